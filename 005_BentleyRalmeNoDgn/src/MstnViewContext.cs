@@ -1,0 +1,371 @@
+using Bentley.RalmeNo.Graphics;
+using Bentley.RalmeNo.LinearGeometry;
+using Bentley.GeometryNET;
+using System;
+using System.Drawing;
+using System.Runtime.CompilerServices;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+
+namespace Bentley.RalmeNo.Dgn
+{
+    public partial class MstnViewContext : IViewContext, ITransformHandler, IDisposable
+    {
+        /// <summary>
+        /// m_popTransformCount counts transforms pushed through ITransformHandler that are not yet
+        /// popped. Cleanup pops all of them, so the native context gets back the transform stack it
+        /// had before.
+        /// </summary>
+        protected unsafe Bentley.DgnPlatform.ElementHandle* m_elem;
+        private unsafe Bentley.DgnPlatform.ViewContext* m_native;
+        private IViewport m_viewport;
+        private IViewDraw m_viewDraw;
+        private MstnDrawGeom m_drawGeom;
+        private int m_popTransformCount;
+
+        /// <summary>
+        /// Wraps a native ViewContext without freeing it. Finalization is suppressed here and
+        /// turned back on only once ViewDraw or DrawGeom creates a child wrapper that needs
+        /// disposing.
+        /// </summary>
+        public unsafe MstnViewContext(Bentley.DgnPlatform.ViewContext* viewContext)
+        {
+            this.m_native = viewContext;
+            this.m_popTransformCount = 0;
+            GC.SuppressFinalize(this);
+        }
+
+        public unsafe MstnViewContext(Bentley.DgnPlatform.ElementHandle* elem, Bentley.DgnPlatform.ViewContext* viewContext) : this(viewContext)
+        {
+            bool flag = false;
+            try
+            {
+                this.m_elem = elem;
+                flag = true;
+            }
+            finally
+            {
+                if (!flag)
+                {
+                    ((IDisposable)this).Dispose();
+                }
+            }
+        }
+
+        private void Cleanup()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+
+        /// <summary>
+        /// Pops transforms first, while the native context is still in use, then disposes the child
+        /// wrappers. Each field is nulled, so a second call does nothing more.
+        /// </summary>
+        private void CleanupImpl()
+        {
+            if (this.m_popTransformCount != 0)
+            {
+                // The loop ends only once each pop has lowered m_popTransformCount.
+                do
+                {
+                    this.PopTransform();
+                }
+                while (this.m_popTransformCount != 0);
+            }
+            IDisposable disposable;
+            IViewport viewport = this.m_viewport;
+            if (viewport != null)
+            {
+                disposable = viewport as IDisposable;
+                if (disposable != null)
+                {
+                    disposable.Dispose();
+                }
+                this.m_viewport = null;
+            }
+            MstnDrawGeom drawGeom = this.m_drawGeom;
+            if (drawGeom != null)
+            {
+                disposable = drawGeom as IDisposable;
+                if (disposable != null)
+                {
+                    disposable.Dispose();
+                }
+                this.m_drawGeom = null;
+            }
+            IViewDraw viewDraw = this.m_viewDraw;
+            if (viewDraw != null)
+            {
+                disposable = viewDraw as IDisposable;
+                if (disposable != null)
+                {
+                    disposable.Dispose();
+                }
+                this.m_viewDraw = null;
+            }
+        }
+
+        unsafe void ITransformHandler.PushTransform(Transform* trfs)
+        {
+            this.m_native->PushTransform(trfs);
+            this.m_popTransformCount = this.m_popTransformCount + 1;
+            GC.KeepAlive(this);
+        }
+
+        /// <summary>
+        /// Pops only transforms recorded by PushTransform. An unmatched pop is ignored and leaves
+        /// transforms pushed elsewhere in place.
+        /// </summary>
+        unsafe void ITransformHandler.PopTransform()
+        {
+            if (this.m_popTransformCount > 0)
+            {
+                this.m_native->PopTransformClip();
+                this.m_popTransformCount = this.m_popTransformCount - 1;
+            }
+            GC.KeepAlive(this);
+        }
+
+        public virtual unsafe IViewDraw ViewDraw
+        {
+            get
+            {
+                if (this.m_viewDraw == null)
+                {
+                    this.m_viewDraw = new MstnViewDraw(this.m_native, this);
+                    // Suppressing before re-registering keeps a single finalization registration
+                    // even when both ViewDraw and DrawGeom are created.
+                    GC.SuppressFinalize(this);
+                    GC.ReRegisterForFinalize(this);
+                }
+                return this.m_viewDraw;
+            }
+        }
+
+        public virtual unsafe IDrawGeom DrawGeom
+        {
+            get
+            {
+                if (this.m_drawGeom == null)
+                {
+                    this.m_drawGeom = new MstnDrawGeom(this.m_native, this);
+                    GC.SuppressFinalize(this);
+                    GC.ReRegisterForFinalize(this);
+                }
+                return this.m_drawGeom;
+            }
+        }
+
+        public virtual unsafe DrawPurpose DrawPurpose
+        {
+            get
+            {
+                // The native draw purpose is cast to DrawPurpose by number, so the two enums must
+                // keep the same numbering.
+                int num = (int)this.m_native->GetDrawPurpose();
+                GC.KeepAlive(this);
+                return (DrawPurpose)num;
+            }
+        }
+
+        public unsafe Bentley.DgnPlatform.ViewContext* NativeViewContext
+        {
+            get
+            {
+                return this.m_native;
+            }
+        }
+
+        /// <summary>
+        /// Picks the first sprite whose width in world units, pixels divided by Viewport.Scale.X,
+        /// is below maxSize. Arrays should therefore run from largest to smallest. Example: a
+        /// 32-pixel sprite at scale 4 is 8 units wide and passes a maxSize of 10.
+        /// </summary>
+        public virtual void DrawSprite(DPoint3d origin, double maxSize, ISprite[] sprite)
+        {
+			ISprite sprite2 = null;
+			DPoint3d t = new DPoint3d(maxSize, maxSize, maxSize);
+			DPoint3d point = t;
+			if ((int)this.DrawPurpose != 20)
+			{
+				int i = 0;
+				if (0 < sprite.Length)
+				{
+					while (i < sprite.Length)
+					{
+						sprite2 = sprite[i];
+						Size size = sprite2.Size;
+						DPoint3d scale = this.Viewport.Scale;
+						double num = (double)size.Width;
+						if (num / scale.X < maxSize)
+						{
+							break;
+						}
+						i++;
+					}
+				}
+				// No sprite small enough, or an empty array: nothing is drawn.
+				if (i == sprite.Length)
+				{
+					return;
+				}
+				point = this.Viewport.Scale;
+			}
+			// Purposes other than 20 and 22 draw the sprite image. Those two draw its outline as a
+			// closed shape instead.
+			if ((int)this.DrawPurpose != 22 && (int)this.DrawPurpose != 20)
+			{
+				DPoint3d scale2 = this.Viewport.Scale;
+				if (scale2.X > point.X * 0.5)
+				{
+					this.ViewDraw.DrawSprite(sprite2, origin, 0);
+				}
+				return;
+			}
+			// Outline corners are the hotspot offset and the sprite size, converted from pixels to
+			// world units by dividing by point.X. Example: hotspot (16,16), size 32x32 and scale 4
+			// give corners from -4 to +4 around origin in X and Y.
+			DPoint3d[] array = new DPoint3d[4];
+			double num2 = -sprite2.HotSpot.X;
+			double num3 = -sprite2.HotSpot.Y;
+			double width = (double)sprite2.Size.Width + num2;
+			double height = (double)sprite2.Size.Height + num3;
+			num2 /= point.X;
+			num3 /= point.X;
+			width /= point.X;
+			height /= point.X;
+			DPoint3d dpoint3d = new DPoint3d(origin.X + num2, origin.Y + num3, origin.Z);
+			array[0] = dpoint3d;
+			DPoint3d dpoint3d2 = new DPoint3d(origin.X + num2, origin.Y + height, origin.Z);
+			array[1] = dpoint3d2;
+			DPoint3d dpoint3d3 = new DPoint3d(origin.X + width, origin.Y + height, origin.Z);
+			array[2] = dpoint3d3;
+			DPoint3d dpoint3d4 = new DPoint3d(origin.X + width, origin.Y + num3, origin.Z);
+			array[3] = dpoint3d4;
+			this.ViewDraw.DrawShape3d(array, true);
+		}
+
+        /// <summary>
+        /// The single sprite goes through the same size check, so a sprite wider than maxSize is
+        /// not drawn.
+        /// </summary>
+        public virtual void DrawSprite(DPoint3d origin, double maxSize, ISprite sprite)
+        {
+            ISprite[] spriteArray = new ISprite[1];
+            spriteArray[0] = sprite;
+            this.DrawSprite(origin, maxSize, spriteArray);
+        }
+
+        [return: MarshalAs(UnmanagedType.U1)]
+        public virtual bool GetUpdateRangeFromRange(DRange3d range, out DRange3d updateRange)
+        {
+            return this.GetUpdateRangeFromRange(range, out updateRange, 1);
+        }
+
+        private unsafe Bentley.DgnPlatform.DgnModelRef* GetRootModel()
+        {
+            Bentley.DgnPlatform.DgnModelRef* modelRefPtr = this.m_native->GetRootModel();
+            GC.KeepAlive(this);
+            return modelRefPtr;
+        }
+
+        public virtual unsafe IElemDisplayParams CurrentDisplayParams
+        {
+            get
+            {
+                // Builds a new wrapper over the native display params on every read.
+                MstnElemDisplayParams params2 = new MstnElemDisplayParams(this.m_native->GetDisplayParamsCP());
+                GC.KeepAlive(this);
+                return params2;
+            }
+        }
+
+        public virtual unsafe void CookDisplayParams()
+        {
+            this.m_native->CookDisplayParams();
+            GC.KeepAlive(this);
+        }
+
+        public virtual unsafe ObjectHiliteState CurrentHiliteState
+        {
+            get
+            {
+                byte num = (byte)this.m_native->GetCurrentHiliteState();
+                GC.KeepAlive(this);
+                return (ObjectHiliteState)num;
+            }
+        }
+
+        public virtual unsafe bool IsViewIndependent
+        {
+            [return: MarshalAs(UnmanagedType.U1)]
+            get
+            {
+                bool flag = this.m_native->IsViewIndependent();
+                GC.KeepAlive(this);
+                return flag;
+            }
+        }
+
+        public virtual unsafe bool Is3dView
+        {
+            [return: MarshalAs(UnmanagedType.U1)]
+            get
+            {
+                bool flag = this.m_native->Is3dView();
+                GC.KeepAlive(this);
+                return flag;
+            }
+        }
+
+        public virtual unsafe bool IsCameraOn
+        {
+            [return: MarshalAs(UnmanagedType.U1)]
+            get
+            {
+                bool flag = this.m_native->IsCameraOn();
+                GC.KeepAlive(this);
+                return flag;
+            }
+        }
+
+        public virtual unsafe void PopTransformClip()
+        {
+            this.m_native->PopTransformClip();
+            GC.KeepAlive(this);
+        }
+
+        public virtual unsafe void SetLocatePriority(int priority)
+        {
+            this.m_native->SetLocatePriority(priority);
+            GC.KeepAlive(this);
+        }
+
+        public virtual unsafe void SetNonSnappable([MarshalAs(UnmanagedType.U1)] bool unsnappable)
+        {
+            this.m_native->SetNonSnappable(unsnappable);
+            GC.KeepAlive(this);
+        }
+
+        [HandleProcessCorruptedStateExceptions]
+        protected virtual void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                this.CleanupImpl();
+            }
+            else
+            {
+                this.Dispose(true);
+                GC.SuppressFinalize(this);
+            }
+        }
+
+        public void Dispose()
+        {
+            this.Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+    }
+}

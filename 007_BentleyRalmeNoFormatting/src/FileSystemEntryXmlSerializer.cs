@@ -1,0 +1,54 @@
+using System;
+using System.Text;
+
+using Bentley.RalmeNo.Objects;
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.RalmeNo.Formatting
+{
+    class FileSystemEntryXmlSerializer : IXmlSerializer
+    {
+        #region IXmlSerializer implementation
+        /// <summary>
+        /// Expects "base64,bool". Input with no comma yields an empty, unfrozen entry; a bad base64
+        /// string or flag text throws.
+        /// </summary>
+        public object Deserialize(object oldValue, string xml)
+        {
+            string[] values = xml.Split(new [] { ',' });
+            string str = string.Empty;
+            bool isFrozen = false;
+            if (values.Length > 1)
+            {
+                // The text was written as UTF-16 bytes and then base64, so commas inside the path
+                // cannot break the split.
+                str = Encoding.Unicode.GetString(Convert.FromBase64String(values[0]));
+                isFrozen = bool.Parse(values[1]);
+            }
+            return new FileSystemEntry(str,isFrozen);
+
+        }
+
+        public string Serialize(object value)
+        {
+            // Held as StringEntry, so only the Value text is written and the frozen state is
+            // replaced by the fixed compatibility suffix.
+            StringEntry entry = value as FileSystemEntry;
+            IECStructValue sValue = value as IECStructValue;
+
+            if (entry != null)
+            {
+                return Convert.ToBase64String(Encoding.Unicode.GetBytes(entry.Value)) + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
+            }
+            else if (sValue != null)
+            {
+                // A struct value is written as its raw string without base64, unlike the entry
+                // branch.
+                return sValue["Value"].StringValue + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
+            }
+
+            return string.Empty;
+        }
+        #endregion
+    }
+}

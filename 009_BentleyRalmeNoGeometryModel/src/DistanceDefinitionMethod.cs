@@ -1,0 +1,13 @@
+namespace Bentley.RalmeNo.GeometryModel
+{
+    public enum DistanceDefinitionMethod
+    {
+        /// <summary>
+        /// EntireElement is zero, so a default value selects the whole element.
+        /// </summary>
+        EntireElement = 0,
+        GivenDistance = 1,
+        GivenLength = 2,
+        Calculated = 3,
+    }
+}

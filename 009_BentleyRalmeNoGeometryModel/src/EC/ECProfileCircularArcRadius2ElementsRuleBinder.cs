@@ -1,0 +1,50 @@
+using Bentley.RalmeNo.Objects;
+using Bentley.ECObjects.Instance;
+
+
+namespace Bentley.RalmeNo.GeometryModel.EC
+{
+    /// <summary>
+    /// Summary description for ECProfileCircularArcRadius2ElementsRuleBinder.
+    /// </summary>
+    public class ECProfileCircularArcRadius2ElementsRuleBinder
+	{
+        #region Framework
+
+        #region Core functions
+
+        /// <summary>
+		/// Name of the EC class.
+		/// </summary>
+		const string m_name = "ProfileCircularArcRadius2ElementsRule";
+
+		/// <summary>
+		/// The EC class.
+		/// </summary>
+		private static ModelLightweightClass m_class;
+
+		/// <summary>
+		/// Gets the class.
+		/// </summary>
+		/// <value>The class.</value>
+		public static ModelLightweightClass Class
+		{
+			get
+			{
+                if (null == m_class)
+                {
+                    // Created once and cached. It derives from the two-element profile curve rule
+                    // class and adds nothing of its own.
+                    m_class = ModelLightweightClass.Create<ProfileCircularArcRadius2ElementsRule>(m_name, ECProfileCurve2ElementsRuleBinder.Class, ProfileCircularArcRadius2ElementsRule.Create);
+                }
+                return m_class;
+			}
+		}	//	Class
+
+        #endregion Core functions
+
+        #endregion Framework
+
+    }   //  ECProfileCircularArcRadius2ElementsRuleBinder
+
+}

@@ -1,0 +1,75 @@
+using Bentley.RalmeNo.Model;
+using Bentley.RalmeNo.Model.EC;
+using Bentley.RalmeNo.Objects;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Lightweight;
+using Bentley.ECObjects.Schema;
+
+
+using Bentley.RalmeNo.Geometry;
+using Bentley.RalmeNo.Geometry.EC;
+using Bentley.RalmeNo.Geometry.ScalableMesh.Rule;
+using Bentley.GeometryNET;
+
+namespace Bentley.RalmeNo.GeometryModel.EC
+    {
+    /// <summary>
+    /// Named set of surface entities, linked to its geometric container through a surface-specific
+    /// relationship.
+    /// </summary>
+    public class ECSurfaceEntityNameSetBinder 
+        {
+        #region Class name: SurfaceEntityNameSet
+        private const string CLASS_SurfaceEntityNameSet = "SurfaceEntityNameSet";
+        #endregion
+
+        #region Accessors: SurfaceEntityNameSet
+        private static ModelLightweightClass m_class;
+        public static ModelLightweightClass Class
+            {
+            get
+                {
+                if (m_class == null)
+                    {
+                    m_class = ModelLightweightClass.Create<SurfaceEntityNameSet>(CLASS_SurfaceEntityNameSet,
+                                                    ECGeometricEntityNameSetBinder.Class, ()=>SurfaceEntityNameSet.Create ());
+                    m_class.SetObjectHolderDelegates (SetObjectHolder, GetObjectHolder);
+                    }
+
+                return m_class;
+                }
+            }
+        /// <summary>
+        /// Gives the container holder only for the forward surface-set relationship; otherwise
+        /// null.
+        /// </summary>
+        private static IObjectHolder GetObjectHolder (object instance, DirectedRelationship relation)
+            {
+            IObjectHolder nameSetHolder = null;
+
+            if (relation.RelationshipClass.Name             == @"GeometricContainer__SurfaceEntityNameSet" &&
+                relation.RelatedDirection                   == RelatedInstanceDirection.Forward)
+                {
+                // The cast to the base set type works because every entity set derives from it.
+                var nameSet = (GeometricEntityNameSet) instance;
+                nameSetHolder = nameSet.GeometricComponentHolder;
+                }
+
+            return nameSetHolder;
+            }
+
+        /// <summary>
+        /// Stores the holder only for the forward surface-set relationship and ignores all others.
+        /// </summary>
+        private static void SetObjectHolder (object instance, DirectedRelationship relation, IObjectHolder holder)
+            {
+            if (relation.RelationshipClass.Name             == @"GeometricContainer__SurfaceEntityNameSet" &&
+                relation.RelatedDirection                   == RelatedInstanceDirection.Forward)
+                {
+                var nameSet = (GeometricEntityNameSet) instance;
+                nameSet.GeometricComponentHolder = holder;
+                }
+            }
+        #endregion
+        }
+    }

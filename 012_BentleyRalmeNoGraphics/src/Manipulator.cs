@@ -1,0 +1,28 @@
+namespace Bentley.RalmeNo.Graphics
+    {
+    /// <summary>
+    /// The purpose of a manipulator draw.
+    /// </summary>
+    public enum ManipulatorDrawPurpose
+        {
+        Unknown = 0,
+        Draw = 1,
+        Pick = 2
+        }
+
+    /// <summary>
+    /// The state of a manipulator draw.
+    /// </summary>
+    public enum ManipulatorDrawState
+        {
+        /// <summary>
+        /// Value 4 is not used; keep ReadOnly at 5 and Passive at 6.
+        /// </summary>
+        Normal = 0,
+        Selected = 1,
+        SelectedInPropertyPane = 2,
+        OverlapTest = 3,
+        ReadOnly = 5,
+        Passive = 6
+        }
+    }

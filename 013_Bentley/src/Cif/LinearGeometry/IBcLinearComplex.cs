@@ -1,0 +1,3 @@
+namespace Bentley.Cif.LinearGeometry
+{
+}

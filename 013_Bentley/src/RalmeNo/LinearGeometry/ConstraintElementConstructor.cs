@@ -1,0 +1,15 @@
+namespace Bentley.RalmeNo.LinearGeometry
+{
+    using Bentley.GeometryNET;
+    using Bentley.Cif.LinearGeometry;
+
+    /// <summary>
+    /// This is a utility class that helps with composing ConstraintElement objects. 
+    /// </summary>
+    public sealed unsafe class ConstraintElementConstructor
+        {
+        private ConstraintElementConstructor()
+            {
+            }
+        }
+}

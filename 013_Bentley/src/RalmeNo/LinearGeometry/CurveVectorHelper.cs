@@ -1,0 +1,15 @@
+namespace Bentley.RalmeNo.LinearGeometry
+    {
+    /// <summary>
+    /// This is a utility class that helps with identifying primitives in Bentley.RalmeNo.LinearGeometry. 
+    /// </summary>
+    public sealed class CurveVectorHelper
+        {
+        /// <summary>
+        /// Default constructor
+        /// </summary>
+        public CurveVectorHelper()
+            {
+            }
+        }
+    }

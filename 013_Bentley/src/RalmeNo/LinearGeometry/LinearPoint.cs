@@ -1,0 +1,6 @@
+using Bentley.RalmeNo.Common;
+using Bentley.GeometryNET;
+
+namespace Bentley.RalmeNo.LinearGeometry
+{
+}

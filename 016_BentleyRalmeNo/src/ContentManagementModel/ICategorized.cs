@@ -1,0 +1,10 @@
+namespace Bentley.RalmeNo.ContentManagementModel
+{
+    public interface ICategorized
+    {
+        /// <summary>
+        /// The category that contains this item.
+        /// </summary>
+        Category ParentCategory { get; }
+    }
+}

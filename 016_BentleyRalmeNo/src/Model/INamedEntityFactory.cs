@@ -1,0 +1,12 @@
+namespace Bentley.RalmeNo.Model
+{
+    public interface INamedEntityFactory
+    {
+        INamedEntity CreateEntity();
+
+        /// <summary>
+        /// Suffix associated with entities this factory creates.
+        /// </summary>
+        string Suffix { get; }
+    }
+}

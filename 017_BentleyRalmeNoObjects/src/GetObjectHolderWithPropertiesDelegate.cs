@@ -1,0 +1,12 @@
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.RalmeNo.Objects
+{
+	/// <summary>
+	/// A Delegate to obtain the IObjectHolderWithProperties handle associoted to the hand parameter; it also provides a copy of it at deepcopy time.
+	/// </summary>
+	/// <param name="instance">The instance of the object.</param>
+	/// <param name="relation">The handle to the directed relationship class.</param>
+	/// <returns>The ObjectHolder with properties.</returns>
+	public delegate IObjectHolderWithProperties GetObjectHolderWithPropertiesDelegate(object instance, DirectedRelationship relation);
+}

@@ -1,0 +1,10 @@
+namespace Bentley.RalmeNo.Objects
+{
+  /// <summary>
+  /// Exposes one wrapped object through Entity, with read access only.
+  /// </summary>
+  public interface IEntityHolder
+  {
+    object Entity { get; }
+  }
+}

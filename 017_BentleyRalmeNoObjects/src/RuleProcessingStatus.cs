@@ -1,0 +1,25 @@
+namespace Bentley.RalmeNo.Objects
+{
+	/// <summary>
+	/// Valid values for the status of a rule processing.
+	/// </summary>
+	public enum RuleProcessingStatus
+	{
+		/// <summary>
+		/// The rule was accepted.
+		/// </summary>
+		Accepted = 0,
+		/// <summary>
+		/// The rule was rejected.
+		/// </summary>
+		Rejected = 1,
+		/// <summary>
+		/// The processing was stopped.
+		/// </summary>
+		Stopped = 2,
+		/// <summary>
+		/// A circular dependency was detected.
+		/// </summary>
+		CircularDependency = 3
+	}
+}

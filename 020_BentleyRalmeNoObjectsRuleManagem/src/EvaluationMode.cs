@@ -1,0 +1,22 @@
+namespace Bentley.RalmeNo.Objects.RuleManagement
+{
+  /// <summary>
+  /// Specify when to evaluate a rule
+  /// </summary>
+  public enum EvaluationMode
+  {
+    /// <summary>
+    /// evaluate whenever any of its interests are impacted
+    /// </summary>
+    Normal,
+    /// <summary>
+    /// evaluate regardless of the interest
+    /// </summary>
+    Always,
+    /// <summary>
+    /// evaluate regardless of the presence of the interest in a transient wave
+    /// (but still require the interest event independently from the wave)
+    /// </summary>
+    NoTransients
+  }
+}

@@ -1,0 +1,76 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Runtime.ExceptionServices;
+using System.Runtime.InteropServices;
+using Bentley.GeoCoordinates;
+
+namespace Bentley.GeoCoordinatesNET
+{
+	public partial class GCSMemberEnumerator : IEnumerator<BaseGCS>
+	{
+		private int m_currentIndex;
+		private BaseGCS m_current;
+		private GCSGroup m_group;
+		private unsafe Library* m_library;
+
+		public unsafe GCSMemberEnumerator(GCSGroup group)
+		{
+			// -1 marks the spot before the first member, so Current stays null until the
+			// enumerator advances.
+			this.m_currentIndex = -1;
+			this.m_current = null;
+			this.m_group = group;
+			this.m_library = (Library*)null;
+		}
+
+		public virtual BaseGCS Current
+		{
+			get
+			{
+				return this.m_current;
+			}
+		}
+
+		object IEnumerator.Current
+		{
+			get
+			{
+				return this.Current;
+			}
+		}
+
+		public virtual void Reset()
+		{
+			this.m_currentIndex = -1;
+			this.m_current = null;
+		}
+
+		private void Destruct()
+		{
+			ReleaseNative();
+		}
+
+		[HandleProcessCorruptedStateExceptions]
+		protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
+		{
+			// Both branches release the same native state, so explicit disposal and finalization
+			// end alike.
+			if (disposing)
+			{
+				ReleaseNative();
+			}
+			else
+			{
+				ReleaseNative();
+			}
+		}
+
+		public void Dispose()
+		{
+			this.Dispose(true);
+			// Native state was just released, so the finalizer need not run.
+			GC.SuppressFinalize(this);
+		}
+	}
+}

@@ -1,0 +1,16 @@
+using Bentley.InRoads.Sdk;
+using Bentley.InRoads.Sdk.Common;
+
+namespace Bentley.InRoads.Sdk.Cogo
+{
+   /// <summary>
+   /// HorizontalCircle class.
+   /// </summary>
+   public class HorizontalCircle : HorizontalElement
+   {
+      /// <summary>
+      /// Stored as int rather than HorizontalCurveType.
+      /// </summary>
+      private int ChordDefinition;
+   }
+}

@@ -1,0 +1,53 @@
+Partial Class DrawBlockGroupForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControlDrawBlockGroup As System.Windows.Forms.TabControl
+    Friend WithEvents TabPageBlocks As System.Windows.Forms.TabPage
+    Friend WithEvents TabPageLocation As System.Windows.Forms.TabPage
+    Friend WithEvents CheckboxEnableDownstreamBlock As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckboxEnableUpstreamBlock As System.Windows.Forms.CheckBox
+    Friend WithEvents DropDownDownstreamBlock As System.Windows.Forms.ComboBox
+    Friend WithEvents DropDownCenterBlock As System.Windows.Forms.ComboBox
+    Friend WithEvents DropDownUpstreamBlock As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonDrawBlockGroup As System.Windows.Forms.Button
+    Friend WithEvents DropDownUpstreamBlockPlacement As System.Windows.Forms.ComboBox
+    Friend WithEvents DropDownDownstreamBlockPlacement As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelUpstreamBlockSpacing As System.Windows.Forms.Label
+    Friend WithEvents LabelUpstreamBlockOffset As System.Windows.Forms.Label
+    Friend WithEvents TextBoxDownStreamBlockOffset As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxDownstreamBlockSpacing As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxCenterBlockOffset As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxUpstreamBlockSpacing As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxUpstreamBlockOffset As System.Windows.Forms.TextBox
+    Friend WithEvents LabelDownstreamBlockOffset As System.Windows.Forms.Label
+    Friend WithEvents LabelDownstreamBlockSpacing As System.Windows.Forms.Label
+    Friend WithEvents LabelCenterBlockOffset As System.Windows.Forms.Label
+    Friend WithEvents PictureBoxDownStreamBlock As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBoxCenterBlock As System.Windows.Forms.PictureBox
+    Friend WithEvents PictureBoxUpstreamBlock As System.Windows.Forms.PictureBox
+    Friend WithEvents TextBoxEndPointBufferDistance As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxBeginPointBufferDistance As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxEndPoint As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxBeginPoint As System.Windows.Forms.TextBox
+    Friend WithEvents LabelAngle As System.Windows.Forms.Label
+    Friend WithEvents LabelEndPointBufferDistance As System.Windows.Forms.Label
+    Friend WithEvents LabelEndPoint As System.Windows.Forms.Label
+    Friend WithEvents LabelBeginPointBufferDistance As System.Windows.Forms.Label
+    Friend WithEvents LabelBeginPoint As System.Windows.Forms.Label
+    Friend WithEvents DropDownJustification As System.Windows.Forms.ComboBox
+    Friend WithEvents DropDownBlockToJustify As System.Windows.Forms.ComboBox
+    Friend WithEvents DropDownAngleOrientation As System.Windows.Forms.ComboBox
+    Friend WithEvents TextBoxAngle As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxSpacingAmount As System.Windows.Forms.TextBox
+    Friend WithEvents DropDownSpacing As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonBrowseForDownstreamBlock As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseForCenterBlock As System.Windows.Forms.Button
+    Friend WithEvents ButtonBrowseForUpstreamBlock As System.Windows.Forms.Button
+    Friend WithEvents ButtonSelectEntity As System.Windows.Forms.Button
+    Friend WithEvents DropDownEntityType As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonSelectBeginPoint As System.Windows.Forms.Button
+    Friend WithEvents ButtonSelectEndPoint As System.Windows.Forms.Button
+    Friend WithEvents LabelEntitySelected As System.Windows.Forms.Label
+    Friend WithEvents GroupBoxSelectEntity As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBoxBlockPlacementRange As System.Windows.Forms.GroupBox
+End Class

@@ -1,0 +1,50 @@
+Partial Class DrawBlockGroupForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabControlDrawBlockGroup As TabControl
+    Friend WithEvents TabPageBlocks As TabPage
+    Friend WithEvents TabPageLocation As TabPage
+    Friend WithEvents CheckboxEnableDownstreamBlock As CheckBox
+    Friend WithEvents CheckboxEnableUpstreamBlock As CheckBox
+    Friend WithEvents DropDownDownstreamBlock As ComboBox
+    Friend WithEvents DropDownCenterBlock As ComboBox
+    Friend WithEvents DropDownUpstreamBlock As ComboBox
+    Friend WithEvents ButtonDrawBlockGroup As Button
+    Friend WithEvents DropDownUpstreamBlockPlacement As ComboBox
+    Friend WithEvents DropDownDownstreamBlockPlacement As ComboBox
+    Friend WithEvents LabelUpstreamBlockSpacing As Label
+    Friend WithEvents LabelUpstreamBlockOffset As Label
+    Friend WithEvents TextBoxDownStreamBlockOffset As TextBox
+    Friend WithEvents TextBoxDownstreamBlockSpacing As TextBox
+    Friend WithEvents TextBoxCenterBlockOffset As TextBox
+    Friend WithEvents TextBoxUpstreamBlockSpacing As TextBox
+    Friend WithEvents TextBoxUpstreamBlockOffset As TextBox
+    Friend WithEvents LabelDownstreamBlockOffset As Label
+    Friend WithEvents LabelDownstreamBlockSpacing As Label
+    Friend WithEvents LabelCenterBlockOffset As Label
+    Friend WithEvents PictureBoxDownStreamBlock As PictureBox
+    Friend WithEvents PictureBoxCenterBlock As PictureBox
+    Friend WithEvents PictureBoxUpstreamBlock As PictureBox
+    Friend WithEvents TextBoxEndPointBufferDistance As TextBox
+    Friend WithEvents TextBoxBeginPointBufferDistance As TextBox
+    Friend WithEvents TextBoxEndPoint As TextBox
+    Friend WithEvents TextBoxBeginPoint As TextBox
+    Friend WithEvents LabelAngle As Label
+    Friend WithEvents LabelEndPointBufferDistance As Label
+    Friend WithEvents LabelEndPoint As Label
+    Friend WithEvents LabelBeginPointBufferDistance As Label
+    Friend WithEvents LabelBeginPoint As Label
+    Friend WithEvents DropDownJustification As ComboBox
+    Friend WithEvents DropDownBlockToJustify As ComboBox
+    Friend WithEvents DropDownAngleOrientation As ComboBox
+    Friend WithEvents TextBoxAngle As TextBox
+    Friend WithEvents TextBoxSpacingAmount As TextBox
+    Friend WithEvents DropDownSpacing As ComboBox
+    Friend WithEvents ButtonBrowseForDownstreamBlock As Button
+    Friend WithEvents ButtonBrowseForCenterBlock As Button
+    Friend WithEvents ButtonBrowseForUpstreamBlock As Button
+    Friend WithEvents ButtonSelectEntity As Button
+    Friend WithEvents DropDownEntityType As ComboBox
+    Friend WithEvents ButtonSelectBeginPoint As Button
+    Friend WithEvents ButtonSelectEndPoint As Button
+End Class

@@ -1,0 +1,10 @@
+namespace PELTELIN.CADD.Standards.Core.Domain
+{
+    /// <summary>
+    /// LevelNumber is text here but an int in MsLevelXmlData, so mapping between them must convert.
+    /// </summary>
+    public class MsLevelData : LevelData
+    {
+        public virtual string LevelNumber { get; set; } // e.g. 63:0001
+    }
+}

@@ -1,0 +1,63 @@
+Imports System.Windows.Controls
+
+Imports Autodesk
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Geometry
+
+Imports autoCADApplication = Autodesk.AutoCAD.ApplicationServices.Core.Application
+Imports Autodesk.Civil.ApplicationServices
+Imports Autodesk.Civil.DatabaseServices
+Imports Autodesk.Civil
+
+Public Class Utilities
+    Public Shared Function GetListOfAlignmentNames() As List(Of String)
+        Dim db As Database = autoCADApplication.DocumentManager.MdiActiveDocument.Database
+        Dim civ3Doc As CivilDocument = CivilApplication.ActiveDocument
+        Dim alnIDs As ObjectIdCollection
+        Dim alignmentNames As New List(Of String)
+        ' "None" is always at index 0, so the list holds one more entry than there are alignments.
+        alignmentNames.Add("None")
+
+        ' The transaction is only used for reading; disposing it without a commit changes nothing.
+        Using tr As Transaction = db.TransactionManager.StartTransaction
+            alnIDs = civ3Doc.GetAlignmentIds
+            For Each id As ObjectId In alnIDs
+                Dim alnEnt As Autodesk.Civil.DatabaseServices.Alignment = tr.GetObject(id, OpenMode.ForRead)
+                alignmentNames.Add(alnEnt.Name)
+            Next
+        End Using
+
+        Return alignmentNames
+    End Function
+
+    ''' <summary>
+    ''' Returns Nothing when no alignment matches. The name must not be Nothing, because ToLower is
+    ''' called on it.
+    ''' </summary>
+    Public Shared Function GetAlignmentByName(ByVal name As String) As Alignment
+        Dim db As Database = autoCADApplication.DocumentManager.MdiActiveDocument.Database
+        Dim civ3Doc As CivilDocument = CivilApplication.ActiveDocument
+        Dim alignment As Alignment = Nothing
+
+        Using tr As Transaction = db.TransactionManager.StartTransaction
+            Dim alnIDs As ObjectIdCollection = civ3Doc.GetAlignmentIds
+            For Each id As ObjectId In alnIDs
+                Dim evalignment As Alignment = tr.GetObject(id, OpenMode.ForRead)
+                ' The match ignores case, so with names that differ only in case, the first one in
+                ' the ID collection wins.
+                If name.ToLower = evalignment.Name.ToLower Then
+                    alignment = evalignment
+                    Exit For
+                End If
+            Next
+            tr.Commit()
+        End Using
+
+        Return alignment
+
+    End Function
+End Class

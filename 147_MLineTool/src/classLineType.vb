@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members, and GetAllLineTypes returns Nothing.
+''' </summary>
+Public Class classLineType
+End Class

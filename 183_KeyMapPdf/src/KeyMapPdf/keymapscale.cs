@@ -1,0 +1,7 @@
+namespace KeyMapPdf
+{
+    class KeyMapScale
+    {
+        public int Value;
+    }
+}

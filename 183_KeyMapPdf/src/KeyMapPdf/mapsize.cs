@@ -1,0 +1,7 @@
+namespace KeyMapPdf
+{
+    class MapSize
+    {
+        public double Inches;
+    }
+}

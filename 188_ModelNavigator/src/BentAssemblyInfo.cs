@@ -1,0 +1,1 @@
+[assembly: System.Reflection.AssemblyVersion("2025.8.29.0")]

@@ -1,0 +1,16 @@
+using System;
+using System.Reflection;
+
+namespace BRIVABEX.Versioning
+{
+	public class VersionInformation
+	{
+		public static string GetFullVersion()
+		{
+			Version v = Assembly.GetExecutingAssembly().GetName().Version;
+			string str = string.Format("{0:00}.{1:00}.{2:00}", v.Major, v.Minor, v.Build);
+
+			return str;
+		}
+	}
+}

@@ -1,0 +1,57 @@
+Partial Class frmSuperSection
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents tabPageDraw As System.Windows.Forms.TabControl
+    Friend WithEvents tbPageSlab As System.Windows.Forms.TabPage
+    Friend WithEvents tbPageReinforcing As System.Windows.Forms.TabPage
+    Friend WithEvents tbPageBeams As System.Windows.Forms.TabPage
+    Friend WithEvents tbPageLabels As System.Windows.Forms.TabPage
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmdExit As System.Windows.Forms.Button
+    Friend WithEvents cmdDraw As System.Windows.Forms.Button
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents cboxDimensions As System.Windows.Forms.ComboBox
+    Friend WithEvents cboxSection As System.Windows.Forms.ComboBox
+    Friend WithEvents rbEmpirical As System.Windows.Forms.RadioButton
+    Friend WithEvents rbTraditional As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtReinforcingTemperature As System.Windows.Forms.TextBox
+    Friend WithEvents txtReinforcingBottomCover As System.Windows.Forms.TextBox
+    Friend WithEvents txtReinforcingTopCover As System.Windows.Forms.TextBox
+    Friend WithEvents lblContinuity As System.Windows.Forms.Label
+    Friend WithEvents lblBottom As System.Windows.Forms.Label
+    Friend WithEvents lblTop As System.Windows.Forms.Label
+    Friend WithEvents cboxReinforcingContinuity As System.Windows.Forms.ComboBox
+    Friend WithEvents gbDiaphragmReinforcing As System.Windows.Forms.GroupBox
+    Friend WithEvents cboxReinforcingDistribution As System.Windows.Forms.ComboBox
+    Friend WithEvents cboxReinforcingMain As System.Windows.Forms.ComboBox
+    Friend WithEvents lblDistBarSize As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents cbCantileverBars As System.Windows.Forms.CheckBox
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents txtDiaphragmVerticalSpacing As System.Windows.Forms.TextBox
+    Friend WithEvents txtDiaphragmHorizontalSpacing As System.Windows.Forms.TextBox
+    Friend WithEvents cbDrawDiaphragmReinforcing As System.Windows.Forms.CheckBox
+    Friend WithEvents cbDrawDeckReinforcing As System.Windows.Forms.CheckBox
+    Friend WithEvents txtDiaphragmBottomCover As System.Windows.Forms.TextBox
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents txtSkewAngle As System.Windows.Forms.TextBox
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents cbDrawDiaphragmConcrete As System.Windows.Forms.CheckBox
+    Friend WithEvents gbBeamDefinition As System.Windows.Forms.GroupBox
+    Friend WithEvents lblMainBeams As System.Windows.Forms.Label
+    Friend WithEvents cboxMainBeams As System.Windows.Forms.ComboBox
+    Friend WithEvents rbSteelGirder As System.Windows.Forms.RadioButton
+    Friend WithEvents rbFLBulbT As System.Windows.Forms.RadioButton
+    Friend WithEvents rbAASHTO As System.Windows.Forms.RadioButton
+    Friend WithEvents txtNumberOfBeams As System.Windows.Forms.TextBox
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents txtLeftBeamOffset As System.Windows.Forms.TextBox
+End Class

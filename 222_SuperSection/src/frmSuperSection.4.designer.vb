@@ -1,0 +1,54 @@
+Partial Class frmSuperSection
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label40 As System.Windows.Forms.Label
+    Friend WithEvents Label28 As System.Windows.Forms.Label
+    Friend WithEvents cbConstantBeamSpacing As System.Windows.Forms.CheckBox
+    Friend WithEvents cboxMedianBarrier As System.Windows.Forms.ComboBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents txtRightBeamOffset As System.Windows.Forms.TextBox
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents txtSlabThicknessAtCL As System.Windows.Forms.TextBox
+    Friend WithEvents lblSlabThicknessAtCL As System.Windows.Forms.Label
+    Private WithEvents lblRightFasciaBeam As System.Windows.Forms.Label
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents lblToolTip As System.Windows.Forms.Label
+    Friend WithEvents pbSlab As System.Windows.Forms.PictureBox
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MicroStationSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PreferenceFileLoctaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents cmdDGNFilename As System.Windows.Forms.Button
+    Friend WithEvents txtDestinationPath As System.Windows.Forms.TextBox
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents tabPageBeam As System.Windows.Forms.TabControl
+    Friend WithEvents TabLeftBeamPage As System.Windows.Forms.TabPage
+    Friend WithEvents TabMainBeamPage As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents lblLeftTopFlangeWidth As System.Windows.Forms.Label
+    Friend WithEvents txtLeftTopFlangeWidth As System.Windows.Forms.TextBox
+    Friend WithEvents lblLeftTopFlangeThickness As System.Windows.Forms.Label
+    Friend WithEvents txtLeftSlabThicknessAtCL As System.Windows.Forms.TextBox
+    Friend WithEvents txtLeftTopFlangeThickness As System.Windows.Forms.TextBox
+    Friend WithEvents lblLeftSlabThicknessAtCL As System.Windows.Forms.Label
+    Friend WithEvents lblLeftWebHeight As System.Windows.Forms.Label
+    Friend WithEvents txtLeftBottomFlangeThickness As System.Windows.Forms.TextBox
+    Friend WithEvents txtLeftWebHeight As System.Windows.Forms.TextBox
+    Friend WithEvents lblLeftBottomFlangeThickness As System.Windows.Forms.Label
+    Friend WithEvents lblLeftWebThickness As System.Windows.Forms.Label
+    Friend WithEvents txtLeftBottomFlangeWidth As System.Windows.Forms.TextBox
+    Friend WithEvents txtLeftWebThickness As System.Windows.Forms.TextBox
+    Friend WithEvents lblLeftBottomFlangeWidth As System.Windows.Forms.Label
+    Friend WithEvents lblRightTopFlangeWidth As System.Windows.Forms.Label
+    Friend WithEvents txtRightTopFlangeWidth As System.Windows.Forms.TextBox
+    Friend WithEvents lblRightTopFlangeThickness As System.Windows.Forms.Label
+    Friend WithEvents txtRightSlabThicknessAtCL As System.Windows.Forms.TextBox
+    Friend WithEvents txtRightTopFlangeThickness As System.Windows.Forms.TextBox
+    Friend WithEvents lblRightSlabThicknessAtCL As System.Windows.Forms.Label
+    Friend WithEvents lblRightWebHeight As System.Windows.Forms.Label
+    Friend WithEvents txtRightBottomFlangeThickness As System.Windows.Forms.TextBox
+    Friend WithEvents txtRightWebHeight As System.Windows.Forms.TextBox
+    Friend WithEvents lblRightBottomFlangeThickness As System.Windows.Forms.Label
+    Friend WithEvents lblRightWebThickness As System.Windows.Forms.Label
+End Class

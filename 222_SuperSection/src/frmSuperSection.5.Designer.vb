@@ -1,0 +1,55 @@
+Partial Class frmSuperSection
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents txtRightBottomFlangeWidth As System.Windows.Forms.TextBox
+    Friend WithEvents txtRightWebThickness As System.Windows.Forms.TextBox
+    Friend WithEvents lblRightBottomFlangeWidth As System.Windows.Forms.Label
+    Friend WithEvents cmdRightCopyLeft As System.Windows.Forms.Button
+    Friend WithEvents cmdMainCopyLeft As System.Windows.Forms.Button
+    Friend WithEvents cbRightRaisedSidewalk As System.Windows.Forms.CheckBox
+    Friend WithEvents cbLeftRaisedSidewalk As System.Windows.Forms.CheckBox
+    Friend WithEvents cboxContinuityBarSize As System.Windows.Forms.ComboBox
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents gbLongitudinal As System.Windows.Forms.GroupBox
+    Friend WithEvents gbTransverse As System.Windows.Forms.GroupBox
+    Friend WithEvents gbContinuity As System.Windows.Forms.GroupBox
+    Friend WithEvents rbLongitudinalNumberOfBars As System.Windows.Forms.RadioButton
+    Friend WithEvents rbLongitudinalBarSpacing As System.Windows.Forms.RadioButton
+    Friend WithEvents cboxLongitudinalBars As System.Windows.Forms.ComboBox
+    Friend WithEvents Label18 As System.Windows.Forms.Label
+    Friend WithEvents gbDistribution As System.Windows.Forms.GroupBox
+    Friend WithEvents txtDistributionSpacing As System.Windows.Forms.TextBox
+    Friend WithEvents lblDistributionSpacing As System.Windows.Forms.Label
+    Friend WithEvents rbDistributionProportionalSpacing As System.Windows.Forms.RadioButton
+    Friend WithEvents rbDistributionUniformSpacing As System.Windows.Forms.RadioButton
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents cboxLeftSidewalkCurb As System.Windows.Forms.ComboBox
+    Friend WithEvents Label25 As System.Windows.Forms.Label
+    Friend WithEvents cboxRightSidewalkCurb As System.Windows.Forms.ComboBox
+    Friend WithEvents SaveAsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents txtDeckWidth As System.Windows.Forms.TextBox
+    Friend WithEvents Label47 As System.Windows.Forms.Label
+    Friend WithEvents Label51 As Label
+    Friend WithEvents pbBeams As PictureBox
+    Friend WithEvents lblBeamTooltip As Label
+    Friend WithEvents JunkToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Junk2ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Label50 As Label
+    Friend WithEvents txtLeftCopingCover As TextBox
+    Friend WithEvents Label53 As Label
+    Friend WithEvents txtRightCopingCover As TextBox
+    Friend WithEvents Label56 As Label
+    Friend WithEvents txtLeftCopingSteelCover As TextBox
+    Friend WithEvents Label57 As Label
+    Friend WithEvents txtRightCopingSteelCover As TextBox
+    Friend WithEvents cbDrawBeam As CheckBox
+    Friend WithEvents cbFlatSlab As CheckBox
+    Friend WithEvents cbBeamDimensions As CheckBox
+    Friend WithEvents cbDeckDimensions As CheckBox
+    Friend WithEvents cbDiaprhagmType As CheckBox
+    Friend WithEvents btnUserConfig As Button
+    Friend WithEvents txtUserConfig As TextBox
+    Friend WithEvents Label59 As Label
+    Friend WithEvents mtnUstationLocation As Button
+    Friend WithEvents txtUstation As TextBox
+End Class
