@@ -1,4 +1,3 @@
-using PELTELIN_MDI = FDOTCADDCommon.MetadataInterface;
 
 namespace PlanSetManager
 {
