@@ -1,9 +1,14 @@
+''' <summary>
+''' How XMLGroupBy regroups the points: all in one group, by feature code, by the point groups the
+''' file already has, by the description code (the text before the first tab of desc), or by
+''' point group and feature code together.
+''' </summary>
 Public Enum GroupBy
-    None = 0
-    Name = 1
-    Code = 2
-    Role = 3
-    Zone = 4
+    UNGROUPED = 0
+    FEATURECODE = 1
+    POINTGROUP = 2
+    DESCCODE = 3
+    FEATUREPOINTGROUP = 4
 End Enum
 
 Public Class PointValue
