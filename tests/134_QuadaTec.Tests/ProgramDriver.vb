@@ -1,0 +1,163 @@
+Imports System.CodeDom.Compiler
+Imports System.IO
+
+' Runs a WinForms program of this tree in its own process, from its own entry point, and drives
+' its main form once it is open: the program's own start, and room for handlers that call End.
+' Actions: "click:Name" (a button, menu or tool-strip item of the form), "call:Method" (a handler
+' of the form, called with Nothing and EventArgs.Empty), "print:Name" (the Text of a control or
+' item, a list's items), "wait:ms". After the actions the driver prints "DRIVER DONE" and exits
+' with code 3, so a program that ended itself shows as exit code 0 without that line.
+Public Module ProgramDriver
+
+    Private Const Source As String = "
+using System; using System.Reflection; using System.Windows.Forms; using System.Linq;
+static class Driver {
+  static object Member(object o, string name) {
+    var t = o.GetType(); var f = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.FlattenHierarchy;
+    for (var b = t; b != null; b = b.BaseType) {
+      var p = b.GetProperty(name, f); if (p != null && p.GetIndexParameters().Length == 0) return p.GetValue(o, null);
+      var fi = b.GetField(name, f); if (fi != null) return fi.GetValue(o);
+    }
+    return null;
+  }
+  static void Act(Form form, string a) {
+    int i = a.IndexOf(':'); string verb = a.Substring(0, i), name = a.Substring(i + 1);
+    if (verb == ""wait"") { var end = DateTime.Now.AddMilliseconds(int.Parse(name)); while (DateTime.Now < end) { Application.DoEvents(); System.Threading.Thread.Sleep(20); } return; }
+    if (verb == ""call"") {
+      var m = form.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic);
+      m.Invoke(form, m.GetParameters().Length == 0 ? null : new object[] { null, EventArgs.Empty }); return;
+    }
+    object c = Member(form, name);
+    if (c == null) throw new Exception(""no member "" + name);
+    if (verb == ""click"") {
+      if (c is ToolStripItem) ((ToolStripItem)c).PerformClick();
+      else if (c is Button) ((Button)c).PerformClick();
+      else c.GetType().GetMethod(""OnClick"", BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null).Invoke(c, new object[] { EventArgs.Empty });
+    } else if (verb == ""print"") {
+      if (c is ListView) foreach (ListViewItem it in ((ListView)c).Items) Console.WriteLine(name + ""[]="" + it.Text + (it.Selected ? "" (selected)"" : """") + (it.Checked ? "" (checked)"" : """"));
+      else if (c is ListBox) foreach (object it in ((ListBox)c).Items) Console.WriteLine(name + ""[]="" + it);
+      else if (c is CheckBox) Console.WriteLine(name + ""="" + ((CheckBox)c).Checked);
+      else Console.WriteLine(name + ""="" + (c is Control ? ((Control)c).Text : c is ToolStripItem ? ((ToolStripItem)c).Text : c.ToString()));
+    }
+  }
+  [STAThread] static int Main(string[] args) {
+    var asm = Assembly.LoadFrom(args[0]);
+    bool busy = false;
+    Application.Idle += delegate {
+      if (busy || Application.OpenForms.Count == 0) return;
+      busy = true;
+      try { var form = Application.OpenForms[0]; foreach (var a in args.Skip(1)) { Act(form, a); Console.Out.Flush(); } }
+      catch (Exception e) { Console.WriteLine(""DRIVER ERROR "" + (e.InnerException ?? e)); Console.Out.Flush(); Environment.Exit(4); }
+      Console.WriteLine(""DRIVER DONE""); Console.Out.Flush(); Environment.Exit(3);
+    };
+    var main = asm.EntryPoint;
+    main.Invoke(null, main.GetParameters().Length == 0 ? null : new object[] { new string[0] });
+    return 5;
+  }
+}"
+
+    ''' <summary>
+    ''' Compiles the driver (mcs through CodeDom) beside the program, with the program's own config
+    ''' (its binding redirects) as the driver's, and returns its path.
+    ''' </summary>
+    Private Function DriverExe(exe As String) As String
+        Dim driver = Path.Combine(Path.GetDirectoryName(exe), Path.GetFileNameWithoutExtension(exe) & ".driver.exe")
+        If File.Exists(exe & ".config") Then File.Copy(exe & ".config", driver & ".config", True)
+        If File.Exists(driver) Then Return driver
+        Dim params As New CompilerParameters(New String() {"System.dll", "System.Core.dll", "System.Windows.Forms.dll", "System.Drawing.dll"}, driver)
+        params.GenerateExecutable = True
+        Dim results = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(params, Source)
+        If results.Errors.HasErrors Then Throw New Exception(String.Join(vbLf, results.Errors.Cast(Of CompilerError)().Select(Function(e) e.ToString())))
+        Return driver
+    End Function
+
+    Public Class Outcome
+        Public ExitCode As Integer
+        Public Output As String
+        Public Function Line(prefix As String) As String
+            For Each l In Output.Split(ChrW(10))
+                If l.StartsWith(prefix & "=") Then Return l.Substring(prefix.Length + 1).TrimEnd(ChrW(13))
+            Next
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Runs the program at exe with the environment given (name, value pairs; PWD is also its
+    ''' working folder) and the actions.
+    ''' </summary>
+    Public Function Run(exe As String, env As IDictionary(Of String, String), timeoutMs As Integer, ParamArray actions As String()) As Outcome
+        Dim psi As New ProcessStartInfo("mono", """" & DriverExe(exe) & """ """ & exe & """ " & String.Join(" ", actions.Select(Function(a) """" & a & """")))
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.RedirectStandardError = True
+        psi.WorkingDirectory = If(env IsNot Nothing AndAlso env.ContainsKey("PWD"), env("PWD"), Path.GetDirectoryName(exe))
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        If env IsNot Nothing Then
+            For Each kv In env
+                psi.EnvironmentVariables(kv.Key) = kv.Value
+            Next
+        End If
+        Using p = Process.Start(psi)
+            Dim outTask = p.StandardOutput.ReadToEndAsync()
+            Dim errTask = p.StandardError.ReadToEndAsync()
+            If Not p.WaitForExit(timeoutMs) Then
+                p.Kill()
+                p.WaitForExit()
+                Throw New TimeoutException("program did not finish: " & outTask.Result & errTask.Result)
+            End If
+            p.WaitForExit()
+            Return New Outcome With {.ExitCode = p.ExitCode, .Output = outTask.Result & errTask.Result}
+        End Using
+    End Function
+
+    ''' <summary>Path of the part's program, built beside the tests (the project reference copies it).</summary>
+    Public Function PartExe(exeName As String) As String
+        Return Path.Combine(Path.GetDirectoryName(GetType(ProgramDriver).Assembly.Location), exeName)
+    End Function
+
+    Private _registry As String
+
+    ''' <summary>
+    ''' The registry of these tests: Mono keeps HKEY_LOCAL_MACHINE in files under MONO_REGISTRY_PATH,
+    ''' read once a process, so the test process and the programs it starts share one temp folder.
+    ''' </summary>
+    Public Function RegistryPath() As String
+        If _registry Is Nothing Then
+            _registry = TempDir("registry")
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", _registry)
+        End If
+        Return _registry
+    End Function
+
+    ''' <summary>
+    ''' Sets a value under HKEY_LOCAL_MACHINE in the tests' registry and writes it out at once (Mono
+    ''' writes its registry files lazily), so a program started next reads it.
+    ''' </summary>
+    Public Sub SetMachineValue(subKey As String, name As String, value As Object)
+        RegistryPath()
+        Using k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(subKey)
+            k.SetValue(name, value)
+            k.Flush()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Makes the shell's way of opening url record it: Mono starts a URL as a file path under the
+    ''' working folder, so an executable script there, at the URL's path, stands for the browser and
+    ''' writes what it was started as into log.
+    ''' </summary>
+    Public Sub RecordUrl(cwd As String, url As String, log As String)
+        Dim target = Path.Combine(cwd, url.Replace("://", ":/").Replace("/"c, Path.DirectorySeparatorChar))
+        Directory.CreateDirectory(Path.GetDirectoryName(target))
+        File.WriteAllText(target, "#!/bin/sh" & vbLf & "echo ""$0 $@"" >> '" & log & "'" & vbLf)
+        Process.Start("chmod", "+x """ & target & """").WaitForExit()
+    End Sub
+
+    ''' <summary>A fresh temp folder.</summary>
+    Public Function TempDir(name As String) As String
+        Dim d = Path.Combine(Path.GetTempPath(), name & "." & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+End Module
