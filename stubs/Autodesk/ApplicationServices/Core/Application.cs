@@ -1,0 +1,60 @@
+// Stand-in for Autodesk.AutoCAD.ApplicationServices.Core.Application: the host application itself: its
+// documents, system variables and quit event. The running program (stubs/acad) ends a session through
+// AutodeskHost.HostSession.Quit, which raises QuitWillStart.
+using System;
+using System.Collections.Generic;
+using AutodeskHost;
+
+namespace Autodesk.AutoCAD.ApplicationServices.Core
+{
+    public static class Application
+    {
+        private static readonly Dictionary<string, object> systemVariables = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
+        {
+            { "FILEDIA", (short)1 },
+            { "CMDECHO", (short)1 },
+            { "ACADVER", "24.3s (stand-in)" },
+            { "PRODUCT", "AutoCAD" },
+        };
+
+        public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
+
+        public static event EventHandler QuitWillStart;
+        public static event EventHandler BeginQuit;
+
+        internal static void RaiseQuit()
+        {
+            BeginQuit?.Invoke(null, EventArgs.Empty);
+            QuitWillStart?.Invoke(null, EventArgs.Empty);
+        }
+
+        /// <summary>Prints the alert (the host shows it in a box and waits for OK).</summary>
+        public static void ShowAlertDialog(string message) => HostConsole.WriteLine("** " + message);
+
+        /// <summary>Host variables; DWGNAME, DWGPREFIX and CLAYER come from the active drawing.</summary>
+        public static object GetSystemVariable(string name)
+        {
+            var doc = DocumentManager.MdiActiveDocument;
+            switch (name.ToUpperInvariant())
+            {
+                case "DWGNAME": return doc == null ? "" : System.IO.Path.GetFileName(doc.Name);
+                case "DWGPREFIX": return doc == null ? "" : System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(doc.Name)) + System.IO.Path.DirectorySeparatorChar;
+                case "CLAYER": return doc == null ? "0" : ((Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord)doc.Database.Clayer.Target)?.Name ?? "0";
+            }
+            if (systemVariables.TryGetValue(name, out var v)) return v;
+            throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput, "eInvalidInput: unknown system variable " + name);
+        }
+
+        public static void SetSystemVariable(string name, object value)
+        {
+            if (string.Equals(name, "CLAYER", StringComparison.OrdinalIgnoreCase))
+            {
+                var db = DocumentManager.MdiActiveDocument?.Database;
+                var lt = (Autodesk.AutoCAD.DatabaseServices.LayerTable)db.LayerTableId.Target;
+                db.Clayer = lt[Convert.ToString(value)];
+                return;
+            }
+            systemVariables[name] = value;
+        }
+    }
+}

@@ -1,0 +1,35 @@
+// Stand-in for Autodesk.AutoCAD.ApplicationServices.Document: an open drawing with its database and editor.
+using System.Collections;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.EditorInput;
+
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public sealed class Document
+    {
+        internal Document(Database database, string name)
+        {
+            Database = database;
+            Name = name;
+            Editor = new Editor(this);
+        }
+
+        public Database Database { get; }
+        public Editor Editor { get; }
+        /// <summary>The drawing's file path (or "DrawingN.dwg" until saved).</summary>
+        public string Name { get; internal set; }
+        public bool IsReadOnly { get; internal set; }
+        public bool IsActive => Core.Application.DocumentManager.MdiActiveDocument == this;
+        public Hashtable UserData { get; } = new Hashtable();
+
+        public DocumentLock LockDocument() => new DocumentLock();
+
+        public void CloseAndDiscard() => Core.Application.DocumentManager.Remove(this);
+
+        public void CloseAndSave(string fileName)
+        {
+            Database.SaveAs(fileName, DwgVersion.Current);
+            Core.Application.DocumentManager.Remove(this);
+        }
+    }
+}

@@ -1,0 +1,11 @@
+// Stand-in for Autodesk.Civil.Settings.SettingsDrawing: the drawing settings (units and zone among them).
+using Autodesk.AutoCAD.DatabaseServices;
+
+namespace Autodesk.Civil.Settings
+{
+    public sealed class SettingsDrawing
+    {
+        internal SettingsDrawing(Database db) { UnitZoneSettings = new SettingsUnitZone(db); }
+        public SettingsUnitZone UnitZoneSettings { get; }
+    }
+}

@@ -1,0 +1,62 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.Entity: a drawable object with layer, colour, line type,
+// line weight and visibility, owned by a block table record (model space, paper space or a block).
+using Autodesk.AutoCAD.Colors;
+using Autodesk.AutoCAD.Geometry;
+using AutodeskHost;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public abstract class Entity : DBObject
+    {
+        private string layer = "0";
+        private Color color = Color.FromColorIndex(ColorMethod.ByLayer, 256);
+        private LineWeight lineWeight = LineWeight.ByLayer;
+        private string linetype = "ByLayer";
+        private double linetypeScale = 1.0;
+        private bool visible = true;
+
+        public string Layer { get => layer; set { RecordChange(); layer = value; } }
+        public Color Color { get => color; set { RecordChange(); color = value; } }
+        public LineWeight LineWeight { get => lineWeight; set { RecordChange(); lineWeight = value; } }
+        public string Linetype { get => linetype; set { RecordChange(); linetype = value; } }
+        public double LinetypeScale { get => linetypeScale; set { RecordChange(); linetypeScale = value; } }
+        public bool Visible { get => visible; set { RecordChange(); visible = value; } }
+
+        [HostTransient]
+        public ObjectId LayerId
+        {
+            get
+            {
+                if (database == null) return ObjectId.Null;
+                var lt = (LayerTable)database.LayerTableId.Target;
+                return lt.Has(layer) ? lt[layer] : ObjectId.Null;
+            }
+            set { Layer = ((SymbolTableRecord)value.Target).Name; }
+        }
+
+        [HostTransient]
+        public short ColorIndex
+        {
+            get => color.ColorIndex;
+            set => Color = Color.FromColorIndex(ColorMethod.ByAci, value);
+        }
+
+        [HostTransient]
+        public ObjectId BlockId => OwnerId;
+
+        [HostTransient]
+        public string BlockName => (owner as BlockTableRecord)?.Name;
+
+        /// <summary>Moves, turns or scales the entity's geometry.</summary>
+        public virtual void TransformBy(Matrix3d transform) { }
+
+        public void SetDatabaseDefaults() => SetDatabaseDefaults(database ?? HostApplicationServices.WorkingDatabase);
+
+        public void SetDatabaseDefaults(Database db)
+        {
+            if (db == null) return;
+            var clayer = db.Clayer.Target as LayerTableRecord;
+            if (clayer != null) Layer = clayer.Name;
+        }
+    }
+}

@@ -1,0 +1,15 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.HostApplicationServices: the host's working database (the
+// active document's, unless a plug-in sets another).
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public abstract class HostApplicationServices
+    {
+        private static Database working;
+
+        public static Database WorkingDatabase
+        {
+            get => working ?? Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
+            set => working = value;
+        }
+    }
+}

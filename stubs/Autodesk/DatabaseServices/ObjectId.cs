@@ -1,0 +1,44 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.ObjectId: the session reference to a database object.
+using System;
+
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public struct ObjectId : IEquatable<ObjectId>
+    {
+        internal ObjectId(DBObject obj) { Target = obj; }
+
+        internal DBObject Target { get; }
+
+        public static ObjectId Null => default(ObjectId);
+
+        public bool IsNull => Target == null;
+        public bool IsValid => Target != null && Target.Database != null;
+        public bool IsErased => Target != null && Target.IsErased;
+        public bool IsEffectivelyErased => IsErased;
+        public Handle Handle => Target?.Handle ?? new Handle(0);
+        public Database Database => Target?.Database;
+        public Database OriginalDatabase => Database;
+
+        /// <summary>The class of the object (its .NET type in the stand-in).</summary>
+        public Autodesk.AutoCAD.Runtime.RXClass ObjectClass => Target == null ? null : Autodesk.AutoCAD.Runtime.RXClass.GetClass(Target.GetType());
+
+        /// <summary>Opens the object in the database's top transaction.</summary>
+        public DBObject GetObject(OpenMode mode) => GetObject(mode, false);
+
+        public DBObject GetObject(OpenMode mode, bool openErased)
+        {
+            if (Target == null) throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectId);
+            var tr = Target.Database?.TransactionManager.TopTransaction;
+            if (tr != null) return tr.GetObject(this, mode, openErased);
+            if (Target.IsErased && !openErased) throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WasErased);
+            return Target;
+        }
+
+        public bool Equals(ObjectId other) => ReferenceEquals(Target, other.Target);
+        public override bool Equals(object obj) => obj is ObjectId id && Equals(id);
+        public override int GetHashCode() => Target == null ? 0 : Target.GetHashCode();
+        public static bool operator ==(ObjectId a, ObjectId b) => a.Equals(b);
+        public static bool operator !=(ObjectId a, ObjectId b) => !a.Equals(b);
+        public override string ToString() => "(" + (Target == null ? "0" : Target.Handle.ToString()) + ")";
+    }
+}

@@ -1,0 +1,25 @@
+// Stand-in for Autodesk.AutoCAD.Runtime.RXClass: the runtime class of a database object; in the stand-in it
+// wraps the object's .NET type (Name is the type name, e.g. "Line"; DxfName its upper-case form).
+using System;
+
+namespace Autodesk.AutoCAD.Runtime
+{
+    public sealed class RXClass
+    {
+        private RXClass(Type type) { Type = type; }
+
+        internal Type Type { get; }
+
+        public string Name => "AcDb" + Type.Name;
+        public string DxfName => Type.Name.ToUpperInvariant();
+
+        public static RXClass GetClass(Type type) => new RXClass(type);
+
+        public bool IsDerivedFrom(RXClass other) => other != null && other.Type.IsAssignableFrom(Type);
+
+        public override bool Equals(object obj) => obj is RXClass c && c.Type == Type;
+        public override int GetHashCode() => Type.GetHashCode();
+        public static bool operator ==(RXClass a, RXClass b) => ReferenceEquals(a, b) || (!ReferenceEquals(a, null) && a.Equals(b));
+        public static bool operator !=(RXClass a, RXClass b) => !(a == b);
+    }
+}

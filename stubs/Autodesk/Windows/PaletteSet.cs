@@ -1,0 +1,78 @@
+// Stand-in for Autodesk.AutoCAD.Windows.PaletteSet: a dockable host window holding a plug-in's controls. The
+// stand-in shows it as a modeless form titled with the set's name: one page fills it, several are tabs.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace Autodesk.AutoCAD.Windows
+{
+    public class PaletteSet
+    {
+        private readonly List<(Palette palette, Control control)> pages = new List<(Palette, Control)>();
+        private Form window;
+
+        public PaletteSet(string name) : this(name, null, Guid.Empty) { }
+        public PaletteSet(string name, Guid toolId) : this(name, null, toolId) { }
+        public PaletteSet(string name, string cmd, Guid toolId) { Name = name; Command = cmd; Id = toolId; }
+
+        public string Name { get; set; }
+        public string Command { get; }
+        public Guid Id { get; }
+        public PaletteSetStyles Style { get; set; }
+        public Icon Icon { get; set; }
+        public Size Size { get; set; } = new Size(300, 400);
+        public Size MinimumSize { get; set; }
+        public int Count => pages.Count;
+        public Palette this[int index] => pages[index].palette;
+
+        /// <summary>The window the set is shown in while visible (stand-in only; null when hidden).</summary>
+        public Form Window => window != null && !window.IsDisposed ? window : null;
+
+        public Palette Add(string name, Control control)
+        {
+            var p = new Palette(this, name);
+            pages.Add((p, control));
+            return p;
+        }
+
+        public bool Visible
+        {
+            get => Window != null && Window.Visible;
+            set
+            {
+                if (value)
+                {
+                    if (Window == null) window = Build();
+                    window.Show();
+                }
+                else Window?.Hide();
+            }
+        }
+
+        private Form Build()
+        {
+            var f = new Form { Text = Name, Size = Size, Icon = Icon, ShowIcon = Icon != null, FormBorderStyle = FormBorderStyle.SizableToolWindow };
+            if (pages.Count == 1)
+            {
+                pages[0].control.Dock = DockStyle.Fill;
+                f.Controls.Add(pages[0].control);
+            }
+            else
+            {
+                var tabs = new TabControl { Dock = DockStyle.Fill };
+                foreach (var (palette, control) in pages)
+                {
+                    var page = new TabPage(palette.Name);
+                    control.Dock = DockStyle.Fill;
+                    page.Controls.Add(control);
+                    tabs.TabPages.Add(page);
+                }
+                f.Controls.Add(tabs);
+            }
+            // Closing hides the set, as the host's close button does.
+            f.FormClosing += (s, e) => { if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; f.Hide(); } };
+            return f;
+        }
+    }
+}

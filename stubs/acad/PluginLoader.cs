@@ -1,0 +1,63 @@
+// Part of the Autodesk host stand-in's program (acad.exe): loads a plug-in assembly as the host does. Its
+// IExtensionApplication (the one the ExtensionApplication assembly attribute names, else every class that
+// implements it) is created and initialised; its [CommandMethod] and [LispFunction] methods are found in the
+// classes the CommandClass assembly attributes name, else in all its classes.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Autodesk.AutoCAD.Runtime;
+
+namespace Acad
+{
+    internal static class PluginLoader
+    {
+        static PluginLoader()
+        {
+            // A plug-in binds to the host library already loaded, never to a second copy beside it.
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
+            {
+                var name = new AssemblyName(e.Name).Name;
+                return AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name);
+            };
+        }
+
+        internal static Assembly Load(string path) => Assembly.LoadFrom(Path.GetFullPath(path));
+
+        internal static IEnumerable<Type> Types(Assembly asm)
+        {
+            try { return asm.GetTypes(); }
+            catch (ReflectionTypeLoadException e) { return e.Types.Where(t => t != null); }
+        }
+
+        internal static List<IExtensionApplication> ExtensionApplications(Assembly asm)
+        {
+            var named = asm.GetCustomAttributes<ExtensionApplicationAttribute>().Select(a => a.Type).Where(t => t != null).ToList();
+            var types = named.Count > 0 ? named
+                : Types(asm).Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract && !t.IsInterface).ToList();
+            return types.Select(t => (IExtensionApplication)Activator.CreateInstance(t, true)).ToList();
+        }
+
+        internal static List<CommandEntry> Commands(Assembly asm)
+        {
+            var classes = asm.GetCustomAttributes<CommandClassAttribute>().Select(a => a.Type).ToList();
+            var types = classes.Count > 0 ? classes : Types(asm).ToList();
+            var list = new List<CommandEntry>();
+            const BindingFlags flags = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static | BindingFlags.DeclaredOnly;
+            foreach (var t in types)
+                foreach (var m in t.GetMethods(flags))
+                {
+                    foreach (var c in m.GetCustomAttributes<CommandMethodAttribute>())
+                    {
+                        list.Add(new CommandEntry(c.GlobalName.ToUpperInvariant(), m, false));
+                        if (!string.IsNullOrEmpty(c.GroupName))
+                            list.Add(new CommandEntry((c.GroupName + "." + c.GlobalName).ToUpperInvariant(), m, false));
+                    }
+                    foreach (var l in m.GetCustomAttributes<LispFunctionAttribute>())
+                        list.Add(new CommandEntry(l.GlobalName.ToUpperInvariant(), m, true));
+                }
+            return list;
+        }
+    }
+}
