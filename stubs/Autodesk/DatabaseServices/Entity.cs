@@ -16,7 +16,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private bool visible = true;
 
         public string Layer { get => layer; set { RecordChange(); layer = value; } }
-        public Color Color { get => color; set { RecordChange(); color = value; } }
+        public Color Color { get => color; set { RecordChange(); color = value ?? throw new System.ArgumentNullException(nameof(value)); } }
         public LineWeight LineWeight { get => lineWeight; set { RecordChange(); lineWeight = value; } }
         public string Linetype { get => linetype; set { RecordChange(); linetype = value; } }
         public double LinetypeScale { get => linetypeScale; set { RecordChange(); linetypeScale = value; } }

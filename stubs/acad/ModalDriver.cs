@@ -1,0 +1,77 @@
+// Part of the Autodesk host stand-in's program (acad.exe), for tests: lets a test answer the forms a command
+// opens, so no modal form waits for a click. While it lives, a WinForms timer on the creating thread (it ticks
+// inside a command's modal loop) hands each newly shown form of a registered type to the test's action, and
+// closes message boxes, keeping their text in Messages. Create it on the thread that runs the commands.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+
+namespace Acad
+{
+    public sealed class ModalDriver : IDisposable
+    {
+        private readonly Timer timer = new Timer { Interval = 30 };
+        private readonly List<(Type type, Action<Form> action)> handlers = new List<(Type, Action<Form>)>();
+        private readonly HashSet<Form> seen = new HashSet<Form>();
+
+        public ModalDriver()
+        {
+            timer.Tick += (s, e) => Tick();
+            timer.Start();
+        }
+
+        /// <summary>Texts of the message boxes shown (and closed) so far, in order.</summary>
+        public List<string> Messages { get; } = new List<string>();
+
+        /// <summary>Runs action on each form of type T once it is shown.</summary>
+        public ModalDriver On<T>(Action<T> action) where T : Form
+        {
+            handlers.Add((typeof(T), f => action((T)f)));
+            return this;
+        }
+
+        private void Tick()
+        {
+            foreach (var f in Application.OpenForms.Cast<Form>().ToList())
+            {
+                if (!f.Visible || seen.Contains(f)) continue;
+                if (f.GetType().Name == "MessageBoxForm")
+                {
+                    seen.Add(f);
+                    var field = f.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic);
+                    Messages.Add(field?.GetValue(f) as string ?? f.Text);
+                    f.DialogResult = DialogResult.OK;
+                    f.Close();
+                    continue;
+                }
+                var h = handlers.FirstOrDefault(x => x.type.IsInstanceOfType(f));
+                if (h.action == null) continue;
+                seen.Add(f);
+                h.action(f);
+            }
+        }
+
+        /// <summary>Calls a form's or control's private member (an event handler, a field's value) by name.</summary>
+        public static object Call(object target, string method, params object[] args) =>
+            target.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic)
+                .Invoke(target, args);
+
+        public static T Field<T>(object target, string name)
+        {
+            for (var t = target.GetType(); t != null; t = t.BaseType)
+            {
+                var f = t.GetField(name, BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic);
+                if (f != null) return (T)f.GetValue(target);
+            }
+            throw new MissingFieldException(target.GetType().Name, name);
+        }
+
+        public void Dispose()
+        {
+            timer.Stop();
+            timer.Dispose();
+        }
+    }
+}
