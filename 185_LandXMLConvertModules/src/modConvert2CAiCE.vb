@@ -57,7 +57,7 @@ Module modConvert2CAiCE
                                     pointdata.Command &= pointdata.Attribute & " "
                                     pointdata.Command &= pointdata.Zone & " "
                                     Select Case pointdata.Status
-                                        Case PointValue.PointStatus.XYZ
+                                        Case PointValue.PointStatus.Normal2pt
                                             ' The second stored coordinate is written before the
                                             ' first, with two spaces between them, and the z
                                             ' argument is used instead of a stored third value.
@@ -68,13 +68,13 @@ Module modConvert2CAiCE
                                             If z <> "" Then
                                                 pointdata.Command &= " "
                                             End If
-                                        Case PointValue.PointStatus.XY
+                                        Case PointValue.PointStatus.Normal3pt
                                             pointdata.Command &= pointdata.Coors(1) & " " & pointdata.Coors(0) & " " & pointdata.Coors(2) & " "
-                                        Case PointValue.PointStatus.U
+                                        Case PointValue.PointStatus.Warning
                                             pointdata.Command &= pointdata.Coors(0) & " "
                                             wlog.WriteLine(" WARNING: Point " & itm.name & " contains a SINGLE value for coordinate data.")
                                             bWarningsExist = True
-                                        Case PointValue.PointStatus.None
+                                        Case PointValue.PointStatus.Error
                                             wlog.WriteLine(" ERROR: Point " & itm.name & " contains a NO values for coordinate data.")
                                             bErrorsExist = True
                                     End Select
@@ -142,13 +142,13 @@ Module modConvert2CAiCE
                             ' to SRV. Single-value and no-value points are logged again here, as
                             ' well as during parsing.
                             Select Case pointdata.Status
-                                Case PointValue.PointStatus.XYZ, PointValue.PointStatus.XY
+                                Case PointValue.PointStatus.Normal2pt, PointValue.PointStatus.Normal3pt
                                     w.WriteLine(pointdata.Command)
-                                Case PointValue.PointStatus.U
+                                Case PointValue.PointStatus.Warning
                                     w.WriteLine(pointdata.Command)
                                     wlog.WriteLine(" WARNING: Point " & pointdata.Name & " contains a SINGLE value for coordinate data.")
                                     bWarningsExist = True
-                                Case PointValue.PointStatus.None
+                                Case PointValue.PointStatus.Error
                                     wlog.WriteLine(" ERROR: Point " & pointdata.Name & " contains NO values for coordinate data.")
                                     bErrorsExist = True
                             End Select
@@ -158,12 +158,12 @@ Module modConvert2CAiCE
                             wk.WriteLine("PN: " & pointdata.Name)
                             ' XY status writes ZC from the third value, XYZ writes no ZC line, and
                             ' any other status writes zeros for all three.
-                            If pointdata.Status = PointValue.PointStatus.XY Then
+                            If pointdata.Status = PointValue.PointStatus.Normal3pt Then
                                 wk.WriteLine("XC: " & pointdata.Coors(1))
                                 wk.WriteLine("YC: " & pointdata.Coors(0))
                                 wk.WriteLine("ZC: " & pointdata.Coors(2))
                             Else
-                                If pointdata.Status = PointValue.PointStatus.XYZ Then
+                                If pointdata.Status = PointValue.PointStatus.Normal2pt Then
                                     wk.WriteLine("XC: " & pointdata.Coors(1))
                                     wk.WriteLine("YC: " & pointdata.Coors(0))
                                 Else
@@ -297,11 +297,11 @@ Module modConvert2CAiCE
                                                                         pointdata = DirectCast(pointlist.Item(cpoint), PointValue)
 
                                                                         Select Case pointdata.Status
-                                                                            Case PointValue.PointStatus.None
+                                                                            Case PointValue.PointStatus.Error
                                                                                 wlog.WriteLine(" ERROR: Point " & cpoint & " in Chain " & pf.name & " has no xy coordinates defined.")
                                                                                 bErrorsExist = True
 
-                                                                            Case PointValue.PointStatus.U
+                                                                            Case PointValue.PointStatus.Warning
                                                                                 wlog.WriteLine(" ERROR: Point " & cpoint & " in Chain " & pf.name & " has only elevation defined.")
                                                                                 bErrorsExist = True
 
@@ -370,8 +370,9 @@ Module modConvert2CAiCE
                     End If
                 End If
 
-                ' FileInfo reads the length on disk while wk is still open, so it counts only what
-                ' the writer has already flushed.
+                ' FileInfo reads the length on disk while wk is still open, so the writer is flushed
+                ' first: a KCP file with any record ends with the END line.
+                wk.Flush()
                 Dim fi As New System.IO.FileInfo(fout_KCP)
                 If fi.Length > 0 Then wk.WriteLine("*** END ***")
                 wk.Close()
