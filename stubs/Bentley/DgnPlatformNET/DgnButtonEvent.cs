@@ -1,0 +1,10 @@
+// Stand-in for the host's button event handed to tools (Bentley.DgnPlatformNET.DgnButtonEvent): the point in UORs.
+using Bentley.GeometryNET;
+
+namespace Bentley.DgnPlatformNET
+{
+    public class DgnButtonEvent
+    {
+        public DPoint3d Point { get; set; }
+    }
+}

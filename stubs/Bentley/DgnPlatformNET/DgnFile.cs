@@ -1,0 +1,20 @@
+// Stand-in for the host's design file (Bentley.DgnPlatformNET.DgnFile), a view of the stand-in's DesignData.
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET
+{
+    public class DgnFile
+    {
+        internal DgnFile(DesignData data)
+        {
+            Data = data;
+        }
+
+        internal DesignData Data { get; }
+
+        public string GetFileName()
+        {
+            return Data.Path;
+        }
+    }
+}

@@ -1,0 +1,25 @@
+// Stand-in for the host's model (Bentley.DgnPlatformNET.DgnModel), a view of the stand-in's ModelData.
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET
+{
+    public class DgnModel
+    {
+        internal DgnModel(ModelData data)
+        {
+            Data = data;
+        }
+
+        internal ModelData Data { get; }
+
+        public ModelInfo GetModelInfo()
+        {
+            return new ModelInfo(Data);
+        }
+
+        public ModelElementsCollection GetElements()
+        {
+            return new ModelElementsCollection(Data);
+        }
+    }
+}

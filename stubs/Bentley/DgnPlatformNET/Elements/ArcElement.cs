@@ -1,0 +1,23 @@
+// Stand-in for the host's arc element (Bentley.DgnPlatformNET.Elements.ArcElement): centre (Points[0]), radii, rotation,
+// start and sweep (degrees) from the element's values.
+using System;
+using Bentley.GeometryNET;
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET.Elements
+{
+    public class ArcElement : Element
+    {
+        protected internal ArcElement(ElementData data) : base(data) { }
+
+        public CurveVector GetCurveVector()
+        {
+            double rotation = Data.Number("Rotation") * Math.PI / 180;
+            DVector3d axis0 = new DVector3d(Math.Cos(rotation), Math.Sin(rotation), 0) * Data.Number("Radius1");
+            DVector3d axis90 = new DVector3d(-Math.Sin(rotation), Math.Cos(rotation), 0) * Data.Number("Radius2");
+            DEllipse3d ellipse = new DEllipse3d(Data.Points[0], axis0, axis90,
+                Angle.FromDegrees(Data.Number("Start")), Angle.FromDegrees(Data.Number("Sweep")));
+            return new CurveVector { CurvePrimitive.CreateArc(ellipse) };
+        }
+    }
+}

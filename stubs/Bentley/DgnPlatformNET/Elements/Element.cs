@@ -1,0 +1,44 @@
+// Stand-in for the host's element base (Bentley.DgnPlatformNET.Elements.Element), a view of the stand-in's ElementData.
+// FromData makes the class named "<Type>Element" in this namespace (e.g. LineElement for a Line), or a plain Element.
+using System;
+using System.Reflection;
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET.Elements
+{
+    public class Element
+    {
+        protected internal Element(ElementData data)
+        {
+            Data = data;
+        }
+
+        protected internal ElementData Data { get; }
+
+        public long ElementId
+        {
+            get { return Data.Id; }
+        }
+
+        public DgnModel DgnModel
+        {
+            get { return new DgnModel(Data.Model); }
+        }
+
+        public StatusInt DeleteFromModel()
+        {
+            if (Data.Model == null || !Data.Model.Elements.Remove(Data))
+                return StatusInt.Error;
+            Data.Model = null;
+            return StatusInt.Success;
+        }
+
+        internal static Element FromData(ElementData data)
+        {
+            Type type = typeof(Element).Assembly.GetType(typeof(Element).Namespace + "." + data.Type + "Element");
+            if (type == null || !typeof(Element).IsAssignableFrom(type))
+                return new Element(data);
+            return (Element)Activator.CreateInstance(type, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, new object[] { data }, null);
+        }
+    }
+}

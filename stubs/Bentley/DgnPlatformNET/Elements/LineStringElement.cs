@@ -1,0 +1,16 @@
+// Stand-in for the host's line string element (Bentley.DgnPlatformNET.Elements.LineStringElement): an open chain of points.
+using Bentley.GeometryNET;
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET.Elements
+{
+    public class LineStringElement : Element
+    {
+        protected internal LineStringElement(ElementData data) : base(data) { }
+
+        public CurveVector GetCurveVector()
+        {
+            return new CurveVector { CurvePrimitive.CreateLineString(Data.Points) };
+        }
+    }
+}

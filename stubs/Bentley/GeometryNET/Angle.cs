@@ -1,0 +1,30 @@
+// Stand-in for the host geometry library's angle (Bentley.GeometryNET): radians and degrees.
+using System;
+
+namespace Bentley.GeometryNET
+{
+    public struct Angle
+    {
+        public Angle(double radians)
+        {
+            Radians = radians;
+        }
+
+        public double Radians { get; }
+
+        public double Degrees
+        {
+            get { return Radians * 180.0 / Math.PI; }
+        }
+
+        public static Angle FromDegrees(double degrees)
+        {
+            return new Angle(degrees * Math.PI / 180.0);
+        }
+
+        public static Angle FromRadians(double radians)
+        {
+            return new Angle(radians);
+        }
+    }
+}

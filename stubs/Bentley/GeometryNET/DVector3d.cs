@@ -1,0 +1,32 @@
+// Stand-in for the host geometry library's 3D vector (Bentley.GeometryNET): real arithmetic.
+using System;
+
+namespace Bentley.GeometryNET
+{
+    public struct DVector3d
+    {
+        public double X;
+        public double Y;
+        public double Z;
+
+        public DVector3d(double x, double y, double z)
+        {
+            X = x; Y = y; Z = z;
+        }
+
+        public double Magnitude
+        {
+            get { return Math.Sqrt(X * X + Y * Y + Z * Z); }
+        }
+
+        public static DVector3d operator *(DVector3d vector, double scale)
+        {
+            return new DVector3d(vector.X * scale, vector.Y * scale, vector.Z * scale);
+        }
+
+        public static DVector3d operator +(DVector3d a, DVector3d b)
+        {
+            return new DVector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
+        }
+    }
+}

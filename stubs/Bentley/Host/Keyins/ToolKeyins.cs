@@ -1,0 +1,16 @@
+// Stand-in host key-in "reset": hands a reset button event to the active tool.
+using Bentley.DgnPlatformNET;
+
+namespace Bentley.Host.Keyins
+{
+    internal static class ToolKeyins
+    {
+        [HostKeyin("reset")]
+        private static void Reset(string unparsed)
+        {
+            DgnElementSetTool tool = HostRuntime.ActiveTool as DgnElementSetTool;
+            if (tool == null) { HostRuntime.Print("Reset: no active tool"); return; }
+            tool.Reset(new DgnButtonEvent());
+        }
+    }
+}

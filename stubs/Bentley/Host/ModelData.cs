@@ -1,0 +1,22 @@
+// Stand-in for a model of a design file in memory: its name, units (UORs per master unit) and elements.
+using System.Collections.Generic;
+
+namespace Bentley.Host
+{
+    public sealed class ModelData
+    {
+        public string Name { get; set; }
+        /// <summary>Element coordinates are stored in UORs; this many make one master unit.</summary>
+        public double UorPerMaster { get; set; } = 10000;
+        public DesignData Design { get; set; }
+        public List<ElementData> Elements { get; } = new List<ElementData>();
+
+        public ElementData Add(ElementData element)
+        {
+            element.Id = Design.NextElementId++;
+            element.Model = this;
+            Elements.Add(element);
+            return element;
+        }
+    }
+}

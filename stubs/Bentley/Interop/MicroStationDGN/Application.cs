@@ -1,0 +1,43 @@
+// Stand-in for the host's COM application object (Bentley.Interop.MicroStationDGN.Application). It carries the host's
+// ProgId so that CreateObject/GetObject find it; every instance works on the one running stand-in host (HostRuntime).
+using System.IO;
+using System.Runtime.InteropServices;
+using Bentley.Host;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+    [ComVisible(true), ProgId("MicroStationDGN.Application")]
+    public class Application
+    {
+        public Workspace ActiveWorkspace { get; } = new Workspace();
+
+        public CadInputQueue CadInputQueue { get; } = new CadInputQueue();
+
+        public DesignFile ActiveDesignFile
+        {
+            get { return HostRuntime.ActiveDesign == null ? null : new DesignFile(HostRuntime.ActiveDesign, false); }
+        }
+
+        /// <summary>Opens a design file in the background (not as the active file); null when it cannot be read.</summary>
+        public DesignFile OpenDesignFileForProgram(string DesignFileName, bool ReadOnly)
+        {
+            try
+            {
+                return new DesignFile(DesignFileFormat.Load(DesignFileName), true);
+            }
+            catch (IOException)
+            {
+                return null;
+            }
+            catch (System.UnauthorizedAccessException)
+            {
+                return null;
+            }
+        }
+
+        public PropertyHandler CreatePropertyHandler(object Object)
+        {
+            return new PropertyHandler(Object);
+        }
+    }
+}

@@ -1,0 +1,87 @@
+// Stand-in for the host's COM design file object (Bentley.Interop.MicroStationDGN.DesignFile), a view of the stand-in's
+// DesignData: the file's name and properties. Close drops a file opened for a program (the active file stays open).
+using System;
+using Bentley.Host;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+    public class DesignFile
+    {
+        private readonly bool openedForProgram;
+
+        internal DesignFile(DesignData data, bool openedForProgram)
+        {
+            Data = data;
+            this.openedForProgram = openedForProgram;
+        }
+
+        internal DesignData Data { get; }
+
+        public string FullName
+        {
+            get { return Data.Path ?? string.Empty; }
+        }
+
+        public string Name
+        {
+            get { return System.IO.Path.GetFileName(FullName); }
+        }
+
+        public string Author
+        {
+            get { return Data.Author; }
+        }
+
+        public string RevisionNumber
+        {
+            get { return Data.RevisionNumber; }
+        }
+
+        public string Editor
+        {
+            get { return Data.Editor; }
+        }
+
+        public string LastSavedBy
+        {
+            get { return Data.LastSavedBy; }
+        }
+
+        public DateTime DateLastSaved
+        {
+            get { return Data.DateLastSaved; }
+        }
+
+        public DateTime DateCreated
+        {
+            get { return Data.DateCreated; }
+        }
+
+        public DateTime DateLastPlotted
+        {
+            get { return Data.DateLastPlotted; }
+        }
+
+        public MsdDesignFileFormat Format
+        {
+            get { return FormatOf(Data.Format); }
+        }
+
+        public TimeSpan TotalEditingTime
+        {
+            get { return Data.TotalEditingTime; }
+        }
+
+        public void Close()
+        {
+            if (!openedForProgram && HostRuntime.ActiveDesign == Data)
+                HostRuntime.Activate(null);
+        }
+
+        internal static MsdDesignFileFormat FormatOf(string format)
+        {
+            MsdDesignFileFormat value;
+            return Enum.TryParse("msdDesignFileFormat" + format, true, out value) ? value : MsdDesignFileFormat.msdDesignFileFormatUnknown;
+        }
+    }
+}

@@ -1,0 +1,16 @@
+// Stand-in for the host's older form base class (Bentley.MicroStation.WinForms.Adapter): a plain Windows form that can be
+// attached to the host as a top-level window of an add-in.
+using System.Windows.Forms;
+
+namespace Bentley.MicroStation.WinForms
+{
+    public class Adapter : Form
+    {
+        public void AttachAsTopLevelForm(object addIn, bool persistPosition)
+        {
+            AttachedAddIn = addIn;
+        }
+
+        public object AttachedAddIn { get; private set; }
+    }
+}

@@ -1,0 +1,11 @@
+// Stand-in for the host's message-centre message kinds (Bentley.MstnPlatformNET.MessageType).
+namespace Bentley.MstnPlatformNET
+{
+    public enum MessageType
+    {
+        Info,
+        Warning,
+        Error,
+        Debug,
+    }
+}

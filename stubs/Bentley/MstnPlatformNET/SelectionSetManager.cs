@@ -1,0 +1,14 @@
+// Stand-in for the host's selection sets (Bentley.MstnPlatformNET.SelectionSetManager), kept in HostRuntime.Selection.
+using Bentley.Host;
+
+namespace Bentley.MstnPlatformNET
+{
+    public static class SelectionSetManager
+    {
+        public static void EmptyAll()
+        {
+            HostRuntime.Selection.Clear();
+            HostRuntime.Print("Selection sets emptied");
+        }
+    }
+}
