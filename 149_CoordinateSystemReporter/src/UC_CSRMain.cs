@@ -183,8 +183,6 @@ namespace CoordinateSystemReporter
         private void GenerateExcelFile(string savePath)
         {
 
-            // EPPlus needs a license context before the first package is created, or it throws.
-            ExcelPackage.LicenseContext = LicenseContext.Commercial;
             using (ExcelPackage package = new ExcelPackage())
             {
                 // Last used row is one header plus one row per drawing, e.g. 3 drawings give
