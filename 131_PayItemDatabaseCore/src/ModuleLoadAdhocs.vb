@@ -122,7 +122,7 @@ Module moduleLoadAdhocs
         Try
             Dim x As String()
             Dim delim() As Char = "*/-+()[]".ToCharArray
-            x = ComputeMethod.Split("=", StringSplitOptions.None)
+            x = ComputeMethod.Split({"="}, StringSplitOptions.None)
 
             x = x(1).Split(delim, StringSplitOptions.RemoveEmptyEntries)
 
