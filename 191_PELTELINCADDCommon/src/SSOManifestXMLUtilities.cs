@@ -212,7 +212,7 @@ namespace PELTELIN.CADD.Common
                 //unmanaged resources here.
                 //If disposing is false,
                 //only the following code is executed.
-                CloseHandle(handle);
+                if (handle != IntPtr.Zero) CloseHandle(handle);
                 // Cleared after closing so the field no longer holds the released value.
                 handle = IntPtr.Zero;
 
