@@ -20,6 +20,15 @@ Public Class FrmSuperScrubORD
     End Sub
 
     ''' <summary>
+    ''' Fills the version labels and variable text before starting the one-second clock timer.
+    ''' </summary>
+    Private Sub Formm1_load(sender As Object, e As EventArgs)
+        GetVersions()
+        GetSysVar()
+        GetTimer1.Enabled = True
+    End Sub
+
+    ''' <summary>
     ''' GetEnvironmentVariable returns Nothing for an unset variable, and VB's = treats Nothing as
     ''' equal to "". Unset and empty both show "Variable is not set".
     ''' </summary>

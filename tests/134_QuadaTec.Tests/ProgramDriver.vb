@@ -3,15 +3,19 @@ Imports System.IO
 
 ' Runs a WinForms program of this tree in its own process, from its own entry point, and drives
 ' its main form once it is open: the program's own start, and room for handlers that call End.
-' Actions: "click:Name" (a button, menu or tool-strip item of the form), "call:Method" (a handler
-' of the form, called with Nothing and EventArgs.Empty), "print:Name" (the Text of a control or
-' item, a list's items), "wait:ms". After the actions the driver prints "DRIVER DONE" and exits
+' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
+' box), "help:" (F1), "call:Method" (a handler of the form, called with Nothing and
+' EventArgs.Empty), "print:Name" (the Text of a control or item, a list's items), "wait:ms".
+' A dialog that a handler opens is written out ("DIALOG caption | texts") and closed. The program
+' path may end in "|Form.Type" to open that form instead of the program's start. After the actions the driver prints "DRIVER DONE" and exits
 ' with code 3, so a program that ended itself shows as exit code 0 without that line.
 Public Module ProgramDriver
 
     Private Const Source As String = "
 using System; using System.Reflection; using System.Windows.Forms; using System.Linq;
 static class Driver {
+  // Leaves at once, so that no form is laid out or finalized while the runtime shuts down.
+  [System.Runtime.InteropServices.DllImport(""libc"")] static extern void _exit(int code);
   static object Member(object o, string name) {
     var t = o.GetType(); var f = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.FlattenHierarchy;
     for (var b = t; b != null; b = b.BaseType) {
@@ -23,12 +27,14 @@ static class Driver {
   static void Act(Form form, string a) {
     int i = a.IndexOf(':'); string verb = a.Substring(0, i), name = a.Substring(i + 1);
     if (verb == ""wait"") { var end = DateTime.Now.AddMilliseconds(int.Parse(name)); while (DateTime.Now < end) { Application.DoEvents(); System.Threading.Thread.Sleep(20); } return; }
+    if (verb == ""help"") { typeof(Control).GetMethod(""OnHelpRequested"", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { new HelpEventArgs(System.Drawing.Point.Empty) }); return; }
     if (verb == ""call"") {
       var m = form.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic);
       m.Invoke(form, m.GetParameters().Length == 0 ? null : new object[] { null, EventArgs.Empty }); return;
     }
     object c = Member(form, name);
     if (c == null) throw new Exception(""no member "" + name);
+    if (verb == ""check"") { ((CheckBox)c).Checked = true; return; }
     if (verb == ""click"") {
       if (c is ToolStripItem) ((ToolStripItem)c).PerformClick();
       else if (c is Button) ((Button)c).PerformClick();
@@ -40,18 +46,36 @@ static class Driver {
       else Console.WriteLine(name + ""="" + (c is Control ? ((Control)c).Text : c is ToolStripItem ? ((ToolStripItem)c).Text : c.ToString()));
     }
   }
+  static Form main;
+  // Closes each dialog a handler opens (a modal form other than the main form), after writing
+  // its caption and texts, so that no dialog waits for a click.
+  static void CloseDialogs() {
+    foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) {
+      if (f == main || !f.Modal || f.Tag as string == ""seen"") continue;
+      f.Tag = ""seen"";
+      var texts = f.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public)
+        .Where(x => x.FieldType == typeof(string)).Select(x => x.GetValue(f) as string).Where(x => !string.IsNullOrEmpty(x));
+      Console.WriteLine(""DIALOG "" + f.Text + "" | "" + string.Join("" | "", texts).Replace(""\r"", "" "").Replace(""\n"", "" "")); Console.Out.Flush();
+      f.DialogResult = DialogResult.Cancel; f.Close();
+    }
+  }
   [STAThread] static int Main(string[] args) {
-    var asm = Assembly.LoadFrom(args[0]);
+    string[] exeAndForm = args[0].Split('|');
+    var asm = Assembly.LoadFrom(exeAndForm[0]);
     bool busy = false;
+    var closer = new Timer { Interval = 300 };
+    closer.Tick += delegate { CloseDialogs(); };
+    closer.Start();
     Application.Idle += delegate {
       if (busy || Application.OpenForms.Count == 0) return;
       busy = true;
-      try { var form = Application.OpenForms[0]; foreach (var a in args.Skip(1)) { Act(form, a); Console.Out.Flush(); } }
-      catch (Exception e) { Console.WriteLine(""DRIVER ERROR "" + (e.InnerException ?? e)); Console.Out.Flush(); Environment.Exit(4); }
-      Console.WriteLine(""DRIVER DONE""); Console.Out.Flush(); Environment.Exit(3);
+      try { main = Application.OpenForms[0]; foreach (var a in args.Skip(1)) { Act(main, a); Console.Out.Flush(); } }
+      catch (Exception e) { Console.WriteLine(""DRIVER ERROR "" + (e.InnerException ?? e)); Console.Out.Flush(); _exit(4); }
+      Console.WriteLine(""DRIVER DONE""); Console.Out.Flush(); _exit(3);
     };
-    var main = asm.EntryPoint;
-    main.Invoke(null, main.GetParameters().Length == 0 ? null : new object[] { new string[0] });
+    if (exeAndForm.Length > 1) { Application.Run((Form)Activator.CreateInstance(asm.GetType(exeAndForm[1]))); return 5; }
+    var entry = asm.EntryPoint;
+    entry.Invoke(null, entry.GetParameters().Length == 0 ? null : new object[] { new string[0] });
     return 5;
   }
 }"
@@ -61,7 +85,7 @@ static class Driver {
     ''' (its binding redirects) as the driver's, and returns its path.
     ''' </summary>
     Private Function DriverExe(exe As String) As String
-        Dim driver = Path.Combine(Path.GetDirectoryName(exe), Path.GetFileNameWithoutExtension(exe) & ".driver.exe")
+        Dim driver = Path.Combine(Path.GetDirectoryName(exe), Path.GetFileNameWithoutExtension(exe) & ".driver" & Source.GetHashCode().ToString("x") & ".exe")
         If File.Exists(exe & ".config") Then File.Copy(exe & ".config", driver & ".config", True)
         If File.Exists(driver) Then Return driver
         Dim params As New CompilerParameters(New String() {"System.dll", "System.Core.dll", "System.Windows.Forms.dll", "System.Drawing.dll"}, driver)
@@ -153,6 +177,30 @@ static class Driver {
         File.WriteAllText(target, "#!/bin/sh" & vbLf & "echo ""$0 $@"" >> '" & log & "'" & vbLf)
         Process.Start("chmod", "+x """ & target & """").WaitForExit()
     End Sub
+
+    ''' <summary>
+    ''' Puts a recording program called name into dir (a folder to put first on PATH): it writes its
+    ''' name and arguments as one line into log.
+    ''' </summary>
+    Public Sub RecordProgram(dir As String, name As String, log As String)
+        Dim target = Path.Combine(dir, name)
+        File.WriteAllText(target, "#!/bin/sh" & vbLf & "echo """ & name & " $@"" >> '" & log & "'" & vbLf)
+        Process.Start("chmod", "+x """ & target & """").WaitForExit()
+    End Sub
+
+    ''' <summary>
+    ''' A temp home for a program: HOME and the XDG folders Mono takes the user's application data
+    ''' folders from (LocalApplicationData is home/.local/share, ApplicationData home/.config).
+    ''' </summary>
+    Public Function TempHome(env As IDictionary(Of String, String)) As String
+        Dim home = TempDir("home")
+        env("HOME") = home
+        env("XDG_DATA_HOME") = Path.Combine(home, ".local", "share")
+        env("XDG_CONFIG_HOME") = Path.Combine(home, ".config")
+        Directory.CreateDirectory(env("XDG_DATA_HOME"))
+        Directory.CreateDirectory(env("XDG_CONFIG_HOME"))
+        Return home
+    End Function
 
     ''' <summary>A fresh temp folder.</summary>
     Public Function TempDir(name As String) As String
