@@ -10,7 +10,6 @@ Imports System.Xml
 Imports System.Xml.Serialization
 Imports Microsoft.Win32
 Imports System.Security.Cryptography
-Imports System.String
 Imports PayitemNormalize
 Imports PayItemAECEditor.moduleMain
 
@@ -360,13 +359,13 @@ Imports PayItemAECEditor.moduleMain
 
     <XmlIgnore()> Public ReadOnly Property Unit() As String
         Get
-            Dim unit As String = ""
+            Dim units As String = ""
             If Trim(_computeMethod) <> "" Then
-                unit = Me.getComputeMethodUnits
+                units = Me.getComputeMethodUnits
             Else
-                unit = Me.getAdhocUnits
+                units = Me.getAdhocUnits
             End If
-            Return unit
+            Return units
         End Get
     End Property
 
