@@ -79,6 +79,8 @@ namespace StructuresPayItemStandardBuilder
             structuresPayItemFilename = structuresPayItemFilename + "\\"
                 + year + "StructuresPayItemToStandardReferences.xlsx";
             structuresPayItemFilename = structuresPayItemFilename.Replace("file:\\", "");
+            // Mono gives the CodeBase directory as "file:/dir", with a forward slash.
+            structuresPayItemFilename = structuresPayItemFilename.Replace("file:", "");
             return structuresPayItemFilename;
         }
 
