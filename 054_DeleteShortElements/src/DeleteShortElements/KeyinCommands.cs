@@ -71,11 +71,10 @@ namespace DeleteShortElements
                 // classes are ever considered.
                 switch (element.GetType().Name.ToLower())
                 {
-                    // Arcs are tested whether or not their box is checked.
                     case "arcelement":
                         ArcElement arcElement = (ArcElement)element;
                         CurveVector arcCurveVector = arcElement.GetCurveVector();
-                        if (arcCurveVector.SumOfLengths()/conversion1 < minTextLength)
+                        if (typesToDelete.Contains(MSElementType.Arc) && arcCurveVector.SumOfLengths()/conversion1 < minTextLength)
                         {
                             deleteFlag = true;
                         }
@@ -103,8 +102,7 @@ namespace DeleteShortElements
                     case "linestringelement":
                         Bentley.DgnPlatformNET.Elements.LineStringElement lineStringElement = (LineStringElement)element;
                         CurveVector lineStringCurveVector = lineStringElement.GetCurveVector();
-                        // Line strings are tested whether or not their box is checked.
-                        if (lineStringCurveVector.SumOfLengths() / conversion1 < minTextLength)
+                        if (typesToDelete.Contains(MSElementType.LineString) && lineStringCurveVector.SumOfLengths() / conversion1 < minTextLength)
                         {
                             deleteFlag = true;
                         }
