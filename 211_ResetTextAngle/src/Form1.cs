@@ -1,0 +1,30 @@
+using System;
+using System.Globalization;
+using System.Windows.Forms;
+
+namespace ResetTextAngle
+{
+    /// <summary>
+    /// Options of the Reset Text Angle tool (ProgName): the degrees to rotate text by and whether to use the view angle.
+    /// Each entry sets the tool's option as it changes.
+    /// </summary>
+    public partial class Form1 : Form
+    {
+        public Form1()
+        {
+            InitializeComponent();
+        }
+
+        private void textBoxDegrees_TextChanged(object sender, EventArgs e)
+        {
+            double degrees;
+            if (double.TryParse(textBoxDegrees.Text, NumberStyles.Float, CultureInfo.CurrentCulture, out degrees))
+                ProgName.degreesToRotate = degrees;
+        }
+
+        private void checkBoxViewAngle_CheckedChanged(object sender, EventArgs e)
+        {
+            ProgName.viewAngle = checkBoxViewAngle.Checked;
+        }
+    }
+}
