@@ -23,7 +23,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
         public static void CreatePdfSummaryReport(string reportTitle, SummaryReportDefinition summaryReportDefinition, List<SummaryTableData> summaryTableDataList, string summaryReportDefinitionsFile, string outputFilePath)
         {
             SummaryReportHeaderDefinition summaryReportHeaderDefinition = SummaryReportDefinitions.GetSummaryReportHeaderDefinition(summaryReportDefinitionsFile);
-            Document document = new Document(PageSize.LEDGER, 50, 20, 50, 20);
+            Document document = new Document(PageSize.Ledger, 50, 20, 50, 20);
             // The writer owns the file stream and releases it only when document.Close runs at the
             // end, so an exception before that leaves the output file open.
             PdfWriter writer = PdfWriter.GetInstance(document, new System.IO.FileStream(outputFilePath, System.IO.FileMode.Create));
@@ -267,7 +267,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
             cell.VerticalAlignment = Element.ALIGN_MIDDLE;
             cell.BorderWidth = 0;
             cell.BorderWidthBottom = 1.0f;
-            cell.BorderColorBottom = Color.BLACK;
+            cell.BorderColorBottom = BaseColor.Black;
             table.AddCell(cell);
 
             //Next build the report header using the preferences found in the header settings file as well as the updated column names from the quantity columns settings file
@@ -521,7 +521,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                 cell2.VerticalAlignment = Element.ALIGN_MIDDLE;
                 cell2.BorderWidth = 0;
                 cell2.BorderWidthBottom = 1.0f;
-                cell2.BorderColorBottom = Color.BLACK;
+                cell2.BorderColorBottom = BaseColor.Black;
 
                 // This replaces the centre alignment set above. Any value other than RIGHT or
                 // CENTER gives left alignment.
@@ -697,7 +697,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         cell3.VerticalAlignment = Element.ALIGN_TOP;
                         cell3.BorderWidth = 0;
                         cell3.BorderWidthBottom = 1.0f;
-                        cell3.BorderColorBottom = Color.BLACK;
+                        cell3.BorderColorBottom = BaseColor.Black;
                         if (reportColumn.TextAlignment == "RIGHT")
                             cell3.HorizontalAlignment = Element.ALIGN_RIGHT;
                         else if (reportColumn.TextAlignment == "CENTER")
@@ -725,7 +725,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         cell4.VerticalAlignment = Element.ALIGN_TOP;
                         cell4.BorderWidth = 0;
                         cell4.BorderWidthBottom = 1.0f;
-                        cell4.BorderColorBottom = Color.BLACK;
+                        cell4.BorderColorBottom = BaseColor.Black;
                         table.AddCell(cell4);
                     }
                 }
@@ -776,7 +776,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         copy.AddPage(page);
                     }
 
-                    PRAcroForm form = reader.AcroForm;
+                    PrAcroForm form = reader.AcroForm;
 
                     if (form != null)
                     {
@@ -820,7 +820,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         copy.AddPage(page2);
                     }
 
-                    PRAcroForm form2 = reader2.AcroForm;
+                    PrAcroForm form2 = reader2.AcroForm;
 
                     if (form2 != null)
                     {
@@ -850,7 +850,7 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         copy.AddPage(page);
                     }
 
-                    PRAcroForm form = reader.AcroForm;
+                    PrAcroForm form = reader.AcroForm;
 
                     if (form != null)
                     {

@@ -6,7 +6,6 @@ namespace PELTELIN.CADD.Reports.Xml.Data
     using System.Xml.Linq;
     using System.IO;
 
-    using PELTELIN.CADD.Common.Base;
 
     using OfficeOpenXml;
 
