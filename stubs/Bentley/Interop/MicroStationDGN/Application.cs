@@ -29,6 +29,10 @@ namespace Bentley.Interop.MicroStationDGN
             {
                 return null;
             }
+            catch (InvalidDataException)
+            {
+                return null;
+            }
             catch (System.UnauthorizedAccessException)
             {
                 return null;
