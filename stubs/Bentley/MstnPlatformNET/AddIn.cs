@@ -43,10 +43,5 @@ namespace Bentley.MstnPlatformNET
             OnUnloading(new UnloadingEventArgs());
             UnloadedEvent?.Invoke(this, new UnloadedEventArgs());
         }
-
-        internal void RaiseReload()
-        {
-            ReloadEvent?.Invoke(this, new ReloadEventArgs());
-        }
     }
 }
