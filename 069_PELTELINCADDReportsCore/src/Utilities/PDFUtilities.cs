@@ -814,6 +814,14 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                     PdfReader reader2 = new PdfReader(signatureFilePath);
                     reader2.ConsolidateNamedDestinations();
 
+                    // Added before the pages are copied, so the bookmark points at the first of them.
+                    // The bookmark title is the file name after the last backslash with ".pdf"
+                    // removed. The match is case-sensitive, so a name ending in .PDF keeps its
+                    // extension.
+                    string chapterBookmark2 = signatureFilePath.Substring(signatureFilePath.LastIndexOf("\\") + 1).Replace(".pdf", "");
+                    chapter = new iTextSharp.text.Chapter(new iTextSharp.text.Paragraph(chapterBookmark2), chapter_nbr);
+                    document.Add(chapter);
+
                     for (int i = 1; i <= reader2.NumberOfPages; i++)
                     {
                         PdfImportedPage page2 = copy.GetImportedPage(reader2, i);
@@ -827,13 +835,6 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                         copy.CopyAcroForm(reader2);
                     }
 
-                    // The bookmark title is the file name after the last backslash with ".pdf"
-                    // removed. The match is case-sensitive, so a name ending in .PDF keeps its
-                    // extension.
-                    string chapterBookmark2 = signatureFilePath.Substring(signatureFilePath.LastIndexOf("\\") + 1).Replace(".pdf", "");
-                    chapter = new iTextSharp.text.Chapter(new iTextSharp.text.Paragraph(chapterBookmark2), chapter_nbr);
-                    document.Add(chapter);
-
                     reader2.Close();
                     chapter_nbr++;
                 }
@@ -842,6 +843,10 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                 {
                     PdfReader reader = new PdfReader(inputFilePath);
                     reader.ConsolidateNamedDestinations();
+
+                    string chapterBookmark = inputFilePath.Substring(inputFilePath.LastIndexOf("\\") + 1).Replace(".pdf", "");
+                    chapter = new iTextSharp.text.Chapter(new iTextSharp.text.Paragraph(chapterBookmark), chapter_nbr);
+                    document.Add(chapter);
 
                     for (int i = 1; i <= reader.NumberOfPages; i++)
                     {
@@ -856,10 +861,6 @@ namespace PELTELIN.CADD.Reports.Core.Utilities
                     {
                         copy.CopyAcroForm(reader);
                     }
-
-                    string chapterBookmark = inputFilePath.Substring(inputFilePath.LastIndexOf("\\") + 1).Replace(".pdf", "");
-                    chapter = new iTextSharp.text.Chapter(new iTextSharp.text.Paragraph(chapterBookmark), chapter_nbr);
-                    document.Add(chapter);
 
                     reader.Close();
                     chapter_nbr++;
