@@ -3,9 +3,10 @@ Imports System.IO
 
 ' Runs a WinForms program of this tree in its own process, from its own entry point, and drives
 ' its main form once it is open: the program's own start, and room for handlers that call End.
-' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
-' box), "help:" (F1), "call:Method" (a handler of the form, called with Nothing and
-' EventArgs.Empty), "print:Name" (the Text of a control or item, a list's items), "wait:ms".
+'' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
+' box), "select:Name=index" (an item of a list), "help:" (F1), "call:Method" (a handler of the
+' form, called with Nothing and EventArgs.Empty, or "call:Method=text" with its event arguments
+' made from text), "print:Name" (the Text of a control or item, a list's items), "wait:ms".
 ' A dialog that a handler opens is written out ("DIALOG caption | texts") and closed. The program
 ' path may end in "|Form.Type" to open that form instead of the program's start. After the actions the driver prints "DRIVER DONE" and exits
 ' with code 3, so a program that ended itself shows as exit code 0 without that line.
@@ -28,13 +29,22 @@ static class Driver {
     int i = a.IndexOf(':'); string verb = a.Substring(0, i), name = a.Substring(i + 1);
     if (verb == ""wait"") { var end = DateTime.Now.AddMilliseconds(int.Parse(name)); while (DateTime.Now < end) { Application.DoEvents(); System.Threading.Thread.Sleep(20); } return; }
     if (verb == ""help"") { typeof(Control).GetMethod(""OnHelpRequested"", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { new HelpEventArgs(System.Drawing.Point.Empty) }); return; }
+    string arg = null;
+    if (name.Contains(""="")) { arg = name.Substring(name.IndexOf('=') + 1); name = name.Substring(0, name.IndexOf('=')); }
     if (verb == ""call"") {
       var m = form.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic);
-      m.Invoke(form, m.GetParameters().Length == 0 ? null : new object[] { null, EventArgs.Empty }); return;
+      var ps = m.GetParameters();
+      m.Invoke(form, ps.Length == 0 ? null : new object[] { null, arg == null ? EventArgs.Empty : Activator.CreateInstance(ps[1].ParameterType, arg) }); return;
     }
     object c = Member(form, name);
     if (c == null) throw new Exception(""no member "" + name);
     if (verb == ""check"") { ((CheckBox)c).Checked = true; return; }
+    if (verb == ""select"") {
+      if (c is ListView) { foreach (ListViewItem it in ((ListView)c).SelectedItems) it.Selected = false; ((ListView)c).Items[int.Parse(arg)].Selected = true; }
+      else if (c is ComboBox) ((ComboBox)c).SelectedIndex = int.Parse(arg);
+      else ((ListBox)c).SelectedIndex = int.Parse(arg);
+      return;
+    }
     if (verb == ""click"") {
       if (c is ToolStripItem) ((ToolStripItem)c).PerformClick();
       else if (c is Button) ((Button)c).PerformClick();
@@ -200,6 +210,16 @@ static class Driver {
         Directory.CreateDirectory(env("XDG_DATA_HOME"))
         Directory.CreateDirectory(env("XDG_CONFIG_HOME"))
         Return home
+    End Function
+
+    ''' <summary>Copies the program's folder (the tests' bin folder) into a fresh temp folder; returns the program's path there.</summary>
+    Public Function CopyProgram(exeName As String) As String
+        Dim source = Path.GetDirectoryName(PartExe(exeName))
+        Dim dir = TempDir(Path.GetFileNameWithoutExtension(exeName))
+        For Each f In Directory.GetFiles(source)
+            If Not f.Contains(".driver") Then File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+        Next
+        Return Path.Combine(dir, exeName)
     End Function
 
     ''' <summary>A fresh temp folder.</summary>
