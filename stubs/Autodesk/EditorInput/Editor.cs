@@ -1,7 +1,9 @@
 // Stand-in for Autodesk.AutoCAD.EditorInput.Editor: a document's command line. Messages are printed; each
 // prompt prints its message and reads the next input line (the rest of a typed command line first). An empty
-// line is Enter; "*Cancel*" or the end of input cancels. Points are typed "x,y[,z]", entities by handle.
+// line is Enter; "*Cancel*" or the end of input cancels. Points are typed "x,y[,z]", entities by handle
+// (as LIST prints them), selections as handles or ALL until an empty line; SelectAll filters the current space.
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using Autodesk.AutoCAD.ApplicationServices;
@@ -169,6 +171,47 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             if (!long.TryParse(handle, NumberStyles.HexNumber, Inv, out long h)) return ObjectId.Null;
             return Document.Database.TryGetObjectId(new Handle(h), out var id) && id.Target is Entity ? id : ObjectId.Null;
+        }
+
+        // ---- selections ----
+
+        /// <summary>Every entity of the active drawing's current space that passes the filter.</summary>
+        public PromptSelectionResult SelectAll() => SelectAll(null);
+
+        public PromptSelectionResult SelectAll(SelectionFilter filter)
+        {
+            var ids = SpaceEntities().Where(e => filter == null || SelectionFilterMatch.Matches(e, filter.Value)).Select(e => e.ObjectId).ToList();
+            return new PromptSelectionResult(ids.Count == 0 ? PromptStatus.Error : PromptStatus.OK, ids.Count == 0 ? null : new SelectionSet(ids));
+        }
+
+        public PromptSelectionResult GetSelection() => GetSelection(new PromptSelectionOptions(), null);
+        public PromptSelectionResult GetSelection(SelectionFilter filter) => GetSelection(new PromptSelectionOptions(), filter);
+        public PromptSelectionResult GetSelection(PromptSelectionOptions options) => GetSelection(options, null);
+
+        /// <summary>Reads handles (several on a line, or ALL) until an empty line; entities the filter rejects are left out.</summary>
+        public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
+        {
+            var ids = new List<ObjectId>();
+            while (true)
+            {
+                string text = HostConsole.Prompt(options.MessageForAdding);
+                if (IsCancel(text)) return new PromptSelectionResult(PromptStatus.Cancel, null);
+                if (text.Trim().Length == 0) break;
+                var picked = text.Trim().Equals("ALL", StringComparison.OrdinalIgnoreCase)
+                    ? SpaceEntities().Select(e => e.ObjectId)
+                    : text.Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries).Select(FindEntity).Where(i => !i.IsNull);
+                foreach (var id in picked)
+                    if ((filter == null || SelectionFilterMatch.Matches((Entity)id.Target, filter.Value)) && (options.AllowDuplicates || !ids.Contains(id)))
+                        ids.Add(id);
+                if (options.SingleOnly && ids.Count > 0) break;
+            }
+            return new PromptSelectionResult(ids.Count == 0 ? PromptStatus.Error : PromptStatus.OK, ids.Count == 0 ? null : new SelectionSet(ids));
+        }
+
+        private IEnumerable<Entity> SpaceEntities()
+        {
+            var space = (BlockTableRecord)Document.Database.CurrentSpaceId.Target;
+            return space.Owned.OfType<Entity>();
         }
     }
 }

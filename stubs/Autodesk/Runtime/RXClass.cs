@@ -11,7 +11,23 @@ namespace Autodesk.AutoCAD.Runtime
         internal Type Type { get; }
 
         public string Name => "AcDb" + Type.Name;
-        public string DxfName => Type.Name.ToUpperInvariant();
+        /// <summary>The DXF name of the class: the .NET type name in upper case, but for the names below.</summary>
+        public string DxfName
+        {
+            get
+            {
+                for (var t = Type; t != null; t = t.BaseType)
+                    if (DxfNames.TryGetValue(t.Name, out var n)) return n;
+                return Type.Name.ToUpperInvariant();
+            }
+        }
+
+        private static readonly System.Collections.Generic.Dictionary<string, string> DxfNames = new System.Collections.Generic.Dictionary<string, string>
+        {
+            { "DBText", "TEXT" }, { "BlockReference", "INSERT" }, { "Polyline", "LWPOLYLINE" }, { "Polyline2d", "POLYLINE" },
+            { "Polyline3d", "POLYLINE" }, { "DBPoint", "POINT" }, { "MText", "MTEXT" }, { "Xrecord", "XRECORD" },
+            { "DBDictionary", "DICTIONARY" }, { "LayerTableRecord", "LAYER" }, { "BlockTableRecord", "BLOCK_RECORD" },
+        };
 
         public static RXClass GetClass(Type type) => new RXClass(type);
 
