@@ -60,6 +60,21 @@ namespace CoordinateSystemReporter.Tests
         }
 
         [Fact]
+        public void Browse_StartsAtTheProjectsFolderAndPutsTheChosenFolderInTheBox()
+        {
+            var uc = Start();
+            Environment.SetEnvironmentVariable("PELTELIN2023.C3D.PROJECTS", dir);
+            try
+            {
+                // The folder dialog is answered with OK on the folder it starts in.
+                using (new ModalDriver().On<Form>(f => f.DialogResult = DialogResult.OK))
+                    ModalDriver.Call(uc, "buttonBrowse_Click", uc, EventArgs.Empty);
+            }
+            finally { Environment.SetEnvironmentVariable("PELTELIN2023.C3D.PROJECTS", null); }
+            Assert.Equal(dir, ModalDriver.Field<TextBox>(uc, "textBoxFolderPath").Text);
+        }
+
+        [Fact]
         public void Run_ReadsTheCoordinateSystemOfEveryDrawingInTheFolderTree()
         {
             var uc = Start();
