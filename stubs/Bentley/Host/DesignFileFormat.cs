@@ -2,7 +2,7 @@
 // fields "key=value" split by tabs (\t, \n and \\ escaped in values):
 //   design   author=… format=V8 revisions=3 …        (file properties)
 //   level    id=64 name=Default
-//   model    name=Default uor=10000
+//   model    name=Default uor=10000 description=…
 //   element  id=1 type=Line level=Default points=x,y,z;x,y,z [other values]   (belongs to the model above it)
 using System;
 using System.Collections.Generic;
@@ -33,7 +33,7 @@ namespace Bentley.Host
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv)));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -85,6 +85,7 @@ namespace Bentley.Host
                     case "model":
                         model = design.AddModel(f["name"]);
                         model.UorPerMaster = double.Parse(f["uor"], Inv);
+                        if (f.ContainsKey("description")) model.Description = f["description"];
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

@@ -6,6 +6,8 @@ namespace Bentley.Host
     public sealed class ModelData
     {
         public string Name { get; set; }
+        /// <summary>The model's description (a cell library's models are its cells, described here).</summary>
+        public string Description { get; set; } = string.Empty;
         /// <summary>Element coordinates are stored in UORs; this many make one master unit.</summary>
         public double UorPerMaster { get; set; } = 10000;
         public DesignData Design { get; set; }

@@ -7,7 +7,7 @@ using Bentley.Host;
 namespace Bentley.Interop.MicroStationDGN
 {
     [ComVisible(true), ProgId("MicroStationDGN.Application")]
-    public class Application
+    public class Application : global::MicroStationDGN.Application
     {
         public Workspace ActiveWorkspace { get; } = new Workspace();
 
@@ -37,6 +37,11 @@ namespace Bentley.Interop.MicroStationDGN
             {
                 return null;
             }
+        }
+
+        global::MicroStationDGN.DesignFile global::MicroStationDGN.Application.OpenDesignFileForProgram(string DesignFileName, bool ReadOnly)
+        {
+            return OpenDesignFileForProgram(DesignFileName, ReadOnly);
         }
 
         public PropertyHandler CreatePropertyHandler(object Object)

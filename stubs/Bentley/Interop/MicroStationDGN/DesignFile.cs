@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class DesignFile
+    public class DesignFile : global::MicroStationDGN.DesignFile
     {
         private readonly bool openedForProgram;
 
@@ -70,6 +70,17 @@ namespace Bentley.Interop.MicroStationDGN
         public TimeSpan TotalEditingTime
         {
             get { return Data.TotalEditingTime; }
+        }
+
+        /// <summary>The file's models, in file order.</summary>
+        public ModelReferences Models
+        {
+            get { return new ModelReferences(Data); }
+        }
+
+        global::MicroStationDGN.ModelReferences global::MicroStationDGN.DesignFile.Models
+        {
+            get { return Models; }
         }
 
         public void Close()

@@ -1,0 +1,9 @@
+// Stand-in for the host's COM application interface under the interop's older namespace (MicroStationDGN.Application);
+// Bentley.Interop.MicroStationDGN.Application implements it, so both names reach the same stand-in object.
+namespace MicroStationDGN
+{
+    public interface Application
+    {
+        DesignFile OpenDesignFileForProgram(string DesignFileName, bool ReadOnly);
+    }
+}

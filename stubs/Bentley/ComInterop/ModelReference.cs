@@ -1,0 +1,10 @@
+// Stand-in for the host's COM model interface under the interop's older namespace (MicroStationDGN.ModelReference);
+// Bentley.Interop.MicroStationDGN.ModelReference implements it.
+namespace MicroStationDGN
+{
+    public interface ModelReference
+    {
+        string Name { get; }
+        string Description { get; }
+    }
+}
