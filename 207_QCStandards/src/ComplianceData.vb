@@ -395,7 +395,7 @@ Public Class ComplianceData
         ' error is reported.
         Try
             ' Row 1 is the header.
-            Dim rows = From r In ruleSheet.Descendants(Of Row)() Where r.RowIndex > 1 Select r
+            Dim rows = From r In ruleSheet.Descendants(Of Row)() Where r.RowIndex.Value > 1 Select r
 
             For Each dataRow As Row In rows
                 ReDim cellText(8)
