@@ -592,7 +592,7 @@ namespace ProjectValidator
             //converts the full file path to the relative path starting at the projectnumber folder.
             //if the file doesn't contain the project number folder, it returns the project number followed by the file name.
             string iFoldId = projectNumber;
-            string[] foldArray = fullFileName.Split('\\');
+            string[] foldArray = fullFileName.Split('\\', '/');
 
             string ltruncName = "";
 
@@ -630,7 +630,7 @@ namespace ProjectValidator
         {
             //this sets the project number global variable based on the project folder
             string projectmanagerpath = new DirectoryInfo(ProjectFile).Name;
-            string[] fieldArray = ProjectFile.Split('\\');
+            string[] fieldArray = ProjectFile.Split('\\', '/');
 
             int intI = 0;
 
@@ -668,7 +668,7 @@ namespace ProjectValidator
         {
             //this method returns the position of the project number folder in the file path, or -1 if it is not there.
 
-            string[] foldArray = fullFileName.Split('\\');
+            string[] foldArray = fullFileName.Split('\\', '/');
 
             int intI = -1;
 
