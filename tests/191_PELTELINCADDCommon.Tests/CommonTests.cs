@@ -148,6 +148,20 @@ namespace PELTELIN.CADD.Common.Tests
     public class EnvironmentTests
     {
         [Fact]
+        public void SystemInfo_IsWrittenToTheConsole()
+        {
+            var info = new SystemInfoUtilities();
+            var output = new StringWriter();
+            TextWriter old = Console.Out;
+            Console.SetOut(output);
+            try { info.WriteSystemInfoToConsole(); }
+            finally { Console.SetOut(old); }
+
+            Assert.Contains("MachineName: " + info.MachineName, output.ToString());
+            Assert.Contains("GetEnvironmentVariables: ", output.ToString());
+        }
+
+        [Fact]
         public void Environments_ReadTheirRegistrySnapshot()
         {
             using (var k = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\PELTELIN\PELTELIN2027.C3D"))
