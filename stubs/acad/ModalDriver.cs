@@ -16,8 +16,10 @@ namespace Acad
         private readonly List<(Type type, Action<Form> action)> handlers = new List<(Type, Action<Form>)>();
         private readonly HashSet<Form> seen = new HashSet<Form>();
 
+        /// <summary>Forms already open when the driver is made are left alone.</summary>
         public ModalDriver()
         {
+            foreach (Form f in Application.OpenForms) seen.Add(f);
             timer.Tick += (s, e) => Tick();
             timer.Start();
         }
