@@ -89,7 +89,7 @@ Module moduleElevationUtils
             Next
         Catch ex As Exception
             moduleMain.WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
         Return 0.0
     End Function

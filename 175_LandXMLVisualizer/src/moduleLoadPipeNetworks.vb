@@ -19,7 +19,7 @@ Module moduleLoadPipeNetworks
             rootTreeNode.Nodes.Add(tnPipeNetworks)
         Catch ex As Exception
             WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
     End Sub
 
@@ -47,7 +47,7 @@ Module moduleLoadPipeNetworks
                 frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
                            " Reason: " & ex.Message
                 WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
             End Try
         Next
     End Sub
@@ -85,14 +85,14 @@ Module moduleLoadPipeNetworks
                     [Structure].ToTreeNode(tnStruct)
                     tnStructs.Nodes.Add(tnStruct)
                 Else : WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: Failed to load structure data for, " & strNameDef & ".", bolLog:=True)
+                           " Reason: Failed to load structure data for, " & strNameDef & ".", UpdateListView:=True)
                 End If
             Loop
         Catch ex As Exception
             frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
                            " Reason: " & ex.Message
             WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
     End Sub
 
@@ -119,14 +119,14 @@ Module moduleLoadPipeNetworks
                     pipe.ToTreeNode(tnPipe)
                     tnPipes.Nodes.Add(tnPipe)
                 Else : WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: Failed to load pipe data for, " & strNameDef & ".", bolLog:=True)
+                           " Reason: Failed to load pipe data for, " & strNameDef & ".", UpdateListView:=True)
                 End If
             Loop
         Catch ex As Exception
             frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
                            " Reason: " & ex.Message
             WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Module moduleLoadPipeNetworks
             frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
                            " Reason: " & ex.Message
             WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
         Return Nothing
     End Function
@@ -227,7 +227,7 @@ Module moduleLoadPipeNetworks
                 startPoint = ptMgr.GetPnPoint(pipe.Attributes.refStart)
                 endPoint = ptMgr.GetPnPoint(pipe.Attributes.refEnd)
             Catch ex As Exception
-                WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & ", getting reference Point. Reason: " & ex.Message, bolLog:=True)
+                WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & ", getting reference Point. Reason: " & ex.Message, UpdateListView:=True)
             End Try
             ' A pipe is drawn only when both ends resolve. Otherwise index stays 0.
             If (startPoint IsNot Nothing) And (endPoint IsNot Nothing) Then
@@ -245,7 +245,7 @@ Module moduleLoadPipeNetworks
             frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
                            " Reason: " & ex.Message
             WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name &
-                           " Reason: " & ex.Message, bolLog:=True)
+                           " Reason: " & ex.Message, UpdateListView:=True)
         End Try
         Return Nothing
     End Function

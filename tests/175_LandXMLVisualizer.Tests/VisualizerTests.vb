@@ -1,0 +1,197 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports LandXMLVisualizer
+Imports Xunit
+
+''' <summary>
+''' The viewer's jobs through formMain and its handlers. The program writes its log and pen styles
+''' under the user's local application data, so the tests give it a temp HOME first.
+''' </summary>
+Public Class VisualizerTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Home As String = MakeHome()
+    Private Shared ReadOnly Asm As Assembly = GetType(formMain).Assembly
+    Private ReadOnly frm As formMain
+    Private ReadOnly site As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "site.xml")
+
+    Private Shared Function MakeHome() As String
+        Dim h As String = Path.Combine(Path.GetTempPath(), "lxv175_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(h)
+        Environment.SetEnvironmentVariable("HOME", h)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(h, ".local", "share"))
+        Return h
+    End Function
+
+    Public Sub New()
+        Assert.NotNull(Home)
+        frm = New formMain()
+        frm.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not frm.IsDisposed Then frm.Close()
+        frm.Dispose()
+    End Sub
+
+    Private Shared Function ModuleMember(moduleName As String, name As String) As Object
+        Dim t As Type = Asm.GetType("LandXMLVisualizer." & moduleName)
+        Dim f As FieldInfo = t.GetField(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+        Return f.GetValue(Nothing)
+    End Function
+
+    Private Shared Sub CallModule(moduleName As String, name As String, ParamArray args As Object())
+        Asm.GetType("LandXMLVisualizer." & moduleName).GetMethod(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
+    End Sub
+
+    Private Shared Function Member(Of T)(target As Object, name As String) As T
+        Dim ty As Type = target.GetType()
+        Const flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim p As PropertyInfo = ty.GetProperty(name, flags)
+        If p IsNot Nothing Then Return CType(p.GetValue(target), T)
+        Return CType(ty.GetField(name, flags).GetValue(target), T)
+    End Function
+
+    Private Shared Sub Handler(target As Object, name As String, Optional e As EventArgs = Nothing)
+        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {target, If(e, EventArgs.Empty)})
+    End Sub
+
+    Private Shared Function StyleManager() As DisplayStyleManager
+        Return CType(ModuleMember("moduleStyles", "StyleManager"), DisplayStyleManager)
+    End Function
+
+    Private ReadOnly Property LogText As String
+        Get
+            Return File.ReadAllText(CStr(ModuleMember("moduleMain", "LogFileName")))
+        End Get
+    End Property
+
+    Private Function Plan() As GraphicsPlane
+        Return Member(Of GraphicsPlane)(frm, "GraphicsPlanePlanView")
+    End Function
+
+    Private Function FindNode(nodes As TreeNodeCollection, text As String) As TreeNode
+        For Each n As TreeNode In nodes
+            If n.Text = text Then Return n
+            Dim found As TreeNode = FindNode(n.Nodes, text)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    Private Function Window(plane As GraphicsPlane) As Double()
+        Return New Double() {Member(Of Double)(plane, "originX"), Member(Of Double)(plane, "originY"), Member(Of Double)(plane, "extentsX"), Member(Of Double)(plane, "extentsY")}
+    End Function
+
+    <Fact>
+    Public Sub Start_LogsUnderTheUsersAppDataAndDefinesEveryPenStyle()
+        Dim logfile As String = CStr(ModuleMember("moduleMain", "LogFileName"))
+        Assert.StartsWith(Home, Path.GetFullPath(logfile.Replace("\", "/")))
+        Assert.Contains("Started at", LogText)
+        Assert.DoesNotContain("not defined in PenStyleConfig.xml", LogText)
+        Dim ds As DisplayStyle = Nothing
+        Assert.True(StyleManager().GetDisplayStyle(ds, "CgPoint"))
+    End Sub
+
+    <Fact>
+    Public Sub Open_LoadsPlanAndProfileTreesAndViews()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        Assert.Equal("LandXML", tree.Nodes(0).Text)
+        Assert.NotNull(FindNode(tree.Nodes, "Ground"))
+        Assert.NotNull(FindNode(tree.Nodes, "CP1"))
+        Assert.NotNull(FindNode(tree.Nodes, "Main"))
+        Assert.NotNull(FindNode(tree.Nodes, "PlanFeature - Fence"))
+        Assert.True(Plan().ObjectCount() > 5)
+        ' The first point's object lies at easting 2000, northing 5000.
+        Dim cp1 As TreeNode = FindNode(tree.Nodes, "CP1")
+        Dim r As CoordRange = Plan().getObjectRange(CInt(CType(cp1.Tag, DictionaryEntry).Key))
+        Assert.Equal(2000.0, r.OriginX)
+        Assert.Equal(5000.0, r.OriginY)
+        Assert.True(Member(Of TreeView)(frm, "TreeViewProfiles").Nodes.Count > 0)
+    End Sub
+
+    <Fact>
+    Public Sub TreeMenu_HideShowZoomToAndCenterOn()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        Dim fence As TreeNode = FindNode(tree.Nodes, "PlanFeature - Fence")
+        Dim index As Integer = CInt(CStr(CType(fence.Tag, DictionaryEntry).Key).Trim())
+        tree.SelectedNode = fence
+        frm.GetType().GetField("CurrentTreeview", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, tree)
+
+        Handler(frm, "ToolStripMenuItemHideShow_Click")
+        Assert.False(Plan().getDrawingObject(index).Show)
+        Handler(frm, "ToolStripMenuItemHideShow_Click")
+        Assert.True(Plan().getDrawingObject(index).Show)
+
+        ' Zoom To frames the fence line (easting 2000 to 2200 at northing 5050).
+        Handler(frm, "ZoomToToolStripMenuItem_Click")
+        Dim w As Double() = Window(Plan())
+        Assert.True(w(0) <= 2000 AndAlso w(2) >= 2200)
+        Assert.True(w(1) <= 5050 AndAlso w(3) >= 5050 AndAlso w(3) - w(1) < 400)
+
+        ' Center On keeps the span and centres on the selected object.
+        Dim cp3 As TreeNode = FindNode(tree.Nodes, "CP3")
+        tree.SelectedNode = cp3
+        Handler(frm, "CenterOnToolStripMenuItem_Click")
+        w = Window(Plan())
+        Assert.Equal(2200.0, (w(0) + w(2)) / 2, 3)
+        Assert.Equal(5000.0, (w(1) + w(3)) / 2, 3)
+    End Sub
+
+    <Fact>
+    Public Sub ViewToolbar_ZoomInHalvesAndPreviousGoesBack()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim plane As GraphicsPlane = Plan()
+        Dim before As Double() = Window(plane)
+        Dim zoomIn As ToolBarButton = Member(Of ToolBarButton)(plane, "toolBarZoomIn")
+        plane.GetType().GetMethod("toolBar_ButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(plane, New Object() {plane, New ToolBarButtonClickEventArgs(zoomIn)})
+        Dim after As Double() = Window(plane)
+        Assert.Equal((before(2) - before(0)) / 2, after(2) - after(0), 3)
+        ' The mouse wheel backwards zooms out again by a quarter on each side.
+        plane.GetType().GetMethod("GraphicsPlane_MouseWheel", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(plane, New Object() {plane, New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120)})
+        Dim outw As Double() = Window(plane)
+        Assert.Equal((after(2) - after(0)) * 1.5, outw(2) - outw(0), 3)
+    End Sub
+
+    <Fact>
+    Public Sub Customize_ChangesAPenAndExitSavesIt()
+        Dim styles As New fromPenStyles()
+        styles.Show(frm)
+        Application.DoEvents()
+        Dim names As ComboBox = Member(Of ComboBox)(styles, "ComboBoxStyleName")
+        names.SelectedItem = "CgPoint"
+        Member(Of ComboBox)(styles, "ComboBoxColor").SelectedItem = "Blue"
+        Dim ds As DisplayStyle = Nothing
+        Assert.True(StyleManager().GetDisplayStyle(ds, "CgPoint"))
+        Assert.Equal("Blue", ds.StyleColor.Name)
+        styles.Close()
+
+        Handler(frm, "ExitToolStripMenuItem_Click")
+        Dim saved As String = Path.Combine(Path.GetDirectoryName(Application.LocalUserAppDataPath), "PenStyleConfig.xml")
+        Assert.StartsWith(Home, saved)
+        Dim xml As String = File.ReadAllText(saved)
+        Assert.Contains("<Pen name=""CgPoint"">" & Environment.NewLine & "    <color>Blue</color>", xml)
+        Assert.Contains("Closed at", LogText)
+    End Sub
+
+    <Fact>
+    Public Sub Help_AboutShowsTheVersionAndReadmeOpens()
+        Using about As New AboutBox1()
+            about.Show(frm)
+            Application.DoEvents()
+            Assert.StartsWith("Version ", Member(Of Label)(about, "LabelVersion").Text)
+            about.Close()
+        End Using
+        Using readme As New formBrowser()
+            readme.Show(frm)
+            Application.DoEvents()
+            Assert.True(readme.Visible)
+            readme.Close()
+        End Using
+    End Sub
+
+End Class
