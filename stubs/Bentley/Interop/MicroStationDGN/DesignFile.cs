@@ -83,6 +83,12 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Models; }
         }
 
+        /// <summary>Writes the file to its path in the stand-in's format.</summary>
+        public void Save()
+        {
+            DesignFileFormat.Save(Data, Data.Path);
+        }
+
         public void Close()
         {
             if (!openedForProgram && HostRuntime.ActiveDesign == Data)

@@ -16,11 +16,26 @@ namespace Bentley.Interop.MicroStationDGN
         public string Name
         {
             get { return Data.Name; }
+            set { Data.Name = value; }
         }
 
         public string Description
         {
             get { return Data.Description; }
+        }
+
+        /// <summary>The model's reference attachments.</summary>
+        public Attachments Attachments
+        {
+            get { return new Bentley.Host.Com.AttachmentsObject(); }
+        }
+
+        /// <summary>Makes this model the active one (its file becomes the active file).</summary>
+        public void Activate()
+        {
+            if (HostRuntime.ActiveDesign != Data.Design)
+                HostRuntime.Activate(Data.Design);
+            HostRuntime.ActiveModel = Data;
         }
     }
 }

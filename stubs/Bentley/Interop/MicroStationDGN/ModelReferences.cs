@@ -20,6 +20,19 @@ namespace Bentley.Interop.MicroStationDGN
             get { return design.Models.Count; }
         }
 
+        /// <summary>A model by its 1-based index or by its name.</summary>
+        public ModelReference this[object IndexOrName]
+        {
+            get
+            {
+                string name = IndexOrName as string;
+                ModelData model = name != null ? design.FindModel(name) : design.Models[System.Convert.ToInt32(IndexOrName) - 1];
+                if (model == null)
+                    throw new System.ArgumentException("No model " + name);
+                return new ModelReference(model);
+            }
+        }
+
         public IEnumerator GetEnumerator()
         {
             return design.Models.Select(m => new ModelReference(m)).ToList().GetEnumerator();

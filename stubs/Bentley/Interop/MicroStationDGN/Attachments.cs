@@ -1,0 +1,37 @@
+// The host's COM interop declaration Bentley.Interop.MicroStationDGN.Attachments, as 100_Bentley declares it (its copy
+// leaves 100's build; the Bentley stand-in compiles it once for every part).
+using System;
+using System.Collections;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+	/// <summary>
+	/// TypeIdentifier marks this as an embedded interop type matched by GUID; members are bound by
+	/// slot order, so members must not be reordered or removed here.
+	/// </summary>
+	[Guid("E7EAE901-F6D3-4FFE-81A9-32618052BDA2")]
+	[DefaultMember("Item")]
+	[TypeIdentifier]
+	[ComImport]
+	public interface Attachments : IEnumerable
+	{
+		/// <summary>
+		/// DispId -4 is the COM enumeration member; the custom marshaler turns the returned
+		/// enumerator into a .NET IEnumerator, so foreach works on this collection.
+		/// </summary>
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		[DispId(-4)]
+		[return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=1.0.5000.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
+		new IEnumerator GetEnumerator();
+
+		/// <summary>
+		/// The specifier is passed as a VARIANT, so it can carry whatever kind of value the program
+		/// accepts to pick the attachment.
+		/// </summary>
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		void Remove([MarshalAs(UnmanagedType.Struct)][In] object AttachmentSpecifier);
+	}
+}

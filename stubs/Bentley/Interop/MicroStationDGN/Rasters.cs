@@ -1,0 +1,22 @@
+// The host's COM interop declaration Bentley.Interop.MicroStationDGN.Rasters, as 100_Bentley declares it (its copy
+// leaves 100's build; the Bentley stand-in compiles it once for every part).
+using System;
+using System.Collections;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+	[Guid("5753A290-5C73-48c1-8C55-C2875EB63CDE")]
+	[DefaultMember("Item")]
+	[TypeIdentifier]
+	[ComImport]
+	public interface Rasters : IEnumerable
+	{
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		[DispId(-4)]
+		[return: MarshalAs(UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=1.0.5000.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
+		new IEnumerator GetEnumerator();
+	}
+}
