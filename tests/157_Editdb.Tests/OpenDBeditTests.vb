@@ -19,7 +19,7 @@ Public Class OpenDBeditTests
     End Function
 
     <Fact>
-    Public Sub OpenDBedit_StartsTheEditorFromTheSiblingEntityManagerFolder()
+    Public Sub OpenDBedit_LooksForTheEditorInTheSiblingEntityManagerFolder()
         ' The plug-in's folder "Tools" becomes "EntityManager". Here the assembly's code base folder reads
         ' "file:/..." rather than "file:\...", so the prefix stays, the start fails and the command says where
         ' it looked.
