@@ -3,13 +3,15 @@ Imports System.IO
 
 ' Runs a WinForms program of this tree in its own process, from its own entry point, and drives
 ' its main form once it is open: the program's own start, and room for handlers that call End.
-'' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
-' box), "select:Name=index" (an item of a list), "help:" (F1), "call:Method" (a handler of the
-' form, called with Nothing and EventArgs.Empty, or "call:Method=text" with its event arguments
-' made from text), "print:Name" (the Text of a control or item, a list's items), "wait:ms".
-' A dialog that a handler opens is written out ("DIALOG caption | texts") and closed. The program
-' path may end in "|Form.Type" to open that form instead of the program's start. After the actions the driver prints "DRIVER DONE" and exits
-' with code 3, so a program that ended itself shows as exit code 0 without that line.
+' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
+' box or option), "select:Name=index" (an item of a list), "help:" (F1), "call:Method" (a
+' handler Control_Event of the form, called with that control and EventArgs.Empty, or
+' "call:Method=value" with its event arguments made from value), "print:Name" (the Text of a
+' control or item, a list's rows), "wait:ms". A dialog that a handler opens is written out
+' ("DIALOG caption | texts") and closed, or, given "dialog:Caption=action;action" (with "ok:" for
+' its OK button), those actions run on it. The program path may end in "|Form.Type" to open that
+' form instead of the program's start. After the actions the driver prints "DRIVER DONE" and
+' exits with code 3, so a program that ended itself shows as exit code 0 without that line.
 Public Module ProgramDriver
 
     Private Const Source As String = "
@@ -28,17 +30,26 @@ static class Driver {
   static void Act(Form form, string a) {
     int i = a.IndexOf(':'); string verb = a.Substring(0, i), name = a.Substring(i + 1);
     if (verb == ""wait"") { var end = DateTime.Now.AddMilliseconds(int.Parse(name)); while (DateTime.Now < end) { Application.DoEvents(); System.Threading.Thread.Sleep(20); } return; }
+    if (verb == ""ok"") {
+      var ok = AllControls(form).OfType<Button>().FirstOrDefault(b => b.DialogResult == DialogResult.OK || b.Text.Replace(""&"", """") == ""OK"");
+      if (ok != null) typeof(Button).GetMethod(""OnClick"", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(ok, new object[] { EventArgs.Empty });
+      else form.DialogResult = DialogResult.OK;
+      return;
+    }
     if (verb == ""help"") { typeof(Control).GetMethod(""OnHelpRequested"", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { new HelpEventArgs(System.Drawing.Point.Empty) }); return; }
     string arg = null;
     if (name.Contains(""="")) { arg = name.Substring(name.IndexOf('=') + 1); name = name.Substring(0, name.IndexOf('=')); }
     if (verb == ""call"") {
       var m = form.GetType().GetMethod(name, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic);
       var ps = m.GetParameters();
-      m.Invoke(form, ps.Length == 0 ? null : new object[] { null, arg == null ? EventArgs.Empty : Activator.CreateInstance(ps[1].ParameterType, arg) }); return;
+      object ea = EventArgs.Empty;
+      if (arg != null) { var ctor = ps[1].ParameterType.GetConstructors().First(x => x.GetParameters().Length == 1); ea = ctor.Invoke(new[] { Convert.ChangeType(arg, ctor.GetParameters()[0].ParameterType) }); }
+      object sender = name.Contains(""_"") ? Member(form, name.Substring(0, name.LastIndexOf('_'))) : null;
+      m.Invoke(form, ps.Length == 0 ? null : new object[] { sender, ea }); return;
     }
     object c = Member(form, name);
     if (c == null) throw new Exception(""no member "" + name);
-    if (verb == ""check"") { ((CheckBox)c).Checked = true; return; }
+    if (verb == ""check"") { c.GetType().GetProperty(""Checked"").SetValue(c, true, null); return; }
     if (verb == ""select"") {
       if (c is ListView) { foreach (ListViewItem it in ((ListView)c).SelectedItems) it.Selected = false; ((ListView)c).Items[int.Parse(arg)].Selected = true; }
       else if (c is ComboBox) ((ComboBox)c).SelectedIndex = int.Parse(arg);
@@ -50,13 +61,17 @@ static class Driver {
       else if (c is Button) ((Button)c).PerformClick();
       else c.GetType().GetMethod(""OnClick"", BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { typeof(EventArgs) }, null).Invoke(c, new object[] { EventArgs.Empty });
     } else if (verb == ""print"") {
-      if (c is ListView) foreach (ListViewItem it in ((ListView)c).Items) Console.WriteLine(name + ""[]="" + it.Text + (it.Selected ? "" (selected)"" : """") + (it.Checked ? "" (checked)"" : """"));
+      if (c is ListView) foreach (ListViewItem it in ((ListView)c).Items) Console.WriteLine(name + ""[]="" + string.Join("" | "", it.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(x => x.Text)) + (it.Selected ? "" (selected)"" : """") + (it.Checked ? "" (checked)"" : """"));
       else if (c is ListBox) foreach (object it in ((ListBox)c).Items) Console.WriteLine(name + ""[]="" + it);
       else if (c is CheckBox) Console.WriteLine(name + ""="" + ((CheckBox)c).Checked);
       else Console.WriteLine(name + ""="" + (c is Control ? ((Control)c).Text : c is ToolStripItem ? ((ToolStripItem)c).Text : c.ToString()));
     }
   }
   static Form main;
+  static System.Collections.Generic.Dictionary<string, string[]> dialogScripts = new System.Collections.Generic.Dictionary<string, string[]>();
+  static System.Collections.Generic.IEnumerable<Control> AllControls(Control c) {
+    foreach (Control x in c.Controls) { yield return x; foreach (var y in AllControls(x)) yield return y; }
+  }
   // Closes each dialog a handler opens (a modal form other than the main form), after writing
   // its caption and texts, so that no dialog waits for a click.
   static void CloseDialogs() {
@@ -64,14 +79,42 @@ static class Driver {
       if (f == main || !f.Modal || f.Tag as string == ""seen"") continue;
       f.Tag = ""seen"";
       var texts = f.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public)
-        .Where(x => x.FieldType == typeof(string)).Select(x => x.GetValue(f) as string).Where(x => !string.IsNullOrEmpty(x));
+        .Where(x => x.FieldType == typeof(string)).Select(x => x.GetValue(f) as string)
+        .Concat(AllControls(f).Where(x => !(x is Button)).Select(x => x.Text)).Where(x => !string.IsNullOrEmpty(x));
       Console.WriteLine(""DIALOG "" + f.Text + "" | "" + string.Join("" | "", texts).Replace(""\r"", "" "").Replace(""\n"", "" "")); Console.Out.Flush();
+      string[] script;
+      if (dialogScripts.TryGetValue(f.Text, out script)) {
+        dialogScripts.Remove(f.Text);
+        try { foreach (var a in script) Act(f, a); }
+        catch (Exception e) { Console.WriteLine(""DRIVER ERROR "" + (e.InnerException ?? e)); Console.Out.Flush(); _exit(4); }
+        if (f.Visible && f.DialogResult == DialogResult.None) { f.DialogResult = DialogResult.Cancel; f.Close(); }
+        continue;
+      }
       f.DialogResult = DialogResult.Cancel; f.Close();
     }
   }
+  // The program runs as the entry assembly of an application domain of its own (so that what it
+  // reads of itself, its name and folder, is its own), with the driver hooked in first.
   [STAThread] static int Main(string[] args) {
     string[] exeAndForm = args[0].Split('|');
-    var asm = Assembly.LoadFrom(exeAndForm[0]);
+    var setup = new AppDomainSetup { ApplicationBase = System.IO.Path.GetDirectoryName(exeAndForm[0]), ConfigurationFile = exeAndForm[0] + "".config"" };
+    var domain = AppDomain.CreateDomain(System.IO.Path.GetFileNameWithoutExtension(exeAndForm[0]), null, setup);
+    domain.SetData(""driver.args"", args);
+    domain.DoCallBack(Hook);
+    if (exeAndForm.Length > 1) domain.DoCallBack(RunForm);
+    else domain.ExecuteAssembly(exeAndForm[0], new string[0]);
+    return 5;
+  }
+  static void RunForm() {
+    var exeAndForm = ((string[])AppDomain.CurrentDomain.GetData(""driver.args""))[0].Split('|');
+    Application.Run((Form)Activator.CreateInstance(Assembly.LoadFrom(exeAndForm[0]).GetType(exeAndForm[1])));
+  }
+  static void Hook() {
+    var args = (string[])AppDomain.CurrentDomain.GetData(""driver.args"");
+    foreach (var a in args.Where(x => x.StartsWith(""dialog:""))) {
+      var d = a.Substring(7); dialogScripts[d.Substring(0, d.IndexOf('='))] = d.Substring(d.IndexOf('=') + 1).Split(';');
+    }
+    args = args.Where(x => !x.StartsWith(""dialog:"")).ToArray();
     bool busy = false;
     var closer = new Timer { Interval = 300 };
     closer.Tick += delegate { CloseDialogs(); };
@@ -83,10 +126,6 @@ static class Driver {
       catch (Exception e) { Console.WriteLine(""DRIVER ERROR "" + (e.InnerException ?? e)); Console.Out.Flush(); _exit(4); }
       Console.WriteLine(""DRIVER DONE""); Console.Out.Flush(); _exit(3);
     };
-    if (exeAndForm.Length > 1) { Application.Run((Form)Activator.CreateInstance(asm.GetType(exeAndForm[1]))); return 5; }
-    var entry = asm.EntryPoint;
-    entry.Invoke(null, entry.GetParameters().Length == 0 ? null : new object[] { new string[0] });
-    return 5;
   }
 }"
 
@@ -212,12 +251,17 @@ static class Driver {
         Return home
     End Function
 
-    ''' <summary>Copies the program's folder (the tests' bin folder) into a fresh temp folder; returns the program's path there.</summary>
+    ''' <summary>
+    ''' Copies the program's folder (the tests' bin folder) into a fresh temp folder; returns the
+    ''' program's path there.
+    ''' </summary>
     Public Function CopyProgram(exeName As String) As String
         Dim source = Path.GetDirectoryName(PartExe(exeName))
         Dim dir = TempDir(Path.GetFileNameWithoutExtension(exeName))
-        For Each f In Directory.GetFiles(source)
-            If Not f.Contains(".driver") Then File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+        For Each f In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim target = Path.Combine(dir, f.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            If Not f.Contains(".driver") Then File.Copy(f, target)
         Next
         Return Path.Combine(dir, exeName)
     End Function
