@@ -114,6 +114,42 @@ Public Class VisualizerTests
     End Sub
 
     <Fact>
+    Public Sub Open_LoadsPipeNetworksAndSectionsFromTheirCoordinates()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        ' Structure centres are read northing first: the plan shows easting as X.
+        Assert.NotNull(FindNode(tree.Nodes, "Center - X:2100, Y:5000"))
+        Dim p1 As TreeNode = FindNode(tree.Nodes, "P1")
+        Dim pipe As CoordRange = Plan().getObjectRange(CInt(CType(p1.Tag, DictionaryEntry).Key))
+        Assert.Equal(2000.0, pipe.OriginX)
+        Assert.Equal(2100.0, pipe.ExtentsX)
+
+        ' Selecting a station draws its section: offsets -20 to 20, elevations 99 to 100.
+        Dim sections As TreeView = Member(Of TreeView)(frm, "TreeViewSections")
+        Dim sta As TreeNode = FindNode(sections.Nodes, "Sta. 50.0")
+        sections.SelectedNode = sta
+        Dim view As GraphicsPlane = Member(Of GraphicsPlane)(frm, "GraphicsPlaneSectionView")
+        Dim section As DrawObject = view.CrossSectionObjects.Cast(Of DrawObject).Last()
+        Dim r As CoordRange = section.ObjectRange()
+        Assert.Equal(-20.0, r.OriginX)
+        Assert.Equal(20.0, r.ExtentsX)
+        Assert.Equal(99.0, r.OriginY)
+        Assert.Equal(100.0, r.ExtentsY)
+    End Sub
+
+    <Fact>
+    Public Sub TreeCheck_UncheckingAGroupUnchecksItsEntries()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        Dim group As TreeNode = FindNode(tree.Nodes, "CgPoints - Field")
+        group.Checked = False
+        Handler(frm, "TreeView_AfterCheck", New TreeViewEventArgs(group, TreeViewAction.ByMouse))
+        Assert.All(group.Nodes.Cast(Of TreeNode), Sub(n) Assert.False(n.Checked))
+        ' The root stays checked while another group is.
+        Assert.True(tree.Nodes(0).Checked)
+    End Sub
+
+    <Fact>
     Public Sub TreeMenu_HideShowZoomToAndCenterOn()
         CallModule("moduleLoadXML", "LoadLandXMLFile", site)
         Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
