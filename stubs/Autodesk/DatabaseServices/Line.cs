@@ -1,21 +1,38 @@
-// Stand-in for Autodesk.AutoCAD.DatabaseServices.Line: a straight line between two points.
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.Line: a straight line between two points; its parameter is the
+// distance from the start point.
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Line : Entity
+    public class Line : Curve
     {
         private Point3d startPoint, endPoint;
 
         public Line() { }
         public Line(Point3d pointer1, Point3d pointer2) { startPoint = pointer1; endPoint = pointer2; }
 
-        public Point3d StartPoint { get => startPoint; set { RecordChange(); startPoint = value; } }
-        public Point3d EndPoint { get => endPoint; set { RecordChange(); endPoint = value; } }
+        public override Point3d StartPoint { get => startPoint; set { RecordChange(); startPoint = value; } }
+        public override Point3d EndPoint { get => endPoint; set { RecordChange(); endPoint = value; } }
 
         public Vector3d Delta => endPoint - startPoint;
         public double Length => Delta.Length;
         public double Angle => new Vector2d(Delta.X, Delta.Y).Angle;
+
+        public override double StartParam => 0.0;
+        public override double EndParam => Length;
+
+        public override Point3d GetPointAtParameter(double value) => Length == 0 ? startPoint : startPoint + Delta.GetNormal() * value;
+
+        protected override double NearestParameter(Point3d point, bool extend)
+        {
+            if (Length == 0) return 0;
+            double t = (point - startPoint).DotProduct(Delta.GetNormal());
+            return extend ? t : System.Math.Max(0, System.Math.Min(Length, t));
+        }
+
+        public override Vector3d GetFirstDerivative(double value) => Delta.GetNormal();
+        public override double GetDistanceAtParameter(double value) => value;
+        public override double GetParameterAtDistance(double dist) => dist;
 
         public override void TransformBy(Matrix3d transform)
         {

@@ -4,6 +4,6 @@ using System;
 
 namespace AutodeskHost
 {
-    [AttributeUsage(AttributeTargets.Property)]
+    [AttributeUsage(AttributeTargets.Property, Inherited = false)]
     public sealed class HostTransientAttribute : Attribute { }
 }
