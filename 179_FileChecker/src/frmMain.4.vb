@@ -258,7 +258,7 @@ Partial Public Class frmMain
                 slAllProjectFileTypes.Clear()
                 ModUtilities.InitProjectFiles()
 
-                fcProject = New PROJECT
+                fcProject = New PELTELINProjectIndex
 
                 If Not DigitalDelivery Then
                     fcProject = LoadProjectIndex()

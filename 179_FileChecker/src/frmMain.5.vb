@@ -302,7 +302,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Has no Handles clause, so it runs only if attached at run time.
     ''' </summary>
-    Private Sub ListViewIndexFilesAll_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs)
+    Private Sub ListViewIndexFilesAll_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListViewIndexFilesAll.ColumnClick
         Try
             Dim Listview1 As ListView = CType(sender, ListView)
             SortListview(Listview1, e.Column, SortOrder.None)
@@ -550,7 +550,7 @@ Partial Public Class frmMain
     ''' placeholder words, in any case, is replaced by it, so " ALL names " becomes "[All Names]".
     ''' Matching is by control Name, so a renamed control is no longer normalized.
     ''' </summary>
-    Private Sub Text_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub Text_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TextBoxNameFilter.Validating, ComboBoxTypeFilter.Validating, TextBoxSearchText.Validating
         Dim oCtrl As Control = CType(sender, Control)
         oCtrl.Text = oCtrl.Text.Trim()
 
@@ -591,7 +591,7 @@ Partial Public Class frmMain
 
     Private Sub CheckBoxSearchPreviousResults_CheckedChanged _
                             (ByVal sender As System.Object, _
-                             ByVal e As System.EventArgs)
+                             ByVal e As System.EventArgs) Handles CheckBoxSearchPreviousResults.CheckedChanged
         'allow user to serach checked files only if using previous search results as source file list
         CheckBoxSearchCheckedFilesOnly.Enabled = CheckBoxSearchPreviousResults.Checked
 
@@ -599,7 +599,7 @@ Partial Public Class frmMain
 
     Private Sub CheckBoxSearchCheckedFilesOnly_CheckedChanged _
                         (ByVal sender As System.Object, _
-                         ByVal e As System.EventArgs)
+                         ByVal e As System.EventArgs) Handles CheckBoxSearchCheckedFilesOnly.CheckedChanged
 
         ListViewSearchResults.CheckBoxes = CheckBoxSearchCheckedFilesOnly.Checked
         If ListViewSearchResults.CheckBoxes Then
@@ -682,7 +682,7 @@ Partial Public Class frmMain
     ''' ancestors are checked, then each ancestor is recomputed from its children. The report button
     ''' is enabled only while the root is checked.
     ''' </summary>
-    Private Sub TreeViewReports_AfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeViewReports_AfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewReports.AfterCheck
         Static WorkingIsIdle As Boolean = True
         Dim RootNode As TreeNode = TreeViewReports.Nodes(0)
         Dim TagNode As TreeNode = CType(e.Node, TreeNode)
@@ -715,7 +715,7 @@ Partial Public Class frmMain
 
     Private Sub ButtonCreateReport_Click _
                     (ByVal sender As System.Object, _
-                     ByVal e As System.EventArgs)
+                     ByVal e As System.EventArgs) Handles ButtonCreateReport.Click
 
         'call method to create report
         modReport.CreateReport()
@@ -791,7 +791,7 @@ Partial Public Class frmMain
 
     Private Sub ButtonSearch_Click _
             (ByVal sender As System.Object, _
-              ByVal e As System.EventArgs)
+              ByVal e As System.EventArgs) Handles ButtonSearch.Click
 
         Try
             Dim TypeIsAll As Boolean = False
@@ -850,7 +850,7 @@ Partial Public Class frmMain
 
     Private Sub ButtonReset_Click _
             (ByVal sender As System.Object, _
-             ByVal e As System.EventArgs)
+             ByVal e As System.EventArgs) Handles ButtonReset.Click
 
         ' A disabled search button means a search is running, so the click asks for a stop through
         ' StopProcessing instead of clearing the results.
@@ -868,7 +868,7 @@ Partial Public Class frmMain
 
     Private Sub CheckBoxREType_CheckedChanged _
                 (ByVal sender As System.Object, _
-                 ByVal e As System.EventArgs)
+                 ByVal e As System.EventArgs) Handles CheckBoxREType.CheckedChanged
 
         If CheckBoxREType.Checked Then
             ' In regular expression mode the combo box is swapped for a free text box, which
@@ -892,7 +892,7 @@ Partial Public Class frmMain
 
     Private Sub ButtonRegExpHelp_Click _
             (ByVal sender As System.Object, _
-             ByVal e As System.EventArgs)
+             ByVal e As System.EventArgs) Handles ButtonRegExpHelp.Click
         Try
             fRegExpHelp.Show()
 
@@ -924,7 +924,7 @@ Partial Public Class frmMain
 
     Private Sub TextBoxSearchText_TextChanged _
         (ByVal sender As System.Object, _
-      ByVal e As System.EventArgs)
+      ByVal e As System.EventArgs) Handles TextBoxSearchText.TextChanged
         'enable/diasable case sensitive and mutiple records depending on the search text
 
         If Not TextBoxSearchText.Text = "[Ignore Text]" Then
@@ -947,7 +947,7 @@ Partial Public Class frmMain
 
     Private Sub CheckBoxREName_CheckedChanged _
         (ByVal sender As System.Object, _
-         ByVal e As System.EventArgs)
+         ByVal e As System.EventArgs) Handles CheckBoxREName.CheckedChanged
 
         ' Clearing the field keeps the placeholder from being taken as a pattern. As a regular
         ' expression, "[All Names]" is a character class that matches any name containing one of
@@ -960,7 +960,7 @@ Partial Public Class frmMain
 
     Private Sub CheckBoxREText_CheckedChanged _
         (ByVal sender As System.Object, _
-         ByVal e As System.EventArgs)
+         ByVal e As System.EventArgs) Handles CheckBoxREText.CheckedChanged
 
         ' Cleared for the same reason as the name filter: "[Ignore Text]" would be read as a
         ' character class.
@@ -974,12 +974,12 @@ Partial Public Class frmMain
 
 #Region "<Verbose - Event Handlers>"
 
-    Private Sub MenuItemVerbose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemVerbose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemVerbose.Click
 
     End Sub
 
 
-    Private Sub CheckBoxShowAllAttributes_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CheckBoxShowAllAttributes_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBoxShowAllAttributes.CheckedChanged
         ListViewAttributeDataAll.Visible = CheckBoxShowAllAttributes.Checked
         ListViewAttributeData.Visible = Not CheckBoxShowAllAttributes.Checked
 

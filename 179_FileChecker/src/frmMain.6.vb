@@ -203,7 +203,7 @@ Partial Public Class frmMain
         UpdateSortedList(SelectedListViewItem.ListView, SelectedListViewItem)
     End Sub
 
-    Private Sub MenuItemOpenFile_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemOpenFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemOpenFile.Click
         Try
             Dim item As ListViewItem = SelectedListViewItem
             Dim fi As FileInfo
@@ -226,7 +226,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub MenuItemOpenFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemOpenFolder_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemOpenFolder.Click
         Try
             Dim fi As DirectoryInfo
             ' Uses the same column layout as MenuItemOpenFile_Click, but only the folder part.
@@ -277,7 +277,7 @@ Partial Public Class frmMain
         SaveComments(True)
     End Sub
 
-    Private Sub ContextMenu1_Popup(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ContextMenu1_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles ContextMenuMain.Popup
         Try
             If SelectedListViewItem Is Nothing Then
                 MenuItemOpenFile.Visible = False
@@ -298,7 +298,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub CheckBoxAllowMultipleRecords_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckBoxAllowMultipleRecords_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBoxAllowMultipleRecords.CheckedChanged
         ' Multiple-record mode unchecks and disables both search-narrowing options. Unchecking it
         ' does not re-enable them here.
         If CheckBoxAllowMultipleRecords.Checked Then
@@ -309,7 +309,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub MenuItemShowSignedSealed_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemShowSignedSealed_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemShowSignedSealed.Click
         Dim mnu As MenuItem = CType(sender, MenuItem)
         mnu.Checked = Not (mnu.Checked)
         If mnu.Checked Then
@@ -423,11 +423,11 @@ Partial Public Class frmMain
         StopProcessing = False
         TestAll()
     End Sub
-    Private Sub MenuItemSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemSearch.Click
         Me.TabControlMain.SelectedTab = Me.TabPageFileSearch
     End Sub
 
-    Private Sub MenuItemReport_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub MenuItemReport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItemReport.Click
         Me.TabControlMain.SelectedTab = Me.TabPageReports
     End Sub
 
@@ -489,7 +489,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub TreeViewReports_BeforeCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub TreeViewReports_BeforeCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles TreeViewReports.BeforeCheck
         ' In DigitalDelivery mode the "Design Attributes" report node cannot change its check
         ' state. Nodes(key) returns Nothing when no node has that key, so the test is then simply
         ' false.

@@ -21,7 +21,7 @@ Module modMain
     Friend Const vbQT As String = ChrW(34)
     Friend CurrentProject As String
     Friend TotalProjectFiles As Integer
-    Friend fAbort As Form
+    Friend fAbort As frmAbort
     ''' <summary>
     ''' Also serves as the application name for the GetSetting lookup of the last project.
     ''' </summary>
@@ -30,7 +30,7 @@ Module modMain
 
     Friend SheetInfoFile As String
     Friend PAI As ProjectAttributeInfo
-    Friend fcProject As PROJECT
+    Friend fcProject As PELTELINProjectIndex
 
     ''' <summary>
     ''' Values restart at 0 for three separate groups, so members of different groups compare equal,

@@ -152,7 +152,7 @@ Module modPeddsFiles
     ''' Builds one row per indexed sheet. It checks that the file exists, that the manifest and a
     ''' signatory list it, and that their SHA values match the disk hash.
     ''' </summary>
-    Private Function ProcessIndexFiles(ByVal p As PROJECT) As Boolean
+    Private Function ProcessIndexFiles(ByVal p As PELTELINProjectIndex) As Boolean
         ProcessIndexFiles = True
         Dim errtext As String = ""
         Dim fifile As FileInfo
@@ -431,7 +431,7 @@ Module modPeddsFiles
 
     End Function
 
-    Private Sub LoadIndexFiles(ByVal p As PROJECT)
+    Private Sub LoadIndexFiles(ByVal p As PELTELINProjectIndex)
         Dim sp As String
         Try
             Dim Sh As PROJECTFileSheetInfo
@@ -449,7 +449,7 @@ Module modPeddsFiles
         End Try
     End Sub
 
-    Private Function ProcessSignatureFiles(ByVal p As PROJECT) As Boolean
+    Private Function ProcessSignatureFiles(ByVal p As PELTELINProjectIndex) As Boolean
         ' Errors are reported by message box and in the lists; nothing in this function sets the
         ' result to False.
         ProcessSignatureFiles = True
@@ -839,13 +839,17 @@ Module modPeddsFiles
         FindInProjectList.SubItems.Add("Not Found on Disk; ")
     End Function
 
-    Friend Function LoadProjectIndex() As PROJECT
+    Friend Function LoadProjectIndex() As PELTELINProjectIndex
         Try
             ' Read project index file from QC_CONTROL NOT PEDDS_FILES
             Dim fip As New FileInfo(ProjectPath & "ProjectIndex.xml")
             If fip.Exists Then
-                ' Read the project index file
-                Return PROJECT.Read(fip.FullName)
+                ' Read the project index file; a file that can't be read gives Nothing, as before
+                Try
+                    Return PELTELINProjectIndex.Read(fip.FullName)
+                Catch
+                    Return Nothing
+                End Try
             Else
                 ' This is thrown only to reach the common catch. The user sees the message and
                 ' Nothing is returned, which LoadPeddsFiles treats as having no index.

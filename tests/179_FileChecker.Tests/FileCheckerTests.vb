@@ -1,0 +1,183 @@
+Imports System.IO
+Imports Xunit
+
+' Each test runs FileChecker.exe in its own process (ProgramRun) from its own start, on a project
+' made for it (TestData), and checks what the pages show.
+Public Class FileCheckerTests
+
+    Private Shared Function Run(d As TestData, script As String, Optional answer As String = "", Optional withServer As Boolean = True) As ProgramRun.Result
+        Dim r = ProgramRun.Run(script, d.Project, If(withServer, d.Server, Nothing), d.Home, answer)
+        Assert.True(r.ExitCode = 3, r.Output)
+        Return r
+    End Function
+
+    Private Shared Function Row(r As ProgramRun.Result, list As String, first As String) As String
+        Dim rows = r.Values(list).Where(Function(v) v.StartsWith(first & " | ")).ToArray()
+        Assert.True(rows.Length = 1, list & " " & first & vbLf & r.Output)
+        Return rows(0)
+    End Function
+
+    <Fact>
+    Public Sub Start_OpensTheCommandLineProjectAgainstTheTemplate()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Opened")
+            Assert.DoesNotContain("DIALOG", r.Output)
+            Assert.EndsWith("- DIGITAL DELIVERY", r.Values("Text").Single())
+            Assert.Equal({"root {WindowText}", "-_meta_info {WindowText}", "-roadway {WindowText}", "--eng_data {WindowText}",
+                          "-drainage {WindowText}", "--eng_data {WindowText}", "-structures {WindowText}"}, r.Values("Template"))
+            Dim project = r.Values("Project")
+            Assert.Equal({"-_meta_info {Green} #0", "-roadway {Green} #5", "--eng_data {Green} #1", "-drainage {Green} #2", "-temp stuff {Blue} #1"},
+                         project.Skip(1).ToArray())
+            Assert.Equal({".\temp stuff {Red}"}, r.Values("ListViewExtraneous"))
+            Assert.Equal({".\temp stuff | Space(s).  {Red}"}, r.Values("ListViewInvalidFolderNames"))
+            Assert.Equal("Ready", r.Values("Status").Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Start_WithoutTheServer_UsesTheEmbeddedTemplateAndSaysSo()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Opened", withServer:=False)
+            Assert.Contains("DIALOG FileChecker | OK | Default PROJECT_TEMPLATE loaded from application embedded resourse.", r.Output)
+            Assert.Contains("-structures {WindowText}", r.Values("Template"))
+            Assert.Contains("-signals {WindowText}", r.Values("Template"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenClassic_ListsMissingFolders()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "OpenClassic", "RadioButtonClassic")
+            Assert.Contains("DIALOG Project Type |", r.Output)
+            Assert.EndsWith("- CLASSIC (EDI) DELIVERY", r.Values("Text").Single())
+            Assert.Equal({".\drainage\eng_data {Red}", ".\structures {Red}"}, r.Values("ListViewMissing"))
+            Assert.Contains("-structures {Red}", r.Values("Template"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestAll_ProcessesEveryPage()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "TestAll")
+            Assert.DoesNotContain("DIALOG", r.Output)
+            ' Project Files: the empty file, the two notes.txt.
+            Assert.EndsWith("Zero length file. {Red}", Row(r, "ListViewProjectFiles", "empty"))
+            Assert.Equal(8, r.Values("ListViewProjectFilesAll").Length)
+            Assert.Equal(2, r.Values("ListViewDuplicateFileNames").Where(Function(v) v.StartsWith("notes | txt")).Count())
+            ' MicroStation Files: against the compliance rules.
+            Assert.EndsWith("| OK | rdplan {Green}", Row(r, "ListViewMSFileNamesAll", "rdplan01"))
+            Assert.EndsWith("| Name belongs to discipline drainage. | drxs {Goldenrod}", Row(r, "ListViewMSFileNames", "drxs01"))
+            Assert.EndsWith("| Non-standard file name. |  {Red}", Row(r, "ListViewMSFileNames", "xyz1"))
+            Assert.EndsWith("| Critical | rdplan | Roadway plan sheets {Green}", Row(r, "ListViewCriticalFileReport", "rdplan01"))
+            ' Quality Control Reports.
+            Assert.Equal({"qcreport.txt"}, r.Values("QCReportFile"))
+            Assert.Equal("rdplan01 | dgn | c:\projects\prj1\roadway | Yes | 97% |  | 3/7/2024 9:05:02 PM | tester | roadway.rules | Passed {Green}",
+                         Row(r, "ListViewQCReport", "rdplan01"))
+            Assert.EndsWith("| 60% |  | 3/7/2024 9:05:02 PM | tester | roadway.rules | Failed {Red}", Row(r, "ListViewQCReport", "xyz1"))
+            Assert.Equal("Ready", r.Values("Status").Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenAndTestAll_OpensTheChosenFolder()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = ProgramRun.Run("OpenAndTestAll", Path.Combine(d.Root, "none"), d.Server, d.Home, "OK", projects:=d.Project)
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.Contains("DIALOG Browse For Folder", r.Output)
+            Assert.Matches("^FileChecker .*prj1[/\\]* - DIGITAL DELIVERY$", r.Values("Text").Single())
+            Assert.Equal(2, r.Values("ListViewMSFileNames").Length)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Distribution_ShowsFilesPerFolder()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Distribution")
+            Dim labels = r.Values("Label")
+            ' Each folder row: name, percent of the 8 files, count; the bars scale to the largest.
+            Assert.Equal({".\roadway", "62", "5"}, labels.SkipWhile(Function(l) l <> ".\roadway").Take(3).ToArray())
+            Assert.Equal({".\drainage", "25", "2"}, labels.SkipWhile(Function(l) l <> ".\drainage").Take(3).ToArray())
+            Assert.Equal("8", labels(Array.IndexOf(labels, "Total Files") + 1))
+            Assert.Contains("5/5", r.Values("Bar"))
+            Assert.Contains("2/5", r.Values("Bar"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Search_FindsByRegularExpression_AndResetClears()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Search")
+            Dim found = r.Values("ListViewSearchResults")
+            Assert.Single(found)
+            Assert.StartsWith(" | rdplan01 | dgn |", found(0))
+            Assert.Equal("[All Names]", r.Values("NameFilter").Single())
+            Assert.Equal("0", r.Values("Results").Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Report_WritesTheCheckedSectionsAsHtml()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Report", "Open")
+            Assert.Contains("DIALOG Create Report File |", r.Output)
+            Dim html = File.ReadAllText(Path.Combine(d.Project, "FileChecker.htm"))
+            Assert.Contains("<html>", html)
+            Assert.Contains("Non-Standard Folder Names", html)
+            Assert.Contains("temp stuff", html)
+            Assert.Contains("Zero length file.", html)
+            Assert.Contains("Quality Control Reports", html)
+            Assert.Contains("roadway.rules", html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Comment_IsKeptOnTheRowAndSavedWithTheProject()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Comment", "TextBoxComment=check this name;OK;Save")
+            Assert.Equal("check this name", r.Values("Tag").Single())
+            Dim cmt = File.ReadAllText(Path.Combine(d.Project, "FileChecker.cmt"))
+            Assert.Contains("ListViewMSFileNames+drxs01+dgn+", cmt)
+            Assert.Contains(" = check this name", cmt)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Pedds_ChecksManifestSignaturesAndHashes()
+        Using d As New TestData()
+            d.MakeProject()
+            d.MakeDelivery()
+            Dim r = Run(d, "PeddsClassic", "RadioButtonClassic")
+            Assert.EndsWith("| OK {Green}", Row(r, "ListViewPeddsAll", "rdplan01"))
+            Assert.EndsWith("| Disk file SHA mismatch. {Red}", Row(r, "ListViewPedds", "xyz1"))
+            Assert.EndsWith("| Not Found on Disk. {Red}", Row(r, "ListViewPedds", "gone"))
+            Assert.EndsWith("| OK {Green}", Row(r, "ListViewSignatureFilesAll", "pe1234"))
+            Assert.EndsWith("| OK {Green}", Row(r, "ListViewSignatureFilesAll", "rdplan01"))
+            Assert.EndsWith("| SHA mismatch in Manifest. {Red}", Row(r, "ListViewDiskFiles", "xyz1"))
+            Assert.EndsWith("| Not in Manifest. {Red}", Row(r, "ListViewDiskFiles", "drxs01"))
+            Assert.Equal(2, r.Values("ListViewNotSignedSealed").Length)
+            Assert.EndsWith("Not found in signatories {Goldenrod}", Row(r, "ListViewNotSignedSealed", "xyz1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpAndExit()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "HelpAndExit")
+            Assert.Contains("DIALOG About FileChecker |", r.Output)
+            Assert.Contains("DIALOG User Feedback for FileChecker |", r.Output)
+            Assert.Contains("ReadMe Notes", r.Values("Open"))
+            Assert.Equal("True", r.Values("Closed").Single())
+        End Using
+    End Sub
+
+End Class
