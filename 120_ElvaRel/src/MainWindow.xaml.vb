@@ -134,7 +134,7 @@ Public Class MainWindow
             Dim Directories As New DirectoryInfo(Me.WinUsersDir)
             Dim Folders As New List(Of String)
             Dim admin As String = Environment.UserDomainName & "\" & Environment.UserName
-            For Each Dir In Directories.GetDirectories
+            For Each Dir As DirectoryInfo In Directories.GetDirectories
                 ' Logged-on users already have their hive loaded under their SID and would not
                 ' load a second time, so only folders whose name matches no loaded account are
                 ' queued. Folders without NTUSER.DAT are skipped too.
