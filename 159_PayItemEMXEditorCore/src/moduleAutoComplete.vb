@@ -1,5 +1,5 @@
 Imports entityDM
-Imports PayitemCategory
+Imports PayItem = PayItemEMXEditorCore.PayitemCategory.PayItem
 ''' <summary>
 ''' Shared lists and autocomplete collections for the editor. LoadEntityManagerDB creates the EMX
 ''' lists and BlockLibraryPairs. The AEC lists are not created in this module and must exist before

@@ -42,7 +42,7 @@ Module moduleDatabase
 
     Private Function isUnitsAdhoc(ByVal ah As EntityAttributes.Adhoc, ByVal ea As EntityAttributes) As Boolean
         If Unquote(ah.Name) = ea.Unit Then
-            If ah.Type = EntityAttributes.Adhoc.AdhocType.Unit Then
+            If ah.Type = AdhocType.Unit Then
                 If Unquote(ah.Locked) = "1" Then
                     Return True
                 End If
