@@ -1,7 +1,8 @@
 // Part of the Autodesk host stand-in's program (acad.exe): the command line. Each line is a command, a space
 // is Enter (words after the command name answer its prompts), "(name args...)" calls a LISP function. Host
 // commands: NETLOAD <dll>, NEW [file], OPEN <file>, SAVE, SAVEAS <file>, CLOSE, QUIT, LINE, LAYER, LIST;
-// every other name runs the loaded plug-ins' command of that name in the active drawing. Tests drive the
+// every other name runs the loaded plug-ins' command of that name in the active drawing; "(command "name" ...)"
+// runs a command with its answers. Text a command sends (Document.SendStringToExecute) runs after it. Tests drive the
 // same dispatch in-process: new AcadSession(input, output), then Run() or Execute(line).
 using System;
 using System.Collections.Generic;
@@ -33,6 +34,7 @@ namespace Acad
             HostConsole.Input = input;
             HostConsole.Out = output;
             HostConsole.ClearPending();
+            HostSession.ClearPosted();
             foreach (var d in Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager) HostSession.Close(d);
         }
 
@@ -53,8 +55,47 @@ namespace Acad
             }
         }
 
-        /// <summary>Runs one command line; later prompts read further lines from the input.</summary>
+        /// <summary>Runs one command line, then the text the command sent to the command line
+        /// (Document.SendStringToExecute); later prompts read further lines from the input.</summary>
         public void Execute(string line)
+        {
+            ExecuteOne(line);
+            while (!HasQuit && HostSession.TryTakePosted(out var doc, out var text))
+            {
+                if (doc != null && Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Contains(doc))
+                    Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument = doc;
+                foreach (var posted in PostedLines(text)) ExecuteOne(posted);
+            }
+        }
+
+        /// <summary>Sent text as command lines: Escape and Ctrl+C cancel (dropped), a LISP expression is one line,
+        /// otherwise a line break ends a line.</summary>
+        private static IEnumerable<string> PostedLines(string text)
+        {
+            text = (text ?? "").Replace("\u001b", "").Replace("\u0003", "");
+            int i = 0;
+            while (i < text.Length)
+            {
+                if (char.IsWhiteSpace(text[i])) { i++; continue; }
+                int start = i;
+                if (text[i] == '(')
+                {
+                    int depth = 0; bool quoted = false;
+                    for (; i < text.Length; i++)
+                    {
+                        char c = text[i];
+                        if (c == '"' && (i == 0 || text[i - 1] != '\\')) quoted = !quoted;
+                        else if (!quoted && c == '(') depth++;
+                        else if (!quoted && c == ')' && --depth == 0) { i++; break; }
+                    }
+                }
+                else
+                    while (i < text.Length && text[i] != '\n' && text[i] != '\r') i++;
+                yield return text.Substring(start, i - start).Trim();
+            }
+        }
+
+        private void ExecuteOne(string line)
         {
             line = (line ?? "").Trim();
             if (line.Length == 0 || line.StartsWith(";")) return;
@@ -76,24 +117,7 @@ namespace Acad
                     case "CLOSE": HostSession.Close(Active()); return;
                     case "QUIT": case "EXIT": Quit(); return;
                 }
-                HostConsole.ClearPending();
-                if (rest.Length > 0) HostConsole.Push(rest.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries));
-                try
-                {
-                    switch (name.ToUpperInvariant())
-                    {
-                        case "LINE": Line(); return;
-                        case "LAYER": Layer(); return;
-                        case "LIST": List(); return;
-                    }
-                    if (!commands.TryGetValue(name, out var entry) || entry.IsLisp)
-                    {
-                        HostConsole.WriteLine("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help.");
-                        return;
-                    }
-                    Invoke(entry, null);
-                }
-                finally { HostConsole.ClearPending(); }
+                RunCommand(name, rest.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries));
             }
             catch (System.Exception e)
             {
@@ -101,6 +125,29 @@ namespace Acad
                 LastError = e;
                 HostConsole.WriteLine("; error: " + e.Message);
             }
+        }
+
+        /// <summary>Runs a host or plug-in command with answers for its first prompts.</summary>
+        private void RunCommand(string name, IEnumerable<string> answers)
+        {
+            HostConsole.ClearPending();
+            HostConsole.Push(answers);
+            try
+            {
+                switch (name.ToUpperInvariant())
+                {
+                    case "LINE": Line(); return;
+                    case "LAYER": Layer(); return;
+                    case "LIST": List(); return;
+                }
+                if (!commands.TryGetValue(name, out var entry) || entry.IsLisp)
+                {
+                    HostConsole.WriteLine("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help.");
+                    return;
+                }
+                Invoke(entry, null);
+            }
+            finally { HostConsole.ClearPending(); }
         }
 
         private static string Arg(string rest, string prompt)
@@ -155,6 +202,13 @@ namespace Acad
         {
             var tokens = LispTokens(line.Trim().TrimStart('(').TrimEnd(')'));
             if (tokens.Count == 0) return;
+            if (new[] { "command", "command-s", "vl-cmdf" }.Contains(tokens[0].text.ToLowerInvariant()))
+            {
+                // (command "name" "answer" ...): runs the command with the answers; "" is Enter.
+                if (tokens.Count > 1) RunCommand(tokens[1].text.TrimStart('_', '.', '-'), tokens.Skip(2).Select(t => t.text));
+                HostConsole.WriteLine("nil");
+                return;
+            }
             if (!commands.TryGetValue(tokens[0].text, out var entry) || !entry.IsLisp)
             {
                 HostConsole.WriteLine("; error: no function definition: " + tokens[0].text.ToUpperInvariant());

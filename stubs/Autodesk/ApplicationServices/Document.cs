@@ -24,6 +24,11 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public DocumentLock LockDocument() => new DocumentLock();
 
+        /// <summary>Types the text on this drawing's command line once the running command has ended (a space or
+        /// line break is Enter, Escape cancels).</summary>
+        public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)
+            => AutodeskHost.HostSession.Post(this, command);
+
         public void CloseAndDiscard() => Core.Application.DocumentManager.Remove(this);
 
         public void CloseAndSave(string fileName)

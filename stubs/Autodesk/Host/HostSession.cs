@@ -1,5 +1,6 @@
 // Plumbing of the Autodesk host stand-in (no host API): what the running program (stubs/acad) does to the
-// host state: open, create, save and close drawings, and quit.
+// host state: open, create, save and close drawings, quit, and the text plug-ins send to the command line.
+using System.Collections.Generic;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 
@@ -7,6 +8,21 @@ namespace AutodeskHost
 {
     public static class HostSession
     {
+        private static readonly Queue<(Document document, string text)> posted = new Queue<(Document, string)>();
+
+        /// <summary>Text a plug-in sent to a drawing's command line, run by the program after the current command.</summary>
+        public static void Post(Document document, string text) => posted.Enqueue((document, text));
+
+        public static bool TryTakePosted(out Document document, out string text)
+        {
+            document = null; text = null;
+            if (posted.Count == 0) return false;
+            (document, text) = posted.Dequeue();
+            return true;
+        }
+
+        public static void ClearPosted() => posted.Clear();
+
         public static Document New(string path)
         {
             var doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Add(null);
