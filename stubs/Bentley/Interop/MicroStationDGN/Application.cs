@@ -13,6 +13,8 @@ namespace Bentley.Interop.MicroStationDGN
 
         public CadInputQueue CadInputQueue { get; } = new CadInputQueue();
 
+        public _MessageCenter MessageCenter { get; } = new _MessageCenter();
+
         public DesignFile ActiveDesignFile
         {
             get { return HostRuntime.ActiveDesign == null ? null : new DesignFile(HostRuntime.ActiveDesign, false); }

@@ -1,5 +1,6 @@
 // Stand-in for the host's COM model object (Bentley.Interop.MicroStationDGN.ModelReference), a view of one model of the
 // stand-in's DesignData: its name and description.
+using System.Linq;
 using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
@@ -28,6 +29,13 @@ namespace Bentley.Interop.MicroStationDGN
         public Attachments Attachments
         {
             get { return new Bentley.Host.Com.AttachmentsObject(); }
+        }
+
+        /// <summary>The model's elements that the criteria accept, in model order.</summary>
+        public ElementEnumerator Scan(ElementScanCriteria ScanCriteria = null)
+        {
+            return new ElementEnumerator(Data.Elements.Where(e => ScanCriteria == null || ScanCriteria.Accepts(e.Type))
+                .Select(Bentley.Host.Com.ElementObject.From).ToList());
         }
 
         /// <summary>Makes this model the active one (its file becomes the active file).</summary>

@@ -1,0 +1,58 @@
+// Stand-in for the host's COM element objects (Bentley.Interop.MicroStationDGN.Element and its kinds), a view of one
+// stand-in ElementData. Changes are held on the object until Rewrite writes them into the element.
+using System.Collections.Generic;
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal class ElementObject : _Element
+    {
+        protected ElementObject(ElementData data)
+        {
+            Data = data;
+            Pending = new Dictionary<string, string>(data.Values);
+        }
+
+        internal ElementData Data { get; }
+
+        /// <summary>The element's values as changed through this object, written by Rewrite.</summary>
+        protected Dictionary<string, string> Pending { get; }
+
+        /// <summary>The COM object for an element: a text element, a text node, or a plain element.</summary>
+        internal static _Element From(ElementData data)
+        {
+            switch (data.Type)
+            {
+                case "Text": return new TextElementObject(data);
+                case "TextNode": return new TextNodeElementObject(data);
+                default: return new ElementObject(data);
+            }
+        }
+
+        /// <summary>The stand-in's element type name for a COM element type.</summary>
+        internal static string TypeName(MsdElementType type)
+        {
+            return type == MsdElementType.msdElementTypeText ? "Text" : type == MsdElementType.msdElementTypeTextNode ? "TextNode" : type.ToString();
+        }
+
+        public bool IsTextElement()
+        {
+            return Data.Type == "Text";
+        }
+
+        public bool IsTextNodeElement()
+        {
+            return Data.Type == "TextNode";
+        }
+
+        public void Rewrite()
+        {
+            foreach (KeyValuePair<string, string> value in Pending)
+                Data.Values[value.Key] = value.Value;
+        }
+
+        public void Redraw(MsdDrawingMode DrawMode = MsdDrawingMode.msdDrawingModeNormal)
+        {
+        }
+    }
+}

@@ -1,0 +1,35 @@
+// Stand-in for the host's COM text node object: the node's lines, numbered from 1.
+using System;
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class TextNodeElementObject : ElementObject, TextNodeElement
+    {
+        internal TextNodeElementObject(ElementData data) : base(data) { }
+
+        private string[] Lines
+        {
+            get { string text; return Pending.TryGetValue(TextData.Key, out text) ? text.Split('\n') : new string[0]; }
+        }
+
+        public int TextLinesCount
+        {
+            get { return Lines.Length; }
+        }
+
+        public string get_TextLine(int Index)
+        {
+            return Lines[Index - 1];
+        }
+
+        public void set_TextLine(int Index, string Value)
+        {
+            string[] lines = Lines;
+            if (Index < 1 || Index > lines.Length)
+                throw new ArgumentOutOfRangeException("Index");
+            lines[Index - 1] = Value;
+            Pending[TextData.Key] = TextData.Join(lines);
+        }
+    }
+}

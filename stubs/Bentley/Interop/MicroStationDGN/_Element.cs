@@ -1,0 +1,12 @@
+// Stand-in for the host's COM element interface (Bentley.Interop.MicroStationDGN._Element; named with its underscore so it stands clear of the host .NET API's Element): the members the parts call;
+// Bentley.Host.Com.ElementObject implements it over the stand-in's ElementData.
+namespace Bentley.Interop.MicroStationDGN
+{
+    public interface _Element
+    {
+        bool IsTextElement();
+        bool IsTextNodeElement();
+        void Rewrite();
+        void Redraw(MsdDrawingMode DrawMode = MsdDrawingMode.msdDrawingModeNormal);
+    }
+}
