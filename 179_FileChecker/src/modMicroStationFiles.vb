@@ -70,11 +70,60 @@ Module modMicroStationFiles
             NothingToReport(fmain.ListViewCriticalFileReport)
             fmain.LoadComments(fmain.ListViewMSFileNames)
             fmain.LoadComments(fmain.ListViewMSFileNamesAll)
+            If Not DigitalDelivery Then LoadDesignAttributes()
             Return SearchForQCReports()
         Catch ex As Exception
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' The Design Attributes page (classic delivery): one row per design file of the project's
+    ''' Index.xml with its sheet numbers, model names and reference files; a file that isn't on
+    ''' disk is red. Without Index.xml the page has nothing to report.
+    ''' </summary>
+    Private Sub LoadDesignAttributes()
+        fmain.ListViewAttributeData.Items.Clear()
+        fmain.ListViewAttributeDataAll.Items.Clear()
+        If EDIndexLoaded AndAlso PAI IsNot Nothing AndAlso PAI.Folders IsNot Nothing Then
+            For Each fai As FolderAttributeInfo In PAI.Folders
+                If fai.Files Is Nothing Then Continue For
+                For Each afi As AttributeInfo2004 In fai.Files
+                    If afi Is Nothing OrElse afi.NAME Is Nothing Then Continue For
+                    Dim md As KeySheetFiles.cDgnMetadata = afi.DgnMetadata
+                    Dim sheets As New List(Of String)
+                    Dim models As New List(Of String)
+                    Dim refs As New List(Of String)
+                    If md IsNot Nothing AndAlso md.SheetMetadata IsNot Nothing Then
+                        sheets.AddRange(md.SheetMetadata.Select(Function(si) si.SheetNumber))
+                    End If
+                    If md IsNot Nothing AndAlso md.Models IsNot Nothing AndAlso md.Models.Model IsNot Nothing Then
+                        For Each m As KeySheetFiles.cDgnMetadata.cModels.cModel In md.Models.Model
+                            models.Add(m.name)
+                            If m.ReferenceFiles IsNot Nothing AndAlso m.ReferenceFiles.ReferenceFile IsNot Nothing Then refs.AddRange(m.ReferenceFiles.ReferenceFile)
+                        Next
+                    End If
+                    Dim lvi As New ListViewItem(Path.GetFileNameWithoutExtension(afi.NAME).ToLower)
+                    lvi.SubItems.Add(Path.GetExtension(afi.NAME).TrimStart("."c).ToLower)
+                    lvi.SubItems.Add(MakeRelative(Path.GetDirectoryName(Path.Combine(ProjectPath, afi.NAME))).ToLower)
+                    lvi.SubItems.Add(String.Join(", ", sheets))
+                    lvi.SubItems.Add(String.Join(", ", models))
+                    lvi.SubItems.Add(String.Join(", ", refs.Distinct()))
+                    If File.Exists(Path.Combine(ProjectPath, afi.NAME)) Then
+                        lvi.SubItems.Add("OK")
+                        lvi.ForeColor = Color.Green
+                    Else
+                        lvi.SubItems.Add("File not found on disk.")
+                        lvi.ForeColor = Color.Red
+                        fmain.ListViewAttributeData.Items.Add(CType(lvi.Clone, ListViewItem))
+                    End If
+                    fmain.ListViewAttributeDataAll.Items.Add(lvi)
+                Next
+            Next
+        End If
+        NothingToReport(fmain.ListViewAttributeData)
+        fmain.LoadComments(fmain.ListViewAttributeData)
+    End Sub
 
     ''' <summary>
     ''' Fills the QC report list with every text file of the project that has one of the two

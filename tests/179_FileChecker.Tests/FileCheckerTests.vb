@@ -95,6 +95,18 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub ReloadData_ProcessesThePageAgain()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "Reload")
+            Dim lines = r.Lines
+            Dim at = Array.IndexOf(lines, "Reloaded=")
+            Assert.Contains(lines.Take(at), Function(l) l.StartsWith("ListViewProjectFiles=empty | txt") AndAlso l.EndsWith("Zero length file. {Red}"))
+            Assert.Equal({"ListViewProjectFiles=Nothing to report. {Green}"}, lines.Skip(at + 1).Where(Function(l) l.StartsWith("ListViewProjectFiles=")).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Distribution_ShowsFilesPerFolder()
         Using d As New TestData()
             d.MakeProject()
@@ -151,6 +163,19 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub CommentsOpen_AppliesTheFileToTheRows()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim key = ("ListViewMSFileNames+xyz1+dgn+" & Path.Combine(d.Project, "roadway").ToLower()).Replace(" ", "_")
+            d.WriteFile("FileChecker.cmt", key & " = renamed next week" & vbCrLf)
+            Dim r = Run(d, "CommentsOpen", "Open;OK")
+            Assert.Contains("DIALOG Applying Comment Data |", r.Output)
+            Assert.Contains("xyz1 | renamed next week", r.Values("Comment"))
+            Assert.Contains("drxs01 | ", r.Values("Comment"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Pedds_ChecksManifestSignaturesAndHashes()
         Using d As New TestData()
             d.MakeProject()
@@ -165,6 +190,25 @@ Public Class FileCheckerTests
             Assert.EndsWith("| Not in Manifest. {Red}", Row(r, "ListViewDiskFiles", "drxs01"))
             Assert.Equal(2, r.Values("ListViewNotSignedSealed").Length)
             Assert.EndsWith("Not found in signatories {Goldenrod}", Row(r, "ListViewNotSignedSealed", "xyz1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SheetInfoAndDesignAttributes_FromTheIndex()
+        Using d As New TestData()
+            d.MakeProject()
+            d.MakeSheetIndex()
+            Dim r = Run(d, "SheetInfoClassic", "RadioButtonClassic")
+            Dim delivered = Row(r, "ListViewSheetInfo", "000100070rdplan01.PS")
+            Assert.Contains("| Roadway Plans |  | 7 | Plan sheet |", delivered)
+            Assert.EndsWith("| OK | 010000000000070000 {Green}", delivered)
+            Assert.Contains("| File not found on disk; Not found in Index.xml;", Row(r, "ListViewSheetInfo", "000100080rdprof01.PS"))
+            Assert.EndsWith("{Red}", Row(r, "ListViewSheetInfo", "000100080rdprof01.PS"))
+            Assert.Single(r.Values("ListViewSheetInfoAll"))
+            Assert.EndsWith("| OK | 010000000000070000 {Green}", Row(r, "ListViewSheetInfoAll", "000100070rdplan01.PS"))
+            ' Design Attributes (MicroStation page) from the same Index.xml.
+            Assert.EndsWith("| 7 | Default | rdtopo01.dgn | OK {Green}", Row(r, "ListViewAttributeDataAll", "rdplan01"))
+            Assert.EndsWith("|  |  |  | File not found on disk. {Red}", Row(r, "ListViewAttributeData", "rdxs01"))
         End Using
     End Sub
 

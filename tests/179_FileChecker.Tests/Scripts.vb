@@ -91,6 +91,22 @@ Public Module Scripts
         PrintList(f, "ListViewNotSignedSealed")
     End Sub
 
+    ' A classic delivery project's Sheet Info page (the delivered sheets against Index.xml, and
+    ' every sheet Index.xml holds), then the MicroStation page's Design Attributes.
+    Public Sub SheetInfoClassic(f As Form)
+        Dim settings As Type = f.GetType().Assembly.GetType("FileChecker.My.MySettings")
+        Dim s As Object = settings.GetProperty("Default").GetValue(Nothing, Nothing)
+        settings.GetProperty("ENABLE_CLASSIC_ELECTRONIC_DELIVERY").SetValue(s, True, Nothing)
+        f.GetType().GetMethod("OpenProject", Flags).Invoke(f, New Object() {CStr(ModuleField(f, "modMain", "ProjectPath")), False})
+        CType(Member(f, "TabControlMain"), TabControl).SelectedTab = CType(Member(f, "TabPageSheetInfo"), TabPage)
+        PrintList(f, "ListViewSheetInfo")
+        PrintList(f, "ListViewSheetInfoAll")
+        Print("Status", CType(Member(f, "StatusBar1"), StatusBar).Text)
+        CType(Member(f, "TabControlMain"), TabControl).SelectedTab = CType(Member(f, "TabPageMicroStationFiles"), TabPage)
+        PrintList(f, "ListViewAttributeData")
+        PrintList(f, "ListViewAttributeDataAll")
+    End Sub
+
     ' A comment on a row (double-click, the comment dialog) saved with the project.
     Public Sub Comment(f As Form)
         Handler(f, "MenuItemTestAll_Click")
@@ -100,6 +116,16 @@ Public Module Scripts
         Print("Tag", lv.Items(0).Tag)
         f.GetType().GetMethod("SaveComments", Flags, Nothing, New Type() {GetType(Boolean)}, Nothing).Invoke(f, New Object() {False})
         Print("Status", CType(Member(f, "StatusBar1"), StatusBar).Text)
+    End Sub
+
+    ' Comments > Open: a comments file read into the project (the file dialog and the reload
+    ' question answered by the run), then the MicroStation page shows it on its row.
+    Public Sub CommentsOpen(f As Form)
+        Handler(f, "MenuItemCommentsOpen_Click")
+        Handler(f, "MenuItemTestAll_Click")
+        For Each it As ListViewItem In CType(Member(f, "ListViewMSFileNames"), ListView).Items
+            Print("Comment", it.Text & " | " & If(it.Tag Is Nothing, "", it.Tag.ToString))
+        Next
     End Sub
 
     ' Help > About, User Feedback, ReadMe notes, then File > Exit.
@@ -135,6 +161,17 @@ Public Module Scripts
         Next
         PrintList(f, "ListViewQCReport")
         Print("Status", CType(Member(f, "StatusBar1"), StatusBar).Text)
+    End Sub
+
+    ' Reload Data on the Project Files page after a file changed on disk.
+    Public Sub Reload(f As Form)
+        Handler(f, "MenuItemTestAll_Click")
+        CType(Member(f, "TabControlMain"), TabControl).SelectedTab = CType(Member(f, "TabPageProjectFiles"), TabPage)
+        PrintList(f, "ListViewProjectFiles")
+        File.WriteAllText(Path.Combine(CStr(ModuleField(f, "modMain", "ProjectPath")), "drainage", "empty.txt"), "no longer empty")
+        Handler(f, "MenuItemReloadData_Click")
+        Print("Reloaded", "")
+        PrintList(f, "ListViewProjectFiles")
     End Sub
 
     ' The Distribution page.

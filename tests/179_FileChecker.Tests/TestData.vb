@@ -109,6 +109,37 @@ Public Class TestData
             "</Project.Files></Manifest>")
     End Sub
 
+    ''' <summary>
+    ''' The sheet indexes of a classic delivery: Index.xml (roadway\rdplan01.dgn holds sheet 7 of
+    ''' component 1), its plot file under roadway\eng_data (named by the old convention), and
+    ''' ProjectIndex.xml delivering that plot file and one that exists nowhere. The delivered
+    ''' plot file is named as the program builds it (folder of the design file, then
+    ''' "eng_data\" and the name, joined by the system's Path.Combine).
+    ''' </summary>
+    Public Sub MakeSheetIndex()
+        WriteFile("roadway/eng_data/000100070rdplan01.PS", "%!PS")
+        Dim components As String = "<ComponentMetadata primary_component=""1""><Components><Component ref_id=""1"" name=""Roadway Plans"" /></Components></ComponentMetadata>"
+        WriteFile("Index.xml",
+            "<ProjectAttributes>" & components &
+            "<FolderData NAME=""roadway""><AttributeInfo NAME=""roadway/rdplan01.dgn""><DgnMetadata>" &
+            "<FileLocation><FileName>rdplan01.dgn</FileName></FileLocation>" &
+            "<Models active=""Default""><Model name=""Default""><ReferenceFiles><ReferenceFile>rdtopo01.dgn</ReferenceFile></ReferenceFiles></Model></Models>" &
+            "<SheetMetadata><Plot>Yes</Plot><SheetNumber>7</SheetNumber><SheetRevision>0</SheetRevision>" &
+            "<SheetDescription>Plan sheet</SheetDescription><SheetComponent sequence=""1"">Roadway Plans</SheetComponent></SheetMetadata>" &
+            "</DgnMetadata></AttributeInfo>" &
+            "<AttributeInfo NAME=""roadway/rdxs01.dgn""><DgnMetadata><FileLocation><FileName>rdxs01.dgn</FileName></FileLocation></DgnMetadata></AttributeInfo>" &
+            "</FolderData></ProjectAttributes>")
+        WriteFile("ProjectIndex.xml",
+            "<PROJECT PATH="""" SUPPORT="""">" & components &
+            "<FileSheetInfo><Discipline>roadway</Discipline><Path>roadway</Path><Name>rdplan01</Name><Extension>dgn</Extension>" &
+            "<SheetInfo><Number>7</Number><NumberOrder>7</NumberOrder><SheetOrder>1</SheetOrder><Complete>Plan</Complete>" &
+            "<Postscript>" & Path.Combine("roadway", "eng_data\000100070rdplan01.PS") & "</Postscript></SheetInfo></FileSheetInfo>" &
+            "<FileSheetInfo><Discipline>roadway</Discipline><Path>roadway</Path><Name>rdprof01</Name><Extension>dgn</Extension>" &
+            "<SheetInfo><Number>8</Number><NumberOrder>8</NumberOrder><SheetOrder>1</SheetOrder><Complete>Profile</Complete>" &
+            "<Postscript>" & Path.Combine("roadway", "eng_data\000100080rdprof01.PS") & "</Postscript></SheetInfo></FileSheetInfo>" &
+            "</PROJECT>")
+    End Sub
+
     ' The sheet "Rule_Filename": a header row, then one row per rule (critical, discipline, -,
     ' name, model, description, -, -, obsolete), every cell a shared string.
     Private Shared Sub WriteWorkbook(file As String, ParamArray rules As String()())
