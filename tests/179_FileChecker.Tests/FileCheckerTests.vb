@@ -135,6 +135,19 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub Search_FindsTextInTheChosenTypes_AndAsksBeforeSearchingAllTypes()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim r = Run(d, "SearchText", "No")
+            Dim found = r.Values("ListViewSearchResults")
+            Assert.Single(found)
+            Assert.StartsWith(" | notes | txt | " & Path.Combine(d.Project, "drainage").ToLower(), found(0))
+            Assert.Contains("Continue searching for ""other"" in all file types anyway?", r.Output)
+            Assert.Equal("0", r.Values("AllTypes").Single())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Report_WritesTheCheckedSectionsAsHtml()
         Using d As New TestData()
             d.MakeProject()

@@ -197,6 +197,20 @@ Public Module Scripts
         Print("Results", CType(Member(f, "ListViewSearchResults"), ListView).Items.Count)
     End Sub
 
+    ' The Search page: text in the files of one type; then the same text in all types, which asks
+    ' first (answered No by the run).
+    Public Sub SearchText(f As Form)
+        Handler(f, "MenuItemSearch_Click")
+        CType(Member(f, "ComboBoxTypeFilter"), ComboBox).Text = "*.doc,*.txt,*.rtf"
+        CType(Member(f, "TextBoxSearchText"), TextBox).Text = "other"
+        CType(Member(f, "ButtonSearch"), Button).PerformClick()
+        PrintList(f, "ListViewSearchResults")
+        CType(Member(f, "ListViewSearchResults"), ListView).Items.Clear()
+        CType(Member(f, "ComboBoxTypeFilter"), ComboBox).Text = "[All Types]"
+        CType(Member(f, "ButtonSearch"), Button).PerformClick()
+        Print("AllTypes", CType(Member(f, "ListViewSearchResults"), ListView).Items.Count)
+    End Sub
+
     ' Reports > Create Report after Test All, into the file the report dialog is given.
     Public Sub Report(f As Form)
         Handler(f, "MenuItemTestAll_Click")
