@@ -125,4 +125,19 @@ Public Class PayItemDataBaseTests
         Assert.Equal("", GEOPayItems.TranslateComputeMethod(Nothing))
     End Sub
 
+    <Fact>
+    Public Sub GroupCodes_FindByKeyWithOrWithoutLeadingZero()
+        Dim gc As New GroupCodes
+        Dim item As New GroupCodes.GroupItem("120-1") With {.Description = "EXCAVATION"}
+        item.GroupCode.Code = "7"
+        gc.Add(item)
+        Assert.Equal("0007", item.GroupCode.Code)
+        Assert.Same(item, gc.getItem("1201"))
+        Assert.Same(item, gc.getItem("01201"))
+        Assert.Null(gc.getItem("120 1"))
+        Assert.Null(New GroupCodes().getItem("1201"))
+        item.GroupCode.Code = ""
+        Assert.Equal(GroupCodes.DefaultCode, item.GroupCode.Code)
+    End Sub
+
 End Class
