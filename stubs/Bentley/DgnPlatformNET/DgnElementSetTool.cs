@@ -1,5 +1,6 @@
 // Stand-in for the host's element-set tool base (Bentley.DgnPlatformNET.DgnElementSetTool). InstallTool makes the tool the
-// host's active tool and calls OnPostInstall; the host key-in "reset" hands a reset to the active tool; ExitTool ends it.
+// host's active tool and calls OnPostInstall; the host key-ins "point absolute" and "reset" hand a data point and a reset
+// to the active tool; DoLocate finds the element at a data point; ExitTool ends it.
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.Host;
 
@@ -20,6 +21,22 @@ namespace Bentley.DgnPlatformNET
         }
 
         protected virtual void OnPostInstall() { }
+
+        protected virtual bool OnDataButton(DgnButtonEvent ev)
+        {
+            return false;
+        }
+
+        /// <summary>The element nearest the event's point in the active model, or null when none is within tolerance.</summary>
+        protected HitPath DoLocate(DgnButtonEvent ev, bool newSearch, int complexComponent)
+        {
+            ElementData element = Locate.Nearest(ev.Point);
+            return element == null ? null : new HitPath(element);
+        }
+
+        protected void SetLocateCursor(bool enableLocate)
+        {
+        }
 
         protected virtual bool OnResetButton(DgnButtonEvent ev)
         {
@@ -44,6 +61,11 @@ namespace Bentley.DgnPlatformNET
                 HostRuntime.ActiveTool = null;
                 HostRuntime.Print("Tool exited: " + GetType().Name);
             }
+        }
+
+        internal bool DataButton(DgnButtonEvent ev)
+        {
+            return OnDataButton(ev);
         }
 
         internal bool Reset(DgnButtonEvent ev)

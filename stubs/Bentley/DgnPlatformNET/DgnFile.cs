@@ -12,6 +12,13 @@ namespace Bentley.DgnPlatformNET
 
         internal DesignData Data { get; }
 
+        /// <summary>The file's models, in file order.</summary>
+        public System.Collections.Generic.IEnumerable<DgnModel> GetModels()
+        {
+            foreach (ModelData model in Data.Models)
+                yield return new DgnModel(model);
+        }
+
         public string GetFileName()
         {
             return Data.Path;

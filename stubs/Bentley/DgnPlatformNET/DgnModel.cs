@@ -3,9 +3,9 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnModel
+    public class DgnModel : DgnModelRef
     {
-        internal DgnModel(ModelData data)
+        internal DgnModel(ModelData data) : base(data)
         {
             Data = data;
         }
@@ -15,6 +15,11 @@ namespace Bentley.DgnPlatformNET
         public ModelInfo GetModelInfo()
         {
             return new ModelInfo(Data);
+        }
+
+        public FileLevelCache GetFileLevelCache()
+        {
+            return new FileLevelCache(Data.Design);
         }
 
         public ModelElementsCollection GetElements()

@@ -5,6 +5,12 @@ namespace Bentley.MstnPlatformNET
 {
     public static class SelectionSetManager
     {
+        public static void AddElement(Bentley.DgnPlatformNET.Elements.Element element, Bentley.DgnPlatformNET.DgnModelRef modelRef)
+        {
+            if (!HostRuntime.Selection.Contains(element.Data))
+                HostRuntime.Selection.Add(element.Data);
+        }
+
         public static void EmptyAll()
         {
             HostRuntime.Selection.Clear();

@@ -25,6 +25,21 @@ namespace Bentley.DgnPlatformNET.Elements
             get { return new DgnModel(Data.Model); }
         }
 
+        public DgnModelRef DgnModelRef
+        {
+            get { return DgnModel; }
+        }
+
+        /// <summary>The id of the element's level in its file (an id of no level when the file lacks the level).</summary>
+        public LevelId LevelId
+        {
+            get
+            {
+                LevelData level = Data.Model == null ? null : Data.Model.Design.FindLevel(Data.Level);
+                return new LevelId(level == null ? -1 : level.Id);
+            }
+        }
+
         public StatusInt DeleteFromModel()
         {
             if (Data.Model == null || !Data.Model.Elements.Remove(Data))

@@ -1,0 +1,22 @@
+// Stand-in for the host's level table of a design file (Bentley.DgnPlatformNET.FileLevelCache), over the stand-in's
+// DesignData levels.
+using System.Linq;
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET
+{
+    public class FileLevelCache
+    {
+        private readonly DesignData design;
+
+        internal FileLevelCache(DesignData design)
+        {
+            this.design = design;
+        }
+
+        public LevelHandle GetLevel(LevelId levelId)
+        {
+            return new LevelHandle(design.Levels.FirstOrDefault(l => l.Id == levelId.Value));
+        }
+    }
+}
