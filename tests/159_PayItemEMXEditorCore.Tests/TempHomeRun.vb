@@ -19,16 +19,20 @@ Public Class TempHomeRun
         psi.EnvironmentVariables("HOME") = home
         psi.EnvironmentVariables("EMX159_CHILD") = "1"
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using child As Process = Process.Start(psi)
-            Dim errText = child.StandardError.ReadToEndAsync()
-            Dim outText = child.StandardOutput.ReadToEndAsync()
-            If Not child.WaitForExit(120000) Then child.Kill()
-            child.WaitForExit()
-            Dim report As String = outText.Result & errText.Result
-            Assert.True(child.ExitCode = 0, report)
-            Assert.Contains("Failed: 0", report)
-            Assert.DoesNotContain("Total: 0", report)
-        End Using
+        Try
+            Using child As Process = Process.Start(psi)
+                Dim errText = child.StandardError.ReadToEndAsync()
+                Dim outText = child.StandardOutput.ReadToEndAsync()
+                If Not child.WaitForExit(120000) Then child.Kill()
+                child.WaitForExit()
+                Dim report As String = outText.Result & errText.Result
+                Assert.True(child.ExitCode = 0, report)
+                Assert.Contains("Failed: 0", report)
+                Assert.DoesNotContain("Total: 0", report)
+            End Using
+        Finally
+            Directory.Delete(home, True)
+        End Try
     End Sub
 
 End Class

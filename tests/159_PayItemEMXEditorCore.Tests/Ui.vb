@@ -32,10 +32,10 @@ Friend Module Ui
     End Function
 
     ''' <summary>
-    ''' A fresh copy of the part's sample database.
+    ''' A fresh copy of the part's sample database, in the temporary HOME.
     ''' </summary>
     Friend Function SampleCopy() As String
-        Dim fn As String = Path.Combine(Path.GetTempPath(), "emx159_" & Guid.NewGuid.ToString("N") & ".xml")
+        Dim fn As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "emx159_" & Guid.NewGuid.ToString("N") & ".xml")
         File.Copy(Path.Combine(PartFolder(), "Data", "PayItemDatabase.xml"), fn)
         Return fn
     End Function

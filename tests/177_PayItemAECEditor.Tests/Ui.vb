@@ -25,6 +25,7 @@ Friend Module Ui
             File.Copy(f, Path.Combine(data, Path.GetFileName(f)))
         Next
         Environment.SetEnvironmentVariable("PELTELIN2016.C3D.SERVER", root)
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Directory.Delete(root, True)
         Return root
     End Function
 
