@@ -1,6 +1,7 @@
 // Part of the Autodesk host stand-in's program (acad.exe): the command line. Each line is a command, a space
 // is Enter (words after the command name answer its prompts), "(name args...)" calls a LISP function. Host
-// commands: NETLOAD <dll>, NEW [file], OPEN <file>, SAVE, SAVEAS <file>, CLOSE, QUIT, LINE, LAYER, LIST;
+// commands: NETLOAD <dll>, NEW [file], OPEN <file>, SAVE, SAVEAS <file>, CLOSE, QUIT, LINE, LAYER, LIST, and the
+// corridor runner's ALIGNMENT, SURFACE, SUBASSEMBLY (CorridorRunner);
 // every other name runs the loaded plug-ins' command of that name in the active drawing; "(command "name" ...)"
 // runs a command with its answers. Text a command sends (Document.SendStringToExecute) runs after it. Tests drive the
 // same dispatch in-process: new AcadSession(input, output), then Run() or Execute(line).
@@ -139,6 +140,9 @@ namespace Acad
                     case "LINE": Line(); return;
                     case "LAYER": Layer(); return;
                     case "LIST": List(); return;
+                    case "ALIGNMENT": CorridorRunner.Alignment(Active()); return;
+                    case "SURFACE": CorridorRunner.Surface(Active()); return;
+                    case "SUBASSEMBLY": CorridorRunner.Run(Active()); return;
                 }
                 if (!commands.TryGetValue(name, out var entry) || entry.IsLisp)
                 {

@@ -11,5 +11,8 @@ namespace Autodesk.Civil.ApplicationServices
         public SettingsRoot Settings { get; }
 
         public static CivilDocument GetCivilDocument(Database db) => new CivilDocument(db);
+
+        /// <summary>The corridor state of the subassembly step now running (set by the runner); null outside one.</summary>
+        public Autodesk.Civil.Runtime.CorridorState CorridorState => AutodeskHost.CorridorHost.Current;
     }
 }

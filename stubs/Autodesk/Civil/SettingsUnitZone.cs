@@ -16,5 +16,12 @@ namespace Autodesk.Civil.Settings
             get => db.GetHeaderValue("CoordinateSystemCode") ?? "";
             set => db.SetHeaderValue("CoordinateSystemCode", value);
         }
+
+        /// <summary>The drawing's linear unit, kept in the header (value DrawingUnits); feet when not set.</summary>
+        public DrawingUnitType DrawingUnits
+        {
+            get => db.GetHeaderValue("DrawingUnits") == "Meters" ? DrawingUnitType.Meters : DrawingUnitType.Feet;
+            set => db.SetHeaderValue("DrawingUnits", value.ToString());
+        }
     }
 }

@@ -28,6 +28,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsAnonymous => Name.StartsWith("*") && !IsLayout;
         public bool IsFromExternalReference => !string.IsNullOrEmpty(pathName);
         public bool IsFromOverlayReference => false;
+        /// <summary>An attached drawing whose file is found (the stand-in reads it from PathName).</summary>
+        public bool IsResolved => IsFromExternalReference && System.IO.File.Exists(pathName);
+
+        /// <summary>The attached drawing read from its file; null when it is not found.</summary>
+        public Database GetXrefDatabase(bool incrementUnresolved)
+        {
+            if (!IsResolved) return null;
+            var db = new Database(false, true);
+            db.ReadDwgFile(pathName, FileOpenMode.OpenForReadAndAllShare, false, null);
+            return db;
+        }
         public bool HasAttributeDefinitions => false;
 
         public ObjectId AppendEntity(Entity entity)

@@ -50,6 +50,31 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>Moves, turns or scales the entity's geometry.</summary>
         public virtual void TransformBy(Matrix3d transform) { }
 
+        /// <summary>The box the entity fills (null for an entity with no extent).</summary>
+        [HostTransient]
+        public Extents3d? Bounds => PlanIntersection.Bounds(this);
+
+        /// <summary>Adds to points where this entity and the other cross, projected onto the XY plane.</summary>
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Autodesk.AutoCAD.Geometry.Plane projectionPlane,
+                                  Autodesk.AutoCAD.Geometry.Point3dCollection points, System.IntPtr thisGraphicSystemMarker, System.IntPtr otherGraphicSystemMarker)
+            => PlanIntersection.Intersect(this, entityPointer, intersectType, points);
+
+        public void IntersectWith(Entity entityPointer, Intersect intersectType, Autodesk.AutoCAD.Geometry.Point3dCollection points,
+                                  System.IntPtr thisGraphicSystemMarker, System.IntPtr otherGraphicSystemMarker)
+            => PlanIntersection.Intersect(this, entityPointer, intersectType, points);
+
+        /// <summary>A copy of the entity that belongs to no database.</summary>
+        public virtual object Clone()
+        {
+            var copy = (Entity)MemberwiseClone();
+            copy.database = null;
+            copy.owner = null;
+            copy.ownerKey = null;
+            copy.handle = 0;
+            copy.xdata = new System.Collections.Generic.List<TypedValue>(xdata);
+            return copy;
+        }
+
         public void SetDatabaseDefaults() => SetDatabaseDefaults(database ?? HostApplicationServices.WorkingDatabase);
 
         public void SetDatabaseDefaults(Database db)

@@ -32,6 +32,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return tr.GetObject(id, mode, openErased);
         }
 
+        public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased, bool forceOpenOnLockedLayer)
+        {
+            var tr = TopTransaction ?? throw new Runtime.Exception(ErrorStatus.NoActiveTransactions);
+            return tr.GetObject(id, mode, openErased, forceOpenOnLockedLayer);
+        }
+
         public void AddNewlyCreatedDBObject(DBObject obj, bool add)
         {
             var tr = TopTransaction ?? throw new Runtime.Exception(ErrorStatus.NoActiveTransactions);

@@ -14,6 +14,7 @@ namespace Autodesk.AutoCAD.Geometry
         public static Point2d Origin => new Point2d(0, 0);
 
         public double DistanceTo(Point2d p) => (p - this).Length;
+        public double GetDistanceTo(Point2d p) => DistanceTo(p);
         public Vector2d GetVectorTo(Point2d p) => p - this;
         public Point3d Convert3d() => new Point3d(X, Y, 0);
         public bool IsEqualTo(Point2d p) => DistanceTo(p) <= Tolerance.Global.EqualPoint;

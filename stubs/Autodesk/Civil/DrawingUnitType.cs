@@ -1,0 +1,9 @@
+// Stand-in for Autodesk.Civil.Settings.DrawingUnitType: the linear unit of a drawing.
+namespace Autodesk.Civil.Settings
+{
+    public enum DrawingUnitType
+    {
+        Feet = 0,
+        Meters = 1,
+    }
+}
