@@ -144,7 +144,6 @@ Partial Public Class frmMain
         LabelNumFiles.TextAlign = ContentAlignment.MiddleRight
         LabelNumFiles.Name = "LabelNumFiles"
 
-        cDistribution = LabelFileFD
         TabPageFileDistribution.Controls.AddRange(New Control() {caption, captionPercent, captionFiles, LabelFileFD, ProgressBarFD,
                                                                  LabelFilePercentFD, LabelFilesFD, LabelTotalFiles, LabelNumFiles})
     End Sub
