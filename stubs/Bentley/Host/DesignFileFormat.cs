@@ -33,7 +33,7 @@ namespace Bentley.Host
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -86,6 +86,7 @@ namespace Bentley.Host
                         model = design.AddModel(f["name"]);
                         model.UorPerMaster = double.Parse(f["uor"], Inv);
                         if (f.ContainsKey("description")) model.Description = f["description"];
+                        if (f.ContainsKey("type")) model.Type = f["type"];
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

@@ -65,6 +65,7 @@ namespace Bentley.Host
             ActiveTool = null;
             ActiveLevel = "Default";
             Selection.Clear();
+            ActiveSettings.Reset();
         }
     }
 }

@@ -1,5 +1,5 @@
 // Stand-in for the host's element locate: the element of the active model nearest a point in plan (its segments, or
-// for an arc its circle), within the locate tolerance of half a master unit.
+// for an arc its circle, for a cell its range), within the locate tolerance of half a master unit.
 using System;
 using System.Linq;
 using Bentley.GeometryNET;
@@ -20,6 +20,8 @@ namespace Bentley.Host
         private static double Distance(ElementData element, DPoint3d p)
         {
             if (element.Points.Count == 0) return double.MaxValue;
+            if (element.Type == "Cell")
+                return Cells.Distance(element, p);
             if (element.Type == "Arc")
             {
                 DPoint3d c = element.Points[0];

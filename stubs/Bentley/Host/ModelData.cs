@@ -9,6 +9,8 @@ namespace Bentley.Host
         /// <summary>The model's description (a cell library's models are its cells, described here).</summary>
         public string Description { get; set; } = string.Empty;
         /// <summary>Element coordinates are stored in UORs; this many make one master unit.</summary>
+        /// <summary>Normal, Sheet or Drawing.</summary>
+        public string Type { get; set; } = "Normal";
         public double UorPerMaster { get; set; } = 10000;
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();

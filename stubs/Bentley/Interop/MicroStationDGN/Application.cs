@@ -15,6 +15,13 @@ namespace Bentley.Interop.MicroStationDGN
 
         public _MessageCenter MessageCenter { get; } = new _MessageCenter();
 
+        public ModelReference ActiveModelReference
+        {
+            get { return HostRuntime.ActiveModel == null ? null : new ModelReference(HostRuntime.ActiveModel); }
+        }
+
+        public CommandState CommandState { get; } = new Bentley.Host.Com.CommandStateObject();
+
         public DesignFile ActiveDesignFile
         {
             get { return HostRuntime.ActiveDesign == null ? null : new DesignFile(HostRuntime.ActiveDesign, false); }

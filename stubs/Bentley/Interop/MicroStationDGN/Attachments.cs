@@ -1,5 +1,5 @@
 // The host's COM interop declaration Bentley.Interop.MicroStationDGN.Attachments, as 100_Bentley declares it (its copy
-// leaves 100's build; the Bentley stand-in compiles it once for every part).
+// leaves 100's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, for every part).
 using System;
 using System.Collections;
 using System.Reflection;
@@ -9,12 +9,10 @@ using System.Runtime.InteropServices;
 namespace Bentley.Interop.MicroStationDGN
 {
 	/// <summary>
-	/// TypeIdentifier marks this as an embedded interop type matched by GUID; members are bound by
-	/// slot order, so members must not be reordered or removed here.
+	/// Members are bound by slot order, so members must not be reordered or removed here.
 	/// </summary>
 	[Guid("E7EAE901-F6D3-4FFE-81A9-32618052BDA2")]
 	[DefaultMember("Item")]
-	[TypeIdentifier]
 	[ComImport]
 	public interface Attachments : IEnumerable
 	{

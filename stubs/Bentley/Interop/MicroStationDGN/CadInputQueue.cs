@@ -15,5 +15,16 @@ namespace Bentley.Interop.MicroStationDGN
         {
             HostRuntime.Keyin(Keyin);
         }
+
+        /// <summary>A data point (master units) to the active command, as the key-in "point absolute".</summary>
+        public void SendDataPoint(Point3d Point, int View = 1)
+        {
+            HostRuntime.Keyin(string.Format(System.Globalization.CultureInfo.InvariantCulture, "point absolute {0:R},{1:R},{2:R}", Point.X, Point.Y, Point.Z));
+        }
+
+        public void SendReset()
+        {
+            HostRuntime.Keyin("reset");
+        }
     }
 }

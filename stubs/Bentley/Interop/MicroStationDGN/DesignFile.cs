@@ -22,6 +22,12 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Data.Path ?? string.Empty; }
         }
 
+        /// <summary>The folder of the file.</summary>
+        public string Path
+        {
+            get { return System.IO.Path.GetDirectoryName(FullName); }
+        }
+
         public string Name
         {
             get { return System.IO.Path.GetFileName(FullName); }

@@ -20,6 +20,15 @@ namespace Bentley.Interop.MicroStationDGN
             set { Data.Name = value; }
         }
 
+        public MsdModelType Type
+        {
+            get
+            {
+                MsdModelType type;
+                return System.Enum.TryParse("msdModelType" + Data.Type, true, out type) ? type : MsdModelType.msdModelTypeNormal;
+            }
+        }
+
         public string Description
         {
             get { return Data.Description; }

@@ -1,5 +1,5 @@
 // The host's COM interop declaration Bentley.Interop.MicroStationDGN.RasterInformation, as 100_Bentley declares it (its copy
-// leaves 100's build; the Bentley stand-in compiles it once for every part).
+// leaves 100's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, for every part).
 using System;
 using System.Collections;
 using System.Reflection;
@@ -9,7 +9,6 @@ using System.Runtime.InteropServices;
 namespace Bentley.Interop.MicroStationDGN
 {
 	[Guid("84194223-8F2F-411e-847E-EEBC5D0EEEC6")]
-	[TypeIdentifier]
 	[ComImport]
 	public interface RasterInformation
 	{

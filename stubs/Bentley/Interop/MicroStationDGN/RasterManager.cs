@@ -1,5 +1,5 @@
 // The host's COM interop declaration Bentley.Interop.MicroStationDGN.RasterManager, as 100_Bentley declares it (its copy
-// leaves 100's build; the Bentley stand-in compiles it once for every part).
+// leaves 100's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, for every part).
 using System;
 using System.Collections;
 using System.Reflection;
@@ -9,7 +9,6 @@ using System.Runtime.InteropServices;
 namespace Bentley.Interop.MicroStationDGN
 {
 	[Guid("9C663BC7-BC9D-4d4e-AE6D-7294B7DAFF1C")]
-	[TypeIdentifier]
 	[ComImport]
 	public interface RasterManager
 	{

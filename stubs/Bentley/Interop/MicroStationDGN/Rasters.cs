@@ -1,5 +1,5 @@
 // The host's COM interop declaration Bentley.Interop.MicroStationDGN.Rasters, as 100_Bentley declares it (its copy
-// leaves 100's build; the Bentley stand-in compiles it once for every part).
+// leaves 100's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, for every part).
 using System;
 using System.Collections;
 using System.Reflection;
@@ -10,7 +10,6 @@ namespace Bentley.Interop.MicroStationDGN
 {
 	[Guid("5753A290-5C73-48c1-8C55-C2875EB63CDE")]
 	[DefaultMember("Item")]
-	[TypeIdentifier]
 	[ComImport]
 	public interface Rasters : IEnumerable
 	{

@@ -12,7 +12,7 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         /// <summary>The variable's value ("" when undefined); with Expand, $(NAME) references are replaced by their values.</summary>
-        public string ConfigurationVariableValue(string ConfigurationVariable, bool Expand)
+        public string ConfigurationVariableValue(string ConfigurationVariable, bool Expand = false)
         {
             string value;
             if (!HostRuntime.Variables.TryGetValue(ConfigurationVariable, out value))

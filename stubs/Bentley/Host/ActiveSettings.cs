@@ -1,0 +1,20 @@
+// Stand-in for the host's active settings that cell placement uses: the active cell, scale and angle (degrees), and
+// the attached cell library (a design file of the stand-in's format whose models are the cells).
+namespace Bentley.Host
+{
+    public static class ActiveSettings
+    {
+        public static string CellName { get; set; } = string.Empty;
+        public static double Scale { get; set; } = 1;
+        public static double Angle { get; set; }
+        public static string CellLibrary { get; set; }
+
+        public static void Reset()
+        {
+            CellName = string.Empty;
+            Scale = 1;
+            Angle = 0;
+            CellLibrary = null;
+        }
+    }
+}

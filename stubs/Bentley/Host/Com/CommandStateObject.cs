@@ -1,0 +1,16 @@
+// Stand-in for the host's COM command state (Bentley.Interop.MicroStationDGN.CommandState): starting the default
+// command ends the active tool.
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class CommandStateObject : CommandState
+    {
+        public void StartDefaultCommand()
+        {
+            if (HostRuntime.ActiveTool != null)
+                HostRuntime.Print("Tool exited: " + HostRuntime.ActiveTool.GetType().Name);
+            HostRuntime.ActiveTool = null;
+        }
+    }
+}

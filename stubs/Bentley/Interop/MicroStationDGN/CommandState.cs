@@ -1,0 +1,21 @@
+// The host's COM interop declaration Bentley.Interop.MicroStationDGN.CommandState, as 042_Bentley declares it (its copy
+// leaves 042's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, implemented by Bentley.Host.Com.CommandStateObject).
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+	/// <summary>
+	/// This wraps the application's command state, used here only to start the default command.
+	/// </summary>
+	[ComImport, Guid("ED2EB821-EA2A-11D4-A8E0-00508B4D8FED")]
+	public interface CommandState
+	{
+		//
+		// Method: StartDefaultCommand
+		//
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		void StartDefaultCommand();
+	}
+}
