@@ -96,6 +96,32 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
 
+        /// <summary>One polyline parallel to this one at the distance given, to the right of its direction for a
+        /// positive distance and to the left for a negative one; neighbouring segments meet where their offsets cross.</summary>
+        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            var lines = new List<(Point2d a, Point2d b)>();
+            for (int i = 0; i < SegmentCount; i++)
+            {
+                var a = vertices[i]; var b = vertices[(i + 1) % vertices.Count];
+                var n = (b - a).GetNormal();
+                var shift = new Vector2d(n.Y, -n.X) * offsetDist;
+                lines.Add((a + shift, b + shift));
+            }
+            var result = new Polyline { elevation = elevation, closed = closed };
+            for (int i = 0; i < lines.Count; i++)
+            {
+                if (i == 0 && !closed) { result.vertices.Add(lines[0].a); continue; }
+                var prev = lines[(i - 1 + lines.Count) % lines.Count];
+                var cross = new Line2d(prev.a, prev.b).IntersectWith(new Line2d(lines[i].a, lines[i].b));
+                result.vertices.Add(cross == null ? lines[i].a : cross[0]);
+            }
+            if (!closed && lines.Count > 0) result.vertices.Add(lines[lines.Count - 1].b);
+            var list = new DBObjectCollection();
+            list.Add(result);
+            return list;
+        }
+
         internal IEnumerable<(Point3d, Point3d)> Segments()
         {
             for (int i = 0; i < SegmentCount; i++) yield return (Vertex(i), Vertex(i + 1));

@@ -12,16 +12,17 @@ namespace Autodesk.Civil.DatabaseServices
         public int Count => items.Count;
         public Link this[int index] => items[index];
 
-        public Link Add(Point point1, Point point2) => Add(new[] { point1, point2 }, (string[])null);
-        public Link Add(Point point1, Point point2, string code) => Add(new[] { point1, point2 }, new[] { code });
-        public Link Add(Point point1, Point point2, string[] codes) => Add(new[] { point1, point2 }, codes);
-        public Link Add(Point[] points, string code) => Add(points, new[] { code });
+        public Link Add(IPoint point1, IPoint point2) => Add(new[] { point1, point2 }, (string[])null);
+        public Link Add(IPoint point1, IPoint point2, string code) => Add(new[] { point1, point2 }, new[] { code });
+        public Link Add(IPoint point1, IPoint point2, string[] codes) => Add(new[] { point1, point2 }, codes);
+        public Link Add(IPoint[] points, string code) => Add(points, new[] { code });
 
-        public Link Add(Point[] points, string[] codes)
+        /// <summary>A link through points of this subassembly (points made by its point collection).</summary>
+        public Link Add(IPoint[] points, string[] codes)
         {
-            if (points == null || points.Length < 2 || points.Any(p => p == null))
-                throw new System.ArgumentException("A link needs two or more points.", nameof(points));
-            var l = new Link(items.Count, points);
+            if (points == null || points.Length < 2 || points.Any(p => !(p is Point)))
+                throw new System.ArgumentException("A link needs two or more points of the subassembly.", nameof(points));
+            var l = new Link(items.Count, points.Cast<Point>());
             l.Codes.AddAll(codes);
             items.Add(l);
             return l;
