@@ -7,7 +7,7 @@ Imports Autodesk.Civil.Runtime
 ''' assigned.
 ''' </summary>
 Public Class FDOTCIPCoping
-    Inherits Autodesk.Civil.Runtime.SATemplate
+    Inherits ElsaNo.SATemplate
 
     'Constants
     Private Const SideDefault As Integer = 0
