@@ -27,6 +27,19 @@ namespace Bentley.Interop.MicroStationDGN
             get { return HostRuntime.ActiveDesign == null ? null : new DesignFile(HostRuntime.ActiveDesign, false); }
         }
 
+        /// <summary>
+        /// Opens a design file as the active file (its first model active). The file that was active is written first,
+        /// as the host writes changes to disk as they are made.
+        /// </summary>
+        public DesignFile OpenDesignFile(string DesignFileName, bool ReadOnly = false, MsdV7Action V7Action = MsdV7Action.AskUser)
+        {
+            if (HostRuntime.ActiveDesign != null && HostRuntime.ActiveDesign.Path != null)
+                DesignFileFormat.Save(HostRuntime.ActiveDesign, HostRuntime.ActiveDesign.Path);
+            HostRuntime.Activate(DesignFileFormat.Load(DesignFileName));
+            HostRuntime.Print("Design file opened: " + HostRuntime.ActiveDesign.Path);
+            return ActiveDesignFile;
+        }
+
         /// <summary>Opens a design file in the background (not as the active file); null when it cannot be read.</summary>
         public DesignFile OpenDesignFileForProgram(string DesignFileName, bool ReadOnly)
         {
