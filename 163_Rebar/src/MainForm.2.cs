@@ -6,28 +6,6 @@ namespace Rebar
 {
     public partial class MainForm : Form
     {
-        private DataGridViewCell currentCell;
-        private int rowIndex;
-
-        private DataGridView DGVCards;
-        private DataGridViewComboBoxColumn BarSize;
-        private DataGridViewTextBoxColumn Designation;
-        private DataGridViewTextBoxColumn NoBars;
-        private DataGridViewComboBoxColumn BarType;
-        private DataGridViewTextBoxColumn VariedSets;
-        private DataGridViewComboBoxColumn A;
-        private DataGridViewComboBoxColumn G;
-        private DataGridViewTextBoxColumn B;
-        private DataGridViewTextBoxColumn C;
-        private DataGridViewTextBoxColumn D;
-        private DataGridViewTextBoxColumn E;
-        private DataGridViewTextBoxColumn F;
-        private DataGridViewTextBoxColumn H;
-        private DataGridViewTextBoxColumn J;
-        private DataGridViewTextBoxColumn K;
-        private DataGridViewTextBoxColumn N;
-        private DataGridViewTextBoxColumn O;
-
         /// <summary>
         /// Recomputes which cells of one row are editable from that row's bar type. Every dimension
         /// cell is first locked and greyed, and then only the cells the bar type uses are unlocked.

@@ -56,6 +56,14 @@ namespace Rebar
             this.importToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.pelteLinBoxCulvertToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.legacyRebarFilesToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.saveToolStripMenuItem1 = new System.Windows.Forms.ToolStripMenuItem();
+            this.toolStripMenuItem2 = new System.Windows.Forms.ToolStripMenuItem();
+            this.contextMenuStrip1 = new System.Windows.Forms.ContextMenuStrip(this.components);
+            this.cutSelectedRowsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.copySelectedRowsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.pasteCutRowsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.pasteCopiedRowsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.deleteSelectedRowsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.contextMenuStrip3 = new System.Windows.Forms.ContextMenuStrip(this.components);
             this.addUnitToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.contextMenuStrip2 = new System.Windows.Forms.ContextMenuStrip(this.components);
@@ -143,6 +151,14 @@ namespace Rebar
             this.TVunits.DrawNode += new System.Windows.Forms.DrawTreeNodeEventHandler(this.TVunits_DrawNode);
             this.TVunits.MouseEnter += new System.EventHandler(this.TVunits_MouseEnter);
             this.TVunits.MouseLeave += new System.EventHandler(this.TVunits_MouseLeave);
+            this.TVunits.AllowDrop = true;
+            this.TVunits.DragDrop += new System.Windows.Forms.DragEventHandler(this.TVunits_DragDrop);
+            this.TVunits.DragEnter += new System.Windows.Forms.DragEventHandler(this.TVunits_DragEnter);
+            this.TVunits.DragOver += new System.Windows.Forms.DragEventHandler(this.TVunits_DragOver);
+            this.TVunits.ItemDrag += new System.Windows.Forms.ItemDragEventHandler(this.TVunits_ItemDrag);
+            this.TVunits.Enter += new System.EventHandler(this.TVunits_Enter);
+            this.TVunits.Leave += new System.EventHandler(this.TVunits_Leave);
+            this.TVunits.MouseDown += new System.Windows.Forms.MouseEventHandler(this.TVunits_MouseDown);
             // 
             // lblG
             // 
@@ -233,6 +249,7 @@ namespace Rebar
             this.fileToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.clearToolStripMenuItem,
             this.saveToolStripMenuItem,
+            this.saveToolStripMenuItem1,
             this.loadToolStripMenuItem,
             this.exitToolStripMenuItem});
             this.fileToolStripMenuItem.Name = "fileToolStripMenuItem";
@@ -263,6 +280,14 @@ namespace Rebar
             this.loadToolStripMenuItem.Text = "Open";
             this.loadToolStripMenuItem.Click += new System.EventHandler(this.loadToolStripMenuItem_Click);
             // 
+            // saveToolStripMenuItem1
+            // 
+            this.saveToolStripMenuItem1.Enabled = false;
+            this.saveToolStripMenuItem1.Name = "saveToolStripMenuItem1";
+            this.saveToolStripMenuItem1.Size = new System.Drawing.Size(122, 28);
+            this.saveToolStripMenuItem1.Text = "Save Current";
+            this.saveToolStripMenuItem1.Click += new System.EventHandler(this.saveToolStripMenuItem1_Click);
+            // 
             // exitToolStripMenuItem
             // 
             this.exitToolStripMenuItem.BackColor = System.Drawing.SystemColors.Window;
@@ -280,6 +305,7 @@ namespace Rebar
             this.unitToolStripMenuItem.Name = "unitToolStripMenuItem";
             this.unitToolStripMenuItem.Size = new System.Drawing.Size(120, 26);
             this.unitToolStripMenuItem.Text = "Structure-Unit";
+            this.unitToolStripMenuItem.MouseEnter += new System.EventHandler(this.unitToolStripMenuItem_MouseEnter);
             // 
             // createUnitToolStripMenuItem
             // 
@@ -301,7 +327,8 @@ namespace Rebar
             // 
             this.reportToolStripMenuItem.BackColor = System.Drawing.SystemColors.Window;
             this.reportToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
-            this.compatibleToolStripMenuItem});
+            this.compatibleToolStripMenuItem,
+            this.toolStripMenuItem2});
             this.reportToolStripMenuItem.Name = "reportToolStripMenuItem";
             this.reportToolStripMenuItem.Size = new System.Drawing.Size(75, 26);
             this.reportToolStripMenuItem.Text = "Report";
@@ -312,6 +339,40 @@ namespace Rebar
             this.compatibleToolStripMenuItem.Size = new System.Drawing.Size(243, 28);
             this.compatibleToolStripMenuItem.Text = "Compatible";
             this.compatibleToolStripMenuItem.Click += new System.EventHandler(this.compatibleToolStripMenuItem_Click);
+            // 
+            // toolStripMenuItem2
+            // 
+            this.toolStripMenuItem2.Name = "toolStripMenuItem2";
+            this.toolStripMenuItem2.Size = new System.Drawing.Size(243, 28);
+            this.toolStripMenuItem2.Text = "XLSX";
+            this.toolStripMenuItem2.Click += new System.EventHandler(this.toolStripMenuItem2_Click);
+            // 
+            // contextMenuStrip1
+            // 
+            this.contextMenuStrip1.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
+            this.cutSelectedRowsToolStripMenuItem,
+            this.copySelectedRowsToolStripMenuItem,
+            this.pasteCutRowsToolStripMenuItem,
+            this.pasteCopiedRowsToolStripMenuItem,
+            this.deleteSelectedRowsToolStripMenuItem});
+            this.contextMenuStrip1.Name = "contextMenuStrip1";
+            this.cutSelectedRowsToolStripMenuItem.Name = "cutSelectedRowsToolStripMenuItem";
+            this.cutSelectedRowsToolStripMenuItem.Text = "Cut Selected Rows";
+            this.cutSelectedRowsToolStripMenuItem.Click += new System.EventHandler(this.cutSelectedRowsToolStripMenuItem_Click);
+            this.copySelectedRowsToolStripMenuItem.Name = "copySelectedRowsToolStripMenuItem";
+            this.copySelectedRowsToolStripMenuItem.Text = "Copy Selected Rows";
+            this.copySelectedRowsToolStripMenuItem.Click += new System.EventHandler(this.copySelectedRowsToolStripMenuItem_Click);
+            this.pasteCutRowsToolStripMenuItem.Name = "pasteCutRowsToolStripMenuItem";
+            this.pasteCutRowsToolStripMenuItem.Text = "Paste Cut Rows";
+            this.pasteCutRowsToolStripMenuItem.Visible = false;
+            this.pasteCutRowsToolStripMenuItem.Click += new System.EventHandler(this.pasteCutRowsToolStripMenuItem_Click);
+            this.pasteCopiedRowsToolStripMenuItem.Name = "pasteCopiedRowsToolStripMenuItem";
+            this.pasteCopiedRowsToolStripMenuItem.Text = "Paste Copied Rows";
+            this.pasteCopiedRowsToolStripMenuItem.Visible = false;
+            this.pasteCopiedRowsToolStripMenuItem.Click += new System.EventHandler(this.pasteCopiedRowsToolStripMenuItem_Click);
+            this.deleteSelectedRowsToolStripMenuItem.Name = "deleteSelectedRowsToolStripMenuItem";
+            this.deleteSelectedRowsToolStripMenuItem.Text = "Delete Selected Rows";
+            this.deleteSelectedRowsToolStripMenuItem.Click += new System.EventHandler(this.deleteSelectedRowsToolStripMenuItem_Click);
             // 
             // importToolStripMenuItem
             // 
@@ -472,6 +533,12 @@ namespace Rebar
             this.DGVCards.CellValueChanged += new System.Windows.Forms.DataGridViewCellEventHandler(this.DGVCards_CellValueChanged);
             this.DGVCards.ColumnAdded += new System.Windows.Forms.DataGridViewColumnEventHandler(this.DGVCards_ColumnAdded);
             this.DGVCards.MouseDown += new System.Windows.Forms.MouseEventHandler(this.DGVCards_MouseDown);
+            this.DGVCards.CellEnter += new System.Windows.Forms.DataGridViewCellEventHandler(this.DGVCards_CellEnter);
+            this.DGVCards.CellMouseMove += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.DGVCards_CellMouseMove);
+            this.DGVCards.CellMouseUp += new System.Windows.Forms.DataGridViewCellMouseEventHandler(this.DGVCards_CellMouseUp);
+            this.DGVCards.CellValidating += new System.Windows.Forms.DataGridViewCellValidatingEventHandler(this.DGVCards_CellValidating);
+            this.DGVCards.KeyDown += new System.Windows.Forms.KeyEventHandler(this.DGVCards_KeyDown);
+            this.DGVCards.MouseUp += new System.Windows.Forms.MouseEventHandler(this.DGVCards_MouseUp);
             // 
             // BarSize
             // 
@@ -722,6 +789,7 @@ namespace Rebar
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "Rebar";
             this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.MainForm_FormClosing);
+            this.Load += new System.EventHandler(this.MainForm_Load);
             this.splitContainer1.Panel1.ResumeLayout(false);
             this.splitContainer1.Panel1.PerformLayout();
             this.splitContainer1.Panel2.ResumeLayout(false);
@@ -784,6 +852,7 @@ namespace Rebar
         private System.Windows.Forms.ToolStripMenuItem moveSubUnitLocationUpToolStripMenuItem;
         private System.Windows.Forms.ToolStripMenuItem moveSubUnitLocationDownToolStripMenuItem;
         private System.Windows.Forms.ToolStripMenuItem compatibleToolStripMenuItem;
+        private System.Windows.Forms.ToolStripMenuItem toolStripMenuItem2;
         private System.Windows.Forms.DataGridViewComboBoxColumn BarSize;
         private System.Windows.Forms.DataGridViewTextBoxColumn Designation;
         private System.Windows.Forms.DataGridViewTextBoxColumn NoBars;
