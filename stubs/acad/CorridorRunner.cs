@@ -208,11 +208,11 @@ namespace Acad
         private static void Print(CorridorState state)
         {
             foreach (var p in state.Points)
-                HostConsole.WriteLine("Point " + p.Index + " " + F(p.Offset) + " " + F(p.Elevation) + " " + p.Codes);
+                HostConsole.WriteLine(("Point " + p.Index + " " + F(p.Offset) + " " + F(p.Elevation) + " " + p.Codes).TrimEnd());
             foreach (var l in state.Links)
-                HostConsole.WriteLine("Link " + l.Index + " " + string.Join(",", l.Points.Select(p => p.Index)) + " " + l.Codes);
+                HostConsole.WriteLine(("Link " + l.Index + " " + string.Join(",", l.Points.Select(p => p.Index)) + " " + l.Codes).TrimEnd());
             foreach (var s in state.Shapes)
-                HostConsole.WriteLine("Shape " + s.Index + " " + string.Join(",", s.Links.Select(l => l.Index)) + " " + s.Codes);
+                HostConsole.WriteLine(("Shape " + s.Index + " " + string.Join(",", s.Links.Select(l => l.Index)) + " " + s.Codes).TrimEnd());
             var outputs = state.ParamsLong.Cast<IParam>().Concat(state.ParamsDouble).Concat(state.ParamsString)
                 .Where(p => p.Access == ParamAccessType.Output || p.Access == ParamAccessType.InOut);
             foreach (var p in outputs)
@@ -225,7 +225,7 @@ namespace Acad
             {
                 var e = state.Errors[printed];
                 HostConsole.WriteLine(e.Level + " " + (Enum.IsDefined(typeof(CorridorError), e.Error) ? e.Error.ToString() : ((int)e.Error).ToString(Inv))
-                                      + ": " + e.Message.Trim() + (e.Source.Length > 0 ? " (" + e.Source + ")" : ""));
+                                      + (": " + e.Message.Trim()).TrimEnd() + (e.Source.Length > 0 ? " (" + e.Source + ")" : ""));
             }
         }
     }
