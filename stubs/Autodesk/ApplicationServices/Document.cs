@@ -16,6 +16,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Database Database { get; }
         public Editor Editor { get; }
+        public TransactionManager TransactionManager => Database.TransactionManager;
         /// <summary>The drawing's file path (or "DrawingN.dwg" until saved).</summary>
         public string Name { get; internal set; }
         public bool IsReadOnly { get; internal set; }

@@ -11,5 +11,9 @@ namespace Autodesk.Civil.DatabaseServices
         public double Offset { get; set; }
         public double Elevation { get; set; }
         public CodeCollection Codes { get; } = new CodeCollection();
+        /// <summary>A point that closes a loop of links (the first point met again).</summary>
+        public bool IsLoopPoint { get; set; }
+        /// <summary>A point the corridor keeps but does not display.</summary>
+        public bool IsHidden { get; set; }
     }
 }

@@ -21,5 +21,9 @@ namespace Autodesk.Civil.Runtime
         SurfaceTargetIsMissing,
         TargetNotFound,
         TargetsFailed,
+        User1,
+        TargetNotFound2,
+        InvalidValueForParameter2,
+        SubassemblyErrorG0,
     }
 }

@@ -41,6 +41,7 @@ namespace Autodesk.Civil.Runtime
         public double CurrentRegionStartStation { get; set; }
         public double CurrentRegionEndStation { get; set; }
         public string CurrentSubassemblyName { get; set; } = "";
+        public string CurrentCorridorName { get; set; } = "";
 
         public List<CorridorErrorRecord> Errors { get; } = new List<CorridorErrorRecord>();
 
@@ -53,6 +54,9 @@ namespace Autodesk.Civil.Runtime
 
         public void RecordError(CorridorError error, CorridorErrorLevel level, string message, string source) =>
             RecordError(error, level, message, source, true);
+
+        public void RecordError(CorridorError error, string message, string source) =>
+            RecordError(error, CorridorErrorLevel.Error, message, source, true);
 
         /// <summary>Starts a station: the points, links and shapes of the last one are dropped.</summary>
         public void ClearGeometry()
