@@ -1,8 +1,10 @@
 // Stand-in for the third-party RikTheVeggie.TriStateTreeView control (not served by any registry).
 // Written from its callers in 219_StructuresPayItemStandardBuilder: a TreeView whose nodes carry a
 // three-way check state in StateImageIndex (0 unchecked, 1 checked, 2 mixed). Checking a node
-// (by a click on its state image, or by setting TreeNode.Checked) passes the state down to all of
-// its children and up to its parents, which become mixed when their children differ.
+// (by a click on its state image, the space key, or by setting TreeNode.Checked) passes the state
+// down to all of its children and up to its parents, which become mixed when their children differ.
+// Under Mono, setting TreeNode.Checked to the value it already has raises no AfterCheck, so such a
+// set changes no state image here (Select None leaves a mixed bridge as it is).
 using System.Drawing;
 using System.Windows.Forms;
 using System.Windows.Forms.VisualStyles;
@@ -55,6 +57,28 @@ namespace RikTheVeggie
             {
                 ignoreClickAction = false;
             }
+        }
+
+        /// <summary>
+        /// Nodes shown for the first time (as their parent opens) get the state image of their Checked value, and the
+        /// parent then takes its state from them.
+        /// </summary>
+        protected override void OnBeforeExpand(TreeViewCancelEventArgs e)
+        {
+            base.OnBeforeExpand(e);
+            if (e.Cancel || e.Node.Nodes.Count == 0)
+                return;
+            bool anyNew = false;
+            foreach (TreeNode child in e.Node.Nodes)
+            {
+                if (child.StateImageIndex < 0)
+                {
+                    child.StateImageIndex = child.Checked ? (int)CheckedState.Checked : (int)CheckedState.UnChecked;
+                    anyNew = true;
+                }
+            }
+            if (anyNew)
+                UpdateParentState(e.Node);
         }
 
         /// <summary>A left click on a node's state image toggles it (a mixed node becomes checked).</summary>
