@@ -1,5 +1,5 @@
 // Stand-in for the host's active settings that cell placement uses: the active cell, scale and angle (degrees), and
-// the attached cell library (a design file of the stand-in's format whose models are the cells).
+// the attached cell library, the active level filter (a design file of the stand-in's format whose models are the cells).
 namespace Bentley.Host
 {
     public static class ActiveSettings
@@ -8,6 +8,8 @@ namespace Bentley.Host
         public static double Scale { get; set; } = 1;
         public static double Angle { get; set; }
         public static string CellLibrary { get; set; }
+        /// <summary>The level filter of the level display ("all levels" when none is set).</summary>
+        public static string LevelFilter { get; set; } = "all levels";
 
         public static void Reset()
         {
@@ -15,6 +17,7 @@ namespace Bentley.Host
             Scale = 1;
             Angle = 0;
             CellLibrary = null;
+            LevelFilter = "all levels";
         }
     }
 }

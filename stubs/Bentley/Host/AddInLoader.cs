@@ -22,7 +22,8 @@ namespace Bentley.Host
                 HostRuntime.Print("MDL load failed: " + taskIdOrPath + " not found");
                 return null;
             }
-            foreach (Type type in assembly.GetTypes())
+            // An assembly may hold several add-ins: the one whose task id was asked for comes first.
+            foreach (Type type in assembly.GetTypes().OrderBy(t => string.Equals(AttributeValue(t, "MdlTaskID"), taskIdOrPath, StringComparison.OrdinalIgnoreCase) ? 0 : 1))
             {
                 if (type.IsAbstract || !typeof(IHostedAddIn).IsAssignableFrom(type))
                     continue;

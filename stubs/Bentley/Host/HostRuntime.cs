@@ -43,6 +43,8 @@ namespace Bentley.Host
         /// <summary>Makes a design file the active one (its first model active) and keeps _DGNDIR/_DGNFILE in step.</summary>
         public static void Activate(DesignData design)
         {
+            if (ActiveDesign != null)
+                Bentley.MstnPlatformNET.AddIn.RaiseNewDesignFile(Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.BeforeDesignFileClose);
             ActiveDesign = design;
             ActiveModel = design != null && design.Models.Count > 0 ? design.Models[0] : null;
             Selection.Clear();
@@ -51,6 +53,8 @@ namespace Bentley.Host
                 Variables["_DGNFILE"] = design.Path;
                 Variables["_DGNDIR"] = Path.GetDirectoryName(Path.GetFullPath(design.Path)) + Path.DirectorySeparatorChar;
             }
+            if (design != null)
+                Bentley.MstnPlatformNET.AddIn.RaiseNewDesignFile(Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.AfterDesignFileOpen);
         }
 
         /// <summary>Unloads every add-in and forgets the design file, variables, tool and selection (a fresh host).</summary>

@@ -10,10 +10,28 @@ namespace Bentley.MstnPlatformNET
         public delegate void ReloadEventHandler(AddIn sender, ReloadEventArgs eventArgs);
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
         public delegate void UnloadingEventHandler(AddIn sender, UnloadingEventArgs eventArgs);
+        public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
 
         public class ReloadEventArgs : EventArgs { }
         public class UnloadedEventArgs : EventArgs { }
         public class UnloadingEventArgs : EventArgs { }
+
+        /// <summary>A design file event: before the active file closes, or after a file opens as the active one.</summary>
+        public class NewDesignFileEventArgs : EventArgs
+        {
+            public enum When
+            {
+                BeforeDesignFileClose = 0,
+                AfterDesignFileOpen = 1,
+            }
+
+            internal NewDesignFileEventArgs(When whenCode)
+            {
+                WhenCode = whenCode;
+            }
+
+            public When WhenCode { get; }
+        }
 
         protected AddIn(IntPtr mdlDesc)
         {
@@ -25,6 +43,14 @@ namespace Bentley.MstnPlatformNET
         public event ReloadEventHandler ReloadEvent;
         public event UnloadedEventHandler UnloadedEvent;
         public event UnloadingEventHandler UnloadingEvent;
+        public event NewDesignFileEventHandler NewDesignFileEvent;
+
+        /// <summary>Raises the design file event on every loaded add-in (the host calls it as files close and open).</summary>
+        internal static void RaiseNewDesignFile(NewDesignFileEventArgs.When whenCode)
+        {
+            foreach (LoadedAddIn loaded in HostRuntime.AddIns.ToArray())
+                (loaded.Instance as AddIn)?.NewDesignFileEvent?.Invoke((AddIn)loaded.Instance, new NewDesignFileEventArgs(whenCode));
+        }
 
         protected abstract int Run(string[] commandLine);
 

@@ -13,6 +13,19 @@ namespace Bentley.Interop.MicroStationDGN
 
         public CadInputQueue CadInputQueue { get; } = new CadInputQueue();
 
+        private string caption = "ustation";
+
+        /// <summary>The host window's title (printed when set).</summary>
+        public string Caption
+        {
+            get { return caption; }
+            set
+            {
+                caption = value;
+                HostRuntime.Print("[Caption] " + value);
+            }
+        }
+
         public _MessageCenter MessageCenter { get; } = new _MessageCenter();
 
         public ModelReference ActiveModelReference
