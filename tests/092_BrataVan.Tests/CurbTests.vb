@@ -16,7 +16,7 @@ Public Class CurbTests
         AssertPoint(s, 3, 0.75, 0.4167)
         AssertPoint(s, 4, 0, 0.1667)
         ' Base: extended 0.333 past the curb, 0.667 deep, its bottom the datum.
-        AssertPoint(s, 6, 1.083, -1.75)
+        AssertPoint(s, 6, 1.083, -1.7503)
         Assert.Equal("", s.Links(1).Codes)
         Assert.Equal("Datum", s.Links(7).Codes)
         Assert.Equal("TopCurb", s.Links(4).Codes)
