@@ -51,4 +51,11 @@ Public Class RalroVel2Tests
         Assert.Empty(s.Points)
         Assert.Equal({"Warning StringParameterException:"}, s.Errors)
     End Sub
+    <Fact>
+    Public Sub AStepThatThrowsIsRecordedOnTheCorridorState()
+        ' No baseline: opening the alignment fails inside the draw step; the template records it as an error.
+        Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, "mode corridor", "station 300", "point MP1 300 -12 105", "param MarkedPointName MP1").First
+        Assert.Single(s.Points)
+        Assert.Equal({"Error -2147221503: NullObjectId (Autodesk.Host)"}, s.Errors)
+    End Sub
 End Class
