@@ -50,6 +50,15 @@ Public Class FDOTCIPCopingTests
     End Sub
 
     <Fact>
+    Public Sub AnAssemblyFixedOnAnOffsetAlignmentMeasuresFromItsFixedElevation()
+        ' The origin is the offset alignment's elevation plus the fixed 2: the target is 0.5 above it.
+        Dim s = SubassemblyRun.Run(Dll, Cls, {"ALIGNMENT CL 0,0 1000,0", "LAYER Make COPING", "LINE 0,3,12.5 1000,3,12.5", ""},
+                                   "mode corridor", "alignment CL", "station 250", "elevation 10", "fixed 1 2",
+                                   "elevationtarget TopCopingControlElevation COPING").First
+        Assert.Equal(0.5, s.Points(0).Elevation, 4)
+    End Sub
+
+    <Fact>
     Public Sub BadDimensionsAreAllReportedAndNothingIsDrawn()
         Dim s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param CopingHeight 0", "param WallGap 0").First
         Assert.Empty(s.Points)
