@@ -1,7 +1,8 @@
 // Part of the Bentley host stand-in's program (ustation.exe), for tests: lets a test answer the forms and dialogs a
 // key-in opens, so no modal form waits for a click. While it lives, a WinForms timer on the creating thread (it ticks
 // inside a key-in's modal loop) hands each newly shown form of a registered type to the test's action, answers file
-// dialogs with the test's file name (null cancels), and closes message boxes, keeping their text in Messages.
+// dialogs with the test's file name (null cancels), and closes message boxes (OK, or the
+// test's answer), keeping their text in Messages.
 // Create it on the thread that runs the key-ins.
 using System;
 using System.Collections.Generic;
@@ -18,6 +19,7 @@ namespace Ustation
         private readonly List<KeyValuePair<Type, Action<Form>>> handlers = new List<KeyValuePair<Type, Action<Form>>>();
         private readonly HashSet<Form> seen = new HashSet<Form>();
         private Func<FileDialog, string> fileDialogAnswer = d => null;
+        private Func<string, DialogResult> messageBoxAnswer = text => DialogResult.OK;
 
         public ModalDriver()
         {
@@ -38,6 +40,13 @@ namespace Ustation
             return this;
         }
 
+        /// <summary>Answers each message box with the result the function gives for its text (OK unless set).</summary>
+        public ModalDriver OnMessageBox(Func<string, DialogResult> answer)
+        {
+            messageBoxAnswer = answer;
+            return this;
+        }
+
         /// <summary>Answers each open/save file dialog with the file name the function gives (null cancels it).</summary>
         public ModalDriver OnFileDialog(Func<FileDialog, string> answer)
         {
@@ -54,8 +63,9 @@ namespace Ustation
                 {
                     seen.Add(form);
                     FieldInfo text = form.GetType().GetField("msgbox_text", Any);
-                    Messages.Add(text?.GetValue(form) as string ?? form.Text);
-                    form.DialogResult = DialogResult.OK;
+                    string message = text?.GetValue(form) as string ?? form.Text;
+                    Messages.Add(message);
+                    form.DialogResult = messageBoxAnswer(message);
                     form.Close();
                     continue;
                 }

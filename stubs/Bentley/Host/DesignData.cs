@@ -23,6 +23,8 @@ namespace Bentley.Host
         public int RevisionCount { get; set; }
         public TimeSpan TotalEditingTime { get; set; }
         public long NextElementId { get; set; } = 1;
+        /// <summary>Further file properties by name (title, company, work set, geographic coordinate system).</summary>
+        public Dictionary<string, string> Properties { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 
         public List<LevelData> Levels { get; } = new List<LevelData>();
         public List<ModelData> Models { get; } = new List<ModelData>();

@@ -1,6 +1,7 @@
 // Stand-in for the host's design-file storage: a plain text file of the stand-in's own format, one record a line,
 // fields "key=value" split by tabs (\t, \n and \\ escaped in values):
 //   design   author=… format=V8 revisions=3 …        (file properties)
+//   property name=Title value=…                       (further file properties)
 //   level    id=64 name=Default
 //   model    name=Default uor=10000 description=…
 //   element  id=1 type=Line level=Default points=x,y,z;x,y,z [other values]   (belongs to the model above it)
@@ -29,11 +30,13 @@ namespace Bentley.Host
                 "plotted", design.DateLastPlotted.ToString("o", Inv), "format", design.Format, "originalformat", design.OriginalFormat,
                 "revisions", design.RevisionCount.ToString(Inv), "editingtime", design.TotalEditingTime.ToString("c", Inv),
                 "nextid", design.NextElementId.ToString(Inv)));
+            foreach (KeyValuePair<string, string> property in design.Properties)
+                text.AppendLine(Record("property", "name", property.Key, "value", property.Value));
             foreach (LevelData level in design.Levels)
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0"));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -79,6 +82,9 @@ namespace Bentley.Host
                         design.TotalEditingTime = TimeSpan.ParseExact(f["editingtime"], "c", Inv);
                         design.NextElementId = long.Parse(f["nextid"], Inv);
                         break;
+                    case "property":
+                        design.Properties[f["name"]] = f["value"];
+                        break;
                     case "level":
                         design.Levels.Add(new LevelData { Id = int.Parse(f["id"], Inv), Name = f["name"] });
                         break;
@@ -87,6 +93,7 @@ namespace Bentley.Host
                         model.UorPerMaster = double.Parse(f["uor"], Inv);
                         if (f.ContainsKey("description")) model.Description = f["description"];
                         if (f.ContainsKey("type")) model.Type = f["type"];
+                        if (f.ContainsKey("is3d")) model.Is3D = f["is3d"] == "1";
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

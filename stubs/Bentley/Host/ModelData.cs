@@ -11,6 +11,7 @@ namespace Bentley.Host
         /// <summary>Element coordinates are stored in UORs; this many make one master unit.</summary>
         /// <summary>Normal, Sheet or Drawing.</summary>
         public string Type { get; set; } = "Normal";
+        public bool Is3D { get; set; }
         public double UorPerMaster { get; set; } = 10000;
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();

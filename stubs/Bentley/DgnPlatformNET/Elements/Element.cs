@@ -40,6 +40,17 @@ namespace Bentley.DgnPlatformNET.Elements
             }
         }
 
+        /// <summary>The model a new element is made for, until AddToModel adds it there.</summary>
+        internal ModelData TargetModel { get; set; }
+
+        public StatusInt AddToModel()
+        {
+            if (Data.Model != null || TargetModel == null)
+                return StatusInt.Error;
+            TargetModel.Add(Data);
+            return StatusInt.Success;
+        }
+
         public StatusInt DeleteFromModel()
         {
             if (Data.Model == null || !Data.Model.Elements.Remove(Data))

@@ -51,6 +51,11 @@ namespace Bentley.Host.Com
                 Data.Values[value.Key] = value.Value;
         }
 
+        /// <summary>Called as the element is added to a model.</summary>
+        internal virtual void AddedToModel()
+        {
+        }
+
         public void Redraw(MsdDrawingMode DrawMode = MsdDrawingMode.msdDrawingModeNormal)
         {
         }

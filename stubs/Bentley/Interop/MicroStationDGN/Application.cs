@@ -28,6 +28,19 @@ namespace Bentley.Interop.MicroStationDGN
 
         public _MessageCenter MessageCenter { get; } = new _MessageCenter();
 
+        public SmartSolid SmartSolid { get; } = new Bentley.Host.Com.SmartSolidObject();
+
+        /// <summary>A transform moving by the point (no rotation).</summary>
+        public Transform3d Transform3dFromPoint3d(ref Point3d Translation)
+        {
+            return new Transform3d
+            {
+                RowX = new Point3d { X = 1 }, TranslationX = Translation.X,
+                RowY = new Point3d { Y = 1 }, TranslationY = Translation.Y,
+                RowZ = new Point3d { Z = 1 }, TranslationZ = Translation.Z,
+            };
+        }
+
         public ModelReference ActiveModelReference
         {
             get { return HostRuntime.ActiveModel == null ? null : new ModelReference(HostRuntime.ActiveModel); }
@@ -51,6 +64,24 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Activate(DesignFileFormat.Load(DesignFileName));
             HostRuntime.Print("Design file opened: " + HostRuntime.ActiveDesign.Path);
             return ActiveDesignFile;
+        }
+
+        /// <summary>
+        /// Creates a design file from a seed (a copy of the seed written to the new name) and, unless Open is false, opens
+        /// it as the active file; without a seed file the new file is a fresh one.
+        /// </summary>
+        public DesignFile CreateDesignFile(string SeedFile, string NewDesignFileName, bool Open = true)
+        {
+            DesignData design = File.Exists(SeedFile) ? DesignFileFormat.Load(SeedFile) : DesignData.CreateNew(NewDesignFileName);
+            design.Path = Path.GetFullPath(NewDesignFileName);
+            DesignFileFormat.Save(design, design.Path);
+            return Open ? OpenDesignFile(design.Path, false) : new DesignFile(design, true);
+        }
+
+        /// <summary>The geographic coordinate system of this key name (a name in the host's coordinate system library).</summary>
+        public GeographicCoordinateSystem CreateGCSFromKeyName(string KeyName)
+        {
+            return new GeographicCoordinateSystem(KeyName);
         }
 
         /// <summary>Opens a design file in the background (not as the active file); null when it cannot be read.</summary>

@@ -36,6 +36,25 @@ namespace Bentley.Interop.MicroStationDGN
         public string Author
         {
             get { return Data.Author; }
+            set { Data.Author = value; }
+        }
+
+        public string Title
+        {
+            get { return Property("Title"); }
+            set { Data.Properties["Title"] = value ?? string.Empty; }
+        }
+
+        public string Company
+        {
+            get { return Property("Company"); }
+            set { Data.Properties["Company"] = value ?? string.Empty; }
+        }
+
+        private string Property(string name)
+        {
+            string value;
+            return Data.Properties.TryGetValue(name, out value) ? value : string.Empty;
         }
 
         public string RevisionNumber

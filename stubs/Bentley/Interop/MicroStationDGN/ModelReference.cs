@@ -20,6 +20,46 @@ namespace Bentley.Interop.MicroStationDGN
             set { Data.Name = value; }
         }
 
+        public bool Is3D
+        {
+            get { return Data.Is3D; }
+        }
+
+        /// <summary>Adds an element made through COM to this model.</summary>
+        public void AddElement(_Element Element)
+        {
+            Bentley.Host.Com.ElementObject element = (Bentley.Host.Com.ElementObject)Element;
+            Data.Add(element.Data);
+            element.AddedToModel();
+        }
+
+        /// <summary>Removes the element from this model; an element already removed (in no model) stays removed.</summary>
+        public void RemoveElement(_Element Element)
+        {
+            Bentley.Host.Com.ElementObject element = (Bentley.Host.Com.ElementObject)Element;
+            if (element.Data.Model == null)
+                return;
+            if (element.Data.Model != Data || !Data.Elements.Remove(element.Data))
+                throw new System.ArgumentException("The element is not in model " + Data.Name);
+            element.Data.Model = null;
+        }
+
+        public _Element GetElementByID(ref long ElementId)
+        {
+            long id = ElementId;
+            ElementData element = Data.Elements.FirstOrDefault(e => e.Id == id);
+            if (element == null)
+                throw new System.ArgumentException("No element " + id + " in model " + Data.Name);
+            return Bentley.Host.Com.ElementObject.From(element);
+        }
+
+        /// <summary>Gives the model's design file this geographic coordinate system (written to the file when it is saved).</summary>
+        public void WriteGCS(GeographicCoordinateSystem GCS, bool PrimaryCoordSys, bool ReprojectData)
+        {
+            Data.Design.Properties["GCS"] = GCS.KeyName;
+            DesignFileFormat.Save(Data.Design, Data.Design.Path);
+        }
+
         public MsdModelType Type
         {
             get

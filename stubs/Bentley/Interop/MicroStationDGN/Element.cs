@@ -1,0 +1,37 @@
+// The host's COM interop declaration Bentley.Interop.MicroStationDGN.Element, as 042_Bentley declares it (the parts'
+// copies leave their builds; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy; internal, and seen by the parts that declare it, as an embedded interop type is seen only in its part, so that parts importing both this namespace and the host's .NET element namespace keep one Element).
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+	/// <summary>
+	/// This is the base element interface. Check the Is methods before calling AsEllipseElement.
+	/// </summary>
+	[ComImport, Guid("C9F8AC07-4FD2-496B-B9F0-EDD75A0551C0")]
+	internal interface Element : _Element
+	{
+		//
+		// Method: IsComplexShapeElement
+		//
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		bool IsComplexShapeElement();
+		//
+		// Method: IsEllipseElement
+		//
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		bool IsEllipseElement();
+		//
+		// Method: AsEllipseElement
+		//
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		[return: MarshalAs(UnmanagedType.Interface)]
+		Bentley.Interop.MicroStationDGN.EllipseElement AsEllipseElement();
+		//
+		// Method: IsShapeElement
+		//
+		[MethodImpl(MethodImplOptions.InternalCall)]
+		bool IsShapeElement();
+	}
+}

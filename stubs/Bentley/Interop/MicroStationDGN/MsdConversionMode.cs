@@ -1,0 +1,21 @@
+// The host's COM interop declaration Bentley.Interop.MicroStationDGN.MsdConversionMode, as 042_Bentley declares it (the parts'
+// copies leave their builds; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy).
+using System;
+using System.Runtime.InteropServices;
+
+namespace Bentley.Interop.MicroStationDGN
+{
+	[Serializable]
+	public enum MsdConversionMode
+	{
+		// Fields
+		Always = 1,
+
+		/// <summary>
+		/// Never is zero and is the value passed when attaching libraries.
+		/// </summary>
+		Never = 0,
+
+		Prompt = 2
+	}
+}
