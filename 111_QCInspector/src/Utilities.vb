@@ -27,7 +27,7 @@ Public Class Utilities
 
             Dim fi As New IO.FileInfo(filename)
             If fi.Extension IsNot Nothing AndAlso fi.Extension <> "" Then filename = fi.FullName.Replace(fi.Extension, "")
-            Dim fileparts() As String = filename.Split("\"c)
+            Dim fileparts() As String = filename.Split("\"c, "/"c)
             filename = fileparts(fileparts.Length - 1)
             ' Drops a leading b and digits in either case: "B12plan" becomes "plan".
             Dim start As String = Text.RegularExpressions.Regex.Replace(filename, "^b\d+", "", Text.RegularExpressions.RegexOptions.IgnoreCase)

@@ -846,7 +846,7 @@ Public Class QCInspector
                 'Count Entities
                 entityCount += 1
 
-                Dim layoutname As String = Utilities.GetLayoutName(Ent)
+                Dim layoutname As String = Global.QCInspector.Utilities.GetLayoutName(Ent)
 
                 ' Under the "open" rule (in any case), entities are still counted but never
                 ' checked, so the file scores 100%.
@@ -1408,10 +1408,12 @@ Public Class QCInspector
         suppressFileCloseCheck = True
     End Sub
     ''' <summary>
-    ''' Clears the suppression flag read by docBeginDocClose.
+    ''' Re-attaches the close handler (once) and clears the suppression flag read by docBeginDocClose.
     ''' </summary>
     <CommandMethod("StartQC")>
     Public Sub StartQC()
+        RemoveHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.DocumentToBeDestroyed, AddressOf docBeginDocClose
+        AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.DocumentToBeDestroyed, AddressOf docBeginDocClose
         checkClosingFile = True
         suppressFileCloseCheck = False
     End Sub
@@ -1989,7 +1991,7 @@ Public Class QCInspector
                         ' which VB compares equal to "", so nothing is added.
                         If ReadLine <> "" Then
 
-                            csvvalues = (ReadLine.Split(",", StringSplitOptions.None))
+                            csvvalues = (ReadLine.Split({","}, StringSplitOptions.None))
                             'this is a good set of strings
                             If csvvalues.Length >= 6 AndAlso csvvalues(0) <> "" AndAlso csvvalues(1) <> "" AndAlso csvvalues(2) <> "" AndAlso csvvalues(3) <> "" AndAlso
                                 csvvalues(4) <> "" AndAlso csvvalues(5) <> "" Then

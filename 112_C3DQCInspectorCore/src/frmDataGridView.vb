@@ -391,11 +391,11 @@ Public Class frmDataGridView
                             If dgsr.Cells(2).Value Is "" Then 'we don't want to alter the layer, just perhaps the props
                                 Dim tid As ObjectId = StrToObjectID(dgsr.Cells(6).Value.ToString)
                                 Dim ent1 As Entity = TryCast(tr.GetObject(tid, OpenMode.ForWrite), Entity)
-                                If dgsr.Cells(3).Value Is "" Then
+                                If dgsr.Cells(3).Value IsNot "" Then
                                     ent1.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByLayer, 256)
                                     rowChanged = True
                                 End If
-                                If dgsr.Cells(4).Value Is "" Then
+                                If dgsr.Cells(4).Value IsNot "" Then
                                     ent1.LineWeight = LineWeight.ByLayer
                                     rowChanged = True
                                 End If
@@ -512,7 +512,7 @@ Public Class frmDataGridView
                             Cursor.Current = Cursors.WaitCursor
                             Try
                                 For Each dgsr As DataGridViewRow In DataGridView1.SelectedRows
-                                    If Not exceptionEntryExists(exceptions, dgsr.Cells(7).Value, dgsr.Cells(3).Value, dgsr.Cells(4).Value, dgsr.Cells(5).Value) Then
+                                    If Not exceptionEntryExists(exceptions, dgsr.Cells(8).Value, dgsr.Cells(3).Value, dgsr.Cells(4).Value, dgsr.Cells(5).Value) Then
                                         ' This is checked per row, so a multi-row selection stops
                                         ' adding at maxExceptions and leaves the rest listed.
                                         If exceptionCount < maxExceptions Then

@@ -9,6 +9,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
     public static class Application
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
+        public static Autodesk.AutoCAD.Windows.StatusBar StatusBar { get; } = (Autodesk.AutoCAD.Windows.StatusBar)System.Activator.CreateInstance(typeof(Autodesk.AutoCAD.Windows.StatusBar), true);
 
         public static event EventHandler QuitWillStart
         {

@@ -17,11 +17,34 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public int Count => documents.Count;
         public bool IsApplicationContext => false;
 
+        /// <summary>Raised when a drawing is opened or made (after it is added).</summary>
+        public event DocumentCollectionEventHandler DocumentCreated;
+        /// <summary>Raised when another drawing becomes the active one.</summary>
+        public event DocumentCollectionEventHandler DocumentBecameCurrent;
+        /// <summary>Raised as a drawing closes, before it leaves the collection.</summary>
+        public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+
         public Document MdiActiveDocument
         {
             get => active;
-            set { if (value != null && !documents.Contains(value)) documents.Add(value); active = value; }
+            set
+            {
+                bool added = value != null && !documents.Contains(value);
+                if (added) documents.Add(value);
+                SetActive(value);
+                if (added) DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(value));
+            }
         }
+
+        private void SetActive(Document doc)
+        {
+            bool changed = active != doc;
+            active = doc;
+            if (changed && doc != null) DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(doc));
+        }
+
+        /// <summary>The open drawing of that database (null when none).</summary>
+        public Document GetDocument(Database database) => documents.FirstOrDefault(d => d.Database == database);
 
         public Document CurrentDocument => active;
 
@@ -50,15 +73,18 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         internal Document Activate(Document doc)
         {
-            if (!documents.Contains(doc)) documents.Add(doc);
-            active = doc;
+            bool added = !documents.Contains(doc);
+            if (added) documents.Add(doc);
+            SetActive(doc);
+            if (added) DocumentCreated?.Invoke(this, new DocumentCollectionEventArgs(doc));
             return doc;
         }
 
         internal void Remove(Document doc)
         {
+            if (documents.Contains(doc)) DocumentToBeDestroyed?.Invoke(this, new DocumentCollectionEventArgs(doc));
             documents.Remove(doc);
-            if (active == doc) active = documents.Count == 0 ? null : documents[documents.Count - 1];
+            if (active == doc) SetActive(documents.Count == 0 ? null : documents[documents.Count - 1]);
         }
 
         public IEnumerator<Document> GetEnumerator() => documents.ToList().GetEnumerator();

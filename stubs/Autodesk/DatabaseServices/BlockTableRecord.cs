@@ -41,6 +41,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
         public bool HasAttributeDefinitions => false;
 
+        /// <summary>The layout of a model or paper space record (null id for other blocks): "Model" for model
+        /// space, "Layout1", "Layout2"... for the paper spaces in name order.</summary>
+        [AutodeskHost.HostTransient]
+        public ObjectId LayoutId => AutodeskHost.LayoutDictionary.LayoutOf(this);
+
         public ObjectId AppendEntity(Entity entity)
         {
             if (entity.Database != null) throw new Runtime.Exception(ErrorStatus.AlreadyInDb);

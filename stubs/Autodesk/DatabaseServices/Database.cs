@@ -25,6 +25,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public TransactionManager TransactionManager { get; }
+        /// <summary>The drawing's properties (last saved by, ...), kept in header values.</summary>
+        public DatabaseSummaryInfo SummaryInfo => new DatabaseSummaryInfo(this);
         public string Filename { get; internal set; } = "";
         public string OriginalFileName => Filename;
 
@@ -85,6 +87,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void SaveAs(string fileName, DwgVersion version)
         {
+            header["LASTSAVEDBY"] = Environment.UserName;
             DrawingFile.Save(this, fileName);
             Filename = fileName;
         }

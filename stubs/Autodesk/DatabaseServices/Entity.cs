@@ -47,6 +47,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [HostTransient]
         public string BlockName => (owner as BlockTableRecord)?.Name;
 
+        /// <summary>The stand-in draws nothing, so highlighting only has to be asked for.</summary>
+        public void Highlight() { }
+        public void Unhighlight() { }
+
         /// <summary>Moves, turns or scales the entity's geometry.</summary>
         public virtual void TransformBy(Matrix3d transform) { }
 

@@ -7,7 +7,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
 
-        public Point3d MinPoint { get; }
-        public Point3d MaxPoint { get; }
+        public Point3d MinPoint { get; private set; }
+        public Point3d MaxPoint { get; private set; }
+
+        /// <summary>The box around the eight corners moved by the matrix.</summary>
+        public void TransformBy(Matrix3d transform)
+        {
+            double[] xs = { MinPoint.X, MaxPoint.X }, ys = { MinPoint.Y, MaxPoint.Y }, zs = { MinPoint.Z, MaxPoint.Z };
+            bool first = true;
+            Point3d lo = default(Point3d), hi = default(Point3d);
+            foreach (var x in xs) foreach (var y in ys) foreach (var z in zs)
+            {
+                var p = transform.Transform(new Point3d(x, y, z));
+                lo = first ? p : new Point3d(System.Math.Min(lo.X, p.X), System.Math.Min(lo.Y, p.Y), System.Math.Min(lo.Z, p.Z));
+                hi = first ? p : new Point3d(System.Math.Max(hi.X, p.X), System.Math.Max(hi.Y, p.Y), System.Math.Max(hi.Z, p.Z));
+                first = false;
+            }
+            MinPoint = lo; MaxPoint = hi;
+        }
     }
 }

@@ -7,6 +7,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         internal ObjectId(DBObject obj) { Target = obj; }
 
+        /// <summary>The id of the object with that session number (OldIdPtr, as ToString shows it); null when none.</summary>
+        public ObjectId(System.IntPtr oldId) : this(AutodeskHost.ObjectIdNumbers.Find(oldId.ToInt64())) { }
+        public ObjectId(long oldId) : this(AutodeskHost.ObjectIdNumbers.Find(oldId)) { }
+
+        /// <summary>The object's number in this session (the host's in-memory id).</summary>
+        public System.IntPtr OldIdPtr => Target == null ? System.IntPtr.Zero : new System.IntPtr(AutodeskHost.ObjectIdNumbers.NumberOf(Target));
+
         internal DBObject Target { get; }
 
         public static ObjectId Null => default(ObjectId);
@@ -39,6 +46,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override int GetHashCode() => Target == null ? 0 : Target.GetHashCode();
         public static bool operator ==(ObjectId a, ObjectId b) => a.Equals(b);
         public static bool operator !=(ObjectId a, ObjectId b) => !a.Equals(b);
-        public override string ToString() => "(" + (Target == null ? "0" : Target.Handle.ToString()) + ")";
+        /// <summary>"(number)": the object's session number, as the host shows an id.</summary>
+        public override string ToString() => "(" + OldIdPtr.ToInt64().ToString(System.Globalization.CultureInfo.InvariantCulture) + ")";
     }
 }

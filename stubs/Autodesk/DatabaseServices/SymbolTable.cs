@@ -37,7 +37,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>Erased records are left out, as the host does by default.</summary>
-        public IEnumerator<ObjectId> GetEnumerator() => Owned.Select(o => o.ObjectId).ToList().GetEnumerator();
+        public SymbolTableEnumerator GetEnumerator() => new SymbolTableEnumerator(Owned.Select(o => o.ObjectId).ToList().GetEnumerator());
+        IEnumerator<ObjectId> IEnumerable<ObjectId>.GetEnumerator() => GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
         public SymbolTable IncludingErased => this;

@@ -22,6 +22,16 @@ namespace Autodesk.AutoCAD.EditorInput
         public Document Document { get; }
         public Matrix3d CurrentUserCoordinateSystem { get; set; } = Matrix3d.Identity;
 
+        private ViewTableRecord currentView = new ViewTableRecord();
+        private ObjectId[] impliedSelection = new ObjectId[0];
+
+        /// <summary>A copy of the drawing's current view; SetCurrentView makes a view current.</summary>
+        public ViewTableRecord GetCurrentView() => currentView.CopyView();
+        public void SetCurrentView(ViewTableRecord value) => currentView = value.CopyView();
+
+        /// <summary>The pickfirst selection (objects selected before a command).</summary>
+        public void SetImpliedSelection(ObjectId[] selectedObjects) => impliedSelection = (ObjectId[])(selectedObjects ?? new ObjectId[0]).Clone();
+
         public void WriteMessage(string message) => HostConsole.Write(message);
         public void WriteMessage(string message, params object[] parameter) => HostConsole.Write(string.Format(message, parameter));
 

@@ -20,6 +20,16 @@ namespace Autodesk.AutoCAD.Geometry
         public static Matrix3d Displacement(Vector3d v) =>
             new Matrix3d(new double[] { 1, 0, 0, v.X, 0, 1, 0, v.Y, 0, 0, 1, v.Z, 0, 0, 0, 1 }, true);
 
+        /// <summary>From the plane through the origin with that normal to the world. The plane's X axis follows
+        /// the arbitrary-axis rule (world Y x normal for a normal near Z, else world Z x normal); Y = normal x X.</summary>
+        public static Matrix3d PlaneToWorld(Vector3d normal)
+        {
+            Vector3d n = normal.GetNormal();
+            Vector3d x = (Math.Abs(n.X) < 1.0 / 64 && Math.Abs(n.Y) < 1.0 / 64) ? Vector3d.YAxis.CrossProduct(n).GetNormal() : Vector3d.ZAxis.CrossProduct(n).GetNormal();
+            Vector3d y = n.CrossProduct(x).GetNormal();
+            return new Matrix3d(new double[] { x.X, y.X, n.X, 0, x.Y, y.Y, n.Y, 0, x.Z, y.Z, n.Z, 0, 0, 0, 0, 1 }, true);
+        }
+
         public static Matrix3d Scaling(double s, Point3d center) =>
             new Matrix3d(new double[] { s, 0, 0, center.X * (1 - s), 0, s, 0, center.Y * (1 - s), 0, 0, s, center.Z * (1 - s), 0, 0, 0, 1 }, true);
 

@@ -1,0 +1,15 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.Layout: a named layout ("Model", "Layout1", ...) tied to its
+// model or paper space block record. The stand-in files layouts in the named-objects dictionary's ACAD_LAYOUT
+// dictionary, made for a layout record the first time its LayoutId is asked for.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class Layout : DBObject
+    {
+        private string layoutName = "";
+        private ObjectId blockTableRecordId;
+
+        public string LayoutName { get => layoutName; set { RecordChange(); layoutName = value; } }
+        public ObjectId BlockTableRecordId { get => blockTableRecordId; set { RecordChange(); blockTableRecordId = value; } }
+        public int TabOrder => layoutName == "Model" ? 0 : 1;
+    }
+}
