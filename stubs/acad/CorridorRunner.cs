@@ -13,6 +13,8 @@
 //     elevationtarget LOGICALNAME NAME   the 3D line on layer NAME
 //     surface LOGICALNAME NAME           surface NAME
 //     point NAME STATION OFFSET ELEVATION   a marked point
+//     corridor NAME                      the corridor's name
+//     assembly NAME                      the assembly the subassembly belongs to (made in the drawing if none has the name)
 // The class is created by name and its steps are called as the host calls them (GetLogicalNames,
 // GetInputParameters, GetOutputParameters, then Draw at each station, with a transaction open); the points,
 // links, shapes, output parameters and recorded errors of each station are printed.
@@ -76,6 +78,15 @@ namespace Acad
             if (HostConsole.HasPending) s.GradeY = Num(HostConsole.Prompt("Grade Y: "));
             Append(doc, s);
             HostConsole.WriteLine("Surface " + name + " " + s.Handle);
+        }
+
+        private static ObjectId AssemblyId(Document doc, string name)
+        {
+            foreach (var e in ModelSpace(doc.Database))
+                if (e is Assembly a && string.Equals(a.Name, name, StringComparison.OrdinalIgnoreCase)) return e.ObjectId;
+            var made = new Assembly { Name = name };
+            Append(doc, made);
+            return made.ObjectId;
         }
 
         private static IEnumerable<Autodesk.AutoCAD.DatabaseServices.Entity> ModelSpace(Database db)
@@ -165,6 +176,8 @@ namespace Acad
                             state.ParamsElevationTarget.Add(s[1], new SlopeElevationTarget(Find(db, s[2], e => e is Line, false, false)));
                             break;
                         case "surface": state.ParamsSurface.Add(s[1], Find(db, s[2], null, false, true)); break;
+                        case "corridor": state.CurrentCorridorName = s[1]; break;
+                        case "assembly": state.CurrentAssemblyId = AssemblyId(doc, s[1]); break;
                         case "point":
                             state.ParamsPoint.Add(s[1].ToUpperInvariant(), Num(s[2]), Num(s[3]), Num(s[4]));
                             break;

@@ -8,8 +8,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public static Database WorkingDatabase
         {
-            get => working ?? Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
-            set => working = value;
+            get => working ?? ActiveDatabase;
+            // Setting the active document's database back makes the working database follow the active document again.
+            set => working = value == ActiveDatabase ? null : value;
         }
+
+        private static Database ActiveDatabase => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database;
     }
 }
