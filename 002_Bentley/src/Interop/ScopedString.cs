@@ -113,6 +113,19 @@ namespace Bentley.Interop
         }
 
         /// <summary>
+        /// The UTF-16 copy, made on the first request and kept until Dispose; null for a null string.
+        /// </summary>
+        public char* Uni()
+        {
+            if (isNull) return null;
+            if (null == nativeUCS2String)
+            {
+                nativeUCS2String = (char*)Marshal.StringToHGlobalUni(managedString).ToPointer();
+            }
+            return nativeUCS2String;
+        }
+
+        /// <summary>
         /// There is no finalizer, so native memory is released only through an explicit Dispose; an
         /// instance that is never disposed leaks its buffers.
         /// </summary>

@@ -1,5 +1,5 @@
 using Bentley.DgnPlatformNET;
-using Bentley.PowerPlatform.Resx;
+using Bentley.PowerPlatform;
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -24,7 +24,7 @@ namespace Bentley.RalmeNo
         public static string GetAppName ()
             {
             // Attempt to add an application name to the file path of exception logs to make them more identifiable.
-            return ProductNames.ProductShortName;
+            return Resx.ProductNames_ProductShortName;
             }
 
         /// <summary>
@@ -263,6 +263,7 @@ namespace Bentley.RalmeNo
         /// </summary>
         public void ForceDebugMode ()
             {
+            m_debugMode = true;
             }
 
         /// <summary>
@@ -270,6 +271,7 @@ namespace Bentley.RalmeNo
         /// </summary>
         public void ForceReleaseMode ()
             {
+            m_debugMode = false;
             }
 
         public bool InDebugMode

@@ -134,5 +134,51 @@ namespace Bentley.RalmeNo
             }
             return retVal;
         }
+
+        /// <summary>
+        /// Sends a message to the host's message center; the detailed text may be empty.
+        /// </summary>
+        public static unsafe void OutputMessage(OutputMessagePriority priority, string briefMessage, string detailedMessage, OutputMessageAlert alert)
+        {
+            Bentley.Interop.ScopedString scopedBrief = new Bentley.Interop.ScopedString(briefMessage);
+            Bentley.Interop.ScopedString scopedDetailed = new Bentley.Interop.ScopedString(detailedMessage);
+            try
+            {
+                DgnPlatform.NotificationManager.OutputMessage(
+                    (Bentley.DgnPlatform.NotificationManager.OutputMessagePriority)priority,
+                    scopedBrief.Uni(),
+                    scopedDetailed.Uni(),
+                    (Bentley.DgnPlatform.NotificationManager.OutputMessageAlert)alert);
+            }
+            finally
+            {
+                scopedBrief.Dispose();
+                scopedDetailed.Dispose();
+            }
+        }
+
+        /// <summary>
+        /// An information message.
+        /// </summary>
+        public static void OutputMessage(string message)
+        {
+            OutputMessage(OutputMessagePriority.Info, message, string.Empty, OutputMessageAlert.None);
+        }
+
+        /// <summary>
+        /// An error message.
+        /// </summary>
+        public static void OutputErrorMessage(string message)
+        {
+            OutputMessage(OutputMessagePriority.Error, message, string.Empty, OutputMessageAlert.None);
+        }
+
+        /// <summary>
+        /// A message for the status bar.
+        /// </summary>
+        public static void OutputStatusMessage(string message)
+        {
+            OutputMessage(OutputMessagePriority.TempLeft, message, string.Empty, OutputMessageAlert.None);
+        }
     }
 }

@@ -11,6 +11,16 @@ namespace Bentley.DgnPlatformNET
             return HostRuntime.Variables.ContainsKey(name);
         }
 
+        /// <summary>Defined with 1, true or on (any case).</summary>
+        public static bool IsVariableDefinedAndTrue(string name)
+        {
+            string value;
+            if (!HostRuntime.Variables.TryGetValue(name, out value) || value == null)
+                return false;
+            value = value.Trim();
+            return value == "1" || value.Equals("true", System.StringComparison.OrdinalIgnoreCase) || value.Equals("on", System.StringComparison.OrdinalIgnoreCase);
+        }
+
         /// <summary>The variable's value; empty when it is not defined.</summary>
         public static string GetVariable(string name)
         {

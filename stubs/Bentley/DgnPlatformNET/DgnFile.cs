@@ -1,16 +1,84 @@
-// Stand-in for the host's design file (Bentley.DgnPlatformNET.DgnFile), a view of the stand-in's DesignData.
+// Stand-in for the host's design file (Bentley.DgnPlatformNET.DgnFile), a view of the stand-in's DesignData. A file made
+// with Create for a document is read by LoadDgnFile and, when its full-save flag is set, written back by Release.
 using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
     public class DgnFile
     {
+        private readonly DgnDocument document;
+        private readonly DgnFileOpenMode mode;
+        private bool fullSave;
+
         internal DgnFile(DesignData data)
         {
             Data = data;
         }
 
-        internal DesignData Data { get; }
+        private DgnFile(DgnDocument document, DgnFileOpenMode mode)
+        {
+            this.document = document;
+            this.mode = mode;
+        }
+
+        internal DesignData Data { get; private set; }
+
+        /// <summary>A file for the document, not yet read (LoadDgnFile reads it).</summary>
+        public static DgnFileOwner Create(DgnDocument document, DgnFileOpenMode openMode)
+        {
+            return new DgnFileOwner(new DgnFile(document, openMode));
+        }
+
+        public DgnFileStatus LoadDgnFile(out StatusInt openForWriteStatus)
+        {
+            try
+            {
+                Data = DesignFileFormat.Load(document.FileName);
+                openForWriteStatus = mode == DgnFileOpenMode.ReadWrite ? StatusInt.Success : StatusInt.Error;
+                return DgnFileStatus.Success;
+            }
+            catch (System.Exception ex) when (ex is System.IO.IOException || ex is System.IO.InvalidDataException || ex is System.UnauthorizedAccessException)
+            {
+                openForWriteStatus = StatusInt.Error;
+                return DgnFileStatus.Error;
+            }
+        }
+
+        public void SetFullSaveFlag()
+        {
+            fullSave = true;
+        }
+
+        /// <summary>Lets go of the file, writing it first when it was opened for writing with the full-save flag set.</summary>
+        public void Release()
+        {
+            if (fullSave && mode == DgnFileOpenMode.ReadWrite && Data != null)
+                DesignFileFormat.Save(Data, document.FileName);
+        }
+
+        /// <summary>The first model of the file.</summary>
+        public ModelId DefaultModelId
+        {
+            get { return new ModelId(Data != null && Data.Models.Count > 0 ? 0 : -1); }
+        }
+
+        /// <summary>The id of the model of that name (not case-sensitive); an invalid id (-1) when there is none.</summary>
+        public ModelId FindModelIdByName(string name)
+        {
+            return new ModelId(Data == null ? -1 : Data.Models.IndexOf(Data.FindModel(name)));
+        }
+
+        /// <summary>The model with that id; null with Error when the id names no model.</summary>
+        public DgnModel LoadRootModelById(out StatusInt status, ModelId id)
+        {
+            if (Data == null || id.Value < 0 || id.Value >= Data.Models.Count)
+            {
+                status = StatusInt.Error;
+                return null;
+            }
+            status = StatusInt.Success;
+            return new DgnModel(Data.Models[id.Value]);
+        }
 
         /// <summary>The file's models, in file order.</summary>
         public System.Collections.Generic.IEnumerable<DgnModel> GetModels()
