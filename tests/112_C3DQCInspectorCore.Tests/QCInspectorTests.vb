@@ -73,4 +73,71 @@ Public Class QCInspectorTests
         Assert.Equal({"Model|LINE (RoadCL)||1|||RoadCL"}, host.GridRows())
         host.CloseGrid()
     End Sub
+
+    <Fact>
+    Public Sub QCCheck_AndTheCloseCheck_StopQC_StartQC()
+        host.Run("OPEN " & dwg)
+        Dim out As String = host.Run("QCCheck")
+        Assert.Null(host.LastError)
+        Assert.Contains("Scanning Layout: *Model_Space: 5 of 5", out)
+        ' Closing a saved drawing runs the same summary check.
+        Assert.Contains("Scanning Layout: *Model_Space", host.Run("CLOSE"))
+        host.Run("StopQC")
+        host.Run("OPEN " & dwg)
+        Assert.DoesNotContain("Scanning", host.Run("CLOSE"))
+        host.Run("StartQC")
+        host.Run("OPEN " & dwg)
+        Assert.Contains("Scanning Layout: *Model_Space", host.Run("CLOSE"))
+    End Sub
+
+    <Fact>
+    Public Sub QCProject_WritesTheProjectReport()
+        Directory.CreateDirectory(proj & "\_meta_info")
+        host.QCProject(proj)
+        Dim report As String = File.ReadAllText(proj & "\_meta_info\ProjectQCReport-Autodesk.txt")
+        Assert.Contains("DSGNRD01.dwg", report)
+        Assert.Contains("QC Status: Failed (<90%)", report)
+        Assert.Contains("Compliance: 40% (3 error(s) out of 5 entities checked)", report)
+    End Sub
+
+    <Fact>
+    Public Sub QCProject_RejectsAFolderWithoutMetaInfo()
+        host.QCProject(proj)
+        Assert.Contains("The selected folder is not a valid project folder: no _meta_info folder detected", host.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub QCBatch_WritesTheBatchReport()
+        Dim report As String = Path.Combine(inst.Root, "batch.txt")
+        ' The picker starts in the active drawing's folder, found by a backslash in its name (an
+        ' unsaved drawing starts at the shared desktop, which Mono does not name).
+        Dim start As String = inst.Root & "/work\start.dwg"
+        host.MakeDrawing(start)
+        host.Run("OPEN " & start)
+        host.QCBatch(proj, report, False)
+        Dim text As String = File.ReadAllText(report)
+        Assert.Contains("DSGNRD01.dwg", text)
+        Assert.Contains("Compliance: 40%", text)
+    End Sub
+
+    <Fact>
+    Public Sub QCFilename_QCVersion_GetObjectID()
+        host.Run("OPEN " & dwg)
+        host.Run("QCFilename")
+        Assert.Contains(host.Messages, Function(m) m.StartsWith("Original Filename: " & dwg))
+        Assert.Contains("QC Inspector Version: ", host.Run("QCVersion"))
+        Assert.Contains(host.Messages, Function(m) m.StartsWith("QCInspector Suite version: "))
+        Assert.Contains("AcDbLine: LINE", host.Run("GetObjectID", ids(0)))
+    End Sub
+
+    <Fact>
+    Public Sub QCQuick_WrongDisciplineFolder_StillListsButFails()
+        Dim other As String = Path.Combine(proj, "drainage", "DSGNRD02.dwg")
+        host.MakeDrawing(other)
+        host.Run("OPEN " & other)
+        host.Run("QCQuick")
+        Assert.Equal("QC Status: Failed (file not located in correct discipline folder)", host.GridLabel("lblCritical"))
+        Assert.Equal(3, host.GridRows().Length)
+        host.CloseGrid()
+    End Sub
 End Class
