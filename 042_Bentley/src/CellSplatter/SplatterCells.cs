@@ -71,7 +71,7 @@ namespace CellSplatter
                     // is treated as a miss.
                     if (polygon.PointInOnOutXY(point) == CurveVector.InOutClassification.In)
                     {
-                        var scale = cellSplatterFormData.Scale;
+                        double scale = cellSplatterFormData.Scale;
                         var rotation = 0.0;
                         if (cellSplatterFormData.RandomScale)
                         {

@@ -1,10 +1,20 @@
-// Stand-in for the host geometry library's curve vector (Bentley.GeometryNET): a chain of curve primitives.
+// Stand-in for the host geometry library's curve vector (Bentley.GeometryNET): a chain of curve primitives, and the
+// in/out/on classification of a point against a region.
 using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
 {
     public class CurveVector : List<CurvePrimitive>
     {
+        /// <summary>Where a point lies against a closed region.</summary>
+        public enum InOutClassification
+        {
+            Unknown = 0,
+            In = 1,
+            Out = 2,
+            On = 3,
+        }
+
         public double SumOfLengths()
         {
             double sum = 0;

@@ -1,5 +1,5 @@
-// Stand-in for the host's active settings that cell placement uses: the active cell, scale and angle (degrees), and
-// the attached cell library, the active level filter (a design file of the stand-in's format whose models are the cells).
+// Stand-in for the host's active settings: the active cell, scale and angle (degrees), the attached cell library (a
+// design file of the stand-in's format whose models are the cells), the level filter, and the fence.
 namespace Bentley.Host
 {
     public static class ActiveSettings
@@ -10,6 +10,8 @@ namespace Bentley.Host
         public static string CellLibrary { get; set; }
         /// <summary>The level filter of the level display ("all levels" when none is set).</summary>
         public static string LevelFilter { get; set; } = "all levels";
+        /// <summary>A copy of the closed element the fence was defined by (a shape or a full ellipse), or null.</summary>
+        public static ElementData Fence { get; set; }
 
         public static void Reset()
         {
@@ -18,6 +20,7 @@ namespace Bentley.Host
             Angle = 0;
             CellLibrary = null;
             LevelFilter = "all levels";
+            Fence = null;
         }
     }
 }

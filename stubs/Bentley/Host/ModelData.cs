@@ -12,6 +12,7 @@ namespace Bentley.Host
         /// <summary>Normal, Sheet or Drawing.</summary>
         public string Type { get; set; } = "Normal";
         public bool Is3D { get; set; }
+        public bool CanBePlacedAsCell { get; set; } = true;
         public double UorPerMaster { get; set; } = 10000;
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();

@@ -10,6 +10,18 @@ namespace Bentley.MstnPlatformNET
 
         private Session() { }
 
+        /// <summary>The view the host works in (the stand-in has one).</summary>
+        public static Viewport GetActiveViewport()
+        {
+            return new Viewport();
+        }
+
+        /// <summary>Runs a key-in through the host's dispatch.</summary>
+        public void Keyin(string keyin)
+        {
+            HostRuntime.Keyin(keyin);
+        }
+
         public DgnModel GetActiveDgnModel()
         {
             return HostRuntime.ActiveModel == null ? null : new DgnModel(HostRuntime.ActiveModel);

@@ -5,7 +5,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal class ElementObject : _Element
+    internal class ElementObject : Element
     {
         protected ElementObject(ElementData data)
         {
@@ -25,6 +25,9 @@ namespace Bentley.Host.Com
             {
                 case "Text": return new TextElementObject(data);
                 case "TextNode": return new TextNodeElementObject(data);
+                case "Cell": return new CellElementObject(data);
+                case "Shape": return new ShapeElementObject(data);
+                case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ElementObject(data);
                 default: return new ElementObject(data);
             }
         }
@@ -38,6 +41,26 @@ namespace Bentley.Host.Com
         public bool IsTextElement()
         {
             return Data.Type == "Text";
+        }
+
+        public bool IsShapeElement()
+        {
+            return this is ShapeElement;
+        }
+
+        public bool IsComplexShapeElement()
+        {
+            return this is ComplexShapeElement;
+        }
+
+        public bool IsEllipseElement()
+        {
+            return this is EllipseElement;
+        }
+
+        public EllipseElement AsEllipseElement()
+        {
+            return (EllipseElement)this;
         }
 
         public bool IsTextNodeElement()

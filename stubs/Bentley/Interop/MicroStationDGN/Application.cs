@@ -28,6 +28,46 @@ namespace Bentley.Interop.MicroStationDGN
 
         public _MessageCenter MessageCenter { get; } = new _MessageCenter();
 
+        /// <summary>Attaches the cell library (a design file whose models are cells) that cells are created from.</summary>
+        public void AttachCellLibrary(string CellLibraryName, MsdConversionMode ConvertFromV7 = MsdConversionMode.Never)
+        {
+            HostRuntime.Keyin("attach library \"" + CellLibraryName + "\"");
+        }
+
+        /// <summary>A rotation by the angle (radians) about axis 0 (X), 1 (Y) or 2 (Z).</summary>
+        public Matrix3d Matrix3dFromAxisAndRotationAngle(int Axis, double Radians)
+        {
+            double c = System.Math.Cos(Radians), s = System.Math.Sin(Radians);
+            switch (Axis)
+            {
+                case 0: return new Matrix3d { RowX = new Point3d { X = 1 }, RowY = new Point3d { Y = c, Z = -s }, RowZ = new Point3d { Y = s, Z = c } };
+                case 1: return new Matrix3d { RowX = new Point3d { X = c, Z = s }, RowY = new Point3d { Y = 1 }, RowZ = new Point3d { X = -s, Z = c } };
+                default: return new Matrix3d { RowX = new Point3d { X = c, Y = -s }, RowY = new Point3d { X = s, Y = c }, RowZ = new Point3d { Z = 1 } };
+            }
+        }
+
+        /// <summary>
+        /// A cell element (not yet in a model) of the attached library's cell at the origin (master units of the active
+        /// model), scaled by Scale's X and turned by the rotation's angle in plan.
+        /// </summary>
+        internal CellElement CreateCellElement2(string CellName, ref Point3d Origin, ref Point3d Scale, bool TrueScale, ref Matrix3d Rotation)
+        {
+            ModelData cell = Cells.Find(CellName);
+            if (cell == null)
+                throw new System.ArgumentException("Cell " + CellName + " not found");
+            double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
+            double angle = System.Math.Atan2(Rotation.RowY.X, Rotation.RowX.X) * 180 / System.Math.PI;
+            ElementData element = Cells.Create(cell, new Bentley.GeometryNET.DPoint3d(Origin.X * uor, Origin.Y * uor, Origin.Z * uor), Scale.X, angle);
+            return (CellElement)Bentley.Host.Com.ElementObject.From(element);
+        }
+
+        internal CellElement CreateCellElement3(string CellName, ref Point3d Origin, bool TrueScale)
+        {
+            Point3d scale = new Point3d { X = 1, Y = 1, Z = 1 };
+            Matrix3d rotation = Matrix3dFromAxisAndRotationAngle(2, 0);
+            return CreateCellElement2(CellName, ref Origin, ref scale, TrueScale, ref rotation);
+        }
+
         public SmartSolid SmartSolid { get; } = new Bentley.Host.Com.SmartSolidObject();
 
         /// <summary>A transform moving by the point (no rotation).</summary>

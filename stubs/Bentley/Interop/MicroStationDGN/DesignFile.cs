@@ -22,6 +22,12 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Data.Path ?? string.Empty; }
         }
 
+        /// <summary>The fence of the active file (defined through FenceManager).</summary>
+        internal Fence Fence
+        {
+            get { return new Bentley.Host.Com.FenceObject(); }
+        }
+
         /// <summary>The folder of the file.</summary>
         public string Path
         {

@@ -72,6 +72,14 @@ namespace Bentley.Interop.MicroStationDGN
         public string Description
         {
             get { return Data.Description; }
+            set { Data.Description = value; }
+        }
+
+        /// <summary>Whether the model is offered as a cell of its file.</summary>
+        public bool CanBePlacedAsCell
+        {
+            get { return Data.CanBePlacedAsCell; }
+            set { Data.CanBePlacedAsCell = value; }
         }
 
         /// <summary>The model's reference attachments.</summary>

@@ -1,0 +1,8 @@
+// Stand-in for the host's view (Bentley.DgnPlatformNET.Viewport): the one view the stand-in host has.
+namespace Bentley.DgnPlatformNET
+{
+    public class Viewport
+    {
+        internal Viewport() { }
+    }
+}
