@@ -9,22 +9,12 @@ using Microsoft.Win32;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;  
 using Bentley.DgnPlatformNET.DgnEC;
-using Bentley.DgnPlatformNET.Extensions;
 using Bentley.GeometryNET;
-using Bentley.ECObjects.Instance;
-using Bentley.ECObjects.Schema;
 using Bentley.MstnPlatformNET;
 using Bentley.Interop.MicroStationDGN;
 using static Bentley.MstnPlatformNET.InteropServices.Utilities;
 
-using Bentley.Windowing;
-using Bentley.Windowing.Dialogs;
-using Bentley.EC.Persistence;
-using Bentley.EC.Persistence.Query;
 
-using Bentley.UI.Controls.Tree;
-using Bentley.Collections;
-using Bentley.UI;
 
 
 using CreateFileGUI;

@@ -6,7 +6,6 @@ using Bentley.MicroStation;
 using Bentley.Interop.MicroStationDGN;
 using CreateFileV8i.Properties;
 using Bentley.MicroStation.InteropServices;
-using PELTELIN.CADD.Common.Files;
 using System.IO;
 
 namespace CreateFileV8i

@@ -7,8 +7,6 @@ using Bentley.Interop.MicroStationDGN;
 using System.Windows.Forms;
 
 using CreateFileGUI;
-using PELTELIN.CADD.Common.Files;
-using PELTELIN.CADD.Common;
 
 namespace CreateFileV8i
 {

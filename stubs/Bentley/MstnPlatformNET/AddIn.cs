@@ -52,6 +52,12 @@ namespace Bentley.MstnPlatformNET
                 (loaded.Instance as AddIn)?.NewDesignFileEvent?.Invoke((AddIn)loaded.Instance, new NewDesignFileEventArgs(whenCode));
         }
 
+        /// <summary>Whether an add-in with this task id is loaded (case-insensitive).</summary>
+        public static bool IsAddInLoaded(string taskId)
+        {
+            return HostRuntime.AddIns.Exists(a => string.Equals(a.TaskId, taskId, StringComparison.OrdinalIgnoreCase));
+        }
+
         protected abstract int Run(string[] commandLine);
 
         protected virtual void OnUnloading(UnloadingEventArgs eventArgs)

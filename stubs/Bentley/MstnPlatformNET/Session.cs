@@ -27,6 +27,18 @@ namespace Bentley.MstnPlatformNET
             return HostRuntime.ActiveModel == null ? null : new DgnModel(HostRuntime.ActiveModel);
         }
 
+        /// <summary>Opens the design file of this name as the active file, a new one when no file has that name.</summary>
+        public void NewDesignFile(string fileName)
+        {
+            if (HostRuntime.ActiveDesign != null && HostRuntime.ActiveDesign.Path != null)
+                DesignFileFormat.Save(HostRuntime.ActiveDesign, HostRuntime.ActiveDesign.Path);
+            DesignData design = System.IO.File.Exists(fileName) ? DesignFileFormat.Load(fileName) : DesignData.CreateNew(System.IO.Path.GetFullPath(fileName));
+            if (!System.IO.File.Exists(fileName))
+                DesignFileFormat.Save(design, design.Path);
+            HostRuntime.Activate(design);
+            HostRuntime.Print("Design file opened: " + design.Path);
+        }
+
         public DgnFile GetActiveDgnFile()
         {
             return HostRuntime.ActiveDesign == null ? null : new DgnFile(HostRuntime.ActiveDesign);

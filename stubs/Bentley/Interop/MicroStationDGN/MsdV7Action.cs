@@ -17,6 +17,8 @@ namespace Bentley.Interop.MicroStationDGN
 		/// Workmode is pinned to 3, so the value 2 is skipped; the numbers must match what the
 		/// program expects, so none may be renumbered or reordered.
 		/// </summary>
-		Workmode = 3
+		Workmode = 3,
+		/// <summary>Open as the file is, asking nothing (the name 051_CreateFileV8i calls it by).</summary>
+		MsdV7ActionNone = 4
 	}
 }
