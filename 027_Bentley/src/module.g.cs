@@ -1,5 +1,6 @@
 using System;
 using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
 using System.Security;
 using Bentley.DgnPlatform;
 using Bentley.ECObjects.Instance;
@@ -67,6 +68,41 @@ internal class Module1
   [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
   [SuppressUnmanagedCodeSecurity]
   internal static extern unsafe void SetReprojectElevation(ReprojectionSettings* settings, [MarshalAs(UnmanagedType.U1)] bool value);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int hv(Bentley.GeoCoordinates.DgnGCS* dgnGCS, DgnModelRef* modelRef, [MarshalAs(UnmanagedType.U1)] bool primaryCoordSys, [MarshalAs(UnmanagedType.U1)] bool writeToFile, [MarshalAs(UnmanagedType.U1)] bool reprojectData, [MarshalAs(UnmanagedType.U1)] bool showProblems);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe double hx(Bentley.GeoCoordinates.DgnGCS* dgnGCS);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int hy(Bentley.GeoCoordinates.DgnGCS* dgnGCS, double paperScale, DgnModelRef* modelRef);
+
+  // The model's coordinate system (null when it has none).
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe Bentley.GeoCoordinates.DgnGCS* DgnGCSFromModel(DgnModelRef* modelRef, [MarshalAs(UnmanagedType.U1)] bool primaryCoordSys);
+
+  // Hands each EC instance stored as an XAttribute on the model to the callback, until it returns true.
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe void TraverseECXAttributes(DgnModelRef* modelRef, Func<IECInstance, IntPtr, object, bool> callback, object userObj);
+
+  // Stores the EC instance as an XAttribute on the model (replacing one of its class); 0 on success.
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int WriteECXAttribute(DgnModelRef* modelRef, IECInstance instance);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int GetModelRefListCount(DgnModelRefList* modelRefList);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DgnModelRef* GetModelRefListItem(DgnModelRefList* modelRefList, int index);
 
   internal static unsafe IGeoCoordinateReprojectionSettings* CreateSettingsFromInstance(ReprojectionSettingsManager* manager, IECInstance ecSettings)
   {

@@ -12,5 +12,20 @@ namespace Bentley.DgnPlatformNET
         }
 
         internal ModelData RefData { get; }
+
+        private static readonly System.Collections.Generic.Dictionary<ModelData, System.Runtime.InteropServices.GCHandle> natives =
+            new System.Collections.Generic.Dictionary<ModelData, System.Runtime.InteropServices.GCHandle>();
+
+        /// <summary>The handle native code knows this model by (the same for every reference to one model).</summary>
+        public System.IntPtr GetNative()
+        {
+            System.Runtime.InteropServices.GCHandle handle;
+            if (!natives.TryGetValue(RefData, out handle))
+            {
+                handle = System.Runtime.InteropServices.GCHandle.Alloc(RefData);
+                natives.Add(RefData, handle);
+            }
+            return System.Runtime.InteropServices.GCHandle.ToIntPtr(handle);
+        }
     }
 }

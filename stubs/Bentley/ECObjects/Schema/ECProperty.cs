@@ -1,0 +1,33 @@
+// Stand-in for the host's EC property (Bentley.ECObjects.Schema.ECProperty).
+using System.Collections.Generic;
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.ECObjects.Schema
+{
+    public class ECProperty : IECProperty
+    {
+        private readonly List<IECInstance> attributes = new List<IECInstance>();
+
+        public ECProperty(string name, IECType type)
+        {
+            Name = name;
+            Type = type;
+            DisplayLabel = name;
+        }
+
+        public string Name { get; }
+        public IECType Type { get; }
+        public string DisplayLabel { get; set; }
+
+        public void SetCustomAttribute(IECInstance attribute)
+        {
+            attributes.RemoveAll(a => a.ClassDefinition.Name == attribute.ClassDefinition.Name);
+            attributes.Add(attribute);
+        }
+
+        public IECInstance GetCustomAttributes(string attributeClassName)
+        {
+            return attributes.Find(a => a.ClassDefinition.Name == attributeClassName);
+        }
+    }
+}

@@ -1,0 +1,27 @@
+// Stand-in for the host's EC class (Bentley.ECObjects.Schema.IECClass): named properties, custom attributes, and the
+// instances made from it.
+using System.Collections.Generic;
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.ECObjects.Schema
+{
+    public interface IECClass : IEnumerable<IECProperty>
+    {
+        string Name { get; }
+        string DisplayLabel { get; set; }
+        IECSchema Schema { get; }
+
+        void Add(IECProperty property);
+
+        /// <summary>The property of that name; null when the class has none.</summary>
+        IECProperty this[string propertyName] { get; }
+
+        void SetCustomAttribute(IECInstance attribute);
+
+        /// <summary>The custom attribute whose class has that name; null when none is set.</summary>
+        IECInstance GetCustomAttributes(string attributeClassName);
+
+        /// <summary>A new instance of the class with every property null.</summary>
+        IECInstance CreateInstance();
+    }
+}

@@ -1,0 +1,17 @@
+// Stand-in for the host's EC property (Bentley.ECObjects.Schema.IECProperty).
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.ECObjects.Schema
+{
+    public interface IECProperty
+    {
+        string Name { get; }
+        IECType Type { get; }
+        string DisplayLabel { get; set; }
+
+        void SetCustomAttribute(IECInstance attribute);
+
+        /// <summary>The custom attribute whose class has that name; null when none is set.</summary>
+        IECInstance GetCustomAttributes(string attributeClassName);
+    }
+}

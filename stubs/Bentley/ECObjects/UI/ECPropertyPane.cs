@@ -1,0 +1,154 @@
+// Stand-in for the host's EC property pane (Bentley.ECObjects.UI.ECPropertyPane): a grid of the first instance's
+// properties, highest priority first, each row its display label and value; a value typed into a row is written to
+// every instance of the set. Integer properties with standard values and booleans with display strings show and take
+// those strings. The static helpers make and set the custom attributes the pane reads (category, priority, boolean
+// display strings, standard values).
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.ECObjects.UI
+{
+    public class ECPropertyPane : UserControl
+    {
+        private static readonly ECPrimitiveType ListType = new ECPrimitiveType("object");
+        private readonly DataGridView grid = new DataGridView();
+        private ECInstanceListSet instances;
+
+        public ECPropertyPane(object host, object context, object settings, string name, bool showToolbar, bool showDescription, bool readOnly, object filter, int minimumHeight)
+        {
+            Name = name;
+            grid.Dock = DockStyle.Fill;
+            grid.AllowUserToAddRows = false;
+            grid.AllowUserToDeleteRows = false;
+            grid.RowHeadersVisible = false;
+            grid.Columns.Add("Label", "Property");
+            grid.Columns.Add("Value", "Value");
+            grid.Columns[0].ReadOnly = true;
+            grid.Columns[1].ReadOnly = readOnly;
+            grid.CellEndEdit += (s, e) => WriteRow(e.RowIndex);
+            Controls.Add(grid);
+        }
+
+        /// <summary>The grid's rows: each property's display label and shown value.</summary>
+        public DataGridView Grid
+        {
+            get { return grid; }
+        }
+
+        public void SetInstanceListSet(ECInstanceListSet listSet)
+        {
+            instances = listSet;
+            grid.Rows.Clear();
+            IECInstance first = Instances().FirstOrDefault();
+            if (first == null)
+                return;
+            foreach (IECProperty property in first.ClassDefinition.OrderByDescending(GetPriority))
+            {
+                int row = grid.Rows.Add(property.DisplayLabel, ToDisplay(property, first.GetPropertyValue(property.Name)));
+                grid.Rows[row].Tag = property;
+            }
+        }
+
+        private IEnumerable<IECInstance> Instances()
+        {
+            return instances == null ? Enumerable.Empty<IECInstance>() : instances.SelectMany(list => list);
+        }
+
+        private void WriteRow(int row)
+        {
+            IECProperty property = (IECProperty)grid.Rows[row].Tag;
+            object text = grid.Rows[row].Cells[1].Value;
+            object value = FromDisplay(property, text == null ? string.Empty : text.ToString());
+            foreach (IECInstance instance in Instances())
+                instance[property.Name].NativeValue = value;
+        }
+
+        private static int GetPriority(IECProperty property)
+        {
+            IECInstance attribute = property.GetCustomAttributes("PropertyPriority");
+            return attribute == null ? 0 : attribute["Priority"].IntValue;
+        }
+
+        private static string ToDisplay(IECProperty property, IECPropertyValue value)
+        {
+            if (value == null || value.IsNull)
+                return string.Empty;
+            IECInstance standard = property.GetCustomAttributes("StandardValues");
+            if (standard != null)
+            {
+                int index = Array.IndexOf((int[])standard["Values"].NativeValue, value.IntValue);
+                if (index >= 0)
+                    return ((string[])standard["DisplayStrings"].NativeValue)[index];
+            }
+            IECInstance booleans = property.GetCustomAttributes("BooleanDisplay");
+            if (booleans != null)
+                return value.IntValue != 0 ? booleans["TrueString"].StringValue : booleans["FalseString"].StringValue;
+            return value.StringValue;
+        }
+
+        private static object FromDisplay(IECProperty property, string text)
+        {
+            IECInstance standard = property.GetCustomAttributes("StandardValues");
+            if (standard != null)
+            {
+                int index = Array.IndexOf((string[])standard["DisplayStrings"].NativeValue, text);
+                if (index >= 0)
+                    return ((int[])standard["Values"].NativeValue)[index];
+            }
+            IECInstance booleans = property.GetCustomAttributes("BooleanDisplay");
+            if (booleans != null)
+                return text == booleans["TrueString"].StringValue;
+            return text;
+        }
+
+        private static IECInstance CreateAttribute(string className, params KeyValuePair<string, object>[] values)
+        {
+            ECClass attributeClass = new ECClass(className);
+            foreach (KeyValuePair<string, object> value in values)
+            {
+                IECType type = value.Value is int ? ECObjects.IntegerType : value.Value is bool ? ECObjects.BooleanType
+                    : value.Value is string || value.Value == null ? ECObjects.StringType : (IECType)ListType;
+                attributeClass.Add(new ECProperty(value.Key, type));
+            }
+            IECInstance attribute = attributeClass.CreateInstance();
+            foreach (KeyValuePair<string, object> value in values)
+                attribute[value.Key].NativeValue = value.Value;
+            return attribute;
+        }
+
+        private static KeyValuePair<string, object> Pair(string name, object value)
+        {
+            return new KeyValuePair<string, object>(name, value);
+        }
+
+        public static IECInstance CreateCategory(string name, string displayLabel, string description, int priority, bool expand)
+        {
+            return CreateAttribute("Category", Pair("Name", name), Pair("DisplayLabel", displayLabel), Pair("Description", description),
+                Pair("Priority", priority), Pair("Expand", expand));
+        }
+
+        public static IECInstance CreateBooleanDisplayStringsAttribute(string trueString, string falseString)
+        {
+            return CreateAttribute("BooleanDisplay", Pair("TrueString", trueString), Pair("FalseString", falseString));
+        }
+
+        public static IECInstance CreateStandardIntValuesAttribute(bool mustBeFromList, string[] displayStrings, int[] values)
+        {
+            return CreateAttribute("StandardValues", Pair("MustBeFromList", mustBeFromList), Pair("DisplayStrings", displayStrings), Pair("Values", values));
+        }
+
+        public static void SetPriority(IECProperty property, int priority)
+        {
+            property.SetCustomAttribute(CreateAttribute("PropertyPriority", Pair("Priority", priority)));
+        }
+
+        public static void SetCategory(IECClass ecClass, IECInstance category)
+        {
+            ecClass.SetCustomAttribute(category);
+        }
+    }
+}
