@@ -167,7 +167,7 @@ Public Class CydaTro
                 vRoundingDecimalPoints = RoundingDecimalPointsDefault
             End Try
             Try
-                vTargetXrefs = oParamsLong.Value("TargetXrefs")
+                vTargetXrefs = oParamsLong.Value("TargetXRefEntities")
             Catch ex As Exception
                 vTargetXrefs = TargetXrefsDefault
             End Try
