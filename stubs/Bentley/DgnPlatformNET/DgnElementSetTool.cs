@@ -22,6 +22,11 @@ namespace Bentley.DgnPlatformNET
 
         protected virtual void OnPostInstall() { }
 
+        /// <summary>Called as the cursor moves while dynamics run (the stand-in has no cursor: no frame is drawn).</summary>
+        protected virtual void OnDynamicFrame(DgnButtonEvent ev)
+        {
+        }
+
         protected virtual bool OnDataButton(DgnButtonEvent ev)
         {
             return false;

@@ -1,7 +1,7 @@
-// Stand-in for the host's notifications (Bentley.MstnPlatformNET.NotificationManager): prompts are printed.
+// Stand-in for the host's notifications (Bentley.DgnPlatformNET.NotificationManager): prompts are printed.
 using Bentley.Host;
 
-namespace Bentley.MstnPlatformNET
+namespace Bentley.DgnPlatformNET
 {
     public static class NotificationManager
     {

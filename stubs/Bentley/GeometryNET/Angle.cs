@@ -10,11 +10,12 @@ namespace Bentley.GeometryNET
             Radians = radians;
         }
 
-        public double Radians { get; }
+        public double Radians { get; set; }
 
         public double Degrees
         {
             get { return Radians * 180.0 / Math.PI; }
+            set { Radians = value * Math.PI / 180.0; }
         }
 
         public static Angle FromDegrees(double degrees)

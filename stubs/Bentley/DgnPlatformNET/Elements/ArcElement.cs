@@ -10,6 +10,19 @@ namespace Bentley.DgnPlatformNET.Elements
     {
         protected internal ArcElement(ElementData data) : base(data) { }
 
+        /// <summary>An arc of the ellipse (centre, radii, rotation of its first axis, start and sweep) for a model.</summary>
+        public ArcElement(DgnModel dgnModel, Element templateElement, DEllipse3d ellipse)
+            : base(new ElementData { Type = "Arc", Level = templateElement == null ? HostRuntime.ActiveLevel : templateElement.Data.Level })
+        {
+            Data.Points.Add(ellipse.Center);
+            Data.SetNumber("Radius1", ellipse.Vector0.Magnitude);
+            Data.SetNumber("Radius2", ellipse.Vector90.Magnitude);
+            Data.SetNumber("Rotation", Math.Atan2(ellipse.Vector0.Y, ellipse.Vector0.X) * 180 / Math.PI);
+            Data.SetNumber("Start", ellipse.Start.Degrees);
+            Data.SetNumber("Sweep", ellipse.Sweep.Degrees);
+            TargetModel = dgnModel.Data;
+        }
+
         public CurveVector GetCurveVector()
         {
             double rotation = Data.Number("Rotation") * Math.PI / 180;

@@ -8,6 +8,13 @@ namespace Bentley.DgnPlatformNET.Elements
     {
         protected internal LineStringElement(ElementData data) : base(data) { }
 
+        public LineStringElement(DgnModel dgnModel, Element templateElement, DPoint3d[] points)
+            : base(new ElementData { Type = "LineString", Level = templateElement == null ? HostRuntime.ActiveLevel : templateElement.Data.Level })
+        {
+            Data.Points.AddRange(points);
+            TargetModel = dgnModel.Data;
+        }
+
         public CurveVector GetCurveVector()
         {
             return new CurveVector { CurvePrimitive.CreateLineString(Data.Points) };

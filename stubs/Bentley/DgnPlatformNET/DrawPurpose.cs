@@ -1,0 +1,9 @@
+// Stand-in for the host's drawing purposes (Bentley.DgnPlatformNET.DrawPurpose) that tools draw previews for.
+namespace Bentley.DgnPlatformNET
+{
+    public enum DrawPurpose
+    {
+        NotSpecified = 0,
+        Dynamics = 1,
+    }
+}
