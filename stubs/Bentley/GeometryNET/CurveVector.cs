@@ -15,6 +15,12 @@ namespace Bentley.GeometryNET
             On = 3,
         }
 
+        /// <summary>The curve vector a native handle stands for (the stand-in's handles are GC handles of the managed object).</summary>
+        public static CurveVector CreateFromNative(System.IntPtr native)
+        {
+            return native == System.IntPtr.Zero ? null : (CurveVector)System.Runtime.InteropServices.GCHandle.FromIntPtr(native).Target;
+        }
+
         public double SumOfLengths()
         {
             double sum = 0;

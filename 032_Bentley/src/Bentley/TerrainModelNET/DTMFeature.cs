@@ -1,3 +1,4 @@
+using static global::Module1;
 using Bentley.Exceptions;
 using Bentley.GeometryNET;
 using Bentley.TerrainModel;

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 
 namespace Bentley.TerrainModelNET
 {
-internal unsafe class DTMFeatureInfoDirect: DTMFeatureInfo, IDisposable
+internal unsafe partial class DTMFeatureInfoDirect: DTMFeatureInfo, IDisposable
 {
 Bentley.TerrainModel.DTMFeatureInfo* m_impl;
 void DisposeNative() {Module1.delete (m_impl, 16); GC.KeepAlive(this);}
