@@ -26,6 +26,9 @@ Public Class ConvertFormTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each t As Timer In dialogTimers
+            t.Stop()
+        Next
         frm.Close()
         frm.Dispose()
         Directory.Delete(dir, True)
@@ -68,6 +71,74 @@ Public Class ConvertFormTests
         ' A path to no file leaves Process off.
         Ctl(Of TextBox)("TextBoxInput").Text = Path.Combine(dir, "none.xml")
         Assert.False(Ctl(Of Button)("ButtonProcess").Enabled)
+    End Sub
+
+    Private Shared Iterator Function AllControls(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y As Control In AllControls(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Answers the next file dialog the form opens with its Open or Save button, after typing
+    ''' typed (a full path) into its file name box when given; otherwise it keeps the name the
+    ''' handler put in it.
+    ''' </summary>
+    Private ReadOnly dialogTimers As New List(Of Timer)
+
+    Private Sub AcceptNextDialog(Optional typed As String = Nothing)
+        Dim t As New Timer With {.Interval = 200}
+        Dim handled As New List(Of Form)
+        dialogTimers.Add(t)
+        AddHandler t.Tick, Sub()
+                               Dim open As Form() = Application.OpenForms.Cast(Of Form).ToArray()
+                               ' Done once the dialog is gone; until then a further dialog (an
+                               ' error message it raised) is closed, so none waits for a click.
+                               If handled.Count > 0 AndAlso Not open.Contains(handled(0)) Then
+                                   t.Stop()
+                                   Exit Sub
+                               End If
+                               For Each f As Form In open
+                                   If f Is frm OrElse Not f.Modal OrElse handled.Contains(f) Then Continue For
+                                   handled.Add(f)
+                                   If handled.Count > 1 Then
+                                           f.Close()
+                                       Continue For
+                                   End If
+                                   Dim controls As Control() = AllControls(f).ToArray()
+                                   If typed IsNot Nothing Then
+                                       controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = typed
+                                   End If
+                                   Dim accept As Button = controls.OfType(Of Button).First(Function(x) x.Text.Replace("&", "") = "Open" OrElse x.Text.Replace("&", "") = "Save")
+                                   GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(accept, New Object() {EventArgs.Empty})
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    <Fact>
+    Public Sub InputFileButton_SetsAllFourOutputsAfterTheDialog()
+        Ctl(Of TextBox)("TextBoxInput").Text = input
+        Ctl(Of TextBox)("TextBoxOutSRV").Text = Path.Combine(dir, "other.srv")
+        AcceptNextDialog()
+        Handler("ButtonInputFile_Click")
+        Assert.Equal(input, Ctl(Of TextBox)("TextBoxInput").Text)
+        Assert.Equal(Out(".srv"), Ctl(Of TextBox)("TextBoxOutSRV").Text)
+        Assert.Equal("Ready", Status)
+    End Sub
+
+    <Fact>
+    Public Sub OutputButtons_TakeTheNameChosenInTheDialog()
+        Ctl(Of TextBox)("TextBoxInput").Text = input
+        For Each kind As String In {"SRV", "KCP", "INP", "XML"}
+            Dim chosen As String = Path.Combine(dir, "chosen." & kind.ToLower())
+            AcceptNextDialog(chosen)
+            Handler(If(kind = "SRV", "ButtonOutputFile_Click", "ButtonOutputFile" & kind & "_Click"))
+            Assert.Equal(chosen, Ctl(Of TextBox)("TextBoxOut" & kind).Text)
+        Next
     End Sub
 
     <Fact>

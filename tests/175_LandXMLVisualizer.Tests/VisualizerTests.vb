@@ -32,6 +32,9 @@ Public Class VisualizerTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each t As Timer In dialogTimers
+            t.Stop()
+        Next
         If Not frm.IsDisposed Then frm.Close()
         frm.Dispose()
     End Sub
@@ -57,6 +60,49 @@ Public Class VisualizerTests
     Private Shared Sub Handler(target As Object, name As String, Optional e As EventArgs = Nothing)
         target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, New Object() {target, If(e, EventArgs.Empty)})
     End Sub
+
+    Private Shared Iterator Function AllControls(c As Control) As IEnumerable(Of Control)
+        For Each x As Control In c.Controls
+            Yield x
+            For Each y As Control In AllControls(x)
+                Yield y
+            Next
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Handles the next modal form the program opens: act runs on it (and closes it when it
+    ''' returns True), so no dialog waits for a click.
+    ''' </summary>
+    Private ReadOnly dialogTimers As New List(Of Timer)
+
+    Private Sub OnNextDialog(act As Func(Of Form, Boolean))
+        Dim t As New Timer With {.Interval = 200}
+        Dim handled As New List(Of Form)
+        dialogTimers.Add(t)
+        AddHandler t.Tick, Sub()
+                               Dim open As Form() = Application.OpenForms.Cast(Of Form).ToArray()
+                               ' Done once the dialog is gone; until then a further dialog (an
+                               ' error message it raised) is closed, so none waits for a click.
+                               If handled.Count > 0 AndAlso Not open.Contains(handled(0)) Then
+                                   t.Stop()
+                                   Exit Sub
+                               End If
+                               For Each f As Form In open
+                                   If f Is frm OrElse Not f.Modal OrElse handled.Contains(f) Then Continue For
+                                   handled.Add(f)
+                                   If handled.Count > 1 OrElse act(f) Then f.Close()
+                               Next
+                           End Sub
+        t.Start()
+    End Sub
+
+    Private Shared Function AcceptFile(f As Form) As Boolean
+        Dim controls As Control() = AllControls(f).ToArray()
+        Dim accept As Button = controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Open")
+        GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(accept, New Object() {EventArgs.Empty})
+        Return False
+    End Function
 
     Private Shared Function StyleManager() As DisplayStyleManager
         Return CType(ModuleMember("moduleStyles", "StyleManager"), DisplayStyleManager)
@@ -93,6 +139,39 @@ Public Class VisualizerTests
         Assert.DoesNotContain("not defined in PenStyleConfig.xml", LogText)
         Dim ds As DisplayStyle = Nothing
         Assert.True(StyleManager().GetDisplayStyle(ds, "CgPoint"))
+    End Sub
+
+    <Fact>
+    Public Sub FileOpen_LoadsTheChosenFileAndTitlesTheWindow()
+        ' The dialog opens on the file, as when it was chosen before, and Open takes it.
+        Member(Of OpenFileDialog)(frm, "OpenFileDialogLandXMLFile").FileName = site
+        OnNextDialog(AddressOf AcceptFile)
+        Handler(frm, "OpenToolStripMenuItem_Click")
+        Assert.EndsWith(" - site.xml", frm.Text)
+        Assert.Equal("Ready", Member(Of ToolStripStatusLabel)(frm, "ToolStripStatusLabel1").Text)
+        Assert.NotNull(FindNode(Member(Of TreeView)(frm, "TreeViewPlan").Nodes, "CP1"))
+        Assert.Contains("Loaded file " & site, LogText)
+    End Sub
+
+    <Fact>
+    Public Sub HelpMenu_ReadmeAndAboutOpenAndClose()
+        Dim seen As New List(Of Form)
+        OnNextDialog(Function(f)
+                         seen.Add(f)
+                         Return True
+                     End Function)
+        Handler(frm, "ReadmeToolStripMenuItem_Click")
+        Assert.IsType(Of formBrowser)(seen.Single())
+
+        Dim version As String = Nothing
+        OnNextDialog(Function(f)
+                         seen.Add(f)
+                         version = Member(Of Label)(f, "LabelVersion").Text
+                         Return True
+                     End Function)
+        Handler(frm, "AboutToolStripMenuItem_Click")
+        Assert.IsType(Of AboutBox1)(seen.Last())
+        Assert.StartsWith("Version ", version)
     End Sub
 
     <Fact>
@@ -212,22 +291,6 @@ Public Class VisualizerTests
         Dim xml As String = File.ReadAllText(saved)
         Assert.Contains("<Pen name=""CgPoint"">" & Environment.NewLine & "    <color>Blue</color>", xml)
         Assert.Contains("Closed at", LogText)
-    End Sub
-
-    <Fact>
-    Public Sub Help_AboutShowsTheVersionAndReadmeOpens()
-        Using about As New AboutBox1()
-            about.Show(frm)
-            Application.DoEvents()
-            Assert.StartsWith("Version ", Member(Of Label)(about, "LabelVersion").Text)
-            about.Close()
-        End Using
-        Using readme As New formBrowser()
-            readme.Show(frm)
-            Application.DoEvents()
-            Assert.True(readme.Visible)
-            readme.Close()
-        End Using
     End Sub
 
 End Class
