@@ -6,7 +6,7 @@ Public Class frmSPT
     Public gmlData As New TorsaLia.GML
 
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-        Dim fname As String = FileUtils.fileBrowser("", "xml files (*.xml)|*.xml|All files (*.*)|*.*")
+        Dim fname As String = FileUtils.File.fileBrowser("", "xml files (*.xml)|*.xml|All files (*.*)|*.*")
         ' An empty result leaves the current path in place.
         If fname <> "" Then
             txtFilename.Text = fname
@@ -33,7 +33,7 @@ Public Class frmSPT
             Return
         End If
 
-        If txtFilename.Text <> "" AndAlso FileUtils.FileExists(txtFilename.Text) Then
+        If txtFilename.Text <> "" AndAlso FileUtils.File.FileExists(txtFilename.Text) Then
             '-- attempt to open the project data file
             Try
                 gmlData = TorsaLia.GML.Read(txtFilename.Text)
@@ -75,7 +75,7 @@ Public Class frmSPT
     End Sub
 
     Private Sub txtFilename_Validating(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtFilename.Validating
-        If txtFilename.Text = "" Or Not FileUtils.FileExists(txtFilename.Text) Then
+        If txtFilename.Text = "" OrElse Not FileUtils.File.FileExists(txtFilename.Text) Then
             ' An empty path or missing file holds focus the same way.
             e.Cancel = True
             txtFilename.Select(0, txtFilename.Text.Length)

@@ -96,7 +96,7 @@ Namespace TorsaLia
                         ' CDbl throws if Top_of_Boring is not numeric; the catch below then shows
                         ' a message and returns Nothing, so that hole is left out of the result.
                         bore.Elevation = CDbl(hole.Top_of_Boring)
-                        bore.Grout = hole.SPT(0).Grout_Quantity
+                        bore.GroutQuantity = hole.SPT(0).Grout_Quantity
                         bore.Hammer = hole.SPT(0).Hammer_Type
                         bore.Latitude = hole.Latitude
                         bore.Longitude = hole.Longitude
