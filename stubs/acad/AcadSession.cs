@@ -133,25 +133,36 @@ namespace Acad
         {
             HostConsole.ClearPending();
             HostConsole.Push(answers);
+            // The drawing's command events (CommandWillStart, then CommandEnded, or CommandCancelled when it fails).
+            var doc = ActiveDocument;
+            bool known = commands.TryGetValue(name, out var entry) && !entry.IsLisp
+                         || new[] { "LINE", "LAYER", "LIST", "ALIGNMENT", "SURFACE", "SUBASSEMBLY" }.Contains(name.ToUpperInvariant());
+            if (known) HostSession.CommandWillStart(doc, name);
+            bool ended = false;
             try
             {
                 switch (name.ToUpperInvariant())
                 {
-                    case "LINE": Line(); return;
-                    case "LAYER": Layer(); return;
-                    case "LIST": List(); return;
-                    case "ALIGNMENT": CorridorRunner.Alignment(Active()); return;
-                    case "SURFACE": CorridorRunner.Surface(Active()); return;
-                    case "SUBASSEMBLY": CorridorRunner.Run(Active()); return;
+                    case "LINE": Line(); ended = true; return;
+                    case "LAYER": Layer(); ended = true; return;
+                    case "LIST": List(); ended = true; return;
+                    case "ALIGNMENT": CorridorRunner.Alignment(Active()); ended = true; return;
+                    case "SURFACE": CorridorRunner.Surface(Active()); ended = true; return;
+                    case "SUBASSEMBLY": CorridorRunner.Run(Active()); ended = true; return;
                 }
-                if (!commands.TryGetValue(name, out var entry) || entry.IsLisp)
+                if (!known)
                 {
                     HostConsole.WriteLine("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help.");
                     return;
                 }
                 Invoke(entry, null);
+                ended = true;
             }
-            finally { HostConsole.ClearPending(); }
+            finally
+            {
+                HostConsole.ClearPending();
+                if (known) { if (ended) HostSession.CommandEnded(doc, name); else HostSession.CommandCancelled(doc, name); }
+            }
         }
 
         private static string Arg(string rest, string prompt)

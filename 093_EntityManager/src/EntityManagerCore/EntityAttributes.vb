@@ -701,8 +701,25 @@ Public Class EntityAttributes
         End Set
     End Property
 
+    ''' <summary>The adhoc types that are parameters a user sets: markups (text) and ad hoc values (numbers).</summary>
+    Public Class AttributeTypes
+        Public Enum types As Integer
+            Markup = 1
+            Adhoc = 2
+        End Enum
+    End Class
+
     <Serializable()>
     Public Class Adhoc
+        ''' <summary>What an adhoc of a pay item holds, by its stored type code (String 1 ... Unknown 6).</summary>
+        Public Enum AttributeType As Integer
+            blockname = 1
+            length = 2
+            unit = 3
+            label = 4
+            formula = 5
+            unknown = 6
+        End Enum
 
         Private _name As String
         Private _type As Integer

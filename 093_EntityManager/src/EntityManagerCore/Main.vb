@@ -93,7 +93,7 @@ Namespace EntityManagerCore
                                 ' above the assembly's own folder is used, e.g.
                                 ' C:\Tools\Soft\bin\x64\EM.dll gives C:\Tools\Soft before
                                 ' AppendSlash.
-                                PELTELINSoftwareLocation = AppendSlash(Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName([Assembly].GetExecutingAssembly().Location))))
+                                PELTELINSoftwareLocation = AppendSlash(Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location))))
                             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                                 ' Only an AutoCAD runtime exception is caught here and sent to the
                                 ' retry; other exceptions reach the outer handlers instead.

@@ -107,7 +107,7 @@ Module moduleXData
                     frmMain.ListViewProperties.Items.Clear()
                     ed_WriteMessage("No pay item data.")
                 Else
-                    Dim list As List(Of EntityAttributes) = frmMain.RefreshProperties(obj.XData, True)
+                    Dim list As Collection = frmMain.RefreshProperties(obj.XData, True)
                     If list.Count = 0 Then
                         ed_WriteMessage("No pay item data.")
                     End If

@@ -203,7 +203,7 @@ Partial Public Class UCEntityManager
 
     Private Sub ToolStripButtonAddToSelected_Click(sender As Object, e As EventArgs) Handles ToolStripButtonAddToSelected.Click
 
-        If isPayItem(Nothing) Then
+        If isPayItem() Then
             SelectPayItems()
         Else
             Beep()

@@ -78,7 +78,7 @@ Public Class formEditPayItem
             Select Case .ComputeMethodType
                 Case ComputeMethodEnum.Adhoc
                     ComboBoxMethodType.Text = moduleDatabase.ComputeMethodEnum.Adhoc.ToString
-                Case ComputeMethodEnum.Condition
+                Case ComputeMethodEnum.Criteria
                     ComboBoxMethodType.Text = moduleDatabase.ComputeMethodEnum.Criteria.ToString
                 Case ComputeMethodEnum.Equation
                     ComboBoxMethodType.Text = moduleDatabase.ComputeMethodEnum.Equation.ToString
@@ -151,7 +151,7 @@ Public Class formEditPayItem
                     Case moduleDatabase.ComputeMethodEnum.Adhoc.ToString
                         .ComputeMethodType = ComputeMethodEnum.Adhoc
                     Case moduleDatabase.ComputeMethodEnum.Criteria.ToString
-                        .ComputeMethodType = ComputeMethodEnum.Condition
+                        .ComputeMethodType = ComputeMethodEnum.Criteria
                     Case moduleDatabase.ComputeMethodEnum.Equation.ToString
                         .ComputeMethodType = ComputeMethodEnum.Equation
                     Case moduleDatabase.ComputeMethodEnum.Standard.ToString

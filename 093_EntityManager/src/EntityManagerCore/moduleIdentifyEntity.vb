@@ -14,6 +14,7 @@ Imports EntityManagerCore.moduleUtilities
 Imports EntityManagerCore.moduleMain
 Imports EntityManagerCore.Main
 Imports System.Windows.Forms
+Imports MenuItem = Autodesk.AutoCAD.Windows.MenuItem
 
 Namespace EntityManagerCore
 Module moduleIdentifyEntity

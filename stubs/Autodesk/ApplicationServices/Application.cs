@@ -6,7 +6,7 @@ using System.Windows.Forms;
 
 namespace Autodesk.AutoCAD.ApplicationServices
 {
-    public static class Application
+    public static partial class Application
     {
         public static DocumentCollection DocumentManager => Core.Application.DocumentManager;
         public static Autodesk.AutoCAD.Windows.StatusBar StatusBar { get; } = (Autodesk.AutoCAD.Windows.StatusBar)System.Activator.CreateInstance(typeof(Autodesk.AutoCAD.Windows.StatusBar), true);

@@ -25,6 +25,16 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public DocumentLock LockDocument() => new DocumentLock();
 
+        public event CommandEventHandler CommandWillStart;
+        public event CommandEventHandler CommandEnded;
+        public event CommandEventHandler CommandCancelled;
+
+        internal void OnCommand(string globalCommandName, int stage)
+        {
+            var e = new CommandEventArgs(globalCommandName);
+            (stage == 0 ? CommandWillStart : stage == 1 ? CommandEnded : CommandCancelled)?.Invoke(this, e);
+        }
+
         /// <summary>Types the text on this drawing's command line once the running command has ended (a space or
         /// line break is Enter, Escape cancels).</summary>
         public void SendStringToExecute(string command, bool activate, bool wrapUpInactiveDoc, bool echoCommand)

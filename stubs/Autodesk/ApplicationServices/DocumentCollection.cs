@@ -23,6 +23,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event DocumentCollectionEventHandler DocumentBecameCurrent;
         /// <summary>Raised as a drawing closes, before it leaves the collection.</summary>
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
+        /// <summary>Raised when a drawing becomes the active one (with DocumentBecameCurrent).</summary>
+        public event DocumentCollectionEventHandler DocumentActivated;
 
         public Document MdiActiveDocument
         {
@@ -41,6 +43,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
             bool changed = active != doc;
             active = doc;
             if (changed && doc != null) DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(doc));
+            if (changed && doc != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));
         }
 
         /// <summary>The open drawing of that database (null when none).</summary>

@@ -6,9 +6,19 @@ namespace Autodesk.Civil.ApplicationServices
 {
     public sealed class CivilDocument
     {
-        private CivilDocument(Database db) { Settings = new SettingsRoot(db); }
+        private CivilDocument(Database db) { Settings = new SettingsRoot(db); database = db; }
 
         public SettingsRoot Settings { get; }
+
+        private Database database;
+        /// <summary>The alignments of the drawing (model space).</summary>
+        public ObjectIdCollection GetAlignmentIds()
+        {
+            var ids = new ObjectIdCollection();
+            var ms = SymbolUtilityServices.GetBlockModelSpaceId(database).Target as BlockTableRecord;
+            if (ms != null) foreach (ObjectId id in ms) if (id.Target is Autodesk.Civil.DatabaseServices.Alignment && !id.IsErased) ids.Add(id);
+            return ids;
+        }
 
         public static CivilDocument GetCivilDocument(Database db) => new CivilDocument(db);
 

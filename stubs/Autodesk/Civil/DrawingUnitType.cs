@@ -3,7 +3,7 @@ namespace Autodesk.Civil.Settings
 {
     public enum DrawingUnitType
     {
-        Feet = 0,
-        Meters = 1,
+        Feet = 30,
+        Meters = 2,
     }
 }

@@ -5,7 +5,8 @@ namespace Autodesk.Civil.Settings
 {
     public sealed class SettingsDrawing
     {
-        internal SettingsDrawing(Database db) { UnitZoneSettings = new SettingsUnitZone(db); }
+        internal SettingsDrawing(Database db) { UnitZoneSettings = new SettingsUnitZone(db); AmbientSettings = new SettingsAmbient(db); }
+        public SettingsAmbient AmbientSettings { get; }
         public SettingsUnitZone UnitZoneSettings { get; }
     }
 }

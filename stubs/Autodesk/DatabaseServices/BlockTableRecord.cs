@@ -8,7 +8,7 @@ using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public sealed class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>, IEnumerable
+    public sealed partial class BlockTableRecord : SymbolTableRecord, IEnumerable<ObjectId>, IEnumerable
     {
         private string comments = "";
         private Point3d origin;

@@ -7,5 +7,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string Key { get; }
         public ObjectId Value { get; }
         public ObjectId m_value => Value;
+
+        public static implicit operator System.Collections.DictionaryEntry(DBDictionaryEntry e) => new System.Collections.DictionaryEntry(e.Key, e.Value);
     }
 }

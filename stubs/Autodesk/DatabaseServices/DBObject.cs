@@ -8,7 +8,7 @@ using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class DBObject : IDisposable
+    public partial class DBObject : Autodesk.AutoCAD.GraphicsInterface.Drawable, IDisposable
     {
         internal const string ExtensionDictionaryKey = "*EXTDICT";
 
@@ -21,7 +21,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal List<TypedValue> xdata = new List<TypedValue>();
 
         public ObjectId ObjectId => database == null ? ObjectId.Null : new ObjectId(this);
-        public ObjectId Id => ObjectId;
+        public override ObjectId Id => ObjectId;
         public Handle Handle => new Handle(handle);
         public Database Database => database;
         public ObjectId OwnerId => owner == null ? ObjectId.Null : owner.ObjectId;

@@ -9,7 +9,7 @@ using AutodeskHost;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Database : IDisposable
+    public partial class Database : IDisposable
     {
         internal readonly Dictionary<long, DBObject> objects = new Dictionary<long, DBObject>();
         internal readonly Dictionary<string, string> header = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
@@ -110,6 +110,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal bool HasRegApp(string name) => regAppTable is RegAppTable t && t.Has(name);
 
+        /// <summary>Raised when an object is added to the drawing.</summary>
+        public event ObjectEventHandler ObjectAppended;
+
         /// <summary>Puts a new object in this database under its owner (filed as key in a dictionary).</summary>
         internal ObjectId AddObject(DBObject obj, DBObject owner, string key)
         {
@@ -121,6 +124,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             objects[obj.handle] = obj;
             owner?.owned.Add(obj);
             TransactionManager.TopTransaction?.NoteAdded(obj);
+            ObjectAppended?.Invoke(this, new ObjectEventArgs(obj));
             return obj.ObjectId;
         }
 

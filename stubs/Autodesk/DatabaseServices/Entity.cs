@@ -6,7 +6,7 @@ using AutodeskHost;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public abstract class Entity : DBObject
+    public abstract partial class Entity : DBObject
     {
         private string layer = "0";
         private Color color = Color.FromColorIndex(ColorMethod.ByLayer, 256);

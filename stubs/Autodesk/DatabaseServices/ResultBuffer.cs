@@ -17,7 +17,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Add(object value) => values.Add((TypedValue)value);
         public TypedValue[] AsArray() => values.ToArray();
 
-        public IEnumerator<TypedValue> GetEnumerator() => values.GetEnumerator();
+        public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
+        IEnumerator<TypedValue> IEnumerable<TypedValue>.GetEnumerator() => values.GetEnumerator();
+        public bool IsDisposed => false;
         IEnumerator IEnumerable.GetEnumerator() => values.GetEnumerator();
         public void Dispose() { }
 

@@ -8,6 +8,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private double textSize;
 
         public string FileName { get => fileName; set { RecordChange(); fileName = value; } }
+        /// <summary>Annotative state (kept on the object, see DBObject.Annotative).</summary>
+        [AutodeskHost.HostTransient]
+        public new AnnotativeStates Annotative { get => base.Annotative; set => base.Annotative = value; }
         public double TextSize { get => textSize; set { RecordChange(); textSize = value; } }
     }
 }

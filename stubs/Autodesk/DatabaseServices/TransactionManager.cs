@@ -23,6 +23,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public Transaction StartOpenCloseTransaction() => StartTransaction();
+        /// <summary>The stand-in draws nothing, so there is nothing to flush.</summary>
+        public void FlushGraphics() { }
 
         public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false);
 

@@ -13,7 +13,7 @@ using AutodeskHost;
 
 namespace Autodesk.AutoCAD.EditorInput
 {
-    public sealed class Editor
+    public sealed partial class Editor
     {
         private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
 

@@ -11,6 +11,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public bool AllowDuplicates { get; set; }
         public bool RejectObjectsFromNonCurrentSpace { get; set; }
         public bool RejectObjectsOnLockedLayers { get; set; }
+        public bool RejectPaperspaceViewport { get; set; }
         public KeywordCollection Keywords { get; } = new KeywordCollection();
     }
 }

@@ -23,6 +23,11 @@ namespace AutodeskHost
 
         public static void ClearPosted() => posted.Clear();
 
+        /// <summary>The drawing's command events: a command starts, ends, or is cancelled (or fails).</summary>
+        public static void CommandWillStart(Document document, string name) => document?.OnCommand(name.ToUpperInvariant(), 0);
+        public static void CommandEnded(Document document, string name) => document?.OnCommand(name.ToUpperInvariant(), 1);
+        public static void CommandCancelled(Document document, string name) => document?.OnCommand(name.ToUpperInvariant(), 2);
+
         public static Document New(string path)
         {
             var doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Add(null);

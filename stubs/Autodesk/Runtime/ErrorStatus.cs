@@ -4,6 +4,9 @@ namespace Autodesk.AutoCAD.Runtime
     public enum ErrorStatus
     {
         OK = 0,
+        NotApplicable = 1,
+        UnknownHandle = 73,
+        InvalidExtents = 94,
         NotImplementedYet = 3,
         InvalidInput = 5,
         KeyNotFound = 52,

@@ -24,10 +24,18 @@ namespace Autodesk.AutoCAD.Windows
         public Size Size { get; set; } = new Size(300, 400);
         public Size MinimumSize { get; set; }
         public int Count => pages.Count;
+        /// <summary>The stand-in shows the set floating.</summary>
+        public DockSides Dock { get; set; } = DockSides.None;
+        public bool KeepFocus { get; set; }
+        public bool RolledUp { get; set; }
         public Palette this[int index] => pages[index].palette;
 
         /// <summary>The window the set is shown in while visible (stand-in only; null when hidden).</summary>
         public Form Window => window != null && !window.IsDisposed ? window : null;
+
+        public event EventHandler<PaletteSetStateEventArgs> StateChanged;
+        public event EventHandler<PaletteSetMoveEventArgs> PaletteSetMoved;
+        public event EventHandler<PaletteSetFocusedEventArgs> Focused;
 
         public Palette Add(string name, Control control)
         {
@@ -45,8 +53,13 @@ namespace Autodesk.AutoCAD.Windows
                 {
                     if (Window == null) window = Build();
                     window.Show();
+                    StateChanged?.Invoke(this, new PaletteSetStateEventArgs(StateEventIndex.Show));
                 }
-                else Window?.Hide();
+                else if (Window != null)
+                {
+                    Window.Hide();
+                    StateChanged?.Invoke(this, new PaletteSetStateEventArgs(StateEventIndex.Hide));
+                }
             }
         }
 
@@ -70,6 +83,8 @@ namespace Autodesk.AutoCAD.Windows
                 }
                 f.Controls.Add(tabs);
             }
+            f.Activated += (s, e) => Focused?.Invoke(this, new PaletteSetFocusedEventArgs());
+            f.Move += (s, e) => PaletteSetMoved?.Invoke(this, new PaletteSetMoveEventArgs(f.Left, f.Top));
             // Closing hides the set, as the host's close button does.
             f.FormClosing += (s, e) => { if (e.CloseReason == CloseReason.UserClosing) { e.Cancel = true; f.Hide(); } };
             return f;

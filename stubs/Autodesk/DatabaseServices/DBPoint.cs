@@ -1,0 +1,8 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.DBPoint: a point entity.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class DBPoint : Entity
+    {
+        public DBPoint() { }
+    }
+}

@@ -1,0 +1,8 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.Mline: a multiline.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class Mline : Entity
+    {
+        public Mline() { }
+    }
+}

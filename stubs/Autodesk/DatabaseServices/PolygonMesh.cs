@@ -1,0 +1,8 @@
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.PolygonMesh: a polygon mesh.
+namespace Autodesk.AutoCAD.DatabaseServices
+{
+    public class PolygonMesh : Entity
+    {
+        public PolygonMesh() { }
+    }
+}

@@ -1,0 +1,12 @@
+// Stand-in for Autodesk.AutoCAD.Windows.ContextMenuExtension: a plug-in's items for the host's right-click menu.
+using System.Collections.Generic;
+
+namespace Autodesk.AutoCAD.Windows
+{
+    public class ContextMenuExtension
+    {
+        public string Title { get; set; }
+        public List<MenuItem> MenuItems { get; } = new List<MenuItem>();
+        public void Dispose() { }
+    }
+}
