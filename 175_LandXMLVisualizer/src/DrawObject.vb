@@ -9,7 +9,9 @@ Public Class DrawObject
     Private _elements As New List(Of DrawingElement)
     Private _name As String = ""
     Private _geomType As String = ""
-    Private _show As Boolean = False
+    ' Objects are drawn unless hidden: the loaders set Show only on some, and their tree nodes start
+    ' checked and shown.
+    Private _show As Boolean = True
     Private _centerPoint As DrawPoint
 
     Public Property Name As String

@@ -258,10 +258,27 @@ Public Class VisualizerTests
     End Sub
 
     <Fact>
+    Public Sub Measure_ShowsTheWorldDistanceFromTheClickToTheCursor()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim plane As GraphicsPlane = Plan()
+        Dim x0 As Integer = CInt(plane.translateX(2000)), y0 As Integer = CInt(plane.translateY(5000))
+        Dim x1 As Integer = CInt(plane.translateX(2200)), y1 As Integer = CInt(plane.translateY(5000))
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        plane.GetType().GetMethod("GraphicsPlane_MouseDown", flags).Invoke(plane, New Object() {plane, New MouseEventArgs(MouseButtons.Left, 1, x0, y0, 0)})
+        plane.GetType().GetMethod("GraphicsPlane_MouseMove", flags).Invoke(plane, New Object() {plane, New MouseEventArgs(MouseButtons.None, 0, x1, y1, 0)})
+        ' CP1 to CP3 is 200 units; whole pixels leave a small rounding.
+        Dim shown As Double = Double.Parse(Member(Of Label)(plane, "LabelDistance").Text, Globalization.CultureInfo.InvariantCulture)
+        Assert.InRange(shown, 195.0, 205.0)
+    End Sub
+
+    <Fact>
     Public Sub ViewToolbar_ZoomInHalvesAndPreviousGoesBack()
         CallModule("moduleLoadXML", "LoadLandXMLFile", site)
         Dim plane As GraphicsPlane = Plan()
         Dim before As Double() = Window(plane)
+        ' Loading fits every shown object: CgPoints, surface, alignment and features span
+        ' easting 2000 to 2200.
+        Assert.True(before(0) <= 2000 AndAlso before(2) >= 2200)
         Dim zoomIn As ToolBarButton = Member(Of ToolBarButton)(plane, "toolBarZoomIn")
         plane.GetType().GetMethod("toolBar_ButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(plane, New Object() {plane, New ToolBarButtonClickEventArgs(zoomIn)})
         Dim after As Double() = Window(plane)
