@@ -1,0 +1,204 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using ClosedXML.Excel;
+using Ustation;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace Rebar.Tests
+{
+    /// <summary>The editor's menus, grid and files, through MainForm's own handlers; ModalDriver answers its dialogs.</summary>
+    public class MainFormTests : IDisposable
+    {
+        private readonly string dir = Path.Combine(Path.GetTempPath(), "rebar-" + Guid.NewGuid().ToString("N"));
+        private readonly MainForm form = new MainForm();
+
+        public MainFormTests()
+        {
+            Directory.CreateDirectory(dir);
+            form.Show();
+            ActiveWindow.Set(form);
+        }
+
+        public void Dispose()
+        {
+            typeof(MainForm).GetField("changes", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).SetValue(form, false);
+            form.Close();
+            form.Dispose();
+            Directory.Delete(dir, true);
+        }
+
+        private TreeView Tree => ModalDriver.Field<TreeView>(form, "TVunits");
+        private DataGridView Grid => ModalDriver.Field<DataGridView>(form, "DGVCards");
+
+        private void Click(string handler) => ModalDriver.Call(form, handler, form, EventArgs.Empty);
+
+        private static void Answer(Form f, string name, int? count = null)
+        {
+            f.BeginInvoke(new Action(() =>
+            {
+                f.Controls.OfType<TextBox>().First().Text = name;
+                NumericUpDown number = f.Controls.OfType<NumericUpDown>().FirstOrDefault();
+                if (count.HasValue) number.Value = count.Value;
+                ((Button)f.AcceptButton).PerformClick();
+            }));
+        }
+
+        private void CreateStructure(string name)
+        {
+            using (new ModalDriver().On<UnitForm>(f => Answer(f, name)))
+                Click("createUnitToolStripMenuItem_Click");
+        }
+
+        private void AddUnit(string structure, string name, int count)
+        {
+            Tree.SelectedNode = Tree.Nodes.Cast<TreeNode>().First(n => n.Text == structure);
+            using (new ModalDriver().On<SubUnitForm>(f => Answer(f, name, count)))
+                Click("addSubUnitToolStripMenuItem_Click");
+        }
+
+        private void SelectUnit(string structure, string unitText)
+        {
+            Tree.SelectedNode = Tree.Nodes.Cast<TreeNode>().First(n => n.Text == structure).Nodes.Cast<TreeNode>().First(n => n.Text == unitText);
+        }
+
+        /// <summary>Types a bar row into the grid (columns BarSize to O) and saves the unit's cards as the program does.</summary>
+        private void AddBar(string size, string mark, string bars, string type, string b)
+        {
+            int row = Grid.Rows.Add(size, mark, bars, type, "0", "0", "0", b);
+            ModalDriver.Call(form, "UpdateCellsThatAreReadOnly", row);
+            ModalDriver.Call(form, "UpdateMaxCellsThatAreReadonly", row);
+            ModalDriver.Call(form, "SaveCardsForSubUnit", Tree.SelectedNode);
+        }
+
+        private string[] TreeTexts() => Tree.Nodes.Cast<TreeNode>().SelectMany(n => new[] { n.Text }.Concat(n.Nodes.Cast<TreeNode>().Select(c => "  " + c.Text))).ToArray();
+
+        [Fact]
+        public void StructureMenusBuildRenameMoveAndDeleteTheTree()
+        {
+            CreateStructure("Bridge");
+            AddUnit("Bridge", "Wall", 2);
+            AddUnit("Bridge", "Slab", 1);
+            Assert.Equal(new[] { "Bridge", "  Wall[2]", "  Slab[1]" }, TreeTexts());
+
+            SelectUnit("Bridge", "Wall[2]");
+            using (new ModalDriver().On<RenameForm>(f => Answer(f, "Wing", 3)))
+                Click("renameSubUnitToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Bridge", "  Wing[3]", "  Slab[1]" }, TreeTexts());
+
+            SelectUnit("Bridge", "Wing[3]");
+            Click("moveSubUnitLocationDownToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Bridge", "  Slab[1]", "  Wing[3]" }, TreeTexts());
+
+            SelectUnit("Bridge", "Slab[1]");
+            Click("deleteSubUnitToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Bridge", "  Wing[3]" }, TreeTexts());
+        }
+
+        [Fact]
+        public void CreateStructureRefusesANameInUse()
+        {
+            CreateStructure("Bridge");
+            ModalDriver driver = new ModalDriver().On<UnitForm>(f => f.BeginInvoke(new Action(() =>
+            {
+                f.Controls.OfType<TextBox>().First().Text = "Bridge";
+                ((Button)f.AcceptButton).PerformClick();
+                f.BeginInvoke(new Action(() => ((Button)f.CancelButton).PerformClick()));
+            })));
+            using (driver)
+                Click("createUnitToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Bridge already exists." }, driver.Messages);
+            Assert.Equal(new[] { "Bridge" }, TreeTexts());
+        }
+
+        [Fact]
+        public void SaveThenOpenBringsBackStructuresUnitsAndCards()
+        {
+            CreateStructure("Culvert");
+            AddUnit("Culvert", "Barrel", 4);
+            SelectUnit("Culvert", "Barrel[4]");
+            AddBar("5", "A1", "10", "1", "12.5");
+            string file = Path.Combine(dir, "job.xml");
+            using (new ModalDriver().OnFileDialog(d => file))
+                Click("saveToolStripMenuItem_Click");
+            Assert.Contains("<Designation>A1</Designation>", File.ReadAllText(file));
+
+            using (new ModalDriver().On<SavedForm>(f => f.BeginInvoke(new Action(() => f.Controls.OfType<Button>().First(b => b.Text == "No").PerformClick()))))
+                Click("clearToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Your Unit - Right Click to Edit", "  Your Subunit/Location - Right Click to Edit[1]" }, TreeTexts());
+
+            using (new ModalDriver().OnFileDialog(d => file).On<SavedForm>(f => f.BeginInvoke(new Action(() => f.Controls.OfType<Button>().First(b => b.Text == "No").PerformClick()))))
+                Click("loadToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Culvert", "  Barrel[4]" }, TreeTexts());
+            SelectUnit("Culvert", "Barrel[4]");
+            Assert.Equal("A1", Grid.Rows[0].Cells["Designation"].Value);
+            Assert.Equal("12.5", Grid.Rows[0].Cells["B"].Value?.ToString());
+        }
+
+        [Fact]
+        public void ClosingWithChangesAsksAndCancelKeepsTheFormOpen()
+        {
+            CreateStructure("Pier");
+            ModalDriver driver = new ModalDriver().On<SavedForm>(f => f.BeginInvoke(new Action(() => ((Button)f.CancelButton).PerformClick())));
+            FormClosingEventArgs args = new FormClosingEventArgs(CloseReason.UserClosing, false);
+            using (driver)
+                ModalDriver.Call(form, "MainForm_FormClosing", form, args);
+            Assert.True(args.Cancel);
+            Assert.Single(driver.Forms);
+        }
+
+        [Fact]
+        public void XlsxReportWritesTheRebarDataSheetWithRowTells()
+        {
+            CreateStructure("Culvert");
+            AddUnit("Culvert", "Barrel", 2);
+            SelectUnit("Culvert", "Barrel[2]");
+            AddBar("5", "A1", "10", "1", "12.5");
+            string file = Path.Combine(dir, "out.xlsx");
+            using (new ModalDriver().OnFileDialog(d => file))
+            {
+                try { Click("toolStripMenuItem2_Click"); }
+                catch (System.Reflection.TargetInvocationException e) when (e.InnerException is System.ComponentModel.Win32Exception) { }
+            }
+            using (XLWorkbook book = new XLWorkbook(file))
+            {
+                IXLWorksheet sheet = book.Worksheet("RebarData");
+                Assert.Equal("Culvert", sheet.Cell(1, 1).GetString());
+                Assert.Equal("unit", sheet.Cell(1, 35).GetString());
+                IXLRow bar = sheet.RowsUsed().First(r => r.Cell(35).GetString() == "row");
+                Assert.Equal("A1", bar.Cell(2).GetString());
+                Assert.Equal("12", bar.Cell(9).GetString());
+                Assert.Equal("6", bar.Cell(10).GetString());
+                Assert.Contains(sheet.RowsUsed(), r => r.Cell(1).GetString().StartsWith("LOCATION Barrel") && r.Cell(35).GetString() == "subunit");
+            }
+        }
+
+        [Fact]
+        public void LegacyImportReadsUnitsCommentsAndListsUnsupportedBarTypes()
+        {
+            string file = Path.Combine(dir, "old.INP");
+            File.WriteAllLines(file, new[]
+            {
+                "U    2 WALL",
+                "CPLACE BARS EACH FACE",
+                "Z",
+                "B 5A1          1099",
+            });
+            ModalDriver driver = new ModalDriver().OnFileDialog(d => file).On<UnsupportedBarTypeForm>(f => { });
+            using (driver)
+            {
+                Click("legacyRebarFilesToolStripMenuItem_Click");
+                Application.DoEvents();
+            }
+            Assert.Equal(new[] { "Unit 1", "  WALL[2]" }, TreeTexts());
+            SelectUnit("Unit 1", "WALL[2]");
+            Assert.Equal("PLACE BARS EACH FACE", Grid.Rows[0].Cells["Designation"].Value);
+            ListView list = Application.OpenForms.OfType<UnsupportedBarTypeForm>().Single().Controls.OfType<ListView>().Single();
+            Assert.Equal("99", list.Items[0].SubItems[2].Text);
+            Application.OpenForms.OfType<UnsupportedBarTypeForm>().Single().Close();
+        }
+    }
+}
