@@ -8,7 +8,7 @@ namespace Bentley.TerrainModelNET.Formats
     /// <summary>
     /// Wraps a native importer that the base class owns and releases.
     /// </summary>
-    public class InroadsImporter : TerrainImporter
+    public partial class InroadsImporter : TerrainImporter
     {
         unsafe Bentley.TerrainModel.InroadsImporter* m_importer;
         internal unsafe InroadsImporter(Bentley.TerrainModel.InroadsImporter* importer)

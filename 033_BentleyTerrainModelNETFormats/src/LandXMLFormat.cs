@@ -6,7 +6,7 @@ using Bentley.GeometryNET;
 
 namespace Bentley.TerrainModelNET.Formats
 {
-    public class LandXMLImporter : TerrainImporter
+    public partial class LandXMLImporter : TerrainImporter
     {
         unsafe Bentley.TerrainModel.LandXMLImporter* m_importer;
         internal unsafe LandXMLImporter(Bentley.TerrainModel.LandXMLImporter* importer)
@@ -101,6 +101,15 @@ namespace Bentley.TerrainModelNET.Formats
                 GC.KeepAlive(this);
                 return name;
             }
+            set
+            {
+                fixed (char* pValue = value)
+                {
+                    Module1.SetLandXMLExporterApplicationName(m_exporter, pValue);
+                }
+
+                GC.KeepAlive(this);
+            }
         }
 
         /// <summary>
@@ -120,6 +129,15 @@ namespace Bentley.TerrainModelNET.Formats
 
                 GC.KeepAlive(this);
                 return version;
+            }
+            set
+            {
+                fixed (char* pValue = value)
+                {
+                    Module1.SetLandXMLExporterVersion(m_exporter, pValue);
+                }
+
+                GC.KeepAlive(this);
             }
         }
 
@@ -141,6 +159,15 @@ namespace Bentley.TerrainModelNET.Formats
                 GC.KeepAlive(this);
                 return name;
             }
+            set
+            {
+                fixed (char* pValue = value)
+                {
+                    Module1.SetLandXMLExporterProjectName(m_exporter, pValue);
+                }
+
+                GC.KeepAlive(this);
+            }
         }
 
         /// <summary>
@@ -160,6 +187,15 @@ namespace Bentley.TerrainModelNET.Formats
 
                 GC.KeepAlive(this);
                 return description;
+            }
+            set
+            {
+                fixed (char* pValue = value)
+                {
+                    Module1.SetLandXMLExporterProjectDescription(m_exporter, pValue);
+                }
+
+                GC.KeepAlive(this);
             }
         }
     }

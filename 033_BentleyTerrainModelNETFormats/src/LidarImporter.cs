@@ -7,7 +7,7 @@ using Bentley.TerrainModelNET;
 
 namespace Bentley.TerrainModelNET.Formats
 {
-    public class LidarImporter : TerrainImporter
+    public partial class LidarImporter : TerrainImporter
     {
         private unsafe Bentley.TerrainModel.LidarImporter* m_importer;
         internal unsafe LidarImporter (Bentley.TerrainModel.LidarImporter* importer)

@@ -5,7 +5,7 @@ using Bentley.GeometryNET;
 
 namespace Bentley.TerrainModelNET.Formats
 {
-    public class MXFilImporter : TerrainImporter
+    public partial class MXFilImporter : TerrainImporter
     {
         unsafe Bentley.TerrainModel.MXFilImporter* m_importer;
         internal unsafe MXFilImporter(Bentley.TerrainModel.MXFilImporter* importer)

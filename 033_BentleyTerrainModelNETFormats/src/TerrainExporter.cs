@@ -6,7 +6,7 @@ using Bentley.GeometryNET;
 namespace Bentley.TerrainModelNET.Formats
     {
     /// <summary>Abstract class for implementations of terrain model exporter. Stores the callback functions to use during the export process.</summary>
-    public abstract unsafe class TerrainExporter : IDisposable
+    public abstract unsafe partial class TerrainExporter : IDisposable
         {       
         internal _TerrainExporter_Unmanaged* m_unmanaged;
         internal IFeatureInfoCallback m_callback = null;
@@ -112,6 +112,10 @@ namespace Bentley.TerrainModelNET.Formats
                 // Stays null unless m_callback is assigned from within this assembly or a derived
                 // class.
                 return m_callback;
+                }
+            set
+                {
+                m_callback = value;
                 }
             }
         }

@@ -8,7 +8,7 @@ namespace Bentley.TerrainModelNET.Formats
     /// <summary>
     /// Abstract class for implementations of terrain model importer. Stores the callback functions to use during the import process. 
     /// </summary>
-    public abstract unsafe class TerrainImporter : IDisposable
+    public abstract unsafe partial class TerrainImporter : IDisposable
         {
         internal _TerrainImporter_Unmanaged* m_unmanaged;
         internal IImporterCallback m_callback = null;
@@ -97,6 +97,10 @@ namespace Bentley.TerrainModelNET.Formats
             get
                 {
                 return m_callback;
+                }
+            set
+                {
+                m_callback = value;
                 }
             }
         }

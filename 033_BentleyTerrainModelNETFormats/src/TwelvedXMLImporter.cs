@@ -6,7 +6,7 @@ using Bentley.GeometryNET;
 
 namespace Bentley.TerrainModelNET.Formats
 {
-    public class TwelvedXMLImporter : TerrainImporter
+    public partial class TwelvedXMLImporter : TerrainImporter
     {
         unsafe Bentley.TerrainModel.TwelvedXMLImporter* m_importer;
         internal unsafe TwelvedXMLImporter(Bentley.TerrainModel.TwelvedXMLImporter* importer)

@@ -1,0 +1,17 @@
+// Stand-in for the terrain engine's native file units (Bentley.TerrainModel.FileUnit). The managed
+// Bentley.TerrainModelNET.Formats.FileUnit is cast to and from it, so both keep the same names and values.
+namespace Bentley.TerrainModel
+{
+    public enum FileUnit
+    {
+        Unknown = 0,
+        Millimeters = 1,
+        Centimeters = 2,
+        Meters = 3,
+        Kilometers = 4,
+        Inches = 5,
+        Feet = 6,
+        SurveyFeet = 7,
+        Miles = 8,
+    }
+}
