@@ -47,8 +47,13 @@ Public Class ConvertModulesTests
         Assert.Contains("BEGIN CENTER B 1 12.5000 CL CTR", srvLines)
         Dim kcpText As String = File.ReadAllText(kcp)
         Assert.Contains("PN: CL10" & Environment.NewLine & "XC: 2000.00" & Environment.NewLine & "YC: 5000.00" & Environment.NewLine & "ZC: 101.50", kcpText)
-        ' The chain's consecutive points are condensed to one range.
+        ' The description's text after a tab is the point's comment.
+        Assert.Contains("CM: found" & Environment.NewLine & "PD: CTR", kcpText)
+        ' The chain's consecutive points are condensed to one range; its description gathers the
+        ' plan feature's and the chain's.
+        Assert.Contains("*** SURVEY CHAIN ***" & Environment.NewLine & "CN: CENTER" & Environment.NewLine & "ST: 12.5000", kcpText)
         Assert.Contains("CP: CL10-12", kcpText)
+        Assert.Contains("DS: Centerline - CTR", kcpText)
         Assert.EndsWith("*** END ***" & Environment.NewLine, kcpText)
         ' A point without geometry, a single value and an undefined chain point are logged.
         Assert.Contains("Geometry value missing for Point STN1", log)
