@@ -21,6 +21,12 @@ Public Class VisualizerTests
         Directory.CreateDirectory(h)
         Environment.SetEnvironmentVariable("HOME", h)
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(h, ".local", "share"))
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub()
+                                                             Try
+                                                                 Directory.Delete(h, True)
+                                                             Catch
+                                                             End Try
+                                                         End Sub
         Return h
     End Function
 
