@@ -243,24 +243,24 @@ namespace PELTELIN.CADD.Civil3D.Core
         {
             // The listed layout names must match the drawing's layout names exactly, because the
             // lookup below compares them case-sensitively.
-            BRIRINIX_PlotDrawingFileData drawingFileData = new BRIRINIX_PlotDrawingFileData(@"C:\e\AutoCAD Projects\222333444455\roadway\PLANRD1.dwg");
+            ECSO_PlotDrawingFileData drawingFileData = new ECSO_PlotDrawingFileData(@"C:\e\AutoCAD Projects\222333444455\roadway\PLANRD1.dwg");
             // Add the sheetSet's DSD File PlotData to the drawingFileData.SheetDataDict Dictionary
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("1 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS1", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("1 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS1", true));
             // Each entry pairs a layout name with its output file; layouts not listed here are
             // skipped.
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("2 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS2", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("3 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS3", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("4 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS4", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("5 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS5", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("6 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS6", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("7 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS7", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("8 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS8", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("9 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS9", true));
-            drawingFileData.PlotSheetDataList.Add(new BRIRINIX_PlotSheetData("10 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS10", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("2 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS2", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("3 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS3", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("4 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS4", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("5 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS5", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("6 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS6", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("7 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS7", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("8 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS8", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("9 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS9", true));
+            drawingFileData.PlotSheetDataList.Add(new ECSO_PlotSheetData("10 ROADWAY PLANS", @"C:\e\AutoCAD Projects\222333444455\roadway\eng_data\PLANS10", true));
 
             String DrawingFilePath = drawingFileData.DrawingFilePath;
 
-            List<BRIRINIX_PlotSheetErrorData> SheetPlotErrors = new List<BRIRINIX_PlotSheetErrorData>();
+            List<ECSO_PlotSheetErrorData> SheetPlotErrors = new List<ECSO_PlotSheetErrorData>();
             // Counts only plots that succeeded; nothing reads it afterwards.
             int sheetNumber = 1;
 
@@ -308,7 +308,7 @@ namespace PELTELIN.CADD.Civil3D.Core
                         {
                             // Starts empty for every layout; the error handlers read its fields,
                             // so an unlisted or failed layout logs empty names and paths.
-                            BRIRINIX_PlotSheetData plotSheetData = new BRIRINIX_PlotSheetData();
+                            ECSO_PlotSheetData plotSheetData = new ECSO_PlotSheetData();
                             // Errors are caught per layout, so one failure does not stop the rest
                             // of the layouts from plotting.
                             try
@@ -318,7 +318,7 @@ namespace PELTELIN.CADD.Civil3D.Core
                                 ed.WriteMessage("\n*** layout.LayoutName: " + layout.LayoutName + " ***\n"); 
 
                                 bool foundLayoutInSheetSetPlotData = false;
-                                foreach (BRIRINIX_PlotSheetData PlotSheetData in drawingFileData.PlotSheetDataList)
+                                foreach (ECSO_PlotSheetData PlotSheetData in drawingFileData.PlotSheetDataList)
                                 {
                                     // Only the first matching entry is used, so a duplicated name
                                     // takes its first output path.
@@ -468,7 +468,7 @@ namespace PELTELIN.CADD.Civil3D.Core
                                                     ed.WriteMessage("\n*** LayoutManager.Current.CurrentLayout: " + LayoutManager.Current.CurrentLayout + " ***\n");
                                                     ed.WriteMessage("\n*** layout.LayoutName: " + layout.LayoutName + " ***\n");
                                                     ed.WriteMessage("\n*** plotSheetData.SheetLayoutName: " + plotSheetData.SheetLayoutName + " ***\n");
-                                                    BRIRINIX_PlotSheetErrorData SheetPlotError = new BRIRINIX_PlotSheetErrorData();
+                                                    ECSO_PlotSheetErrorData SheetPlotError = new ECSO_PlotSheetErrorData();
                                                     SheetPlotError.PlotDeviceName = PELTELINAutoCADEnvironment.PlotDeviceName;
                                                     SheetPlotError.MediaName = PELTELINAutoCADEnvironment.MediaName;
                                                     SheetPlotError.DrawingFilePath = DrawingFilePath;
@@ -496,7 +496,7 @@ namespace PELTELIN.CADD.Civil3D.Core
                                 ed.WriteMessage("\n*** Drawing File: " + DrawingFilePath + " ***\n");
                                 ed.WriteMessage("\n*** LayoutManager.Current.CurrentLayout: " + LayoutManager.Current.CurrentLayout + " ***\n");
                                 ed.WriteMessage("\n*** plotSheetData.SheetLayoutName: " + plotSheetData.SheetLayoutName + " ***\n");
-                                BRIRINIX_PlotSheetErrorData SheetPlotError = new BRIRINIX_PlotSheetErrorData();
+                                ECSO_PlotSheetErrorData SheetPlotError = new ECSO_PlotSheetErrorData();
                                 SheetPlotError.PlotDeviceName = PELTELINAutoCADEnvironment.PlotDeviceName;
                                 SheetPlotError.MediaName = PELTELINAutoCADEnvironment.MediaName;
                                 SheetPlotError.DrawingFilePath = DrawingFilePath;

@@ -1,9 +1,9 @@
 // Stand-in for Autodesk.AutoCAD.DatabaseServices.Layout: a named layout ("Model", "Layout1", ...) tied to its
 // model or paper space block record. The stand-in files layouts in the named-objects dictionary's ACAD_LAYOUT
-// dictionary, made for a layout record the first time its LayoutId is asked for.
+// dictionary, made for a layout record the first time its LayoutId is asked for. Its page setup is its PlotSettings.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Layout : DBObject
+    public class Layout : PlotSettings
     {
         private string layoutName = "";
         private ObjectId blockTableRecordId;

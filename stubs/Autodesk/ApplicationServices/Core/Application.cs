@@ -31,7 +31,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>Prints the alert (the host shows it in a box and waits for OK).</summary>
         public static void ShowAlertDialog(string message) => HostConsole.WriteLine("** " + message);
 
-        /// <summary>Host variables; DWGNAME, DWGPREFIX and CLAYER come from the active drawing.</summary>
+        /// <summary>Host variables; DWGNAME, DWGPREFIX, CLAYER, TILEMODE and CVPORT come from the active drawing.</summary>
         public static object GetSystemVariable(string name)
         {
             var doc = DocumentManager.MdiActiveDocument;
@@ -40,6 +40,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
                 case "DWGNAME": return doc == null ? "" : System.IO.Path.GetFileName(doc.Name);
                 case "DWGPREFIX": return doc == null ? "" : System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(doc.Name)) + System.IO.Path.DirectorySeparatorChar;
                 case "CLAYER": return doc == null ? "0" : ((Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord)doc.Database.Clayer.Target)?.Name ?? "0";
+                case "TILEMODE": return (short)(doc == null || doc.Database.GetHeaderValue("TILEMODE") != "0" ? 1 : 0);
+                case "CVPORT": return (short)(doc == null || doc.Database.GetHeaderValue("TILEMODE") != "0" ? 2 : 1);
             }
             if (systemVariables.TryGetValue(name, out var v)) return v;
             throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput, "eInvalidInput: unknown system variable " + name);
@@ -52,6 +54,11 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
                 var db = DocumentManager.MdiActiveDocument?.Database;
                 var lt = (Autodesk.AutoCAD.DatabaseServices.LayerTable)db.LayerTableId.Target;
                 db.Clayer = lt[Convert.ToString(value)];
+                return;
+            }
+            if (string.Equals(name, "TILEMODE", StringComparison.OrdinalIgnoreCase))
+            {
+                DocumentManager.MdiActiveDocument?.Database.SetHeaderValue("TILEMODE", Convert.ToInt32(value) == 0 ? "0" : "1");
                 return;
             }
             systemVariables[name] = value;

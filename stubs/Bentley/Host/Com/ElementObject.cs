@@ -25,7 +25,8 @@ namespace Bentley.Host.Com
             {
                 case "Text": return new TextElementObject(data);
                 case "TextNode": return new TextNodeElementObject(data);
-                case "Cell": return new CellElementObject(data);
+                case "Cell": return data.Values.ContainsKey("shared") ? (_Element)new SharedCellElementObject(data) : new CellElementObject(data);
+                case "Line": return new LineElementObject(data);
                 case "Shape": return new ShapeElementObject(data);
                 case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ElementObject(data);
                 default: return new ElementObject(data);
@@ -72,6 +73,53 @@ namespace Bentley.Host.Com
         {
             foreach (KeyValuePair<string, string> value in Pending)
                 Data.Values[value.Key] = value.Value;
+        }
+
+        /// <summary>The element's level (a level of no file, or the Default level, while the element is in no model).</summary>
+        public Level Level
+        {
+            get
+            {
+                DesignData design = Data.Model != null ? Data.Model.Design : HostRuntime.ActiveDesign;
+                LevelData level = design == null ? null : design.FindLevel(Data.Level);
+                return level == null ? null : new LevelObject(level);
+            }
+            set
+            {
+                if (value != null)
+                    Data.Level = value.Name;
+            }
+        }
+
+        /// <summary>The colour number (-1: by level).</summary>
+        public int Color
+        {
+            get { return (int)Number("color"); }
+            set { Data.SetNumber("color", value); }
+        }
+
+        public LineStyle LineStyle
+        {
+            get { string name; return new LineStyleObject(Data.Values.TryGetValue("style", out name) ? name : "0"); }
+            set { if (value != null) Data.Values["style"] = value.Name; }
+        }
+
+        /// <summary>The line weight (-1: by level).</summary>
+        public int LineWeight
+        {
+            get { return (int)Number("weight"); }
+            set { Data.SetNumber("weight", value); }
+        }
+
+        public MsdElementClass Class
+        {
+            get { string name; MsdElementClass value; return Data.Values.TryGetValue("class", out name) && System.Enum.TryParse(name, out value) ? value : MsdElementClass.Primary; }
+            set { Data.Values["class"] = value.ToString(); }
+        }
+
+        private double Number(string name)
+        {
+            return Data.Values.ContainsKey(name) ? Data.Number(name) : 0;
         }
 
         /// <summary>Called as the element is added to a model.</summary>

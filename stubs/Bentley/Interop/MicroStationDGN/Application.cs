@@ -68,7 +68,83 @@ namespace Bentley.Interop.MicroStationDGN
             return CreateCellElement2(CellName, ref Origin, ref scale, TrueScale, ref rotation);
         }
 
-        public SmartSolid SmartSolid { get; } = new Bentley.Host.Com.SmartSolidObject();
+        /// <summary>A line (not yet in a model) between two points in master units of the active model.</summary>
+        internal LineElement CreateLineElement2(_Element Template, ref Point3d StartPoint, ref Point3d EndPoint)
+        {
+            double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
+            ElementData line = new ElementData { Type = "Line", Level = HostRuntime.ActiveLevel };
+            line.Points.Add(new Bentley.GeometryNET.DPoint3d(StartPoint.X * uor, StartPoint.Y * uor, StartPoint.Z * uor));
+            line.Points.Add(new Bentley.GeometryNET.DPoint3d(EndPoint.X * uor, EndPoint.Y * uor, EndPoint.Z * uor));
+            LineElement element = (LineElement)Bentley.Host.Com.ElementObject.From(line);
+            if (Template != null)
+            {
+                element.Level = Template.Level;
+                element.Color = Template.Color;
+                element.LineStyle = Template.LineStyle;
+                element.LineWeight = Template.LineWeight;
+            }
+            return element;
+        }
+
+        /// <summary>A shared cell (not yet in a model) of the attached library's cell, as CreateCellElement2.</summary>
+        internal SharedCellElement CreateSharedCellElement2(string CellName, Point3d Origin, Point3d Scale, bool TrueScale, Matrix3d Rotation)
+        {
+            ElementData cell = ((Bentley.Host.Com.ElementObject)CreateCellElement2(CellName, ref Origin, ref Scale, TrueScale, ref Rotation)).Data;
+            cell.Values["shared"] = "1";
+            return (SharedCellElement)Bentley.Host.Com.ElementObject.From(cell);
+        }
+
+        public Matrix3d Matrix3dIdentity()
+        {
+            return Matrix3dFromAxisAndRotationAngle(2, 0);
+        }
+
+        /// <summary>The colour value meaning "by level".</summary>
+        public int ByLevelColor()
+        {
+            return -1;
+        }
+
+        public LineStyle ByLevelLineStyle()
+        {
+            return new Bentley.Host.Com.LineStyleObject("ByLevel");
+        }
+
+        /// <summary>The weight value meaning "by level".</summary>
+        public int ByLevelLineWeight()
+        {
+            return -1;
+        }
+
+        /// <summary>A rotation by the angle (radians, right hand) about the line from start to end.</summary>
+        public Transform3d Transform3dFromLineAndRotationAngle(Point3d StartPoint, Point3d EndPoint, double Radians)
+        {
+            double ux = EndPoint.X - StartPoint.X, uy = EndPoint.Y - StartPoint.Y, uz = EndPoint.Z - StartPoint.Z;
+            double length = System.Math.Sqrt(ux * ux + uy * uy + uz * uz);
+            ux /= length; uy /= length; uz /= length;
+            double c = System.Math.Cos(Radians), s = System.Math.Sin(Radians), t = 1 - c;
+            double[] r =
+            {
+                t * ux * ux + c, t * ux * uy - s * uz, t * ux * uz + s * uy,
+                t * ux * uy + s * uz, t * uy * uy + c, t * uy * uz - s * ux,
+                t * ux * uz - s * uy, t * uy * uz + s * ux, t * uz * uz + c,
+            };
+            Point3d p = StartPoint;
+            return new Transform3d
+            {
+                RowX = new Point3d { X = r[0], Y = r[1], Z = r[2] }, TranslationX = p.X - (r[0] * p.X + r[1] * p.Y + r[2] * p.Z),
+                RowY = new Point3d { X = r[3], Y = r[4], Z = r[5] }, TranslationY = p.Y - (r[3] * p.X + r[4] * p.Y + r[5] * p.Z),
+                RowZ = new Point3d { X = r[6], Y = r[7], Z = r[8] }, TranslationZ = p.Z - (r[6] * p.X + r[7] * p.Y + r[8] * p.Z),
+            };
+        }
+
+        internal SmartSolid SmartSolid { get; } = new Bentley.Host.Com.SmartSolidObject();
+
+        /// <summary>A transform moving by the point (no rotation); the point passed by value, as COM callers may.</summary>
+        public Transform3d Transform3dFromPoint3d(Point3d Translation)
+        {
+            return Transform3dFromPoint3d(ref Translation);
+        }
 
         /// <summary>A transform moving by the point (no rotation).</summary>
         public Transform3d Transform3dFromPoint3d(ref Point3d Translation)

@@ -22,6 +22,22 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Data.Path ?? string.Empty; }
         }
 
+        public Levels Levels
+        {
+            get { return new Bentley.Host.Com.LevelsObject(Data); }
+        }
+
+        public LineStyles LineStyles
+        {
+            get { return new Bentley.Host.Com.LineStylesObject(); }
+        }
+
+        /// <summary>The file's first (default) model.</summary>
+        public ModelReference DefaultModelReference
+        {
+            get { return new ModelReference(Data.Models[0]); }
+        }
+
         /// <summary>The fence of the active file (defined through FenceManager).</summary>
         internal Fence Fence
         {

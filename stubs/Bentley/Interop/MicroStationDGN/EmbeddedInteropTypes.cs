@@ -1,6 +1,8 @@
 // The parts that declare the host's COM element interfaces kept internal to the stand-in (Element, ShapeElement,
-// ComplexShapeElement, EllipseElement, CellElement, Fence) see them, as each part saw its own embedded copies.
+// ComplexShapeElement, EllipseElement, CellElement, Fence, LineElement, SharedCellElement, SmartSolid, SmartSolidElement)
+// see them, as each part saw its own embedded copies.
 using System.Runtime.CompilerServices;
 
 [assembly: InternalsVisibleTo("BoxCulvertBuilder")]
 [assembly: InternalsVisibleTo("CellSplatter")]
+[assembly: InternalsVisibleTo("DrainageCellBuilder")]

@@ -67,6 +67,14 @@ namespace Bentley.Interop.MicroStationDGN
                 MsdModelType type;
                 return System.Enum.TryParse("msdModelType" + Data.Type, true, out type) ? type : MsdModelType.msdModelTypeNormal;
             }
+            set { Data.Type = value.ToString().Replace("msdModelType", string.Empty); }
+        }
+
+        /// <summary>The kind of cell the model is placed as.</summary>
+        public MsdCellType CellType
+        {
+            get { MsdCellType type; return System.Enum.TryParse(Data.CellType, out type) ? type : MsdCellType.Graphic; }
+            set { Data.CellType = value.ToString(); }
         }
 
         public string Description

@@ -33,6 +33,20 @@ namespace Bentley.Interop.MicroStationDGN
             }
         }
 
+        /// <summary>A new model of the file (its name must be new), 3D or 2D, with the source model's units.</summary>
+        public ModelReference Add(ModelReference SourceModel, string Name, string Description, MsdModelType Type, bool Is3D)
+        {
+            if (design.FindModel(Name) != null)
+                throw new System.ArgumentException("A model named " + Name + " already exists");
+            ModelData model = design.AddModel(Name);
+            model.Description = Description ?? string.Empty;
+            model.Is3D = Is3D;
+            if (SourceModel != null)
+                model.UorPerMaster = SourceModel.Data.UorPerMaster;
+            model.Type = Type.ToString().Replace("msdModelType", string.Empty);
+            return new ModelReference(model);
+        }
+
         public IEnumerator GetEnumerator()
         {
             return design.Models.Select(m => new ModelReference(m)).ToList().GetEnumerator();

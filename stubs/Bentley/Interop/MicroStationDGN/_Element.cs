@@ -8,5 +8,10 @@ namespace Bentley.Interop.MicroStationDGN
         bool IsTextNodeElement();
         void Rewrite();
         void Redraw(MsdDrawingMode DrawMode = MsdDrawingMode.msdDrawingModeNormal);
+        Level Level { get; set; }
+        int Color { get; set; }
+        LineStyle LineStyle { get; set; }
+        int LineWeight { get; set; }
+        MsdElementClass Class { get; set; }
     }
 }
