@@ -36,7 +36,7 @@ namespace Bentley.Host
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0"));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0", "celltype", model.CellType));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -95,6 +95,7 @@ namespace Bentley.Host
                         if (f.ContainsKey("type")) model.Type = f["type"];
                         if (f.ContainsKey("is3d")) model.Is3D = f["is3d"] == "1";
                         if (f.ContainsKey("cell")) model.CanBePlacedAsCell = f["cell"] == "1";
+                        if (f.ContainsKey("celltype")) model.CellType = f["celltype"];
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

@@ -13,6 +13,8 @@ namespace Bentley.Host
         public string Type { get; set; } = "Normal";
         public bool Is3D { get; set; }
         public bool CanBePlacedAsCell { get; set; } = true;
+        /// <summary>The kind of cell the model is placed as (Graphic, Point, Menu).</summary>
+        public string CellType { get; set; } = "Graphic";
         public double UorPerMaster { get; set; } = 10000;
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();

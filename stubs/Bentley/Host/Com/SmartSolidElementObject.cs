@@ -1,5 +1,6 @@
 // Stand-in for the host's COM solid element (Bentley.Interop.MicroStationDGN.SmartSolidElement): an element of type
-// "SmartSolid" whose "solid" value describes how it was built, e.g. "subtract(slab(2,3,4),slab(1,1,1))", each slab
+// "SmartSolid" whose "solid" value describes how it was built, e.g. "subtract(slab(2,3,4),cylinder(0.5,1))", each slab
+// or cylinder (radius, height)
 // with its placement as "@[r11 r12 r13 tx; r21 r22 r23 ty; r31 r32 r33 tz]" when it is moved, and whose points are the
 // placed corners of its slabs (of the first operand of a subtraction), in UORs once it is in a model.
 using System;
@@ -25,6 +26,14 @@ namespace Bentley.Host.Com
         internal static SmartSolidElementObject Slab(double width, double length, double height)
         {
             SmartSolidElementObject solid = new SmartSolidElementObject { kind = "slab", size = new[] { width, length, height } };
+            solid.Write();
+            return solid;
+        }
+
+        /// <summary>A cylinder about the Z axis, centred on the origin (its corners those of its bounding box).</summary>
+        internal static SmartSolidElementObject Cylinder(double radius, double height)
+        {
+            SmartSolidElementObject solid = new SmartSolidElementObject { kind = "cylinder", size = new[] { 2 * radius, 2 * radius, height } };
             solid.Write();
             return solid;
         }
@@ -90,7 +99,7 @@ namespace Bentley.Host.Com
         {
             if (operands != null)
                 return kind + "(" + operands[0].Describe() + "," + operands[1].Describe() + ")";
-            string text = "slab(" + string.Join(",", size.Select(v => Round(v))) + ")";
+            string text = kind == "cylinder" ? "cylinder(" + Round(size[0] / 2) + "," + Round(size[2]) + ")" : "slab(" + string.Join(",", size.Select(v => Round(v))) + ")";
             bool moved = !matrix.SequenceEqual(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0 });
             return moved ? text + "@[" + string.Join("; ", Enumerable.Range(0, 3).Select(i => string.Join(" ", matrix.Skip(i * 4).Take(4).Select(Round)))) + "]" : text;
         }

@@ -1,4 +1,5 @@
-// Stand-in for the host's COM model type enumeration (Bentley.Interop.MicroStationDGN.MsdModelType).
+// Stand-in for the host's COM model type enumeration (Bentley.Interop.MicroStationDGN.MsdModelType): the host's
+// msdModelType names and the short names 056_DrainageCellBuilder uses, same values.
 namespace Bentley.Interop.MicroStationDGN
 {
     public enum MsdModelType
@@ -6,5 +7,8 @@ namespace Bentley.Interop.MicroStationDGN
         msdModelTypeNormal = 0,
         msdModelTypeSheet = 1,
         msdModelTypeDrawing = 2,
+        Normal = 0,
+        Sheet = 1,
+        Drawing = 2,
     }
 }

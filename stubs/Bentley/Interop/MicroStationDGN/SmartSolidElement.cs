@@ -1,5 +1,6 @@
 // The host's COM interop declaration Bentley.Interop.MicroStationDGN.SmartSolidElement, as 035_BoxCulvertBuilder declares it (its copy
-// leaves 035's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy, its element base being the stand-in's _Element; implemented by Bentley.Host.Com.SmartSolidElementObject).
+// leaves 035's build; the Bentley stand-in compiles it once, without the TypeIdentifier marker of an embedded copy; internal, as its base Element, and seen by the parts that
+// declare or use it; implemented by Bentley.Host.Com.SmartSolidElementObject).
 namespace Bentley.Interop.MicroStationDGN
 {
     /// <summary>
@@ -8,7 +9,7 @@ namespace Bentley.Interop.MicroStationDGN
     /// </summary>
     [global::System.Runtime.InteropServices.ComImport]
     [global::System.Runtime.InteropServices.Guid("0294B684-EFC5-4c2d-89AA-C8D06031C982")]
-    public interface SmartSolidElement : _Element, PointElement, ComplexElement, DroppableElement
+    internal interface SmartSolidElement : Element, PointElement, ComplexElement, DroppableElement
     {
         /// <summary>
         /// Transform3d is passed by reference but marked In, so the caller's copy is not written

@@ -1,0 +1,20 @@
+// Stand-in for the host's COM level object: a level of the stand-in's design file.
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class LevelObject : Level
+    {
+        internal LevelObject(LevelData data)
+        {
+            Data = data;
+        }
+
+        internal LevelData Data { get; }
+
+        public string Name
+        {
+            get { return Data.Name; }
+        }
+    }
+}

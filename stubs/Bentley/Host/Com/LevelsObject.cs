@@ -1,0 +1,29 @@
+// Stand-in for the host's COM level table: the levels of a stand-in design file, found by name (or number).
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class LevelsObject : Levels
+    {
+        private readonly DesignData design;
+
+        internal LevelsObject(DesignData design)
+        {
+            this.design = design;
+        }
+
+        public Level Item(string NameOrCode)
+        {
+            Level level = Find(NameOrCode);
+            if (level == null)
+                throw new System.ArgumentException("Level " + NameOrCode + " not found");
+            return level;
+        }
+
+        public Level Find(string NameOrCode, Level LevelAfter = null)
+        {
+            LevelData level = design.FindLevel(NameOrCode) ?? design.Levels.Find(l => l.Id.ToString() == NameOrCode);
+            return level == null ? null : new LevelObject(level);
+        }
+    }
+}
