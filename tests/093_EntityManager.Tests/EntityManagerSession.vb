@@ -5,7 +5,7 @@ Imports EntityManagerCore
 
 ''' <summary>
 ''' A test's own world: the sample software folder, a projects folder, settings and log folders, and a drawing made for
-''' the test; commands typed into acad.exe's dispatch (NEW or OPEN, NETLOAD, then the plug-in's commands).
+''' the test; commands typed into acad.exe's dispatch (OPEN, NETLOAD, then the plug-in's commands).
 ''' </summary>
 Public MustInherit Class EntityManagerSession
     Implements IDisposable
@@ -14,6 +14,7 @@ Public MustInherit Class EntityManagerSession
     Protected ReadOnly Drawing As String
     Protected Output As StringWriter
     Protected Session As AcadSession
+    Private ReadOnly Pending As New Queue(Of String)
 
     Protected Shared ReadOnly Plugin As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EntityManagerCore.dll")
     Protected Shared ReadOnly Software As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "093_EntityManager", "Data"))
@@ -38,6 +39,12 @@ Public MustInherit Class EntityManagerSession
                 Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
                 ms.AppendEntity(New Line(New Point3d(0, 0, 0), New Point3d(100, 0, 0)))
                 ms.AppendEntity(New Circle(New Point3d(50, 50, 0), Vector3d.ZAxis, 5))
+                ' A block "SIGN-STOP" with one reference at (200,0): a circle of radius 2 in the block.
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                Dim sign As New BlockTableRecord With {.Name = "SIGN-STOP"}
+                bt.Add(sign)
+                sign.AppendEntity(New Circle(New Point3d(0, 0, 0), Vector3d.ZAxis, 2))
+                ms.AppendEntity(New BlockReference(New Point3d(200, 0, 0), sign.ObjectId))
                 tr.Commit()
             End Using
             db.SaveAs(Drawing, DwgVersion.Current)
@@ -68,14 +75,38 @@ Public MustInherit Class EntityManagerSession
                                              End Sub)
     End Function
 
-    ''' <summary>Opens the test's drawing, loads the plug-in and runs the lines.</summary>
+    ''' <summary>Opens the test's drawing, loads the plug-in and runs the lines (a new session).</summary>
     Protected Function Run(ParamArray lines As String()) As String
         Output = New StringWriter()
-        Dim all As New List(Of String) From {"OPEN " & Drawing, "NETLOAD " & Plugin}
-        all.AddRange(lines)
-        Session = New AcadSession(New StringReader(String.Join(vbLf, all)), Output)
+        Pending.Clear()
+        Session = New AcadSession(Function() If(Pending.Count > 0, Pending.Dequeue(), Nothing), Output)
+        Pending.Enqueue("OPEN " & Drawing)
+        Pending.Enqueue("NETLOAD " & Plugin)
+        Return Type(lines)
+    End Function
+
+    ''' <summary>Types more lines into the same session; returns what they printed.</summary>
+    Protected Function Type(ParamArray lines As String()) As String
+        Dim start = Output.ToString().Length
+        For Each l In lines
+            Pending.Enqueue(l)
+        Next
         Session.Run()
-        Return Output.ToString()
+        Return Output.ToString().Substring(start)
+    End Function
+
+    ''' <summary>Selects a pay item's row in the palette's list, as a click does.</summary>
+    Protected Shared Function PickPayItem(payItem As String) As EntityAttributes
+        Dim row = moduleMain.lvPayitems.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = payItem AndAlso TypeOf i.Tag Is EntityAttributes)
+        moduleMain.lvPayitems.SelectedItems.Clear()
+        ModalDriver.Call(moduleMain.frmMain, "ListView_MouseDown", moduleMain.lvPayitems, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+        row.Selected = True
+        Return CType(row.Tag, EntityAttributes)
+    End Function
+
+    ''' <summary>The handles of the test drawing's entities, in order (line, circle, block reference).</summary>
+    Protected Function EntityHandles() As String()
+        Return Entities(Drawing).Select(Function(e) e.Handle.ToString()).ToArray()
     End Function
 
     ''' <summary>The entities of model space in a drawing file, with their xdata.</summary>
@@ -86,5 +117,18 @@ Public MustInherit Class EntityManagerSession
             Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
             Return ms.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Entity)).ToArray()
         End Using
+    End Function
+
+    ''' <summary>A control of a form or of the palette by name (the designer's WithEvents members are properties).</summary>
+    Protected Shared Function Member(Of T)(target As Object, name As String) As T
+        Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+        Dim p = target.GetType().GetProperty(name, flags)
+        If p IsNot Nothing Then Return CType(p.GetValue(target), T)
+        Return ModalDriver.Field(Of T)(target, name)
+    End Function
+
+    ''' <summary>An entity's xdata as code:value items joined by "|".</summary>
+    Protected Shared Function XdataText(e As Entity) As String
+        Return If(e.XData Is Nothing, "", String.Join("|", e.XData.AsArray().Select(Function(v) v.TypeCode & ":" & Convert.ToString(v.Value))))
     End Function
 End Class

@@ -67,7 +67,7 @@ Public Class formTableData
     ''' <summary>
     ''' TabControl selected tab changed event to show/hide the XData note based on selected tab.
     ''' </summary>
-    Private Sub TabControl1_TabIndexChanged(sender As Object, e As EventArgs) Handles TabControlMain.SelectedIndexChanged
+    Private Sub TabControl1_TabIndexChanged(sender As Object, e As EventArgs) Handles TabControlMain.SelectedIndexChanged, TabControlMain.TabIndexChanged
         ' The green-text XData note only applies to the object tabs.
         If Me.TabControlMain.SelectedTab Is Me.TabPageRegisteredApplicationObjects Then
             Me.ToolStripStatusLabel1.Visible = False

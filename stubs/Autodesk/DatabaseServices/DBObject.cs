@@ -32,6 +32,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsDisposed => false;
 
         /// <summary>All extended data, grouped by application (each group starts with its 1001 name); null when none.</summary>
+        [AutodeskHost.HostTransient]
         public ResultBuffer XData
         {
             get => xdata.Count == 0 ? null : new ResultBuffer(xdata.ToArray());

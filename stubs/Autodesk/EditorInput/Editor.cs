@@ -36,7 +36,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public void WriteMessage(string message, params object[] parameter) => HostConsole.Write(string.Format(message, parameter));
 
         /// <summary>The stand-in draws nothing, so a regeneration only has to be asked for.</summary>
-        public void Regen() { }
+        public void Regen() => AutodeskHost.Display.Regen(Document.Database);
         public void UpdateScreen() { }
         public void UpdateTiledViewportsFromDatabase() { }
 

@@ -6,6 +6,7 @@ namespace Autodesk.AutoCAD.GraphicsInterface
     {
         public SubEntityTraits SubEntityTraits { get; } = new SubEntityTraits();
         public bool RegenAbort => false;
-        public WorldGeometry Geometry { get; } = new WorldGeometry();
+        public WorldGeometry Geometry { get; }
+        public WorldDraw() { Geometry = new WorldGeometry(this); }
     }
 }

@@ -87,6 +87,8 @@ namespace AutodeskHost
 
         public static Extents3d? Bounds(Entity e)
         {
+            // A block reference fills the box of its block's entities, moved into place.
+            if (e is BlockReference br) return BlockBounds(br);
             var pts = new List<Point3d>();
             foreach (var p in Pieces(e))
             {
@@ -101,6 +103,25 @@ namespace AutodeskHost
                 maxX = Math.Max(maxX, p.X); maxY = Math.Max(maxY, p.Y); maxZ = Math.Max(maxZ, p.Z);
             }
             return new Extents3d(new Point3d(minX, minY, minZ), new Point3d(maxX, maxY, maxZ));
+        }
+
+        private static Extents3d? BlockBounds(BlockReference br)
+        {
+            var btr = br.BlockTableRecord.Target as BlockTableRecord;
+            if (btr == null) return null;
+            var m = br.BlockTransform;
+            Extents3d? box = null;
+            foreach (ObjectId id in btr)
+            {
+                var piece = (Entity)((Entity)id.Target).Clone();
+                piece.TransformBy(m);
+                var b = Bounds(piece);
+                if (b == null) continue;
+                box = box == null ? b : new Extents3d(
+                    new Point3d(Math.Min(box.Value.MinPoint.X, b.Value.MinPoint.X), Math.Min(box.Value.MinPoint.Y, b.Value.MinPoint.Y), Math.Min(box.Value.MinPoint.Z, b.Value.MinPoint.Z)),
+                    new Point3d(Math.Max(box.Value.MaxPoint.X, b.Value.MaxPoint.X), Math.Max(box.Value.MaxPoint.Y, b.Value.MaxPoint.Y), Math.Max(box.Value.MaxPoint.Z, b.Value.MaxPoint.Z)));
+            }
+            return box;
         }
     }
 }
