@@ -51,7 +51,7 @@ Public MustInherit Class EntityManagerSession
         End Using
     End Sub
 
-    Private Shared Sub ClearPalette()
+    Protected Shared Sub ClearPalette()
         If moduleMain.ps IsNot Nothing AndAlso moduleMain.ps.Window IsNot Nothing Then moduleMain.ps.Window.Dispose()
         moduleMain.frmMain = Nothing
         moduleMain.ps = Nothing

@@ -302,14 +302,14 @@ Public Class PayitemCategory
 
     Public Sub Read(ByVal InputName As String)
         ' Does not fill this instance. The deserialized object replaces
-        ' EntityManagerDatabase.Root, whichever instance calls it. On any failure the error is
+        ' EntityManagerCore.EntityManagerDatabase.Root (the palette's), whichever instance calls it. On any failure the error is
         ' logged and Root is left as it was.
         Try
             Using reader As FileStream = New FileStream(InputName, System.IO.FileMode.Open, FileAccess.Read)
                 Dim dbSerializer As XmlSerializer = New XmlSerializer(GetType(PayitemCategory))
                 ' Create an instance of the XmlSerializer class;
                 ' specify the type of object to be deserialized.
-                EntityManagerDatabase.Root = CType(dbSerializer.Deserialize(reader), PayitemCategory)
+                EntityManagerCore.EntityManagerDatabase.Root = CType(dbSerializer.Deserialize(reader), PayitemCategory)
             End Using
         Catch fex As FileNotFoundException
             Log.Error("Exception in: " + System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & fex.Message)
