@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 namespace PELTELIN.CADD.Civil3D
 {
     using System;

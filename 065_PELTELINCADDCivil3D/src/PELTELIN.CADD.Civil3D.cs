@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Runtime.InteropServices;
 using System.EnterpriseServices;

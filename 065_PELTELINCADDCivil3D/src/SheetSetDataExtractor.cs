@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 #region Imports
 
 using Autodesk.AutoCAD.ApplicationServices;

@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Linq;
 using System.Runtime.InteropServices;
@@ -5,7 +6,6 @@ using System.EnterpriseServices;
 
 using System.IO;
 using PELTELIN.CADD.Common.Xml;
-using PELTELIN.CADD.Common.Utilities;
 using Autodesk.AutoCAD.DatabaseServices;
 
 namespace PELTELIN.CADD.Civil3D 

@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
@@ -8,8 +9,6 @@ using System.Xml.Serialization;
 using System.Text;
 using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Common.Xml;
-using PELTELIN.CADD.Common.Enums;
-using PELTELIN.CADD.Common.Errors;
 
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -33,21 +32,21 @@ namespace PELTELIN.CADD.Civil3D
 		/// Plots every drawing of every sheet set in order and merges all per-sheet failures into
 		/// one result. An empty list at either level yields an empty error list, not an error.
 		/// </summary>
-		public BRIRINIX_PlotErrorData PlotFiles(BRIRINIX_PlotData plotFileData, bool userPrompt)
+		public ECSO_PlotErrorData PlotFiles(ECSO_PlotData plotFileData, bool userPrompt)
 		{
-			BRIRINIX_PlotErrorData plotFileErrorsData = new BRIRINIX_PlotErrorData();
+			ECSO_PlotErrorData plotFileErrorsData = new ECSO_PlotErrorData();
 
 			// The sheet set path is carried through to PlotLayouts but never used to open the
 			// sheet set; only the drawing files listed under it are plotted.
-			foreach (BRIRINIX_PlotSheetSetFileData plotSheetSetFileData in plotFileData.PlotSheetSetFileDataList)
+			foreach (ECSO_PlotSheetSetFileData plotSheetSetFileData in plotFileData.PlotSheetSetFileDataList)
 			{
 				string sheetSetFilePath = plotSheetSetFileData.SheetSetFilePath;
 
-				foreach(BRIRINIX_PlotDrawingFileData plotDrawingFileData in plotSheetSetFileData.PlotDrawingFileDataList)
+				foreach(ECSO_PlotDrawingFileData plotDrawingFileData in plotSheetSetFileData.PlotDrawingFileDataList)
 				{
 					// This method may require a little longer to complete since it's making a call to plot.  So if it takes time
 					// to complete the plot, it will be within the method itself.
-					List<BRIRINIX_PlotSheetErrorData> plotSheetErrorDataList = PlotLayouts(sheetSetFilePath, plotDrawingFileData, userPrompt);
+					List<ECSO_PlotSheetErrorData> plotSheetErrorDataList = PlotLayouts(sheetSetFilePath, plotDrawingFileData, userPrompt);
 
 					// Failures from earlier drawings stay in the result even when later drawings
 					// fail too.
@@ -63,7 +62,7 @@ namespace PELTELIN.CADD.Civil3D
 		/// layout that failed validation or plotting; layouts with no matching entry are skipped
 		/// silently and are not reported.
 		/// </summary>
-		private List<BRIRINIX_PlotSheetErrorData> PlotLayouts(string sheetSetFilePath, BRIRINIX_PlotDrawingFileData plotDrawingFileData, bool userPrompt)
+		private List<ECSO_PlotSheetErrorData> PlotLayouts(string sheetSetFilePath, ECSO_PlotDrawingFileData plotDrawingFileData, bool userPrompt)
 		{
 			string drawingFilePath = plotDrawingFileData.DrawingFilePath;
 
@@ -74,7 +73,7 @@ namespace PELTELIN.CADD.Civil3D
 			string mediaName = PELTELINAutoCADEnvironment.MediaName;
 
 			//Tracks everything that does not successfully publish the PDF. The data gets sent back to the caller
-			List<BRIRINIX_PlotSheetErrorData> plotSheetErrorDataList = new List<BRIRINIX_PlotSheetErrorData>();
+			List<ECSO_PlotSheetErrorData> plotSheetErrorDataList = new List<ECSO_PlotSheetErrorData>();
 
 			// Set PlotCount fix
 			int plotCount = 1;
@@ -124,7 +123,7 @@ namespace PELTELIN.CADD.Civil3D
 						if (btr.IsLayout && (btr.Name.ToUpper() != BlockTableRecord.ModelSpace.ToUpper()))
 						{
 							// This instance is added to the plotSheetErrorDataList in the catch statement
-							BRIRINIX_PlotSheetData plotSheetData = new BRIRINIX_PlotSheetData();
+							ECSO_PlotSheetData plotSheetData = new ECSO_PlotSheetData();
 
 							try
 							{
@@ -137,7 +136,7 @@ namespace PELTELIN.CADD.Civil3D
 								// The first entry whose SheetLayoutName equals the layout name,
 								// compared case-sensitively, wins; later duplicates are ignored.
 								bool foundMenuItemMatch = false;
-								foreach (BRIRINIX_PlotSheetData tempPlotSheetData in plotDrawingFileData.PlotSheetDataList)
+								foreach (ECSO_PlotSheetData tempPlotSheetData in plotDrawingFileData.PlotSheetDataList)
 								{
 									if (tempPlotSheetData.SheetLayoutName == layout.LayoutName)
 									{
@@ -305,7 +304,7 @@ namespace PELTELIN.CADD.Civil3D
 													// Errors raised while plotting are caught here and
 													// reported as "Unable to Plot Sheet", kept apart
 													// from validation failures caught further out.
-													BRIRINIX_PlotSheetErrorData plotSheetErrorData = new BRIRINIX_PlotSheetErrorData();
+													ECSO_PlotSheetErrorData plotSheetErrorData = new ECSO_PlotSheetErrorData();
 													plotSheetErrorData.PlotDeviceName = plotDeviceName;
 													plotSheetErrorData.MediaName = mediaName;
 													plotSheetErrorData.DrawingFilePath = drawingFilePath;
@@ -341,7 +340,7 @@ namespace PELTELIN.CADD.Civil3D
 								// device or media name and layout switching, and reports them as
 								// "Unable to Validate Plot Layout Settings". A non-matching layout
 								// cannot reach this point with empty data.
-								BRIRINIX_PlotSheetErrorData plotSheetErrorData = new BRIRINIX_PlotSheetErrorData();
+								ECSO_PlotSheetErrorData plotSheetErrorData = new ECSO_PlotSheetErrorData();
 								plotSheetErrorData.PlotDeviceName = plotDeviceName;
 								plotSheetErrorData.MediaName = mediaName;
 								plotSheetErrorData.DrawingFilePath= drawingFilePath;

@@ -8,7 +8,6 @@ namespace ACSMCOMPONENTS25Lib
     /// Lock states are bit values, so they can be tested as flags.
     /// </summary>
     [Guid("2223D95C-E397-4D4F-89D0-F9E7318E55FA")]
-    [TypeIdentifier("1d699551-94ba-4d13-8c93-7afbf62a713e", "ACSMCOMPONENTS25Lib.AcSmLockStatus")]
     public enum AcSmLockStatus
     {
         AcSmLockStatus_UnLocked = 0,
@@ -21,7 +20,6 @@ namespace ACSMCOMPONENTS25Lib
     [ComImport]
     [Guid("17162FCB-39F8-4641-BDAC-F585A1108381")]
     [InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
-    [TypeIdentifier]
     public interface IAcSmDatabase : IAcSmComponent
     {
         /// <summary>
