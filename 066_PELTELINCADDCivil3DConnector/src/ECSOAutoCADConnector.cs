@@ -1,3 +1,4 @@
+using PELTELIN.CADD.Civil3D.Core;
 using Autodesk.AutoCAD.Interop;
 using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Common.Xml;

@@ -1,0 +1,26 @@
+// Stand-in for Autodesk.AutoCAD.Interop.AcadDocument: a drawing as COM clients see it. SendCommand runs its text
+// on the host's command line (a line break or space-ended text ends a command), in this drawing.
+using System;
+using AutodeskHost;
+
+namespace Autodesk.AutoCAD.Interop
+{
+    public class AcadDocument
+    {
+        internal AcadDocument(ApplicationServices.Document document) { Document = document; }
+
+        internal ApplicationServices.Document Document { get; }
+
+        public string Name => System.IO.Path.GetFileName(Document.Name);
+        public string FullName => Document.Name;
+
+        public void SendCommand(string Command)
+        {
+            if (string.IsNullOrWhiteSpace(Command)) return;
+            if (HostCommandLine.Run == null) throw new InvalidOperationException("No command line runs the host");
+            ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument = Document;
+            foreach (string line in Command.Split(new[] { '\n', '\r' }, StringSplitOptions.RemoveEmptyEntries))
+                HostCommandLine.Run(line.TrimEnd());
+        }
+    }
+}
