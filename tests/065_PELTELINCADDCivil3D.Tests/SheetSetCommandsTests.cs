@@ -30,6 +30,13 @@ namespace PELTELIN.CADD.Civil3D.Tests
             return output.ToString();
         }
 
+        /// <summary>A component as the connector makes it: by ProgId through the host's application object, the plug-in loaded.</summary>
+        private static T Component<T>(string name)
+        {
+            Run("NETLOAD " + Plugin);
+            return (T)new Autodesk.AutoCAD.Interop.AcadApplication().GetInterfaceObject("PELTELIN.CADD.Civil3D.SheetSetData" + name);
+        }
+
         private static List<IAcSmComponent> Children(IAcSmEnumComponent e)
         {
             var list = new List<IAcSmComponent>();
@@ -89,7 +96,7 @@ namespace PELTELIN.CADD.Civil3D.Tests
         {
             string project = MakeProject();
 
-            ECSO_ProjectData data = new SheetSetDataExtractor().ExtractProjectDataFromAutoCAD(project);
+            ECSO_ProjectData data = Component<ISheetSetDataExtractor>("Extractor").ExtractProjectDataFromAutoCAD(project);
 
             // The set without sheets is left out.
             var set = Assert.Single(data.SheetSetDataList);
@@ -110,7 +117,7 @@ namespace PELTELIN.CADD.Civil3D.Tests
         public void SaveSheetChanges_WritesEditedSheetsAndMovesSheetsBetweenSubsets()
         {
             string project = MakeProject();
-            var data = new SheetSetDataExtractor().ExtractProjectDataFromAutoCAD(project);
+            var data = Component<ISheetSetDataExtractor>("Extractor").ExtractProjectDataFromAutoCAD(project);
             var sheet = data.SheetSetDataList[0].SubSetDataList[0].SheetDataList[0];
             sheet.SheetTitle = "TYPICAL SECTION";
             sheet.SheetNumber = "2";
@@ -118,7 +125,7 @@ namespace PELTELIN.CADD.Civil3D.Tests
             sheet.AllowPlotting = false;
             sheet.NeedsSaving = true;
 
-            var updater = new SheetSetDataUpdater();
+            var updater = Component<ISheetSetDataUpdater>("Updater");
             updater.SaveSheetDataChanges(data);
             sheet.ComponentName = "Lighting Plans";
             updater.SaveSheetSubsetChanges(data);
@@ -142,12 +149,12 @@ namespace PELTELIN.CADD.Civil3D.Tests
         public void SaveSheetDataChanges_LeavesSheetsNotMarkedForSaving()
         {
             string project = MakeProject();
-            var data = new SheetSetDataExtractor().ExtractProjectDataFromAutoCAD(project);
+            var data = Component<ISheetSetDataExtractor>("Extractor").ExtractProjectDataFromAutoCAD(project);
             data.SheetSetDataList[0].SubSetDataList[0].SheetDataList[0].SheetTitle = "CHANGED";
 
-            new SheetSetDataUpdater().SaveSheetDataChanges(data);
+            Component<ISheetSetDataUpdater>("Updater").SaveSheetDataChanges(data);
 
-            var again = new SheetSetDataExtractor().ExtractProjectDataFromAutoCAD(project);
+            var again = Component<ISheetSetDataExtractor>("Extractor").ExtractProjectDataFromAutoCAD(project);
             Assert.Equal("ROADWAY PLAN", again.SheetSetDataList[0].SubSetDataList[0].SheetDataList[0].SheetTitle);
         }
 
