@@ -36,6 +36,7 @@ namespace Acad
             HostConsole.Out = output;
             HostConsole.ClearPending();
             HostSession.ClearPosted();
+            HostCommandLine.Run = ExecuteOne;
             foreach (var d in Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager) HostSession.Close(d);
         }
 

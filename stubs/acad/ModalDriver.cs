@@ -1,7 +1,7 @@
 // Part of the Autodesk host stand-in's program (acad.exe), for tests: lets a test answer the forms a command
 // opens, so no modal form waits for a click. While it lives, a WinForms timer on the creating thread (it ticks
 // inside a command's modal loop) hands each newly shown form of a registered type to the test's action, and
-// closes message boxes, keeping their text in Messages. Create it on the thread that runs the commands.
+// closes message boxes (OK, or the test's answer), keeping their text in Messages. Create it on the thread that runs the commands.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -15,6 +15,7 @@ namespace Acad
         private readonly Timer timer = new Timer { Interval = 30 };
         private readonly List<(Type type, Action<Form> action)> handlers = new List<(Type, Action<Form>)>();
         private readonly HashSet<Form> seen = new HashSet<Form>();
+        private Func<string, DialogResult> messageBoxAnswer = text => DialogResult.OK;
 
         /// <summary>Forms already open when the driver is made are left alone.</summary>
         public ModalDriver()
@@ -26,6 +27,13 @@ namespace Acad
 
         /// <summary>Texts of the message boxes shown (and closed) so far, in order.</summary>
         public List<string> Messages { get; } = new List<string>();
+
+        /// <summary>Answers each message box with the result the function gives for its text (OK unless set).</summary>
+        public ModalDriver OnMessageBox(Func<string, DialogResult> answer)
+        {
+            messageBoxAnswer = answer;
+            return this;
+        }
 
         /// <summary>Runs action on each form of type T once it is shown.</summary>
         public ModalDriver On<T>(Action<T> action) where T : Form
@@ -43,8 +51,9 @@ namespace Acad
                 {
                     seen.Add(f);
                     var field = f.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic);
-                    Messages.Add(field?.GetValue(f) as string ?? f.Text);
-                    f.DialogResult = DialogResult.OK;
+                    string message = field?.GetValue(f) as string ?? f.Text;
+                    Messages.Add(message);
+                    f.DialogResult = messageBoxAnswer(message);
                     f.Close();
                     continue;
                 }

@@ -7,6 +7,7 @@ using System.IO;
 using Microsoft.Win32;
 using System.Xml;
 using Application = Autodesk.AutoCAD.ApplicationServices.Application;
+using Exception = System.Exception;
 using System.Xml.Serialization;
 using System.Windows.Forms;
 using System.Collections.Generic;
