@@ -302,4 +302,8 @@ internal class Module1
   [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
   [SuppressUnmanagedCodeSecurity]
   internal static extern unsafe DTMStatusInt saveAsGeopakTinFile(BcDTM* dtm, char* fileName);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt transformDtm(BcDTM* dtm, DTransform3d* transform);
 }

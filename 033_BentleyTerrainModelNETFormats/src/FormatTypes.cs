@@ -5,18 +5,24 @@ namespace Bentley.TerrainModelNET.Formats
 {
     /// <summary>
     /// Units of the coordinates in a terrain file. Cast to and from the native FileUnit, so both keep
-    /// the same names and values.
+    /// the same names and values (several names share a value: None, Unknown, NullSubUnit and TERRAIN_MODEL_FILE_UNIT_Undefined; Meters and
+    /// Meter; SurveyFeet and USsurveyFoot).
     /// </summary>
     public enum FileUnit
     {
-        Unknown = 0,
+        None = 0,
+        Unknown = None,
+        NullSubUnit = None,
+        TERRAIN_MODEL_FILE_UNIT_Undefined = None,
         Millimeters = 1,
         Centimeters = 2,
         Meters = 3,
+        Meter = Meters,
         Kilometers = 4,
         Inches = 5,
         Feet = 6,
         SurveyFeet = 7,
+        USsurveyFoot = SurveyFeet,
         Miles = 8,
     }
 
@@ -59,11 +65,13 @@ namespace Bentley.TerrainModelNET.Formats
     }
 
     /// <summary>
-    /// Asked by an exporter for the name, description and style of each feature it writes (false keeps
-    /// the exporter's own), and told when the terrain is written.
+    /// Told by an exporter of each terrain it starts to write, asked for the name, description and style
+    /// of each feature it writes (false keeps the exporter's own), and told when the terrain is written.
     /// </summary>
     public interface IFeatureInfoCallback
     {
+        void StartTerrain(NamedTerrain terrain);
+
         bool GetFeatureInfo(ref string name, ref string description, ref string featureStyle,
             DTMFeatureType type, DTMFeatureId id, long userTag);
 

@@ -99,12 +99,16 @@ namespace Bentley.TerrainModelNET.Formats
                 _InteropMethods.startExport (exporter, pFile, callback);
                 foreach (NamedTerrain terrain in terrains)
                     {
+                    if (callback != null)
+                        callback.StartTerrain (terrain);
                     fixed (char* pName = terrain.Name)
                     fixed (char* pDescription = terrain.Description)
                         {
                         _InteropMethods.addTerrain (exporter, (Bentley.TerrainModel.BcDTM*)terrain.Terrain.ExternalHandle.ToPointer (), pName, pDescription);
                         }
                     GC.KeepAlive (terrain.Terrain);
+                    if (callback != null)
+                        callback.EndTerrain ();
                     }
                 int status = _InteropMethods.endExport (exporter);
                 if (status != 0)
@@ -292,6 +296,44 @@ namespace Bentley.TerrainModelNET.Formats
         ~ImagePPConverter ()
             {
             Dispose (false);
+            }
+
+        /// <summary>
+        /// The coordinate system the raster names; null when it names none.
+        /// </summary>
+        public Bentley.GeoCoordinatesNET.BaseGCS GCS
+            {
+            get
+                {
+                Bentley.GeoCoordinates.BaseGCS* gcs = _InteropMethods.getGCS3 (_InteropMethods.getStreamConverter ((Bentley.NativeValue8B*)m_unmanaged));
+                GC.KeepAlive (this);
+                return null == gcs ? null : new Bentley.GeoCoordinatesNET.BaseGCS (new IntPtr (gcs));
+                }
+            }
+
+        /// <summary>
+        /// The name of the raster's units (for example "meter", "US survey foot").
+        /// </summary>
+        public string Units
+            {
+            get
+                {
+                char* units = _InteropMethods.getUnits3 (_InteropMethods.getStreamConverter ((Bentley.NativeValue8B*)m_unmanaged));
+                GC.KeepAlive (this);
+                return null == units ? null : new string (units);
+                }
+            }
+
+        /// <summary>
+        /// A terrain of the raster's elevations, thinned to at most the given number of points.
+        /// </summary>
+        public DTM ImportDTM (ulong maxNumberOfPoints)
+            {
+            Bentley.TerrainModel.BcDTM* dtm = _InteropMethods.importDTM3 (_InteropMethods.getStreamConverter ((Bentley.NativeValue8B*)m_unmanaged), maxNumberOfPoints);
+            GC.KeepAlive (this);
+            if (null == dtm)
+                throw ThrowingPolicy.Apply (new DTMException (1));
+            return DTM.FromHandle (new IntPtr (dtm));
             }
         }
     }

@@ -116,4 +116,16 @@ internal static class _InteropMethods
   [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
   [SuppressUnmanagedCodeSecurity]
   internal static extern unsafe int endExport(_TerrainExporter_Unmanaged* exporter);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe Bentley.GeoCoordinates.BaseGCS* getGCS3(void* streamConverter);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe char* getUnits3(void* streamConverter);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe Bentley.TerrainModel.BcDTM* importDTM3(void* streamConverter, ulong maxNumberOfPoints);
 }

@@ -16,6 +16,9 @@ namespace Bentley.GeometryNET
 
         public DPoint3d(double x, double y) : this(x, y, 0) { }
 
+        /// <summary>The origin.</summary>
+        public static readonly DPoint3d Zero = new DPoint3d(0, 0, 0);
+
         public double Distance(DPoint3d other)
         {
             return Math.Sqrt((X - other.X) * (X - other.X) + (Y - other.Y) * (Y - other.Y) + (Z - other.Z) * (Z - other.Z));

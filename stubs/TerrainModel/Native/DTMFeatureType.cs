@@ -1,7 +1,7 @@
-// Stand-in for the terrain engine's native feature types (global DTMFeatureType in the mixed-mode assemblies). The
+// Stand-in for the terrain engine's native feature types (global DTMFeatureType in the mixed-mode assemblies, internal to them). The
 // managed Bentley.TerrainModelNET.DTMFeatureType is cast to and from it, so both list the same names with the same
 // values (the numbering is the stand-ins' own).
-public enum DTMFeatureType
+internal enum DTMFeatureType
 {
     None = 0,
     Spot = 1,

@@ -4,14 +4,19 @@ namespace Bentley.TerrainModel
 {
     public enum FileUnit
     {
-        Unknown = 0,
+        None = 0,
+        Unknown = None,
+        NullSubUnit = None,
+        TERRAIN_MODEL_FILE_UNIT_Undefined = None,
         Millimeters = 1,
         Centimeters = 2,
         Meters = 3,
+        Meter = Meters,
         Kilometers = 4,
         Inches = 5,
         Feet = 6,
         SurveyFeet = 7,
+        USsurveyFoot = SurveyFeet,
         Miles = 8,
     }
 }

@@ -1,5 +1,5 @@
 // Stand-in for the terrain engine's native ReleaseMarshaller (global namespace in the mixed-mode assemblies): an opaque native object
 // that the managed wrappers only point at.
-public struct ReleaseMarshaller
+internal struct ReleaseMarshaller
 {
 }

@@ -1,5 +1,5 @@
 // Stand-in for the terrain formats engine's native _ImagePPConverter_Unmanaged (global namespace in the mixed-mode assemblies): the native
 // block a managed importer, exporter or converter owns; opaque.
-public struct _ImagePPConverter_Unmanaged
+internal struct _ImagePPConverter_Unmanaged
 {
 }

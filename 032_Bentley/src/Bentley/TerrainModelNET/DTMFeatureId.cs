@@ -19,6 +19,14 @@ namespace Bentley.TerrainModelNET
             get { return m_id; }
         }
 
+        /// <summary>
+        /// The identifier with that number.
+        /// </summary>
+        public static DTMFeatureId FromId(Int64 id)
+        {
+            return new DTMFeatureId(id);
+        }
+
         public bool Equals(DTMFeatureId other)
         {
             return m_id == other.m_id;

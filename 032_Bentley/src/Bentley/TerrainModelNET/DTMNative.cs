@@ -169,6 +169,14 @@ namespace Bentley.TerrainModelNET
             return found;
         }
 
+        /// <summary> Transforms every coordinate of this DTM. </summary>
+        public unsafe void Transform(DTransform3d transform)
+        {
+            DTMException.CheckForErrorStatus((int)Module1.transformDtm(Handle, &transform));
+            CheckMemoryPressure();
+            GC.KeepAlive(this);
+        }
+
         /// <summary> Copies this DTM with its internal data. </summary>
         public virtual unsafe DTM Clone()
         {

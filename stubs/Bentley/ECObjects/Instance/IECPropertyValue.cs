@@ -7,6 +7,8 @@ namespace Bentley.ECObjects.Instance
     {
         IECProperty Property { get; }
         IECInstance Instance { get; }
+        /// <summary>The property's name as the instance is asked for it.</summary>
+        string AccessString { get; }
         bool IsNull { get; }
         object NativeValue { get; set; }
         int IntValue { get; set; }

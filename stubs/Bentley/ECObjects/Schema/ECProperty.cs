@@ -19,6 +19,8 @@ namespace Bentley.ECObjects.Schema
         public IECType Type { get; }
         public string DisplayLabel { get; set; }
 
+        public Dictionary<string, object> ExtendedDataValueSetter { get; } = new Dictionary<string, object>();
+
         public void SetCustomAttribute(IECInstance attribute)
         {
             attributes.RemoveAll(a => a.ClassDefinition.Name == attribute.ClassDefinition.Name);

@@ -9,6 +9,9 @@ namespace Bentley.ECObjects.Schema
         IECType Type { get; }
         string DisplayLabel { get; set; }
 
+        /// <summary>Named values kept with the property for its users (for example "do not persist").</summary>
+        System.Collections.Generic.Dictionary<string, object> ExtendedDataValueSetter { get; }
+
         void SetCustomAttribute(IECInstance attribute);
 
         /// <summary>The custom attribute whose class has that name; null when none is set.</summary>

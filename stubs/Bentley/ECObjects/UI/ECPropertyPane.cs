@@ -1,8 +1,9 @@
 // Stand-in for the host's EC property pane (Bentley.ECObjects.UI.ECPropertyPane): a grid of the first instance's
 // properties, highest priority first, each row its display label and value; a value typed into a row is written to
-// every instance of the set. Integer properties with standard values and booleans with display strings show and take
-// those strings. The static helpers make and set the custom attributes the pane reads (category, priority, boolean
-// display strings, standard values).
+// every instance of the set (a read-only lightweight property's row takes none). Integer properties with standard values and booleans with display strings show and take
+// those strings; a property marked to require a reload makes the pane read every value again after its edit. The
+// static helpers make and set the custom attributes the pane reads (category, priority, boolean display strings,
+// standard values, extended type, reload).
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -50,6 +51,9 @@ namespace Bentley.ECObjects.UI
             {
                 int row = grid.Rows.Add(property.DisplayLabel, ToDisplay(property, first.GetPropertyValue(property.Name)));
                 grid.Rows[row].Tag = property;
+                Bentley.ECObjects.Lightweight.LightweightProperty lightweight = property as Bentley.ECObjects.Lightweight.LightweightProperty;
+                if (lightweight != null && lightweight.IsReadOnly)
+                    grid.Rows[row].ReadOnly = true;
             }
         }
 
@@ -65,6 +69,8 @@ namespace Bentley.ECObjects.UI
             object value = FromDisplay(property, text == null ? string.Empty : text.ToString());
             foreach (IECInstance instance in Instances())
                 instance[property.Name].NativeValue = value;
+            if (property.GetCustomAttributes("RequiresReload") != null)
+                SetInstanceListSet(instances);
         }
 
         private static int GetPriority(IECProperty property)
@@ -149,6 +155,33 @@ namespace Bentley.ECObjects.UI
         public static void SetCategory(IECClass ecClass, IECInstance category)
         {
             ecClass.SetCustomAttribute(category);
+        }
+
+        public static void SetCategory(IECProperty property, IECInstance category)
+        {
+            property.SetCustomAttribute(category);
+        }
+
+        /// <summary>A named editor kind for a property (the pane shows every kind as text).</summary>
+        public static IECInstance CreateExtendedType(string name)
+        {
+            return CreateAttribute("ExtendedType", Pair("Name", name));
+        }
+
+        public static void SetExtendedType(IECProperty property, IECInstance extendedType)
+        {
+            property.SetCustomAttribute(extendedType);
+        }
+
+        /// <summary>Marks a property whose change makes the pane read every value again.</summary>
+        public static void SetRequiresReload(IECProperty property)
+        {
+            property.SetCustomAttribute(CreateAttribute("RequiresReload"));
+        }
+
+        public static void SetStandardIntValues(IECProperty property, bool mustBeFromList, string[] displayStrings, int[] values)
+        {
+            property.SetCustomAttribute(CreateStandardIntValuesAttribute(mustBeFromList, displayStrings, values));
         }
     }
 }

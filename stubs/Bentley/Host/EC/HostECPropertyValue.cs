@@ -20,6 +20,11 @@ namespace Bentley.Host.EC
         public IECProperty Property { get; }
         public IECInstance Instance { get; }
 
+        public string AccessString
+        {
+            get { return Property.Name; }
+        }
+
         public bool IsNull
         {
             get { return value == null; }

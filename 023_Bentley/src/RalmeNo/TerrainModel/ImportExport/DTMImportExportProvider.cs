@@ -20,7 +20,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
         /// <summary>
         /// Identifies whether a terrain contains triangles/features or just source data.
         /// </summary>
-        public enum DTMDataState { Triangulation, SourceData }
+        public enum DTMDataState { Triangulation, SourceData, BothDataAndDefinition }
 
         /// <summary>
         /// Identifies the local pw_workdir for a file.

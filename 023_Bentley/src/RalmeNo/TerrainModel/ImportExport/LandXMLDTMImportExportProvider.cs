@@ -170,7 +170,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
                 // Every description is marked as having both source data and definition. Its
                 // DataState is BothDataAndDefinition only when the terrain carries a definition,
                 // and SourceData otherwise.
-                m_descriptions.Add(new LandXMLDTMImportExportDescription(item.Name, filename, this, item.HasDefinition ? DTMDataState.BothDataAndDefinition : DTMDataState.SourceData, hasBoth));
+                m_descriptions.Add(new LandXMLDTMImportExportDescription(item.Name, filename, this, item.HasDefinition ? DTMImportExportDescription.DTMDataState.BothDataAndDefinition : DTMImportExportDescription.DTMDataState.SourceData, hasBoth));
             }
             // Unit and GCS come from the last file initialized. GetFileUnit and GetFileGCS ignore
             // their argument and return these values, so IsFileSupported or GetDTMNames must run

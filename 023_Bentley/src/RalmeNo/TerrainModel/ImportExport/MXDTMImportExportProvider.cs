@@ -124,7 +124,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             {
             // PW_WORKDIR names are placeholders rather than real paths, so they are rejected
             // before the file system is touched.
-            if (    filename.StartsWith(PW_WORKDIR) ||
+            if (    filename.StartsWith(DTMImportExportDescription.PW_WORKDIR) ||
                     !base.IsFileSupported (filename))
                 return false;
 

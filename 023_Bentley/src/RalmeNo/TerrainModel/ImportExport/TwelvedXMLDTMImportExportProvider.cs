@@ -166,7 +166,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             {
             // PW_WORKDIR identifiers are not real paths, so they are rejected before any file
             // access.
-            if (    filename.StartsWith(PW_WORKDIR) ||
+            if (    filename.StartsWith(DTMImportExportDescription.PW_WORKDIR) ||
                     !base.IsFileSupported (filename))
                 return false;
 

@@ -1,0 +1,34 @@
+// Stand-in for the host's lightweight bool property type (Bentley.ECObjects.Lightweight.LightweightBooleanType): values read
+// and written by the delegates it is made with.
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.ECObjects.Lightweight
+{
+    public class LightweightBooleanType : LightweightType
+    {
+        public delegate bool ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+
+        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, bool value);
+
+        private readonly ValueDelegate getter;
+        private readonly SetDelegate setter;
+
+        public LightweightBooleanType(ValueDelegate getter, SetDelegate setter)
+            : base("boolean")
+        {
+            this.getter = getter;
+            this.setter = setter;
+        }
+
+        internal override object GetValue(object instanceData, object propertyData, IECPropertyValue propVal)
+        {
+            return getter(instanceData, propertyData, -1, propVal);
+        }
+
+        internal override void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value)
+        {
+            if (setter != null)
+                setter(instanceData, propertyData, -1, propVal, value is string ? bool.Parse((string)value) : System.Convert.ToBoolean(value, System.Globalization.CultureInfo.InvariantCulture));
+        }
+    }
+}

@@ -1,0 +1,22 @@
+// Stand-in for the host's lightweight class (Bentley.ECObjects.Lightweight.LightweightClass): an EC class whose
+// instances keep no values of their own but read and write an object of the caller's through its properties' types.
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+using Bentley.Host.EC;
+
+namespace Bentley.ECObjects.Lightweight
+{
+    public class LightweightClass : ECClass
+    {
+        public LightweightClass(string name)
+            : base(name)
+        {
+        }
+
+        /// <summary>An instance over the given object.</summary>
+        public IECInstance CreateInstance(object instanceData)
+        {
+            return new HostLightweightInstance(this, instanceData);
+        }
+    }
+}

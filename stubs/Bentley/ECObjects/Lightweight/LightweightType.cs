@@ -1,0 +1,24 @@
+// Stand-in for the host's lightweight property type (Bentley.ECObjects.Lightweight.LightweightType): a value type whose
+// values are read and written by delegates on the instance's own data (LightweightClass.CreateInstance).
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.ECObjects.Lightweight
+{
+    public abstract class LightweightType : IECType
+    {
+        protected LightweightType(string name)
+        {
+            Name = name;
+        }
+
+        public string Name { get; }
+
+        /// <summary>Asked before a value is read; null means never null.</summary>
+        public IsNullDelegate IsNullDelegate { get; set; }
+
+        internal abstract object GetValue(object instanceData, object propertyData, IECPropertyValue propVal);
+
+        internal abstract void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value);
+    }
+}

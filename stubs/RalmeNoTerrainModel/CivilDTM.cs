@@ -1,0 +1,18 @@
+// Stand-in for the civil engine's terrain helpers (Bentley.RalmeNo.TerrainModel.CivilDTM): the members the parts call,
+// done with 032's DTM (whose terrain work is native and cannot run here).
+using Bentley.GeometryNET;
+using Bentley.TerrainModelNET;
+
+namespace Bentley.RalmeNo.TerrainModel
+{
+    public static class CivilDTM
+    {
+        /// <summary>A copy of the terrain with every coordinate transformed; the terrain itself is left as it is.</summary>
+        public static DTM GetTransformedDTM(DTM dtm, DTransform3d transform)
+        {
+            DTM copy = dtm.Clone();
+            copy.Transform(transform);
+            return copy;
+        }
+    }
+}
