@@ -55,6 +55,17 @@ namespace Autodesk.Civil.DatabaseServices
         public void StationOffset(double easting, double northing, double tolerance, ref double station, ref double offset) =>
             StationOffset(easting, northing, ref station, ref offset);
 
+        /// <summary>The station as text, "12+34.56" (hundreds, then the rest to two places); the stand-in's
+        /// alignment has no station equations.</summary>
+        public string GetStationStringWithEquations(double rawStation)
+        {
+            double r = Math.Round(rawStation, 2);
+            string sign = r < 0 ? "-" : "";
+            r = Math.Abs(r);
+            double hundreds = Math.Floor(r / 100);
+            return sign + hundreds.ToString(CultureInfo.InvariantCulture) + "+" + (r - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
+
         /// <summary>The cross slope of a segment at the station; the host's error when the alignment gives none for it.</summary>
         public double GetCrossSlopeAtStation(double station, SuperelevationCrossSegmentType type, bool interpolate)
         {
