@@ -10,6 +10,8 @@ using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;  
 using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.GeometryNET;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
 using Bentley.MstnPlatformNET;
 using Bentley.Interop.MicroStationDGN;
 using static Bentley.MstnPlatformNET.InteropServices.Utilities;
