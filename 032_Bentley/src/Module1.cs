@@ -306,4 +306,24 @@ internal class Module1
   [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
   [SuppressUnmanagedCodeSecurity]
   internal static extern unsafe DTMStatusInt transformDtm(BcDTM* dtm, DTransform3d* transform);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe IntPtr createSideSlopeTable(int direction, int cornerOption, int strokeCornerOption, double cornerStroke, double pointTolerance, long startCode, long endCode);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt addSideSlopeRadial(IntPtr table, int kind, DPoint3d point, int radialOption, int cutFillOption, BcDTM* surface, double cutSlope, double fillSlope, double value);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt calculateSideSlopes(IntPtr table, Func<IntPtr, object, bool> resultBrowser, object oArg);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe void deleteSideSlopeTable(IntPtr table);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int createPond(DPoint3d* points, int numPoints, double sideSlope, double freeBoard, int designMethod, int target, double targetElevation, double targetVolume, BcDTM** dtm);
 }
