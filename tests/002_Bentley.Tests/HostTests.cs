@@ -50,6 +50,34 @@ namespace Bentley.RalmeNo.Tests
         }
 
         [Fact]
+        public void InDebugModeTheDialogLetsTheUserContinueOrAbort()
+        {
+            ExceptionManager manager = ExceptionManager.Instance;
+            manager.ForceDebugMode();
+            try
+            {
+                using (ModalDriver driver = new ModalDriver().OnMessageBox(text => text.Contains("first failure") ? DialogResult.OK : DialogResult.Cancel))
+                {
+                    manager.ForceDisplayNextDebugWarningDialog();
+                    int continued = manager.ManagedCallBack<int>(() => { throw new InvalidOperationException("first failure"); }, null, -1);
+                    Assert.Equal(-1, continued);
+
+                    // Cancel in the dialog ends the callback: the exception goes on to the caller.
+                    InvalidOperationException aborted = Assert.Throws<InvalidOperationException>(() =>
+                        manager.ManagedCallBack<int>(() => { throw new InvalidOperationException("second failure"); }, null, -2));
+                    Assert.Equal("second failure", aborted.Message);
+                    Assert.Equal(2, driver.Messages.Count);
+                    Assert.Contains("This dialog box is displayed in DEBUG mode only.", driver.Messages[0]);
+                }
+            }
+            finally
+            {
+                manager.ForceReleaseMode();
+            }
+            Assert.True(!manager.InDebugMode);
+        }
+
+        [Fact]
         public void AVoidCallBackRunsItsMethodAndSwallowsTheFailure()
         {
             bool ran = false;
@@ -72,7 +100,7 @@ namespace Bentley.RalmeNo.Tests
             logger.Unindent();
             logger.LogObject("value", 42);
 
-            string[] lines = output.ToString().Replace("\r", "").TrimEnd('\n').Split('\n');
+            string[] lines = Array.FindAll(output.ToString().Replace("\r", "").Split('\n'), l => l.StartsWith("[Civil.Test]"));
             Assert.Equal(new[]
             {
                 "[Civil.Test] LOG_DEBUG + start",

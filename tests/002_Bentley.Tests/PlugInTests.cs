@@ -85,6 +85,8 @@ namespace Bentley.RalmeNo.Tests
         }
     }
 
+    // Plug-ins are logged through the host's output, which the host tests capture: run with them, one at a time.
+    [Collection("host output")]
     public class PlugInTests
     {
         private static string TestFolder
