@@ -65,6 +65,39 @@ namespace PELTELIN.CADD.Common
         }
 
         /// <summary>
+        /// The sheet components (sheet-set subsets) a project's sheets are filed under, with the reference ids their
+        /// plot file names begin with.
+        /// </summary>
+        public static ComponentsXMLData GetDefaultSheetComponents()
+        {
+            string[,] components =
+            {
+                { "0", "Primary Component" }, { "1", "Roadway Plans" }, { "2", "Signing and Pavement Marking Plans" },
+                { "3", "Signalization Plans" }, { "4", "Intelligent Transportation System (ITS) Plans" }, { "5", "Lighting Plans" },
+                { "6", "Landscape Plans" }, { "7", "Architectural Plans" }, { "8", "Structures Plans" },
+                { "9", "Utility Joint Participation Agreement Plans" }, { "10", "Right of Way Maps" }, { "99", "Unknown" },
+            };
+            ComponentsXMLData data = new ComponentsXMLData();
+            for (int i = 0; i < components.GetLength(0); i++)
+                data.ComponentsList.Add(new ComponentsXMLData.ComponentData { ReferrenceId = components[i, 0], ComponentName = components[i, 1], DefaultPrefix = "" });
+            return data;
+        }
+
+        /// <summary>
+        /// A project folder holds, in its _meta_info folder, projectId.xml and manifest.xml, or a
+        /// ProjectProperties*.xml file.
+        /// </summary>
+        public static bool IsValidProjectStructure(string projectRoot)
+        {
+            string metaInfo = Path.Combine(projectRoot, "_meta_info");
+            if (!Directory.Exists(metaInfo))
+                return false;
+            if (File.Exists(Path.Combine(metaInfo, "projectId.xml")) && File.Exists(Path.Combine(metaInfo, "manifest.xml")))
+                return true;
+            return Directory.GetFiles(metaInfo, "ProjectProperties*.xml").Length > 0;
+        }
+
+        /// <summary>
         /// SHA-1 of the file's bytes, as upper-case hex pairs joined by dashes.
         /// </summary>
         public static string GetFormattedSHA1HashCode(string filePath)

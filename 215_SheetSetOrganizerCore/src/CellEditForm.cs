@@ -1,6 +1,5 @@
 using PELTELIN.CADD.Common.Core;
-using PELTELIN.CADD.Reports.Core.FileAccess;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
@@ -18,7 +17,7 @@ namespace SheetSetOrganizerCore
 		/// </summary>
 		private List<CountyData> counties = Counties.GetCounties();
 
-		private XML_Data_Classes.ComponentsXMLData sheetComponents = Utilities.GetDefaultSheetComponents();
+		private PELTELIN.CADD.Common.ComponentsXMLData sheetComponents = Utilities.GetDefaultSheetComponents();
 
 		/// <summary>
 		/// The label text picks the editor: exact matches of "Component Name:" or "County1:" to
@@ -44,7 +43,7 @@ namespace SheetSetOrganizerCore
 				comboBoxCounties2.Visible = false;
 				comboBoxCounties3.Visible = false;
 
-				foreach (XML_Data_Classes.ComponentsXMLData.ComponentData comp in sheetComponents.ComponentsList)
+				foreach (PELTELIN.CADD.Common.ComponentsXMLData.ComponentData comp in sheetComponents.ComponentsList)
 				{
 					comboBoxComponents.Items.Add(comp.ComponentName);
 				}
@@ -149,11 +148,11 @@ namespace SheetSetOrganizerCore
 				}
 				else
 				{
-					// Every selected row must be bound to a BRIRINIX_SheetData, or the cast
+					// Every selected row must be bound to a ECSO_SheetData, or the cast
 					// throws.
 					foreach (DataGridViewRow selectedRows in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
 					{
-						BRIRINIX_SheetData sheetData = (BRIRINIX_SheetData)selectedRows.DataBoundItem;
+						ECSO_SheetData sheetData = (ECSO_SheetData)selectedRows.DataBoundItem;
 						sheetData.ComponentName = comboBoxComponents.Text;
 					}
 					// Component changes go through the main form's plot-file update and tree icon
@@ -176,7 +175,7 @@ namespace SheetSetOrganizerCore
 				{
 					foreach (DataGridViewRow selectedRows in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
 					{
-						BRIRINIX_SheetData sheetData = (BRIRINIX_SheetData)selectedRows.DataBoundItem;
+						ECSO_SheetData sheetData = (ECSO_SheetData)selectedRows.DataBoundItem;
 						sheetData.County1 = comboBoxCounties1.Text;
 						// With no selected rows the save controls keep their previous state.
 						SheetSetOrganizerCore.mainForm.btnSaveChanges.Enabled = true;
@@ -197,7 +196,7 @@ namespace SheetSetOrganizerCore
 				{
 					foreach (DataGridViewRow selectedRows in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
 					{
-						BRIRINIX_SheetData sheetData = (BRIRINIX_SheetData)selectedRows.DataBoundItem;
+						ECSO_SheetData sheetData = (ECSO_SheetData)selectedRows.DataBoundItem;
 						sheetData.County2 = comboBoxCounties2.Text;
 						SheetSetOrganizerCore.mainForm.btnSaveChanges.Enabled = true;
 						SheetSetOrganizerCore.mainForm.saveChangesToolStripMenuItem.Enabled = true;
@@ -217,7 +216,7 @@ namespace SheetSetOrganizerCore
 				{
 					foreach (DataGridViewRow selectedRows in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
 					{
-						BRIRINIX_SheetData sheetData = (BRIRINIX_SheetData)selectedRows.DataBoundItem;
+						ECSO_SheetData sheetData = (ECSO_SheetData)selectedRows.DataBoundItem;
 						sheetData.County3 = comboBoxCounties3.Text;
 						SheetSetOrganizerCore.mainForm.btnSaveChanges.Enabled = true;
 						SheetSetOrganizerCore.mainForm.saveChangesToolStripMenuItem.Enabled = true;
@@ -232,7 +231,7 @@ namespace SheetSetOrganizerCore
 			{
 				foreach (DataGridViewRow selectedRows in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
 				{
-					var sheetData = (BRIRINIX_SheetData)selectedRows.DataBoundItem;
+					var sheetData = (ECSO_SheetData)selectedRows.DataBoundItem;
 
 					foreach (DataGridViewCell cell in selectedRows.Cells)
 					{

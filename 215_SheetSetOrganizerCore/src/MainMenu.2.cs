@@ -2,7 +2,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using PELTELIN.CADD.Common.Core;
 using PELTELIN.CADD.Reports.Core;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

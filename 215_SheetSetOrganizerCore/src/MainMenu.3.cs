@@ -4,7 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 
 namespace SheetSetOrganizerCore
 {

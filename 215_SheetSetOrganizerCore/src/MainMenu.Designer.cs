@@ -1,7 +1,8 @@
-using PELTELIN.CADD.Common.Core.XML_Data_Classes;
+using PELTELIN.CADD.Common;
 using Microsoft.Win32;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
+using CountyData = PELTELIN.CADD.Common.Core.CountyData;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
@@ -9,7 +10,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
-using static SheetSetOrganizerCoreData.ECSO_ProjectData;
+using static PELTELIN.CADD.Civil3D.Core.ECSO_ProjectData;
 
 namespace SheetSetOrganizerCore
 {

@@ -4,9 +4,9 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Linq;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 
-using ComponentsXMLData = PELTELIN.CADD.Common.Core.XML_Data_Classes.ComponentsXMLData;
+using ComponentsXMLData = PELTELIN.CADD.Common.ComponentsXMLData;
 
 namespace SheetSetOrganizerCore
 {
@@ -560,7 +560,7 @@ namespace SheetSetOrganizerCore
             ComponentsXMLData defaultSheetComponents = PELTELIN.CADD.Common.Core.Utilities.GetDefaultSheetComponents();
             treeViewComponents.Nodes.Clear();
 
-            foreach (PELTELIN.CADD.Common.Core.XML_Data_Classes.ComponentsXMLData.ComponentData component in defaultSheetComponents.ComponentsList)
+            foreach (PELTELIN.CADD.Common.ComponentsXMLData.ComponentData component in defaultSheetComponents.ComponentsList)
             {
                 TreeNode componentNode = new TreeNode(component.ComponentName);
                 projectNode.Nodes.Add(componentNode);

@@ -2,8 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
-using PELTELIN.CADD.Common.Core.XML_Data_Classes;
+using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Common.Core;
+using Utilities = PELTELIN.CADD.Common.Core.Utilities;
 using System.Resources;
 using System.Linq;
 
@@ -12,14 +13,14 @@ namespace SheetSetOrganizerCore
 {
     public partial class MultiEditForm : Form
     {
-        List<SheetSetOrganizerCoreData.BRIRINIX_SheetData> selectedRowSheetDataList = new List<SheetSetOrganizerCoreData.BRIRINIX_SheetData>();
+        List<PELTELIN.CADD.Civil3D.Core.ECSO_SheetData> selectedRowSheetDataList = new List<PELTELIN.CADD.Civil3D.Core.ECSO_SheetData>();
         /// <summary>
         /// Template behind the custom properties grid. One set of values is meant for all selected
         /// sheets, so it holds no sheet's own data.
         /// </summary>
-        SheetSetOrganizerCoreData.BRIRINIX_SheetData tempSheetData = new SheetSetOrganizerCoreData.BRIRINIX_SheetData();
+        PELTELIN.CADD.Civil3D.Core.ECSO_SheetData tempSheetData = new PELTELIN.CADD.Civil3D.Core.ECSO_SheetData();
 
-        public MultiEditForm(List<SheetSetOrganizerCoreData.BRIRINIX_SheetData> selectedRowSheetDataListIn)
+        public MultiEditForm(List<PELTELIN.CADD.Civil3D.Core.ECSO_SheetData> selectedRowSheetDataListIn)
         {
             InitializeComponent();
             // Keeps the caller's list by reference, not a copy, so Apply changes the same sheet
@@ -141,7 +142,7 @@ namespace SheetSetOrganizerCore
         // this method is the first iteration of creating a new revision entry for multiple selected sheets
         private void PopulateRevisionsDataGridView()
         {
-            SheetSetOrganizerCoreData.BRIRINIX_RevisionData revData = new SheetSetOrganizerCoreData.BRIRINIX_RevisionData();
+            PELTELIN.CADD.Civil3D.Core.ECSO_RevisionData revData = new PELTELIN.CADD.Civil3D.Core.ECSO_RevisionData();
             tempSheetData.RevisionDataList.Add(revData);
         }
 
@@ -149,9 +150,9 @@ namespace SheetSetOrganizerCore
         {
 
             // only need one custom property to populate the dgv as we are setting all sheets to a single value
-            foreach (SheetSetOrganizerCoreData.BRIRINIX_CustomPropertyBagData customPropertyBagData in selectedRowSheetDataList[0].CustomPropertyBagDataList)
+            foreach (PELTELIN.CADD.Civil3D.Core.ECSO_CustomPropertyBagData customPropertyBagData in selectedRowSheetDataList[0].CustomPropertyBagDataList)
             {
-                SheetSetOrganizerCoreData.BRIRINIX_CustomPropertyBagData tempCustomPropertyBagData = new SheetSetOrganizerCoreData.BRIRINIX_CustomPropertyBagData();
+                PELTELIN.CADD.Civil3D.Core.ECSO_CustomPropertyBagData tempCustomPropertyBagData = new PELTELIN.CADD.Civil3D.Core.ECSO_CustomPropertyBagData();
                 tempCustomPropertyBagData.Name = customPropertyBagData.Name;
                 // Blank so the grid opens empty instead of showing the first sheet's values.
                 tempCustomPropertyBagData.Value = "";
@@ -367,7 +368,7 @@ namespace SheetSetOrganizerCore
         private void btnApply_Click(object sender, EventArgs e)
         {
             bool componentEdited = false;
-            foreach (SheetSetOrganizerCoreData.BRIRINIX_SheetData sheetData in selectedRowSheetDataList)
+            foreach (PELTELIN.CADD.Civil3D.Core.ECSO_SheetData sheetData in selectedRowSheetDataList)
             {
                 // An unticked field keeps each sheet's own value. A ticked field with empty text
                 // writes an empty string to every sheet.

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System.IO;
 using System.ComponentModel;
 using PELTELIN.CADD.Reports.Core;

@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 
 namespace SheetSetOrganizerCore
 {
@@ -304,7 +304,7 @@ namespace SheetSetOrganizerCore
         private System.Windows.Forms.TextBox txtExampleFormat;
         private System.Windows.Forms.Button btnCancel;
         private System.Windows.Forms.Button btnReNumber;
-        private List<BRIRINIX_SheetData> selectedSheetDataList = new List<BRIRINIX_SheetData>();
+        private List<ECSO_SheetData> selectedSheetDataList = new List<ECSO_SheetData>();
         private System.Windows.Forms.TextBox txtNumSheets;
         private System.Windows.Forms.GroupBox groupBox1;
         private System.Windows.Forms.Label label7;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 
 namespace SheetSetOrganizerCore
 {
@@ -11,11 +11,11 @@ namespace SheetSetOrganizerCore
         {
             this.InitializeComponent();
 
-            BRIRINIX_SheetData bririnixSheet = new BRIRINIX_SheetData();
+            ECSO_SheetData bririnixSheet = new ECSO_SheetData();
 
             foreach (DataGridViewRow row in SheetSetOrganizerCore.mainForm.dataGridViewSheets.SelectedRows)
             {
-                 bririnixSheet = (BRIRINIX_SheetData)row.DataBoundItem;  
+                 bririnixSheet = (ECSO_SheetData)row.DataBoundItem;  
                 selectedSheetDataList.Add(bririnixSheet);
             }
 

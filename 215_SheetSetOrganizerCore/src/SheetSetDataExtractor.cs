@@ -1,6 +1,6 @@
 using Autodesk.AutoCAD.ApplicationServices;
 using AutoCAD = Autodesk.AutoCAD.Interop;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -1,9 +1,9 @@
 using Autodesk.AutoCAD.Interop;
 using Autodesk.AutoCAD.Interop.Common;
-using PELTELIN.CADD.Common.Core.File_Processor;
-using PELTELIN.CADD.Common.Core.XML_Data_Classes;
+using PELTELIN.CADD.Common.Xml;
+using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Reports.Core;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.IO;
 using System.Linq;

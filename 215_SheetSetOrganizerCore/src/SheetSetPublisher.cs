@@ -3,7 +3,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.PlottingServices;
 using Autodesk.AutoCAD.Runtime;
-using SheetSetOrganizerCoreData;
+using PELTELIN.CADD.Civil3D.Core;
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;

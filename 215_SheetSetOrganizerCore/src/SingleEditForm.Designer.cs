@@ -123,7 +123,7 @@ namespace SheetSetOrganizerCore
             // 
             // eCSORevisionDataBindingSource
             // 
-            eCSORevisionDataBindingSource.DataSource = typeof(SheetSetOrganizerCoreData.ECSO_RevisionData);
+            eCSORevisionDataBindingSource.DataSource = typeof(PELTELIN.CADD.Civil3D.Core.ECSO_RevisionData);
             // 
             // lblObsolete
             // 

@@ -1,17 +1,18 @@
 using System;
+using CountyData = PELTELIN.CADD.Common.Core.CountyData;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using static PELTELIN.CADD.Common.Core.XML_Data_Classes.ComponentsXMLData;
+using static PELTELIN.CADD.Common.ComponentsXMLData;
 
 namespace SheetSetOrganizerCore
 {
     public partial class SingleEditForm : Form
     {
-        private SheetSetOrganizerCoreData.ECSO_SheetData selectedRowSheetData = new SheetSetOrganizerCoreData.ECSO_SheetData();
+        private PELTELIN.CADD.Civil3D.Core.ECSO_SheetData selectedRowSheetData = new PELTELIN.CADD.Civil3D.Core.ECSO_SheetData();
         private bool isFormLoaded = false;
 
-        public SingleEditForm(SheetSetOrganizerCoreData.ECSO_SheetData selectedRowSheetDataIn)
+        public SingleEditForm(PELTELIN.CADD.Civil3D.Core.ECSO_SheetData selectedRowSheetDataIn)
         {
             InitializeComponent();
             // Apply writes every field back into this instance.
@@ -30,9 +31,9 @@ namespace SheetSetOrganizerCore
                this.comboBoxCounties3.Items.Add(countyData.Name);
             }
 
-            PELTELIN.CADD.Common.Core.XML_Data_Classes.ComponentsXMLData components = PELTELIN.CADD.Common.Core.Utilities.GetDefaultSheetComponents();	
+            PELTELIN.CADD.Common.ComponentsXMLData components = PELTELIN.CADD.Common.Core.Utilities.GetDefaultSheetComponents();	
 
-            foreach (PELTELIN.CADD.Common.Core.XML_Data_Classes.ComponentsXMLData.ComponentData componentData in components.ComponentsList)
+            foreach (PELTELIN.CADD.Common.ComponentsXMLData.ComponentData componentData in components.ComponentsList)
             {
                 comboBoxComponents.Items.Add(componentData.ComponentName);
             }

@@ -10,6 +10,16 @@ namespace PELTELIN.CADD.Common.Core
             return PELTELIN.CADD.Common.Utilities.GetFormattedSHA1HashCode(filePath);
         }
 
+        public static ComponentsXMLData GetDefaultSheetComponents()
+        {
+            return PELTELIN.CADD.Common.Utilities.GetDefaultSheetComponents();
+        }
+
+        public static bool IsValidProjectStructure(string projectRoot)
+        {
+            return PELTELIN.CADD.Common.Utilities.IsValidProjectStructure(projectRoot);
+        }
+
         public static string ReadFromLocalMachineRegistry(string keyPath, string valueName)
         {
             return PELTELIN.CADD.Common.Utilities.ReadFromLocalMachineRegistry(keyPath, valueName);

@@ -1,0 +1,8 @@
+// Sheet-set stand-in (stubs/AcSm): the embedded interop type Autodesk.AutoCAD.Interop.AcSmSheetSetMgrClass (the manager's coclass),
+// compiled into the part (215) that names it.
+namespace Autodesk.AutoCAD.Interop
+{
+    public class AcSmSheetSetMgrClass : AcSmSheetSetMgr
+    {
+    }
+}
