@@ -2,6 +2,7 @@ using System;
 using System.IO;
 // PELTELIN namespaces
 using PELTELIN.CADD.Civil3D;
+using PELTELIN.CADD.Civil3D.Core;
 using PELTELIN.CADD.Civil3D.Connector;
 using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Common.Xml;

@@ -16,7 +16,7 @@ namespace CreateProject
         /// separator, so it must end with a backslash for names like "name.cfg" to land inside the
         /// folder.
         /// </summary>
-        private static string worksetsDirectory = PELTELINConnectEnvironment.WorksetsDirectoryReg;
+        private static string worksetsDirectory = PELTELINConnect2026Environment.WorksetsDirectoryReg;
 
         /// <summary>
         /// Create a MicroStation Connect workset at the passed in directory.
@@ -25,7 +25,7 @@ namespace CreateProject
         /// <returns></returns>
         public static void CreateConnectProject(String projectDirectoryPath)
         {
-            String microstationProjectPath = PELTELINConnectEnvironment.WorksetsTemplateDirectory;
+            String microstationProjectPath = PELTELINConnect2026Environment.WorksetsTemplateDirectory;
             System.IO.Directory.CreateDirectory(projectDirectoryPath);
             FileUtilities.CopyDirectory(microstationProjectPath, projectDirectoryPath, true);
 

@@ -157,6 +157,26 @@ namespace Bentley.Interop.MicroStationDGN
             };
         }
 
+        /// <summary>Whether the host window shows (an automation client hides it); the stand-in has no window.</summary>
+        public bool Visible { get; set; } = true;
+
+        /// <summary>Ends the automation session: the active design file is closed.</summary>
+        public void Quit()
+        {
+            HostRuntime.Activate(null);
+            HostRuntime.Print("Quit");
+        }
+
+        global::MicroStationDGN.DesignFile global::MicroStationDGN._Application.OpenDesignFile(string DesignFileName, bool ReadOnly, global::MicroStationDGN.MsdV7Action V7Action)
+        {
+            return OpenDesignFile(DesignFileName, ReadOnly);
+        }
+
+        global::MicroStationDGN.PropertyHandler global::MicroStationDGN._Application.CreatePropertyHandler(object Object)
+        {
+            return CreatePropertyHandler(Object);
+        }
+
         public ModelReference ActiveModelReference
         {
             get { return HostRuntime.ActiveModel == null ? null : new ModelReference(HostRuntime.ActiveModel); }

@@ -1,15 +1,16 @@
 // Stand-in for the host's COM property reader (Bentley.Interop.MicroStationDGN.PropertyHandler). For a design file it
 // knows the access strings FileSize (bytes on disk), DesignRevisionCount, OriginalFileFormat, Levels, LevelsUsed and
-// Models (counts), all read from the stand-in's DesignData.
+// Models (counts), all read from the stand-in's DesignData, and the file's further properties (set with setValue).
 using System.IO;
 using System.Linq;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class PropertyHandler
+    public class PropertyHandler : global::MicroStationDGN.PropertyHandler
     {
         private readonly object target;
         private object selected;
+        private string fileProperty;
 
         internal PropertyHandler(object target)
         {
@@ -19,6 +20,7 @@ namespace Bentley.Interop.MicroStationDGN
         public bool SelectByAccessString(string AccessString)
         {
             selected = null;
+            fileProperty = null;
             DesignFile file = target as DesignFile;
             if (file == null)
                 return false;
@@ -44,9 +46,27 @@ namespace Bentley.Interop.MicroStationDGN
                     selected = file.Data.Models.Count;
                     break;
                 default:
-                    return false;
+                    // A further property of the file (a work set's description, numbers, names, ...).
+                    string value;
+                    if (!file.Data.Properties.TryGetValue(AccessString, out value))
+                        return false;
+                    fileProperty = AccessString;
+                    selected = value;
+                    break;
             }
             return true;
+        }
+
+        /// <summary>Sets the selected further property of the design file and writes the file.</summary>
+        public void setValue(object Value)
+        {
+            DesignFile file = target as DesignFile;
+            if (file == null || fileProperty == null)
+                throw new System.InvalidOperationException("No file property selected");
+            file.Data.Properties[fileProperty] = System.Convert.ToString(Value, System.Globalization.CultureInfo.InvariantCulture);
+            selected = Value;
+            if (file.Data.Path != null)
+                Bentley.Host.DesignFileFormat.Save(file.Data, file.Data.Path);
         }
 
         public object GetValue()
