@@ -82,7 +82,9 @@ namespace PELTELIN.CADD.Civil3D.Tests
             Assert.Empty(errors.PlotSheetErrorDataList);
             Assert.Equal(new[] { "1_ROADWAY_PLANS.pdf", "2_ROADWAY_PLANS.pdf" },
                 Directory.GetFiles(Path.Combine(work.Dir, "out")).Select(Path.GetFileName).OrderBy(f => f).ToArray());
-            Assert.Equal("PAGE 1 ROADWAY PLANS | ANSI_B_(11.00_x_17.00_Inches)", File.ReadAllLines(Path.Combine(work.Dir, "out", "1_ROADWAY_PLANS.pdf"))[2]);
+            string pdf = File.ReadAllText(Path.Combine(work.Dir, "out", "1_ROADWAY_PLANS.pdf"));
+            Assert.StartsWith("%PDF", pdf);
+            Assert.Contains(@"(PAGE 1 ROADWAY PLANS | ANSI_B_\(11.00_x_17.00_Inches\))", pdf);
             // The drawing is closed again, unsaved.
             Assert.Empty(Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Cast<object>());
         }

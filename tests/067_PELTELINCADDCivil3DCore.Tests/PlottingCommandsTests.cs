@@ -112,8 +112,9 @@ namespace PELTELIN.CADD.Civil3D.Core.Tests
 
             Run("NETLOAD " + Plugin, "plotLayouts", "", "");
 
-            Assert.Equal("PAGE 1 ROADWAY PLANS | ANSI_B_(11.00_x_17.00_Inches)", File.ReadAllLines(plans + "1.pdf")[2]);
-            Assert.Equal("PAGE 2 ROADWAY PLANS | ANSI_B_(11.00_x_17.00_Inches)", File.ReadAllLines(plans + "2.pdf")[2]);
+            Assert.StartsWith("%PDF", File.ReadAllText(plans + "1.pdf"));
+            Assert.Contains(@"(PAGE 1 ROADWAY PLANS | ANSI_B_\(11.00_x_17.00_Inches\))", File.ReadAllText(plans + "1.pdf"));
+            Assert.Contains(@"(PAGE 2 ROADWAY PLANS | ANSI_B_\(11.00_x_17.00_Inches\))", File.ReadAllText(plans + "2.pdf"));
             // The layout the list does not name is skipped.
             Assert.Equal(2, Directory.GetFiles(Path.GetDirectoryName(plans), "*.pdf").Length);
             // The drawing is closed without saving.
