@@ -270,9 +270,9 @@ namespace SheetSetOrganizerCore
             County1 = ComboColumn("County1", "County1");
             County2 = ComboColumn("County2", "County2");
             County3 = ComboColumn("County3", "County3");
-            RoadNumber = TextColumn("RoadNumber", "Road Number", false);
+            RoadNumber = TextColumn("RoadNumber", "Road #", false);
             ProjectDescription = TextColumn("ProjectDescription", "Project Description", false);
-            StructProjectName = TextColumn("StructProjectName", "Struct. Project Name", false);
+            StructProjectName = TextColumn("StructProjectName", "Structures Project Name", false);
             DstFilePath = TextColumn("DstFilePath", "Sheet Set File", true);
             DwgFilePath = TextColumn("DwgFilePath", "Drawing File", true);
             DesignedBy = TextColumn("DesignedBy", "Designed By", false);

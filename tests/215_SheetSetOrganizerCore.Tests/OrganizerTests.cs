@@ -9,20 +9,136 @@ using Xunit;
 
 namespace SheetSetOrganizerCore.Tests
 {
+    /// <summary>The organizer window the SheetSetOrganizerCore command opens (through acad's dispatch), driven by its
+    /// own handlers; its dialogs and message boxes are answered by acad's ModalDriver.</summary>
     public class OrganizerTests : IDisposable
     {
         private readonly Organizer organizer = new Organizer();
 
         public void Dispose() => organizer.Dispose();
 
+        private static T F<T>(object form, string name) => ModalDriver.Field<T>(form, name);
+
         [Fact]
-        public void OpenProject_ListsSheetSetsAndSubsets()
+        public void OpenProject_ListsSheetSetsAndComponents()
         {
             using (var driver = organizer.Open())
             {
-                var list = ModalDriver.Field<ListView>(organizer.Form, "listViewDSTFiles");
+                var list = F<ListView>(organizer.Form, "listViewDSTFiles");
                 Assert.Equal(new[] { "Roadway" }, list.Items.Cast<ListViewItem>().Select(i => i.Text));
+                var tree = F<TreeView>(organizer.Form, "treeViewComponents");
+                Assert.Equal(organizer.Root, tree.Nodes[0].Text);
+                Assert.Contains("Roadway Plans", tree.Nodes[0].Nodes.Cast<TreeNode>().Select(n => n.Text));
                 Assert.Contains(driver.Messages, m => m.Contains("Successfully Loaded"));
+            }
+        }
+
+        [Fact]
+        public void OpenProject_WithoutMetaInfo_ReportsAnInvalidStructure()
+        {
+            Directory.Delete(Path.Combine(organizer.Root, "_meta_info"), true);
+
+            using (var driver = organizer.Open())
+            {
+                Assert.Contains(driver.Messages, m => m.StartsWith("Invalid Project Structure!"));
+                Assert.Empty(F<ListView>(organizer.Form, "listViewDSTFiles").Items);
+            }
+        }
+
+        [Fact]
+        public void SheetSetSelection_ShowsTheSheetsOfTheCheckedSets()
+        {
+            using (organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                Assert.Equal(new[] { "1", "2", "3" }, organizer.Rows.Select(r => r.SheetNumber).OrderBy(n => n));
+
+                ModalDriver.Call(organizer.Form, "btnDeselectAllSheetSets_Click", null, EventArgs.Empty);
+                Assert.Empty(organizer.Rows);
+
+                ModalDriver.Call(organizer.Form, "btnInvertSheetSetSelection_Click", null, EventArgs.Empty);
+                Assert.Equal(3, organizer.Rows.Count);
+            }
+        }
+
+        [Fact]
+        public void SheetSelection_SelectsDeselectsAndInverts()
+        {
+            using (organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                var label = F<Label>(organizer.Form, "lblSheetsSelectedTotal");
+
+                ModalDriver.Call(organizer.Form, "btnSelectAllSheets_Click", null, EventArgs.Empty);
+                Assert.Equal(3, organizer.Grid.SelectedRows.Count);
+                ModalDriver.Call(organizer.Form, "btnDeselectAllSheets_Click", null, EventArgs.Empty);
+                Assert.Empty(organizer.Grid.SelectedRows);
+                organizer.Select("1");
+                ModalDriver.Call(organizer.Form, "btnInvertSheetSelection_Click", null, EventArgs.Empty);
+                Assert.Equal(new[] { "2", "3" }, organizer.Grid.SelectedRows.Cast<DataGridViewRow>()
+                    .Select(r => ((PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)r.DataBoundItem).SheetNumber).OrderBy(n => n));
+                Assert.Equal("Sheets Selected: 2", label.Text);
+            }
+        }
+
+        [Fact]
+        public void EditSelectedCells_SetsTheColumnOnEverySelectedSheet()
+        {
+            using (var driver = organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                organizer.Select("1", "2");
+                driver.On<CellEditForm>(f =>
+                {
+                    F<TextBox>(f, "txtValue").Text = "SHEET DESIGNER";
+                    ModalDriver.Call(f, "btnApply_Click", null, EventArgs.Empty);
+                });
+
+                ModalDriver.Call(organizer.Form, "EditSelectedCells", "Designed By");
+
+                var designers = organizer.Rows.OrderBy(r => r.SheetNumber).Select(r => r.DesignedBy).ToList();
+                Assert.Equal(new[] { "SHEET DESIGNER", "SHEET DESIGNER" }, designers.Take(2));
+                Assert.NotEqual("SHEET DESIGNER", designers[2]);
+            }
+        }
+
+        [Fact]
+        public void RenumberAndSave_WritesTheNewNumbersToTheSheetSet()
+        {
+            using (var driver = organizer.Open())
+            {
+                driver.OnMessageBox(text => DialogResult.Yes);
+                organizer.ShowAllSheets();
+                organizer.Select("1", "2");
+                driver.On<ReNumberSheetsForm>(f =>
+                {
+                    F<NumericUpDown>(f, "numericUpDownStarting").Value = 10;
+                    ModalDriver.Call(f, "btnReNumber_Click", null, EventArgs.Empty);
+                });
+
+                ModalDriver.Call(organizer.Form, "reNumberSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.True(organizer.Form.btnSaveChanges.Enabled);
+                ModalDriver.Call(organizer.Form, "btnSaveChanges_Click", null, EventArgs.Empty);
+
+                Assert.True(driver.Messages.Any(m => m.StartsWith("Changes Successfully")), string.Join(" | ", driver.Messages));
+                Assert.Equal(new[] { ("Roadway Plans", "10", "10 KEY SHEET", "KEY SHEET"), ("Roadway Plans", "11", "11 TYPICAL SECTION", "TYPICAL SECTION"), ("Lighting Plans", "3", "3 LIGHTING PLAN", "LIGHTING PLAN") },
+                    organizer.SavedSheets());
+                Assert.False(organizer.Form.btnSaveChanges.Enabled);
+            }
+        }
+
+        [Fact]
+        public void Renumber_SheetsOfDifferentComponents_IsRefused()
+        {
+            using (var driver = organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                organizer.Select("2", "3");
+
+                ModalDriver.Call(organizer.Form, "reNumberSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+
+                Assert.Contains(driver.Messages, m => m.StartsWith("Sheets selected for Re-Numbering Must be contained"));
+                Assert.Equal(new[] { "1", "2", "3" }, organizer.Rows.Select(r => r.SheetNumber).OrderBy(n => n));
             }
         }
     }
