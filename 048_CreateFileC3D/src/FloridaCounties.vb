@@ -16,7 +16,7 @@ Public Class FloridaCounties
         "Dixie", "Gilchrist", "Hamilton", "Lafayette", "Levy", "Madison", "Marion", "Suwannee", "Taylor", "Union", "Bay", "Calhoun", "Escambia", _
         "Franklin", "Gadsden", "Gulf", "Holmes", "Jackson", "Jefferson", "Leon", "Liberty", "Okaloosa", "Santa Rosa", "Wakulla", "Walton", "Washington", _
         "Brevard", "Clay", "Duval", "Flagler", "Nassau", "Orange", "Putnam", "Seminole", "St. Johns", "Volusia", "Indian River", "Broward", "Miami-Dade", "Martin", _
-        "Monroe", "Okeechobee", "Osceola", "Palm Beach", "St.Lucie"}
+        "Monroe", "Okeechobee", "Osceola", "Palm Beach", "St. Lucie"}
 
     Public Sub New()
         Dim cctFL As String = "FL83-EF" 'central calsses
@@ -47,7 +47,8 @@ Public Class FloridaCounties
                         Case "polk", "manatee", "hardee", "desoto", "sarasota", "charlotte", "lee"
                             projCode = wctFL
                     End Select
-                Case "taylor", "madison", "hamilton", "suwannee", "lafayette", "dixie", "baker", "columbia", "union", "bradford", "gilchrist", "alachua"
+                Case "taylor", "madison", "hamilton", "suwannee", "lafayette", "dixie", "baker", "columbia", "union", "bradford", "gilchrist", "alachua",
+                     "levy", "nassau", "duval", "clay", "st. johns", "putnam"
                     'North Central Counties
                     countyNumber = "2"
                     Select Case County.ToLower
@@ -59,7 +60,7 @@ Public Class FloridaCounties
                     'Panhandle counties
                     countyNumber = "3"
                     projCode = nctFL
-                Case "indian river", "st.lucie", "martin", "palm beach", "broward"
+                Case "indian river", "st. lucie", "martin", "palm beach", "broward"
                     'East and West Counties in Treasure Coast
                     countyNumber = "4"
                     projCode = cctFL
@@ -72,7 +73,7 @@ Public Class FloridaCounties
                         Case "marion", "sumter"
                             projCode = wctFL
                     End Select
-                Case "dade", "monroe"
+                Case "miami-dade", "monroe"
                     'Keys
                     countyNumber = "6"
                     projCode = cctFL

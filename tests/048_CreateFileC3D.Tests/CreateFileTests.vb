@@ -155,5 +155,11 @@ Public Class CreateFileTests
         Assert.Equal("Polk", counties.GetCountyNameByNumber("16"))
         Assert.Equal("", counties.GetCountyNameByNumber("sixteen"))
         Assert.Null(counties.GetCountyObjectByName("Nowhere"))
+        ' Every county has its own district, zone and number (none takes the previous county's).
+        Dim clay As County = counties.GetCountyObjectByName("Clay")
+        Assert.Equal({"2", "FL83-NF", "71"}, {clay.District, clay.CoordinateSystem, clay.CountyNumber.ToString()})
+        Assert.Equal("6", counties.GetCountyObjectByName("Miami-Dade").District)
+        Assert.Equal(94, counties.GetCountyObjectByName("St. Lucie").CountyNumber)
+        Assert.Equal(67, counties.Counties.Count)
     End Sub
 End Class
