@@ -141,5 +141,118 @@ namespace SheetSetOrganizerCore.Tests
                 Assert.Equal(new[] { "1", "2", "3" }, organizer.Rows.Select(r => r.SheetNumber).OrderBy(n => n));
             }
         }
+
+        [Fact]
+        public void CreateProjectPdf_PlotsEverySheetAndMergesThem()
+        {
+            string plotters = Path.Combine(organizer.Root, "plotters");
+            Directory.CreateDirectory(plotters);
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plotters", "FDOTPDF.pc3"), Path.Combine(plotters, "FDOTPDF.pc3"));
+            Environment.SetEnvironmentVariable("ACAD_PLOTTERS", plotters);
+            try
+            {
+                using (var driver = organizer.Open())
+                {
+                    ModalDriver.Call(organizer.Form, "btnCreateProjectPdf_Click", null, EventArgs.Empty);
+
+                    Assert.True(driver.Messages.Any(m => m.StartsWith("Project.pdf Successfully Created!")), string.Join(" | ", driver.Messages));
+                    var reader = new iTextSharp.text.pdf.PdfReader(Path.Combine(organizer.Root, "Project.pdf"));
+                    Assert.Equal(3, reader.NumberOfPages);
+                    reader.Close();
+                    // The sheet plots are merged, then deleted.
+                    Assert.Empty(Directory.GetFiles(organizer.Root, "PLANRD*.pdf"));
+                }
+            }
+            finally { Environment.SetEnvironmentVariable("ACAD_PLOTTERS", null); }
+        }
+
+        private string[] Order() => organizer.Form.MasterSheetDataList.Select(r => r.SheetNumber).ToArray();
+
+        [Fact]
+        public void MoveUp_MovesASheetWithinItsComponentOnly()
+        {
+            using (var driver = organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                Assert.Equal(new[] { "1", "2", "3" }, Order());
+
+                organizer.Select("2");
+                ModalDriver.Call(organizer.Form, "moveUpToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Equal(new[] { "2", "1", "3" }, Order());
+
+                organizer.Select("3");
+                ModalDriver.Call(organizer.Form, "moveUpToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Contains(driver.Messages, m => m.StartsWith("Warning: Previous Sheet's Component does Not match"));
+                Assert.Equal(new[] { "2", "1", "3" }, Order());
+            }
+        }
+
+        [Fact]
+        public void Exit_WithUnsavedChanges_AsksAndLeavesTheSheetSetWhenDeclined()
+        {
+            using (var driver = organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                organizer.Select("1", "2");
+                driver.On<ReNumberSheetsForm>(f =>
+                {
+                    F<NumericUpDown>(f, "numericUpDownStarting").Value = 10;
+                    ModalDriver.Call(f, "btnReNumber_Click", null, EventArgs.Empty);
+                });
+                ModalDriver.Call(organizer.Form, "reNumberSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+                driver.OnMessageBox(text => DialogResult.No);
+
+                ModalDriver.Call(organizer.Form, "btnExit_Click", null, EventArgs.Empty);
+
+                Assert.Contains(driver.Messages, m => m.StartsWith("Warning: Unsaved Changes Found!"));
+                Assert.False(organizer.Form.Visible);
+                Assert.Equal(new[] { "1", "2", "3" }, organizer.SavedSheets().Select(s => s.number));
+            }
+        }
+
+        [Fact]
+        public void ColumnChooser_ShowsAndHidesGridColumns()
+        {
+            using (organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                Type selectorType = typeof(MainMenu).Assembly.GetType("SheetSetOrganizer.DataGridViewColumnSelector");
+                object selector = Activator.CreateInstance(selectorType, organizer.Grid);
+                // A click on the grid's top-left header cell opens the chooser (the selector's handler of the grid's
+                // CellMouseClick, called as the grid calls it: this Mono's grid can't raise it for that cell).
+                ModalDriver.Call(selector, "mDataGridView_CellMouseClick", organizer.Grid, new DataGridViewCellMouseEventArgs(-1, -1, 1, 1, new MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)));
+                var menu = F<UserControlMenu>(selector, "pUserControl1");
+                int sheetTitle = organizer.Grid.Columns["SheetTitle"].Index;
+                Assert.True(organizer.Grid.Columns[sheetTitle].Visible);
+
+                // One row a column, 18 pixels high: a click on the SheetTitle row unchecks it.
+                ModalDriver.Call(menu, "UserControlMenu_MouseDown", menu, new MouseEventArgs(MouseButtons.Left, 1, 10, sheetTitle * 18 + 5, 0));
+                Assert.False(organizer.Grid.Columns[sheetTitle].Visible);
+
+                // "Select All" (the first command, below the columns and a separator line) shows every column.
+                int selectAll = (organizer.Grid.Columns.Count + 1) * 18 + 5;
+                ModalDriver.Call(menu, "UserControlMenu_MouseDown", menu, new MouseEventArgs(MouseButtons.Left, 1, 10, selectAll, 0));
+                Assert.True(organizer.Grid.Columns.Cast<DataGridViewColumn>().All(c => c.Visible));
+            }
+        }
+
+        [Fact]
+        public void Save_WithDuplicateSheetNamesInAComponent_IsRefused()
+        {
+            using (var driver = organizer.Open())
+            {
+                driver.OnMessageBox(text => DialogResult.Yes);
+                organizer.ShowAllSheets();
+                var first = organizer.Form.MasterSheetDataList.First(r => r.SheetNumber == "1");
+                var second = organizer.Form.MasterSheetDataList.First(r => r.SheetNumber == "2");
+                second.SheetName = first.SheetName;
+                second.NeedsSaving = true;
+
+                ModalDriver.Call(organizer.Form, "btnSaveChanges_Click", null, EventArgs.Empty);
+
+                Assert.Contains(driver.Messages, m => m.StartsWith("Unable to Save Changes"));
+                Assert.Equal(new[] { "1 KEY SHEET", "2 TYPICAL SECTION", "3 LIGHTING PLAN" }, organizer.SavedSheets().Select(s => s.name));
+            }
+        }
     }
 }
