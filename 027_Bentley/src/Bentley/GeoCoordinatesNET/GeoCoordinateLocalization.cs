@@ -17,5 +17,15 @@ namespace Bentley.GeoCoordinatesNET
                 return key;
             return s_resources.GetString(key) ?? key;
         }
+
+        /// <summary>
+        /// The table's string for the key; null when the table has none (the key is not put in its place).
+        /// </summary>
+        public static string GetLocalizedStringNoSubst(string key)
+        {
+            if (string.IsNullOrEmpty(key))
+                return null;
+            return s_resources.GetString(key);
+        }
     }
 }

@@ -121,6 +121,19 @@ namespace Bentley.Interop
                 FreeNativeStrings();
             }
         }
+
+        /// <summary>
+        /// The UTF-16 copy, made on the first request and kept until Dispose; null for a null string.
+        /// </summary>
+        public unsafe char* Uni()
+        {
+            if (isNull) return null;
+            if (null == nativeUCS2String)
+            {
+                nativeUCS2String = (char*)Marshal.StringToHGlobalUni(managedString).ToPointer();
+            }
+            return nativeUCS2String;
+        }
         #endregion
 
         #region IDisposable methods

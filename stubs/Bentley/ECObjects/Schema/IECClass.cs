@@ -1,11 +1,11 @@
 // Stand-in for the host's EC class (Bentley.ECObjects.Schema.IECClass): named properties, custom attributes, and the
-// instances made from it.
+// instances made from it. A class is also the type of a struct property (its value holds the class's properties).
 using System.Collections.Generic;
 using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Schema
 {
-    public interface IECClass : IEnumerable<IECProperty>
+    public interface IECClass : IEnumerable<IECProperty>, IECType
     {
         string Name { get; }
         string DisplayLabel { get; set; }

@@ -1,5 +1,5 @@
-// Stand-in for the host's EC instance implementation behind IECInstance: one value a property of its class, null until
-// set.
+// Stand-in for the host's EC instance implementation behind IECInstance: one value a property of its class (a primitive
+// value null until set, a struct value, an array value).
 using System;
 using System.Collections.Generic;
 using Bentley.ECObjects.Instance;
@@ -9,7 +9,7 @@ namespace Bentley.Host.EC
 {
     public sealed class HostECInstance : IECInstance
     {
-        private readonly Dictionary<string, HostECPropertyValue> values = new Dictionary<string, HostECPropertyValue>();
+        private readonly Dictionary<string, IECPropertyValue> values = new Dictionary<string, IECPropertyValue>();
 
         public HostECInstance(IECClass ecClass)
         {
@@ -31,13 +31,13 @@ namespace Bentley.Host.EC
 
         public IECPropertyValue GetPropertyValue(string propertyName)
         {
-            HostECPropertyValue value;
+            IECPropertyValue value;
             if (!values.TryGetValue(propertyName, out value))
             {
                 IECProperty property = ClassDefinition[propertyName];
                 if (property == null)
                     return null;
-                value = new HostECPropertyValue(this, property);
+                value = HostECValues.Create(this, property);
                 values.Add(propertyName, value);
             }
             return value;

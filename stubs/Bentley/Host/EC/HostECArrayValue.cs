@@ -1,0 +1,63 @@
+// Stand-in for the host's array value implementation: the values of an array property in order; null until its first
+// value is added.
+using System;
+using System.Collections.Generic;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.Host.EC
+{
+    public sealed class HostECArrayValue : IECArrayValue
+    {
+        private readonly List<IECPropertyValue> items = new List<IECPropertyValue>();
+
+        public HostECArrayValue(IECInstance instance, ECArrayProperty property)
+        {
+            Instance = instance;
+            Property = property;
+        }
+
+        public IECProperty Property { get; }
+        public IECInstance Instance { get; }
+
+        public string AccessString
+        {
+            get { return Property.Name; }
+        }
+
+        public int Count
+        {
+            get { return items.Count; }
+        }
+
+        public IECPropertyValue this[int index]
+        {
+            get { return items[index]; }
+        }
+
+        public IECPropertyValue Add()
+        {
+            IECClass structClass = Property.Type as IECClass;
+            IECPropertyValue item = structClass != null
+                ? (IECPropertyValue)new HostECStructValue(Instance, null, structClass)
+                : new HostECPropertyValue(Instance, new ECProperty(Property.Name, Property.Type));
+            items.Add(item);
+            return item;
+        }
+
+        public bool IsNull
+        {
+            get { return items.Count == 0; }
+        }
+
+        public object NativeValue
+        {
+            get { return items; }
+            set { throw new InvalidOperationException("An array value is set item by item."); }
+        }
+
+        public int IntValue { get { throw new InvalidOperationException("An array has no int value."); } set { throw new InvalidOperationException("An array has no int value."); } }
+        public double DoubleValue { get { throw new InvalidOperationException("An array has no double value."); } set { throw new InvalidOperationException("An array has no double value."); } }
+        public string StringValue { get { throw new InvalidOperationException("An array has no string value."); } set { throw new InvalidOperationException("An array has no string value."); } }
+    }
+}
