@@ -19,6 +19,8 @@ namespace Rebar.Tests
         public MainFormTests()
         {
             Directory.CreateDirectory(dir);
+            // Mono's file dialogs open in the desktop folder and refuse any answer while it is missing.
+            Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Desktop"));
             form.Show();
             ActiveWindow.Set(form);
         }

@@ -87,6 +87,38 @@ namespace Bentley.DgnPlatformNET
                 yield return new DgnModel(model);
         }
 
+        public DgnModel LoadRootModelById(out StatusInt status, ModelId id, bool fillCache, bool loadAttachments, bool includeUndisplayed)
+        {
+            return LoadRootModelById(out status, id);
+        }
+
+        public FileLevelCache GetLevelCache()
+        {
+            return new FileLevelCache(Data);
+        }
+
+        public System.Collections.Generic.IEnumerable<DgnTextStyle> GetTextStyles()
+        {
+            return DgnTextStyle.Of(Data);
+        }
+
+        /// <summary>A new model of this file with the seed model's units and a copy of its elements (null when the name is in use).</summary>
+        public DgnModel CreateNewModel(out DgnModelStatus status, string name, DgnModelType type, bool is3D, DgnModel seedModel)
+        {
+            if (Data.FindModel(name) != null)
+            {
+                status = DgnModelStatus.DuplicateModelName;
+                return null;
+            }
+            ModelData model = Data.AddModel(name);
+            model.Type = type.ToString();
+            model.Is3D = is3D;
+            if (seedModel != null)
+                model.CopyFrom(seedModel.Data);
+            status = DgnModelStatus.Success;
+            return new DgnModel(model);
+        }
+
         public string GetFileName()
         {
             return Data.Path;

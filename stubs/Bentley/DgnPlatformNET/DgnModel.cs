@@ -22,6 +22,12 @@ namespace Bentley.DgnPlatformNET
             return new FileLevelCache(Data.Design);
         }
 
+        /// <summary>Keeps the model's settings; the stand-in's models hold them in memory already.</summary>
+        public StatusInt SaveModelSettings()
+        {
+            return StatusInt.Success;
+        }
+
         public ModelElementsCollection GetElements()
         {
             return new ModelElementsCollection(Data);

@@ -14,6 +14,11 @@ namespace Bentley.DgnPlatformNET
             this.design = design;
         }
 
+        public LevelHandle GetLevelByName(string name, bool useDisplayName)
+        {
+            return new LevelHandle(design.FindLevel(name));
+        }
+
         public LevelHandle GetLevel(LevelId levelId)
         {
             return new LevelHandle(design.Levels.FirstOrDefault(l => l.Id == levelId.Value));

@@ -18,6 +18,11 @@ namespace Bentley.DgnPlatformNET
             get { return data != null; }
         }
 
+        public LevelId LevelId
+        {
+            get { return new LevelId(data == null ? -1 : data.Id); }
+        }
+
         public string Name
         {
             get { return data == null ? string.Empty : data.Name; }

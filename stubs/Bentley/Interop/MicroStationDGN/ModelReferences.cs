@@ -47,6 +47,18 @@ namespace Bentley.Interop.MicroStationDGN
             return new ModelReference(model);
         }
 
+        /// <summary>A new model (its name must be new) copied from a model of this file or another: units, description and elements.</summary>
+        public ModelReference Copy(ModelReference Source, string NewName, string NewDescription)
+        {
+            if (design.FindModel(NewName) != null)
+                throw new System.ArgumentException("A model named " + NewName + " already exists");
+            ModelData model = design.AddModel(NewName);
+            model.Type = Source.Data.Type;
+            model.Description = NewDescription ?? string.Empty;
+            model.CopyFrom(Source.Data);
+            return new ModelReference(model);
+        }
+
         public IEnumerator GetEnumerator()
         {
             return design.Models.Select(m => new ModelReference(m)).ToList().GetEnumerator();

@@ -1,0 +1,24 @@
+// Stand-in for the host's text block (Bentley.DgnPlatformNET.TextBlock): the text, origin (storage units) and style a
+// text element is made from.
+using Bentley.GeometryNET;
+
+namespace Bentley.DgnPlatformNET
+{
+    public class TextBlock
+    {
+        public TextBlock(DgnTextStyle style, DgnModel model)
+        {
+            Style = style;
+            Model = model;
+        }
+
+        internal DgnTextStyle Style { get; }
+        internal DgnModel Model { get; }
+        internal DPoint3d Origin { get; private set; }
+        internal string Text { get; private set; } = string.Empty;
+
+        public void SetUserOrigin(DPoint3d origin) { Origin = origin; }
+
+        public void AppendText(string text) { Text += text; }
+    }
+}

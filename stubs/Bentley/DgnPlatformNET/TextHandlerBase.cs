@@ -1,0 +1,27 @@
+// Stand-in for the host's text element handler (Bentley.DgnPlatformNET.TextHandlerBase): makes a text element (not yet
+// in a model) from a text block: its string, origin, the style's name, height and width, on the active level.
+using System.Globalization;
+using Bentley.DgnPlatformNET.Elements;
+using Bentley.Host;
+
+namespace Bentley.DgnPlatformNET
+{
+    public static class TextHandlerBase
+    {
+        public static Element CreateElement(Element template, TextBlock block)
+        {
+            ElementData data = new ElementData { Type = "Text", Level = template?.Data.Level ?? HostRuntime.ActiveLevel };
+            data.Points.Add(block.Origin);
+            data.Values[TextData.Key] = block.Text;
+            if (block.Style != null)
+            {
+                data.Values["style"] = block.Style.Name;
+                data.Values["height"] = block.Style.Value(TextStyleProperty.Height).ToString(CultureInfo.InvariantCulture);
+                data.Values["width"] = block.Style.Value(TextStyleProperty.Width).ToString(CultureInfo.InvariantCulture);
+            }
+            Element element = Element.FromData(data);
+            element.TargetModel = block.Model.Data;
+            return element;
+        }
+    }
+}

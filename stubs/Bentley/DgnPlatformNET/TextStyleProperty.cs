@@ -1,0 +1,11 @@
+// Stand-in for the host's text style property ids (Bentley.DgnPlatformNET.TextStyleProperty): the ones the add-ins read
+// and set.
+namespace Bentley.DgnPlatformNET
+{
+    public enum TextStyleProperty
+    {
+        Height,
+        Width,
+        IsUnderlined,
+    }
+}
