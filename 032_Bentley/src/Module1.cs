@@ -326,4 +326,33 @@ internal class Module1
   [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
   [SuppressUnmanagedCodeSecurity]
   internal static extern unsafe int createPond(DPoint3d* points, int numPoints, double sideSlope, double freeBoard, int designMethod, int target, double targetElevation, double targetVolume, BcDTM** dtm);
+
+  // Hands each feature of the type to the browser as a new native feature info (the managed wrapper deletes it).
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt browseFeatures(BcDTM* dtm, global::DTMFeatureType featureType, int maxFeatures, Func<IntPtr, bool> browser);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt browsePoints(BcDTM* dtm, int selection, int maxPoints, Func<DPoint3d[], bool> browser);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt transformPoints(BcDTM* dtm, Func<DPoint3d[], bool> transformer);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt deleteFeaturesByType(BcDTM* dtm, global::DTMFeatureType featureType);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe DTMStatusInt calculateVolume(BcDTM* dtm, BcDTM* other, double elevation, DPoint3d* polygon, int numPolygonPoints, double* cut, double* fill);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe int getDtmFeaturePointCount(Bentley.TerrainModel.DTMFeatureInfo* info);
+
+  [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+  [SuppressUnmanagedCodeSecurity]
+  internal static extern unsafe void getDtmFeaturePoints(Bentley.TerrainModel.DTMFeatureInfo* info, DPoint3d* points, int count);
 }

@@ -3,7 +3,7 @@ namespace Bentley.TerrainModelNET
     /// <summary>
     /// A feature the feature enumerator hands out: its type, identifier and user tag.
     /// </summary>
-    public abstract class DTMFeatureInfo
+    public abstract partial class DTMFeatureInfo
     {
         public abstract DTMFeatureType DtmFeatureType { get; }
 
