@@ -32,6 +32,7 @@ Public MustInherit Class EntityManagerSession
         Catch ex As ArgumentException
         End Try
         moduleMain.ShowDatabaseDialog = moduleMain.ShowMe.Maybe
+        AutodeskHost.Display.Highlighted.Clear()
         moduleMain.LocalAppData = Path.Combine(Dir, "data", moduleMain.AppName)
         Drawing = Path.Combine(Dir, "site.dwg")
         Using db As New Database(True, True)
@@ -65,9 +66,10 @@ Public MustInherit Class EntityManagerSession
         End Try
     End Sub
 
-    ''' <summary>A driver that cancels the host's file dialogs (they would wait for a click) and answers message boxes OK.</summary>
+    ''' <summary>A driver that cancels the host's file dialogs (they would wait for a click), answers message boxes and the
+    ''' selected-pay-items warning OK.</summary>
     Protected Shared Function Driver() As ModalDriver
-        Return New ModalDriver().On(Of Form)(Sub(f)
+        Return New ModalDriver().On(Of formWarnSelectedPayitems)(Sub(f) f.Close()).On(Of Form)(Sub(f)
                                                  If f.GetType().Name = "DialogForm" Then
                                                      f.DialogResult = DialogResult.Cancel
                                                      f.Close()

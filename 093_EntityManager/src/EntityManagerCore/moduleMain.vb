@@ -110,7 +110,7 @@ Public Module moduleMain
     Public pitemsAEC As AECPayItems
     Public AECCategories As iAECCategories
     Public AECRootFound As Boolean
-    Public sDisplay As SubdueEntityDisplay
+    Public sDisplay As New SubdueEntityDisplay
     Public DrawableDisplayState As DrawableState = DrawableState.ClearHighlight
 
     ' ---------- dialogs ----------

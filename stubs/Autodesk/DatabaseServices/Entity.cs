@@ -47,9 +47,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         [HostTransient]
         public string BlockName => (owner as BlockTableRecord)?.Name;
 
-        /// <summary>The stand-in draws nothing, so highlighting only has to be asked for.</summary>
-        public void Highlight() { }
-        public void Unhighlight() { }
+        /// <summary>Highlights the entity on screen (the stand-in keeps it in AutodeskHost.Display.Highlighted).</summary>
+        public void Highlight() { if (!ObjectId.IsNull) AutodeskHost.Display.Highlighted.Add(ObjectId); }
+        public void Unhighlight() => AutodeskHost.Display.Highlighted.Remove(ObjectId);
 
         /// <summary>Moves, turns or scales the entity's geometry.</summary>
         public virtual void TransformBy(Matrix3d transform) { }

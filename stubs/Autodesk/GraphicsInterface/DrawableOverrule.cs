@@ -8,6 +8,10 @@ namespace Autodesk.AutoCAD.GraphicsInterface
     public class DrawableOverrule : Overrule
     {
         /// <summary>Draws the object; the base draws it as it is.</summary>
-        public virtual bool WorldDraw(Drawable drawable, WorldDraw wd) => true;
+        public virtual bool WorldDraw(Drawable drawable, WorldDraw wd)
+        {
+            wd.EntityDrawn = true;
+            return true;
+        }
     }
 }

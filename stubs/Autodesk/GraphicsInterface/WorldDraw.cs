@@ -8,5 +8,7 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         public bool RegenAbort => false;
         public WorldGeometry Geometry { get; }
         public WorldDraw() { Geometry = new WorldGeometry(this); }
+        /// <summary>Whether the entity's own graphics were drawn (the overrule called the base draw; stand-in only).</summary>
+        public bool EntityDrawn { get; internal set; }
     }
 }
