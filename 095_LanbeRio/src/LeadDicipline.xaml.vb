@@ -1,6 +1,9 @@
 Imports System.Windows
 Imports System.Threading
 Imports Microsoft.Win32
+' The main window's shared values and Subs, read unqualified below (a project-wide import would hide Strings.Left
+' from ProcessProjectID behind the window's Left).
+Imports LanbeRio.LanbeRio
 
 Public Class KeySheetWindow
 

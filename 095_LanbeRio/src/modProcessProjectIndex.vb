@@ -18,7 +18,7 @@ Module modProcessProjectIndex
         KSD = KSD.Read(Win1.TextBoxProjectIndexXML.Text)
 
         'Check for errors and/or warnings
-        If Not KSD.Error.Status = ErrLevel.None Then
+        If Not KSD.Error.Status = ErrLevel.OK Then
             Dim s As String = ""
             ' Each pass overwrites s, so only the last exception's text reaches the caller.
             For Each exc As KeySheetIndexLib.KeysheetData.ReturnStatus.SheetExceptions In KSD.Error.Exceptions
@@ -26,7 +26,7 @@ Module modProcessProjectIndex
             Next
             ' Warnings do not stop processing; only an Error status returns early with the
             ' message.
-            If (KSD.Error.Status = ErrLevel.Error) Then
+            If (KSD.Error.Status = ErrLevel.Critical) Then
                 Return s
             End If
         End If
