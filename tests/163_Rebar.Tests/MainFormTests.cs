@@ -141,6 +141,51 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void BarTypeUnlocksItsLegsClearsTheOthersAndGivesTheBarLength()
+        {
+            CreateStructure("Wall");
+            AddUnit("Wall", "Stem", 1);
+            SelectUnit("Wall", "Stem[1]");
+            int row = Grid.Rows.Add("5", "B1", "x", "1", "0", "0", "0", "10.25", "", "3");
+            ModalDriver.Call(form, "UpdateCellsThatAreReadOnly", row);
+            Assert.False(Grid.Rows[row].Cells["B"].ReadOnly);
+            Assert.True(Grid.Rows[row].Cells["C"].ReadOnly);
+            Assert.Equal("", Grid.Rows[row].Cells["C"].Value?.ToString() ?? "");
+
+            ModalDriver.Call(form, "SaveCardsForSubUnit", Tree.SelectedNode);
+            // The bar count "x" is no whole number: it is cleared in the grid and read as 0.
+            Assert.Equal("", Grid.Rows[row].Cells["NoBars"].Value);
+            Unit unit = ModalDriver.Field<System.Collections.Generic.List<Unit>>(form, "allUnits").Single(u => u.Name == "Wall");
+            Card card = unit.SubUnits.Single().Cards.Single();
+            Assert.Equal(0, card.NumberOfBars);
+            Assert.Equal("10.25", card.TotalLength);
+            Assert.True(card.isBlankC);
+        }
+
+        [Fact]
+        public void CompatibleReportWritesTheScheduleSheet()
+        {
+            CreateStructure("Culvert");
+            AddUnit("Culvert", "Barrel", 2);
+            SelectUnit("Culvert", "Barrel[2]");
+            AddBar("5", "A1", "10", "1", "12.5");
+            string file = Path.Combine(dir, "schedule.xlsx");
+            using (new ModalDriver().OnFileDialog(d => file))
+            {
+                try { Click("compatibleToolStripMenuItem_Click"); }
+                catch (System.Reflection.TargetInvocationException e) when (e.InnerException is System.ComponentModel.Win32Exception) { }
+            }
+            using (XLWorkbook book = new XLWorkbook(file))
+            {
+                IXLWorksheet sheet = book.Worksheet("RebarData");
+                Assert.Equal("Culvert", sheet.Cell(1, 1).GetString());
+                Assert.Equal("MARK", sheet.Cell(2, 1).GetString());
+                Assert.Contains(sheet.RowsUsed(), r => r.Cell(1).GetString() == "LOCATION Barrel            NO. REQUIRED = 2");
+                Assert.Contains(sheet.RowsUsed(), r => r.Cell(2).GetString() == "A1" && r.Cell(9).GetString() == "12" && r.Cell(10).GetString() == "6");
+            }
+        }
+
+        [Fact]
         public void ClosingWithChangesAsksAndCancelKeepsTheFormOpen()
         {
             CreateStructure("Pier");
@@ -176,6 +221,30 @@ namespace Rebar.Tests
                 Assert.Equal("6", bar.Cell(10).GetString());
                 Assert.Contains(sheet.RowsUsed(), r => r.Cell(1).GetString().StartsWith("LOCATION Barrel") && r.Cell(35).GetString() == "subunit");
             }
+        }
+
+        [Fact]
+        public void BoxCulvertImportGroupsBarsByMarkAndReadsVariedBars()
+        {
+            string file = Path.Combine(dir, "box.PRN");
+            File.WriteAllLines(file, new[]
+            {
+                "5 101 x 10 1 0 0 12.5 0 0 0 0 0 0 0 0",
+                "4 102 x 6 1 0 0 8 0 0 0 0 0 0 0 0",
+                "-1 102 x 6 1 0 0 9 0 0 0 0 0 0 0 0",
+            });
+            ModalDriver driver = new ModalDriver().OnFileDialog(d => file);
+            using (driver)
+                Click("pelteLinBoxCulvertToolStripMenuItem_Click");
+            Assert.Single(driver.Messages);
+            Unit box = ModalDriver.Field<System.Collections.Generic.List<Unit>>(form, "allUnits").Single(u => u.Name == "Box Culvert");
+            SubUnit main = Assert.Single(box.SubUnits);
+            Assert.Equal("Main Box", main.Name);
+            Assert.Equal(new[] { "101", "102" }, main.Cards.Select(c => c.Designation));
+            Card varied = main.Cards[1];
+            Assert.Equal(1, varied.NumberOfSets);
+            Assert.Equal("8", varied.BLength);
+            Assert.Equal("9", varied.BMax);
         }
 
         [Fact]
