@@ -59,7 +59,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>Adds a copy of each entity of the block, moved into place; the copies are in no database.</summary>
-        public void Explode(DBObjectCollection entitySet)
+        public override void Explode(DBObjectCollection entitySet)
         {
             var btr = blockTableRecord.Target as BlockTableRecord;
             if (btr == null) throw new Runtime.Exception(Runtime.ErrorStatus.NullObjectId);

@@ -3,6 +3,27 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public class Hatch : Entity
     {
+        private double area, patternScale = 1, patternSpace = 1;
+        private string patternName = "";
+        private HatchPatternType patternType;
+
         public Hatch() { }
+
+        /// <summary>The area it fills; the stand-in's hatch keeps it as data of its own (it holds no loops).</summary>
+        public double Area { get => area; set { RecordChange(); area = value; } }
+        public double PatternScale { get => patternScale; set { RecordChange(); patternScale = value; } }
+        public double PatternSpace { get => patternSpace; set { RecordChange(); patternSpace = value; } }
+        public string PatternName => patternName;
+        public HatchPatternType PatternType => patternType;
+
+        public void SetHatchPattern(HatchPatternType patternType, string patternName)
+        {
+            RecordChange();
+            this.patternType = patternType;
+            this.patternName = patternName ?? "";
+        }
+
+        /// <summary>Recomputes the pattern lines; the stand-in draws none, so nothing changes.</summary>
+        public void EvaluateHatch(bool underEstimateNumLines) { }
     }
 }

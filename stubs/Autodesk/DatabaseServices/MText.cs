@@ -22,6 +22,17 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Location { get => location; set { RecordChange(); location = value; } }
         public ObjectId TextStyleId { get => textStyleId; set { RecordChange(); textStyleId = value; } }
 
+        /// <summary>The four corners of the text's box, from the top-left insertion: top left, top right, bottom
+        /// left, bottom right; the box is Width wide and one TextHeight a line ("\\P" breaks a line) tall, turned
+        /// by Rotation.</summary>
+        public Point3dCollection GetBoundingPoints()
+        {
+            int lines = contents.Split(new[] { "\\P" }, System.StringSplitOptions.None).Length;
+            double w = width, h = textHeight * lines, c = System.Math.Cos(rotation), s = System.Math.Sin(rotation);
+            Point3d At(double x, double y) => new Point3d(location.X + x * c - y * s, location.Y + x * s + y * c, location.Z);
+            return new Point3dCollection(new[] { At(0, 0), At(w, 0), At(0, -h), At(w, -h) });
+        }
+
         public override void TransformBy(Matrix3d transform) { RecordChange(); location = location.TransformBy(transform); }
     }
 }

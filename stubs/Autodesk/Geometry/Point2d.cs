@@ -13,6 +13,13 @@ namespace Autodesk.AutoCAD.Geometry
 
         public static Point2d Origin => new Point2d(0, 0);
 
+        /// <summary>This point turned by the angle (radians, counter-clockwise) about the centre.</summary>
+        public Point2d RotateBy(double angle, Point2d centre)
+        {
+            double dx = X - centre.X, dy = Y - centre.Y, c = Math.Cos(angle), s = Math.Sin(angle);
+            return new Point2d(centre.X + dx * c - dy * s, centre.Y + dx * s + dy * c);
+        }
+
         public double DistanceTo(Point2d p) => (p - this).Length;
         public double GetDistanceTo(Point2d p) => DistanceTo(p);
         public Vector2d GetVectorTo(Point2d p) => p - this;
