@@ -28,6 +28,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event CommandEventHandler CommandWillStart;
         public event CommandEventHandler CommandEnded;
         public event CommandEventHandler CommandCancelled;
+        /// <summary>Raised by the host as the drawing's file has been read (before plug-ins see the document).</summary>
+        public event DrawingOpenEventHandler EndDwgOpen;
 
         internal void OnCommand(string globalCommandName, int stage)
         {

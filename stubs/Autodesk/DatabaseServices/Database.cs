@@ -48,7 +48,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 header.TryGetValue("CLAYER", out var name);
                 return lt.Has(name ?? "0") ? lt[name ?? "0"] : (lt.Has("0") ? lt["0"] : ObjectId.Null);
             }
-            set => header["CLAYER"] = ((SymbolTableRecord)value.Target).Name;
+            set
+            {
+                header["CLAYER"] = ((SymbolTableRecord)value.Target).Name;
+                if (Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database == this)
+                    Autodesk.AutoCAD.ApplicationServices.Core.Application.RaiseSystemVariableChanged("CLAYER");
+            }
         }
 
         /// <summary>Header values of the drawing, saved with it (system variables kept in the drawing).</summary>

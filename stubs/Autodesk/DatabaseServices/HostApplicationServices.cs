@@ -6,6 +6,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private static Database working;
 
+        /// <summary>The host application's services object (the stand-in's one instance).</summary>
+        public static HostApplicationServices Current { get; } = new StandIn();
+        private sealed class StandIn : HostApplicationServices { }
+
+        /// <summary>The current user's registry key of the host product (under HKEY_CURRENT_USER).</summary>
+        public string UserRegistryProductRootKey => @"Software\Autodesk\AutoCAD\R24.3\ACAD-4101:409";
+
         public static Database WorkingDatabase
         {
             get => working ?? ActiveDatabase;

@@ -15,11 +15,17 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             { "CMDECHO", (short)1 },
             { "ACADVER", "24.3s (stand-in)" },
             { "PRODUCT", "AutoCAD" },
+            { "LOGFILENAME", System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Drawing1_1_1_0000.log") },
         };
 
         public static DocumentCollection DocumentManager { get; } = new DocumentCollection();
 
         public static event EventHandler QuitWillStart;
+        /// <summary>Raised after a host variable is set (also CLAYER when the active drawing's current layer changes).</summary>
+        public static event SystemVariableChangedEventHandler SystemVariableChanged;
+
+        internal static void RaiseSystemVariableChanged(string name) =>
+            SystemVariableChanged?.Invoke(null, new SystemVariableChangedEventArgs(name, true));
         public static event EventHandler BeginQuit;
 
         internal static void RaiseQuit()
@@ -59,9 +65,11 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             if (string.Equals(name, "TILEMODE", StringComparison.OrdinalIgnoreCase))
             {
                 DocumentManager.MdiActiveDocument?.Database.SetHeaderValue("TILEMODE", Convert.ToInt32(value) == 0 ? "0" : "1");
+                RaiseSystemVariableChanged(name);
                 return;
             }
             systemVariables[name] = value;
+            RaiseSystemVariableChanged(name);
         }
     }
 }

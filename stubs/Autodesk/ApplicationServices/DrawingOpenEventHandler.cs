@@ -1,0 +1,5 @@
+// Stand-in for Autodesk.AutoCAD.ApplicationServices.DrawingOpenEventHandler.
+namespace Autodesk.AutoCAD.ApplicationServices
+{
+    public delegate void DrawingOpenEventHandler(object sender, DrawingOpenEventArgs e);
+}

@@ -1,0 +1,8 @@
+// Stand-in for Autodesk.Windows.RibbonTextBox: a text box on the ribbon.
+namespace Autodesk.Windows
+{
+    public class RibbonTextBox : RibbonItem
+    {
+        public object TextValue { get; set; }
+    }
+}
