@@ -6,6 +6,11 @@ namespace Bentley.Host.Com
 {
     internal sealed class CommandStateObject : CommandState
     {
+        public View LastView
+        {
+            get { return new ViewObject(1); }
+        }
+
         public void StartDefaultCommand()
         {
             if (HostRuntime.ActiveTool != null)

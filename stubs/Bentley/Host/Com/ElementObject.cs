@@ -27,6 +27,7 @@ namespace Bentley.Host.Com
                 case "TextNode": return new TextNodeElementObject(data);
                 case "Cell": return data.Values.ContainsKey("shared") ? (_Element)new SharedCellElementObject(data) : new CellElementObject(data);
                 case "Line": return new LineElementObject(data);
+                case "Dimension": return new DimensionElementObject(data);
                 case "Shape": return new ShapeElementObject(data);
                 case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ElementObject(data);
                 default: return new ElementObject(data);
@@ -67,6 +68,65 @@ namespace Bentley.Host.Com
         public bool IsTextNodeElement()
         {
             return Data.Type == "TextNode";
+        }
+
+        public bool IsCellElement()
+        {
+            return Data.Type == "Cell";
+        }
+
+        public bool IsDimensionElement()
+        {
+            return Data.Type == "Dimension";
+        }
+
+        /// <summary>Sets a value on the element and on the changes held for Rewrite.</summary>
+        internal void Set(string name, object value)
+        {
+            string text = value is double ? ((double)value).ToString("R", System.Globalization.CultureInfo.InvariantCulture) : value.ToString();
+            Data.Values[name] = text;
+            Pending[name] = text;
+        }
+
+        /// <summary>
+        /// The element's extent in master units: a cell's recorded range, a text's box from its origin, height, width
+        /// (a character each) and justification, else the box of its points.
+        /// </summary>
+        public Range3d Range
+        {
+            get
+            {
+                double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+                double xmin, ymin, xmax, ymax;
+                string range;
+                if (Data.Values.TryGetValue("range", out range))
+                {
+                    double[] r = System.Array.ConvertAll(range.Split(','), v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture));
+                    xmin = r[0] / uor; ymin = r[1] / uor; xmax = r[2] / uor; ymax = r[3] / uor;
+                }
+                else if (Data.Type == "Text" || Data.Type == "TextNode")
+                {
+                    string[] lines = TextData.Lines(Data);
+                    double width = Data.Number("width") * (lines.Length == 0 ? 0 : System.Linq.Enumerable.Max(lines, l => l.Length));
+                    double height = Data.Number("height") * System.Math.Max(1, lines.Length) + Data.Number("linespacing") * System.Math.Max(0, lines.Length - 1);
+                    string justification;
+                    Data.Values.TryGetValue("justification", out justification);
+                    justification = (justification ?? "LeftBottom").Replace("msdTextJustification", "");
+                    double x = Data.Points[0].X / uor, y = Data.Points[0].Y / uor;
+                    xmin = justification.StartsWith("Right") ? x - width : justification.StartsWith("Center") ? x - width / 2 : x;
+                    ymin = justification.EndsWith("Top") ? y - height : justification.EndsWith("Bottom") ? y : y - height / 2;
+                    xmax = xmin + width;
+                    ymax = ymin + height;
+                }
+                else if (Data.Points.Count > 0)
+                {
+                    xmin = System.Linq.Enumerable.Min(Data.Points, p => p.X) / uor; ymin = System.Linq.Enumerable.Min(Data.Points, p => p.Y) / uor;
+                    xmax = System.Linq.Enumerable.Max(Data.Points, p => p.X) / uor; ymax = System.Linq.Enumerable.Max(Data.Points, p => p.Y) / uor;
+                }
+                else
+                    xmin = ymin = xmax = ymax = 0;
+                return new Range3d { Low = new Point3d { X = xmin, Y = ymin }, High = new Point3d { X = xmax, Y = ymax } };
+            }
         }
 
         public void Rewrite()

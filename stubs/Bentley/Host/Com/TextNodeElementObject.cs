@@ -18,6 +18,15 @@ namespace Bentley.Host.Com
             get { return Lines.Length; }
         }
 
+        /// <summary>Adds a line at the end of the node.</summary>
+        public void AddTextLine(string Text)
+        {
+            string[] lines = Lines;
+            System.Array.Resize(ref lines, lines.Length + 1);
+            lines[lines.Length - 1] = Text;
+            Set(TextData.Key, TextData.Join(lines));
+        }
+
         public string get_TextLine(int Index)
         {
             return Lines[Index - 1];

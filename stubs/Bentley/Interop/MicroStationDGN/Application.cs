@@ -157,6 +157,81 @@ namespace Bentley.Interop.MicroStationDGN
             };
         }
 
+        /// <summary>The active text style, dimension style, level and annotation scale setting.</summary>
+        public Settings ActiveSettings { get; } = new Settings();
+
+        private static double Uor
+        {
+            get { return HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster; }
+        }
+
+        private static Bentley.GeometryNET.DPoint3d ToUor(Point3d point)
+        {
+            return new Bentley.GeometryNET.DPoint3d(point.X * Uor, point.Y * Uor, point.Z * Uor);
+        }
+
+        /// <summary>A shape (not yet in a model) through the vertices (master units), closed back to the first.</summary>
+        internal ShapeElement CreateShapeElement1(_Element Template, Point3d[] Vertices, MsdFillMode FillMode = MsdFillMode.msdFillModeUseActive)
+        {
+            ElementData shape = new ElementData { Type = "Shape", Level = HostRuntime.ActiveLevel };
+            foreach (Point3d vertex in Vertices)
+                shape.Points.Add(ToUor(vertex));
+            shape.Points.Add(ToUor(Vertices[0]));
+            if (FillMode == MsdFillMode.msdFillModeFilled)
+                shape.Values["fill"] = "0";
+            return (ShapeElement)Bentley.Host.Com.ElementObject.From(shape);
+        }
+
+        /// <summary>A line string (a line for two points, not yet in a model) through the points in master units.</summary>
+        internal LineElement CreateLineElement1(_Element Template, Point3d[] Vertices)
+        {
+            Point3d start = Vertices[0], end = Vertices[Vertices.Length - 1];
+            LineElement line = CreateLineElement2(Template, ref start, ref end);
+            ElementData data = ((Bentley.Host.Com.ElementObject)line).Data;
+            data.Points.Clear();
+            foreach (Point3d vertex in Vertices)
+                data.Points.Add(ToUor(vertex));
+            return line;
+        }
+
+        /// <summary>A text element (not yet in a model) at the origin in the active text style.</summary>
+        public TextElement CreateTextElement1(_Element Template, string Text, ref Point3d Origin, ref Matrix3d Rotation)
+        {
+            ElementData text = new ElementData { Type = "Text", Level = HostRuntime.ActiveLevel };
+            text.Points.Add(ToUor(Origin));
+            text.Values[TextData.Key] = Text;
+            Bentley.Host.Com.TextElementObject.SetStyle(text, ActiveSettings.TextStyle);
+            return (TextElement)Bentley.Host.Com.ElementObject.From(text);
+        }
+
+        /// <summary>An empty text node (not yet in a model) at the origin in the active text style and node justification.</summary>
+        public TextNodeElement CreateTextNodeElement1(_Element Template, ref Point3d Origin, ref Matrix3d Rotation)
+        {
+            ElementData node = new ElementData { Type = "TextNode", Level = HostRuntime.ActiveLevel };
+            node.Points.Add(ToUor(Origin));
+            Bentley.Host.Com.TextElementObject.SetStyle(node, ActiveSettings.TextStyle);
+            node.Values["justification"] = ActiveSettings.TextStyle.NodeJustification.ToString();
+            return (TextNodeElement)Bentley.Host.Com.ElementObject.From(node);
+        }
+
+        /// <summary>A dimension (not yet in a model) of the type, in the active dimension style, with no points yet.</summary>
+        internal DimensionElement CreateDimensionElement1(_Element Template, ref Matrix3d Rotation, MsdDimType Type, View View = null)
+        {
+            ElementData dimension = new ElementData { Type = "Dimension", Level = HostRuntime.ActiveLevel };
+            dimension.Values["dimtype"] = Type.ToString();
+            if (ActiveSettings.DimensionStyle != null)
+                dimension.Values["dimstyle"] = ActiveSettings.DimensionStyle.Name;
+            return (DimensionElement)Bentley.Host.Com.ElementObject.From(dimension);
+        }
+
+        /// <summary>An area pattern of the attached cell library's cell, with its spacings, angle and scale.</summary>
+        public Pattern CreateAreaPattern(double RowSpacing, double ColumnSpacing, double Angle, string CellName, double Scale)
+        {
+            if (Cells.Find(CellName) == null)
+                throw new System.ArgumentException("Pattern cell " + CellName + " not found");
+            return new Pattern { RowSpacing = RowSpacing, ColumnSpacing = ColumnSpacing, Angle = Angle, CellName = CellName, Scale = Scale };
+        }
+
         /// <summary>Whether the host window shows (an automation client hides it); the stand-in has no window.</summary>
         public bool Visible { get; set; } = true;
 

@@ -22,6 +22,18 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Keyin(string.Format(System.Globalization.CultureInfo.InvariantCulture, "point absolute {0:R},{1:R},{2:R}", Point.X, Point.Y, Point.Z));
         }
 
+        /// <summary>A data point in a view (the stand-in has one drawing space, so the view is not used).</summary>
+        public void SendDataPoint(Point3d Point, View View)
+        {
+            SendDataPoint(Point, View == null ? 1 : View.Index);
+        }
+
+        /// <summary>Hands a message to a loaded host application (the stand-in prints it; it has no such applications).</summary>
+        public void SendMessageToApplication(string MdlApplication, string Message)
+        {
+            HostRuntime.Print("[" + MdlApplication + "] " + Message);
+        }
+
         public void SendReset()
         {
             HostRuntime.Keyin("reset");

@@ -23,5 +23,10 @@ namespace Bentley.Interop.MicroStationDGN
 		//
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		int DrawToEnhancedMetafile([In] int Width, [In] int Height, [In] bool DrawBackGround);
+		// The cell's components (added for the parts that walk them).
+		ElementEnumerator GetSubElements();
+		bool MoveToNextElement(bool EnterComplexElements = false);
+		_Element CopyCurrentElement();
+		void ReplaceCurrentElement(_Element NewElement);
 	}
 }

@@ -17,5 +17,8 @@ namespace Bentley.Interop.MicroStationDGN
 		//
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		void StartDefaultCommand();
+
+		/// <summary>The view the last data point went to.</summary>
+		View LastView { get; }
 	}
 }

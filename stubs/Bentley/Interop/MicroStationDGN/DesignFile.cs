@@ -27,6 +27,18 @@ namespace Bentley.Interop.MicroStationDGN
             get { return new Bentley.Host.Com.LevelsObject(Data); }
         }
 
+        /// <summary>The file's text styles (made with the host key-in "textstyle create").</summary>
+        public TextStyles TextStyles
+        {
+            get { return new Bentley.Host.Com.TextStylesObject(Data); }
+        }
+
+        /// <summary>The file's dimension styles (made with the host key-in "dimstyle create").</summary>
+        internal DimensionStyles DimensionStyles
+        {
+            get { return new Bentley.Host.Com.DimensionStylesObject(Data); }
+        }
+
         public LineStyles LineStyles
         {
             get { return new Bentley.Host.Com.LineStylesObject(); }

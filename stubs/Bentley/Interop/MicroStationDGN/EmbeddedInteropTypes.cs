@@ -6,3 +6,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("BoxCulvertBuilder")]
 [assembly: InternalsVisibleTo("CellSplatter")]
 [assembly: InternalsVisibleTo("DrainageCellBuilder")]
+[assembly: InternalsVisibleTo("TorsaLia")]

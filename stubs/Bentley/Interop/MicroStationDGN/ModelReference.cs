@@ -25,6 +25,12 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Data.Is3D; }
         }
 
+        /// <summary>The model's elements in the order they were added.</summary>
+        internal ElementCache GraphicalElementCache
+        {
+            get { return new ElementCache(Data); }
+        }
+
         /// <summary>Adds an element made through COM to this model.</summary>
         public void AddElement(_Element Element)
         {

@@ -1,6 +1,6 @@
 // Stand-in for the host's COM property reader (Bentley.Interop.MicroStationDGN.PropertyHandler). For a design file it
 // knows the access strings FileSize (bytes on disk), DesignRevisionCount, OriginalFileFormat, Levels, LevelsUsed and
-// Models (counts), all read from the stand-in's DesignData, and the file's further properties (set with setValue).
+// Models (counts), all read from the stand-in's DesignData, and the file's further properties (set with setValue); for an element, Priority (its display priority).
 using System.IO;
 using System.Linq;
 
@@ -11,6 +11,7 @@ namespace Bentley.Interop.MicroStationDGN
         private readonly object target;
         private object selected;
         private string fileProperty;
+        private string selectedName;
 
         internal PropertyHandler(object target)
         {
@@ -21,6 +22,17 @@ namespace Bentley.Interop.MicroStationDGN
         {
             selected = null;
             fileProperty = null;
+            selectedName = null;
+            Bentley.Host.Com.ElementObject element = target as Bentley.Host.Com.ElementObject;
+            if (element != null)
+            {
+                // An element's display priority, kept in its "priority" value.
+                if (AccessString != "Priority")
+                    return false;
+                selectedName = "priority";
+                selected = (int)element.Data.Number("priority");
+                return true;
+            }
             DesignFile file = target as DesignFile;
             if (file == null)
                 return false;
@@ -57,9 +69,16 @@ namespace Bentley.Interop.MicroStationDGN
             return true;
         }
 
-        /// <summary>Sets the selected further property of the design file and writes the file.</summary>
+        /// <summary>Sets the selected element property, or the selected further property of the design file and writes the file.</summary>
         public void setValue(object Value)
         {
+            Bentley.Host.Com.ElementObject element = target as Bentley.Host.Com.ElementObject;
+            if (element != null && selectedName != null)
+            {
+                element.Set(selectedName, System.Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture));
+                selected = Value;
+                return;
+            }
             DesignFile file = target as DesignFile;
             if (file == null || fileProperty == null)
                 throw new System.InvalidOperationException("No file property selected");

@@ -17,5 +17,9 @@ namespace Bentley.Interop.MicroStationDGN
 		//
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		Bentley.Interop.MicroStationDGN.Point3d[] GetVertices();
+		// Fill and area pattern (added for the parts that set them).
+		MsdFillMode FillMode { get; set; }
+		int FillColor { get; set; }
+		void SetPattern(Pattern Pattern, Matrix3d Rotation);
 	}
 }

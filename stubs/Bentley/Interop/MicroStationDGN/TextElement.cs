@@ -4,5 +4,7 @@ namespace Bentley.Interop.MicroStationDGN
     public interface TextElement : _Element
     {
         string Text { get; set; }
+        /// <summary>The element's own text style (height, width, justification); setting it copies the style into the element.</summary>
+        TextStyle TextStyle { get; set; }
     }
 }

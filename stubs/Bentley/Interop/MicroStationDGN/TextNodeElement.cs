@@ -5,6 +5,7 @@ namespace Bentley.Interop.MicroStationDGN
     public interface TextNodeElement : _Element
     {
         int TextLinesCount { get; }
+        void AddTextLine(string Text);
         string get_TextLine(int Index);
         void set_TextLine(int Index, string Value);
     }

@@ -6,6 +6,11 @@ namespace Bentley.Interop.MicroStationDGN
     {
         bool IsTextElement();
         bool IsTextNodeElement();
+        bool IsShapeElement();
+        bool IsCellElement();
+        bool IsDimensionElement();
+        /// <summary>The element's extent in master units.</summary>
+        Range3d Range { get; }
         void Rewrite();
         void Redraw(MsdDrawingMode DrawMode = MsdDrawingMode.msdDrawingModeNormal);
         Level Level { get; set; }

@@ -1,0 +1,53 @@
+// Stand-in for the host's COM text style of one text element or text node: the element's own height, width, line
+// spacing and justification, kept in its values ("height", "width", "linespacing", "justification"), so that changing
+// this style changes the element.
+using System;
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class ElementTextStyleObject : TextStyle
+    {
+        private readonly ElementObject element;
+
+        internal ElementTextStyleObject(ElementObject element)
+        {
+            this.element = element;
+        }
+
+        public string Name
+        {
+            get { string name; return element.Data.Values.TryGetValue("textstyle", out name) ? name : string.Empty; }
+        }
+
+        public double Height
+        {
+            get { return element.Data.Number("height"); }
+            set { element.Set("height", value); }
+        }
+
+        public double Width
+        {
+            get { return element.Data.Number("width"); }
+            set { element.Set("width", value); }
+        }
+
+        public double NodeLineSpacing
+        {
+            get { return element.Data.Number("linespacing"); }
+            set { element.Set("linespacing", value); }
+        }
+
+        public MsdTextJustification Justification
+        {
+            get { string name; MsdTextJustification value; return element.Data.Values.TryGetValue("justification", out name) && Enum.TryParse(name, out value) ? value : MsdTextJustification.msdTextJustificationLeftBottom; }
+            set { element.Set("justification", value.ToString()); }
+        }
+
+        public MsdTextJustification NodeJustification
+        {
+            get { return Justification; }
+            set { Justification = value; }
+        }
+    }
+}

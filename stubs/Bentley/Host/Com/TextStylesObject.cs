@@ -1,0 +1,29 @@
+// Stand-in for the host's COM text style collection of a design file: its styles by name.
+using System;
+using Bentley.Interop.MicroStationDGN;
+
+namespace Bentley.Host.Com
+{
+    internal sealed class TextStylesObject : TextStyles
+    {
+        private readonly DesignData design;
+
+        internal TextStylesObject(DesignData design)
+        {
+            this.design = design;
+        }
+
+        public TextStyle Item(string Name)
+        {
+            TextStyle style = Find(Name);
+            if (style == null)
+                throw new ArgumentException("Text style " + Name + " not found");
+            return style;
+        }
+
+        public TextStyle Find(string Name)
+        {
+            return TextStyleObject.Of(design, Name);
+        }
+    }
+}
