@@ -3,6 +3,12 @@
 // automation interface _Application as well.
 namespace MicroStationDGN
 {
+    /// <summary>
+    /// Its coclass is the stand-in's application class, so VB's `New MicroStationDGN.Application()` (and C#'s new) makes
+    /// one, as the interop's coclass does.
+    /// </summary>
+    [System.Runtime.InteropServices.ComImport, System.Runtime.InteropServices.Guid("DD0B3F5A-E246-4944-A3F8-EB55FE7C8CAC"),
+     System.Runtime.InteropServices.CoClass(typeof(Bentley.Interop.MicroStationDGN.Application))]
     public interface Application : _Application
     {
         DesignFile OpenDesignFileForProgram(string DesignFileName, bool ReadOnly);
