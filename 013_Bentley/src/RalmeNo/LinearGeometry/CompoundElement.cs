@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// A linear element that overrides Z.Plan's Profiled Linear Element ProfiledStroking method.
     /// </summary>
-    public unsafe sealed class CompoundElement : ProfiledElement, IReversible
+    public unsafe sealed partial class CompoundElement : ProfiledElement, IReversible
         {
         /// <summary>
         /// Returns unmanaged object pointer

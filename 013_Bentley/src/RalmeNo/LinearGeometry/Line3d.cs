@@ -9,7 +9,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// Represents line element with three dimensional points in global coordinate space.
     /// </summary>
-    public class Line3d : ProfiledElement, IReversible
+    public partial class Line3d : ProfiledElement, IReversible
     {
 
         /// <summary>

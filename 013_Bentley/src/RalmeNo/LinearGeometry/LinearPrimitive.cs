@@ -7,7 +7,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// Base class of the primitive linear elements.
     /// </summary>
-    public abstract class LinearPrimitive : LinearElement, IPrimitive
+    public abstract partial class LinearPrimitive : LinearElement, IPrimitive
     {
         /// <summary>
         /// Property containing information about the type of geometric primitives within the element.

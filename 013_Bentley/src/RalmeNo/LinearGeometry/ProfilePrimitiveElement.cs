@@ -7,7 +7,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// This is the base for single, non-complex profile pieces, and carries CurveSetInfo for
     /// packaging.
     /// </summary>
-    public unsafe abstract class ProfilePrimitiveElement : ProfileElement, IPrimitive
+    public unsafe abstract partial class ProfilePrimitiveElement : ProfileElement, IPrimitive
         {
         /// <summary>
         /// Specific information for format and packaging of primitive curves.

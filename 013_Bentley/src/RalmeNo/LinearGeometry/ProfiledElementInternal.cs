@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// Class which provides access to protected members of ProfiledElement
     /// </summary>
-    internal unsafe class ProfiledElementInternal : ProfiledElement
+    internal unsafe partial class ProfiledElementInternal : ProfiledElement
         {
         /// <summary>
         /// Creates a ProfiledElementInternal from IBcProfiledLinearEl

@@ -1,0 +1,14 @@
+// Stand-in for the host geometry library's 2D point (Bentley.GeometryNET): a plain value.
+namespace Bentley.GeometryNET
+{
+    public struct DPoint2d
+    {
+        public double X;
+        public double Y;
+
+        public DPoint2d(double x, double y)
+        {
+            X = x; Y = y;
+        }
+    }
+}

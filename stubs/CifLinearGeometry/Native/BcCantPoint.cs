@@ -1,0 +1,8 @@
+// Stand-in for the civil engine's native BcCantPoint (Bentley.Cif.LinearGeometry): an opaque native object that the managed
+// geometry wrappers only point at.
+namespace Bentley.Cif.LinearGeometry
+{
+    public struct BcCantPoint
+    {
+    }
+}
