@@ -82,4 +82,16 @@ Public Class WorksetTests
         Ustation.Ustation.Run("file open """ & dgns & "Roadway/NOTES001.dgn""")
         Assert.Equal("Standards.planrd", ActiveSettings.LevelFilter)
     End Sub
+    <Fact>
+    Public Sub ClosingACellLibrary_CleansItsFontsAndStartsTheTimedForm()
+        Ustation.Ustation.Run("define CIVIL_ORGANIZATION_STANDARDS /standards/", "file new """ & dgns & "cells.cel""", "model create Cell1",
+            "mdl load PELTELIN.OnFileOpen")
+
+        Dim output As String = Ustation.Ustation.Run("file open """ & dgns & "Roadway/PLANRD01.dgn""")
+
+        Dim lines As String() = output.Split({vbLf}, StringSplitOptions.None)
+        Assert.Equal(2, lines.Count(Function(l) l = "> delete unused fonts"))
+        Assert.Contains("> file disassociateworkset", lines)
+        Assert.Contains("> %/standards/mdlapps\TimedForm.exe", lines)
+    End Sub
 End Class

@@ -130,5 +130,18 @@ namespace MileRix.Tests
                 Assert.Contains("There are too many files in this ZIP.", driver.Messages);
             }
         }
+
+        [Fact]
+        public void ClosingTheForm_EndsTheToolAndClearsTheLists()
+        {
+            Choose("type_Combobox", "W");
+            Form form = Form1();
+
+            form.Close();
+
+            Assert.Null(HostRuntime.ActiveTool);
+            Assert.Empty(ModalDriver.Field<ComboBox>(form, "type_Combobox").Items);
+            Assert.Empty(ModalDriver.Field<ComboBox>(form, "name_Combobox").Items);
+        }
     }
 }

@@ -66,7 +66,7 @@ Public Class ReplaceCellsTests
     End Sub
 
     <Fact>
-    Public Sub PictureButtons_MoveTheSelectedFilesBetweenTheLists_AndAskForASelection()
+    Public Sub PictureButtonsAndDragDrop_MoveFilesBetweenTheLists_AndAskForASelection()
         Ustation.Ustation.Run("mdl load AldaTo")
         Dim form As AldaTo.FrmReplaceCells = Application.OpenForms.OfType(Of AldaTo.FrmReplaceCells)().Single()
         Dim available As ListBox = ModalDriver.Field(Of ListBox)(form, "_ListBox1")
@@ -87,6 +87,16 @@ Public Class ReplaceCellsTests
             ModalDriver.Call(form, "PictureBox2_Click", Nothing, EventArgs.Empty)
             Assert.Equal({"Please select a Sheet"}, driver.Messages)
         End Using
+
+        ' Dropped text is taken as a file entry; only text drags are accepted.
+        Dim dropped As New DragEventArgs(New DataObject(DataFormats.Text, "extra.dgn"), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.None)
+        ModalDriver.Call(form, "ListBox2_DragEnter", toProcess, dropped)
+        Assert.Equal(DragDropEffects.Copy, dropped.Effect)
+        ModalDriver.Call(form, "ListBox2_DragDrop", toProcess, dropped)
+        Assert.Equal({"extra.dgn"}, toProcess.Items.Cast(Of Object)().ToArray())
+        Dim picture As New DragEventArgs(New DataObject(DataFormats.Bitmap, New Bitmap(1, 1)), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+        ModalDriver.Call(form, "ListBox1_DragEnter", available, picture)
+        Assert.Equal(DragDropEffects.None, picture.Effect)
     End Sub
 
     <Fact>
