@@ -49,8 +49,8 @@ namespace QuantityTakeoffManager
                         summaryTableData.Thickness = payItemData.ComputeMethodData.Thickness;
                         summaryTableData.ConstructionPhase = qto.EntityManagerData.ConstructionPhase;
                         summaryTableData.AlignmentName = qto.EntityManagerData.AlignmentName;
-                        summaryTableData.BeginStation = qto.StartStation;
-                        summaryTableData.EndStation = qto.EndStation;
+                        summaryTableData.BeginStation = qto.StartStation.ToString();
+                        summaryTableData.EndStation = qto.EndStation.ToString();
                         summaryTableData.Offset = qto.MinOffset.ToString();
                         summaryTableData.ObjectId = qto.ObjectHandle;
                         summaryTableData.ObjectHandle = qto.ObjectHandle;

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Autodesk.AutoCAD.DatabaseServices;
 using PELTELIN.CADD.Common;
+using Utilities = GalviVio.Utilities;
 using NCalc;
 
 namespace QuantityTakeoffManagerCore;
@@ -12,6 +13,7 @@ public class QuantityTakeoffManager
     public static List<EventViewerData> EventViewerMessageList = [];
     public static bool ErrorsFound = false;
     public static string LogFilePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + @"\PELTELIN\TakeoffManager\TakeoffManagerLogFile.txt";
+    public static string DefaultAecMergeFilePath = PELTELINAutoCADEnvironment.LocalDirectoryReg + @"Data\Pay Item Data\AECMERGE.xml";
 
     public static void ComputeQuantityTakeoff(string selectedAlignmentName, bool includeXRefs, QuantityTakeoffData quantityTakeoffData, string aecMergeFilePath)
     {

@@ -16,6 +16,9 @@ namespace GalviVio.Data_Classes {
             this.Description = "";
             this.BarrierWidth = "";
             this.ConstructionPhase = "";
+            this.Cycles = "";
+            this.Duration = "";
+            this.Frequency = "";
             this.DesignNotes = "";
             this.Function = "";
             this.LengthRestriction = "";
@@ -36,6 +39,9 @@ namespace GalviVio.Data_Classes {
         public string Description { get; set; }
         public string BarrierWidth { get; set; }
         public string ConstructionPhase { get; set; }
+        public string Cycles { get; set; }
+        public string Duration { get; set; }
+        public string Frequency { get; set; }
         public string DesignNotes { get; set; }
         public string Function { get; set; }
         public string LengthRestriction { get; set; }

@@ -134,6 +134,10 @@ namespace GalviVio.Data_Classes {
         public double EndStation { get; set; }
         public double MinOffset { get; set; }
         public double MaxOffset { get; set; }
+        /// <summary>
+        /// The station the summary rows sort by: the start station.
+        /// </summary>
+        public double SortStation => StartStation;
         public Point3dCollection DataPoints { get; set; } = new Point3dCollection();
         internal EntityManagerXData EntityManagerXData { get; set; } = new EntityManagerXData();
         internal EntityManagerData EntityManagerData { get; set; } = new EntityManagerData();
@@ -175,13 +179,16 @@ namespace GalviVio.Data_Classes {
         public string UnitOfMeasure { get; set; } = "";
         public string QuantityFactor { get; set; } = "";
         /// <summary>
-        /// Filled from the adhoc whose name equals the item's unit of measure.
+        /// Filled from the adhoc whose name equals the item's unit of measure; unset (null, read as 0) until then.
         /// </summary>
-        public string QuantityValue { get; set; } = "";
+        public string QuantityValue { get; set; }
 
         public string AddQty { get; set; } = "";
         public string Cycles { get; set; } = "";
         public string Days { get; set; } = "";
+        public string Duration { get; set; } = "";
+        public string Frequency { get; set; } = "";
+        public string ExtraLength { get; set; } = "";
         public string Layers { get; set; } = "";
         public string Pounds { get; set; } = "";
         public string Rate { get; set; } = "";

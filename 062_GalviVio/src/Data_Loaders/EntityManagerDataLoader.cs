@@ -115,6 +115,18 @@ namespace GalviVio.Data_Loaders
                             {
                                 entityManagerData.ConstructionPhase = parts[3].Replace("\"", "");
                             }
+                            if (parts[0] == "adhoc=\"CYCLES\"")
+                            {
+                                entityManagerData.Cycles = parts[3].Replace("\"", "");
+                            }
+                            if (parts[0] == "adhoc=\"DURATION\"")
+                            {
+                                entityManagerData.Duration = parts[3].Replace("\"", "");
+                            }
+                            if (parts[0] == "adhoc=\"FREQUENCY\"")
+                            {
+                                entityManagerData.Frequency = parts[3].Replace("\"", "");
+                            }
                             if (parts[0] == "adhoc=\"DESIGN NOTES\"")
                             {
                                 entityManagerData.DesignNotes = parts[3].Replace("\"", "");

@@ -10,7 +10,7 @@ using GalviVio.Data_Classes;
 using PELTELIN.CADD.Common;
 using PELTELIN.CADD.Civil3D;
 
-using static GalviVio;
+using static QuantityTakeoffManagerCore.QuantityTakeoffManager;
 
 using Autodesk.AECC.Interop.Land;
 
@@ -21,6 +21,9 @@ namespace GalviVio.Data_Loaders {
         /// 1000 are read as pay item ids; an empty selection list means every numeric id is loaded,
         /// otherwise only ids in the list.
         /// </summary>
+        internal static bool LoadPayItemData(QuantityTakeoffObjectData quantityTakeoffObjectData, string aecMergeFilePath) =>
+            LoadPayItemData(quantityTakeoffObjectData, new List<string>(), aecMergeFilePath);
+
         internal static bool LoadPayItemData(QuantityTakeoffObjectData quantityTakeoffObjectData, List<string> selectedPayItemIds, string aecMergeFilePath) {
             bool errorFound = false;
             string errorLocation = "";

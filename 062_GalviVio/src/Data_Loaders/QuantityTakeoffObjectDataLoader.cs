@@ -6,9 +6,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Colors;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.DatabaseServices;
-using Autodesk.Civil.DatabaseServices.Styles;
 using GalviVio.Data_Classes;
-using PELTELIN.CADD.Civil3D.Common;
 using System.Drawing;
 using System.Windows.Forms;
 using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
@@ -151,6 +149,29 @@ namespace GalviVio.Data_Loaders
                 quantityTakeoffObjectData.EndStation = tempMaxStation;
                 quantityTakeoffObjectData.MinOffset = tempMinOffset;
                 quantityTakeoffObjectData.MaxOffset = tempMaxOffset;
+            }
+        }
+
+        /// <summary>
+        /// Counts the object once and records its sample points, its length (a curve's full length) and its area
+        /// (a closed curve's or a hatch's); other objects keep zero length and area.
+        /// </summary>
+        internal static void LoadGeometryData(DBObject dbObject, QuantityTakeoffObjectData quantityTakeoffObjectData)
+        {
+            quantityTakeoffObjectData.Count = 1;
+            quantityTakeoffObjectData.DataPoints = GetObjectDataPoints(dbObject);
+
+            if (dbObject is Curve curve)
+            {
+                quantityTakeoffObjectData.Length = curve.GetDistanceAtParameter(curve.EndParam);
+                if (curve.Closed)
+                {
+                    quantityTakeoffObjectData.Area = curve.Area;
+                }
+            }
+            else if (dbObject is Hatch hatch)
+            {
+                quantityTakeoffObjectData.Area = hatch.Area;
             }
         }
 

@@ -7,8 +7,6 @@ using System.Windows.Forms;
 using System.Xml.Linq;
 using GalviVio.Data_Classes;
 using PELTELIN.CADD.Reports;
-using PELTELIN.CADD.Civil3D.BaseObjs;
-using PELTELIN.CADD.Civil3D.Common;
 using Autodesk.Civil.DatabaseServices;
 
 namespace GalviVio.Data_Loaders
@@ -29,7 +27,7 @@ namespace GalviVio.Data_Loaders
             try
             {
                 // load Overall Results attribute values
-                XDocument unitsDescription = XDocument.Load(new StreamReader(Assembly.GetExecutingAssembly().GetManifestResourceStream("GalviVio.UnitsOfMeasure.xml")));
+                XDocument unitsDescription = XDocument.Load(new StreamReader(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("GalviVio.UnitsOfMeasure.xml")));
 
                 var unitsOfMeasurePrecisions =
                     from item in unitsDescription.Descendants("UnitOfMeasure")

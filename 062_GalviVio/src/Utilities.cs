@@ -1,0 +1,125 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.Civil.ApplicationServices;
+using Autodesk.Civil.DatabaseServices;
+
+using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
+
+namespace GalviVio
+{
+    /// <summary>
+    /// The takeoff's helpers (stations, pay-item ids, the drawing's alignments), which its palettes, loaders and the
+    /// takeoff engine call as Utilities. The log file is PELTELIN.CADD.Common's; the alignment members and
+    /// IsNumericPayItemId are those of 208's Utilities.
+    /// </summary>
+    public static class Utilities
+    {
+        internal static void WriteToLogFile(string logFilePath, string message, Exception ex = null) =>
+            PELTELIN.CADD.Common.Utilities.WriteToLogFile(logFilePath, message, ex);
+
+        /// <summary>
+        /// "12+34.56" (or a plain number) as 1234.56; an empty or unreadable station throws FormatException.
+        /// </summary>
+        internal static double ConvertStationToDouble(string station)
+        {
+            return double.Parse(station.Trim().Replace("+", ""), NumberStyles.Float, CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>1234.567 as "12+34.57".</summary>
+        internal static string ConvertDoubleToStationFormat(double station)
+        {
+            double r = Math.Round(station, 2);
+            string sign = r < 0 ? "-" : "";
+            r = Math.Abs(r);
+            double hundreds = Math.Floor(r / 100);
+            return sign + hundreds.ToString(CultureInfo.InvariantCulture) + "+" + (r - hundreds * 100).ToString("00.00", CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>The station as the reports print it: the station format.</summary>
+        internal static string ConvertStationToReportFormat(double station) => ConvertDoubleToStationFormat(station);
+
+        /// <summary>The offset to two places: -12.345 as "-12.35".</summary>
+        internal static string ConvertDoubleToOffsetFormat(double offset) =>
+            Math.Round(offset, 2).ToString("0.00", CultureInfo.InvariantCulture);
+
+        /// <summary>
+        /// Returns every alignment in the active drawing, sorted by name. Objects are opened inside
+        /// a transaction that is disposed before returning, so the caller gets them after their
+        /// transaction has ended.
+        /// </summary>
+        public static List<Alignment> GetAlignments()
+        {
+            List<Alignment> alignments = new List<Alignment>();
+
+            Database db = Application.DocumentManager.MdiActiveDocument.Database;
+            ObjectIdCollection alignmentIds =
+                CivilApplication.ActiveDocument.GetAlignmentIds();
+
+            using(Transaction tx = db.TransactionManager.StartTransaction())
+            {
+                foreach(ObjectId alignmentId in alignmentIds)
+                {
+                    Alignment alignment =
+                        (Alignment)tx.GetObject(alignmentId, OpenMode.ForRead);
+                    alignments.Add(alignment);
+                }
+                tx.Commit();
+            }
+
+            alignments = alignments.OrderBy(x => x.Name).ToList();
+            return alignments;
+        }
+
+        /// <summary>
+        /// Returns the first alignment whose name matches exactly, case included, or null when none
+        /// matches or the drawing has no alignments.
+        /// </summary>
+        internal static Alignment GetAlignmentByName(string alignmentName)
+        {
+            Alignment alignment = null;
+
+            Database db = Application.DocumentManager.MdiActiveDocument.Database;
+            ObjectIdCollection alignmentIds =
+                CivilApplication.ActiveDocument.GetAlignmentIds();
+
+            using(Transaction tx = db.TransactionManager.StartTransaction())
+            {
+                foreach(ObjectId alignmentId in alignmentIds)
+                {
+                    Alignment a = (Alignment)tx.GetObject(alignmentId, OpenMode.ForRead);
+                    if(a.Name == alignmentName)
+                    {
+                        alignment = a;
+                        break;
+                    }
+                }
+                tx.Commit();
+            }
+
+            return alignment;
+        }
+
+        /// <summary>
+        /// Spaces are removed before checking, so "123 45" counts as numeric. An empty or all-space
+        /// id also returns true because no character fails the test; a null id throws.
+        /// </summary>
+        internal static bool IsNumericPayItemId(string payItemId)
+        {
+            bool isNumeric = true;
+
+            string s = payItemId.Replace(" ", "");
+
+            foreach(char c in s)
+            {
+                // Char.IsDigit accepts any Unicode decimal digit, not only 0 to 9.
+                isNumeric = isNumeric && Char.IsDigit(c);
+            }
+
+            return isNumeric;
+        }
+    }
+}
