@@ -59,6 +59,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         /// <summary>Adds a copy of each entity of the block, moved into place; the copies are in no database.</summary>
+        /// <summary>The reference's attributes (objects it owns).</summary>
+        public AttributeCollection AttributeCollection => new AttributeCollection(this);
+
         public override void Explode(DBObjectCollection entitySet)
         {
             var btr = blockTableRecord.Target as BlockTableRecord;

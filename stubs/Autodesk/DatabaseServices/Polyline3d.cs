@@ -1,8 +1,22 @@
-// Stand-in for Autodesk.AutoCAD.DatabaseServices.Polyline3d: a 3D polyline.
+// Stand-in for Autodesk.AutoCAD.DatabaseServices.Polyline3d: a 3D polyline. Its vertices are objects of
+// their own (PolylineVertex3d) owned by the polyline; enumerating the polyline gives their ids in order.
+using System.Collections;
+using System.Linq;
+
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Polyline3d : Entity
+    public class Polyline3d : Entity, IEnumerable
     {
         public Polyline3d() { }
+
+        /// <summary>Adds the vertex at the end; the polyline must be in a drawing.</summary>
+        public ObjectId AppendVertex(PolylineVertex3d vertexToAppend)
+        {
+            if (database == null) throw new Runtime.Exception(Runtime.ErrorStatus.NotInDatabase);
+            RecordChange();
+            return database.AddObject(vertexToAppend, this, null);
+        }
+
+        public IEnumerator GetEnumerator() => Owned.Select(o => o.ObjectId).ToList().GetEnumerator();
     }
 }

@@ -9,6 +9,7 @@ namespace Autodesk.AutoCAD.EditorInput
         public bool SingleOnly { get; set; }
         public bool SinglePickInSpace { get; set; }
         public bool AllowDuplicates { get; set; }
+        public bool AllowSubSelections { get; set; }
         public bool RejectObjectsFromNonCurrentSpace { get; set; }
         public bool RejectObjectsOnLockedLayers { get; set; }
         public bool RejectPaperspaceViewport { get; set; }
