@@ -82,6 +82,9 @@ namespace BoxCulvertBuilder.Tests
                 string output = Ustation.Ustation.Run("BoxCulvertBuilder ShowDialog");
                 Assert.DoesNotContain("Key-in failed", output);
                 Assert.Equal(validation.HasValue ? 1 : 0, shown.Count);
+                // The key-in leaves its dialogs undisposed; they are disposed here, not by the finalizer thread.
+                foreach (Form form in driver.Forms)
+                    form.Dispose();
                 return driver.Messages;
             }
         }

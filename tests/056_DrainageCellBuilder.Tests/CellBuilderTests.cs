@@ -52,6 +52,9 @@ namespace DrainageCellBuilder.Tests
             {
                 string output = Ustation.Ustation.Run(keyin);
                 Assert.DoesNotContain("Key-in failed", output);
+                // The key-in leaves its dialogs undisposed; they are disposed here, not by the finalizer thread.
+                foreach (Form form in driver.Forms)
+                    form.Dispose();
                 return driver.Messages;
             }
         }

@@ -64,6 +64,9 @@ namespace DrainageIndexSwapper.Tests
             {
                 string output = Ustation.Ustation.Run("DrainageIndexSwapper Process");
                 Assert.DoesNotContain("Key-in failed", output);
+                // The key-in leaves its dialogs undisposed; they are disposed here, not by the finalizer thread.
+                foreach (Form form in driver.Forms)
+                    form.Dispose();
                 messages?.AddRange(driver.Messages);
             }
             return rows;
