@@ -10,6 +10,10 @@ using Bentley.MicroStation;
 
 
 using CADD = PELTELIN.CADD.Common.CADDCommon.CADDCommonUserSettings;
+// Element and DimensionStyle here are the host's .NET types (the report fills these lists with them), not the COM
+// interop's of the same names.
+using Element = Bentley.DgnPlatformNET.Elements.Element;
+using DimensionStyle = Bentley.DgnPlatformNET.DimensionStyle;
 
 namespace MSGeotechnicalTools
 {

@@ -97,9 +97,19 @@ namespace Bentley.DgnPlatformNET
             return new FileLevelCache(Data);
         }
 
-        public System.Collections.Generic.IEnumerable<DgnTextStyle> GetTextStyles()
+        public TextStyleCollection GetTextStyles()
         {
-            return DgnTextStyle.Of(Data);
+            return new TextStyleCollection(Data);
+        }
+
+        public DimensionStyleCollection GetDimensionStyles()
+        {
+            return new DimensionStyleCollection(Data);
+        }
+
+        public SharedCellDefinitionCollection GetNamedSharedCellDefinitions()
+        {
+            return new SharedCellDefinitionCollection(Data);
         }
 
         /// <summary>A new model of this file with the seed model's units and a copy of its elements (null when the name is in use).</summary>

@@ -41,6 +41,12 @@ namespace Bentley.DgnPlatformNET
             return StatusInt.Success;
         }
 
+        public StatusInt SetProperty(TextStyleProperty property, double value)
+        {
+            values[property] = value;
+            return StatusInt.Success;
+        }
+
         internal double Value(TextStyleProperty property)
         {
             return values[property];

@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class FileLevelCache
+    public class FileLevelCache : LevelCache
     {
         private readonly DesignData design;
 
@@ -14,7 +14,7 @@ namespace Bentley.DgnPlatformNET
             this.design = design;
         }
 
-        public LevelHandle GetLevelByName(string name, bool useDisplayName)
+        public override LevelHandle GetLevelByName(string name, bool useDisplayName)
         {
             return new LevelHandle(design.FindLevel(name));
         }

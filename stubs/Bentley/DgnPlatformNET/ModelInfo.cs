@@ -1,4 +1,4 @@
-// Stand-in for the host's model settings (Bentley.DgnPlatformNET.ModelInfo): units.
+// Stand-in for the host's model settings (Bentley.DgnPlatformNET.ModelInfo): units and annotation scale.
 using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
@@ -10,6 +10,12 @@ namespace Bentley.DgnPlatformNET
         internal ModelInfo(ModelData data)
         {
             this.data = data;
+        }
+
+        /// <summary>The model's annotation scale (host key-in "model set annotationscale").</summary>
+        public double AnnotationScaleFactor
+        {
+            get { return data.AnnotationScale; }
         }
 
         /// <summary>UORs in one master unit.</summary>

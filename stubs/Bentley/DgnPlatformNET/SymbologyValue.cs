@@ -5,5 +5,6 @@ namespace Bentley.DgnPlatformNET
     {
         public const uint ColorByLevel = 0xFFFFFFFF;
         public const uint WeightByLevel = 0xFFFFFFFF;
+        public const uint StyleByLevel = 0x7FFFFFFF;
     }
 }

@@ -19,6 +19,14 @@ namespace Bentley.DgnPlatformNET
 
         public void SetUserOrigin(DPoint3d origin) { Origin = origin; }
 
+        /// <summary>The rotation of the text (kept with the block).</summary>
+        internal DMatrix3d Orientation { get; private set; } = DMatrix3d.Identity;
+
+        public void SetOrientation(DMatrix3d orientation) { Orientation = orientation; }
+
         public void AppendText(string text) { Text += text; }
+
+        /// <summary>Ends the line; text appended after it starts a new line (the block becomes a text node).</summary>
+        public void AppendLineBreak() { Text += "\n"; }
     }
 }

@@ -1,5 +1,5 @@
 // Stand-in for the host's text element handler (Bentley.DgnPlatformNET.TextHandlerBase): makes a text element (not yet
-// in a model) from a text block: its string, origin, the style's name, height and width, on the active level.
+// in a model) from a text block: its string (a text node of its lines when it has more than one), origin, the style's name, height and width, on the active level.
 using System.Globalization;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.Host;
@@ -10,9 +10,11 @@ namespace Bentley.DgnPlatformNET
     {
         public static Element CreateElement(Element template, TextBlock block)
         {
-            ElementData data = new ElementData { Type = "Text", Level = template?.Data.Level ?? HostRuntime.ActiveLevel };
+            // A block of more than one line (line breaks, or "\r\n" in its text) makes a text node of those lines.
+            string[] lines = block.Text.Replace("\r\n", "\n").Split('\n');
+            ElementData data = new ElementData { Type = lines.Length > 1 ? "TextNode" : "Text", Level = template?.Data.Level ?? HostRuntime.ActiveLevel };
             data.Points.Add(block.Origin);
-            data.Values[TextData.Key] = block.Text;
+            data.Values[TextData.Key] = TextData.Join(lines);
             if (block.Style != null)
             {
                 data.Values["style"] = block.Style.Name;

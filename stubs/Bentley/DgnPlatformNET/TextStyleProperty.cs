@@ -7,5 +7,8 @@ namespace Bentley.DgnPlatformNET
         Height,
         Width,
         IsUnderlined,
+        LineSpacing,
+        Slant,
+        WidthScaleFactor,
     }
 }

@@ -16,6 +16,8 @@ namespace Bentley.GeometryNET
 
         public DPoint3d(double x, double y) : this(x, y, 0) { }
 
+        public DPoint3d(DPoint3d point) : this(point.X, point.Y, point.Z) { }
+
         /// <summary>The origin.</summary>
         public static readonly DPoint3d Zero = new DPoint3d(0, 0, 0);
 
@@ -37,6 +39,39 @@ namespace Bentley.GeometryNET
         public override string ToString()
         {
             return X + "," + Y + "," + Z;
+        }
+
+        public static DPoint3d Add(DPoint3d point, DVector3d vector)
+        {
+            return point + vector;
+        }
+
+        public static DVector3d Subtract(DPoint3d a, DPoint3d b)
+        {
+            return a - b;
+        }
+
+        public static DPoint3d operator +(DPoint3d a, DPoint3d b)
+        {
+            return new DPoint3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
+        }
+
+        /// <summary>Distance in the XY plane (Z ignored).</summary>
+        public double DistanceXY(DPoint3d other)
+        {
+            return Math.Sqrt((X - other.X) * (X - other.X) + (Y - other.Y) * (Y - other.Y));
+        }
+
+        /// <summary>True if X and Y are exactly equal (Z ignored).</summary>
+        public bool EqualsXY(DPoint3d other)
+        {
+            return X == other.X && Y == other.Y;
+        }
+
+        /// <summary>True if X and Y each differ by no more than the tolerance (Z ignored).</summary>
+        public bool IsWithinToleranceXY(DPoint3d other, double tolerance)
+        {
+            return Math.Abs(X - other.X) <= tolerance && Math.Abs(Y - other.Y) <= tolerance;
         }
     }
 }

@@ -20,6 +20,12 @@ namespace Bentley.GeometryNET
             };
         }
 
+        /// <summary>A move by the given distances (no rotation or scale).</summary>
+        public static DTransform3d FromTranslation(double x, double y, double z)
+        {
+            return new DTransform3d { M00 = 1, M11 = 1, M22 = 1, Tx = x, Ty = y, Tz = z };
+        }
+
         public DPoint3d Multiply(DPoint3d point)
         {
             return new DPoint3d(

@@ -16,6 +16,8 @@ namespace Bentley.Host
         /// <summary>The kind of cell the model is placed as (Graphic, Point, Menu).</summary>
         public string CellType { get; set; } = "Graphic";
         public double UorPerMaster { get; set; } = 10000;
+        /// <summary>The factor annotation (text, cells) is enlarged by in this model.</summary>
+        public double AnnotationScale { get; set; } = 1;
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();
 

@@ -7,7 +7,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class ComplexShapeElement : Element
+    public class ComplexShapeElement : DisplayableElement
     {
         protected internal ComplexShapeElement(ElementData data) : base(data) { }
 

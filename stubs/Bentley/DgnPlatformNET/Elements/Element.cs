@@ -1,5 +1,6 @@
 // Stand-in for the host's element base (Bentley.DgnPlatformNET.Elements.Element), a view of the stand-in's ElementData.
 // FromData makes the class named "<Type>Element" in this namespace (e.g. LineElement for a Line), or a plain Element.
+// ApplyTransform moves its points (and a cell's recorded range).
 using System;
 using System.Reflection;
 using Bentley.Host;
@@ -56,6 +57,21 @@ namespace Bentley.DgnPlatformNET.Elements
             if (Data.Model == null || !Data.Model.Elements.Remove(Data))
                 return StatusInt.Error;
             Data.Model = null;
+            return StatusInt.Success;
+        }
+
+        /// <summary>Moves the element's points (and a cell's recorded range) by the transform.</summary>
+        public StatusInt ApplyTransform(TransformInfo transform)
+        {
+            for (int i = 0; i < Data.Points.Count; i++)
+                Data.Points[i] = transform.Transform.Multiply(Data.Points[i]);
+            string stored;
+            if (Data.Values.TryGetValue("range", out stored))
+            {
+                double[] r = System.Array.ConvertAll(stored.Split(','), v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture));
+                Bentley.GeometryNET.DPoint3d low = transform.Transform.Multiply(new Bentley.GeometryNET.DPoint3d(r[0], r[1])), high = transform.Transform.Multiply(new Bentley.GeometryNET.DPoint3d(r[2], r[3]));
+                Data.Values["range"] = string.Join(",", System.Array.ConvertAll(new[] { low.X, low.Y, high.X, high.Y }, v => v.ToString("R", System.Globalization.CultureInfo.InvariantCulture)));
+            }
             return StatusInt.Success;
         }
 

@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class LineElement : Element
+    public class LineElement : DisplayableElement
     {
         protected internal LineElement(ElementData data) : base(data) { }
 

@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class LineStringElement : Element
+    public class LineStringElement : DisplayableElement
     {
         protected internal LineStringElement(ElementData data) : base(data) { }
 

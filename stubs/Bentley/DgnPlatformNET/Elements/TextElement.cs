@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class TextElement : Element
+    public class TextElement : DisplayableElement
     {
         protected internal TextElement(ElementData data) : base(data) { }
     }

@@ -86,6 +86,12 @@ namespace Bentley.Interop.MicroStationDGN
             return element;
         }
 
+        /// <summary>A shared cell as CreateSharedCellElement2, its arguments passed by reference as COM callers may.</summary>
+        internal SharedCellElement CreateSharedCellElement2(string CellName, ref Point3d Origin, ref Point3d Scale, bool TrueScale, ref Matrix3d Rotation)
+        {
+            return CreateSharedCellElement2(CellName, Origin, Scale, TrueScale, Rotation);
+        }
+
         /// <summary>A shared cell (not yet in a model) of the attached library's cell, as CreateCellElement2.</summary>
         internal SharedCellElement CreateSharedCellElement2(string CellName, Point3d Origin, Point3d Scale, bool TrueScale, Matrix3d Rotation)
         {

@@ -7,3 +7,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("CellSplatter")]
 [assembly: InternalsVisibleTo("DrainageCellBuilder")]
 [assembly: InternalsVisibleTo("TorsaLia")]
+[assembly: InternalsVisibleTo("MSGeotechnicalTools")]
