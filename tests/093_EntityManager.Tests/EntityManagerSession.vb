@@ -68,13 +68,16 @@ Public MustInherit Class EntityManagerSession
 
     ''' <summary>A driver that cancels the host's file dialogs (they would wait for a click), answers message boxes and the
     ''' selected-pay-items warning OK.</summary>
-    Protected Shared Function Driver() As ModalDriver
-        Return New ModalDriver().On(Of formWarnSelectedPayitems)(Sub(f) f.Close()).On(Of Form)(Sub(f)
-                                                 If f.GetType().Name = "DialogForm" Then
-                                                     f.DialogResult = DialogResult.Cancel
-                                                     f.Close()
-                                                 End If
-                                             End Sub)
+    Protected Shared Function Driver(Optional first As Action(Of ModalDriver) = Nothing) As ModalDriver
+        ' The first handler that fits a form takes it, so the test's own come before the catch-all.
+        Dim d As New ModalDriver()
+        If first IsNot Nothing Then first(d)
+        Return d.On(Of formWarnSelectedPayitems)(Sub(f) f.Close()).On(Of Form)(Sub(f)
+                                                                                   If f.GetType().Name = "DialogForm" Then
+                                                                                       f.DialogResult = DialogResult.Cancel
+                                                                                       f.Close()
+                                                                                   End If
+                                                                               End Sub)
     End Function
 
     ''' <summary>Opens the test's drawing, loads the plug-in and runs the lines (a new session).</summary>

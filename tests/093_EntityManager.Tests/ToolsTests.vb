@@ -1,0 +1,65 @@
+Imports Acad
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports EntityManagerCore
+Imports Xunit
+
+''' <summary>The palette's tools: favorites, the environment inspector, place block group (the pay item's unlocked
+''' parameters, asked before the tool is loaded by path from APPS\PlaceBlockGroup, which is not here).</summary>
+Public Class ToolsTests
+    Inherits EntityManagerSession
+
+    <Fact>
+    Public Sub Favorites_AddedFromTheListAndRemovedInTheOrganizer()
+        Dim rows = -1
+        Using d = Driver(Sub(x) x.On(Of formFavorites)(Sub(f)
+                                                           Dim grid = Member(Of DataGridView)(f, "DataGridView1")
+                                                           rows = grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow)
+                                                           grid.Rows.RemoveAt(0)
+                                                           Member(Of Button)(f, "ButtonOK").PerformClick()
+                                                       End Sub))
+            Run("EMX")
+            PickPayItem("0285  7")
+            ModalDriver.Call(moduleMain.frmMain, "AddToFavoritesToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(1, moduleMain.slFavorites.Count)
+            Dim fav = CType(moduleMain.slFavorites.GetByIndex(0), EntityManager.Favorite)
+            Assert.Contains("0285  7", fav.Path)
+            ModalDriver.Call(moduleMain.frmMain, "OrganizeFavoritesToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(1, rows)
+        End Using
+        Assert.Equal(0, moduleMain.slFavorites.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EnvironmentInspector_ShowsTheConfiguredFolders()
+        Dim local As String = Nothing, release As String = Nothing
+        Using d = Driver(Sub(x) x.On(Of formPELTELINEnvironmentInspector)(Sub(f)
+                                                                              local = Member(Of TextBox)(f, "txtLocalDirectory").Text
+                                                                              release = Member(Of TextBox)(f, "txtReleaseVersion").Text
+                                                                              f.Close()
+                                                                          End Sub))
+            Run("EMX")
+            ModalDriver.Call(moduleMain.frmMain, "ToolStripMenuItemVerifyEnvironment_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal(Software, local)
+        Assert.Equal("PELTELIN2025.C3D", release)
+    End Sub
+
+    <Fact>
+    Public Sub PlaceBlockGroup_AsksForThePayItemUnlockedParameters()
+        Dim seen As String() = Nothing
+        Using d = Driver(Sub(x) x.On(Of formSetAllParms)(Sub(f)
+                                                             Dim grid = Member(Of DataGridView)(f, "DataGridViewParms")
+                                                             seen = grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value) & "=" & CStr(r.Cells(1).Value)).ToArray()
+                                                             grid.Rows(0).Cells(1).Value = "2"
+                                                             Member(Of Button)(f, "ButtonOK").PerformClick()
+                                                         End Sub))
+            Run("EMX")
+            PickPayItem("0700  1 11")
+            ModalDriver.Call(moduleMain.frmMain, "ToolStripMenuItemPlaceBlockGroup_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal({"posts=1"}, seen)
+        Dim modified = CType(GetType(Main).Assembly.GetType("EntityManagerCore.moduleSetParms").GetField("ModifiedAdhocs").GetValue(Nothing), List(Of EntityAttributes.Adhoc))
+        Dim posts = modified.Single()
+        Assert.Equal("""2""", posts.Tag)
+    End Sub
+End Class
