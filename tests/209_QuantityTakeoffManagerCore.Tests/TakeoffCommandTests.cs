@@ -78,6 +78,19 @@ namespace QuantityTakeoffManagerCore.Tests
         }
 
         [Fact]
+        public void TaggedEntitiesInABlock_AreTakenOffAtTheInsert_AndHiddenOnesAreNot()
+        {
+            var hidden = TakeoffDrawing.Tagged(new Point3d(0, 10, 0), new Point3d(40, 10, 0), "CL", new[] { TakeoffDrawing.Curb });
+            hidden.Visible = false;
+            data.SaveWithBlock(new[] { TakeoffDrawing.Tagged(new Point3d(0, 10, 0), new Point3d(100, 10, 0), "CL", new[] { TakeoffDrawing.Sod }) }, hidden);
+            string[][] rows;
+            using (new ModalDriver())
+                rows = Compute(Start(), "CL", data.Catalog);
+            var row = Assert.Single(rows);
+            Assert.Equal(new[] { TakeoffDrawing.Sod, "200", "2+00.00", "3+00.00" }, new[] { row[2], row[4], row[6], row[7] });
+        }
+
+        [Fact]
         public void APayItemMissingFromTheCatalog_IsReportedAndLeftOut()
         {
             data.Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Unknown, TakeoffDrawing.Sod }));

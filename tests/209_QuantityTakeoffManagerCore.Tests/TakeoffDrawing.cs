@@ -31,7 +31,10 @@ namespace QuantityTakeoffManagerCore.Tests
             $"<ComputeMethodDescription>by formula</ComputeMethodDescription><Adhocs>{adhocs}</Adhocs></PayItem>";
 
         /// <summary>Saves the drawing: alignments CL (station 0 at x 0, along +x) and SR, and the given elements.</summary>
-        public string Save(params Entity[] elements)
+        public string Save(params Entity[] elements) => SaveWithBlock(null, elements);
+
+        /// <summary>As Save, with a block "TURF" of the given entities inserted at (200, 0) when they are given.</summary>
+        public string SaveWithBlock(Entity[] blockEntities, params Entity[] elements)
         {
             using (var db = new Database(true, true))
             using (var tr = db.TransactionManager.StartTransaction())
@@ -43,6 +46,14 @@ namespace QuantityTakeoffManagerCore.Tests
                 ms.AppendEntity(new Alignment { Name = "CL", StartPoint = new Point2d(0, 0), EndPoint = new Point2d(2000, 0) });
                 ms.AppendEntity(new Alignment { Name = "SR", StartPoint = new Point2d(0, 500), EndPoint = new Point2d(2000, 500) });
                 foreach (var e in elements) ms.AppendEntity(e);
+                if (blockEntities != null)
+                {
+                    var blocks = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForWrite);
+                    var block = new BlockTableRecord { Name = "TURF" };
+                    var blockId = blocks.Add(block);
+                    foreach (var e in blockEntities) block.AppendEntity(e);
+                    ms.AppendEntity(new BlockReference(new Point3d(200, 0, 0), blockId));
+                }
                 tr.Commit();
                 db.SaveAs(Drawing, DwgVersion.Current);
             }
