@@ -28,5 +28,25 @@ namespace Bentley.GeometryNET
         {
             return new DVector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         }
+
+        /// <summary>Scales the vector to unit length (a zero vector stays zero).</summary>
+        public void NormalizeInPlace()
+        {
+            double magnitude = Magnitude;
+            if (magnitude > 0)
+            {
+                X /= magnitude; Y /= magnitude; Z /= magnitude;
+            }
+        }
+
+        public void ScaleInPlace(double scale)
+        {
+            X *= scale; Y *= scale; Z *= scale;
+        }
+
+        public static explicit operator DPoint3d(DVector3d vector)
+        {
+            return new DPoint3d(vector.X, vector.Y, vector.Z);
+        }
     }
 }

@@ -14,7 +14,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// Object representing a complex element. 
     /// </summary>
-    public class ClosedLinearComplex : LinearComplex, ILinearClosed
+    public partial class ClosedLinearComplex : LinearComplex, ILinearClosed
     {
         public virtual unsafe bool IsClockWise
         {

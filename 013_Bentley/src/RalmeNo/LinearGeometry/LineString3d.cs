@@ -83,7 +83,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// A 3D closed LineString.
     /// </summary>
-    public unsafe class ClosedLineString3d : LineString3d, ILinearClosedPrimitive
+    public unsafe partial class ClosedLineString3d : LineString3d, ILinearClosedPrimitive
         {
             /// <summary>
             /// Is the ClosedLineString3d ClockWise?

@@ -35,6 +35,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             return result;
             }
 
+            [System.Runtime.CompilerServices.IndexerName("Points")]
             public LinearPoint this[int i] => this.Item(i);
 
             public int Count

@@ -372,18 +372,6 @@ namespace Bentley.RalmeNo.LinearGeometry
         public virtual string TagInComplex { get; set; }
     }
 
-    public partial class LinearComplex
-    {
-        /// <summary>The components of the complex, in order.</summary>
-        public virtual LinearElement[] GetSubLinearElements()
-        {
-            var elements = new List<LinearElement>();
-            foreach (LinearElement element in this)
-                elements.Add(element);
-            return elements.ToArray();
-        }
-    }
-
     public abstract unsafe partial class ProfileElement
     {
         /// <summary>True if the profile element is defined at the given x-value.</summary>

@@ -11,7 +11,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     public class LinearPoint
     {
         public LinearPoint(DPoint3d coordinates, double distanceAlong, double offset, DVector3d tangentVector,
-            double curvature, double parameter, double chordDistance, int subComponentIndex, bool isOnExtension,
+            Curvature curvature, double parameter, double chordDistance, int subComponentIndex, bool isOnExtension,
             DPoint3d pointOnExtension, double distanceOnExtension, double offsetOnExtension)
         {
             Coordinates = coordinates;
@@ -32,7 +32,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         public double DistanceAlong { get; set; }
         public double Offset { get; set; }
         public DVector3d TangentVector { get; set; }
-        public double Curvature { get; set; }
+        public Curvature Curvature { get; set; }
         public double Parameter { get; set; }
         public double ChordDistance { get; set; }
         public int SubComponentIndex { get; set; }
@@ -45,6 +45,12 @@ namespace Bentley.RalmeNo.LinearGeometry
         public double TangentDirection
         {
             get { return System.Math.Atan2(TangentVector.Y, TangentVector.X); }
+        }
+
+        /// <summary>The tangent vector as a point (its components).</summary>
+        public DPoint3d Tangent
+        {
+            get { return new DPoint3d(TangentVector.X, TangentVector.Y, TangentVector.Z); }
         }
 
         public LinearPoint ShallowCopy()

@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.LinearGeometry
 	/// <summary>
 	/// This class is the managed factory for a linear geometry. 
 	/// </summary>
-	public class ManagedFactory
+	public partial class ManagedFactory
 		{
         private static ManagedFactory m_Instance; //!< singleton instance
 

@@ -10,6 +10,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// is not used.
         /// </summary>
         Clothoid = 0,               // Spirals-Clothoid. 
+        CubicParabola = 100,        // Bound of the cubic kinds: the cubic spirals are numbered above it.
         Bloss = 1,                  // Spirals-Bloss. 
         Sinusoid = 2,               // Spirals-Sinusoid.
         Biquadratic = 3,            // Spirals-Biquadratic.
