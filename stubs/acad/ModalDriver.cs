@@ -1,7 +1,7 @@
 // Part of the Autodesk host stand-in's program (acad.exe), for tests: lets a test answer the forms a command
 // opens, so no modal form waits for a click. While it lives, a WinForms timer on the creating thread (it ticks
 // inside a command's modal loop) hands each newly shown form of a registered type to the test's action, and
-// closes message boxes (OK, or the test's answer), keeping their text in Messages. Create it on the thread that runs the commands.
+// closes message boxes (OK, or the test's answer), keeping their text in Messages; answers file dialogs with the test's file name (null cancels). Create it on the thread that runs the commands.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -16,6 +16,7 @@ namespace Acad
         private readonly List<(Type type, Action<Form> action)> handlers = new List<(Type, Action<Form>)>();
         private readonly HashSet<Form> seen = new HashSet<Form>();
         private Func<string, DialogResult> messageBoxAnswer = text => DialogResult.OK;
+        private Func<FileDialog, string> fileDialogAnswer = d => null;
 
         /// <summary>Forms already open when the driver is made are left alone.</summary>
         public ModalDriver()
@@ -32,6 +33,13 @@ namespace Acad
         public ModalDriver OnMessageBox(Func<string, DialogResult> answer)
         {
             messageBoxAnswer = answer;
+            return this;
+        }
+
+        /// <summary>Answers each open/save file dialog with the file name the function gives (null cancels it).</summary>
+        public ModalDriver OnFileDialog(Func<FileDialog, string> answer)
+        {
+            fileDialogAnswer = answer;
             return this;
         }
 
@@ -57,6 +65,20 @@ namespace Acad
                     f.Close();
                     continue;
                 }
+                var dialog = f.GetType().GetField("owner", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(f) as FileDialog;
+                if (dialog != null)
+                {
+                    seen.Add(f);
+                    string fileName = fileDialogAnswer(dialog);
+                    if (fileName == null)
+                        CallBase(dialog, "OnClickCancelButton", null, EventArgs.Empty);
+                    else
+                    {
+                        Field<ComboBox>(dialog, "fileNameComboBox").Text = fileName;
+                        CallBase(dialog, "OnClickOpenSaveButton", null, EventArgs.Empty);
+                    }
+                    continue;
+                }
                 var h = handlers.FirstOrDefault(x => x.type.IsInstanceOfType(f));
                 if (h.action == null) continue;
                 seen.Add(f);
@@ -68,6 +90,16 @@ namespace Acad
         public static object Call(object target, string method, params object[] args) =>
             target.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic)
                 .Invoke(target, args);
+
+        private static void CallBase(object target, string method, params object[] args)
+        {
+            for (var t = target.GetType(); t != null; t = t.BaseType)
+            {
+                var m = t.GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.DeclaredOnly);
+                if (m != null) { m.Invoke(target, args); return; }
+            }
+            throw new MissingMethodException(target.GetType().Name, method);
+        }
 
         public static T Field<T>(object target, string name)
         {
