@@ -22,7 +22,7 @@ namespace GalviVio.Tests
             var data = new QuantityTakeoffData();
             data.BaselineAlignment.Name = "cl";
             var element = new QuantityTakeoffObjectData { ObjectTypeName = "Line", ObjectName = "curb", StartStation = 1234.5, EndStation = 1300, MinOffset = -12.346, MaxOffset = 3 };
-            foreach (var (id, unit, quantity) in new[] { ("A", "EA", 2.6), ("B", "LF", 12.345), ("C", "SY", 7.0) })
+            foreach (var (id, unit, quantity) in new[] { ("A", "EA", 2.6), ("B", "LF", 12.346), ("C", "SY", 7.0) })
                 element.PayItemDataList.Add(new PayItemData
                 {
                     PayItemId = id, Description = "item " + id, ComputedQuantity = quantity,
