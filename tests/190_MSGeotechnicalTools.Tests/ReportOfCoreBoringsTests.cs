@@ -189,5 +189,40 @@ namespace MSGeotechnicalTools.Tests
             Assert.Equal(new[] { "abcdefghij", "klm" }, ReportOfCoreBorings.WordWrap("abcdefghijklm", 10));
             Assert.Equal(new[] { "" }, ReportOfCoreBorings.WordWrap("", 10));
         }
+    
+
+        [Fact]
+        public void StyleLookups_SearchTheFileIgnoringCaseThenTheLibraries()
+        {
+            string library = Path.Combine(dir, "styles.dgnlib");
+            Ustation.Ustation.Run("file save", "file new \"" + library + "\"", "dimstyle create LibDims");
+            HostRuntime.ActiveDesign.Properties["TextStyle:Library Text"] = "0.2;0.2;0";
+            Ustation.Ustation.Run("file save", "file open \"" + Path.Combine(dir, "report.dgn") + "\"", "define MS_DGNLIBLIST " + library);
+
+            Assert.Equal("PELTELIN (Small)", ReportOfCoreBorings.GetTextStyleByName("peltelin (SMALL)").Name);
+            Assert.Equal("Library Text", ReportOfCoreBorings.GetTextStyleByName("library text").Name);
+            Assert.Null(ReportOfCoreBorings.GetTextStyleByName("Nowhere"));
+            Assert.Equal("PELTELIN_GeoLab", ReportOfCoreBorings.GetDimensionStyleByName("peltelin_geolab").Name);
+            Assert.Equal("LibDims", ReportOfCoreBorings.GetDimensionStyleByName("LIBDIMS").Name);
+            Assert.Null(ReportOfCoreBorings.GetDimensionStyleByName("Nowhere"));
+        }
+
+        [Fact]
+        public void DrawLegend_DrawsASquareAndNameForEachNamedPattern()
+        {
+            Ustation.Ustation.Run("attach library geotech.cel");
+            CoreBoringSettings settings = new CoreBoringSettings();
+            double uor = HostRuntime.ActiveModel.UorPerMaster;
+            ReportOfCoreBorings.DrawLegend(new List<string> { "Sand", "", "Asphalt" }, new Bentley.GeometryNET.DPoint3d(0, 0), uor, settings);
+
+            List<ElementData> squares = HostRuntime.ActiveModel.Elements.Where(e => e.Type == "Shape").ToList();
+            Assert.Equal(2, squares.Count);
+            Assert.StartsWith("Pat-Sand;", squares[0].Values["pattern"]);
+            Assert.Equal("1", squares[1].Values["fill"]);
+            // squares 10 units wide, 15 units apart, 20 units right of the origin
+            Assert.Equal(20, squares[0].Points.Min(p => p.X) / uor, 6);
+            Assert.Equal(-15, squares[1].Points.Max(p => p.Y) / uor, 6);
+            Assert.Equal(new[] { "Sand", "Asphalt" }, HostRuntime.ActiveModel.Elements.Where(e => e.Type == "Text").Select(e => e.Values[TextData.Key]));
+        }
     }
 }

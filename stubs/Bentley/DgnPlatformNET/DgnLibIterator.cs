@@ -1,5 +1,6 @@
 // Stand-in for the host's library iterator (Bentley.DgnPlatformNET.DgnLibIterator): the design libraries the
-// configuration variable MS_DGNLIBLIST lists (paths separated by ';'), those that exist, each as an unloaded file.
+// configuration variable MS_DGNLIBLIST lists (paths separated by ';'), those that exist, each as a file not yet loaded
+// (LoadDgnFile reads it).
 using System.Collections;
 using System.Collections.Generic;
 using System.IO;
@@ -21,7 +22,7 @@ namespace Bentley.DgnPlatformNET
 
         public IEnumerator<DgnFile> GetEnumerator()
         {
-            return paths.Select(p => new DgnFile(DesignFileFormat.Load(p))).GetEnumerator();
+            return paths.Select(p => DgnFile.Create(DgnDocument.CreateForLocalFile(p), DgnFileOpenMode.ReadOnly).DgnFile).GetEnumerator();
         }
 
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
