@@ -32,6 +32,9 @@ Public MustInherit Class EntityManagerSession
         Catch ex As ArgumentException
         End Try
         moduleMain.ShowDatabaseDialog = moduleMain.ShowMe.Maybe
+        ' The plug-in's settings (My.Settings) back to their defaults.
+        Dim settings = GetType(Main).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing)
+        settings.GetType().GetMethod("Reset").Invoke(settings, Nothing)
         AutodeskHost.Display.Highlighted.Clear()
         moduleMain.LocalAppData = Path.Combine(Dir, "data", moduleMain.AppName)
         Drawing = Path.Combine(Dir, "site.dwg")

@@ -62,4 +62,44 @@ Public Class ToolsTests
         Dim posts = modified.Single()
         Assert.Equal("""2""", posts.Tag)
     End Sub
+
+    ''' <summary>A value of the plug-in's settings (My.Settings), by name.</summary>
+    Private Shared Function Setting(name As String) As Object
+        Dim settings = GetType(Main).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing)
+        Return settings.GetType().GetProperty(name).GetValue(settings)
+    End Function
+
+    <Fact>
+    Public Sub Options_OKKeepsTheSettingsAndUpdatesThePalette_CancelDropsThem()
+        Dim pass = 0
+        Using d = Driver(Sub(x) x.On(Of formOptions)(Sub(f)
+                                                         pass += 1
+                                                         Member(Of CheckBox)(f, "CheckBoxShowDrawingTools").Checked = False
+                                                         Member(Of CheckBox)(f, "CheckBoxShowLayerWarning").Checked = False
+                                                         Member(Of Button)(f, If(pass = 1, "ButtonCancel", "ButtonOK")).PerformClick()
+                                                     End Sub))
+            Run("EMX")
+            Dim open = Sub() ModalDriver.Call(moduleMain.frmMain, "ToolStripMenuItemOptions_Click", Nothing, EventArgs.Empty)
+            open()
+            Assert.True(CBool(Setting("ShowDrawingTools")))
+            open()
+        End Using
+        Assert.Equal(2, pass)
+        Assert.False(CBool(Setting("ShowDrawingTools")))
+        Assert.False(Member(Of ToolStripMenuItem)(moduleMain.frmMain, "ToolStripMenuItemShowDrawingTools").Checked)
+        Assert.False(Member(Of ToolStripMenuItem)(moduleMain.frmMain, "ToolStripMenuItemShowLayerWarning").Checked)
+    End Sub
+
+    <Fact>
+    Public Sub Quit_TakesTheContextMenusAwayAndKeepsThePaletteSettings()
+        Using d = Driver()
+            Run("EMX")
+            Assert.Contains(Autodesk.AutoCAD.ApplicationServices.Application.DefaultContextMenus, Function(m) m.Title = "PELTELIN Entity Manager")
+            PickPayItem("0285  7")
+            Type("QUIT")
+        End Using
+        Assert.DoesNotContain(Autodesk.AutoCAD.ApplicationServices.Application.DefaultContextMenus, Function(m) m.Title = "PELTELIN Entity Manager")
+        ' The last pay item viewed is kept for the next start.
+        Assert.Contains("0285  7", GetSetting(moduleMain.AppName, "TreeView\CurrentPath", "Path", ""))
+    End Sub
 End Class
