@@ -5,3 +5,4 @@ using System.Runtime.CompilerServices;
 
 [assembly: InternalsVisibleTo("Bentley.TerrainModelNET")]
 [assembly: InternalsVisibleTo("Bentley.TerrainModelNET.Formats")]
+[assembly: InternalsVisibleTo("Bentley.RalmeNo.TerrainModel")]

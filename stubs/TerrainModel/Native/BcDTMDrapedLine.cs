@@ -4,5 +4,10 @@ namespace Bentley.TerrainModel
 {
     public struct BcDTMDrapedLine
     {
+        /// <summary>The native flag of a draped line's points (no managed code names a value).</summary>
+        public enum DTMDrapedLineFlag
+        {
+            None = 0,
+        }
     }
 }

@@ -1,0 +1,8 @@
+// Stand-in for the geometry engine's native Bentley::DPoint3d as the terrain module class points at it: an opaque native
+// object.
+namespace Bentley
+{
+    public struct DPoint3d
+    {
+    }
+}

@@ -1,0 +1,5 @@
+// Stand-in for the terrain assembly's native object the module class calls ag (global namespace, name as found): an
+// opaque native object the module class only points at.
+public struct ag
+{
+}
