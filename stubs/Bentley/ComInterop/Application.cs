@@ -12,5 +12,10 @@ namespace MicroStationDGN
     public interface Application : _Application
     {
         DesignFile OpenDesignFileForProgram(string DesignFileName, bool ReadOnly);
+        CadInputQueue CadInputQueue { get; }
+        ModelReference ActiveModelReference { get; }
+        Workspace ActiveWorkspace { get; }
+        CommandState CommandState { get; }
+        void SetCExpressionValue(string Expression, object NewValue, string MdlApplication = "");
     }
 }

@@ -6,5 +6,6 @@ namespace MicroStationDGN
     {
         string Name { get; }
         string Description { get; }
+        Element GetLastValidGraphicalElement();
     }
 }

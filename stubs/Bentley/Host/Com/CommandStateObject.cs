@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class CommandStateObject : CommandState
+    internal sealed class CommandStateObject : CommandState, global::MicroStationDGN.CommandState
     {
         public View LastView
         {

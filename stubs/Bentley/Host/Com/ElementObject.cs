@@ -5,7 +5,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal class ElementObject : Element
+    internal class ElementObject : Element, global::MicroStationDGN.Element
     {
         protected ElementObject(ElementData data)
         {

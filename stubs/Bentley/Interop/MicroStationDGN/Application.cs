@@ -327,6 +327,32 @@ namespace Bentley.Interop.MicroStationDGN
             return OpenDesignFileForProgram(DesignFileName, ReadOnly);
         }
 
+        global::MicroStationDGN.CadInputQueue global::MicroStationDGN.Application.CadInputQueue
+        {
+            get { return CadInputQueue; }
+        }
+
+        global::MicroStationDGN.ModelReference global::MicroStationDGN.Application.ActiveModelReference
+        {
+            get { return ActiveModelReference; }
+        }
+
+        global::MicroStationDGN.Workspace global::MicroStationDGN.Application.ActiveWorkspace
+        {
+            get { return ActiveWorkspace; }
+        }
+
+        global::MicroStationDGN.CommandState global::MicroStationDGN.Application.CommandState
+        {
+            get { return (global::MicroStationDGN.CommandState)CommandState; }
+        }
+
+        /// <summary>Sets a variable of a loaded host application; the stand-in has no such applications and prints it.</summary>
+        public void SetCExpressionValue(string Expression, object NewValue, string MdlApplication = "")
+        {
+            HostRuntime.Print("[" + MdlApplication + "] " + Expression + " = " + NewValue);
+        }
+
         public PropertyHandler CreatePropertyHandler(object Object)
         {
             return new PropertyHandler(Object);

@@ -4,8 +4,32 @@ using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class CadInputQueue
+    public class CadInputQueue : global::MicroStationDGN.CadInputQueue
     {
+        void global::MicroStationDGN.CadInputQueue.SendDataPoint(global::MicroStationDGN.Point3d Point, int View)
+        {
+            SendDataPoint(new Point3d { X = Point.X, Y = Point.Y, Z = Point.Z }, View);
+        }
+
+        /// <summary>
+        /// Waits for the user's next input, which the stand-in host reads as a line of its standard input:
+        /// "point absolute x,y[,z]" is a data point (master units), "reset" (or the end of input) a reset, any other line
+        /// a key-in. Inputs of none of the kinds asked for (msdCadInputTypeAny takes every kind) are passed over; a reset
+        /// always ends the wait.
+        /// </summary>
+        global::MicroStationDGN.CadInputMessage global::MicroStationDGN.CadInputQueue.GetInput(global::MicroStationDGN.MsdCadInputType Type1,
+            global::MicroStationDGN.MsdCadInputType Type2, global::MicroStationDGN.MsdCadInputType Type3, global::MicroStationDGN.MsdCadInputType Type4)
+        {
+            global::MicroStationDGN.MsdCadInputType[] kinds = { Type1, Type2, Type3, Type4 };
+            while (true)
+            {
+                Bentley.Host.Com.CadInputMessageObject message = Bentley.Host.Com.CadInputMessageObject.Parse(System.Console.In.ReadLine());
+                if (message.InputType == global::MicroStationDGN.MsdCadInputType.msdCadInputTypeReset
+                    || System.Array.Exists(kinds, k => k == global::MicroStationDGN.MsdCadInputType.msdCadInputTypeAny || k == message.InputType))
+                    return message;
+            }
+        }
+
         public void SendCommand(string Command, bool TreatLikeKeyboardInput = false)
         {
             HostRuntime.Keyin(Command);

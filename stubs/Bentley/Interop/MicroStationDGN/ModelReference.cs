@@ -14,6 +14,15 @@ namespace Bentley.Interop.MicroStationDGN
 
         internal ModelData Data { get; }
 
+        /// <summary>The model's last element; the host raises an error when the model has none.</summary>
+        global::MicroStationDGN.Element global::MicroStationDGN.ModelReference.GetLastValidGraphicalElement()
+        {
+            ElementData last = Data.Elements.LastOrDefault();
+            if (last == null)
+                throw new System.Runtime.InteropServices.COMException("The model has no graphic element");
+            return (global::MicroStationDGN.Element)Bentley.Host.Com.ElementObject.From(last);
+        }
+
         public string Name
         {
             get { return Data.Name; }

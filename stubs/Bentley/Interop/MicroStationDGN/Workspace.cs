@@ -4,8 +4,13 @@ using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class Workspace
+    public class Workspace : global::MicroStationDGN.Workspace
     {
+        public void AddConfigurationVariable(string ConfigurationVariable, string Value, bool Locked = false)
+        {
+            HostRuntime.Variables[ConfigurationVariable] = Value;
+        }
+
         public bool IsConfigurationVariableDefined(string ConfigurationVariable)
         {
             return HostRuntime.Variables.ContainsKey(ConfigurationVariable);
