@@ -12,7 +12,7 @@ using Autodesk.AutoCAD.Runtime;
 
 using Autodesk.Windows;
 
-using PELTELIN.CADD.Common.Core;
+using PELTELIN.CADD.Common;
 
 using TalleRio.Data_Loaders;
 using Data_Classes = TalleRio.Data_Classes;
@@ -31,7 +31,7 @@ namespace TalleRio {
         /// Has no trailing separator, so an Application button's parameter must start with one.
         /// With "\Tool.exe" the path becomes ...\APPS\Tool.exe.
         /// </summary>
-        private static readonly string AppsDirectory = PELTELIN2026C3DEnvironment.LocalDirectoryReg + "\\APPS";
+        private static readonly string AppsDirectory = PELTELIN2027C3DEnvironment.LocalDirectoryReg + "\\APPS";
         /// <summary>
         /// Ends with a separator, so the folder and file names below are appended directly.
         /// </summary>

@@ -7,17 +7,12 @@ namespace Autodesk.Windows
 {
     public class RibbonButton : RibbonItem
     {
-        private object orientation;
-
         public object CommandParameter { get; set; }
         public ICommand CommandHandler { get; set; }
         public Uri HelpSource { get; set; }
         public string HelpTopic { get; set; }
-        public System.Windows.Controls.Orientation Orientation
-        {
-            get => orientation == null ? System.Windows.Controls.Orientation.Horizontal : (System.Windows.Controls.Orientation)orientation;
-            set => orientation = value;
-        }
+        /// <summary>The WPF orientation (System.Windows.Controls.Orientation) on the host; a plain object here (no WPF).</summary>
+        public object Orientation { get; set; }
 
         public void PerformClick()
         {

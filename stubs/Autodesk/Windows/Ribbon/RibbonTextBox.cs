@@ -3,6 +3,6 @@ namespace Autodesk.Windows
 {
     public class RibbonTextBox : RibbonItem
     {
-        public object TextValue { get; set; }
+        public string TextValue { get; set; }
     }
 }
