@@ -31,6 +31,9 @@ Public Class ToolsTests
 
     <Fact>
     Public Sub EnvironmentInspector_ShowsTheConfiguredFolders()
+        ' The environment class is the 2026 release's (067_PELTELINCADDCivil3DCore).
+        Dim previous = Environment.GetEnvironmentVariable("PELTELIN2026.C3D.LOCAL")
+        Environment.SetEnvironmentVariable("PELTELIN2026.C3D.LOCAL", Dir)
         Dim local As String = Nothing, release As String = Nothing
         Using d = Driver(Sub(x) x.On(Of formPELTELINEnvironmentInspector)(Sub(f)
                                                                               local = Member(Of TextBox)(f, "txtLocalDirectory").Text
@@ -40,8 +43,9 @@ Public Class ToolsTests
             Run("EMX")
             ModalDriver.Call(moduleMain.frmMain, "ToolStripMenuItemVerifyEnvironment_Click", Nothing, EventArgs.Empty)
         End Using
-        Assert.Equal(Software, local)
-        Assert.Equal("PELTELIN2025.C3D", release)
+        Environment.SetEnvironmentVariable("PELTELIN2026.C3D.LOCAL", previous)
+        Assert.Equal(Dir, local)
+        Assert.Equal("PELTELIN2026.C3D", release)
     End Sub
 
     <Fact>
