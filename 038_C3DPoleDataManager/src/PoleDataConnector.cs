@@ -113,11 +113,10 @@ namespace C3DPoleDataManager
                                       GeoLocationData geoData = (GeoLocationData)trans.GetObject(db.GeoDataObject, OpenMode.ForRead);
                                       Point3d point3D = new Point3d(easting, northing, 0);
                                       // TransformToLonLatAlt returns longitude in X and latitude
-                                      // in Y, and the fields below are filled from those in that
-                                      // order.
+                                      // in Y.
                                       Point3d transformPoint3d = geoData.TransformToLonLatAlt(point3D);
-                                      loadCenterData.latitude = transformPoint3d.X;
-                                      loadCenterData.longitude = transformPoint3d.Y;
+                                      loadCenterData.latitude = transformPoint3d.Y;
+                                      loadCenterData.longitude = transformPoint3d.X;
 
 
                                       // The alignment is found by the name read from XData; a
@@ -226,7 +225,7 @@ namespace C3DPoleDataManager
                                       catch { }
                                       try { int LuminTilt = propSet.PropertyNameToId("LuminTilt"); lightPoleData.luminaireTilt = (string)propSet.GetAt(LuminTilt); }
                                       catch { }
-                                      try { int LuminWatts = propSet.PropertyNameToId("LuminWatts"); lightPoleData.armLength = (string)propSet.GetAt(LuminWatts); }
+                                      try { int LuminWatts = propSet.PropertyNameToId("LuminWatts"); lightPoleData.luminaireWattage = (string)propSet.GetAt(LuminWatts); }
                                       catch { }
                                       try { int LuminVolts = propSet.PropertyNameToId("LuminVolts"); lightPoleData.luminaireVoltage = (string)propSet.GetAt(LuminVolts); }
                                       catch { }
@@ -271,8 +270,8 @@ namespace C3DPoleDataManager
                                       GeoLocationData geoData = (GeoLocationData)trans.GetObject(db.GeoDataObject, OpenMode.ForRead);
                                       Point3d point3D = new Point3d(easting, northing, 0);
                                       Point3d transformPoint3d = geoData.TransformToLonLatAlt(point3D);
-                                      lightPoleData.latitude = transformPoint3d.X;
-                                      lightPoleData.longitude = transformPoint3d.Y;
+                                      lightPoleData.latitude = transformPoint3d.Y;
+                                      lightPoleData.longitude = transformPoint3d.X;
 
                                       // The result of this call is not used further in this
                                       // method.
@@ -448,7 +447,7 @@ namespace C3DPoleDataManager
                               catch { }
                               try { int LuminTilt = propSet.PropertyNameToId("LuminTilt"); if (propSet.IsWriteEnabled) { propSet.SetAt(LuminTilt, lightPoleDataObject.luminaireTilt); } }
                               catch { }
-                              try { int LuminWatts = propSet.PropertyNameToId("LuminWatts"); if (propSet.IsWriteEnabled) { propSet.SetAt(LuminWatts, lightPoleDataObject.armLength); } }
+                              try { int LuminWatts = propSet.PropertyNameToId("LuminWatts"); if (propSet.IsWriteEnabled) { propSet.SetAt(LuminWatts, lightPoleDataObject.luminaireWattage); } }
                               catch { }
                               try { int LuminVolts = propSet.PropertyNameToId("LuminVolts"); if (propSet.IsWriteEnabled) { propSet.SetAt(LuminVolts, lightPoleDataObject.luminaireVoltage); } }
                               catch { }
