@@ -3,7 +3,7 @@ using System.Data;
 using System.Drawing;
 using System.Globalization;
 using System.Windows.Forms;
-using PELTELIN.CADD.Common.Core;
+using PELTELIN.CADD.Common;
 using TalleRio.Data_Classes;
 
 namespace ObreRo.Forms
@@ -14,7 +14,7 @@ namespace ObreRo.Forms
         private readonly string _datGridViewName;
 
         //USE TO ALIGN 3 LOCATIONS AT A TIME
-        private static readonly string AppsDirectory = PELTELIN2026C3DEnvironment.LocalDirectoryReg + @"\APPS\";
+        private static readonly string AppsDirectory = PELTELIN2027C3DEnvironment.LocalDirectoryReg + @"\APPS\";
         private static readonly string HelpDirectory = AppsDirectory + @"Support\Help\";
         private static readonly string ImageDirectory = AppsDirectory + @"TalleRio\Images\";
 

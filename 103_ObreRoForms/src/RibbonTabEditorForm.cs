@@ -1,4 +1,4 @@
-using PELTELIN.CADD.Common.Core;
+using PELTELIN.CADD.Common;
 using TalleRio.Data_Classes;
 using TalleRio.Data_Loaders;
 using System.IO;
@@ -12,7 +12,7 @@ namespace ObreRo.Forms
         /// The Load and OK handlers both use this folder plus the same file name, so they read and
         /// write one file.
         /// </summary>
-        private static readonly string XMLDirectory = PELTELIN2026C3DEnvironment.LocalDirectoryReg + @"\APPS\TalleRio\";
+        private static readonly string XMLDirectory = PELTELIN2027C3DEnvironment.LocalDirectoryReg + @"\APPS\TalleRio\";
         private RibbonTabData _ribbonTabXmlData;
 
         public RibbonTabEditorForm()

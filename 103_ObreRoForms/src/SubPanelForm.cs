@@ -316,9 +316,10 @@ public class SubPanelForm : Form
     /// </param>
     private void btnOk_Click(object sender, EventArgs e)
     {
-        // No DialogResult is set, so a caller of ShowDialog gets Cancel. Additions and button
+        // OK tells the caller (the tab editor's Add) to keep the panel. Additions and button
         // edits are already in _ribbonPanelSourceData at this point, and text box edits reach it
         // when the text box is validated.
+        DialogResult = DialogResult.OK;
         Close();
     }
 
