@@ -19,9 +19,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public ResultBufferEnumerator GetEnumerator() => new ResultBufferEnumerator(values);
         IEnumerator<TypedValue> IEnumerable<TypedValue>.GetEnumerator() => values.GetEnumerator();
-        public bool IsDisposed => false;
+        /// <summary>As the host's wrapper: true once disposed, and for an empty buffer (which holds no native list).</summary>
+        public bool IsDisposed => disposed || values.Count == 0;
         IEnumerator IEnumerable.GetEnumerator() => values.GetEnumerator();
-        public void Dispose() { }
+        private bool disposed;
+        public void Dispose() => disposed = true;
 
         public override string ToString() => "(" + string.Join(" ", values) + ")";
     }
