@@ -139,4 +139,20 @@ Public Class XDataTests
         Assert.Contains(rows, Function(r) r.Contains("0120  1"))
         Assert.Contains(rows, Function(r) r.Contains("REGULAR EXCAVATION"))
     End Sub
+
+    <Fact>
+    Public Sub AnotherDrawingOpened_TheCommandsWorkOnIt()
+        Dim other = Path.Combine(Dir, "other.dwg")
+        File.Copy(Drawing, other)
+        Dim h = EntityHandles()
+        Using d = Driver()
+            Run("EMX")
+            PickPayItem("0120  1")
+            Type("OPEN " & other, "PELTELIN_EMX_AppendsPayitems", h(1), "", "SAVE")
+        End Using
+        ' The palette follows the active drawing: the circle of the other drawing has the pay item, the first is untouched.
+        Assert.Equal(other, moduleMain.doc.Name)
+        Assert.Equal({"0120  1"}, PayItems(Entities(other)(1)))
+        Assert.All(Entities(Drawing), Sub(x) Assert.Null(x.XData))
+    End Sub
 End Class
