@@ -24,6 +24,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public Hashtable UserData { get; } = new Hashtable();
 
         public DocumentLock LockDocument() => new DocumentLock();
+        public DocumentLock LockDocument(DocumentLockMode lockMode, string globalCommandName, string localCommandName, bool promptIfFails) => new DocumentLock();
 
         public event CommandEventHandler CommandWillStart;
         public event CommandEventHandler CommandEnded;

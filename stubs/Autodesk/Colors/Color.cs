@@ -13,6 +13,9 @@ namespace Autodesk.AutoCAD.Colors
             ColorMethod = method; ColorIndex = index; Red = r; Green = g; Blue = b;
         }
 
+        /// <summary>A colour given by nothing yet (ColorMethod None).</summary>
+        public Color() : this(ColorMethod.None, 0, 0, 0, 0) { }
+
         public ColorMethod ColorMethod { get; }
         public short ColorIndex { get; }
         public byte Red { get; }

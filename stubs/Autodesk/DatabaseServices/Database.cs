@@ -26,7 +26,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public TransactionManager TransactionManager { get; }
         /// <summary>The drawing's properties (last saved by, ...), kept in header values.</summary>
-        public DatabaseSummaryInfo SummaryInfo => new DatabaseSummaryInfo(this);
+        public DatabaseSummaryInfo SummaryInfo { get => new DatabaseSummaryInfo(this); set => value.WriteTo(this); }
         public string Filename { get; internal set; } = "";
         public string OriginalFileName => Filename;
 

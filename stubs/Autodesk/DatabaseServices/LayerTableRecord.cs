@@ -11,6 +11,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private ObjectId linetypeObjectId;
         private bool isOff, isFrozen, isLocked, isPlottable = true;
         private string description = "";
+        private string plotStyleName = "Normal";
 
         public Color Color { get => color; set { RecordChange(); color = value; } }
         public LineWeight LineWeight { get => lineWeight; set { RecordChange(); lineWeight = value; } }
@@ -20,5 +21,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool IsLocked { get => isLocked; set { RecordChange(); isLocked = value; } }
         public bool IsPlottable { get => isPlottable; set { RecordChange(); isPlottable = value; } }
         public string Description { get => description; set { RecordChange(); description = value; } }
+        /// <summary>The layer's named plot style (an entry of the drawing's plot style name dictionary).</summary>
+        public string PlotStyleName { get => plotStyleName; set { RecordChange(); plotStyleName = value ?? ""; } }
     }
 }

@@ -17,6 +17,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public static ObjectId GetBlockModelSpaceId(Database db) => ((BlockTable)db.BlockTableId.Target)[BlockModelSpaceName];
         public static ObjectId GetBlockPaperSpaceId(Database db) => ((BlockTable)db.BlockTableId.Target)[BlockPaperSpaceName];
         public static ObjectId GetLayerZeroId(Database db) => ((LayerTable)db.LayerTableId.Target)[LayerZeroName];
+        public static ObjectId GetLinetypeContinuousId(Database db) => ((LinetypeTable)db.LinetypeTableId.Target)[LinetypeContinuousName];
+        public static ObjectId GetLinetypeByLayerId(Database db) => ((LinetypeTable)db.LinetypeTableId.Target)[LinetypeByLayerName];
+        public static ObjectId GetLinetypeByBlockId(Database db) => ((LinetypeTable)db.LinetypeTableId.Target)[LinetypeByBlockName];
 
         public static bool IsBlockModelSpaceName(string name) => string.Equals(name, BlockModelSpaceName, StringComparison.OrdinalIgnoreCase);
         public static bool IsBlockPaperSpaceName(string name) => string.Equals(name, BlockPaperSpaceName, StringComparison.OrdinalIgnoreCase);

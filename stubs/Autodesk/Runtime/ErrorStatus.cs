@@ -5,6 +5,7 @@ namespace Autodesk.AutoCAD.Runtime
     {
         OK = 0,
         NotApplicable = 1,
+        UndefinedLineType = 47,
         UnknownHandle = 73,
         InvalidExtents = 94,
         NotImplementedYet = 3,
