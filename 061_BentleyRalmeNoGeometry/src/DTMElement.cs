@@ -166,7 +166,7 @@ namespace Bentley.RalmeNo.Geometry
         DTMDrapedPointCode _returnCode;
     }
 
-    public class SurfaceElementResult
+    public partial class SurfaceElementResult
     {
         public SurfaceElementResult(SurfaceElement surface, int status)
         {

@@ -38,5 +38,67 @@ namespace Bentley.GeometryNET
             }
             return true;
         }
+
+        /// <summary>The kinds of curve primitive.</summary>
+        public enum CurvePrimitiveType
+        {
+            Invalid = 0,
+            Line = 1,
+            LineString = 2,
+            Arc = 3,
+        }
+
+        public CurvePrimitiveType GetCurvePrimitiveType()
+        {
+            if (arc.HasValue)
+                return CurvePrimitiveType.Arc;
+            return points.Count == 2 ? CurvePrimitiveType.Line : CurvePrimitiveType.LineString;
+        }
+
+        /// <summary>Adds a line string's points to the list; false for an arc.</summary>
+        public bool TryGetLineString(List<DPoint3d> linestring)
+        {
+            if (arc.HasValue)
+                return false;
+            linestring.AddRange(points);
+            return true;
+        }
+
+        public CurvePrimitive Clone()
+        {
+            return new CurvePrimitive(points == null ? null : new List<DPoint3d>(points), arc);
+        }
+
+        /// <summary>The point at the fraction of a line string's length; false for an arc (the host's arc evaluation is not rebuilt).</summary>
+        public bool FractionToPoint(double fraction, out DPoint3d point)
+        {
+            point = DPoint3d.Zero;
+            if (arc.HasValue || points.Count == 0)
+                return false;
+            Length(out double length);
+            double target = fraction * length, walked = 0;
+            for (int i = 1; i < points.Count; i++)
+            {
+                double segment = points[i - 1].Distance(points[i]);
+                if (walked + segment >= target && segment > 0)
+                {
+                    double t = (target - walked) / segment;
+                    point = new DPoint3d(points[i - 1].X + t * (points[i].X - points[i - 1].X),
+                        points[i - 1].Y + t * (points[i].Y - points[i - 1].Y), points[i - 1].Z + t * (points[i].Z - points[i - 1].Z));
+                    return true;
+                }
+                walked += segment;
+            }
+            point = points[points.Count - 1];
+            return true;
+        }
+
+        /// <summary>A copy with the points transformed (an arc is the host's and is not transformed here).</summary>
+        internal CurvePrimitive Transformed(DTransform3d transform)
+        {
+            if (arc.HasValue)
+                throw new System.NotSupportedException("Transforming an arc is the host geometry kernel, which the stand-in does not rebuild.");
+            return new CurvePrimitive(points.Select(point => transform.Multiply(point)).ToList(), null);
+        }
     }
 }

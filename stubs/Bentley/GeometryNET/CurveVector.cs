@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
 {
-    public class CurveVector : List<CurvePrimitive>
+    public class CurveVector : List<CurvePrimitive>, CurveVectorIList
     {
         /// <summary>Where a point lies against a closed region.</summary>
         public enum InOutClassification
@@ -31,6 +31,128 @@ namespace Bentley.GeometryNET
                     sum += length;
             }
             return sum;
+        }
+
+        /// <summary>How the primitives bound a region.</summary>
+        public enum BoundaryType
+        {
+            None = 0,
+            Open = 1,
+            Outer = 2,
+            Inner = 3,
+            ParityRegion = 4,
+            UnionRegion = 5,
+        }
+
+        public BoundaryType GetBoundaryType()
+        {
+            return m_boundaryType;
+        }
+
+        private BoundaryType m_boundaryType = BoundaryType.None;
+
+        public static CurveVector Create(BoundaryType boundaryType)
+        {
+            return new CurveVector { m_boundaryType = boundaryType };
+        }
+
+        /// <summary>One line string through the points (closed back to the first point for a region).</summary>
+        public static CurveVector CreateLinear(IList<DPoint3d> points, BoundaryType boundaryType, bool forceXYOrientation)
+        {
+            var closed = new List<DPoint3d>(points);
+            if (boundaryType != BoundaryType.Open && closed.Count > 0 && !closed[0].Equals(closed[closed.Count - 1]))
+                closed.Add(closed[0]);
+            var vector = Create(boundaryType);
+            vector.Add(CurvePrimitive.CreateLineString(closed));
+            return vector;
+        }
+
+        /// <summary>Where the point lies in plan against the region its line strings bound (even-odd).</summary>
+        public InOutClassification PointInOnOutXY(DPoint3d point)
+        {
+            bool inside = false;
+            foreach (var primitive in this)
+            {
+                var ring = new List<DPoint3d>();
+                if (!primitive.TryGetLineString(ring))
+                    return InOutClassification.Unknown;
+                for (int i = 0, j = ring.Count - 1; i < ring.Count; j = i++)
+                {
+                    if (new DSegmentXY(ring[j], ring[i]).Contains(point))
+                        return InOutClassification.On;
+                    if ((ring[i].Y > point.Y) != (ring[j].Y > point.Y) &&
+                        point.X < (ring[j].X - ring[i].X) * (point.Y - ring[i].Y) / (ring[j].Y - ring[i].Y) + ring[i].X)
+                        inside = !inside;
+                }
+            }
+            return inside ? InOutClassification.In : InOutClassification.Out;
+        }
+
+        /// <summary>The point of the line strings nearest the given point in plan.</summary>
+        public CurveLocationDetail ClosestPointBoundedXY(DPoint3d point)
+        {
+            DPoint3d best = point;
+            double bestDistance = double.MaxValue;
+            foreach (var primitive in this)
+            {
+                var line = new List<DPoint3d>();
+                if (!primitive.TryGetLineString(line))
+                    continue;
+                for (int i = 1; i < line.Count; i++)
+                {
+                    DPoint3d candidate = new DSegmentXY(line[i - 1], line[i]).ClosestPoint(point);
+                    double distance = candidate.DistanceXY(point);
+                    if (distance < bestDistance)
+                    {
+                        bestDistance = distance;
+                        best = candidate;
+                    }
+                }
+            }
+            return bestDistance == double.MaxValue ? null : new CurveLocationDetail(best);
+        }
+
+        /// <summary>The primitives split where they cross the given curves: the host geometry kernel, not rebuilt.</summary>
+        public CurveVector CloneWithSplits(CurveVector splitters)
+        {
+            throw new System.NotSupportedException("CurveVector.CloneWithSplits is the host geometry kernel, which the stand-in does not rebuild.");
+        }
+
+        public CurvePrimitive GetPrimitive(int index)
+        {
+            return index >= 0 && index < Count ? this[index] : null;
+        }
+
+        /// <summary>Transforms every primitive in place.</summary>
+        public void Transform(DTransform3d transform)
+        {
+            for (int i = 0; i < Count; i++)
+                this[i] = this[i].Transformed(transform);
+        }
+
+        /// <summary>A plan segment: whether a point lies on it, and its nearest point to a given one.</summary>
+        private struct DSegmentXY
+        {
+            private readonly DPoint3d m_start, m_end;
+
+            public DSegmentXY(DPoint3d start, DPoint3d end)
+            {
+                m_start = start;
+                m_end = end;
+            }
+
+            public DPoint3d ClosestPoint(DPoint3d point)
+            {
+                double dx = m_end.X - m_start.X, dy = m_end.Y - m_start.Y, length2 = dx * dx + dy * dy;
+                double t = length2 == 0 ? 0 : ((point.X - m_start.X) * dx + (point.Y - m_start.Y) * dy) / length2;
+                t = System.Math.Max(0, System.Math.Min(1, t));
+                return new DPoint3d(m_start.X + t * dx, m_start.Y + t * dy, m_start.Z + t * (m_end.Z - m_start.Z));
+            }
+
+            public bool Contains(DPoint3d point)
+            {
+                return ClosestPoint(point).DistanceXY(point) < 1e-12;
+            }
         }
     }
 }

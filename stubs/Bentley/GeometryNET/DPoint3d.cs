@@ -73,5 +73,7 @@ namespace Bentley.GeometryNET
         {
             return Math.Abs(X - other.X) <= tolerance && Math.Abs(Y - other.Y) <= tolerance;
         }
+
+        public static readonly DPoint3d UnitZ = new DPoint3d(0, 0, 1);
     }
 }

@@ -33,5 +33,27 @@ namespace Bentley.GeometryNET
                 M10 * point.X + M11 * point.Y + M12 * point.Z + Ty,
                 M20 * point.X + M21 * point.Y + M22 * point.Z + Tz);
         }
+
+        /// <summary>The inverse transform; false (and the identity) when the matrix part is singular.</summary>
+        public bool TryInvert(out DTransform3d inverse)
+        {
+            double det = M00 * (M11 * M22 - M12 * M21) - M01 * (M10 * M22 - M12 * M20) + M02 * (M10 * M21 - M11 * M20);
+            inverse = new DTransform3d { M00 = 1, M11 = 1, M22 = 1 };
+            if (det == 0)
+                return false;
+            inverse.M00 = (M11 * M22 - M12 * M21) / det;
+            inverse.M01 = (M02 * M21 - M01 * M22) / det;
+            inverse.M02 = (M01 * M12 - M02 * M11) / det;
+            inverse.M10 = (M12 * M20 - M10 * M22) / det;
+            inverse.M11 = (M00 * M22 - M02 * M20) / det;
+            inverse.M12 = (M02 * M10 - M00 * M12) / det;
+            inverse.M20 = (M10 * M21 - M11 * M20) / det;
+            inverse.M21 = (M01 * M20 - M00 * M21) / det;
+            inverse.M22 = (M00 * M11 - M01 * M10) / det;
+            inverse.Tx = -(inverse.M00 * Tx + inverse.M01 * Ty + inverse.M02 * Tz);
+            inverse.Ty = -(inverse.M10 * Tx + inverse.M11 * Ty + inverse.M12 * Tz);
+            inverse.Tz = -(inverse.M20 * Tx + inverse.M21 * Ty + inverse.M22 * Tz);
+            return true;
+        }
     }
 }

@@ -29,14 +29,15 @@ namespace Bentley.GeometryNET
             return new DVector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
         }
 
-        /// <summary>Scales the vector to unit length (a zero vector stays zero).</summary>
-        public void NormalizeInPlace()
+        /// <summary>Scales the vector to unit length (a zero vector stays zero); returns its length before.</summary>
+        public double NormalizeInPlace()
         {
             double magnitude = Magnitude;
             if (magnitude > 0)
             {
                 X /= magnitude; Y /= magnitude; Z /= magnitude;
             }
+            return magnitude;
         }
 
         public void ScaleInPlace(double scale)
@@ -47,6 +48,23 @@ namespace Bentley.GeometryNET
         public static explicit operator DPoint3d(DVector3d vector)
         {
             return new DPoint3d(vector.X, vector.Y, vector.Z);
+        }
+
+        /// <summary>The vector from the first point to the second.</summary>
+        public DVector3d(DPoint3d start, DPoint3d end) : this(end.X - start.X, end.Y - start.Y, end.Z - start.Z)
+        {
+        }
+
+        public static readonly DVector3d UnitZ = new DVector3d(0, 0, 1);
+
+        public void NegateInPlace()
+        {
+            X = -X; Y = -Y; Z = -Z;
+        }
+
+        public DVector3d CrossProduct(DVector3d other)
+        {
+            return new DVector3d(Y * other.Z - Z * other.Y, Z * other.X - X * other.Z, X * other.Y - Y * other.X);
         }
     }
 }

@@ -588,6 +588,17 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public partial class ProfileLineString
     {
+        /// <summary>A profile line string through the points (x along, y elevation).</summary>
+        public unsafe ProfileLineString(DPoint3d[] points) : this(NativeProfileLineString(points))
+        {
+        }
+
+        private static unsafe IBcVLinearLineString* NativeProfileLineString(DPoint3d[] points)
+        {
+            fixed (DPoint3d* pointsP = points)
+                return NativeLinearGeometry.CreateProfileLineString(pointsP, points.Length);
+        }
+
         public static unsafe ProfileLineString CreateByPoints(DPoint3d[] points)
         {
             fixed (DPoint3d* pointsP = points)

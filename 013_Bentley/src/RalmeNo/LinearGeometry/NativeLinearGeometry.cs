@@ -479,5 +479,14 @@ namespace Bentley.RalmeNo.LinearGeometry
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern unsafe void ReleaseCollection(BCLINEARELCOLLECTION* collection);
 
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe BCLINEARELCOLLECTION* CreateCollection();
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe BCLINEARELCOLLECTION* CreateJoinCoincidentCollection(BCLINEARELCOLLECTION* collection, double tolerance);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe IBcVLinearLineString* CreateProfileLineString(DPoint3d* points, int count);
+
     }
 }

@@ -121,6 +121,19 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public partial class LinearElementCollection
     {
+        /// <summary>An empty collection.</summary>
+        public unsafe LinearElementCollection() : this(NativeLinearGeometry.CreateCollection())
+        {
+        }
+
+        /// <summary>A new collection of the members with the ones whose ends meet within the tolerance joined.</summary>
+        public unsafe LinearElementCollection CreateJoinCoincidentCol(double tolerance)
+        {
+            var joined = NativeLinearGeometry.CreateJoinCoincidentCollection(m_unmanaged, tolerance);
+            GC.KeepAlive(this);
+            return joined == null ? null : new LinearElementCollection(joined);
+        }
+
         ~LinearElementCollection()
         {
             Dispose(false);

@@ -1,0 +1,25 @@
+using System.Globalization;
+using Bentley.DgnPlatformNET;
+
+namespace Bentley.RalmeNo
+{
+    /// <summary>
+    /// The civil engine's named settings: the host's configuration variables, read by name (the parts in
+    /// Bentley.RalmeNo's namespaces call it unqualified).
+    /// </summary>
+    public static class NamedSettings
+    {
+        public static bool IsVariableDefined(string name)
+        {
+            return ConfigurationManager.IsVariableDefined(name);
+        }
+
+        /// <summary>The variable's value as a distance; the default when it is not defined or not a number.</summary>
+        public static double GetDistanceConfigVariableValue(string name, double defaultValue)
+        {
+            double value;
+            return double.TryParse(ConfigurationManager.GetVariable(name), NumberStyles.Float, CultureInfo.InvariantCulture, out value)
+                ? value : defaultValue;
+        }
+    }
+}
