@@ -512,14 +512,14 @@ Public Class CreateTemplate
                 If errorTable.Count > 0 Then
                     Dim errorForm As New frmErrors
                     errorTable.Sort()
-                    For Each str In errorTable
+                    For Each str As String In errorTable
                         errorForm.txtErrors.Text = errorForm.txtErrors.Text & str & Environment.NewLine
                     Next
                     Application.ShowModelessDialog(errorForm)
                 End If
                 If Me.layerDeletErrorTable.Count > 0 Then
                     Dim errorForm As New frmErrors
-                    For Each str In layerDeletErrorTable
+                    For Each str As String In layerDeletErrorTable
                         errorForm.txtErrors.Text = errorForm.txtErrors.Text & str & Environment.NewLine
                     Next
                     Application.ShowModelessDialog(errorForm)
