@@ -10,6 +10,9 @@ namespace Autodesk.Civil.ApplicationServices
 
         public SettingsRoot Settings { get; }
 
+        /// <summary>The drawing's styles (the stand-in's drawings hold no label styles).</summary>
+        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles { get; } = new Autodesk.Civil.DatabaseServices.Styles.StylesRoot();
+
         private Database database;
         /// <summary>The alignments of the drawing (model space).</summary>
         public ObjectIdCollection GetAlignmentIds()

@@ -5,7 +5,7 @@ using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class MLeader : Entity
+    public partial class MLeader : Entity
     {
         private string mtextContents = "";
         private double mtextHeight = 0.2, mtextRotation, textHeight = 0.2, doglegLength = 0.36;

@@ -9,5 +9,6 @@ namespace Autodesk.AutoCAD.EditorInput
         NoZeroResponseAccepted = 0x10,
         NoNegativeResponseAccepted = 0x40,
         GovernedByOrthoMode = 0x1,
+        AcceptMouseUpAsPoint = 0x800,
     }
 }

@@ -15,6 +15,10 @@ namespace Autodesk.AutoCAD.Geometry
 
         public double this[int row, int column] => M[row * 4 + column];
 
+        /// <summary>The coordinate system this matrix maps the world one onto: origin and axes are its columns.</summary>
+        public CoordinateSystem3d CoordinateSystem3d =>
+            new CoordinateSystem3d(new Point3d(M[3], M[7], M[11]), new Vector3d(M[0], M[4], M[8]), new Vector3d(M[1], M[5], M[9]));
+
         public static Matrix3d Identity => new Matrix3d(null, true);
 
         public static Matrix3d Displacement(Vector3d v) =>
