@@ -8,7 +8,7 @@ using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Polyline : Curve
+    public partial class Polyline : Curve
     {
         private readonly List<Point2d> vertices = new List<Point2d>();
         private bool closed;
@@ -98,7 +98,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>One polyline parallel to this one at the distance given, to the right of its direction for a
         /// positive distance and to the left for a negative one; neighbouring segments meet where their offsets cross.</summary>
-        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
         {
             var lines = new List<(Point2d a, Point2d b)>();
             for (int i = 0; i < SegmentCount; i++)
