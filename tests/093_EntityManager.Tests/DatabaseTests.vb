@@ -55,4 +55,21 @@ Public Class DatabaseTests
         Assert.Contains("Roadway", top)
         Assert.Contains(moduleMain.lvPayitems.Items.Cast(Of ListViewItem)(), Function(i) i.Text = "0285  7")
     End Sub
+
+    <Fact>
+    Public Sub ImportDefault_ReloadsTheDefaultDatabasesAndAsksOnlyWhereToSave()
+        Using d = Driver()
+            Run("EMX")
+        End Using
+        moduleMain.Proj.CustomDatabasePath = Path.Combine(Dir, "somewhere.xml")
+        moduleMain.tvPayitems.Nodes(0).Remove()
+        ' A new driver: the save dialog shows the same window again, which the first one has seen.
+        Using d = Driver()
+            ModalDriver.Call(moduleMain.frmMain, "ToolStripMenuItemImportDefault_Click", Nothing, EventArgs.Empty)
+            ' "No" to the details the first time is kept: only the save question comes again.
+            Assert.Equal({"Are you sure you want to cancel saving customized database?"}, d.Messages)
+        End Using
+        Assert.Equal("", moduleMain.Proj.CustomDatabasePath)
+        Assert.Equal({"Roadway", "Signing", "Florida Categories"}, moduleMain.tvPayitems.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+    End Sub
 End Class
