@@ -170,7 +170,7 @@ namespace PlaceBlockGroupCore
                 Common.LogUtility.LogError("Marker Pay Item not found");
                 return;
             }
-            var section = PlaceBlockGroupCore.Drawing.BlockGroupUtility.GetCurve(DrawCellGroupParams.ElementId);
+            var section = PlaceBlockGroupCore.Drawing.PlaceBlockGroup2D.GetCurve(DrawCellGroupParams.ElementId);
             if (section == null)
             {
                 Common.LogUtility.LogError("No curve found");

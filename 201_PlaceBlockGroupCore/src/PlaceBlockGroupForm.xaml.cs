@@ -1137,7 +1137,7 @@ namespace PlaceBlockGroupCore
             if (pwDialog.SelectedBlock == null)
                 return;
             upstreamBlockCollection.Add(Block.CreateEmptyBlock(Settings.Default.userSelectedAlignment));
-            foreach (var tb in pwDialog.BlockCollection)
+            foreach (Block tb in pwDialog.BlockCollection)
                 upstreamBlockCollection.Add(tb);
 
             // The dialog's selection becomes the stored upstream block even when no category
@@ -1163,7 +1163,7 @@ namespace PlaceBlockGroupCore
             if (pwDialog.SelectedBlock == null)
                 return;
             centerBlockCollection.Add(Block.CreateEmptyBlock(Settings.Default.userSelectedAlignment));
-            foreach (var tb in pwDialog.BlockCollection)
+            foreach (Block tb in pwDialog.BlockCollection)
                 centerBlockCollection.Add(tb);
 
             Settings.Default.userCenterCell = pwDialog.SelectedBlock.Name;
@@ -1188,7 +1188,7 @@ namespace PlaceBlockGroupCore
             if (pwDialog.SelectedBlock == null)
                 return;
             downstreamBlockCollection.Add(Block.CreateEmptyBlock(Settings.Default.userSelectedAlignment));
-            foreach (var tb in pwDialog.BlockCollection)
+            foreach (Block tb in pwDialog.BlockCollection)
                 downstreamBlockCollection.Add(tb);
 
             Settings.Default.userDownstreamCell = pwDialog.SelectedBlock.Name;

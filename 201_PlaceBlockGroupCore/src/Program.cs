@@ -1,7 +1,7 @@
 using System.ComponentModel;
 using Autodesk.AutoCAD.DatabaseServices;
 using Common;
-using static Common.AECObjects;
+using Common.AECObjects;
 
 namespace PlaceBlockGroupCore
 {

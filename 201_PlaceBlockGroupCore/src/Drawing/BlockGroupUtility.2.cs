@@ -2,16 +2,17 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
-using PlaceBlockGroupCore.Common;
+using Common;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Globalization;
-using static PlaceBlockGroupCore.Common.LogUtility;
+using static Common.LogUtility;
+using PromptForEntityEndingEventHandler = Common.PromptForEntityEndingEventHandler;
 
 namespace PlaceBlockGroupCore.Drawing
 {
-    public static class BlockGroupUtility
+    public static partial class PlaceBlockGroup2D
     {
         /// <summary>
         /// With an alignment the result is a station: distance along it plus its starting station,

@@ -276,7 +276,7 @@ namespace PlaceBlockGroupCore.Drawing
                 return false;
             var selectedObject = value[0];
             // A default handle means the selection has no real database object.
-            if (selectedObject == null || selectedObject.Handle == default(Handle))
+            if (selectedObject == null || selectedObject.ObjectId.Handle == default(Handle))
                 return false;
             curve = (Curve)selectedObject.ObjectId.Open(OpenMode.ForRead);
             return true;
@@ -313,7 +313,7 @@ namespace PlaceBlockGroupCore.Drawing
                 return false;
             }
             var index = value[0];
-            if (index == null || index.Handle == default(Handle))
+            if (index == null || index.ObjectId.Handle == default(Handle))
             {
                 selAlignment = (Alignment)null;
                 curve1 = (Curve)null;

@@ -8,7 +8,6 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.EditorInput;
 using Common;
 using System.Collections.ObjectModel;
-using PlaceBlockGroupCore.Exceptions;
 using Exception = System.Exception;
 
 namespace PlaceBlockGroupCore.Drawing

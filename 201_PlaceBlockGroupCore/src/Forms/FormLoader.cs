@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Forms.Integration;
 using Autodesk.AutoCAD.Windows;
-using static PlaceBlockGroupCore.Common.LogUtility;
+using static Common.LogUtility;
 using static PlaceBlockGroupCore.Forms.FormUtility;
 
 namespace PlaceBlockGroupCore.Forms

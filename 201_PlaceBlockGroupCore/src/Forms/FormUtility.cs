@@ -1,5 +1,5 @@
 using System;
-using static PlaceBlockGroupCore.Common.LogUtility;
+using static Common.LogUtility;
 
 namespace PlaceBlockGroupCore.Forms
 {

@@ -16,6 +16,10 @@ namespace Autodesk.AutoCAD.ApplicationServices
 
         public Database Database { get; }
         public Editor Editor { get; }
+        /// <summary>The document's graphics manager (off-screen devices and models).</summary>
+        public Autodesk.AutoCAD.GraphicsSystem.Manager GraphicsManager { get; } = new Autodesk.AutoCAD.GraphicsSystem.Manager();
+        /// <summary>The document's frame window.</summary>
+        public Autodesk.AutoCAD.Windows.Window Window { get; } = new Autodesk.AutoCAD.Windows.Window();
         public TransactionManager TransactionManager => Database.TransactionManager;
         /// <summary>The drawing's file path (or "DrawingN.dwg" until saved).</summary>
         public string Name { get; internal set; }

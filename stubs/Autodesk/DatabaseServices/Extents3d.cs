@@ -10,6 +10,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d MinPoint { get; private set; }
         public Point3d MaxPoint { get; private set; }
 
+        /// <summary>Grows this box to hold the other.</summary>
+        public void AddExtents(Extents3d other)
+        {
+            MinPoint = new Point3d(System.Math.Min(MinPoint.X, other.MinPoint.X), System.Math.Min(MinPoint.Y, other.MinPoint.Y), System.Math.Min(MinPoint.Z, other.MinPoint.Z));
+            MaxPoint = new Point3d(System.Math.Max(MaxPoint.X, other.MaxPoint.X), System.Math.Max(MaxPoint.Y, other.MaxPoint.Y), System.Math.Max(MaxPoint.Z, other.MaxPoint.Z));
+        }
+
         /// <summary>The box around the eight corners moved by the matrix.</summary>
         public void TransformBy(Matrix3d transform)
         {

@@ -41,6 +41,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return Target;
         }
 
+        /// <summary>Opens the object outside any transaction (the host's older open/close way).</summary>
+        public DBObject Open(OpenMode mode)
+        {
+            if (Target == null) throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.NullObjectId);
+            if (Target.IsErased) throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.WasErased);
+            return Target;
+        }
+
         public bool Equals(ObjectId other) => ReferenceEquals(Target, other.Target);
         public override bool Equals(object obj) => obj is ObjectId id && Equals(id);
         public override int GetHashCode() => Target == null ? 0 : Target.GetHashCode();

@@ -22,6 +22,7 @@ namespace Autodesk.AutoCAD.Windows
         public PaletteSetStyles Style { get; set; }
         public Icon Icon { get; set; }
         public Size Size { get; set; } = new Size(300, 400);
+        public Point Location { get; set; }
         public Size MinimumSize { get; set; }
         public int Count => pages.Count;
         /// <summary>The stand-in shows the set floating.</summary>

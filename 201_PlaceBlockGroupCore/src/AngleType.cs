@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 
 
-namespace PlaceBlockGroup
+namespace PlaceBlockGroupCore
 {
     /// <summary>
     /// Reads the saved angle type choice. Each flag is a case-insensitive substring test on the

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 
-namespace PlaceBlockGroup
+namespace PlaceBlockGroupCore
 {
     /// <summary>
     /// Reads the saved justification choice with case-insensitive substring tests. The checked

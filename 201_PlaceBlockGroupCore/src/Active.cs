@@ -8,7 +8,7 @@ using C = Autodesk.Civil;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 using Environment = System.Environment;
 
-namespace PlaceBlockGroup
+namespace PlaceBlockGroupCore
 {
     /// <summary>
     /// Every property is re-evaluated on each access against whichever document is active at that

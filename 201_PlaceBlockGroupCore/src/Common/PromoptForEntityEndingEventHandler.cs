@@ -17,7 +17,6 @@ using GeoPoint3dCollection = Autodesk.AutoCAD.Geometry.Point3dCollection;
 
 using Common.AECObjects;
 
-using Common.AECPipeSegment;
 
 using Autodesk.AutoCAD.Colors;
 

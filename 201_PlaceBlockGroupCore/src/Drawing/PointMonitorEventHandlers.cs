@@ -1,11 +1,11 @@
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
-using PlaceBlockGroup.Common;
+using Common;
 using Alignment = Autodesk.Civil.DatabaseServices.Alignment;
 using Color = Autodesk.AutoCAD.Colors.Color;
 
-namespace PlaceBlockGroup.Drawing
+namespace PlaceBlockGroupCore.Drawing
 {
     public class PointMonitorEventHandlers
     {

@@ -1,4 +1,3 @@
-using Common.AECPipeSegment;
 using System.Collections.Generic;
 using System.Xml;
 using System.Xml.Serialization;

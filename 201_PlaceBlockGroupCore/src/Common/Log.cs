@@ -168,6 +168,15 @@ namespace Common
         }
 
         /// <summary>
+        /// Log an INFORMATION message (the same as Log).
+        /// </summary>
+        /// <param name="message">The message you want to tag as information.</param>
+        public static void LogInfo( string message )
+        {
+            Log( message );
+        }
+
+        /// <summary>
         /// Log a TRACE message
         /// </summary>
         /// <param name="message">The message you want to tag as trace.</param>

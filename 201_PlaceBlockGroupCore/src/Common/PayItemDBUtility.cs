@@ -169,7 +169,7 @@ namespace Common
 
         public static string GetUnitOfMeasureFromAECMerge( string payitemnumber )
         {
-            var payItem = PlaceBlockGroup.Program.aecdb.payItems.FirstOrDefault( pitem => pitem.payItemID.ID == payitemnumber );
+            var payItem = PlaceBlockGroupCore.Program.aecdb.payItems.FirstOrDefault( pitem => pitem.payItemID.ID == payitemnumber );
             if ( payItem == null )
             {
                 // Items not found in the merge database default to "EA".
@@ -180,7 +180,7 @@ namespace Common
 
         public static void InitializeAECMergeDatabase()
         {
-            string path = PlaceBlockGroup.OrganizationUtility.PELTELINWorkspacePath();
+            string path = PlaceBlockGroupCore.OrganizationUtility.PELTELINWorkspacePath();
             // The workspace path must hold this relative file, or loading throws.
             SetActiveAECMergeDb( System.IO.Path.Combine( path, "Data\\Pay Item Data\\AECMERGE.XML" ) );
         }
@@ -191,7 +191,7 @@ namespace Common
             {
                 XmlSerializer deserializer = new XmlSerializer( typeof( Common.AECObjects.AECMergeDatabase ) );
                 var db = (Common.AECObjects.AECMergeDatabase)deserializer.Deserialize( textReader );
-                PlaceBlockGroup.Program.aecdb = db;
+                PlaceBlockGroupCore.Program.aecdb = db;
             }
         }
 

@@ -8,7 +8,7 @@ using Autodesk.AutoCAD.Geometry;
 using Common;
 using System.Windows.Forms;
 using Common.AECObjects;
-using PlaceBlockGroup;
+using PlaceBlockGroupCore;
 
 using AcCm = Autodesk.AutoCAD.Colors;
 

@@ -4,7 +4,7 @@ using System.Reflection;
 using System.Windows;
 
 
-namespace PlaceBlockGroup
+namespace PlaceBlockGroupCore
 {
     /// <summary>
     /// Interaction logic for InformationWindow.xaml

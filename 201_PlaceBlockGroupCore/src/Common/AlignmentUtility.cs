@@ -111,6 +111,17 @@ namespace Common
         }
 
         /// <summary>
+        /// Sets alignment to the alignment the id names, or to null when the id is no alignment.
+        /// </summary>
+        public static void GetAlignment( ObjectId id, ref Alignment alignment )
+        {
+            using ( var tr = id.Database.TransactionManager.StartTransaction() )
+            {
+                alignment = tr.GetObject( id, OpenMode.ForRead ) as Alignment;
+            }
+        }
+
+        /// <summary>
         /// Returns alignments.  Caller should open the alignment.
         /// </summary>
         /// <param name="includeEmptyName"></param>

@@ -22,7 +22,7 @@ using GeoPoint3dCollection = Autodesk.AutoCAD.Geometry.Point3dCollection;
 
 using AcAp = Autodesk.AutoCAD.ApplicationServices.Application;
 using ACET = Autodesk.Civil.ApplicationServices;
-using PlaceBlockGroup;
+using PlaceBlockGroupCore;
 using Common.AECObjects;
 
 namespace Common
@@ -207,6 +207,78 @@ namespace Common
                 LogUtility.LogEx(e);
             }
         }
+        /// <summary>
+        /// Inserts Name into model space at point with the given rotation and Scale, puts it on Level
+        /// when that layer exists, and attaches xdata. Does nothing when Name is empty or not defined
+        /// in the drawing; objid is only set once the reference has been appended.
+        /// </summary>
+        public void PlaceBlock(Point3d point, double rotation, ref ObjectId objid)
+        {
+            if (!string.IsNullOrEmpty(Name))
+            {
+                using (Active.Document.LockDocument())
+                {
+
+                    using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
+                    {
+                        BlockTable bt = (BlockTable)tr.GetObject(Active.Database.BlockTableId, OpenMode.ForWrite);
+                        using (BlockTableRecord btr = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForWrite))
+                        {
+                            // Check if the block exists in the current drawing's block table
+                            if (bt.Has(Name))
+                            {
+                                btr.UpgradeOpen();
+                            }
+                            else
+                            {
+                                // Returns without committing, so the transaction is aborted and
+                                // nothing changes.
+                                return;
+                            }
+
+                            // Get the block definition
+                            using (BlockTableRecord sourceBtr = (BlockTableRecord)tr.GetObject(bt[Name], OpenMode.ForRead))
+                            {
+                                // Create a new BlockReference
+                                BlockReference br = new BlockReference(point, sourceBtr.ObjectId);
+
+                                // Append the BlockReference to the current space
+                                objid = btr.AppendEntity(br);
+                                tr.AddNewlyCreatedDBObject(br, true);
+
+                                // Set properties for the BlockReference
+                                br.Rotation = rotation;
+                                // Scale is never set by BuildPIBlock or CreateEmptyBlock, so their
+                                // blocks keep the default Scale3d.
+                                br.ScaleFactors = Scale;
+
+                                // Set the layer if it exists
+                                if (!string.IsNullOrEmpty(Level))
+                                {
+                                    LayerTable lt = (LayerTable)tr.GetObject(Active.Database.LayerTableId, OpenMode.ForRead);
+                                    if (lt.Has(Level))
+                                    {
+                                        br.Layer = Level;
+                                    }
+                                }
+
+                                // Set xdata
+                                ResultBuffer rb = new ResultBuffer();
+                                SetXData(ref rb);
+                                // XData is attached after AddNewlyCreatedDBObject, so the reference is
+                                // already in the database when its application names are checked.
+                                br.XData = rb;
+
+                                // Commit the transaction
+                                tr.Commit();
+                            }
+                        }
+                    }
+
+                }
+            }
+        }
+
         #region "Constructors"
         public Block(string alignmentname)
         {

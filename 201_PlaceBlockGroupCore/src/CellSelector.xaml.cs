@@ -8,7 +8,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Collections.ObjectModel;
 
-namespace PlaceBlockGroup
+namespace PlaceBlockGroupCore
 {
     /// <summary>
     /// Interaction logic for CellSelector.xaml

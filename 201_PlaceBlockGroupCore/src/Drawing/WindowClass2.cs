@@ -1,0 +1,18 @@
+using System;
+using System.Windows.Forms;
+
+namespace PlaceBlockGroupCore.Drawing
+{
+    /// <summary>
+    /// The drawing window, by its handle, as an owner for the placement's windows.
+    /// </summary>
+    public class WindowClass2 : IWin32Window
+    {
+        public WindowClass2(IntPtr handle)
+        {
+            Handle = handle;
+        }
+
+        public IntPtr Handle { get; }
+    }
+}
