@@ -31,11 +31,34 @@ namespace Acad
             catch (ReflectionTypeLoadException e) { return e.Types.Where(t => t != null); }
         }
 
+        /// <summary>A class's methods, less those whose signatures name an assembly that is missing here (under Mono,
+        /// WPF): the host on Windows reads them all, and the plug-in's other commands still register.</summary>
+        private static IEnumerable<MethodInfo> Methods(Type t, BindingFlags flags)
+        {
+            MethodInfo[] methods;
+            try { methods = t.GetMethods(flags); }
+            catch (System.Exception e) when (e is FileNotFoundException || e is TypeLoadException) { yield break; }
+            foreach (var m in methods)
+            {
+                bool readable;
+                try { m.GetCustomAttributes(false); readable = true; }
+                catch (System.Exception e) when (e is FileNotFoundException || e is TypeLoadException) { readable = false; }
+                if (readable) yield return m;
+            }
+        }
+
+        /// <summary>Whether the class is a plug-in application; false for a class Mono can't lay out (WPF fields).</summary>
+        private static bool IsApplication(Type t)
+        {
+            try { return typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract && !t.IsInterface; }
+            catch (TypeLoadException) { return false; }
+        }
+
         internal static List<IExtensionApplication> ExtensionApplications(Assembly asm)
         {
             var named = asm.GetCustomAttributes<ExtensionApplicationAttribute>().Select(a => a.Type).Where(t => t != null).ToList();
             var types = named.Count > 0 ? named
-                : Types(asm).Where(t => typeof(IExtensionApplication).IsAssignableFrom(t) && !t.IsAbstract && !t.IsInterface).ToList();
+                : Types(asm).Where(IsApplication).ToList();
             return types.Select(t => (IExtensionApplication)Activator.CreateInstance(t, true)).ToList();
         }
 
@@ -46,7 +69,7 @@ namespace Acad
             var list = new List<CommandEntry>();
             const BindingFlags flags = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static | BindingFlags.DeclaredOnly;
             foreach (var t in types)
-                foreach (var m in t.GetMethods(flags))
+                foreach (var m in Methods(t, flags))
                 {
                     foreach (var c in m.GetCustomAttributes<CommandMethodAttribute>())
                     {
