@@ -32,6 +32,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         public virtual bool IsReverse
         {
             get { return false; }
+            set { }
         }
 
         /// <summary>
@@ -43,7 +44,11 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         }
 
         public abstract LinearElement GetTransitionElement(DPoint3d startPoint, double startRadius, double targetRadius, double direction, Hand hand);
-        public abstract TransitionLinkType Type { get; }
+        public virtual TransitionLinkType Type
+        {
+            get { return TransitionLinkType.None; }
+            set { SetType(value); }
+        }
         public abstract void SetType(TransitionLinkType trType);
 
         /// <summary>

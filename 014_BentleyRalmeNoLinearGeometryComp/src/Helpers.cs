@@ -91,7 +91,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             return extendEl;
         }
 
-        public static bool CheckForParallelElements(LinearElement firstElement, LinearElement secondElement, double tol)
+        public static unsafe bool CheckForParallelElements(LinearElement firstElement, LinearElement secondElement, double tol)
         {
             return Module1.CheckForParallelElements(firstElement.GetNativeElement(), secondElement.GetNativeElement(), tol);
         }

@@ -23,7 +23,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// <summary>
         /// Spiral natively type
         /// </summary>
-        public override TransitionLinkType Type { set { unsafe { GetBcTransitionLink()->SetType((BcTransitionLinkType)value); GC.KeepAlive(this); } } }
+        public override TransitionLinkType Type { get { unsafe { var type = (TransitionLinkType)GetBcTransitionLink()->GetLinkType(); GC.KeepAlive(this); return type; } } set { unsafe { GetBcTransitionLink()->SetType((BcTransitionLinkType)value); GC.KeepAlive(this); } } }
 
         /// <summary>
         /// Spiral natively type
@@ -119,7 +119,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// Define the spiral type
         /// </summary>
         /// <param name="spiralType">The reference of the spiral type [Enum SpiralType]</param>
-        public void SetSpiralType(SpiralType spiralType) { unsafe { GetBcTransitionLink()->SetSpiralType(spiralType); GC.KeepAlive(this); } }
+        public void SetSpiralType(SpiralType spiralType) { unsafe { GetBcTransitionLink()->SetSpiralType((BcSpiralType)spiralType); GC.KeepAlive(this); } }
 
         /// <summary>
         /// Define the spiral type

@@ -1,8 +1,16 @@
-// Stand-in for the civil engine's native Bentley::ReleaseMarshaller: an opaque native object that the managed
-// wrappers only point at (it releases native objects on the engine's thread).
+// Stand-in for the civil engine's native Bentley::ReleaseMarshaller: the native object that releases reference-counted
+// native objects on the engine's thread; its functions are native and declared without bodies.
+using System.Runtime.CompilerServices;
+using System.Security;
+
 namespace Bentley
 {
-    public struct ReleaseMarshaller
+    public unsafe struct ReleaseMarshaller
     {
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public static extern ReleaseMarshaller* Create();
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public static extern void FreeRef(ReleaseMarshaller* marshaller, IRefCounted* native);
     }
 }

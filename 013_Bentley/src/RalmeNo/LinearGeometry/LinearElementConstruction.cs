@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
 
         /// <summary>The vertices of a line string.</summary>
-        protected unsafe DPoint3d[] GetVertices()
+        public unsafe DPoint3d[] GetVertices()
         {
             var vertices = new DPoint3d[NativeLinearGeometry.GetVertexCount(getBcLinearEl())];
             fixed (DPoint3d* verticesP = vertices)
@@ -105,6 +105,17 @@ namespace Bentley.RalmeNo.LinearGeometry
             return Wrap(NativeLinearGeometry.CreateLineByEndPointTangentDistance(endPoint, tangent, distance));
         }
 
+        /// <summary>The plan direction from the start point to the end point.</summary>
+        public unsafe double Direction
+        {
+            get
+            {
+                var direction = NativeLinearGeometry.GetLineDirection(GetUnmanaged());
+                GC.KeepAlive(this);
+                return direction;
+            }
+        }
+
         private static unsafe Line Wrap(IBcLinearLine* line)
         {
             return line == null ? null : new Line(line);
@@ -115,6 +126,43 @@ namespace Bentley.RalmeNo.LinearGeometry
     {
         internal unsafe CircularArc(IBcLinearCircle* bcArc) : base((IBcLinearEl*)bcArc)
         {
+        }
+
+        /// <summary>An arc about the center with the given radius, start direction and signed sweep.</summary>
+        public unsafe CircularArc(DPoint3d center, double radius, double startDirection, double sweepAngle)
+            : this(NativeLinearGeometry.CreateArcByCenterRadiusStartDirectionSweepAngle(center, radius, startDirection, sweepAngle, Base.__TOL__))
+        {
+        }
+
+        public unsafe double Radius
+        {
+            get
+            {
+                var radius = NativeLinearGeometry.GetArcValue(GetUnmanaged(), 0);
+                GC.KeepAlive(this);
+                return radius;
+            }
+        }
+
+        /// <summary>Direction from the center to the start point.</summary>
+        public unsafe double StartDirection
+        {
+            get
+            {
+                var direction = NativeLinearGeometry.GetArcValue(GetUnmanaged(), 1);
+                GC.KeepAlive(this);
+                return direction;
+            }
+        }
+
+        public unsafe DPoint3d CenterPoint
+        {
+            get
+            {
+                var center = NativeLinearGeometry.GetArcCenter(GetUnmanaged());
+                GC.KeepAlive(this);
+                return center;
+            }
         }
 
         /// <summary>The signed sweep angle (positive counterclockwise).</summary>

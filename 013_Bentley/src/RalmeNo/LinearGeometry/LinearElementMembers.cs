@@ -269,6 +269,18 @@ namespace Bentley.RalmeNo.LinearGeometry
             return Managed(NativeLinearGeometry.ExtendEndByLineOrTrim(getBcLinearEl(), extTrimLength, ptToPtTolerance));
         }
 
+        /// <summary>The end extended or trimmed by the length; without leave to extend the element itself, it is extended by a tangent line.</summary>
+        public LinearElement ExtendOrTrimEnd(double extTrimLength, bool allowExtendOrTrim)
+        {
+            return allowExtendOrTrim ? ExtendOrTrimEnd(extTrimLength) : ExtendEndByLineOrTrim(extTrimLength);
+        }
+
+        /// <summary>The beginning extended or trimmed by the length; without leave to extend the element itself, it is extended by a tangent line.</summary>
+        public LinearElement ExtendOrTrimBegin(double extTrimLength, bool allowExtendOrTrim)
+        {
+            return allowExtendOrTrim ? ExtendOrTrimBegin(extTrimLength) : ExtendBeginByLineOrTrim(extTrimLength);
+        }
+
         public unsafe LinearElement ExtendOrTrimBeginByPoint(DPoint3d extPoint, double ptToPtTolerance)
         {
             return Managed(NativeLinearGeometry.ExtendOrTrimBeginByPoint(getBcLinearEl(), extPoint, ptToPtTolerance));

@@ -11,7 +11,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// hand directly.
         /// </summary>
         CounterClockwise = -1,   // Compass Direction is counterclockwise.
-        Clockwise        =  1    // Compass Direction is clockwise.
+        Clockwise        =  1,   // Compass Direction is clockwise.
+        Left             = -1,   // Turning left is counterclockwise.
+        Right            =  1    // Turning right is clockwise.
     }
 
     // Direction of curvature.

@@ -488,5 +488,14 @@ namespace Bentley.RalmeNo.LinearGeometry
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern unsafe IBcVLinearLineString* CreateProfileLineString(DPoint3d* points, int count);
 
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe double GetArcValue(IBcLinearCircle* arc, int which);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DPoint3d GetArcCenter(IBcLinearCircle* arc);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe double GetLineDirection(IBcLinearLine* line);
+
     }
 }
