@@ -39,7 +39,9 @@ Public Class GalvoVikTests
     Implements IClassFixture(Of AcadFixture), IDisposable
 
     Private ReadOnly fx As AcadFixture
+    ''' <summary>The file the plug-in reads: a literal backslash name in the folder above, or (MONO_IOMAP=all) the one beside the DLL.</summary>
     Private ReadOnly scalesFile As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "\PELTELINScales.xml"
+    Private ReadOnly scalesData As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "PELTELINScales.xml")
 
     Public Sub New(fixture As AcadFixture)
         fx = fixture
@@ -133,7 +135,7 @@ Public Class GalvoVikTests
 
     <Fact>
     Public Sub ResetRoadwayScales_PurgesUnusedScalesAndAddsTheRoadwayScales()
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PELTELINScales.xml"), scalesFile, True)
+        File.Copy(scalesData, scalesFile, True)
         Dim scales = Db.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES")
         scales.AddContext(New AnnotationScale With {.Name = "1:1"})
         scales.AddContext(New AnnotationScale With {.Name = "1:7", .PaperUnits = 1, .DrawingUnits = 7})
@@ -146,13 +148,14 @@ Public Class GalvoVikTests
 
     <Fact>
     Public Sub ResetStructuresScales_AddsOnlyTheStructuresScales()
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PELTELINScales.xml"), scalesFile, True)
+        File.Copy(scalesData, scalesFile, True)
         Run("ResetStructuresScales")
         Assert.Equal({"1/8"" = 1'-0""", "1/4"" = 1'-0""", "1/2"" = 1'-0"""}, ScaleNames())
     End Sub
 
     <Fact>
     Public Sub ResetScales_WithoutTheScalesFile_SaysSoAndChangesNothing()
+        If File.Exists(scalesFile) Then File.Delete(scalesFile)
         Db.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES").AddContext(New AnnotationScale With {.Name = "1:7"})
         Using driver As New ModalDriver()
             Run("ResetRoadwayScales")

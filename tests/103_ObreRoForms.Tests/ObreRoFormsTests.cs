@@ -16,7 +16,8 @@ namespace ObreRo.Forms.Tests
     /// <summary>
     /// The ribbon tab editor opened by its command through acad.exe's dispatch, and its panel and button forms. The
     /// software folder (machine registry PELTELIN2027.C3D.LOCAL, read once a process) is a temporary folder; the code's
-    /// backslash paths below it are literal file names under Mono, so the files are made under those names.
+    /// backslash paths below it are literal file names under Mono (folders under MONO_IOMAP=all): the files are made
+    /// under the code's own names.
     /// </summary>
     public class ObreRoFormsTests : IDisposable
     {
@@ -33,8 +34,13 @@ namespace ObreRo.Forms.Tests
 
         public ObreRoFormsTests()
         {
+            // Under MONO_IOMAP=all the backslashes are folders.
+            Directory.CreateDirectory(Local + "/APPS/TalleRio/Images");
             File.Copy(Path.Combine(Bin, "ElviRio.xml"), Xml, true);
             File.Copy(Path.Combine(Bin, "Tool16.png"), Local + @"\APPS\TalleRio\Images\Tool16.png", true);
+            // The preview's Bitmap opens the file natively, by its literal (backslash) name, whatever MONO_IOMAP says.
+            using (var cp = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("cp", "\"" + Path.Combine(Bin, "Tool16.png") + "\" \"" + Local + @"\APPS\TalleRio\Images\Tool16.png" + "\"") { UseShellExecute = false }))
+                cp.WaitForExit();
             session = new AcadSession(() => null, new StringWriter());
             session.Execute("NEW");
             session.Execute("NETLOAD " + Path.Combine(Bin, "ObreRo.Forms.dll"));
@@ -44,6 +50,7 @@ namespace ObreRo.Forms.Tests
         {
             foreach (var f in Application.OpenForms.Cast<Form>().ToList()) f.Close();
             foreach (var f in Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(Local) + "*")) File.Delete(f);
+            Directory.Delete(Local, true);
         }
 
         private static T C<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
