@@ -66,5 +66,35 @@ namespace GalviVio.Tests
                 definition.TabulationColumns.Start, definition.TabulationColumns.Count, definition.TabulationColumns.HeaderRow));
             Assert.Equal(new[] { "Pay Item=PayItemId", "Description=PayItemDescription" }, definition.Columns.Select(c => c.Name + "=" + c.Source).ToArray());
         }
+
+        [Fact]
+        public void PayItemCategories_HoldTheCatalogItemsInTheirIdRange()
+        {
+            // The categories file stands under the local data folder the environment reads from the registry (the
+            // working folder when the registry has none).
+            string categories = PELTELIN.CADD.Civil3D.Core.PELTELINAutoCADEnvironment.LocalDirectoryReg + "Data/Pay Item Data/FloridaCategories.XML";
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(categories)));
+            File.WriteAllText(categories,
+                "<categories><category title=\"0100\" description=\"General\" start=\"100\" end=\"199\"/>" +
+                "<category title=\"0500\" description=\"Curbs\" start=\"500\" end=\"599\"/></categories>");
+            string catalog = Path.Combine(dir, "AECMERGE.xml");
+            File.WriteAllText(catalog, "<PayItems>" + string.Concat(new[] { "0102 1", "0520 1 10", "0570 1 2", "0999 9" }.Select(id =>
+                $"<PayItem><PayItemID><ID>{id}</ID></PayItemID><PayItemDescription>item {id}</PayItemDescription><UnitOfMeasure units=\"EA\"/><ComputeMethod>(A,EA,ELEMENT_COUNT*QF)</ComputeMethod></PayItem>")) + "</PayItems>");
+            try
+            {
+                System.Collections.Generic.List<CategoryDisplayData> list;
+                using (var driver = new ModalDriver())
+                {
+                    list = PayItemXmlDataLoader.GetCategorizedPayItems(catalog);
+                    Assert.True(driver.Messages.Count == 0, string.Join("|", driver.Messages));
+                }
+                Assert.Equal(new[] { "0100: 0102 1", "0500: 0520 1 10,0570 1 2" },
+                    list.Select(c => c.PayItemId + ": " + string.Join(",", c.PayItemsList.Select(p => p.PayItemId))).ToArray());
+            }
+            finally
+            {
+                File.Delete(categories);
+            }
+        }
     }
 }
