@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.Civil.DatabaseServices;
 using PavementMarkingToolsCore;
+using PavementMarkingToolsCore.Drawing;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -29,25 +29,25 @@ namespace PavementMarkingToolsCore
                     // Clearing first keeps one theme dictionary per panel, so repeated theme
                     // changes do not stack old dictionaries under the new one.
                     FormLoader.mainUC.Resources.MergedDictionaries.Clear();
-                    FormLoader.mainUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/PavementMarkingTool;component/Forms/" + s, UriKind.Absolute) });
+                    FormLoader.mainUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/PavementMarkingToolsCore;component/Forms/" + s, UriKind.Absolute) });
                 }
 
                 if (FormLoader.stripingUC != null)
                 {
                     FormLoader.stripingUC.Resources.MergedDictionaries.Clear();
-                    FormLoader.stripingUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/PavementMarkingTool;component/Forms/" + s, UriKind.Absolute) });
+                    FormLoader.stripingUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/PavementMarkingToolsCore;component/Forms/" + s, UriKind.Absolute) });
                 }
 
                 if (FormLoader.separationUC != null)
                 {
                     FormLoader.separationUC.Resources.MergedDictionaries.Clear();
-                    FormLoader.separationUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/PavementMarkingTool;component/Forms/" + s, UriKind.Absolute) });
+                    FormLoader.separationUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/PavementMarkingToolsCore;component/Forms/" + s, UriKind.Absolute) });
                 }
 
                 if (FormLoader.divergeUC != null)
                 {
                     FormLoader.divergeUC.Resources.MergedDictionaries.Clear();
-                    FormLoader.divergeUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/PavementMarkingTool;component/Forms/" + s, UriKind.Absolute) });
+                    FormLoader.divergeUC.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/PavementMarkingToolsCore;component/Forms/" + s, UriKind.Absolute) });
                 }
             }
             catch (Exception ex)

@@ -91,6 +91,26 @@ namespace PavementMarkingToolsCore
       Stripe05 = null;
     }
 
+        /// <summary>
+        /// Method to Log message
+        /// </summary>
+        /// <param name="message">message that we need to log</param>
+        public static void Log(string message)
+        {
+            MessageGenerator g = new MessageGenerator(new LogMessage());
+            g.SendMessageToUser(message);
+        }
+
+        /// <summary>
+        /// Method to log exception
+        /// </summary>
+        /// <param name="ex">Exception</param>
+        public static void LogEx(System.Exception ex)
+        {
+            MessageGenerator g = new MessageGenerator(new LogMessage());
+            g.SendExceptionToUser(ex);
+        }
+
     /// <summary>
     /// The history lists are created before LoadSettings so they exist even if loading finds
     /// nothing. Any exception is logged and swallowed, so settings may be left partly loaded.

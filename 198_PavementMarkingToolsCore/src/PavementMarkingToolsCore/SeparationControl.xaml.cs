@@ -2,7 +2,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
 using PavementMarkingToolsCore;
-using PavementMarkingToolsCore.Common;
+using Common;
 using PavementMarkingToolsCore.Drawing;
 using System;
 using System.Collections.Generic;

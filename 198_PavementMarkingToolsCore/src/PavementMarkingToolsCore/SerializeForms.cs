@@ -130,9 +130,7 @@ namespace PavementMarkingToolsCore
             Program.settings.SaveSettings();
             Program.settings.LoadSettings();
 
-            // Overflow messages are turned off here because this runs once for each of the eight
-            // panels during a load.
-            FormLoader.stripingUC.UpdateStripingComboBox(comboBoxStripe, stripePayItemHistory, suppressOverflowMessage:true);
+            FormLoader.stripingUC.UpdateStripingComboBox(comboBoxStripe, stripePayItemHistory);
         }
 
 
@@ -242,7 +240,7 @@ namespace PavementMarkingToolsCore
             // Any method text containing "freeform", in any case, is stored as exactly "Freeform",
             // and the method combo box text is left as it was. Every other value goes to both the
             // combo box and the setting unchanged.
-            if (data.userStripingMethod.Contains("freeform", StringComparison.OrdinalIgnoreCase))
+            if (data.userStripingMethod.IndexOf("freeform", StringComparison.OrdinalIgnoreCase) >= 0)
             {
                 Settings.Default.userStripingMethod = "Freeform";
             }

@@ -14,7 +14,7 @@ using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
 namespace PavementMarkingToolsCore.Drawing
 {
-    public static class StripingUtilityDWG
+    public static partial class StripingUtilityDWG
     {
         #region stripe skip
         public enum Properites

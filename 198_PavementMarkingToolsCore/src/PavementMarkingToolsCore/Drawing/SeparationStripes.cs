@@ -4,7 +4,7 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.ApplicationServices;
 
-namespace PavementMarkingTool.Drawing
+namespace PavementMarkingToolsCore.Drawing
 {
     public static class SeparationStripes
     {
@@ -25,7 +25,7 @@ namespace PavementMarkingTool.Drawing
                     BlockTableRecord b = (BlockTableRecord)transaction.GetObject(btt[BlockTableRecord.ModelSpace], OpenMode.ForWrite);
                     CoordinateSystem3d ucsCoordinates = Active.Editor.CurrentUserCoordinateSystem.CoordinateSystem3d;
                     Vector3d xDir = ucsCoordinates.Zaxis;
-                    double start = PavementMarkingTool.Properties.Settings.Default.userSeparationSpacing;
+                    double start = PavementMarkingToolsCore.Properties.Settings.Default.userSeparationSpacing;
                     // Stations run from one spacing step up to, but not including, the centerline
                     // length, so no stripe is placed at distance zero. A spacing of zero or less
                     // never advances and the loop does not end.
@@ -35,12 +35,12 @@ namespace PavementMarkingTool.Drawing
                         Point3d pt = centerpline.GetPointAtDist(start);
                         // The angle setting is in degrees and is converted to radians here, so 90
                         // becomes about 1.5708.
-                        double ux = Math.PI*PavementMarkingTool.Properties.Settings.Default.userSeparationAngle / 180;
+                        double ux = Math.PI*PavementMarkingToolsCore.Properties.Settings.Default.userSeparationAngle / 180;
                         Vector3d fd;
                         // With a "fixed" type, the direction comes from a one-unit segment along
                         // +X, so every stripe has the same orientation whatever way the centerline
                         // bends. Otherwise the centerline tangent at this station is used.
-                        if(PavementMarkingTool.Properties.Settings.Default.userSeparationType.ToLower().Contains("fixed"))
+                        if(PavementMarkingToolsCore.Properties.Settings.Default.userSeparationType.ToLower().Contains("fixed"))
                         {
                             Polyline pl = new Polyline();
                             pl.AddVertexAt(0, new Point2d(pt.X, pt.Y), 0, 0, 0);
@@ -64,7 +64,7 @@ namespace PavementMarkingTool.Drawing
                         // still advance or the loop repeats the same station.
                         if (ptCol.Count < 1 || ptCol2.Count < 1)
                         {
-                            start = start + PavementMarkingTool.Properties.Settings.Default.userSeparationSpacing; continue;
+                            start = start + PavementMarkingToolsCore.Properties.Settings.Default.userSeparationSpacing; continue;
                         }
 
                         Polyline pstrip = new Polyline();
@@ -86,7 +86,7 @@ namespace PavementMarkingTool.Drawing
                         // The xrecord is added after the stripe is appended and registered with
                         // the transaction, so that pstrip.Id is valid.
                         StripingUtilityDWG.AddStripeXrecord(pstrip.Id, pm, alignmentName);
-                        start = start + PavementMarkingTool.Properties.Settings.Default.userSeparationSpacing;
+                        start = start + PavementMarkingToolsCore.Properties.Settings.Default.userSeparationSpacing;
                     }
 
                     // Nothing is committed if an exception is thrown earlier, so an error at one

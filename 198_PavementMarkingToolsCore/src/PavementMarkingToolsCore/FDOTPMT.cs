@@ -1,9 +1,9 @@
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
-using PavementMarkingTool.Common.AECObjects;
+using Common.AECObjects;
 
-namespace PavementMarkingTool
+namespace PavementMarkingToolsCore
 {
     /// <summary>
     /// Holds the pair of elements chosen for a separation marking: the type of each and the curve

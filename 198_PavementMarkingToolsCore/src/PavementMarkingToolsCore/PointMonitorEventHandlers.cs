@@ -7,7 +7,7 @@ using Autodesk.Civil.DatabaseServices;
 using System;
 using System.Drawing;
 
-namespace PavementMarkingTool
+namespace PavementMarkingToolsCore
 {
     public class PointMonitorEventHandlers
     {

@@ -5,7 +5,7 @@ using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 
-namespace PavementMarkingTool.Drawing
+namespace PavementMarkingToolsCore.Drawing
 {
     public static class StripeJigUtility
     {

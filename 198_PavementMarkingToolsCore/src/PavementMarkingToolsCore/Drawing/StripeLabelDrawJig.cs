@@ -6,9 +6,9 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.EditorInput;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
-using PavementMarkingTool.Properties;
+using PavementMarkingToolsCore.Properties;
 
-namespace PavementMarkingTool.Drawing
+namespace PavementMarkingToolsCore.Drawing
 {
 	public class StripeLabelDrawJig : EntityJig
 	{

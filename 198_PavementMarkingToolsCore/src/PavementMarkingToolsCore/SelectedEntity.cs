@@ -1,6 +1,6 @@
 using Autodesk.AutoCAD.DatabaseServices;
 
-namespace PavementMarkingTool
+namespace PavementMarkingToolsCore
 {
     /// <summary>
     /// Pairs a picked drawing object with a prompt message and a flag telling whether it should be

@@ -1,4 +1,4 @@
-namespace PavementMarkingTool
+namespace PavementMarkingToolsCore
 {
     /// <summary>
     /// Lets callers report plain text and exceptions without knowing how the messages are shown.
