@@ -193,5 +193,42 @@ namespace PavementMarkingToolsCore.Tests
             StripeUtility.ClearElementData();
             Assert.Equal("", Get("userStripeElementId"));
         }
+
+        [Fact]
+        public void LabelJig_DragsALeaderWithTheStripeWidthAndColourOnTheLabelLayer()
+        {
+            ObjectId edge1 = AddLine(new Point3d(0, 0, 0), new Point3d(100, 0, 0));
+            ObjectId edge2 = AddLine(new Point3d(0, 12, 0), new Point3d(100, 12, 0));
+            PavementMarking pm = Marking("0711 11 224", "CHEVRON, WHITE, 24", "PMK_CHEVRON");
+            Polyline center = CenterLineBetween2Plines.GetCenterLineCurve(Curve(edge1), Curve(edge2), null);
+            DivergeStripes.Draw(pm, center, Curve(edge1), Curve(edge2), "Ramp A");
+            Polyline chevron = Stripes().First();
+
+            Run("PAVEMENTMARKINGLABELJIG", chevron.Handle.ToString(), "40,30,0");
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                var leader = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<MLeader>().Single();
+                Assert.Equal("0", leader.Layer);
+                Assert.Equal(chevron.GetClosestPointTo(Point3d.Origin, false), leader.FirstVertex);
+                Assert.Equal(new Point3d(40, 30, 0), leader.LastVertex);
+            }
+        }
+
+        [Fact]
+        public void LabelJig_WithALabelLayerTheDrawingLacks_SaysSoAndDrawsNothing()
+        {
+            Set("userLabelLevelName", "PMK-LABELS");
+            try
+            {
+                using (var driver = new ModalDriver())
+                {
+                    string text = Run("PAVEMENTMARKINGLABELJIG", "1");
+                    Assert.Equal(new[] { "Layer PMK-LABELS is not defined." }, driver.Messages);
+                    Assert.DoesNotContain("Select a stripe", text);
+                }
+            }
+            finally { Set("userLabelLevelName", "0"); }
+        }
     }
 }
