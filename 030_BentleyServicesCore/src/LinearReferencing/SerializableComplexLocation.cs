@@ -119,9 +119,9 @@ namespace Bentley.Services.Core.LinearReferencing
                                         FinalLocation  = new SimpleLocation(linearFeatures, FinalLocation, true)
                                     };
             // Offsets within 0.001 count as equal, so 12.3455 stored against 12.3458 computed is
-            // accepted; a wider gap gives OffsetMisMatch.
+            // accepted; a wider gap gives ComplexOffsetDoesNotMatch.
             if (Math.Abs(complexLocation.Offset - Offset) > 0.001) 
-                return LocationValidity.OffsetMisMatch;
+                return LocationValidity.ComplexOffsetDoesNotMatch;
             return LocationValidity.Ok;
         }
     }
