@@ -19,7 +19,13 @@ namespace ObreRo.Forms.Tests
     /// backslash paths below it are literal file names under Mono (folders under MONO_IOMAP=all): the files are made
     /// under the code's own names.
     /// </summary>
-    public class ObreRoFormsTests : IDisposable
+    /// <summary>Takes the machine registry value the tests set away again after the last test.</summary>
+    public class RegistryCleanup : IDisposable
+    {
+        public void Dispose() => Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\PELTELIN\PELTELIN2027.C3D", false);
+    }
+
+    public class ObreRoFormsTests : IClassFixture<RegistryCleanup>, IDisposable
     {
         private static readonly string Local = Path.Combine(Path.GetTempPath(), "obrero103-" + Guid.NewGuid().ToString("N"));
         private static readonly string Xml = Local + @"\APPS\TalleRio\ElviRio.xml";
