@@ -62,8 +62,8 @@ Public Class CreateTemplatesTests
         End Using
     End Function
 
-    <Fact>
-    Public Sub CreateTemplateFile_BuildsOneTemplatePerRuleWithItsLayersFiltersStateAndProperties()
+    ''' <summary>Types CreateTemplateFile and fills the dialog (070's standards data, the seed, the two folders), then OK.</summary>
+    Private Sub CreateTemplates(create As Boolean)
         Dim standards As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "standardsdata")
         Dim driver As New ModalDriver()
         driver.On(Of Global.CreateTemplates.frmMain)(
@@ -74,7 +74,7 @@ Public Class CreateTemplatesTests
                     C(Of TextBox)(f, "txtBoxSeedTemplateFile").Text = seed
                     C(Of TextBox)(f, "txtBoxDestinationFolder").Text = Path.Combine(dir, "dwt")
                     C(Of TextBox)(f, "txtBoxDWSDestinationFolder").Text = Path.Combine(dir, "dws")
-                    C(Of RadioButton)(f, "rbCreate").Checked = True
+                    C(Of RadioButton)(f, If(create, "rbCreate", "rbUpdate")).Checked = True
                     C(Of Button)(f, "OK_Button").PerformClick()
                 End Sub)))
         Using driver
@@ -82,6 +82,12 @@ Public Class CreateTemplatesTests
             Assert.Null(session.LastError)
             Assert.Contains("Processing Complete", driver.Messages)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CreateTemplateFile_BuildsOneTemplatePerRuleWithItsLayersFiltersStateAndProperties()
+        CreateTemplates(True)
+
         Dim plan As Database = Read(dir & "/dwt\PLANRD.dwt")
         Assert.Equal({"0", "RoadCL", "RoadEOP"}, LayerNames(plan))
         Assert.Equal("planrd", plan.SummaryInfo.Subject)
@@ -91,6 +97,19 @@ Public Class CreateTemplatesTests
         Dim state As String() = File.ReadAllLines(dir & "/dwt\PLANRD.las")
         Assert.Equal("LayerState PLANRD", state(0))
         Assert.Contains(state, Function(l) l.StartsWith("RoadCL" & vbTab & "On=True"))
+    End Sub
+
+    <Fact>
+    Public Sub CreateTemplateFile_Update_RebuildsOnlyTheRulesWhoseTemplateIsBesideTheSeed()
+        Using db As New Database(True, True)
+            db.SaveAs(dir & "\PLANRD.dwt", DwgVersion.Current)
+        End Using
+
+        CreateTemplates(False)
+
+        Assert.Equal({"0", "RoadCL", "RoadEOP"}, LayerNames(Read(dir & "/dwt\PLANRD.dwt")))
+        Assert.False(File.Exists(dir & "/dwt\DRAINAGE.dwt"))
+        Assert.True(File.Exists(dir & "/dwt\CombinedLayers.dwt"))
     End Sub
 
     <Fact>
