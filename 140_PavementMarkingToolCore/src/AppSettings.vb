@@ -3,7 +3,7 @@
 ''' each saved value must be a public read/write property. Renaming a property changes its XML
 ''' element name, and values saved under the old name then load as defaults.
 ''' </summary>
-Public Class AppSettings
+Partial Public Class AppSettings
     Public Sub New()
     End Sub
     Private _payItemDialogWidth As Double

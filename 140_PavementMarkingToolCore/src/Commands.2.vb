@@ -7,8 +7,9 @@ Imports TalvoVioCore
 
 'This line is not mandatory, but improves loading performances
 <Assembly: CommandClass(GetType(PavementMarkingToolCore.Commands.MyCommands))>
+<Assembly: CommandClass(GetType(PavementMarkingToolCore.Commands))>
 
-Public Class Commands
+Partial Public Class Commands
 
     Public Class MyCommands
 

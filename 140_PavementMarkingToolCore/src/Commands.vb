@@ -8,7 +8,7 @@ Imports Autodesk.AutoCAD.Runtime
 Imports Autodesk.Civil
 Imports Autodesk.Civil.ApplicationServices
 Imports Autodesk.Civil.DatabaseServices
-Public Class Commands
+Partial Public Class Commands
     ''' <summary>
     ''' Shared across all documents. While it is True, PavMrkTool does nothing.
     ''' </summary>
@@ -20,7 +20,7 @@ Public Class Commands
             If Not IsWindowRunning Then
                 ' The flag is set only after the window opens, so a failure leaves it False and
                 ' the next run tries again. Both catch blocks swallow the error without a message.
-                autoCADApplication.ShowModelessWindow(New MainWindow)
+                autoCADApplication.ShowModelessWindow(New PavementMarkingWindow)
                 IsWindowRunning = True
             End If
         Catch cex As Autodesk.AutoCAD.Runtime.Exception

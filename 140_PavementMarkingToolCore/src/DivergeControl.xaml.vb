@@ -30,7 +30,7 @@ Public Class DivergeControl
     End Sub
 
 
-    Public Sub New(ByVal pi As PayItemDatabaseCore.Payitem)
+    Public Sub New(ByVal pi As PayItemDataBase.Payitem)
         MyBase.New()
         InitializeComponent()
 

@@ -7,7 +7,7 @@ Imports Autodesk.AutoCAD.Geometry
 Imports TalvoVioCore
 Imports System.Windows
 Imports System.Runtime.CompilerServices
-Imports PayItemDatabaseCore
+Imports PayItemDataBase
 
 Module PavementMarkingCore
 

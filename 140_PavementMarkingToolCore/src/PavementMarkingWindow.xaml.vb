@@ -6,7 +6,7 @@ Imports System.Windows.Shapes
 Imports TalvoVioCore
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Runtime
-Imports PayItemDatabaseCore
+Imports PayItemDataBase
 
 Public Class PavementMarkingWindow
     Inherits Window

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows
 Imports System.Windows.Forms
 Imports System.Windows.Controls
-Imports PayItemDatabaseCore
+Imports PayItemDataBase
 Imports System.ComponentModel
 Imports System.Xml.Serialization
 Imports Microsoft.Win32
@@ -12,7 +12,7 @@ Imports Microsoft.Win32
 ''' node's header, and SelectedPayItem2 holds its pay item.
 ''' </summary>
 Public Class PayItemDatabaseWindow
-    Private PayItemDataBase As New PayItemDatabaseCore.PayitemCategory
+    Private PayItemDataBase As New Global.PayItemDataBase.PayitemCategory
 
     Private FilterString = String.Empty
     Private _dontShow As Boolean
@@ -32,12 +32,12 @@ Public Class PayItemDatabaseWindow
         End Set
     End Property
 
-    Private _selectedPayItem2 As PayItemDatabaseCore.Payitem
-    Public Property SelectedPayItem2 As PayItemDatabaseCore.Payitem
+    Private _selectedPayItem2 As Global.PayItemDataBase.Payitem
+    Public Property SelectedPayItem2 As Global.PayItemDataBase.Payitem
         Get
             Return _selectedPayItem2
         End Get
-        Set(value As PayItemDatabaseCore.Payitem)
+        Set(value As Global.PayItemDataBase.Payitem)
             _selectedPayItem2 = value
         End Set
     End Property
@@ -76,13 +76,13 @@ Public Class PayItemDatabaseWindow
             ' With no key or no Custom value the path is empty or Nothing, so the user is
             ' asked to pick a file instead.
             If File.Exists(DatabaseFilePath) Then
-                PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(DatabaseFilePath)
+                PayItemDataBase = Global.PayItemDataBase.PayitemCategory.Read(DatabaseFilePath)
             Else
                 Dim dlg = New System.Windows.Forms.OpenFileDialog()
                 dlg.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
 
                 If dlg.ShowDialog() = Forms.DialogResult.OK Then
-                    PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(dlg.FileName)
+                    PayItemDataBase = Global.PayItemDataBase.PayitemCategory.Read(dlg.FileName)
 
                     ' The path is remembered only when the file read back a database, so a bad
                     ' pick is not saved for next time.
@@ -118,7 +118,7 @@ Public Class PayItemDatabaseWindow
         End Try
     End Sub
 
-    Private Sub getCategories(n As TreeViewItem, cats() As PayItemDatabaseCore.PayitemCategory)
+    Private Sub getCategories(n As TreeViewItem, cats() As Global.PayItemDataBase.PayitemCategory)
         If cats IsNot Nothing Then
             For Each cat In cats
                 Dim newCategory As New TreeViewItem
@@ -135,7 +135,7 @@ Public Class PayItemDatabaseWindow
         End If
     End Sub
 
-    Private Sub getPayitems(n As TreeViewItem, cat As PayItemDatabaseCore.PayitemCategory)
+    Private Sub getPayitems(n As TreeViewItem, cat As Global.PayItemDataBase.PayitemCategory)
         If cat.PayItems IsNot Nothing Then
             For Each payItem In cat.PayItems
                 ' Only pay items whose description or layer contains "stripe" or "skip", in
@@ -184,7 +184,7 @@ Public Class PayItemDatabaseWindow
                 _selectedPayItem = tvi.Header.ToString
                 ' Category nodes carry no Tag, so choosing one sets SelectedPayItem2 to
                 ' Nothing while SelectedPayItem gets the category title.
-                _selectedPayItem2 = TryCast(tvi.Tag, PayItemDatabaseCore.Payitem)
+                _selectedPayItem2 = TryCast(tvi.Tag, Global.PayItemDataBase.Payitem)
 
                 Me.DialogResult = True
                 Me.Close()

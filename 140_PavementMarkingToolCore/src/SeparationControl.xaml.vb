@@ -8,7 +8,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports TalvoVioCore
-Imports PayItemDatabaseCore
+Imports PayItemDataBase
 Imports wImage = System.Windows.Controls.Image
 
 Partial Public Class SeparationControl

@@ -7,7 +7,7 @@ Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.Civil.DatabaseServices
 Imports TalvoVioCore
-Imports PayItemDatabaseCore
+Imports PayItemDataBase
 
 Partial Public Class StripingControl
     Private parentWindow As Window = Nothing
