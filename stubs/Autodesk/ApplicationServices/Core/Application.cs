@@ -15,6 +15,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             { "CMDECHO", (short)1 },
             { "ACADVER", "24.3s (stand-in)" },
             { "PRODUCT", "AutoCAD" },
+            { "OSMODE", (short)4133 },
+            { "COLORTHEME", (short)0 },
             { "LOGFILENAME", System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Drawing1_1_1_0000.log") },
         };
 
