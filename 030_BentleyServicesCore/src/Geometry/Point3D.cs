@@ -4,7 +4,7 @@ namespace Bentley.Services.Core.Geometry
 {
     /// <summary>A point in space.</summary>
     [Serializable]
-    public class Point3D
+    public class Point3D : IBoundable2D, IBoundable3D
     {
         /// <summary>Which two axes a plan (2D) point's X and Y stand for, the third being the remaining axis.</summary>
         public enum AxisMapping
@@ -59,9 +59,23 @@ namespace Bentley.Services.Core.Geometry
             get { return new Point3D(double.NaN, double.NaN, double.NaN); }
         }
 
+        /// <summary>A new point at the origin (each call gives its own point, so it can be filled in).</summary>
+        public static Point3D Origin
+        {
+            get { return new Point3D(0, 0, 0); }
+        }
+
         public double X { get; set; }
         public double Y { get; set; }
         public double Z { get; set; }
+
+        // A point's bounds are the point itself.
+        public double MinX { get { return X; } }
+        public double MaxX { get { return X; } }
+        public double MinY { get { return Y; } }
+        public double MaxY { get { return Y; } }
+        public double MinZ { get { return Z; } }
+        public double MaxZ { get { return Z; } }
 
         public double DistanceTo(Point3D other)
         {
