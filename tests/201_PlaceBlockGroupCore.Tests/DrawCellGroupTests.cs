@@ -144,6 +144,17 @@ namespace PlaceBlockGroupCore.Tests
             Assert.Single(Inserts(session));
         }
 
+        [Theory]
+        [InlineData("End Points", "0,100")]        // one at each end of the element
+        [InlineData("Even", "5,35,65,95")]         // 30 apart, the remainder split between both ends
+        [InlineData("Max Spacing", "0,25,50,75")]  // the even division of the length no wider than 30
+        public void DrawCellGroup_SpacingStyles(string style, string expected)
+        {
+            var (session, output) = Run(Params(style, 30), "PELTELINDrawCellGroup");
+            Assert.True(session.LastError == null, output);
+            Assert.Equal(expected, string.Join(",", Inserts(session).Select(b => Math.Round(b.Position.X, 6)).OrderBy(x => x)));
+        }
+
         [Fact]
         public void DrawCellGroup_FindsTheMarkerByBlockAndTheNumberInTheDisplayText()
         {
