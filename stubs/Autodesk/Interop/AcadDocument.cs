@@ -13,6 +13,8 @@ namespace Autodesk.AutoCAD.Interop
 
         public string Name => System.IO.Path.GetFileName(Document.Name);
         public string FullName => Document.Name;
+        /// <summary>The host's COM application object.</summary>
+        public AcadApplication Application => new AcadApplication();
 
         public void SendCommand(string Command)
         {
