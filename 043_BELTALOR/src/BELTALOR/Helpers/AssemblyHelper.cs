@@ -31,14 +31,15 @@ namespace BELTALOR.Helpers
         /// <param name="embeddedResourceName">Name of the resource that you want saved.</param>
         /// <param name="filepath">Path to save the resource to.</param>
         /// <remarks>None</remarks>
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         internal static void SaveEmbeddedResource(string embeddedResourceName, string filepath)
         {
             // Any failure, including a missing resource or an unwritable path, is swallowed and
             // nothing is reported.
             try
             {
-                AssemblyHelper assemblyHelper = new AssemblyHelper();
-                Assembly assembly = assemblyHelper.GetAssembly();
+                // The resources are the calling part's: this class is built in a library of its own.
+                Assembly assembly = Assembly.GetCallingAssembly();
 
                 // Get a list of all assembly resources.
                 string[] resource_names = assembly.GetManifestResourceNames();
@@ -87,12 +88,13 @@ namespace BELTALOR.Helpers
         /// <param name="embeddedResourceName">Name of the resource you want.</param>
         /// <returns>String representing the embedded resource.</returns>
         /// <remarks>None</remarks>
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         internal static string GetEmbeddedResource(string embeddedResourceName)
         {
             try
             {
-                AssemblyHelper assemblyHelper = new AssemblyHelper();
-                Assembly assembly = assemblyHelper.GetAssembly();
+                // The resources are the calling part's: this class is built in a library of its own.
+                Assembly assembly = Assembly.GetCallingAssembly();
 
                 // Get a list of all assembly resources.
                 string[] resource_names = assembly.GetManifestResourceNames();
@@ -215,8 +217,8 @@ namespace BELTALOR.Helpers
         /// <remarks>None</remarks>
         internal Assembly GetAssembly()
         {
-            // The type's assembly is the one holding this class, which is why the static helpers
-            // create an instance first.
+            // The type's assembly is the one holding this class: the helper library, which sits
+            // beside the part that uses it.
             return this.GetType().Assembly;
         }
         #endregion

@@ -3,7 +3,7 @@ using System.IO;
 
 namespace BELTALOR.Helpers
 {
-    internal class StringHelper
+    internal partial class StringHelper
     {
         internal StringHelper()
         {
