@@ -13,6 +13,7 @@ namespace Autodesk.AutoCAD.Interop
     public class AcadApplication
     {
         public bool Visible { get; set; }
+        public Common.AcWindowState WindowState { get; set; } = Common.AcWindowState.acNorm;
 
         /// <summary>The active drawing (COM error when none is open).</summary>
         public AcadDocument ActiveDocument

@@ -16,6 +16,13 @@ namespace Autodesk.AutoCAD.Interop
         /// <summary>The host's COM application object.</summary>
         public AcadApplication Application => new AcadApplication();
 
+        /// <summary>Closes the drawing; with SaveChanges true it is saved first (under FileName when one is given).</summary>
+        public void Close(object SaveChanges, object FileName)
+        {
+            if (SaveChanges is bool save && save) Document.Database.SaveAs(FileName as string ?? Document.Name, DatabaseServices.DwgVersion.Current);
+            Document.CloseAndDiscard();
+        }
+
         public void SendCommand(string Command)
         {
             if (string.IsNullOrWhiteSpace(Command)) return;
