@@ -9,7 +9,7 @@ namespace Bentley.InRoads.Sdk.Cogo
     /// <summary>
     /// The Point buffer is used to retrieve a large number of Cogo Points.
     /// </summary>
-    public class CogoPointBuffer : IEnumerable
+    public partial class CogoPointBuffer : IEnumerable
     {
         unsafe private ALGalign* Alignment;
         unsafe private ALGproject* ProjectPointer;

@@ -3,7 +3,7 @@ using Bentley.InRoads.Sdk.Common;
 
 namespace Bentley.InRoads.Sdk.Cogo
 {
-    public unsafe class HorizontalAlignment : Alignment
+    public unsafe partial class HorizontalAlignment : Alignment
     {
         public void SetInitialStationing(double startStation)
         {

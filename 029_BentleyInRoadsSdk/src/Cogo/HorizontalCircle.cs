@@ -6,7 +6,7 @@ namespace Bentley.InRoads.Sdk.Cogo
    /// <summary>
    /// HorizontalCircle class.
    /// </summary>
-   public class HorizontalCircle : HorizontalElement
+   public partial class HorizontalCircle : HorizontalElement
    {
       /// <summary>
       /// Stored as int rather than HorizontalCurveType.

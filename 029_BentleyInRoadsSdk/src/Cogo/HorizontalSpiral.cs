@@ -6,7 +6,7 @@ namespace Bentley.InRoads.Sdk.Cogo
    /// <summary>
    /// HorizontalSpiral class.
    /// </summary>
-   public class HorizontalSpiral : HorizontalElement
+   public partial class HorizontalSpiral : HorizontalElement
    {
       /// <summary>
       /// Horizontal Geometric Transition Types.

@@ -7,7 +7,7 @@ namespace Bentley.InRoads.Sdk.Cogo
     /// <summary>
     /// Manager for station equations.
     /// </summary>
-    public unsafe class StationEquationCollection : System.Collections.IEnumerable
+    public unsafe partial class StationEquationCollection : System.Collections.IEnumerable
     {
         #region private members
         private ALGalign* HorizontalAlignment;

@@ -8,7 +8,7 @@ namespace Bentley.InRoads.Sdk.Cogo
    /// <summary>
    /// Turnouts class which represents a turnout in a geometric project.
    /// </summary>
-   public class Turnouts : Alignment
+   public partial class Turnouts : Alignment
    {
       /// <summary>
       /// Turnout point types.

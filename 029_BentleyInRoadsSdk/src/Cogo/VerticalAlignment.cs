@@ -2,7 +2,7 @@ using Bentley.InRoads.Sdk.Common;
 
 namespace Bentley.InRoads.Sdk.Cogo
 {
-    public unsafe class VerticalAlignment : Alignment
+    public unsafe partial class VerticalAlignment : Alignment
     {
         public VerticalEventBuffer EventBuffer
         {

@@ -49,7 +49,7 @@ namespace Bentley.InRoads.Sdk.Cogo
     /// The VerticalCircle class implements a vertical alignment element.  There should be no gap
     /// between each element.
     /// </summary>
-    public class VerticalCircle : VerticalElement
+    public partial class VerticalCircle : VerticalElement
     {
         /// <summary>
         /// Sag and crest are read as separate engine queries; a status other than 0 or 1 raises.
@@ -61,7 +61,7 @@ namespace Bentley.InRoads.Sdk.Cogo
     /// <summary>
     /// The VerticalParabola class implements a Parabolic curve.
     /// </summary>
-    public class VerticalParabola : VerticalElement
+    public partial class VerticalParabola : VerticalElement
     {
         public unsafe bool IsSagCurve{get{return Error.CheckBool(CsMcdSSSDK.scadSDK_cogoVerticalGetIsSag(UnmanagedPointer));}}
         public unsafe bool IsCrestCurve{get{return Error.CheckBool(CsMcdSSSDK.scadSDK_cogoVerticalGetIsCrest(UnmanagedPointer));}}

@@ -1,6 +1,6 @@
 namespace Bentley.InRoads.Sdk.CrossSection
 {
-    public class CrossSection
+    public partial class CrossSection
     {
         private int SetIndex;
         private int SectionIndex;

@@ -5,7 +5,7 @@ namespace Bentley.InRoads.Sdk.CrossSection
     /// <summary>
     /// Acts as its own enumerator, so nested loops over the same set share one cursor.
     /// </summary>
-    public class CrossSectionSet : System.Collections.IEnumerable, System.Collections.IEnumerator
+    public partial class CrossSectionSet : System.Collections.IEnumerable, System.Collections.IEnumerator
     {
         // Define an enumerator for CrossSections.
 

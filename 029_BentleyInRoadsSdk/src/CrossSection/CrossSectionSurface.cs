@@ -6,7 +6,7 @@ namespace Bentley.InRoads.Sdk.CrossSection
     /// Acts as its own enumerator, so every GetEnumerator call shares one cursor, and nested or
     /// parallel loops over one instance interfere.
     /// </summary>
-    public class CrossSectionSurface : System.Collections.IEnumerable, System.Collections.IEnumerator
+    public partial class CrossSectionSurface : System.Collections.IEnumerable, System.Collections.IEnumerator
     {
         // Defines an enumerator for CrossSectionSurfaceCoordinates.
 

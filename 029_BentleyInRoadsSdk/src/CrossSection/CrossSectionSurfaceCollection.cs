@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace Bentley.InRoads.Sdk.CrossSection
 {
-    public class CrossSectionSurfaceCollection : IEnumerable, IEnumerator
+    public partial class CrossSectionSurfaceCollection : IEnumerable, IEnumerator
     {
         int Count;
         int CurrentSurfaceIndex;

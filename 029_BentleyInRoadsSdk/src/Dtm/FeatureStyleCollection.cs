@@ -8,7 +8,7 @@ namespace Bentley.InRoads.Sdk.Dtm
     /// <summary>
     /// The FeatureStyleCollection class is an enumerator for the collection of styles used in a feature.
     /// </summary>
-    public class FeatureStyleCollection : IEnumerable,IEnumerator
+    public partial class FeatureStyleCollection : IEnumerable,IEnumerator
     {
         int Index;
         int Count;

@@ -1,0 +1,7 @@
+// Stand-in for the legacy civil SDK's native record CIVdtmtin (namespace Bentley.InRoads.Sdk): an opaque native object the SDK points at.
+namespace Bentley.InRoads.Sdk
+{
+    public struct CIVdtmtin
+    {
+    }
+}
