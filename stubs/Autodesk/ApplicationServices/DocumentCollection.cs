@@ -25,6 +25,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public event DocumentCollectionEventHandler DocumentToBeDestroyed;
         /// <summary>Raised when a drawing becomes the active one (with DocumentBecameCurrent).</summary>
         public event DocumentCollectionEventHandler DocumentActivated;
+        /// <summary>Raised before the active drawing gives way to another.</summary>
+        public event DocumentCollectionEventHandler DocumentToBeDeactivated;
 
         public Document MdiActiveDocument
         {
@@ -41,6 +43,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
         private void SetActive(Document doc)
         {
             bool changed = active != doc;
+            if (changed && active != null) DocumentToBeDeactivated?.Invoke(this, new DocumentCollectionEventArgs(active));
             active = doc;
             if (changed && doc != null) DocumentBecameCurrent?.Invoke(this, new DocumentCollectionEventArgs(doc));
             if (changed && doc != null) DocumentActivated?.Invoke(this, new DocumentCollectionEventArgs(doc));

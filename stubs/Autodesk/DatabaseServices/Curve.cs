@@ -56,5 +56,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d GetClosestPointTo(Point3d givenPoint, bool extend) => GetPointAtParameter(NearestParameter(givenPoint, extend));
 
         public Vector3d GetFirstDerivative(Point3d point) => GetFirstDerivative(GetParameterAtPoint(point));
+
+        /// <summary>Curves parallel to this one at the distance (right of its direction when positive, left when
+        /// negative); eNotApplicable for curves the stand-in cannot offset.</summary>
+        public virtual DBObjectCollection GetOffsetCurves(double offsetDist) =>
+            throw new Runtime.Exception(ErrorStatus.NotApplicable, "eNotApplicable");
     }
 }

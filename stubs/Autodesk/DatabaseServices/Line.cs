@@ -34,6 +34,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public override double GetDistanceAtParameter(double value) => value;
         public override double GetParameterAtDistance(double dist) => dist;
 
+        /// <summary>The line moved sideways by the distance (right of its direction when positive).</summary>
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
+        {
+            var n = Length == 0 ? new Vector3d(1, 0, 0) : Delta.GetNormal();
+            var shift = new Vector3d(n.Y, -n.X, 0) * offsetDist;
+            var list = new DBObjectCollection();
+            list.Add(new Line(startPoint + shift, endPoint + shift));
+            return list;
+        }
+
         public override void TransformBy(Matrix3d transform)
         {
             StartPoint = transform.Transform(startPoint);

@@ -2,7 +2,7 @@
 // scale, centering). Layout derives from it; CopyFrom takes over another setup's values.
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class PlotSettings : DBObject
+    public partial class PlotSettings : DBObject
     {
         private string plotConfigurationName = "None";
         private string canonicalMediaName = "";

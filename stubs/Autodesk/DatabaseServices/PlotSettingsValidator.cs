@@ -7,7 +7,7 @@ using AutodeskHost;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class PlotSettingsValidator
+    public partial class PlotSettingsValidator
     {
         private PlotSettingsValidator() { }
 

@@ -98,7 +98,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>One polyline parallel to this one at the distance given, to the right of its direction for a
         /// positive distance and to the left for a negative one; neighbouring segments meet where their offsets cross.</summary>
-        public DBObjectCollection GetOffsetCurves(double offsetDist)
+        public override DBObjectCollection GetOffsetCurves(double offsetDist)
         {
             var lines = new List<(Point2d a, Point2d b)>();
             for (int i = 0; i < SegmentCount; i++)

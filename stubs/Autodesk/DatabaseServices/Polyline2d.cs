@@ -5,7 +5,7 @@ using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Polyline2d : Entity, IEnumerable
+    public partial class Polyline2d : Curve, IEnumerable
     {
         public Polyline2d() { }
 

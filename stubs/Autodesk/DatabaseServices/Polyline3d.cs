@@ -5,7 +5,7 @@ using System.Linq;
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public class Polyline3d : Entity, IEnumerable
+    public partial class Polyline3d : Curve, IEnumerable
     {
         public Polyline3d() { }
 

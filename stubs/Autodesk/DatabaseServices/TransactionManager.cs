@@ -12,6 +12,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal Database Database { get; }
 
+        /// <summary>Nothing to flush: the stand-in draws nothing.</summary>
+        public void QueueForGraphicsFlush() { }
+
         public Transaction TopTransaction => stack.Count == 0 ? null : stack[stack.Count - 1];
         public int NumberOfActiveTransactions => stack.Count;
 

@@ -140,7 +140,7 @@ namespace Autodesk.AutoCAD.EditorInput
             {
                 if (!Read(options, out var text, out var early)) return new PromptPointResult(early.Status, early.StringResult, Point3d.Origin);
                 if (text.Trim().Length == 0 && options.AllowNone) return new PromptPointResult(PromptStatus.None, "", Point3d.Origin);
-                if (TryParsePoint(text, out var p)) return new PromptPointResult(PromptStatus.OK, text, p);
+                if (TryParsePoint(text, out var p)) { RaisePointMonitor(p); return new PromptPointResult(PromptStatus.OK, text, p); }
                 HostConsole.WriteLine("Invalid point.");
             }
         }
@@ -173,7 +173,7 @@ namespace Autodesk.AutoCAD.EditorInput
                     HostConsole.WriteLine(options.RejectMessage);
                     continue;
                 }
-                return new PromptEntityResult(PromptStatus.OK, text, id);
+                return RaisePromptForEntityEnding(new PromptEntityResult(PromptStatus.OK, text, id));
             }
         }
 

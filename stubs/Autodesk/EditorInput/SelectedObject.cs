@@ -6,6 +6,7 @@ namespace Autodesk.AutoCAD.EditorInput
     public class SelectedObject
     {
         public SelectedObject(ObjectId id) { ObjectId = id; }
+        public SelectedObject(ObjectId id, SelectionMethod method, System.IntPtr gsMarker) { ObjectId = id; }
         public ObjectId ObjectId { get; }
         public SelectionMethod SelectionMethod => SelectionMethod.PickPoint;
     }

@@ -25,6 +25,15 @@ namespace Autodesk.AutoCAD.Geometry
         public Point3d DivideBy(double f) => new Point3d(X / f, Y / f, Z / f);
         public Point3d TransformBy(Matrix3d m) => m.Transform(this);
         public Point2d Convert2d() => new Point2d(X, Y);
+        /// <summary>The point's coordinates along the plane's axes (those of Plane.EvaluatePoint), from its origin.</summary>
+        public Point2d Convert2d(Plane plane)
+        {
+            var o = plane.PointOnPlane;
+            var u = plane.EvaluatePoint(new Point2d(1, 0)) - o;
+            var v = plane.EvaluatePoint(new Point2d(0, 1)) - o;
+            var d = this - o;
+            return new Point2d(d.DotProduct(u), d.DotProduct(v));
+        }
         public Vector3d GetAsVector() => new Vector3d(X, Y, Z);
         public double[] ToArray() => new[] { X, Y, Z };
         public bool IsEqualTo(Point3d p) => IsEqualTo(p, Tolerance.Global);

@@ -4,5 +4,7 @@ namespace Autodesk.Aec.DatabaseServices
 {
     public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Entity
     {
+        /// <summary>The object's plan curve; null for objects that have none.</summary>
+        [AutodeskHost.HostTransient] public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
     }
 }

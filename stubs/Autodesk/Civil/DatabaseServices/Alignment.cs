@@ -28,6 +28,10 @@ namespace Autodesk.Civil.DatabaseServices
         [AutodeskHost.HostTransient] public double Length => startPoint.DistanceTo(endPoint);
         [AutodeskHost.HostTransient] public double EndingStation => startingStation + Length;
 
+        /// <summary>The alignment's plan curve: a new line from its start to its end.</summary>
+        [AutodeskHost.HostTransient] public override Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve =>
+            new Autodesk.AutoCAD.DatabaseServices.Line(new Point3d(startPoint.X, startPoint.Y, 0), new Point3d(endPoint.X, endPoint.Y, 0));
+
         private Vector2d Direction => Length == 0 ? new Vector2d(1, 0) : (endPoint - startPoint).GetNormal();
 
         public void PointLocation(double station, double offset, ref double easting, ref double northing)
