@@ -23,6 +23,9 @@ namespace Autodesk.Civil.ApplicationServices
             return ids;
         }
 
+        /// <summary>The subassemblies of the drawing.</summary>
+        public Autodesk.Civil.DatabaseServices.SubassemblyCollection SubassemblyCollection => new Autodesk.Civil.DatabaseServices.SubassemblyCollection(database);
+
         public static CivilDocument GetCivilDocument(Database db) => new CivilDocument(db);
 
         /// <summary>The corridor state of the subassembly step now running (set by the runner); null outside one.</summary>

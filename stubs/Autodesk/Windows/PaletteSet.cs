@@ -45,6 +45,9 @@ namespace Autodesk.AutoCAD.Windows
             return p;
         }
 
+        /// <summary>Adds a WPF page; the stand-in has no WPF renderer, so its page is an empty panel.</summary>
+        public Palette AddVisual(string name, System.Windows.Media.Visual visual) => Add(name, new Panel());
+
         public bool Visible
         {
             get => Window != null && Window.Visible;
