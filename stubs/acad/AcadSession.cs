@@ -132,6 +132,8 @@ namespace Acad
         /// <summary>Runs a host or plug-in command with answers for its first prompts.</summary>
         private void RunCommand(string name, IEnumerable<string> answers)
         {
+            // (command "NETLOAD" "<dll>"), as a program driving the host sends it.
+            if (name.Equals("NETLOAD", StringComparison.OrdinalIgnoreCase)) { NetLoad(Arg(answers.FirstOrDefault() ?? "", "Assembly file name: ")); return; }
             HostConsole.ClearPending();
             HostConsole.Push(answers);
             // The drawing's command events (CommandWillStart, then CommandEnded, or CommandCancelled when it fails).
