@@ -230,5 +230,28 @@ namespace PavementMarkingToolsCore.Tests
             }
             finally { Set("userLabelLevelName", "0"); }
         }
+
+        [Fact]
+        public void PayItemDatabase_OpensTheFileTheRegistryNames_AndIsNullWithoutIt()
+        {
+            const string keyName = @"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database";
+            using (var key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(keyName))
+            {
+                try
+                {
+                    key.SetValue("Custom", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "payitemdb.xml"));
+                    PayitemDatabase database = PayItemDBUtility.InitializePayItemDatabase();
+                    PayItem skip = database.GetPayItem("0711 11 124", " skip, white, 6 ");
+                    Assert.Equal("10-30", skip.attributes.Layer);
+                    var marking = new PavementMarking(skip);
+                    Assert.Equal(10, marking.StripeLength);
+                    Assert.Equal(30, marking.SkipLength);
+
+                    key.SetValue("Custom", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "missing.xml"));
+                    Assert.Null(PayItemDBUtility.InitializePayItemDatabase());
+                }
+                finally { key.DeleteValue("Custom", false); }
+            }
+        }
     }
 }
