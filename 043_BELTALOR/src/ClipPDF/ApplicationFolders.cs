@@ -34,7 +34,7 @@ namespace ClipPDF
                 string s = Assembly.GetExecutingAssembly().GetName().CodeBase;
                 int xIdx = s.ToLower().IndexOf(@"file:///");
                 if (xIdx >= 0)
-                    s = s.Substring(xIdx + 8, s.Length - (xIdx + 8));
+                    s = new Uri(s.Substring(xIdx)).LocalPath;
                 return Path.GetDirectoryName(s);
 
             }

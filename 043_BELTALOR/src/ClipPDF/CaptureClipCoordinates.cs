@@ -1,6 +1,6 @@
 using Bentley.Interop.MicroStationDGN;
 using Bentley.MicroStation.InteropServices;
-using BELTALOR;
+using Helpers = BELTALOR.Helpers;
 using System.IO;
 
 namespace ClipPDF

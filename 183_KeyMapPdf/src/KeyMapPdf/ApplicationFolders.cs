@@ -20,7 +20,7 @@ namespace KeyMapPdf
                 int pos = CodeBase.ToLower().IndexOf(@"file:///");
                 if (pos >= 0)
                 {
-                    CodeBase = CodeBase.Substring((pos + 8), CodeBase.Length - (pos + 8));
+                    CodeBase = new Uri(CodeBase.Substring(pos)).LocalPath;
                 }
                 return Path.GetDirectoryName(CodeBase);
             }

@@ -246,6 +246,32 @@ namespace KeyMapPdf
       MSAPP.CadInputQueue.SendCommand("fit all;selview 1;choose none;filedesign");
     }
 
+    /// <summary>
+    /// Attaches the picked PDF read-only as a raster fitted to the view and keeps it as the raster the clip works on;
+    /// the form moves on to the Design stage. A failed attach leaves no raster and the form at Attach.
+    /// </summary>
+    private void AttachRaster()
+    {
+      try
+      {
+        pdfRaster = MSAPP.RasterManager.Rasters.Attach(txtCoMap.Text, (byte)255,
+            M.MsdAttachMode.msdAttachModeFit | M.MsdAttachMode.msdAttachModeMaintainScale,
+            M.MsdFileAccessMode.msdFileAccessModeReadOnly, "", "");
+        stageToggler.SetStage(Stages.Design);
+      }
+      catch (Exception ex)
+      {
+        pdfRaster = null;
+        DMCommon.MessageCenterMsg(string.Format("Unable to attach the PDF: {0}", ex.Message), M.MsdMessageCenterPriority.msdMessageCenterPriorityError);
+      }
+    }
+
+    /// <summary>Clips the attached PDF to the clip square.</summary>
+    private void DrawClipShape()
+    {
+      clipSquare.Clip(pdfRaster, MSAPP);
+    }
+
     private void btnClipMap_Click(object sender, EventArgs e)
     {
       clipSquare.ResetTransient();

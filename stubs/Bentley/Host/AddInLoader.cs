@@ -28,9 +28,12 @@ namespace Bentley.Host
                 if (type.IsAbstract || !typeof(IHostedAddIn).IsAssignableFrom(type))
                     continue;
                 string taskId = AttributeValue(type, "MdlTaskID") ?? type.Name;
-                if (HostRuntime.AddIns.Any(a => string.Equals(a.TaskId, taskId, StringComparison.OrdinalIgnoreCase)))
+                LoadedAddIn loadedBefore = HostRuntime.AddIns.FirstOrDefault(a => string.Equals(a.TaskId, taskId, StringComparison.OrdinalIgnoreCase));
+                if (loadedBefore != null)
                 {
                     HostRuntime.Print("MDL application " + taskId + " is already loaded");
+                    // An add-in of the older API is told it was loaded again.
+                    (loadedBefore.Instance as Bentley.MicroStation.AddIn)?.RaiseReload();
                     return null;
                 }
                 ConstructorInfo constructor = type.GetConstructor(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic,

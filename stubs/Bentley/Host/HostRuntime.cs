@@ -55,6 +55,8 @@ namespace Bentley.Host
             }
             if (design != null)
                 Bentley.MstnPlatformNET.AddIn.RaiseNewDesignFile(Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.AfterDesignFileOpen);
+            if (design != null)
+                Bentley.MicroStation.AddIn.RaiseNewDesignFile();
         }
 
         /// <summary>Unloads every add-in and forgets the design file, variables, tool and selection (a fresh host).</summary>

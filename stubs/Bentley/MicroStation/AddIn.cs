@@ -5,19 +5,35 @@ using Bentley.Host;
 
 namespace Bentley.MicroStation
 {
-    public abstract class AddIn : IHostedAddIn
+    public abstract class AddIn : IHostedAddIn, Bentley.ResourceManagement.IMatchLifetime
     {
         public delegate void ReloadEventHandler(AddIn sender, ReloadEventArgs eventArgs);
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
+        public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
 
         public class ReloadEventArgs : EventArgs { }
         public class UnloadedEventArgs : EventArgs { }
         public class UnloadingEventArgs : EventArgs { }
+        public class NewDesignFileEventArgs : EventArgs { }
 
         protected AddIn(IntPtr mdlDesc) { }
 
         public event ReloadEventHandler ReloadEvent;
         public event UnloadedEventHandler UnloadedEvent;
+        public event NewDesignFileEventHandler NewDesignFileEvent;
+
+        /// <summary>Raises the design file event on every loaded add-in of this API (after a file opens as the active one).</summary>
+        internal static void RaiseNewDesignFile()
+        {
+            foreach (LoadedAddIn loaded in HostRuntime.AddIns.ToArray())
+                (loaded.Instance as AddIn)?.NewDesignFileEvent?.Invoke((AddIn)loaded.Instance, new NewDesignFileEventArgs());
+        }
+
+        /// <summary>Raises the reload event (the host does when the loaded add-in is loaded again).</summary>
+        internal void RaiseReload()
+        {
+            ReloadEvent?.Invoke(this, new ReloadEventArgs());
+        }
 
         protected abstract int Run(string[] commandLine);
 

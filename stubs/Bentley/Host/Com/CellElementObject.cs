@@ -35,6 +35,27 @@ namespace Bentley.Host.Com
             }
         }
 
+        /// <summary>
+        /// Moves the cell's origin by the transform (master units) and scales and turns it by the transform's matrix, held
+        /// for Rewrite.
+        /// </summary>
+        public void Transform(ref Transform3d Transform3d)
+        {
+            Transform3d t = Transform3d;
+            double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+            for (int i = 0; i < Data.Points.Count; i++)
+            {
+                double x = Data.Points[i].X / uor, y = Data.Points[i].Y / uor, z = Data.Points[i].Z / uor;
+                Data.Points[i] = new Bentley.GeometryNET.DPoint3d(
+                    (t.RowX.X * x + t.RowX.Y * y + t.RowX.Z * z + t.TranslationX) * uor,
+                    (t.RowY.X * x + t.RowY.Y * y + t.RowY.Z * z + t.TranslationY) * uor,
+                    (t.RowZ.X * x + t.RowZ.Y * y + t.RowZ.Z * z + t.TranslationZ) * uor);
+            }
+            double scale = System.Math.Sqrt(t.RowX.X * t.RowX.X + t.RowY.X * t.RowY.X);
+            Set("scale", Data.Number("scale") * scale);
+            Set("angle", Data.Number("angle") + System.Math.Atan2(t.RowY.X, t.RowX.X) * 180 / System.Math.PI);
+        }
+
         public ElementEnumerator GetSubElements()
         {
             return new ElementEnumerator(new System.Collections.Generic.List<_Element>(Components));

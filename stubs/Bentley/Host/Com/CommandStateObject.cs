@@ -15,7 +15,22 @@ namespace Bentley.Host.Com
         {
             if (HostRuntime.ActiveTool != null)
                 HostRuntime.Print("Tool exited: " + HostRuntime.ActiveTool.GetType().Name);
+            IPrimitiveCommandEvents primitive = HostRuntime.ActiveTool as IPrimitiveCommandEvents;
             HostRuntime.ActiveTool = null;
+            primitive?.Cleanup();
+        }
+
+        public void StartPrimitive(IPrimitiveCommandEvents CommandHandler, bool UseSameView = false)
+        {
+            StartDefaultCommand();
+            HostRuntime.ActiveTool = CommandHandler;
+            HostRuntime.Print("Tool started: " + CommandHandler.GetType().Name);
+            CommandHandler.Start();
+        }
+
+        public void StartDynamics()
+        {
+            HostRuntime.Print("Dynamics on");
         }
     }
 }

@@ -11,10 +11,20 @@ namespace Bentley.Host.Keyins
         [HostKeyin("point absolute")]
         private static void Absolute(string unparsed)
         {
+            Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents primitive = HostRuntime.ActiveTool as Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents;
             DgnElementSetTool tool = HostRuntime.ActiveTool as DgnElementSetTool;
-            if (tool == null) { HostRuntime.Print("Data point: no active tool"); return; }
+            if (tool == null && primitive == null) { HostRuntime.Print("Data point: no active tool"); return; }
             double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
             double[] xyz = unparsed.Trim().Split(',').Select(w => double.Parse(w, CultureInfo.InvariantCulture)).ToArray();
+            if (primitive != null)
+            {
+                // A primitive command (COM) works in master units: the cursor moves to the point, then the data point.
+                var point = new Bentley.Interop.MicroStationDGN.Point3d { X = xyz[0], Y = xyz[1], Z = xyz.Length > 2 ? xyz[2] : 0 };
+                var view = new Bentley.Host.Com.ViewObject(1);
+                primitive.Dynamics(ref point, view, Bentley.Interop.MicroStationDGN.MsdDrawingMode.Temporary);
+                primitive.DataPoint(ref point, view);
+                return;
+            }
             tool.DataButton(new DgnButtonEvent { Point = new DPoint3d(xyz[0] * uor, xyz[1] * uor, (xyz.Length > 2 ? xyz[2] : 0) * uor) });
         }
     }

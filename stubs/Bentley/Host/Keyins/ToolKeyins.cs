@@ -8,6 +8,8 @@ namespace Bentley.Host.Keyins
         [HostKeyin("reset")]
         private static void Reset(string unparsed)
         {
+            Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents primitive = HostRuntime.ActiveTool as Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents;
+            if (primitive != null) { primitive.Reset(); return; }
             DgnElementSetTool tool = HostRuntime.ActiveTool as DgnElementSetTool;
             if (tool == null) { HostRuntime.Print("Reset: no active tool"); return; }
             tool.Reset(new DgnButtonEvent());

@@ -7,7 +7,7 @@ using Bentley.Host;
 namespace Bentley.Interop.MicroStationDGN
 {
     [ComVisible(true), ProgId("MicroStationDGN.Application")]
-    public class Application : global::MicroStationDGN.Application
+    public partial class Application : global::MicroStationDGN.Application
     {
         public Workspace ActiveWorkspace { get; } = new Workspace();
 
@@ -61,7 +61,7 @@ namespace Bentley.Interop.MicroStationDGN
             return (CellElement)Bentley.Host.Com.ElementObject.From(element);
         }
 
-        internal CellElement CreateCellElement3(string CellName, ref Point3d Origin, bool TrueScale)
+        internal CellElement CreateCellElement3(string CellName, ref Point3d Origin, bool TrueScale = true)
         {
             Point3d scale = new Point3d { X = 1, Y = 1, Z = 1 };
             Matrix3d rotation = Matrix3dFromAxisAndRotationAngle(2, 0);

@@ -28,5 +28,6 @@ namespace Bentley.Interop.MicroStationDGN
 		bool MoveToNextElement(bool EnterComplexElements = false);
 		_Element CopyCurrentElement();
 		void ReplaceCurrentElement(_Element NewElement);
+		void Transform(ref Transform3d Transform3d);
 	}
 }

@@ -18,6 +18,12 @@ namespace Bentley.Interop.MicroStationDGN
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		void StartDefaultCommand();
 
+		/// <summary>Makes the primitive command the active command (its Start is called).</summary>
+		void StartPrimitive(IPrimitiveCommandEvents CommandHandler, bool UseSameView = false);
+
+		/// <summary>Turns on dynamics: the active primitive command's Dynamics runs before each data point.</summary>
+		void StartDynamics();
+
 		/// <summary>The view the last data point went to.</summary>
 		View LastView { get; }
 	}

@@ -8,3 +8,5 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("DrainageCellBuilder")]
 [assembly: InternalsVisibleTo("TorsaLia")]
 [assembly: InternalsVisibleTo("MSGeotechnicalTools")]
+[assembly: InternalsVisibleTo("ClipPDF")]
+[assembly: InternalsVisibleTo("KeyMapPdf")]

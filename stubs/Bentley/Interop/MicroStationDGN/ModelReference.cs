@@ -23,6 +23,12 @@ namespace Bentley.Interop.MicroStationDGN
             return (global::MicroStationDGN.Element)Bentley.Host.Com.ElementObject.From(last);
         }
 
+        /// <summary>The levels of the model's design file.</summary>
+        public Levels Levels
+        {
+            get { return new Bentley.Host.Com.LevelsObject(Data.Design); }
+        }
+
         public string Name
         {
             get { return Data.Name; }

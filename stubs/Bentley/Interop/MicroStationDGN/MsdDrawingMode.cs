@@ -11,5 +11,7 @@ namespace Bentley.Interop.MicroStationDGN
         Temporary = 3,
         TemporaryErase = 4,
         Xor = 6,
+        msdDrawingModeOverlay = 8,
+        MsdDrawingModeNormal = 0,
     }
 }

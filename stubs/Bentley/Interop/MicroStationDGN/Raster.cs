@@ -18,5 +18,12 @@ namespace Bentley.Interop.MicroStationDGN
 			[return: MarshalAs(UnmanagedType.Interface)]
 			get;
 		}
+
+		// Selection, placement and clipping (added for the parts that call them).
+		RasterExtendedInformation ExtendedInformation { get; }
+		RasterGeoReferenceInformation GeoReferenceInformation { get; }
+		/// <summary>The clip shape set on the raster; null when it is not clipped.</summary>
+		VertexList ClipBoundary { get; }
+		void SetClipBoundary(_Element ClipElement, MsdReferenceSystem ReferenceSystem);
 	}
 }

@@ -4,5 +4,7 @@ namespace Bentley.Interop.MicroStationDGN
 {
     public interface VertexList
     {
+        /// <summary>The vertices in master units.</summary>
+        Point3d[] GetVertices();
     }
 }

@@ -11,6 +11,15 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Variables[ConfigurationVariable] = Value;
         }
 
+        /// <summary>The text with each $(NAME) reference replaced by the variable's value ("" when undefined), repeatedly.</summary>
+        public string ExpandConfigurationVariable(string Expression)
+        {
+            string value = Expression ?? string.Empty;
+            for (int pass = 0; pass < 16 && value.Contains("$("); pass++)
+                value = System.Text.RegularExpressions.Regex.Replace(value, @"\$\(([^)]*)\)", m => ConfigurationVariableValue(m.Groups[1].Value));
+            return value;
+        }
+
         public bool IsConfigurationVariableDefined(string ConfigurationVariable)
         {
             return HostRuntime.Variables.ContainsKey(ConfigurationVariable);

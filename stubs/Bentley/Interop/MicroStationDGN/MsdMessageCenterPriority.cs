@@ -1,0 +1,11 @@
+// Stand-in for the host's COM message centre priority enumeration (Bentley.Interop.MicroStationDGN.MsdMessageCenterPriority).
+namespace Bentley.Interop.MicroStationDGN
+{
+    public enum MsdMessageCenterPriority
+    {
+        msdMessageCenterPriorityError = 10,
+        msdMessageCenterPriorityWarning = 11,
+        msdMessageCenterPriorityInfo = 12,
+        msdMessageCenterPriorityDebug = 13,
+    }
+}
