@@ -357,6 +357,14 @@ namespace ClipPDF.Tests
             Assert.Equal(countyFile, Setting("KeymapFile"));
             Assert.Equal(6, Setting("kmType"));
             Assert.Equal("12.5", Setting("kmLLX"));
+
+            Ustation.Ustation.Run("mdl load \"" + AddIn + "\"");
+            MainForm next = (MainForm)typeof(AddInMain).GetField("mainDlg").GetValue(
+                typeof(AddInMain).GetProperty("App", BindingFlags.Static | BindingFlags.NonPublic).GetValue(null));
+            Assert.NotSame(form, next);
+            Assert.Equal("12.5", next.txtXLow.Text);
+            Assert.Equal(6, ModalDriver.Field<ComboBox>(next, "cboType").SelectedIndex);
+            Assert.Equal("FL83-NF", ModalDriver.Field<Label>(next, "lblGCS").Text);
         }
 
         [Fact]
