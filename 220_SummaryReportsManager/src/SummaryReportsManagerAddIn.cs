@@ -24,7 +24,7 @@ namespace SummaryReportsManager
             // Starts the tool as a separate process and keeps no handle to it, so the command
             // returns at once. When the workset variable is undefined, the tool gets an empty
             // argument string.
-            Process summaryReportsManagerProcess = Process.Start(PELTELIN.CADD.Common.PELTELINConnect1012Environment.AppsDirectory + "SummaryReportsManager\\SummaryReportsManager.exe", wsRoot);
+            Process summaryReportsManagerProcess = Process.Start(PELTELIN.CADD.Common.PELTELINConnect2026Environment.AppsDirectory + "SummaryReportsManager\\SummaryReportsManager.exe", wsRoot);
         }
     }
 
