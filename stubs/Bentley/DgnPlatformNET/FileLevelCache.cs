@@ -19,6 +19,23 @@ namespace Bentley.DgnPlatformNET
             return new LevelHandle(design.FindLevel(name));
         }
 
+        public LevelHandle CreateLevel(string name)
+        {
+            return new LevelHandle(design.AddLevel(name));
+        }
+
+        /// <summary>The level holding the code, or null when none does.</summary>
+        public LevelHandle GetLevelByCode(LevelCode code, bool useDisplayName)
+        {
+            LevelData level = design.Levels.FirstOrDefault(l => LevelDefinition.Of(l).Code == (int)code);
+            return level == null ? null : new LevelHandle(level);
+        }
+
+        /// <summary>The stand-in's levels change in place; writing the cache leaves them as they are.</summary>
+        public void Write()
+        {
+        }
+
         public LevelHandle GetLevel(LevelId levelId)
         {
             return new LevelHandle(design.Levels.FirstOrDefault(l => l.Id == levelId.Value));

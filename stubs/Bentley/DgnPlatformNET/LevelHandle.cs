@@ -27,5 +27,10 @@ namespace Bentley.DgnPlatformNET
         {
             get { return data == null ? string.Empty : data.Name; }
         }
+
+        public EditLevelHandle GetEditHandle()
+        {
+            return new EditLevelHandle(data);
+        }
     }
 }

@@ -1,0 +1,13 @@
+// Stand-in for the host's by-level line style (Bentley.DgnPlatformNET.LevelDefinitionLineStyle): a style number of a file.
+namespace Bentley.DgnPlatformNET
+{
+    public class LevelDefinitionLineStyle
+    {
+        public LevelDefinitionLineStyle(int style, LineStyleParams styleParams, DgnFile definitionFile)
+        {
+            Style = style;
+        }
+
+        public int Style { get; }
+    }
+}
