@@ -13,7 +13,7 @@ namespace SummaryReportsManagerCE {
     /// Built once when the class is first used, by appending a fixed relative path to the
     /// organization directory value.
     /// </summary>
-    internal static string SummaryReportDefinitionsFilePath = PELTELINConnect2024Environment.OrganizationDirectoryReg + "PELTELIN\\Asset Manager\\SummaryReportDefinitions.xml";
+    internal static string SummaryReportDefinitionsFilePath = PELTELINConnect2026Environment.OrganizationDirectoryReg + "PELTELIN\\Asset Manager\\SummaryReportDefinitions.xml";
 
     public static void LaunchSummaryReportsManager(string unparsed) {
       // The GetVariable call will error if the variable doesn't exist in the current DgnModel, must check if it is defined first
