@@ -33,6 +33,7 @@ namespace TalleRio.Tests
                 Directory.CreateDirectory(Path.Combine(Bin, "Images"));
                 File.Copy(Path.Combine(Bin, "TalleRio", f), Path.Combine(Bin, f), true);
             }
+            Directory.CreateDirectory(Path.Combine(Bin, "Help"));
             File.Copy(Path.Combine(Bin, "TalleRio", "Help", "Tools.html"), Bin + "\\Help\\Tools.html", true);
             Session = new AcadSession(() => Input.Count > 0 ? Input.Dequeue() : null, Output);
             Session.Execute("NEW");
