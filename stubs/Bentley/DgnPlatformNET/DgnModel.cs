@@ -17,6 +17,11 @@ namespace Bentley.DgnPlatformNET
             return new ModelInfo(Data);
         }
 
+        public DgnModelType ModelType
+        {
+            get { DgnModelType type; return System.Enum.TryParse(Data.Type, true, out type) ? type : DgnModelType.Normal; }
+        }
+
         public FileLevelCache GetFileLevelCache()
         {
             return new FileLevelCache(Data.Design);

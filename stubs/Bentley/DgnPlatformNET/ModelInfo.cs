@@ -12,6 +12,11 @@ namespace Bentley.DgnPlatformNET
             this.data = data;
         }
 
+        public string Name
+        {
+            get { return data.Name; }
+        }
+
         /// <summary>The model's annotation scale (host key-in "model set annotationscale").</summary>
         public double AnnotationScaleFactor
         {

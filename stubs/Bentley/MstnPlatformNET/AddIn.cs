@@ -11,8 +11,18 @@ namespace Bentley.MstnPlatformNET
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
         public delegate void UnloadingEventHandler(AddIn sender, UnloadingEventArgs eventArgs);
         public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
+        public delegate void ModelChangedEventHandler(AddIn sender, ModelChangedEventArgs eventArgs);
 
-        public class ReloadEventArgs : EventArgs { }
+        /// <summary>A load of the add-in while it is loaded: the new load's command line.</summary>
+        public class ReloadEventArgs : EventArgs
+        {
+            internal ReloadEventArgs(string[] commandLine)
+            {
+                CommandLine = commandLine;
+            }
+
+            public string[] CommandLine { get; }
+        }
         public class UnloadedEventArgs : EventArgs { }
         public class UnloadingEventArgs : EventArgs { }
 
@@ -33,6 +43,26 @@ namespace Bentley.MstnPlatformNET
             public When WhenCode { get; }
         }
 
+        /// <summary>A change to a model of the active file: made active, deleted, or restored after a delete.</summary>
+        public class ModelChangedEventArgs : EventArgs
+        {
+            public enum ChangeType
+            {
+                Active,
+                Delete,
+                UnDelete,
+            }
+
+            internal ModelChangedEventArgs(ModelData model, ChangeType change)
+            {
+                DgnModelRef = new Bentley.DgnPlatformNET.DgnModel(model);
+                Change = change;
+            }
+
+            public Bentley.DgnPlatformNET.DgnModel DgnModelRef { get; }
+            public ChangeType Change { get; }
+        }
+
         protected AddIn(IntPtr mdlDesc)
         {
             MdlDescriptor = mdlDesc;
@@ -40,10 +70,30 @@ namespace Bentley.MstnPlatformNET
 
         internal IntPtr MdlDescriptor { get; }
 
+        /// <summary>How the add-in was loaded: always as an application (mdl load) in the stand-in.</summary>
+        public MdlApplicationType ApplicationType
+        {
+            get { return MdlApplicationType.Application; }
+        }
+
+        /// <summary>Raises the reload event (the host does when the loaded add-in is loaded again).</summary>
+        internal void RaiseReload(string[] commandLine)
+        {
+            ReloadEvent?.Invoke(this, new ReloadEventArgs(commandLine));
+        }
+
         public event ReloadEventHandler ReloadEvent;
         public event UnloadedEventHandler UnloadedEvent;
         public event UnloadingEventHandler UnloadingEvent;
         public event NewDesignFileEventHandler NewDesignFileEvent;
+        public event ModelChangedEventHandler ModelChangedEvent;
+
+        /// <summary>Raises the model changed event on every loaded add-in (the host calls it as models change).</summary>
+        internal static void RaiseModelChanged(ModelData model, ModelChangedEventArgs.ChangeType change)
+        {
+            foreach (LoadedAddIn loaded in HostRuntime.AddIns.ToArray())
+                (loaded.Instance as AddIn)?.ModelChangedEvent?.Invoke((AddIn)loaded.Instance, new ModelChangedEventArgs(model, change));
+        }
 
         /// <summary>Raises the design file event on every loaded add-in (the host calls it as files close and open).</summary>
         internal static void RaiseNewDesignFile(NewDesignFileEventArgs.When whenCode)
