@@ -5,19 +5,20 @@ using System.Diagnostics;
 
 namespace BRIVABEX.Helpers
 {
-   internal class AssemblyHelper
+   internal sealed partial class AssemblyHelper
    {
       /// <summary>
       /// The resource name is matched case-insensitively and only the first match is written; the
       /// target file is created or overwritten. Any error is swallowed, so callers get no sign of
       /// failure.
       /// </summary>
+      [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
       internal static void SaveEmbeddedResource(String embeddedResourceName, String filepath)
       {
          try
          {
-            AssemblyHelper resources = new AssemblyHelper();
-            Assembly myAssy = resources.GetAssembly();
+            // The resources are the calling part's own (this class is built once for several parts).
+            Assembly myAssy = Assembly.GetCallingAssembly();
             string[] ress = myAssy.GetManifestResourceNames();
             foreach (string s in ress)
             {
@@ -48,12 +49,13 @@ namespace BRIVABEX.Helpers
       /// Returns the first case-insensitive match as text, or an empty string when no name matches
       /// or reading fails.
       /// </summary>
+      [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
       internal static string GetEmbeddedResource(String embeddedResourceName)
       {
          try
          {
-            AssemblyHelper resources = new AssemblyHelper();
-            Assembly myAssy = resources.GetAssembly();
+            // The resources are the calling part's own (this class is built once for several parts).
+            Assembly myAssy = Assembly.GetCallingAssembly();
             string[] ress = myAssy.GetManifestResourceNames();
             foreach (string s in ress)
             {

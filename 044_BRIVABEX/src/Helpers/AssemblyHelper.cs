@@ -3,16 +3,8 @@ using System.Reflection;
 
 namespace BRIVABEX.Helpers
 {
-	internal sealed class AssemblyHelper
+	internal sealed partial class AssemblyHelper
 	{
-		internal AssemblyHelper()
-		{
-		}
-
-		internal Assembly GetAssembly()
-		{
-			return Assembly.GetExecutingAssembly();
-		}
 
 
 
@@ -21,31 +13,17 @@ namespace BRIVABEX.Helpers
 
 
 		/// <summary>
-		/// True when the named manifest resource exists in this assembly.
+		/// True when the named manifest resource exists in the calling part's assembly.
 		/// </summary>
+		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		internal static bool IsResourceEmbedded(string resourcePath) 
 		{
 			Assembly thisExe;
-			thisExe = System.Reflection.Assembly.GetExecutingAssembly();
+			thisExe = System.Reflection.Assembly.GetCallingAssembly();
 			System.IO.Stream file = thisExe.GetManifestResourceStream(resourcePath);
 			return (file != null);
 		}
 
-		/// <summary>
-		/// Reads a manifest resource as text; the name must match exactly, including namespace and
-		/// folder parts.
-		/// </summary>
-		internal static string GetEmbeddedResource(string resourcePath)
-		{
-			Assembly thisExe;
-			thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-
-			System.IO.Stream file = thisExe.GetManifestResourceStream(resourcePath);
-			System.IO.StreamReader streamReader = new System.IO.StreamReader( file );
-			string text = streamReader.ReadToEnd();
-
-			return text;
-		}
 
 
 	}

@@ -10,7 +10,7 @@ namespace BRIVABEX.Helpers
 	/// <summary>
 	/// Summary description for XmlHelper.
 	/// </summary>
-	internal class XmlHelper
+	internal partial class XmlHelper
 	{
 		#region Constructor/Init
 		internal XmlHelper()
