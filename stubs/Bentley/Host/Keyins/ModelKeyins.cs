@@ -19,6 +19,7 @@ namespace Bentley.Host.Keyins
             if (model == null) { HostRuntime.Print("Model not found: " + unparsed); return; }
             HostRuntime.ActiveModel = model;
             HostRuntime.Print("Active model: " + model.Name);
+            Bentley.MstnPlatformNET.AddIn.RaiseModelChanged(model, Bentley.MstnPlatformNET.AddIn.ModelChangedEventArgs.ChangeType.Active);
         }
 
         [HostKeyin("level create")]
