@@ -214,7 +214,7 @@ namespace App
             {
                 // Level names are lowered so the lookup in CopyElements ignores case; a name
                 // repeated under several features is stored once.
-                string feature = node.GetAttributeValue("name").ToLower();
+                string feature = XmlHelper.GetAttributeValue(node, "name").ToLower();
                 if (!dict.ContainsKey(feature))
                     dict.Add(feature, true);
             }

@@ -34,6 +34,7 @@ namespace Bentley.Host
                     HostRuntime.Print("MDL application " + taskId + " is already loaded");
                     // An add-in of the older API is told it was loaded again.
                     (loadedBefore.Instance as Bentley.MicroStation.AddIn)?.RaiseReload();
+                    (loadedBefore.Instance as Bentley.MstnPlatformNET.AddIn)?.RaiseReload(new[] { taskId }.Concat(arguments).ToArray());
                     return null;
                 }
                 ConstructorInfo constructor = type.GetConstructor(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic,

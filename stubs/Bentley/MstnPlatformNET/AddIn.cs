@@ -13,7 +13,16 @@ namespace Bentley.MstnPlatformNET
         public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
         public delegate void ModelChangedEventHandler(AddIn sender, ModelChangedEventArgs eventArgs);
 
-        public class ReloadEventArgs : EventArgs { }
+        /// <summary>A load of the add-in while it is loaded: the new load's command line.</summary>
+        public class ReloadEventArgs : EventArgs
+        {
+            internal ReloadEventArgs(string[] commandLine)
+            {
+                CommandLine = commandLine;
+            }
+
+            public string[] CommandLine { get; }
+        }
         public class UnloadedEventArgs : EventArgs { }
         public class UnloadingEventArgs : EventArgs { }
 
@@ -60,6 +69,18 @@ namespace Bentley.MstnPlatformNET
         }
 
         internal IntPtr MdlDescriptor { get; }
+
+        /// <summary>How the add-in was loaded: always as an application (mdl load) in the stand-in.</summary>
+        public MdlApplicationType ApplicationType
+        {
+            get { return MdlApplicationType.Application; }
+        }
+
+        /// <summary>Raises the reload event (the host does when the loaded add-in is loaded again).</summary>
+        internal void RaiseReload(string[] commandLine)
+        {
+            ReloadEvent?.Invoke(this, new ReloadEventArgs(commandLine));
+        }
 
         public event ReloadEventHandler ReloadEvent;
         public event UnloadedEventHandler UnloadedEvent;

@@ -137,7 +137,7 @@ namespace App.Commands
             ee.Reset();
             while (ee.MoveNext())
             {
-                elem = ee.Current;
+                elem = (Element)ee.Current;
 
                 if (elem.Level != null && elem.Level.get_IsDisplayedInView(View))
                     elts.Add(elem);

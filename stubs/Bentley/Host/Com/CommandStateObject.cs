@@ -28,6 +28,28 @@ namespace Bentley.Host.Com
             CommandHandler.Start();
         }
 
+        public string CommandName
+        {
+            set { HostRuntime.Print("[Command] " + value); }
+        }
+
+        /// <summary>The stand-in has no cursor to snap.</summary>
+        public void EnableAccuSnap()
+        {
+        }
+
+        /// <summary>The stand-in has no cursor to set.</summary>
+        public void SetDefaultCursor()
+        {
+        }
+
+        public _Element LocateElement(ref Point3d Point, View View, bool ReadOnly)
+        {
+            double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
+            ElementData element = Locate.Nearest(new Bentley.GeometryNET.DPoint3d(Point.X * uor, Point.Y * uor, Point.Z * uor));
+            return element == null ? null : ElementObject.From(element);
+        }
+
         public void StartDynamics()
         {
             HostRuntime.Print("Dynamics on");

@@ -26,7 +26,10 @@ namespace Bentley.Host.Com
                 case "Text": return new TextElementObject(data);
                 case "TextNode": return new TextNodeElementObject(data);
                 case "Cell": return data.Values.ContainsKey("shared") ? (_Element)new SharedCellElementObject(data) : new CellElementObject(data);
-                case "Line": return new LineElementObject(data);
+                case "Line":
+                case "LineString": return new LineElementObject(data);
+                case "ComplexShape": return new ComplexShapeElementObject(data);
+                case "ComplexString": return new ComplexStringElementObject(data);
                 case "Dimension": return new DimensionElementObject(data);
                 case "Shape": return new ShapeElementObject(data);
                 case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ElementObject(data);
@@ -78,6 +81,41 @@ namespace Bentley.Host.Com
         public bool IsDimensionElement()
         {
             return Data.Type == "Dimension";
+        }
+
+        public bool IsLineElement()
+        {
+            return this is LineElement;
+        }
+
+        public LineElement AsLineElement()
+        {
+            return (LineElement)this;
+        }
+
+        public long ID
+        {
+            get { return Data.Model == null ? 0 : Data.Id; }
+        }
+
+        public bool IsGraphical
+        {
+            get { return Data.Points.Count > 0; }
+        }
+
+        public bool IsLocked
+        {
+            get { return Data.Values.ContainsKey("locked"); }
+            set
+            {
+                if (value) Set("locked", "1");
+                else { Data.Values.Remove("locked"); Pending.Remove("locked"); }
+            }
+        }
+
+        public long MdlElementDescrP(bool Rewrite = false)
+        {
+            throw new System.NotSupportedException("The stand-in host has no native element descriptors");
         }
 
         /// <summary>Sets a value on the element and on the changes held for Rewrite.</summary>

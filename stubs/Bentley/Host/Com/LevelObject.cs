@@ -16,5 +16,15 @@ namespace Bentley.Host.Com
         {
             get { return Data.Name; }
         }
+
+        public bool get_IsDisplayedInView(View View)
+        {
+            return LevelDisplay.IsDisplayed(Data, View.Index);
+        }
+
+        public void set_IsDisplayedInView(View View, bool Value)
+        {
+            LevelDisplay.SetDisplayed(Data, View.Index, Value);
+        }
     }
 }

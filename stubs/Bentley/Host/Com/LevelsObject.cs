@@ -1,4 +1,5 @@
 // Stand-in for the host's COM level table: the levels of a stand-in design file, found by name (or number).
+using System.Linq;
 using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
@@ -18,6 +19,16 @@ namespace Bentley.Host.Com
             if (level == null)
                 throw new System.ArgumentException("Level " + NameOrCode + " not found");
             return level;
+        }
+
+        public Level Find(object NameOrCode, Level LevelAfter = null)
+        {
+            return NameOrCode == null ? null : Find(System.Convert.ToString(NameOrCode, System.Globalization.CultureInfo.InvariantCulture), LevelAfter);
+        }
+
+        public System.Collections.IEnumerator GetEnumerator()
+        {
+            return design.Levels.Select(l => (Level)new LevelObject(l)).GetEnumerator();
         }
 
         public Level Find(string NameOrCode, Level LevelAfter = null)

@@ -1,5 +1,5 @@
 // Stand-in host key-ins for models and levels: "model create <name>", "model active <name>", "level create <name>",
-// "active level <name>".
+// "active level <name>". Making a model active tells the model-activate handlers before and after.
 namespace Bentley.Host.Keyins
 {
     internal static class ModelKeyins
@@ -17,8 +17,10 @@ namespace Bentley.Host.Keyins
         {
             ModelData model = HostRuntime.ActiveDesign?.FindModel(FileKeyins.Unquote(unparsed));
             if (model == null) { HostRuntime.Print("Model not found: " + unparsed); return; }
+            ModelActivation.Before(model);
             HostRuntime.ActiveModel = model;
             HostRuntime.Print("Active model: " + model.Name);
+            ModelActivation.After(model);
             Bentley.MstnPlatformNET.AddIn.RaiseModelChanged(model, Bentley.MstnPlatformNET.AddIn.ModelChangedEventArgs.ChangeType.Active);
         }
 

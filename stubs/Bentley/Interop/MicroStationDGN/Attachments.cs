@@ -12,7 +12,6 @@ namespace Bentley.Interop.MicroStationDGN
 	/// Members are bound by slot order, so members must not be reordered or removed here.
 	/// </summary>
 	[Guid("E7EAE901-F6D3-4FFE-81A9-32618052BDA2")]
-	[DefaultMember("Item")]
 	[ComImport]
 	public interface Attachments : IEnumerable
 	{
@@ -31,5 +30,13 @@ namespace Bentley.Interop.MicroStationDGN
 		/// </summary>
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		void Remove([MarshalAs(UnmanagedType.Struct)][In] object AttachmentSpecifier);
+
+		int Count { get; }
+
+		/// <summary>The attachment of this number, counted from 1 (the indexer is the default member Item).</summary>
+		Attachment this[int Index] { get; }
+
+		/// <summary>Attaches the model of the design file under the logical name (the origins are not used by the stand-in).</summary>
+		Attachment Add(string FileSpecification, string ModelName, string LogicalName, string Description, ref Point3d MasterOrigin, ref Point3d ReferenceOrigin, bool TrueScale = true, bool DisplayImmediately = true);
 	}
 }

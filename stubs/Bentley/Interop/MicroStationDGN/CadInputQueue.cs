@@ -35,9 +35,11 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Keyin(Command);
         }
 
+        /// <summary>Runs the key-in; key-ins joined by ";" run one after another.</summary>
         public void SendKeyin(string Keyin)
         {
-            HostRuntime.Keyin(Keyin);
+            foreach (string keyin in Keyin.Split(';'))
+                HostRuntime.Keyin(keyin);
         }
 
         /// <summary>A data point (master units) to the active command, as the key-in "point absolute".</summary>

@@ -24,6 +24,16 @@ namespace Bentley.Interop.MicroStationDGN
 		/// <summary>Turns on dynamics: the active primitive command's Dynamics runs before each data point.</summary>
 		void StartDynamics();
 
+		/// <summary>The active command's name, shown by the host.</summary>
+		string CommandName { set; }
+
+		void EnableAccuSnap();
+
+		void SetDefaultCursor();
+
+		/// <summary>The element of the active model nearest the point (master units) within the locate tolerance, or null.</summary>
+		_Element LocateElement(ref Point3d Point, View View, bool ReadOnly);
+
 		/// <summary>The view the last data point went to.</summary>
 		View LastView { get; }
 	}

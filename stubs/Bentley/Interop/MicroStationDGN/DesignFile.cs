@@ -45,6 +45,12 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         /// <summary>The file's first (default) model.</summary>
+        /// <summary>The file's eight views.</summary>
+        public Views Views
+        {
+            get { return new Bentley.Host.Com.ViewsObject(Data); }
+        }
+
         public ModelReference DefaultModelReference
         {
             get { return new ModelReference(Data.Models[0]); }

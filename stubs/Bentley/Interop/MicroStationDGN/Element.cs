@@ -33,5 +33,18 @@ namespace Bentley.Interop.MicroStationDGN
 		//
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		bool IsShapeElement();
+
+		/// <summary>Whether the element is a line or line string.</summary>
+		bool IsLineElement();
+
+		LineElement AsLineElement();
+
+		/// <summary>The element's id in its model (0 while it is in none).</summary>
+		long ID { get; }
+
+		bool IsLocked { get; set; }
+
+		/// <summary>The host's native element descriptor; the stand-in has none to hand out.</summary>
+		long MdlElementDescrP(bool Rewrite = false);
 	}
 }

@@ -1,5 +1,6 @@
 // Stand-in for the host's COM scan criteria (Bentley.Interop.MicroStationDGN.ElementScanCriteria): which element types a
-// model scan returns. Every element of the stand-in is visible, so IncludeOnlyVisible leaves all of them in.
+// model scan returns. Every element of the stand-in is visible and drawn, so IncludeOnlyVisible and ExcludeNonGraphical
+// leave all of them in.
 using System.Collections.Generic;
 using Bentley.Host.Com;
 
@@ -15,6 +16,11 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         public void IncludeOnlyVisible()
+        {
+        }
+
+        /// <summary>Leaves out elements that are not drawn; the stand-in's elements all are.</summary>
+        public void ExcludeNonGraphical()
         {
         }
 

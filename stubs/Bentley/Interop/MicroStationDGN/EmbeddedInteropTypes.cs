@@ -8,5 +8,6 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("DrainageCellBuilder")]
 [assembly: InternalsVisibleTo("TorsaLia")]
 [assembly: InternalsVisibleTo("MSGeotechnicalTools")]
+[assembly: InternalsVisibleTo("Peltelin.Features")]
 [assembly: InternalsVisibleTo("ClipPDF")]
 [assembly: InternalsVisibleTo("KeyMapPdf")]

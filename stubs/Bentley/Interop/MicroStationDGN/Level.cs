@@ -4,5 +4,10 @@ namespace Bentley.Interop.MicroStationDGN
     public interface Level
     {
         string Name { get; }
+
+        /// <summary>Whether the level shows in the view (the COM property IsDisplayedInView, by view).</summary>
+        bool get_IsDisplayedInView(View View);
+
+        void set_IsDisplayedInView(View View, bool Value);
     }
 }

@@ -3,7 +3,9 @@
 // namespace and the host's .NET element namespace keep one LineElement.
 namespace Bentley.Interop.MicroStationDGN
 {
-    internal interface LineElement : Element
+    internal interface LineElement : Element, ChainableElement
     {
+        /// <summary>The vertices in master units.</summary>
+        Point3d[] GetVertices();
     }
 }

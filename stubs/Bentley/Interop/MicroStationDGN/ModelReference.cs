@@ -65,6 +65,26 @@ namespace Bentley.Interop.MicroStationDGN
             element.Data.Model = null;
         }
 
+        /// <summary>The element of this id, the id passed by value.</summary>
+        internal Element GetElementByID(long ElementId)
+        {
+            return (Element)GetElementByID(ref ElementId);
+        }
+
+        /// <summary>A copy of the element (of any model) added to this model; the copy context is not used by the stand-in.</summary>
+        internal Element CopyElement(_Element Element, object CopyContext = null)
+        {
+            ElementData source = ((Bentley.Host.Com.ElementObject)Element).Data;
+            ElementData copy = new ElementData { Type = source.Type, Level = source.Level };
+            copy.Points.AddRange(source.Points);
+            foreach (System.Collections.Generic.KeyValuePair<string, string> value in source.Values)
+                copy.Values[value.Key] = value.Value;
+            if (Data.Design.FindLevel(copy.Level) == null)
+                Data.Design.AddLevel(copy.Level);
+            Data.Add(copy);
+            return (Element)Bentley.Host.Com.ElementObject.From(copy);
+        }
+
         public _Element GetElementByID(ref long ElementId)
         {
             long id = ElementId;
@@ -114,7 +134,7 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>The model's reference attachments.</summary>
         public Attachments Attachments
         {
-            get { return new Bentley.Host.Com.AttachmentsObject(); }
+            get { return new Bentley.Host.Com.AttachmentsObject(Data); }
         }
 
         /// <summary>The model's elements that the criteria accept, in model order.</summary>

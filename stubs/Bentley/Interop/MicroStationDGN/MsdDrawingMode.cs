@@ -8,6 +8,7 @@ namespace Bentley.Interop.MicroStationDGN
         Normal = 0,
         Erase = 1,
         Hilite = 2,
+        msdDrawingModeHilite = 2,
         Temporary = 3,
         TemporaryErase = 4,
         Xor = 6,

@@ -9,6 +9,9 @@ namespace Bentley.Interop.MicroStationDGN
         bool IsShapeElement();
         bool IsCellElement();
         bool IsDimensionElement();
+
+        /// <summary>Whether the element is drawn (every stand-in element with points is).</summary>
+        bool IsGraphical { get; }
         /// <summary>The element's extent in master units.</summary>
         Range3d Range { get; }
         void Rewrite();

@@ -11,7 +11,7 @@ namespace Bentley.Interop.MicroStationDGN
         internal _MessageCenter() { }
 
         /// <summary>A message of the priority (printed; an alert box is not shown by the stand-in).</summary>
-        public void AddMessage(string Message, string DetailedMessage, MsdMessageCenterPriority Priority, bool OpenAlertBox = false)
+        public void AddMessage(string Message, string DetailedMessage = "", MsdMessageCenterPriority Priority = MsdMessageCenterPriority.msdMessageCenterPriorityInfo, bool OpenAlertBox = false)
         {
             HostRuntime.Print("[" + Priority.ToString().Replace("msdMessageCenterPriority", "") + "] " + Message + (string.IsNullOrEmpty(DetailedMessage) ? "" : " - " + DetailedMessage));
         }

@@ -1,0 +1,21 @@
+// Stand-in for the host's window manager (Bentley.Windowing.WindowManager): docks a form into a WindowContent.
+using System.Windows.Forms;
+
+namespace Bentley.Windowing
+{
+    public class WindowManager
+    {
+        private static readonly WindowManager instance = new WindowManager();
+
+        public static WindowManager GetForMicroStation()
+        {
+            return instance;
+        }
+
+        /// <summary>The form as a docked (here: floating) window with this title; hidden until shown.</summary>
+        public WindowContent DockPanel(Form form, string title, string name, DockLocation location)
+        {
+            return new WindowContent(form, title);
+        }
+    }
+}
