@@ -61,7 +61,7 @@ namespace LevelAddEdit
      
             // The code is assigned only when no level already holds it, so a taken code leaves the
             // current code unchanged.
-            if (fileLevelCache.GetLevelByCode((LevelCode)levelData.levelCode, true) == null)
+            if (!fileLevelCache.GetLevelByCode((LevelCode)levelData.levelCode, true).IsValid)
             {
                 eLevelHandle.LevelCode = (LevelCode)levelData.levelCode;
             }

@@ -1,7 +1,8 @@
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
+using StandardsLevelUI;
 
-namespace StandardsLevelUI
+namespace Bentley.MicroStation.Win.StandardsLevelsUI
 {
     internal class LevelUpdateSetTool : Bentley.DgnPlatformNET.DgnElementSetTool
     {

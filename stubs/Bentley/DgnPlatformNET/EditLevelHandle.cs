@@ -22,25 +22,25 @@ namespace Bentley.DgnPlatformNET
             definition.LineStyle = style.Style;
         }
 
-        public LevelCode LevelCode
+        public new LevelCode LevelCode
         {
             get { return (LevelCode)definition.Code; }
             set { definition.Code = (int)value; }
         }
 
-        public uint ByLevelWeight
+        public new uint ByLevelWeight
         {
             get { return definition.Weight; }
             set { definition.Weight = value; }
         }
 
-        public string Description
+        public new string Description
         {
             get { return definition.Description; }
             set { definition.Description = value ?? string.Empty; }
         }
 
-        public bool Plot
+        public new bool Plot
         {
             get { return definition.Plot; }
             set { definition.Plot = value; }

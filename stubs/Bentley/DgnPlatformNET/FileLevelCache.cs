@@ -19,16 +19,20 @@ namespace Bentley.DgnPlatformNET
             return new LevelHandle(design.FindLevel(name));
         }
 
+        public System.Collections.Generic.IEnumerable<LevelHandle> GetHandles()
+        {
+            return design.Levels.Select(l => new LevelHandle(l)).ToList();
+        }
+
         public LevelHandle CreateLevel(string name)
         {
             return new LevelHandle(design.AddLevel(name));
         }
 
-        /// <summary>The level holding the code, or null when none does.</summary>
+        /// <summary>The level holding the code, or an invalid handle when none does.</summary>
         public LevelHandle GetLevelByCode(LevelCode code, bool useDisplayName)
         {
-            LevelData level = design.Levels.FirstOrDefault(l => LevelDefinition.Of(l).Code == (int)code);
-            return level == null ? null : new LevelHandle(level);
+            return new LevelHandle(design.Levels.FirstOrDefault(l => LevelDefinition.Of(l).Code == (int)code));
         }
 
         /// <summary>The stand-in's levels change in place; writing the cache leaves them as they are.</summary>

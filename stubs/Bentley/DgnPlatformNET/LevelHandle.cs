@@ -28,6 +28,46 @@ namespace Bentley.DgnPlatformNET
             get { return data == null ? string.Empty : data.Name; }
         }
 
+        public string DisplayName
+        {
+            get { return Name; }
+        }
+
+        public LevelCode LevelCode
+        {
+            get { return (LevelCode)LevelDefinition.Of(data).Code; }
+        }
+
+        public LevelDefinitionColor GetByLevelColor()
+        {
+            return new LevelDefinitionColor(LevelDefinition.Of(data).Color, null);
+        }
+
+        public LevelDefinitionLineStyle GetByLevelLineStyle()
+        {
+            return new LevelDefinitionLineStyle(LevelDefinition.Of(data).LineStyle, null, null);
+        }
+
+        public LevelDefinitionMaterial GetByLevelMaterial()
+        {
+            return new LevelDefinitionMaterial(string.Empty);
+        }
+
+        public uint ByLevelWeight
+        {
+            get { return LevelDefinition.Of(data).Weight; }
+        }
+
+        public string Description
+        {
+            get { return LevelDefinition.Of(data).Description; }
+        }
+
+        public bool Plot
+        {
+            get { return LevelDefinition.Of(data).Plot; }
+        }
+
         public EditLevelHandle GetEditHandle()
         {
             return new EditLevelHandle(data);

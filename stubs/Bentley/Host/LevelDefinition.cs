@@ -10,7 +10,8 @@ namespace Bentley.Host
 
         public static LevelDefinition Of(LevelData level)
         {
-            return definitions.GetValue(level, l => new LevelDefinition { Code = l.Id });
+            // A level's code starts as its id; the file's default level (id 64) has code 0.
+            return definitions.GetValue(level, l => new LevelDefinition { Code = l.Id == 64 ? 0 : l.Id });
         }
 
         public int Code { get; set; }
