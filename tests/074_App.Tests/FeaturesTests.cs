@@ -273,6 +273,24 @@ namespace Features.Tests
         }
 
         [Fact]
+        public void Trace_ResetTakesTheLastElementOffTheChain()
+        {
+            Start();
+            Ustation.Ustation.Run("active level Default", "place line 0,0 10,0", "place line 10,0 10,6", "place line 10,6 0,6", "place line 0,6 0,0");
+            Choose("Pavement");
+            Click("btnTraceCommand");
+
+            // The bottom line is taken back, so the chain starts at the right-hand line, and picking the bottom line
+            // again goes on with the chain instead of closing it.
+            Ustation.Ustation.Run("point absolute 9,0", "reset", "point absolute 10,5", "point absolute 1,6", "point absolute 0,1", "point absolute 1,0");
+            Assert.Empty(Elements("ComplexShape"));
+
+            Ustation.Ustation.Run("point absolute 10,1");
+            ElementData shape = Assert.Single(Elements("ComplexShape"));
+            Assert.Equal(new[] { "0,0", "10,0", "10,6", "0,6" }.OrderBy(c => c), Corners(shape).Distinct().OrderBy(c => c));
+        }
+
+        [Fact]
         public void Trace_CrossingElementsAreCutWhereTheyMeet()
         {
             Start();

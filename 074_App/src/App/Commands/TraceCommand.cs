@@ -83,9 +83,16 @@ namespace App.Commands
 
         public void Reset()
         {
-            controller.RewindChain();
-            controller.DrawChain();
-            controller.DrawCircle(AddInMain.ComApp.CommandState.LastView);
+            try
+            {
+                controller.RewindChain();
+                controller.DrawChain();
+                controller.DrawCircle(AddInMain.ComApp.CommandState.LastView);
+            }
+            catch (Exception ex)
+            {
+                Application.ShowException(ex);
+            }
         }
     }
 }
