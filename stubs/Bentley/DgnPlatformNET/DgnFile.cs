@@ -52,7 +52,7 @@ namespace Bentley.DgnPlatformNET
         /// <summary>Lets go of the file, writing it first when it was opened for writing with the full-save flag set.</summary>
         public void Release()
         {
-            if (fullSave && mode == DgnFileOpenMode.ReadWrite && Data != null)
+            if (fullSave && (mode == DgnFileOpenMode.ReadWrite || mode == DgnFileOpenMode.PreferablyReadWrite) && Data != null)
                 DesignFileFormat.Save(Data, document.FileName);
         }
 

@@ -27,6 +27,11 @@ namespace Bentley.MstnPlatformNET
             return HostRuntime.ActiveModel == null ? null : new DgnModel(HostRuntime.ActiveModel);
         }
 
+        public DgnModelRef GetActiveDgnModelRef()
+        {
+            return GetActiveDgnModel();
+        }
+
         /// <summary>Opens the design file of this name as the active file, a new one when no file has that name.</summary>
         public void NewDesignFile(string fileName)
         {
