@@ -1,8 +1,10 @@
 // Stand-in for Autodesk.AutoCAD.DatabaseServices.Polyline (continued): linetype generation, bulges (the stand-in
-// keeps straight segments only: a non-zero bulge is refused), exploding into lines and splitting at points.
+// keeps straight segments only: a non-zero bulge is refused), exploding into lines, splitting at points, and its
+// vertices as saved text.
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Globalization;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 
@@ -11,6 +13,23 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public partial class Polyline
     {
         private bool plinegen;
+
+        /// <summary>The vertices as text, "x,y" entries separated by ';' (stand-in only: so they are saved with the
+        /// drawing and rolled back with an aborted transaction).</summary>
+        public string VertexData
+        {
+            get => string.Join(";", vertices.Select(v => v.X.ToString("R", CultureInfo.InvariantCulture) + "," + v.Y.ToString("R", CultureInfo.InvariantCulture)));
+            set
+            {
+                RecordChange();
+                vertices.Clear();
+                foreach (var entry in (value ?? "").Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
+                {
+                    var xy = entry.Split(',');
+                    vertices.Add(new Point2d(double.Parse(xy[0], CultureInfo.InvariantCulture), double.Parse(xy[1], CultureInfo.InvariantCulture)));
+                }
+            }
+        }
 
         /// <summary>Whether the linetype runs on through the vertices.</summary>
         public bool Plinegen { get => plinegen; set { RecordChange(); plinegen = value; } }
