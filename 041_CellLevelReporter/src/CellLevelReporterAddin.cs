@@ -9,6 +9,8 @@ namespace CellLevelReporter
     using System.Collections.Generic;
     using System.IO;
     using System.Resources;
+    // PELTELIN.CADD.Standards also has a Utilities class; the key-ins mean the host's COM bridge.
+    using Utilities = Bentley.MicroStation.InteropServices.Utilities;
 
     [AddIn(MdlTaskID = "CellLevelReporter", KeyinTree = "CellLevelReporter.keyins")]
     sealed class CellLevelReporter : AddIn

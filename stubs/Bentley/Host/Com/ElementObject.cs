@@ -40,7 +40,7 @@ namespace Bentley.Host.Com
         /// <summary>The stand-in's element type name for a COM element type.</summary>
         internal static string TypeName(MsdElementType type)
         {
-            return type == MsdElementType.msdElementTypeText ? "Text" : type == MsdElementType.msdElementTypeTextNode ? "TextNode" : type.ToString();
+            return type.ToString().Replace("msdElementType", string.Empty);
         }
 
         public bool IsTextElement()

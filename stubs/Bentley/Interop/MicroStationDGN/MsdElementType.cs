@@ -4,7 +4,28 @@ namespace Bentley.Interop.MicroStationDGN
 {
     public enum MsdElementType
     {
+        msdElementTypeLine = 3,
+        msdElementTypeLineString = 4,
+        msdElementTypeShape = 6,
         msdElementTypeTextNode = 7,
+        msdElementTypeCurve = 11,
+        msdElementTypeComplexString = 12,
+        msdElementTypeConic = 13,
+        msdElementTypeComplexShape = 14,
+        msdElementTypeEllipse = 15,
+        msdElementTypeArc = 16,
         msdElementTypeText = 17,
+        msdElementTypeSurface = 18,
+        msdElementTypeSolid = 19,
+        msdElementTypePointString = 22,
+        msdElementTypeCone = 23,
+        msdElementTypeBsplineSurface = 24,
+        msdElementTypeBsplineBoundary = 25,
+        msdElementTypeBsplineCurve = 27,
+        msdElementTypeDimension = 33,
+        msdElementTypeMultiLine = 36,
+        msdElementTypeTag = 37,
+        msdElementTypeTableEntry = 95,
+        msdElementTypeMeshHeader = 105,
     }
 }
