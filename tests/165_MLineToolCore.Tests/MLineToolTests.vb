@@ -294,6 +294,39 @@ Public Class MLineToolTests
         Assert.Equal({"Edge"}, formMLine.MLine.SubLines.Select(Function(s) s.Name))
     End Sub
 
+    <Fact>
+    Public Sub EditSubLine_DoubleClickReplacesTheRowInPlace()
+        Dim form = Start()
+        formMLine.MLine.SubLines.Add(New classSubLine("Edge", Nothing, "EDGE", 5))
+        formMLine.MLine.SubLines.Add(New classSubLine("Lane", Nothing, "EDGE", 12))
+        ModalDriver.Call(form, "BindDataGrid")
+        Dim grid = Ctl(Of DataGridView)(form, "DataGridView1")
+        grid.CurrentCell = grid.Rows(0).Cells(0)
+        driver.On(Of formSubLine)(
+            Sub(f) f.BeginInvoke(New Action(
+                Sub()
+                    Ctl(Of TextBox)(f, "textboxName").Text = "Shoulder"
+                    Ctl(Of TextBox)(f, "textboxOffset").Text = "7"
+                    Click(f, "buttonEdit_Click")
+                End Sub)))
+        Click(form, "DataGridView1_DoubleClick")
+        Assert.Equal({"Shoulder", "Lane"}, formMLine.MLine.SubLines.Select(Function(x) x.Name))
+        Assert.Equal(7.0, formMLine.MLine.SubLines(0).Offset)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshAlignments_ListsOnesAddedSince()
+        Dim form = Start()
+        Dim db = session.ActiveDocument.Database
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+            ms.AppendEntity(New Autodesk.Civil.DatabaseServices.Alignment With {.Name = "SR 9"})
+            tr.Commit()
+        End Using
+        ModalDriver.Call(form, "FillAssociatedAlignmentDropDownList")
+        Assert.Equal({"None", "CL", "SR 9"}, CType(Ctl(Of ComboBox)(form, "comboBoxAssociateAlignment").DataSource, List(Of String)))
+    End Sub
+
     <Theory>
     <InlineData("2'6""", "2.5")>
     <InlineData("3'", "3")>
