@@ -3,3 +3,4 @@ using System.Runtime.CompilerServices;
 // The parts that carried their own copies of these internal classes use this one build of them.
 [assembly: InternalsVisibleTo("BRIVABEX.Batch.net")]
 [assembly: InternalsVisibleTo("Peltelin.Signals")]
+[assembly: InternalsVisibleTo("Peltelin.Adhocs")]

@@ -643,7 +643,8 @@ namespace APP.Adhocs.Forms
             DataGridViewColumn MyColumn = new DataGridViewColumn();
             MyColumn.HeaderText = "ID";
             MyColumn.DataPropertyName = "ID";
-            MyColumn.Width = 0;
+            // The ID column is hidden (a width of 0 is below the column's minimum width and throws).
+            MyColumn.Visible = false;
             MyColumn.Resizable = DataGridViewTriState.False;
             MyColumn.CellTemplate = EditCell;
             dataGridView1.Columns.Add(MyColumn);
