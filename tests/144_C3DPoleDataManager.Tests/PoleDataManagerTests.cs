@@ -20,6 +20,10 @@ namespace C3DPoleDataManager.Tests
         private static string Plugin => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "C3DPoleDataManager.dll");
         private AcadSession session;
         private readonly StringWriter output = new StringWriter();
+        private readonly List<Form> opened = new List<Form>();
+
+        /// <summary>A dialog the code opened, disposed with the test.</summary>
+        private T Keep<T>(T form) where T : Form { opened.Add(form); return form; }
 
         public PoleDataManagerTests() { Directory.CreateDirectory(dir); }
 
@@ -33,6 +37,7 @@ namespace C3DPoleDataManager.Tests
                 f.Close();
                 f.Dispose();
             }
+            foreach (var f in opened) f.Dispose();
             try { Directory.Delete(dir, true); } catch { }
         }
 
@@ -106,6 +111,7 @@ namespace C3DPoleDataManager.Tests
             foreach (DataGridViewRow r in form.dataGridViewLightPoleData.Rows) r.Selected = true;
             using (new ModalDriver().On<FormPoleRenumber>(f =>
             {
+                Keep(f);
                 f.textBoxPoleNumberPrefix.Text = "LP-";
                 f.textBoxStartNumber.Text = "5";
                 f.textBoxIncrement.Text = "3";
@@ -121,11 +127,11 @@ namespace C3DPoleDataManager.Tests
         {
             var form = Start();
             foreach (DataGridViewRow r in form.dataGridViewLoadCenter.Rows) r.Selected = true;
-            using (new ModalDriver().On<FormPoleRenumber>(f => f.CancelButton.PerformClick()))
+            using (new ModalDriver().On<FormPoleRenumber>(f => Keep(f).CancelButton.PerformClick()))
                 ModalDriver.Call(form, "renumberLoadCentersToolStripMenuItem_Click", null, EventArgs.Empty);
             Assert.Equal("LC1", Centers(form)[0].loadCenterNumber);
 
-            using (new ModalDriver().On<FormPoleRenumber>(f => { f.textBoxStartNumber.Text = "4"; f.AcceptButton.PerformClick(); }))
+            using (new ModalDriver().On<FormPoleRenumber>(f => { Keep(f).textBoxStartNumber.Text = "4"; f.AcceptButton.PerformClick(); }))
                 ModalDriver.Call(form, "renumberLoadCentersToolStripMenuItem_Click", null, EventArgs.Empty);
             Assert.Equal("4", Centers(form)[0].loadCenterNumber);
 
@@ -146,6 +152,7 @@ namespace C3DPoleDataManager.Tests
             row.Selected = true;
             using (new ModalDriver().On<FormBulkLightPole>(f =>
             {
+                Keep(f);
                 ModalDriver.Field<CheckBox>(f, "checkBoxMaintainingAgency").Checked = true;
                 ModalDriver.Field<TextBox>(f, "textBoxMaintainingAgency").Text = "City";
                 ModalDriver.Field<CheckBox>(f, "checkBoxCircuitNumber").Checked = false;

@@ -23,6 +23,16 @@ Public Class MLineToolTests
     Private session As AcadSession
     ''' <summary>Answers the forms, file dialogs and message boxes the handlers open (Messages keeps the texts).</summary>
     Private ReadOnly driver As New ModalDriver()
+    ''' <summary>The dialogs the code opened, disposed with the test.</summary>
+    Private ReadOnly opened As New FormList()
+
+    Private Class FormList
+        Inherits List(Of Form)
+        Public Shadows Function Add(f As Form) As Form
+            MyBase.Add(f)
+            Return f
+        End Function
+    End Class
     Private lHandle, sHandle, clHandle As String
 
     Private Const PayItems As String =
@@ -40,6 +50,9 @@ Public Class MLineToolTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         driver.Dispose()
+        For Each f In opened
+            f.Dispose()
+        Next
         For Each f In Application.OpenForms.OfType(Of formMLine)().ToList()
             f.Close()
             f.Dispose()
@@ -184,12 +197,13 @@ Public Class MLineToolTests
         Dim layers As String() = Nothing
         driver.On(Of formPayItemDatabase)(
             Sub(p)
+                opened.Add(p)
                 Dim tree = Ctl(Of TreeView)(p, "TreeViewPayItems")
                 tree.SelectedNode = tree.Nodes(0).Nodes(0)
                 Click(p, "ButtonOK_Click")
             End Sub)
         driver.On(Of formSubLine)(
-            Sub(f) f.BeginInvoke(New Action(
+            Sub(f) opened.Add(f).BeginInvoke(New Action(
                 Sub()
                     ' Run after the driver's tick, so it can answer the pay-item window this opens.
                     layers = Ctl(Of ComboBox)(f, "comboBoxLayers").Items.Cast(Of classLayer)().Select(Function(l) l.Name).ToArray()
@@ -303,7 +317,7 @@ Public Class MLineToolTests
         Dim grid = Ctl(Of DataGridView)(form, "DataGridView1")
         grid.CurrentCell = grid.Rows(0).Cells(0)
         driver.On(Of formSubLine)(
-            Sub(f) f.BeginInvoke(New Action(
+            Sub(f) opened.Add(f).BeginInvoke(New Action(
                 Sub()
                     Ctl(Of TextBox)(f, "textboxName").Text = "Shoulder"
                     Ctl(Of TextBox)(f, "textboxOffset").Text = "7"
