@@ -83,7 +83,7 @@ Public Class frmFolderPicker
                 defaultpath = System.Environment.GetEnvironmentVariable("PELTELIN2010_Projects")
 
                 'set intial folder selection to project folder
-                Dim designFile As String = uStnQCInspector.uStnQCInspector.m_App.ActiveDesignFile.FullName
+                Dim designFile As String = Global.uStnQCInspector.uStnQCInspector.m_App.ActiveDesignFile.FullName
 
                 Try
                     Dim designInfo As New FileInfo(designFile)

@@ -50,7 +50,7 @@ Public Class uStnQCInspector
     End Function
 
     Public Shared Function GetComApp() As Bentley.Interop.MicroStationDGN.Application
-        Return Utilities.ComApp
+        Return Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp
     End Function
 
     Protected Overrides Sub OnUnloading(ByVal eventArgs As UnloadingEventArgs)
@@ -122,7 +122,7 @@ Public Class uStnQCInspector
         ' GetApp depends on this assignment, so it returns Nothing until the add-in has been
         ' constructed.
         s_App = Me
-        m_App = Utilities.ComApp
+        m_App = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp
         ' The close check starts out armed.
         fileCloseFlag = True
         Dim DirectoryPath As String = IO.Path.GetTempPath

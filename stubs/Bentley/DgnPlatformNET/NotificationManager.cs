@@ -9,5 +9,11 @@ namespace Bentley.DgnPlatformNET
         {
             HostRuntime.Print("[Prompt] " + prompt);
         }
+
+        /// <summary>Prints the message (brief, then detailed) with its priority.</summary>
+        public static void OutputMessage(NotifyMessageDetails message)
+        {
+            HostRuntime.Print("[" + message.Priority + "] " + message.BriefMessage + (string.IsNullOrEmpty(message.DetailedMessage) ? "" : " - " + message.DetailedMessage));
+        }
     }
 }

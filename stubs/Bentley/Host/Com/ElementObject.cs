@@ -98,6 +98,21 @@ namespace Bentley.Host.Com
             get { return Data.Model == null ? 0 : Data.Id; }
         }
 
+        /// <summary>Whether the element is drawn highlighted (held on this object).</summary>
+        public bool IsHighlighted { get; set; }
+
+        /// <summary>The element's kind (msdElementType + the stand-in's type name; 0 when it has no such kind).</summary>
+        public MsdElementType Type
+        {
+            get { MsdElementType type; return System.Enum.TryParse("msdElementType" + Data.Type, out type) ? type : 0; }
+        }
+
+        /// <summary>The model holding the element (null while it is in no model).</summary>
+        public ModelReference ModelReference
+        {
+            get { return Data.Model == null ? null : new ModelReference(Data.Model); }
+        }
+
         public bool IsGraphical
         {
             get { return Data.Points.Count > 0; }

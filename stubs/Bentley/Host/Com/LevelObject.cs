@@ -17,6 +17,12 @@ namespace Bentley.Host.Com
             get { return Data.Name; }
         }
 
+        /// <summary>The level's description (the stand-in keeps none: empty).</summary>
+        public string Description
+        {
+            get { return string.Empty; }
+        }
+
         public bool get_IsDisplayedInView(View View)
         {
             return LevelDisplay.IsDisplayed(Data, View.Index);

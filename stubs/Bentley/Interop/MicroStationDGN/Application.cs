@@ -351,6 +351,7 @@ namespace Bentley.Interop.MicroStationDGN
         public void SetCExpressionValue(string Expression, object NewValue, string MdlApplication = "")
         {
             HostRuntime.Print("[" + MdlApplication + "] " + Expression + " = " + NewValue);
+            cExpressionValues[Expression] = NewValue;
         }
 
         public PropertyHandler CreatePropertyHandler(object Object)

@@ -41,6 +41,9 @@ namespace Bentley.Interop.MicroStationDGN
 
 		/// <summary>The element's id in its model (0 while it is in none).</summary>
 		long ID { get; }
+		bool IsHighlighted { get; set; }
+		MsdElementType Type { get; }
+		ModelReference ModelReference { get; }
 
 		bool IsLocked { get; set; }
 

@@ -11,3 +11,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.Features")]
 [assembly: InternalsVisibleTo("ClipPDF")]
 [assembly: InternalsVisibleTo("KeyMapPdf")]
+[assembly: InternalsVisibleTo("CONNECTQCInspector")]

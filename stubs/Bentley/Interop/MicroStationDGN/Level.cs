@@ -5,6 +5,8 @@ namespace Bentley.Interop.MicroStationDGN
     {
         string Name { get; }
 
+        string Description { get; }
+
         /// <summary>Whether the level shows in the view (the COM property IsDisplayedInView, by view).</summary>
         bool get_IsDisplayedInView(View View);
 

@@ -12,6 +12,7 @@ namespace Bentley.Interop.MicroStationDGN
 
         /// <summary>Whether the element is drawn (every stand-in element with points is).</summary>
         bool IsGraphical { get; }
+        long ID { get; }
         /// <summary>The element's extent in master units.</summary>
         Range3d Range { get; }
         void Rewrite();

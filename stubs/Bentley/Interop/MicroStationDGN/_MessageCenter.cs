@@ -16,6 +16,19 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Print("[" + Priority.ToString().Replace("msdMessageCenterPriority", "") + "] " + Message + (string.IsNullOrEmpty(DetailedMessage) ? "" : " - " + DetailedMessage));
         }
 
+        /// <summary>A warning in the status bar (printed).</summary>
+        public string StatusWarning
+        {
+            get { return statusWarning; }
+            set
+            {
+                statusWarning = value;
+                HostRuntime.Print("[Warning] " + value);
+            }
+        }
+
+        private string statusWarning = string.Empty;
+
         public string StatusMessage
         {
             get { return statusMessage; }
