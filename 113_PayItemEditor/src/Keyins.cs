@@ -21,7 +21,7 @@ namespace PayItemEditor
             }
 
             // The editor runs as its own process, and this method does not wait for it to exit.
-            Process.Start(Path.Combine(PELTELINConnect1012Environment.AppsDirectory, "PayItemEditor", "PayItemEditor.exe"),
+            Process.Start(Path.Combine(PELTELINConnect2026Environment.AppsDirectory, "PayItemEditor", "PayItemEditor.exe"),
                             worksetRoot);
         }
     }

@@ -24,7 +24,7 @@ namespace PayItemEditor
         /// Static default catalog path. The two-argument constructor overwrites it for every later
         /// instance too.
         /// </summary>
-        internal static string AecMergeFilePath = PELTELINConnect2024Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
+        internal static string AecMergeFilePath = PELTELINConnect2026Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
         internal string ProjectSpecificPayItemsFilePath;
 
         /// <summary>
