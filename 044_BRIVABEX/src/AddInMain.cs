@@ -10,7 +10,7 @@ namespace BRIVABEX
 		private static BRIVABEX.AddInMain			s_addin;
 		private static Bentley.Interop.MicroStationDGN.Application	s_comApp;
 
-		private BRIVABEX.App.Methods.Application	App;
+		private BRIVABEX.Application	App;
 		private string[]					AppCommandLine;
 		private string[]					AppParameters;
 		private Timer						AppLoadTimer;
@@ -96,7 +96,7 @@ namespace BRIVABEX
 				if (MessagingHandle == (IntPtr) 0)
 					throw new Exception();
 				
-				App = new BRIVABEX.App.Methods.Application();
+				App = new BRIVABEX.Application();
 				App.AddIn = this;
 
 				BRIVABEX.Helpers.AssemblyHelper addin_assembly = new BRIVABEX.Helpers.AssemblyHelper();

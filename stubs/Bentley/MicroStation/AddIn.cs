@@ -11,9 +11,24 @@ namespace Bentley.MicroStation
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
         public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
 
-        public class ReloadEventArgs : EventArgs { }
+        /// <summary>A load of the add-in while it is loaded: the new load's command line (when the host hands it on).</summary>
+        public class ReloadEventArgs : EventArgs
+        {
+            internal ReloadEventArgs(string[] commandLine = null)
+            {
+                CommandLine = commandLine;
+            }
+
+            public string[] CommandLine { get; }
+        }
         public class UnloadedEventArgs : EventArgs { }
-        public class UnloadingEventArgs : EventArgs { }
+        /// <summary>The add-in's answer to an unload request (Ok unless it sets Cancel).</summary>
+        public class UnloadingEventArgs : EventArgs
+        {
+            public enum Response { Ok = 0, Cancel = 1 }
+
+            public Response ResponseCode { get; set; }
+        }
         public class NewDesignFileEventArgs : EventArgs { }
 
         protected AddIn(IntPtr mdlDesc) { }

@@ -19,6 +19,8 @@ namespace Bentley.Interop.MicroStationDGN
 		/// </summary>
 		Workmode = 3,
 		/// <summary>Open as the file is, asking nothing (the name 051_CreateFileV8i calls it by).</summary>
-		MsdV7ActionNone = 4
+		MsdV7ActionNone = 4,
+		/// <summary>The interop's own name of UpgradeToV8 (044_BRIVABEX calls it by).</summary>
+		msdV7ActionUpgradeToV8 = UpgradeToV8
 	}
 }
