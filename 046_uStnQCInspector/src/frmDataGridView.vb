@@ -658,7 +658,7 @@ Public Class frmDataGridView
         'test if the file actually matches to a filemask
         ' does not work with compound models such as as a bents file - 09.08.00.00
         filemask = PELTELIN.CADD.Standards.Files.GetFileMask(filename, stdsLookupXMLData)
-        rulename = PELTELIN.CADD.Standards.Files.GetRuleName(filemask, stdsLookupXMLData, stdsXMLData)
+        rulename = PELTELIN.CADD.Standards.Files.GetRuleName(filename, stdsLookupXMLData, stdsXMLData)
         Me.lblLockEncountered.Text = ""
         ' Moved up
         Dim ruleExceptions As New List(Of ruleExceptions)

@@ -32,7 +32,7 @@ Public Class QCInspectorTests
         design = Path.Combine(roadway, "PLANRD01.dgn")
         Ustation.Ustation.Reset()
         Ustation.Ustation.Run("file new """ & design & """", "level create RoadCL", "level create Bogus",
-                              "active level RoadCL", "place line 0,0 10,0", "place line 0,5 10,5",
+                              "level create RoadEOP", "active level RoadCL", "place line 0,0 10,0", "place line 0,5 10,5",
                               "active level Bogus", "place line 0,10 10,10")
         Dim first As ElementData = HostRuntime.ActiveModel.Elements(0)
         first.Values("color") = "-1"
@@ -178,6 +178,93 @@ Public Class QCInspectorTests
         Dim text As String = File.ReadAllText(report)
         Assert.Contains("PLANRD01.dgn,PLANRD,Critical=True,CorrectFolder=True", text)
         Assert.Contains("DSGNRD1.dgn,PLANRD,Critical=False,CorrectFolder=True", text)
+    End Sub
+
+    ''' <summary>Opens the results grid and makes the row of the element on the level the rule lacks (or the other) current.</summary>
+    Private Shared Function GridAt(ByVal bogusRow As Boolean) As frmDataGridView
+        Ustation.Ustation.Run("uStnQCInspector QCQuick")
+        Dim grid As frmDataGridView = OpenForm(Of frmDataGridView)()
+        Dim view As DataGridView = ModalDriver.Field(Of DataGridView)(grid, "_DataGridView1")
+        Dim row As DataGridViewRow = view.Rows.Cast(Of DataGridViewRow)().Single(Function(r) (CStr(r.Cells(2).Value) <> "") = bogusRow)
+        view.ClearSelection()
+        view.CurrentCell = row.Cells(0)
+        row.Selected = True
+        Return grid
+    End Function
+
+    <Fact>
+    Public Sub SelectingARow_ShowsTheElementsSymbology()
+        Using grid As frmDataGridView = GridAt(False)
+            Assert.Equal("Level       : RoadCL", ModalDriver.Field(Of Label)(grid, "_lblLevel").Text)
+            Assert.Equal("Color       : 0", ModalDriver.Field(Of Label)(grid, "_lblColor").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixLevel_MovesTheElementToThePickedLevel()
+        Using grid As frmDataGridView = GridAt(True), driver As New ModalDriver()
+            driver.On(Of dlgLayers)(Sub(d) d.BeginInvoke(New Action(Sub()
+                                                                       Dim levels As ComboBox = ModalDriver.Field(Of ComboBox)(d, "_cmbxLayerSelector")
+                                                                       levels.SelectedItem = levels.Items.Cast(Of String)().First(Function(i) i.StartsWith("RoadEOP"))
+                                                                       ModalDriver.Field(Of Button)(d, "_OK_Button").PerformClick()
+                                                                   End Sub)))
+            ModalDriver.Call(grid, "menuItemFixLayer_Click", grid, EventArgs.Empty)
+            Assert.Single(driver.Forms)
+            Assert.Equal(1, ModalDriver.Field(Of DataGridView)(grid, "_DataGridView1").Rows.Count)
+            Assert.StartsWith("QC Compliance: 66%", ModalDriver.Field(Of Label)(grid, "_lblStatus").Text)
+        End Using
+        Assert.Equal("RoadEOP", HostRuntime.ActiveModel.Elements(2).Level)
+    End Sub
+
+    <Fact>
+    Public Sub FixSymbology_SetsTheFlaggedSymbologyByLevel_AndTheFileThenPassesMore()
+        Using grid As frmDataGridView = GridAt(False)
+            ModalDriver.Call(grid, "menuItemFixSymbology_Click", grid, EventArgs.Empty)
+            Assert.Equal(1, ModalDriver.Field(Of DataGridView)(grid, "_DataGridView1").Rows.Count)
+        End Using
+        Dim fixedLine As ElementData = HostRuntime.ActiveModel.Elements(1)
+        Assert.Equal("-1", fixedLine.Values("color"))
+        Assert.Equal("ByLevel", fixedLine.Values("style"))
+        Assert.Contains(Popups("uStnQCInspector QCCheck"), Function(m) m.Contains("Compliance: 66%"))
+    End Sub
+
+    <Fact>
+    Public Sub CreateException_StoresTheExceptionAndTheNextQCLetsTheElementPass()
+        Directory.CreateDirectory(Path.Combine(roadway, "eng_data"))
+        Using grid As frmDataGridView = GridAt(True), driver As New ModalDriver()
+            driver.On(Of frmException)(Sub(f) f.BeginInvoke(New Action(Sub()
+                                                                          ModalDriver.Field(Of TextBox)(f, "_txtExceptionName").Text = "Survey"
+                                                                          ModalDriver.Field(Of TextBox)(f, "_txtExceptionDescription").Text = "Survey level"
+                                                                          ModalDriver.Field(Of Button)(f, "_OK_Button").PerformClick()
+                                                                      End Sub)))
+            ModalDriver.Call(grid, "menuItemCreateException_Click", grid, EventArgs.Empty)
+            Assert.Single(driver.Forms)
+        End Using
+        Assert.Equal({"Survey,Survey level,Bogus,0,0,0"}, File.ReadAllLines(Path.Combine(roadway, "eng_data", "PLANRD_exception.csv")))
+        Assert.Contains(Popups("uStnQCInspector QCCheck"), Function(m) m.Contains("Compliance: 66%"))
+    End Sub
+
+    <Fact>
+    Public Sub HiliteColour_SendsSetHiliteWithThePickedColour()
+        Using grid As frmDataGridView = GridAt(True), driver As New ModalDriver()
+            driver.On(Of frmColorChooser)(Sub(f) f.BeginInvoke(New Action(Sub() f.Controls.OfType(Of Button)().Single(Function(b) b.Name = "Red").PerformClick())))
+            Dim button As Button = ModalDriver.Field(Of Button)(grid, "_btnColor")
+            ' The designer keeps the button hidden; its handler is called.
+            ModalDriver.Call(grid, "btnColor_Click", button, EventArgs.Empty)
+            Assert.Single(driver.Forms)
+            Assert.Equal(System.Drawing.Color.Red, button.BackColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QCBatch_Cancelled_WritesNoReport()
+        Dim driver As New ModalDriver()
+        driver.On(Of frmFolderPicker)(Sub(f) f.BeginInvoke(New Action(Sub() ModalDriver.Field(Of Button)(f, "_Cancel_Button").PerformClick())))
+        Using driver
+            Ustation.Ustation.Run("uStnQCInspector QCBatch")
+            Assert.Single(driver.Forms)
+        End Using
+        Assert.Empty(Directory.GetFiles(roadway, "*.txt"))
     End Sub
 
 End Class
