@@ -6,6 +6,14 @@ namespace Bentley.DgnPlatformNET
         public LevelDefinitionLineStyle(int style, LineStyleParams styleParams, DgnFile definitionFile)
         {
             Style = style;
+            this.styleParams = styleParams;
+        }
+
+        private readonly LineStyleParams styleParams;
+
+        public LineStyleParams GetStyleParams()
+        {
+            return styleParams;
         }
 
         public int Style { get; }

@@ -23,7 +23,7 @@ namespace Bentley.Host
                 return null;
             }
             // An assembly may hold several add-ins: the one whose task id was asked for comes first.
-            foreach (Type type in assembly.GetTypes().OrderBy(t => string.Equals(AttributeValue(t, "MdlTaskID"), taskIdOrPath, StringComparison.OrdinalIgnoreCase) ? 0 : 1))
+            foreach (Type type in LoadableTypes(assembly).OrderBy(t => string.Equals(AttributeValue(t, "MdlTaskID"), taskIdOrPath, StringComparison.OrdinalIgnoreCase) ? 0 : 1))
             {
                 if (type.IsAbstract || !typeof(IHostedAddIn).IsAssignableFrom(type))
                     continue;
@@ -140,6 +140,13 @@ namespace Bentley.Host
                     throw new MissingMethodException(function + "(string)");
                 addIn.Keyins.Add(new KeyinHandler(keyin, method));
             }
+        }
+
+        /// <summary>The assembly's types; those that fail to load (an add-in naming WPF, which Mono lacks) are skipped.</summary>
+        private static Type[] LoadableTypes(Assembly assembly)
+        {
+            try { return assembly.GetTypes(); }
+            catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); }
         }
     }
 }

@@ -7,6 +7,22 @@ namespace Bentley.Host.Com
     {
         internal LineElementObject(ElementData data) : base(data) { }
 
+        public int VerticesCount
+        {
+            get { return Data.Points.Count; }
+        }
+
+        public Point3d get_Vertex(int index)
+        {
+            return GetVertices()[index];
+        }
+
+        public void InsertVertex(int index, ref Point3d vertex)
+        {
+            double uor = Data.Model == null ? HostRuntime.ActiveModel.UorPerMaster : Data.Model.UorPerMaster;
+            Data.Points.Insert(index, new Bentley.GeometryNET.DPoint3d(vertex.X * uor, vertex.Y * uor, vertex.Z * uor));
+        }
+
         public Point3d[] GetVertices()
         {
             double uor = Data.Model == null ? HostRuntime.ActiveModel.UorPerMaster : Data.Model.UorPerMaster;

@@ -12,3 +12,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("ClipPDF")]
 [assembly: InternalsVisibleTo("KeyMapPdf")]
 [assembly: InternalsVisibleTo("CONNECTQCInspector")]
+[assembly: InternalsVisibleTo("DalvoLor")]

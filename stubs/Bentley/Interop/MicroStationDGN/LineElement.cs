@@ -7,5 +7,14 @@ namespace Bentley.Interop.MicroStationDGN
     {
         /// <summary>The vertices in master units.</summary>
         Point3d[] GetVertices();
+
+        /// <summary>The number of vertices.</summary>
+        int VerticesCount { get; }
+
+        /// <summary>The vertex at that index (0 first), in master units.</summary>
+        Point3d get_Vertex(int index);
+
+        /// <summary>Inserts a vertex (master units) before that index (VerticesCount appends).</summary>
+        void InsertVertex(int index, ref Point3d vertex);
     }
 }

@@ -7,5 +7,8 @@ namespace Bentley.Interop.MicroStationDGN
         msdMessageCenterPriorityWarning = 11,
         msdMessageCenterPriorityInfo = 12,
         msdMessageCenterPriorityDebug = 13,
+        // The short names of 089_DalvoLor's embedded copy of this enumeration.
+        Warning = 11,
+        Info = 12,
     }
 }

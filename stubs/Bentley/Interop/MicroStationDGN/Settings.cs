@@ -11,6 +11,8 @@ namespace Bentley.Interop.MicroStationDGN
         internal DimensionStyle DimensionStyle { get; set; }
         public bool AnnotationScaleEnabled { get; set; }
 
+        public bool SnapLockEnabled { get; set; }
+
         /// <summary>The active level (the host's active level).</summary>
         public Level Level
         {

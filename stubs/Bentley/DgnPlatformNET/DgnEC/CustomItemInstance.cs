@@ -1,0 +1,59 @@
+// Stand-in for the host's item type instance on an element (the IDgnECInstance that CustomItemHost.ApplyCustomItem gives):
+// an EC instance of the item type's properties; WriteChanges keeps its values on the element.
+using Bentley.DgnPlatformNET.Elements;
+using Bentley.ECObjects;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.DgnPlatformNET.DgnEC
+{
+    public sealed class CustomItemInstance : IDgnECInstance
+    {
+        private readonly Element element;
+        private readonly ItemType itemType;
+        private readonly IECInstance values;
+
+        internal CustomItemInstance(Element element, ItemType itemType)
+        {
+            this.element = element;
+            this.itemType = itemType;
+            ECClass ecClass = new ECClass(itemType.Name);
+            foreach (CustomProperty property in itemType.Properties)
+                ecClass.Add(new ECProperty(property.Name, property.Type == CustomProperty.TypeKind.Double ? ECObjects.ECObjects.DoubleType
+                    : property.Type == CustomProperty.TypeKind.Integer ? ECObjects.ECObjects.IntegerType : ECObjects.ECObjects.StringType));
+            values = ecClass.CreateInstance();
+            foreach (CustomProperty property in itemType.Properties)
+            {
+                string stored;
+                values.GetPropertyValue(property.Name).NativeValue =
+                    element.Data.Values.TryGetValue(itemType.Name + "." + property.Name, out stored) ? stored : property.DefaultValue;
+            }
+        }
+
+        public IECClass ClassDefinition
+        {
+            get { return values.ClassDefinition; }
+        }
+
+        public IECPropertyValue this[string propertyName]
+        {
+            get { return values[propertyName]; }
+        }
+
+        public IECPropertyValue GetPropertyValue(string propertyName)
+        {
+            return values.GetPropertyValue(propertyName);
+        }
+
+        /// <summary>Keeps the values on the element.</summary>
+        public StatusInt WriteChanges()
+        {
+            foreach (CustomProperty property in itemType.Properties)
+            {
+                IECPropertyValue value = values.GetPropertyValue(property.Name);
+                element.Data.Values[itemType.Name + "." + property.Name] = value.IsNull ? "" : value.StringValue;
+            }
+            return StatusInt.Success;
+        }
+    }
+}
