@@ -3,6 +3,7 @@ using Autodesk.AutoCAD.ApplicationServices;
 using System.Windows.Forms;
 
 [assembly: CommandClass(typeof(FenvaVia.C3DGeoTechTools))]
+[assembly: CommandClass(typeof(FenvaVia.C3DGeoTechToolsLable))]
 
 namespace FenvaVia
 {
@@ -20,7 +21,7 @@ namespace FenvaVia
                 var gttForm = new GeoTechToolsForm();
                 // Modeless, so the window stays open beside the drawing and the command returns at
                 // once.
-                Application.ShowModelessDialog((Form)gttForm);
+                Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog((Form)gttForm);
             }
             else
             {
@@ -29,16 +30,13 @@ namespace FenvaVia
         }
     }
 
-    /// <summary>
-    /// Carries no CommandClass attribute, so its command is found by scanning the assembly.
-    /// </summary>
     public class C3DGeoTechToolsLable
     {
         [CommandMethod("GeoTechToolsLabeler")]
         public void LaunchGeoTechToolsLabel()
         {
             var lblForm = new LabelingForm();
-            Application.ShowModelessDialog((Form)lblForm);
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModelessDialog((Form)lblForm);
         }
     }
 }

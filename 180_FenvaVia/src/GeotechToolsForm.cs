@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
-using PELTELIN.CADD.Common.Core.XML_Data_Classes;
+using PELTELIN.CADD.Common.Xml;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using System.Windows.Forms.VisualStyles;
@@ -23,7 +23,7 @@ public partial class GeoTechToolsForm : Form
     private void GeoTechToolsForm_Load(object sender, EventArgs e)
     {
         // Version may be null, in which case the concatenation yields "Place Borehole (v)".
-        this.Text = "Place Borehole (v" + Assembly.GetExecutingAssembly().GetName().Version?.ToString() + ")";
+        this.Text = "Place Borehole (v" + System.Reflection.Assembly.GetExecutingAssembly().GetName().Version?.ToString() + ")";
     }
 
     /// <summary>

@@ -10,7 +10,7 @@ using Autodesk.AutoCAD.GraphicsInterface;
 using Autodesk.AutoCAD.Runtime;
 using Autodesk.Civil.ApplicationServices;
 using Autodesk.Civil.DatabaseServices;
-using PELTELIN.CADD.Common.Core.XML_Data_Classes;
+using PELTELIN.CADD.Common.Xml;
 using System;
 using System.Collections.Generic;
 using System.Dynamic;
@@ -406,7 +406,7 @@ namespace FenvaVia
             ObjectId ua;
             using (Transaction tr = db.TransactionManager.StartTransaction())
             {
-                DBObject ob = tr.GetObject(objectID, OpenMode.ForWrite);
+                Autodesk.AutoCAD.DatabaseServices.DBObject ob = tr.GetObject(objectID, OpenMode.ForWrite);
                 SetPropertySetData(lable, idPropSet, type);
                 PropertyDataServices.AddPropertySet(ob, idPropSet);
                 tr.Commit();

@@ -8,6 +8,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private Point3d position;
 
         public PolylineVertex3d() { }
+        public PolylineVertex3d(Point3d position) { this.position = position; }
 
         public Point3d Position { get => position; set { RecordChange(); position = value; } }
     }

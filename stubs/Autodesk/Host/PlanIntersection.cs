@@ -23,6 +23,7 @@ namespace AutodeskHost
                 case Polyline p: foreach (var (a, b) in p.Segments()) list.Add(new Straight { A = a, B = b }); break;
                 case Arc a: list.Add(new Round { C = a.Center, R = a.Radius, From = a.StartParam, To = a.EndParam }); break;
                 case Circle c: list.Add(new Round { C = c.Center, R = c.Radius, Full = true }); break;
+                case Autodesk.Civil.DatabaseServices.Entity ce when ce.BaseCurve != null: list.AddRange(Pieces(ce.BaseCurve)); break;
             }
             return list;
         }

@@ -4,6 +4,8 @@ namespace Autodesk.Aec.DatabaseServices
 {
     public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Entity
     {
+        /// <summary>The name of the object's kind, as the host shows it.</summary>
+        [AutodeskHost.HostTransient] public virtual string DisplayName => GetType().Name;
         /// <summary>The object's plan curve; null for objects that have none.</summary>
         [AutodeskHost.HostTransient] public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
     }

@@ -32,6 +32,17 @@ namespace Autodesk.Civil.DatabaseServices
         [AutodeskHost.HostTransient] public override Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve =>
             new Autodesk.AutoCAD.DatabaseServices.Line(new Point3d(startPoint.X, startPoint.Y, 0), new Point3d(endPoint.X, endPoint.Y, 0));
 
+        /// <summary>The sample line groups of model space drawn along this alignment.</summary>
+        public Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection GetSampleLineGroupIds()
+        {
+            var ids = new Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection();
+            if (Database == null) return ids;
+            var ms = Autodesk.AutoCAD.DatabaseServices.SymbolUtilityServices.GetBlockModelSpaceId(Database).Target as Autodesk.AutoCAD.DatabaseServices.BlockTableRecord;
+            if (ms != null) foreach (Autodesk.AutoCAD.DatabaseServices.ObjectId id in ms)
+                    if (id.Target is SampleLineGroup g && !id.IsErased && g.AlignmentId == ObjectId) ids.Add(id);
+            return ids;
+        }
+
         private Vector2d Direction => Length == 0 ? new Vector2d(1, 0) : (endPoint - startPoint).GetNormal();
 
         public void PointLocation(double station, double offset, ref double easting, ref double northing)

@@ -11,6 +11,10 @@ namespace Autodesk.Civil.DatabaseServices
         /// <summary>The object's plan curve (a new, unfiled curve); null for objects that have none.</summary>
         [AutodeskHost.HostTransient] public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
 
+        private string entityName = "";
+        /// <summary>The object's name (alignments and surfaces keep their own).</summary>
+        public string Name { get => entityName; set { RecordChange(); entityName = value ?? ""; } }
+
         private Autodesk.AutoCAD.DatabaseServices.Curve Path => BaseCurve ?? throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.NotApplicable, "eNotApplicable");
 
         [AutodeskHost.HostTransient] public override double StartParam => Path.StartParam;

@@ -15,6 +15,30 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
 
         public string Properties { get => properties; set { RecordChange(); properties = value ?? ""; } }
 
+        private string defaults = "";
+
+        /// <summary>The definition's properties, in order; their default values are kept with the definition
+        /// (as "name=value" entries separated by '\n').</summary>
+        [AutodeskHost.HostTransient] public PropertyDefinitionCollection Definitions
+        {
+            get
+            {
+                var list = new PropertyDefinitionCollection();
+                foreach (var (name, type) in Entries) list.Add(new PropertyDefinition(this, name, type));
+                return list;
+            }
+        }
+
+        internal string GetDefault(string name) =>
+            defaults.Split('\n').Select(l => l.Split(new[] { '=' }, 2)).Where(p => p.Length == 2 && p[0] == name).Select(p => p[1]).FirstOrDefault();
+
+        internal void SetDefault(string name, string value)
+        {
+            RecordChange();
+            defaults = string.Join("\n", defaults.Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries)
+                .Where(l => l.Split('=')[0] != name).Concat(new[] { name + "=" + value }));
+        }
+
         internal IEnumerable<(string name, DataType type)> Entries =>
             properties.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Select(e =>
             {
