@@ -267,4 +267,44 @@ Public Class QCInspectorTests
         Assert.Empty(Directory.GetFiles(roadway, "*.txt"))
     End Sub
 
+    <Fact>
+    Public Sub DoubleClickingARowHeader_HighlightsTheElement_AndCancelClosesTheGrid()
+        Using grid As frmDataGridView = GridAt(True)
+            Dim view As DataGridView = ModalDriver.Field(Of DataGridView)(grid, "_DataGridView1")
+            Dim row As Integer = view.CurrentCell.RowIndex
+            ModalDriver.Call(grid, "DataGridView1_CellMouseDoubleClick", view, New DataGridViewCellMouseEventArgs(-1, row, 0, 0, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)))
+            Dim element As Object = ModalDriver.Field(Of Object)(grid, "currentSelectedElement")
+            Assert.Equal(3L, CLng(element.ID))
+            Assert.True(CBool(element.IsHighlighted))
+            ModalDriver.Field(Of Button)(grid, "_btnCancel").PerformClick()
+            Assert.False(CBool(element.IsHighlighted))
+            Assert.True(grid.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FolderPicker_UpdateListWithSubfolders_AndAddTakesTheSelectedFile()
+        Dim subfolder As String = Path.Combine(roadway, "sub")
+        Directory.CreateDirectory(subfolder)
+        File.WriteAllText(Path.Combine(subfolder, "DSGNRD2.dgn"), "")
+        File.WriteAllText(Path.Combine(roadway, "PLANRD01.i.dgn"), "")
+        Dim report As String = Path.Combine(dir, "batch.txt")
+        Dim driver As New ModalDriver()
+        driver.On(Of frmFolderPicker)(Sub(f) f.BeginInvoke(New Action(Sub()
+                                                                         ModalDriver.Field(Of CheckBox)(f, "_cbSubFolders").Checked = True
+                                                                         ModalDriver.Field(Of Button)(f, "_btnUpdateList").PerformClick()
+                                                                         Dim possible As ListBox = ModalDriver.Field(Of ListBox)(f, "_lbPossibleFiles")
+                                                                         possible.SelectedIndex = possible.Items.Cast(Of String)().ToList().FindIndex(Function(i) i.EndsWith("DSGNRD2.dgn"))
+                                                                         ModalDriver.Field(Of Button)(f, "_btnAddFiles").PerformClick()
+                                                                         ModalDriver.Field(Of TextBox)(f, "_txtReportName").Text = report
+                                                                         ModalDriver.Field(Of Button)(f, "_OK_Button").PerformClick()
+                                                                     End Sub)))
+        Using driver
+            Ustation.Ustation.Run("uStnQCInspector QCBatch")
+        End Using
+        Dim lines() As String = File.ReadAllLines(report)
+        Assert.Equal(2, lines.Length)
+        Assert.EndsWith("DSGNRD2.dgn,PLANRD,Critical=False,CorrectFolder=True", lines(1))
+    End Sub
+
 End Class
