@@ -58,3 +58,100 @@ public class BatchLoadTests : IDisposable
         Assert.Contains("Quit", output);
     }
 }
+
+// The batch's end as the controlling window asks for it (RunMessage "BatchExit", deferred through the message
+// timer): the process log and the HTML summary report are written beside the batch, then the host quits.
+public class BatchExitTests : IDisposable
+{
+    private readonly string dir = Path.Combine(Path.GetTempPath(), "batch-" + Guid.NewGuid().ToString("N"));
+    private static string AddIn => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BRIVABEX.Batch.net.dll");
+
+    public BatchExitTests()
+    {
+        Directory.CreateDirectory(dir);
+        Ustation.Ustation.Reset();
+        // The add-in as the host made it (it quits at once: no controlling window).
+        Ustation.Ustation.Run("mdl load \"" + AddIn + "\"");
+    }
+
+    public void Dispose()
+    {
+        Ustation.Ustation.Reset();
+        Directory.Delete(dir, true);
+    }
+
+    private static BRIVABEX.Messaging.ApplicationMessages Messages(BRIVABEX.Application app)
+    {
+        // The window-message link (user32) can't be made here: the dispatcher is built without it.
+        var messages = (BRIVABEX.Messaging.ApplicationMessages)System.Runtime.Serialization.FormatterServices
+            .GetUninitializedObject(typeof(BRIVABEX.Messaging.ApplicationMessages));
+        messages.App = app;
+        messages.MessageTimer = new Timer();
+        return messages;
+    }
+
+    [Fact]
+    public void Batch_exit_writes_the_process_log_and_summary_report()
+    {
+        var app = new BRIVABEX.Application();
+        app.SettingsDocument = new BRIVABEX.App.Xml.BatchSettingsDocumentWrapper(app);
+        app.SettingsDocument.LoadDocument();      // the embedded template: a new, untitled batch
+        app.SettingsDocument.SetDesignFiles("Folder", dir);
+        app.ProcessDocument = new BRIVABEX.App.Xml.BatchProcessDocumentWrapper(app);
+        app.ProcessDocument.LoadDocument();
+        app.FilesToProcess = new BRIVABEX.App.Methods.FilesToProcess(app);
+        app.Processing = new BRIVABEX.App.Methods.Processing(app);
+
+        string v7 = Path.Combine(dir, "old.dgn"), failed = Path.Combine(dir, "locked.dgn");
+        app.ProcessDocument.AppendSkippedFile(v7, "V7 Design File");
+        app.ProcessDocument.CreateFileNode(failed);
+        app.ProcessDocument.AppendFileNode();     // the host has no such current file: an error
+        app.FilesToProcess.TotalFileCount = 2;
+
+        var messages = Messages(app);
+        Assert.Equal("", messages.RunMessage("BatchExit"));
+        Assert.Equal("MessageTimer_BatchExit", messages.MessageTimer.Tag);
+        messages.MessageTimer.Stop();
+
+        TextWriter previous = HostRuntime.Out;
+        var output = new StringWriter();
+        HostRuntime.Out = output;
+        try { messages.RunMessage("MessageTimer_BatchExit"); }
+        finally { HostRuntime.Out = previous; }
+        Assert.Contains("Quit", output.ToString());
+
+        string log = File.ReadAllText(Path.Combine(dir, "Untitled.Process.xml"));
+        Assert.Contains("status=\"skipped\"", log);
+        Assert.Contains("status=\"error\"", log);
+        string report = File.ReadAllText(Path.Combine(dir, "Untitled.Process.Summary.htm"));
+        Assert.Contains("Files found: 2", report);
+        Assert.Contains("Skipped: 1", report);
+        Assert.Contains("Errors: 1", report);
+        Assert.Contains("Files processed: 1", report);
+        Assert.Contains("<td>" + v7 + "</td>", report);
+        Assert.Contains("<td>" + failed + "</td>", report);
+        Assert.DoesNotContain("[[", report);
+    }
+
+    [Fact]
+    public void Reprocessing_passes_over_logged_files_unless_their_status_flag_is_set()
+    {
+        var app = new BRIVABEX.Application();
+        app.SettingsDocument = new BRIVABEX.App.Xml.BatchSettingsDocumentWrapper(app);
+        app.SettingsDocument.LoadDocument();
+        app.SettingsDocument.SetDesignFiles("Folder", dir);
+        app.ProcessDocument = new BRIVABEX.App.Xml.BatchProcessDocumentWrapper(app);
+        app.ProcessDocument.LoadDocument();
+        string skipped = Path.Combine(dir, "a.dgn"), error = Path.Combine(dir, "b.dgn");
+        app.ProcessDocument.AppendSkippedFile(skipped, "V7 Design File");
+        app.ProcessDocument.CreateFileNode(error);
+        app.ProcessDocument.AppendFileNode();
+
+        // The template's flags: errors are processed again, skipped files are not; unlogged files are.
+        Assert.False(app.ProcessDocument.AllowFileReprocess(skipped));
+        Assert.True(app.ProcessDocument.AllowFileReprocess(error));
+        Assert.True(app.ProcessDocument.AllowFileReprocess(Path.Combine(dir, "new.dgn")));
+        app.SettingsDocument.SetReprocessingFlag("skipped", true);
+        Assert.True(app.ProcessDocument.AllowFileReprocess(skipped));
+    }
+}
