@@ -171,5 +171,56 @@ namespace FenvaVia.Tests
             }
             Assert.Equal(new[] { "B-1: StatePlaneZone", "B-2: StatePlaneZone" }, listed);
         }
+
+        [Fact]
+        public void GeoTechTools_SampleLinesFromXmlAlignments_CrossTheAlignmentAtEachBoring()
+        {
+            MakeDrawing("FL83-EF");
+            MakeBoreholes(true);
+            AcadSession session;
+            string alignment;
+            using (var driver = new ModalDriver().OnFileDialog(d => boreholes))
+            {
+                session = Run("NETLOAD " + Plugin, "OPEN " + drawing, "GeoTechTools");
+                var form = OpenForm<GeoTechToolsForm>();
+                F<Button>(form, "buttonBrowse").PerformClick();
+                F<CheckBox>(form, "checkBoxPlace2D").Checked = true;
+                F<CheckBox>(form, "checkBoxUseSurface").Checked = true;
+                F<ComboBox>(form, "comboBoxSurface").SelectedIndex = 1;
+                F<CheckBox>(form, "checkBoxSampleLines").Checked = true;
+                alignment = F<ComboBox>(form, "comboBoxAlignments").Text;
+                F<TextBox>(form, "textBoxSampleLineLeft").Text = "60";
+                F<Button>(form, "buttonPlaceBorings").PerformClick();
+                Assert.Empty(driver.Messages);
+                form.Dispose();
+            }
+            session.Execute("SAVE");
+
+            Assert.Equal("Using XML Data", alignment);
+            var lines = Entities().OfType<Line>().ToList();
+            Assert.Equal(2, lines.Count);
+            // CL runs along X with offsets positive to the right (-Y): 60 left, 100 right of each station.
+            Assert.Equal(new[] { 500.0, 800.0 }, lines.Select(l => l.StartPoint.X));
+            Assert.All(lines, l => { Assert.Equal(60, l.StartPoint.Y, 6); Assert.Equal(-100, l.EndPoint.Y, 6); Assert.Equal(l.StartPoint.X, l.EndPoint.X, 6); });
+        }
+
+        [Fact]
+        public void GeoTechToolsLabeler_IsRegisteredAndOpensTheLabelerOnTheDrawingsAlignments()
+        {
+            MakeDrawing("FL83-EF");
+            MakeBoreholes(true);
+            using (var driver = new ModalDriver().OnFileDialog(d => boreholes))
+            {
+                var session = Run("NETLOAD " + Plugin, "OPEN " + drawing, "GeoTechToolsLabeler");
+                Assert.Null(session.LastError);
+                var form = OpenForm<LabelingForm>();
+                Assert.Equal(new[] { "CL" }, F<ComboBox>(form, "comboBoxAlignments").Items.Cast<string>());
+                Assert.False(F<Button>(form, "buttonLabel").Enabled);
+                F<Button>(form, "buttonBrowse").PerformClick();
+                Assert.True(F<Button>(form, "buttonLabel").Enabled);
+                Assert.Empty(driver.Messages);
+                form.Dispose();
+            }
+        }
     }
 }
