@@ -11,7 +11,7 @@ namespace PayItemEditorCE
     public sealed class Keyins
     {
         internal static string AecMergeFilePath =
-           PELTELIN.CADD.Common.PELTELINConnect2024Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
+           PELTELIN.CADD.Common.PELTELINConnect2026Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
         
 
         /// <summary>
