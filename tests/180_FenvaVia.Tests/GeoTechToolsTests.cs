@@ -222,5 +222,72 @@ namespace FenvaVia.Tests
                 form.Dispose();
             }
         }
+
+        [Fact]
+        public void GeoTechToolsLabeler_Label_AttachesTheBoringsIdToThePointInTheAlignmentsSectionView()
+        {
+            MakeDrawing("FL83-EF");
+            MakeBoreholes(true);
+            // CL's sample line group with one section view; in its window the boring's point (number 1) on GeotechMisc.
+            using (var db = new Database(false, true))
+            {
+                db.ReadDwgFile(drawing, FileOpenMode.OpenForReadAndReadShare, false, null);
+                using (var tr = db.TransactionManager.StartTransaction())
+                {
+                    var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite);
+                    var cl = CivilDocument.GetCivilDocument(db).GetAlignmentIds()[0];
+                    var view = new SectionView { Location = new Point3d(0, -500, 0), Width = 100, Height = 50 };
+                    ms.AppendEntity(view);
+                    var group = new SampleLineGroup { AlignmentId = cl };
+                    ms.AppendEntity(group);
+                    group.AddSectionView(view.ObjectId);
+                    var pointAlignment = new Alignment { StartPoint = new Point2d(40, -480), EndPoint = new Point2d(41, -480), Layer = "GeotechMisc" };
+                    ms.AppendEntity(pointAlignment);
+                    var defs = new Autodesk.Aec.PropertyData.DatabaseServices.DictionaryPropertySetDefinitions(db);
+                    foreach (var name in new[] { "Geotech Label", "Geotech Strata", "Geotech Water" })
+                        defs.AddNewRecord(name, new Autodesk.Aec.PropertyData.DatabaseServices.PropertySetDefinition { Properties = "Label:Text" });
+                    tr.Commit();
+                }
+                db.SaveAs(drawing, DwgVersion.Current);
+            }
+
+            AcadSession session;
+            ObjectId point;
+            using (var driver = new ModalDriver().OnFileDialog(d => boreholes))
+            {
+                session = Run("NETLOAD " + Plugin, "OPEN " + drawing, "GeoTechToolsLabeler");
+                var form = OpenForm<LabelingForm>();
+                F<Button>(form, "buttonBrowse").PerformClick();
+                // The point's civil name is given in the session (the stand-in's alignment keeps a name of its own).
+                var doc = session.ActiveDocument;
+                using (var tr = doc.Database.TransactionManager.StartTransaction())
+                {
+                    var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead);
+                    point = ms.Cast<ObjectId>().Single(id => ((Entity)tr.GetObject(id, OpenMode.ForRead)).Layer == "GeotechMisc");
+                    ((Autodesk.Civil.DatabaseServices.Entity)tr.GetObject(point, OpenMode.ForWrite)).Name = "AcadPoint-1(1)";
+                    tr.Commit();
+                }
+                F<Button>(form, "buttonLabel").PerformClick();
+                Assert.Empty(driver.Messages);
+                form.Dispose();
+            }
+            session.Execute("SAVE");
+
+            using (var db = new Database(false, true))
+            {
+                db.ReadDwgFile(drawing, FileOpenMode.OpenForReadAndReadShare, false, null);
+                using (var tr = db.TransactionManager.StartTransaction())
+                {
+                    var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
+                    var labelled = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead))
+                        .Where(o => Autodesk.Aec.PropertyData.DatabaseServices.PropertyDataServices.GetPropertySets(o).Count > 0)
+                        .Cast<Entity>().Select(e => e.Layer).ToList();
+                    Assert.Equal(new[] { "GeotechMisc" }, labelled);
+                    var label = (Autodesk.Aec.PropertyData.DatabaseServices.PropertySetDefinition)tr.GetObject(
+                        new Autodesk.Aec.PropertyData.DatabaseServices.DictionaryPropertySetDefinitions(db).GetAt("Geotech Label"), OpenMode.ForRead);
+                    Assert.Equal("B-1", label.Definitions[0].DefaultData);
+                }
+            }
+        }
     }
 }

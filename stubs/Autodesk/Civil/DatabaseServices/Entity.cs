@@ -1,15 +1,15 @@
 // Stand-in for Autodesk.Civil.DatabaseServices.Entity: the base of the civil drawing objects (alignments,
-// surfaces, survey figures); as in the host, a curve, measured along its plan curve (BaseCurve). Objects that
+// surfaces, survey figures); an AEC entity and a curve, measured along its plan curve (BaseCurve). Objects that
 // have no plan curve throw eNotApplicable when measured.
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Runtime;
 
 namespace Autodesk.Civil.DatabaseServices
 {
-    public abstract class Entity : Autodesk.AutoCAD.DatabaseServices.Curve
+    public abstract class Entity : Autodesk.Aec.DatabaseServices.Entity
     {
         /// <summary>The object's plan curve (a new, unfiled curve); null for objects that have none.</summary>
-        [AutodeskHost.HostTransient] public virtual Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
+        [AutodeskHost.HostTransient] public override Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve => null;
 
         private string entityName = "";
         /// <summary>The object's name (alignments and surfaces keep their own).</summary>

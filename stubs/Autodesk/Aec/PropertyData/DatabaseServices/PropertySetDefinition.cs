@@ -17,8 +17,10 @@ namespace Autodesk.Aec.PropertyData.DatabaseServices
 
         private string defaults = "";
 
-        /// <summary>The definition's properties, in order; their default values are kept with the definition
-        /// (as "name=value" entries separated by '\n').</summary>
+        /// <summary>The properties' default values, "name=value" entries separated by '\n'.</summary>
+        public string DefaultValues { get => defaults; set { RecordChange(); defaults = value ?? ""; } }
+
+        /// <summary>The definition's properties, in order, with their default values (DefaultValues).</summary>
         [AutodeskHost.HostTransient] public PropertyDefinitionCollection Definitions
         {
             get
