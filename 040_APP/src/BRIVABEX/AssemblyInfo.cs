@@ -4,3 +4,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("BRIVABEX.Batch.net")]
 [assembly: InternalsVisibleTo("Peltelin.Signals")]
 [assembly: InternalsVisibleTo("Peltelin.Adhocs")]
+[assembly: InternalsVisibleTo("Peltelin.TRNSport")]

@@ -4,7 +4,6 @@ using Bentley.MicroStation;
 
 using BentleyM = Bentley.MicroStation;
 using MSDGN = Bentley.Interop.MicroStationDGN;
-using MSWI = Bentley.MicroStation.WinForms.Interop;
 using System.IO;
 using TRNSport;
 using TRNSport_Microstation;

@@ -340,7 +340,7 @@ namespace TRNSport_Microstation
                 County = this.cboCounty.Text,
                 FinancialNumber = this.cboFinancialNumber.Text,
                 RoadNumber = this.txtRoadNumber.Text,
-                SheetNumber = this.txtSheetNumber.Text,
+                SheetNumber = int.Parse(this.txtSheetNumber.Text),
                 SheetNumberPrefix = this.txtSheetNoPrefix.Text,
                 SheetPrefixAndNumber = this.txtSheetNoPrefix.Text + this.txtSheetNumber.Text,
                 SheetTitle2 = this.txtSheetTitle2.Text,

@@ -471,7 +471,7 @@ namespace TRNSport_Microstation
 			ee.Reset();
 			while (ee.MoveNext())
 			{
-				elem = ee.Current;
+				elem = (Element)ee.Current;
 				if (elem.Type == MsdElementType.msdElementTypeTextNode || elem.Type == MsdElementType.msdElementTypeText)
 				{
 					if (elem.Type == MsdElementType.msdElementTypeText)
@@ -582,7 +582,7 @@ namespace TRNSport_Microstation
 			ee.Reset();
 			while (ee.MoveNext())
 			{
-				elem = ee.Current;
+				elem = (Element)ee.Current;
 				if (elem.Type == MsdElementType.msdElementTypeText)
 				{
 					text_elem = elem.AsTextElement();

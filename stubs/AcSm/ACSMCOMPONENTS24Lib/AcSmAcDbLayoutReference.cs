@@ -14,6 +14,9 @@ namespace ACSMCOMPONENTS24Lib
         public AcSmAcDbLayoutReference() { }
         internal AcSmAcDbLayoutReference(SmNode sheet) { this.sheet = sheet; FileName = sheet.LayoutFileName; Name = sheet.LayoutName; }
 
+        /// <summary>Makes the reference a new one of the owning component (the stand-in keeps no owner: ImportSheet ties it to a sheet).</summary>
+        public void InitNew(object pOwner) { }
+
         public string GetFileName() => FileName;
         public void SetFileName(string fileName)
         {

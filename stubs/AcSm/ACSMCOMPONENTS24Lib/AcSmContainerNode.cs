@@ -33,6 +33,15 @@ namespace ACSMCOMPONENTS24Lib
             return new AcSmSheet(sheet);
         }
 
+        /// <summary>A new sheet of this component for a drawing's layout (named after the layout); inserting it again moves it.</summary>
+        public AcSmSheet ImportSheet(AcSmAcDbLayoutReference pLayoutRef)
+        {
+            Changing();
+            var sheet = new SmNode("AcSmSheet") { Name = pLayoutRef?.GetName() ?? "", LayoutFileName = pLayoutRef?.GetFileName() ?? "", LayoutName = pLayoutRef?.GetName() ?? "" };
+            Node.Insert(sheet, null);
+            return new AcSmSheet(sheet);
+        }
+
         public void InsertComponent(IAcSmComponent newSheet, IAcSmComponent beforeComp)
         {
             Changing();

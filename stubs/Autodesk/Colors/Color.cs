@@ -39,6 +39,10 @@ namespace Autodesk.AutoCAD.Colors
             return new Color(ColorMethod.ByAci, colorIndex, c.R, c.G, c.B);
         }
 
+        /// <summary>A colour of a colour book: the stand-in has no colour books, so none is found.</summary>
+        public static Color FromNames(string colorName, string bookName)
+            => throw new Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.InvalidInput, "eInvalidInput: no colour book " + bookName + " (" + colorName + ")");
+
         public static Color FromRgb(byte red, byte green, byte blue) => new Color(ColorMethod.ByColor, 256, red, green, blue);
 
         public static Color FromColor(System.Drawing.Color c) => FromRgb(c.R, c.G, c.B);

@@ -11,5 +11,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public string LayoutName { get => layoutName; set { RecordChange(); layoutName = value; } }
         public ObjectId BlockTableRecordId { get => blockTableRecordId; set { RecordChange(); blockTableRecordId = value; } }
         public int TabOrder => layoutName == "Model" ? 0 : 1;
+
+        /// <summary>The viewports in the layout's block record, in the order they were added (on the host the first is the layout's own paper space viewport).</summary>
+        public ObjectIdCollection GetViewports()
+        {
+            var ids = new ObjectIdCollection();
+            if (blockTableRecordId.Target is BlockTableRecord record)
+                foreach (ObjectId id in record)
+                    if (id.Target is Viewport && !id.Target.IsErased) ids.Add(id);
+            return ids;
+        }
     }
 }

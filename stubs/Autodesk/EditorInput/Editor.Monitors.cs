@@ -19,7 +19,7 @@ namespace Autodesk.AutoCAD.EditorInput
         internal void RaisePointMonitor(Point3d point)
         {
             if (PointMonitor == null) return;
-            LastMonitorDraw = new ViewportDraw(new Viewport(GetCurrentView().Height));
+            LastMonitorDraw = new ViewportDraw(new GraphicsInterface.Viewport(GetCurrentView().Height));
             PointMonitor(this, new PointMonitorEventArgs(new InputPointContext(point, LastMonitorDraw)));
         }
 

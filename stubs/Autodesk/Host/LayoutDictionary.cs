@@ -21,7 +21,7 @@ namespace AutodeskHost
                 if (!dict.Cast<DBDictionaryEntry>().Any(e => ((Layout)e.Value.Target).BlockTableRecordId == btr.ObjectId))
                 {
                     string name = NameFor(db, btr);
-                    dict.SetAt(name, new Layout { LayoutName = name, BlockTableRecordId = btr.ObjectId });
+                    dict.SetAt(name, new Layout { LayoutName = name, BlockTableRecordId = btr.ObjectId, ModelType = name == "Model" });
                 }
             return dict;
         }

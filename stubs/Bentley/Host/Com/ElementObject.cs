@@ -93,6 +93,16 @@ namespace Bentley.Host.Com
             return (LineElement)this;
         }
 
+        public TextElement AsTextElement()
+        {
+            return (TextElement)this;
+        }
+
+        public TextNodeElement AsTextNodeElement()
+        {
+            return (TextNodeElement)this;
+        }
+
         public long ID
         {
             get { return Data.Model == null ? 0 : Data.Id; }

@@ -49,5 +49,12 @@ namespace Bentley.Host.Com
             get { return Justification; }
             set { Justification = value; }
         }
+
+        /// <summary>The element's font, kept by name in its values ("font"; none: the host's default font).</summary>
+        public Font Font
+        {
+            get { string name; return element.Data.Values.TryGetValue("font", out name) && name.Length > 0 ? new FontObject(name, MsdFontType.msdFontTypeWindowsTrueType) : null; }
+            set { element.Set("font", value?.Name ?? string.Empty); }
+        }
     }
 }

@@ -31,6 +31,25 @@ namespace Bentley.Host.Com
             element.Set("justification", style.Justification.ToString());
         }
 
+        public Point3d Origin
+        {
+            get
+            {
+                double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+                return Data.Points.Count == 0 ? new Point3d() : new Point3d { X = Data.Points[0].X / uor, Y = Data.Points[0].Y / uor, Z = Data.Points[0].Z / uor };
+            }
+        }
+
+        public int DataEntryRegionsCount
+        {
+            get { return DataEntryRegion.Find(Text).Count; }
+        }
+
+        public DataEntryRegion get_DataEntryRegion(int Index)
+        {
+            return DataEntryRegion.Find(Text)[Index - 1];
+        }
+
         public string Text
         {
             get { string text; return Pending.TryGetValue(TextData.Key, out text) ? text : string.Empty; }

@@ -10,7 +10,7 @@ namespace Bentley.Host.Com
 
         private string[] Lines
         {
-            get { string text; return Pending.TryGetValue(TextData.Key, out text) ? text.Split('\n') : new string[0]; }
+            get { string text; return Pending.TryGetValue(TextData.Key, out text) && text.Length > 0 ? text.Split('\n') : new string[0]; }
         }
 
         public int TextLinesCount
@@ -25,6 +25,31 @@ namespace Bentley.Host.Com
             System.Array.Resize(ref lines, lines.Length + 1);
             lines[lines.Length - 1] = Text;
             Set(TextData.Key, TextData.Join(lines));
+        }
+
+        int TextNodeElement.MdlElementDescrP(bool Rewrite)
+        {
+            return (int)MdlElementDescrP(Rewrite);
+        }
+
+        public void DeleteAllTextLines()
+        {
+            Pending[TextData.Key] = string.Empty;
+        }
+
+        public ElementEnumerator GetSubElements()
+        {
+            System.Collections.Generic.List<_Element> texts = new System.Collections.Generic.List<_Element>();
+            foreach (string line in Lines)
+            {
+                ElementData text = new ElementData { Type = "Text", Level = Data.Level };
+                text.Points.AddRange(Data.Points);
+                foreach (var value in Data.Values)
+                    text.Values[value.Key] = value.Value;
+                text.Values[TextData.Key] = line;
+                texts.Add(From(text));
+            }
+            return new ElementEnumerator(texts);
         }
 
         public string get_TextLine(int Index)

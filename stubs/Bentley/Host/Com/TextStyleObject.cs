@@ -31,7 +31,7 @@ namespace Bentley.Host.Com
 
         internal TextStyleObject Copy()
         {
-            return new TextStyleObject(Name, Height, Width) { NodeLineSpacing = NodeLineSpacing, Justification = Justification, NodeJustification = NodeJustification };
+            return new TextStyleObject(Name, Height, Width) { NodeLineSpacing = NodeLineSpacing, Justification = Justification, NodeJustification = NodeJustification, Font = Font };
         }
 
         public string Name { get; }
@@ -40,5 +40,6 @@ namespace Bentley.Host.Com
         public double NodeLineSpacing { get; set; }
         public MsdTextJustification Justification { get; set; } = MsdTextJustification.msdTextJustificationLeftBottom;
         public MsdTextJustification NodeJustification { get; set; } = MsdTextJustification.msdTextJustificationLeftTop;
+        public Font Font { get; set; }
     }
 }

@@ -39,6 +39,12 @@ namespace Bentley.Interop.MicroStationDGN
             get { return new Bentley.Host.Com.DimensionStylesObject(Data); }
         }
 
+        /// <summary>The fonts text in the file can use.</summary>
+        public Fonts Fonts
+        {
+            get { return new Bentley.Host.Com.FontsObject(); }
+        }
+
         public LineStyles LineStyles
         {
             get { return new Bentley.Host.Com.LineStylesObject(); }

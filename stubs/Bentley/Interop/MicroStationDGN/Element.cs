@@ -49,5 +49,7 @@ namespace Bentley.Interop.MicroStationDGN
 
 		/// <summary>The host's native element descriptor; the stand-in has none to hand out.</summary>
 		long MdlElementDescrP(bool Rewrite = false);
+		TextElement AsTextElement();
+		TextNodeElement AsTextNodeElement();
 	}
 }

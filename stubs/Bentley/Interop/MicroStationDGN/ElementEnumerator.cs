@@ -24,6 +24,15 @@ namespace Bentley.Interop.MicroStationDGN
             return ++index < elements.Count;
         }
 
+        /// <summary>The elements left to step through (all of them before the first MoveNext).</summary>
+        internal Element[] BuildArrayFromContents()
+        {
+            List<Element> rest = new List<Element>();
+            for (int i = index < 0 ? 0 : index; i < elements.Count; i++)
+                rest.Add((Element)elements[i]);
+            return rest.ToArray();
+        }
+
         public void Reset()
         {
             index = -1;

@@ -13,3 +13,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("KeyMapPdf")]
 [assembly: InternalsVisibleTo("CONNECTQCInspector")]
 [assembly: InternalsVisibleTo("DalvoLor")]
+[assembly: InternalsVisibleTo("Peltelin.TRNSport")]

@@ -8,5 +8,10 @@ namespace Bentley.Interop.MicroStationDGN
         void AddTextLine(string Text);
         string get_TextLine(int Index);
         void set_TextLine(int Index, string Value);
+        void DeleteAllTextLines();
+        /// <summary>The node's native element descriptor (32-bit on this host's older API); the stand-in has none and throws.</summary>
+        int MdlElementDescrP(bool Rewrite = false);
+        /// <summary>The node's lines as text elements at the node's origin.</summary>
+        ElementEnumerator GetSubElements();
     }
 }

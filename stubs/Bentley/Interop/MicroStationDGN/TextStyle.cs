@@ -13,5 +13,7 @@ namespace Bentley.Interop.MicroStationDGN
         double NodeLineSpacing { get; set; }
         MsdTextJustification Justification { get; set; }
         MsdTextJustification NodeJustification { get; set; }
+        /// <summary>The style's font (null: the host's default font).</summary>
+        Font Font { get; set; }
     }
 }

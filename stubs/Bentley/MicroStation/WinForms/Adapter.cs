@@ -12,5 +12,11 @@ namespace Bentley.MicroStation.WinForms
         }
 
         public object AttachedAddIn { get; private set; }
+
+        /// <summary>Whether the host opens the form by itself when the add-in loads (the stand-in never does).</summary>
+        public bool AutoOpen { get; set; }
+
+        /// <summary>Whether the form may dock in the host's window.</summary>
+        public bool NETDockable { get; set; }
     }
 }
