@@ -5,3 +5,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.Signals")]
 [assembly: InternalsVisibleTo("Peltelin.Adhocs")]
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
+[assembly: InternalsVisibleTo("RefTools.net")]

@@ -4,7 +4,6 @@ using System;
 using System.Windows.Forms;
 using System.Diagnostics;
 using BRIVABEX.Messaging;
-using CM.FileIO;
 
 #endregion
 

@@ -22,10 +22,10 @@ namespace Bentley.MicroStation
             public string[] CommandLine { get; }
         }
         public class UnloadedEventArgs : EventArgs { }
-        /// <summary>The add-in's answer to an unload request (Ok unless it sets Cancel).</summary>
+        /// <summary>The add-in's answer to an unload request (Ok unless it sets Cancel; ExitImmediately unloads as Ok does).</summary>
         public class UnloadingEventArgs : EventArgs
         {
-            public enum Response { Ok = 0, Cancel = 1 }
+            public enum Response { Ok = 0, Cancel = 1, ExitImmediately = 2 }
 
             public Response ResponseCode { get; set; }
         }

@@ -820,7 +820,7 @@ namespace APP.Methods
                     {
                         fi = new FileInfo(listfile_fullpath);
                         sw = fi.AppendText();
-                        foreach (var fileop in PROCESS_DOCUMENT.FilesToProcess)
+                        foreach (APP.Documents.ProcessingInstructions.FilesToProcess.FileToProcess fileop in PROCESS_DOCUMENT.FilesToProcess)
                         {
                             //WRITE LINE TO LIST FILE
                             sw.WriteLine(fileop.FullPath);
@@ -1038,7 +1038,7 @@ namespace APP.Methods
                     {
                         fi = new FileInfo(listfile_fullpath);
                         sw = fi.AppendText();
-                        foreach (var fileop in PROCESS_DOCUMENT.FilesToProcess)
+                        foreach (APP.Documents.ProcessingInstructions.FilesToProcess.FileToProcess fileop in PROCESS_DOCUMENT.FilesToProcess)
                         {
                             //WRITE LINE TO LIST FILE
                             sw.WriteLine(fileop.FullPath);

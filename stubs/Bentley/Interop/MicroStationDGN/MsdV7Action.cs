@@ -18,6 +18,8 @@ namespace Bentley.Interop.MicroStationDGN
 		/// program expects, so none may be renumbered or reordered.
 		/// </summary>
 		Workmode = 3,
+		/// <summary>The same action under the prefixed name 210 uses.</summary>
+		msdV7ActionWorkmode = Workmode,
 		/// <summary>Open as the file is, asking nothing (the name 051_CreateFileV8i calls it by).</summary>
 		MsdV7ActionNone = 4,
 		/// <summary>The interop's own name of UpgradeToV8 (044_BRIVABEX calls it by).</summary>

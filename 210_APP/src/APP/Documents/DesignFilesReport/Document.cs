@@ -10,7 +10,6 @@ using System.Windows.Forms;
 
 using APP.Documents.DesignFilesReport.DesignFiles;
 
-using CM.Data;
 
 
 

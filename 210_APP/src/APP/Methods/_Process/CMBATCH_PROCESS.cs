@@ -6,10 +6,6 @@ namespace APP.Methods._Process
     using APP;
     using BRIVABEX.Messaging;
 
-    using BRIVABEX.Diagnostics;
-    using BRIVABEX.IO.Extensions;
-    using BRIVABEX.Localisation;
-    using BRIVABEX.Localisation.Extensions;
 
 
     using APP.Documents.DesignFilesReport.DesignFiles;

@@ -7,7 +7,6 @@ using System.Security.Permissions;
 using System.Security.Policy;
 using Microsoft.Win32;
 
-using CM.Data;
 
 #endregion
 

@@ -5,19 +5,11 @@ namespace APP.Documents.DesignFilesReport.DesignFiles
     using System.Collections;
     using System.IO;
     using System.Xml.Serialization;
-    using BRIVABEX.Python;
-    using BRIVABEX.Json;
-
-    using BRIVABEX.Diagnostics;
-    using BRIVABEX.IO.Extensions;
 
 
-    using BRIVABEX.Localisation.Extensions;
-    using BRIVABEX.Localisation;
 
 
-    using APP.Python.Extensions;
-    using APP.Json.Extensions;
+
 
     using APP;
 
@@ -26,7 +18,6 @@ namespace APP.Documents.DesignFilesReport.DesignFiles
 
 
 
-    using BRIVABEX.Serialization;
 
     using APP.Documents.DesignFilesReport.DesignFiles.Models;
 

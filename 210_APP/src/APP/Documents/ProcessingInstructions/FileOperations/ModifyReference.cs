@@ -3,19 +3,11 @@ namespace APP.Documents.ProcessingInstructions.FileOperations
     using System.Xml;
 
     using System.Xml.Serialization;
-    using BRIVABEX.Python;
-    using BRIVABEX.Json;
-
-    using BRIVABEX.Diagnostics;
-    using BRIVABEX.IO.Extensions;
 
 
-    using BRIVABEX.Localisation.Extensions;
-    using BRIVABEX.Localisation;
 
 
-    using APP.Python.Extensions;
-    using APP.Json.Extensions;
+
 
     using APP;
 
@@ -23,7 +15,6 @@ namespace APP.Documents.ProcessingInstructions.FileOperations
     using System.Net.Mime;
 
 
-    using BRIVABEX.Serialization;
     using System.Collections;
 
 
