@@ -33,7 +33,7 @@ Module modMain
     ''' before any Process routine adds rows.
     ''' </summary>
     Public MissingBlocksSignsData As List(Of ListViewItem)
-    Public ExtraneousBlocks As List(Of ListViewItem)
+    Public ExtraneousBlocks As New List(Of ListViewItem)
     Public AxiomDumpAllCells As List(Of String)
     Public MissingBlocksLibraryData As List(Of ListViewItem)
 
