@@ -27,6 +27,8 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public bool IsActive => Core.Application.DocumentManager.MdiActiveDocument == this;
         public Hashtable UserData { get; } = new Hashtable();
 
+        /// <summary>Lets a command write to a document opened read-only; the stand-in's documents are always writable.</summary>
+        public void UpgradeDocOpen() { }
         public DocumentLock LockDocument() => new DocumentLock();
         public DocumentLock LockDocument(DocumentLockMode lockMode, string globalCommandName, string localCommandName, bool promptIfFails) => new DocumentLock();
 

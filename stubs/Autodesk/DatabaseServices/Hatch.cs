@@ -25,5 +25,18 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>Recomputes the pattern lines; the stand-in draws none, so nothing changes.</summary>
         public void EvaluateHatch(bool underEstimateNumLines) { }
+
+        public bool Associative { get; set; }
+        public int NumberOfLoops => loops.Count;
+        private readonly System.Collections.Generic.List<ObjectId> loops = new System.Collections.Generic.List<ObjectId>();
+
+        /// <summary>Adds a loop of boundary curves: the first loop's area adds to the hatch's area, a later one (an island) takes away.</summary>
+        public void AppendLoop(HatchLoopTypes loopType, ObjectIdCollection dbObjectIds)
+        {
+            double loopArea = 0;
+            foreach (ObjectId id in dbObjectIds) if (id.Target is Curve c) loopArea += System.Math.Abs(c.Area);
+            Area += loops.Count == 0 ? loopArea : -loopArea;
+            foreach (ObjectId id in dbObjectIds) loops.Add(id);
+        }
     }
 }

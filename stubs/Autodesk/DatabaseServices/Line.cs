@@ -30,6 +30,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return extend ? t : System.Math.Max(0, System.Math.Min(Length, t));
         }
 
+        /// <summary>Extends the line to a parameter (a distance from the start) beyond either end.</summary>
+        public void Extend(double newParameter)
+        {
+            if (newParameter > EndParam) EndPoint = GetPointAtParameter(newParameter);
+            else if (newParameter < StartParam) StartPoint = GetPointAtParameter(newParameter);
+            else throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput, "eInvalidInput: parameter within the line");
+        }
+
         public override Vector3d GetFirstDerivative(double value) => Delta.GetNormal();
         public override double GetDistanceAtParameter(double value) => value;
         public override double GetParameterAtDistance(double dist) => dist;
