@@ -14,6 +14,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>Nothing to flush: the stand-in draws nothing.</summary>
         public void QueueForGraphicsFlush() { }
+        public void EnableGraphicsFlush(bool doEnable) { }
 
         public Transaction TopTransaction => stack.Count == 0 ? null : stack[stack.Count - 1];
         public int NumberOfActiveTransactions => stack.Count;

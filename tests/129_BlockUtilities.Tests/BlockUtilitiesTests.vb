@@ -1,0 +1,96 @@
+Imports Acad
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports BlockUtilities
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The BlockUtilities command typed into acad.exe's dispatch over a drawing with a block LOCAL1, with the settings file
+''' beside the DLL pointing BlockPath at a library folder made for the test (Signs.dwg: STOP, YIELD).
+''' </summary>
+Public Class BlockUtilitiesTests
+    Implements IDisposable
+
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "blk129-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Drawing As String
+    Private Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Shared ReadOnly Plugin As String = Path.Combine(Bin, "BlockUtilities.dll")
+    Private ReadOnly ShippedConfig As String
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(Dir, "Blocks"))
+        Drawing = Path.Combine(Dir, "site.dwg")
+        Save(Drawing, "LOCAL1")
+        Save(Path.Combine(Dir, "Blocks", "Signs.dwg"), "STOP", "YIELD")
+        Dim config = Path.Combine(Bin, "BlockUtilities.dll.config")
+        ShippedConfig = File.ReadAllText(config)
+        File.WriteAllText(config, ShippedConfig.Replace("<value>Blocks</value>", "<value>" & Path.Combine(Dir, "Blocks") & "</value>"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.WriteAllText(Path.Combine(Bin, "BlockUtilities.dll.config"), ShippedConfig)
+        For Each f In Application.OpenForms.OfType(Of frmShowBlocks)().ToList()
+            f.Dispose()
+        Next
+        Directory.Delete(Dir, True)
+    End Sub
+
+    Private Shared Sub Save(file As String, ParamArray blocks As String())
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                For Each b In blocks
+                    Dim btr As New BlockTableRecord With {.Name = b}
+                    bt.Add(btr)
+                    btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
+                Next
+                tr.Commit()
+            End Using
+            db.SaveAs(file, DwgVersion.Current)
+        End Using
+    End Sub
+
+    Private Function Open() As frmShowBlocks
+        Dim session As New AcadSession(New StringReader("OPEN " & Drawing & vbLf & "NETLOAD " & Plugin & vbLf & "BlockUtilities"), New StringWriter())
+        session.Run()
+        Assert.Null(session.LastError)
+        Return Application.OpenForms.OfType(Of frmShowBlocks)().Single()
+    End Function
+
+    Private Shared Function Names(form As frmShowBlocks) As String()
+        Return ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary").Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Load_ListsTheDrawingsBlocksThenALibrarysBlocks()
+        Dim form = Open()
+        Dim combo = ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries")
+        Assert.Equal(2, combo.Items.Count)
+        Assert.Equal({"LOCAL1"}, Names(form))
+        Assert.Equal("Display Blocks - " & Drawing, form.Text)
+        combo.SelectedIndex = 1
+        Assert.Equal({"STOP", "YIELD"}, Names(form))
+        Assert.Equal("Display Blocks - " & Path.Combine(Dir, "Blocks", "Signs.dwg"), form.Text)
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        Assert.False(lv.LabelEdit)
+        Assert.Equal({"STOP", "NotApplicable", "Any", "False", "Graphics", "Graphics"}, lv.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SelectAll_Inverse_ClearChecked()
+        Dim form = Open()
+        ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        ModalDriver.Call(form, "SelectAllToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(2, lv.SelectedItems.Count)
+        lv.Items(0).Selected = False
+        ModalDriver.Call(form, "InverseSelectionToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({"STOP"}, lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+        lv.Items(1).Checked = True
+        ModalDriver.Call(form, "ToolStripMenuItemClearChecked_Click", Nothing, EventArgs.Empty)
+        Assert.Empty(lv.CheckedItems)
+        Assert.Empty(lv.SelectedItems)
+    End Sub
+End Class
