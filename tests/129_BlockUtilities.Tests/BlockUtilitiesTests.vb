@@ -52,8 +52,11 @@ Public Class BlockUtilitiesTests
         End Using
     End Sub
 
+    Private Output As StringWriter
+
     Private Function Open() As frmShowBlocks
-        Dim session As New AcadSession(New StringReader("OPEN " & Drawing & vbLf & "NETLOAD " & Plugin & vbLf & "BlockUtilities"), New StringWriter())
+        Output = New StringWriter()
+        Dim session As New AcadSession(New StringReader("OPEN " & Drawing & vbLf & "NETLOAD " & Plugin & vbLf & "BlockUtilities"), Output)
         session.Run()
         Assert.Null(session.LastError)
         Return Application.OpenForms.OfType(Of frmShowBlocks)().Single()
@@ -76,6 +79,25 @@ Public Class BlockUtilitiesTests
         Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
         Assert.False(lv.LabelEdit)
         Assert.Equal({"STOP", "NotApplicable", "Any", "False", "Graphics", "Graphics"}, lv.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub CopyLocal_CopiesTheCheckedLibraryBlocksIntoTheDrawing()
+        Dim form = Open()
+        ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
+        ModalDriver.Call(form, "ToolStripMenuItemCopyLocal_Click", Nothing, EventArgs.Empty)
+        Assert.Contains("** No Blocks checked to process!", Output.ToString())
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        lv.Items(1).Checked = True
+        ModalDriver.Call(form, "ToolStripMenuItemCopyLocal_Click", Nothing, EventArgs.Empty)
+        Assert.Contains("Copied Block named YIELD", Output.ToString())
+        Dim active = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = active.TransactionManager.StartTransaction()
+            Dim bt = CType(tr.GetObject(active.BlockTableId, OpenMode.ForRead), BlockTable)
+            Assert.True(bt.Has("YIELD"))
+            Assert.False(bt.Has("STOP"))
+            Assert.True(bt.Has("LOCAL1"))
+        End Using
     End Sub
 
     <Fact>
