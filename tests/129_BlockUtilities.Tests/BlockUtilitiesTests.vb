@@ -101,6 +101,38 @@ Public Class BlockUtilitiesTests
     End Sub
 
     <Fact>
+    Public Sub DeleteChecked_ErasesTheBlocksAndTheirReferences()
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                For Each b In {"LOCAL1", "LOCAL2"}
+                    Dim btr As New BlockTableRecord With {.Name = b}
+                    bt.Add(btr)
+                    btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
+                    ms.AppendEntity(New BlockReference(New Point3d(5, 5, 0), btr.ObjectId))
+                Next
+                tr.Commit()
+            End Using
+            db.SaveAs(Drawing, DwgVersion.Current)
+        End Using
+        Dim form = Open()
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        lv.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "LOCAL1").Checked = True
+        ModalDriver.Call(form, "ToolStripMenuItemRemoveChecked_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({"LOCAL2"}, Names(form))
+        Assert.Contains("Block References = 1 removed.", Output.ToString())
+        Dim active = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = active.TransactionManager.StartTransaction()
+            Dim bt = CType(tr.GetObject(active.BlockTableId, OpenMode.ForRead), BlockTable)
+            Assert.False(bt.Has("LOCAL1"))
+            Assert.True(bt.Has("LOCAL2"))
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(active), OpenMode.ForRead), BlockTableRecord)
+            Assert.Equal({"LOCAL2"}, ms.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), BlockReference).Name).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SelectAll_Inverse_ClearChecked()
         Dim form = Open()
         ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
