@@ -1,5 +1,6 @@
 Imports Acad
 Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports BlockUtilities
 Imports Xunit
@@ -54,6 +55,24 @@ Public Class BlockUtilitiesTests
 
     Private Output As StringWriter
 
+    ''' <summary>The test's drawing with blocks LOCAL1 and LOCAL2, a reference of each in model space.</summary>
+    Private Sub SaveWithReferences()
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                For Each b In {"LOCAL1", "LOCAL2"}
+                    Dim btr As New BlockTableRecord With {.Name = b}
+                    bt.Add(btr)
+                    btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
+                    ms.AppendEntity(New BlockReference(New Point3d(5, 5, 0), btr.ObjectId))
+                Next
+                tr.Commit()
+            End Using
+            db.SaveAs(Drawing, DwgVersion.Current)
+        End Using
+    End Sub
+
     Private Function Open() As frmShowBlocks
         Output = New StringWriter()
         Dim session As New AcadSession(New StringReader("OPEN " & Drawing & vbLf & "NETLOAD " & Plugin & vbLf & "BlockUtilities"), Output)
@@ -102,20 +121,7 @@ Public Class BlockUtilitiesTests
 
     <Fact>
     Public Sub DeleteChecked_ErasesTheBlocksAndTheirReferences()
-        Using db As New Database(True, True)
-            Using tr = db.TransactionManager.StartTransaction()
-                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
-                Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-                For Each b In {"LOCAL1", "LOCAL2"}
-                    Dim btr As New BlockTableRecord With {.Name = b}
-                    bt.Add(btr)
-                    btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
-                    ms.AppendEntity(New BlockReference(New Point3d(5, 5, 0), btr.ObjectId))
-                Next
-                tr.Commit()
-            End Using
-            db.SaveAs(Drawing, DwgVersion.Current)
-        End Using
+        SaveWithReferences()
         Dim form = Open()
         Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
         lv.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "LOCAL1").Checked = True
@@ -130,6 +136,26 @@ Public Class BlockUtilitiesTests
             Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(active), OpenMode.ForRead), BlockTableRecord)
             Assert.Equal({"LOCAL2"}, ms.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), BlockReference).Name).ToArray())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectGraphics_ChecksTheBlocksOfThePickfirstReferences()
+        SaveWithReferences()
+        Dim form = Open()
+        Dim ed = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
+        Dim active = ed.Document.Database
+        Dim picked As ObjectId
+        Using tr = active.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(active), OpenMode.ForRead), BlockTableRecord)
+            picked = ms.Cast(Of ObjectId)().Single(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), BlockReference).Name = "LOCAL2")
+        End Using
+        ed.SetImpliedSelection({picked})
+        ModalDriver.Call(form, "SelectGraphicsToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        Assert.Equal({"LOCAL2"}, lv.CheckedItems.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+        Assert.Equal({"LOCAL2"}, lv.SelectedItems.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+        Assert.Equal(View.Details, lv.View)
+        Assert.Equal(PromptStatus.Error, ed.SelectImplied().Status)
     End Sub
 
     <Fact>
