@@ -159,6 +159,31 @@ Public Class BlockUtilitiesTests
     End Sub
 
     <Fact>
+    Public Sub EditSelected_SetsScaleAndRotationOfTheCheckedBlocks()
+        Dim form = Open()
+        ModalDriver.Call(form, "ToolStripMenuItemEditBlocks_Click", Nothing, EventArgs.Empty)
+        Assert.Contains("** No Blocks checked to process!", Output.ToString())
+        ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        lv.Items(0).Checked = True
+        lv.Items(1).Checked = True
+        Using d = New ModalDriver().On(Of frmEditBlocks)(
+            Sub(f)
+                ModalDriver.Field(Of CheckBox)(f, "_CheckBoxScale").Checked = True
+                ModalDriver.Field(Of TextBox)(f, "_TextBoxScale").Text = "2.5"
+                ModalDriver.Field(Of CheckBox)(f, "_CheckBoxRotation").Checked = True
+                ModalDriver.Field(Of TextBox)(f, "_TextBoxRotation").Text = "45"
+                ModalDriver.Call(f, "ButtonOK_Click", Nothing, EventArgs.Empty)
+            End Sub)
+            ModalDriver.Call(form, "ToolStripMenuItemEditBlocks_Click", Nothing, EventArgs.Empty)
+        End Using
+        For Each item As ListViewItem In lv.Items
+            Assert.Equal("2.5000", item.SubItems(4).Text)
+            Assert.Equal("45.0000", item.SubItems(5).Text)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SelectAll_Inverse_ClearChecked()
         Dim form = Open()
         ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
