@@ -184,6 +184,26 @@ Public Class BlockUtilitiesTests
     End Sub
 
     <Fact>
+    Public Sub ConvertSelected_RedefinesTheBlockFromItsScaledReferenceAndErasesTheReference()
+        SaveWithReferences()
+        Dim form = Open()
+        Dim lv = ModalDriver.Field(Of ListView)(form, "_ListViewBlockLibrary")
+        Dim local1 = lv.Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "LOCAL1")
+        local1.Checked = True
+        local1.SubItems(4).Text = "2.0000"
+        ModalDriver.Call(form, "ToolStripMenuItemConvert_Click", Nothing, EventArgs.Empty)
+        Dim active = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = active.TransactionManager.StartTransaction()
+            Dim bt = CType(tr.GetObject(active.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim def = CType(tr.GetObject(bt("LOCAL1"), OpenMode.ForRead), BlockTableRecord)
+            Dim circle = CType(tr.GetObject(def.Cast(Of ObjectId)().Single(), OpenMode.ForRead), Circle)
+            Assert.Equal(2.0, circle.Radius, 6)
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(active), OpenMode.ForRead), BlockTableRecord)
+            Assert.Equal({"LOCAL2"}, ms.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), BlockReference).Name).ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SelectAll_Inverse_ClearChecked()
         Dim form = Open()
         ModalDriver.Field(Of ToolStripComboBox)(form, "_ToolStripComboBoxBlockLibraries").SelectedIndex = 1
