@@ -61,8 +61,17 @@ namespace Acad
                     var field = f.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic);
                     string message = field?.GetValue(f) as string ?? f.Text;
                     Messages.Add(message);
-                    f.DialogResult = messageBoxAnswer(message);
-                    f.Close();
+                    // Clicking the box's own button closes it as a user does; closing it from outside leaves
+                    // Mono's later file dialogs answering Cancel unseen.
+                    DialogResult answer = messageBoxAnswer(message);
+                    Button button = f.Controls.OfType<Button>().FirstOrDefault(b => b.DialogResult == answer);
+                    if (button != null)
+                        button.PerformClick();
+                    else
+                    {
+                        f.DialogResult = answer;
+                        f.Close();
+                    }
                     continue;
                 }
                 var dialog = f.GetType().GetField("owner", BindingFlags.Instance | BindingFlags.NonPublic)?.GetValue(f) as FileDialog;

@@ -65,8 +65,17 @@ namespace Ustation
                     FieldInfo text = form.GetType().GetField("msgbox_text", Any);
                     string message = text?.GetValue(form) as string ?? form.Text;
                     Messages.Add(message);
-                    form.DialogResult = messageBoxAnswer(message);
-                    form.Close();
+                    // Clicking the box's own button closes it as a user does; closing it from outside leaves
+                    // Mono's later file dialogs answering Cancel unseen.
+                    DialogResult answer = messageBoxAnswer(message);
+                    Button button = form.Controls.OfType<Button>().FirstOrDefault(b => b.DialogResult == answer);
+                    if (button != null)
+                        button.PerformClick();
+                    else
+                    {
+                        form.DialogResult = answer;
+                        form.Close();
+                    }
                     continue;
                 }
                 FileDialog dialog = form.GetType().GetField("owner", Any)?.GetValue(form) as FileDialog;
