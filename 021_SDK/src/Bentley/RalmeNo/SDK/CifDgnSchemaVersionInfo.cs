@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.SDK
     /// <summary>
     /// Class that provides different types of CIF version info for a single DGN.
     /// </summary>
-    public class CifDgnSchemaVersionInfo
+    public partial class CifDgnSchemaVersionInfo
     {
         #region Fields
 
