@@ -44,7 +44,7 @@ Namespace DataObject
         ''' returns the first hit, or Nothing.
         ''' </summary>
         Public Function GetBlockByBlockName(ByVal value As String) As Block
-            For Each item In List
+            For Each item As Object In List
                 If (CType(item, Block).BlockName = value) Then
                     Return CType(item, Block)
                 End If

@@ -5,5 +5,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class AttributeReference : DBText
     {
         public AttributeReference() { }
+
+        /// <summary>Takes the definition's text and its look, placed by the block reference's transform.</summary>
+        public void SetAttributeFromBlock(AttributeDefinition attributeDefinition, Geometry.Matrix3d blockTransform)
+        {
+            var xAxis = blockTransform.Transform(new Geometry.Vector3d(1, 0, 0));
+            TextString = attributeDefinition.TextString;
+            Position = blockTransform.Transform(attributeDefinition.Position);
+            Rotation = attributeDefinition.Rotation + System.Math.Atan2(xAxis.Y, xAxis.X);
+            Height = attributeDefinition.Height * xAxis.Length;
+            TextStyleId = attributeDefinition.TextStyleId;
+            HorizontalMode = attributeDefinition.HorizontalMode;
+            VerticalMode = attributeDefinition.VerticalMode;
+            WidthFactor = attributeDefinition.WidthFactor;
+            Layer = attributeDefinition.Layer;
+        }
     }
 }

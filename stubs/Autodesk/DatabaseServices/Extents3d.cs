@@ -10,6 +10,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d MinPoint { get; private set; }
         public Point3d MaxPoint { get; private set; }
 
+        public static bool operator ==(Extents3d a, Extents3d b) => a.MinPoint == b.MinPoint && a.MaxPoint == b.MaxPoint;
+        public static bool operator !=(Extents3d a, Extents3d b) => !(a == b);
+        public override bool Equals(object obj) => obj is Extents3d other && this == other;
+        public override int GetHashCode() => MinPoint.GetHashCode() ^ MaxPoint.GetHashCode();
+
         /// <summary>Grows this box to hold the other.</summary>
         public void AddExtents(Extents3d other)
         {

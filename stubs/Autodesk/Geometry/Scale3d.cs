@@ -11,5 +11,10 @@ namespace Autodesk.AutoCAD.Geometry
         public double Z { get; }
 
         public override string ToString() => "(" + X + "," + Y + "," + Z + ")";
+
+        public static bool operator ==(Scale3d a, Scale3d b) => a.X == b.X && a.Y == b.Y && a.Z == b.Z;
+        public static bool operator !=(Scale3d a, Scale3d b) => !(a == b);
+        public override bool Equals(object obj) => obj is Scale3d other && this == other;
+        public override int GetHashCode() => X.GetHashCode() ^ Y.GetHashCode() ^ Z.GetHashCode();
     }
 }
