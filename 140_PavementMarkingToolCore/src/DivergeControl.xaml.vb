@@ -135,7 +135,7 @@ Public Class DivergeControl
                             If ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
 
                                 Dim message As String = "Select Side 1"
-                                Dim selectedEntity As SelectedEntity = PromptForEntityEndingEventHandler.GetEntity(doc, tran, message)
+                                Dim selectedEntity As SelectedEntity = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tran, message)
 
                                 Dim selectedPline As Curve = CType(selectedEntity.SelectedObject, Curve)
 
@@ -181,7 +181,7 @@ Public Class DivergeControl
                         Using tran As Transaction = db.TransactionManager.StartTransaction
                             If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
                                 Dim message As String = "Select Side 2"
-                                Dim selectedEntity As SelectedEntity = PromptForEntityEndingEventHandler.GetEntity(doc, tran, message)
+                                Dim selectedEntity As SelectedEntity = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tran, message)
 
                                 Dim selectedPline As Curve = CType(selectedEntity.SelectedObject, Curve)
 

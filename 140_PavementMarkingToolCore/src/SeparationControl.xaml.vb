@@ -148,7 +148,7 @@ Partial Public Class SeparationControl
                             ' The mode is read from the item text. Any text containing "single"
                             ' picks one curve, and anything else uses a selection set.
                             If ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
-                                Dim ent = PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 1")
+                                Dim ent = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 1")
                                 Dim selectedCurve = CType(ent.SelectedObject, Curve)
                                 If Not selectedCurve Is Nothing Then
                                     'Add object to the local File and External Collections
@@ -191,7 +191,7 @@ Partial Public Class SeparationControl
                         'Start transaction
                         Using tr = db.TransactionManager.StartTransaction
                             If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
-                                Dim ent = PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 2")
+                                Dim ent = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 2")
                                 Dim selectedCurve = CType(ent.SelectedObject, Curve)
                                 If Not selectedCurve Is Nothing Then
                                     'Add object to the local File and External Collections
@@ -338,7 +338,7 @@ Partial Public Class SeparationControl
                 If ComboBoxStripeType.SelectedItem.Content.ToLower = "variable" Then
                     separators.SlashType = DrawPavementMarkingSeparation.Type.variable
                 Else
-                    separators.SlashType = DrawPavementMarkingSeparation.Type.fixedJ
+                    separators.SlashType = DrawPavementMarkingSeparation.Type.Fixed
                 End If
                 Dim checkValue As String = TextBoxDistanceBetweenStripes.Text
                 If IsNumeric(checkValue) Then

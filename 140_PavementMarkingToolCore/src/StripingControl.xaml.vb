@@ -243,7 +243,7 @@ Partial Public Class StripingControl
                     ' it again after a cancel or an error.
                     Me.parentWindow.Hide()
                     Dim message As String = "Select an object"
-                    Dim selection As SelectedEntity = PromptForEntityEndingEventHandler.GetEntity(doc, tr, message)
+                    Dim selection As SelectedEntity = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tr, message)
                     ' A pick that is not a Curve throws here and is reported by the Catch.
                     Dim selectedCurve As Curve = CType(selection.SelectedObject, Curve)
                     If selectedCurve IsNot Nothing Then
