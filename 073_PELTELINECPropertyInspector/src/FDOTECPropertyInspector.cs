@@ -5,8 +5,6 @@ using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
-using Bentley.ECObjects.Schema.Interop;
-using Bentley.ECObjects.Walker;
 using Bentley.ECObjects.XML;
 using Bentley.DgnPlatformNET.Elements;
 using System.Windows.Forms;

@@ -1,5 +1,8 @@
 // Stand-in for the host's item type instance on an element (the IDgnECInstance that CustomItemHost.ApplyCustomItem gives):
 // an EC instance of the item type's properties; WriteChanges keeps its values on the element.
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
@@ -43,6 +46,16 @@ namespace Bentley.DgnPlatformNET.DgnEC
         public IECPropertyValue GetPropertyValue(string propertyName)
         {
             return values.GetPropertyValue(propertyName);
+        }
+
+        public IEnumerator<IECPropertyValue> GetEnumerator()
+        {
+            return itemType.Properties.Select(p => values.GetPropertyValue(p.Name)).GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
         }
 
         /// <summary>Keeps the values on the element.</summary>

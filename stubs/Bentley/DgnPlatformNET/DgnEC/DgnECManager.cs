@@ -1,5 +1,5 @@
-// Stand-in for the host's EC data manager (Bentley.DgnPlatformNET.DgnEC.DgnECManager). The parts so far only import the
-// namespace; members are added as parts call them.
+// Stand-in for the host's EC data manager (Bentley.DgnPlatformNET.DgnEC.DgnECManager): schemas and instances of a file,
+// the item types on an element, a model's and a file's own properties; members are added as parts call them.
 namespace Bentley.DgnPlatformNET.DgnEC
 {
     public sealed class DgnECManager
@@ -24,6 +24,45 @@ namespace Bentley.DgnPlatformNET.DgnEC
                 return System.Linq.Enumerable.FirstOrDefault(System.Linq.Enumerable.OrderByDescending(
                     System.Linq.Enumerable.Where(named, s => s.VersionMajor == versionMajor && s.VersionMinor >= versionMinor), s => s.VersionMinor));
             return System.Linq.Enumerable.FirstOrDefault(named, s => s.VersionMajor == versionMajor && s.VersionMinor == versionMinor);
+        }
+
+        /// <summary>The instances of the item types whose values the element holds (item types of its file's written
+        /// libraries).</summary>
+        public DgnECInstanceCollection GetElementProperties(Elements.Element element, ECQueryProcessFlags flags)
+        {
+            Bentley.Host.ElementData data = element.Data;
+            Bentley.Host.DesignData design = data.Model == null ? null : data.Model.Design;
+            System.Collections.Generic.List<IDgnECInstance> found = new System.Collections.Generic.List<IDgnECInstance>();
+            if (design != null)
+                foreach (ItemTypeLibrary library in ItemTypeLibrary.WrittenTo(design))
+                    foreach (ItemType itemType in library.ItemTypes)
+                        if (System.Linq.Enumerable.Any(itemType.Properties, p => data.Values.ContainsKey(itemType.Name + "." + p.Name)))
+                            found.Add(new CustomItemInstance(element, itemType));
+            return new DgnECInstanceCollection(found);
+        }
+
+        /// <summary>The model's own properties: one instance.</summary>
+        public DgnECInstanceCollection GetModelProperties(DgnModel model, ECQueryProcessFlags flags)
+        {
+            Bentley.Host.ModelData data = model.Data;
+            return new DgnECInstanceCollection(new IDgnECInstance[] { new Bentley.Host.EC.HostDgnECInstance("ModelProperties", new[] {
+                Pair("Name", data.Name), Pair("Description", data.Description), Pair("Type", data.Type),
+                Pair("Is3D", data.Is3D.ToString()), Pair("AnnotationScale", data.AnnotationScale.ToString(System.Globalization.CultureInfo.InvariantCulture)) }) });
+        }
+
+        /// <summary>The file's own properties: one instance.</summary>
+        public DgnECInstanceCollection GetFileProperties(DgnFile file, ECQueryProcessFlags flags)
+        {
+            Bentley.Host.DesignData data = file.Data;
+            return new DgnECInstanceCollection(new IDgnECInstance[] { new Bentley.Host.EC.HostDgnECInstance("FileProperties", new[] {
+                Pair("Author", data.Author), Pair("Editor", data.Editor), Pair("LastSavedBy", data.LastSavedBy),
+                Pair("RevisionNumber", data.RevisionNumber), Pair("Format", data.Format),
+                Pair("DateCreated", data.DateCreated.ToString("s")), Pair("DateLastSaved", data.DateLastSaved.ToString("s")) }) });
+        }
+
+        private static System.Collections.Generic.KeyValuePair<string, string> Pair(string name, string value)
+        {
+            return new System.Collections.Generic.KeyValuePair<string, string>(name, value);
         }
 
         /// <summary>The instances of the query's classes held in the scope's file.</summary>

@@ -38,6 +38,12 @@ namespace Bentley.DgnPlatformNET.DgnEC
             return written.GetOrCreateValue(file.Data).FirstOrDefault(l => l.Name == name);
         }
 
+        /// <summary>The libraries written to that file.</summary>
+        internal static IEnumerable<ItemTypeLibrary> WrittenTo(DesignData design)
+        {
+            return written.GetOrCreateValue(design);
+        }
+
         public ItemType AddItemType(string name)
         {
             ItemType itemType = new ItemType(name, this);

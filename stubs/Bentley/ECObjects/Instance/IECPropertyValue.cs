@@ -14,5 +14,9 @@ namespace Bentley.ECObjects.Instance
         int IntValue { get; set; }
         double DoubleValue { get; set; }
         string StringValue { get; set; }
+        /// <summary>The value as XML text; null when the value is null.</summary>
+        string XmlStringValue { get; }
+        /// <summary>The property's type.</summary>
+        IECType Type { get; }
     }
 }

@@ -59,5 +59,11 @@ namespace Bentley.Host.EC
         public int IntValue { get { throw new InvalidOperationException("An array has no int value."); } set { throw new InvalidOperationException("An array has no int value."); } }
         public double DoubleValue { get { throw new InvalidOperationException("An array has no double value."); } set { throw new InvalidOperationException("An array has no double value."); } }
         public string StringValue { get { throw new InvalidOperationException("An array has no string value."); } set { throw new InvalidOperationException("An array has no string value."); } }
+        public string XmlStringValue { get { throw new InvalidOperationException("An array has no string value."); } }
+
+        public IECType Type
+        {
+            get { return Property.Type; }
+        }
     }
 }

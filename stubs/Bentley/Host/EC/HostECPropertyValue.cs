@@ -54,6 +54,16 @@ namespace Bentley.Host.EC
             set { NativeValue = value; }
         }
 
+        public string XmlStringValue
+        {
+            get { return StringValue; }
+        }
+
+        public IECType Type
+        {
+            get { return Property.Type; }
+        }
+
         private object Convert(object input)
         {
             switch (Property.Type == null ? "string" : Property.Type.Name)

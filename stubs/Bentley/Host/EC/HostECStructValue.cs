@@ -64,5 +64,11 @@ namespace Bentley.Host.EC
         public int IntValue { get { throw new InvalidOperationException("A struct has no int value."); } set { throw new InvalidOperationException("A struct has no int value."); } }
         public double DoubleValue { get { throw new InvalidOperationException("A struct has no double value."); } set { throw new InvalidOperationException("A struct has no double value."); } }
         public string StringValue { get { throw new InvalidOperationException("A struct has no string value."); } set { throw new InvalidOperationException("A struct has no string value."); } }
+        public string XmlStringValue { get { throw new InvalidOperationException("A struct has no string value."); } }
+
+        public IECType Type
+        {
+            get { return structClass; }
+        }
     }
 }

@@ -71,5 +71,15 @@ namespace Bentley.Host.EC
             get { object v = NativeValue; return v == null ? null : Convert.ToString(v, CultureInfo.InvariantCulture); }
             set { NativeValue = value; }
         }
+
+        public string XmlStringValue
+        {
+            get { return StringValue; }
+        }
+
+        IECType IECPropertyValue.Type
+        {
+            get { return property.Type; }
+        }
     }
 }

@@ -1,0 +1,14 @@
+// Stand-in for the host's EC query options (Bentley.DgnPlatformNET.DgnEC.ECQueryProcessFlags). The stand-in's
+// property queries give the same instances whichever flags are passed.
+using System;
+
+namespace Bentley.DgnPlatformNET.DgnEC
+{
+    [Flags]
+    public enum ECQueryProcessFlags
+    {
+        None = 0,
+        Standard = 1,
+        CustomAttributes = 2
+    }
+}

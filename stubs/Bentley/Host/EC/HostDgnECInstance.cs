@@ -1,0 +1,53 @@
+// Stand-in for the host's EC instance of a design file's or model's own properties (the IDgnECInstance that
+// DgnECManager.GetFileProperties / GetModelProperties give): an instance of a class with one string property a value.
+using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
+using Bentley.DgnPlatformNET.DgnEC;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.Host.EC
+{
+    public sealed class HostDgnECInstance : IDgnECInstance
+    {
+        private readonly IECInstance values;
+
+        /// <summary>An instance of the class of that name holding the values (in their order).</summary>
+        public HostDgnECInstance(string className, IEnumerable<KeyValuePair<string, string>> properties)
+        {
+            ECClass ecClass = new ECClass(className);
+            List<KeyValuePair<string, string>> list = properties.ToList();
+            foreach (KeyValuePair<string, string> property in list)
+                ecClass.Add(new ECProperty(property.Key, ECObjects.ECObjects.StringType));
+            values = ecClass.CreateInstance();
+            foreach (KeyValuePair<string, string> property in list)
+                values.GetPropertyValue(property.Key).NativeValue = property.Value;
+        }
+
+        public IECClass ClassDefinition
+        {
+            get { return values.ClassDefinition; }
+        }
+
+        public IECPropertyValue this[string propertyName]
+        {
+            get { return values[propertyName]; }
+        }
+
+        public IECPropertyValue GetPropertyValue(string propertyName)
+        {
+            return values.GetPropertyValue(propertyName);
+        }
+
+        public IEnumerator<IECPropertyValue> GetEnumerator()
+        {
+            return ClassDefinition.Select(p => values.GetPropertyValue(p.Name)).GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+    }
+}
