@@ -23,6 +23,15 @@ namespace Autodesk.Civil.ApplicationServices
             return ids;
         }
 
+        /// <summary>The view frame groups of the drawing (model space).</summary>
+        public ObjectIdCollection GetViewFrameGroupIds()
+        {
+            var ids = new ObjectIdCollection();
+            var ms = SymbolUtilityServices.GetBlockModelSpaceId(database).Target as BlockTableRecord;
+            if (ms != null) foreach (ObjectId id in ms) if (id.Target is Autodesk.Civil.DatabaseServices.ViewFrameGroup && !id.IsErased) ids.Add(id);
+            return ids;
+        }
+
         /// <summary>The subassemblies of the drawing.</summary>
         public Autodesk.Civil.DatabaseServices.SubassemblyCollection SubassemblyCollection => new Autodesk.Civil.DatabaseServices.SubassemblyCollection(database);
 

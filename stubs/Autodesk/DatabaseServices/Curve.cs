@@ -26,7 +26,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public abstract double StartParam { get; }
         public abstract double EndParam { get; }
-        public virtual bool Closed => false;
+        [HostTransient] public virtual bool Closed { get => false; set => throw new Runtime.Exception(ErrorStatus.NotApplicable, "eNotApplicable"); }
         public virtual bool IsPeriodic => false;
         public virtual double Area => 0.0;
 

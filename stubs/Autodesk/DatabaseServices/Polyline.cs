@@ -17,7 +17,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Polyline() { }
         public Polyline(int vertices) { }
 
-        public override bool Closed => closed;
+        public override bool Closed { get => closed; set => SetClosed(value); }
         public void SetClosed(bool value) { RecordChange(); closed = value; }
         public double Elevation { get => elevation; set { RecordChange(); elevation = value; } }
         [AutodeskHost.HostTransient] public int NumberOfVertices => vertices.Count;

@@ -21,6 +21,7 @@ namespace Autodesk.AutoCAD.Geometry
         public static Vector2d operator -(Vector2d a, Vector2d b) => new Vector2d(a.X - b.X, a.Y - b.Y);
         public static Vector2d operator *(Vector2d a, double f) => new Vector2d(a.X * f, a.Y * f);
         public static Vector2d operator *(double f, Vector2d a) => new Vector2d(a.X * f, a.Y * f);
+        public static Vector2d operator /(Vector2d a, double f) => new Vector2d(a.X / f, a.Y / f);
         public static bool operator ==(Vector2d a, Vector2d b) => a.Equals(b);
         public static bool operator !=(Vector2d a, Vector2d b) => !a.Equals(b);
 
