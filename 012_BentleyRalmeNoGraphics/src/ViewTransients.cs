@@ -3,43 +3,6 @@ using Bentley.GeometryNET;
 namespace Bentley.RalmeNo.Graphics
     {
     /// <summary>
-    /// An interface to access information about line, fill, text symbology for viewport graphic
-    /// </summary>
-    public interface ISymbology
-        {
-        /// <summary>
-        /// color override (non-resolved)
-        /// </summary>
-        uint Color { get; set; }
-
-        /// <summary>
-        /// Line weight override (non-resolved)
-        /// </summary>
-        uint LineWeight { get; set; }
-
-        /// <summary>
-        /// Linestyle override (non-resolved)
-        /// </summary>
-        int LineStyle { get; set; }
-        }
-
-    /// <summary>
-    /// An interface to access level information for viewport graphic
-    /// </summary>
-    public interface ILevelSymbology
-        {
-        /// <summary>
-        /// Level associated with the element being processed
-        /// </summary>
-        string Level { get; set; }
-
-        /// <summary>
-        /// Level symbology override (non-resolved)
-        /// </summary>
-        ISymbology Symbology { get; set; }
-        }
-
-    /// <summary>
     /// An interface to access color information for viewport graphic
     /// </summary>
     public interface IElemDisplayParams

@@ -100,5 +100,11 @@ namespace Bentley.GeometryNET
                 throw new System.NotSupportedException("Transforming an arc is the host geometry kernel, which the stand-in does not rebuild.");
             return new CurvePrimitive(points.Select(point => transform.Multiply(point)).ToList(), null);
         }
+
+        public bool GetStartEnd(out DPoint3d start, out DPoint3d end)
+        {
+            bool ok = FractionToPoint(0, out start);
+            return FractionToPoint(1, out end) && ok;
+        }
     }
 }

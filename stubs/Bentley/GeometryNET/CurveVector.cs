@@ -4,8 +4,27 @@ using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
 {
-    public class CurveVector : List<CurvePrimitive>, CurveVectorIList
+    public class CurveVector : List<CurvePrimitive>, CurveVectorIList, System.IDisposable
     {
+        public CurveVector()
+        {
+        }
+
+        public CurveVector(BoundaryType boundaryType)
+        {
+            m_boundaryType = boundaryType;
+        }
+
+        public void Dispose()
+        {
+        }
+
+        /// <summary>The pieces of this chain inside the region: the host's region-splitting kernel, not rebuilt (refuses).</summary>
+        public bool AppendSplitCurvesByRegion(CurveVector region, CurveVector insideCollector, CurveVector outsideCollector, CurveVector onCollector)
+        {
+            throw new System.NotSupportedException("the host's curve-region splitting kernel is not rebuilt");
+        }
+
         /// <summary>Where a point lies against a closed region.</summary>
         public enum InOutClassification
         {
@@ -42,6 +61,7 @@ namespace Bentley.GeometryNET
             Inner = 3,
             ParityRegion = 4,
             UnionRegion = 5,
+            Closed = Outer,
         }
 
         public BoundaryType GetBoundaryType()

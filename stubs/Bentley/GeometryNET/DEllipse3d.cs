@@ -83,5 +83,13 @@ namespace Bentley.GeometryNET
             }
             return Math.Abs(sum * h / 3);
         }
+
+        /// <summary>A full ellipse in plan about (cx, cy): its 0-degree vector (ux, uy) and its 90-degree vector (vx, vy).</summary>
+        public DEllipse3d(double cx, double cy, double ux, double uy, double vx, double vy)
+            : this(new DPoint3d(cx, cy, 0), new DVector3d(ux, uy, 0), new DVector3d(vx, vy, 0), Angle.FromRadians(0), Angle.FromRadians(2 * Math.PI)) { }
+
+        /// <summary>A full ellipse about the centre on the two vectors.</summary>
+        public DEllipse3d(DPoint3d center, DVector3d vector0, DVector3d vector90)
+            : this(center, vector0, vector90, Angle.FromRadians(0), Angle.FromRadians(2 * Math.PI)) { }
     }
 }

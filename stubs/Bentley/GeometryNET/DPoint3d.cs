@@ -75,5 +75,11 @@ namespace Bentley.GeometryNET
         }
 
         public static readonly DPoint3d UnitZ = new DPoint3d(0, 0, 1);
+
+        /// <summary>The point at that distance from the origin in the direction of the angle in plan.</summary>
+        public static DPoint3d Polar(double radius, Angle angle)
+        {
+            return new DPoint3d(radius * System.Math.Cos(angle.Radians), radius * System.Math.Sin(angle.Radians), 0);
+        }
     }
 }

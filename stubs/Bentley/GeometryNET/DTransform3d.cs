@@ -55,5 +55,26 @@ namespace Bentley.GeometryNET
             inverse.Tz = -(inverse.M20 * Tx + inverse.M21 * Ty + inverse.M22 * Tz);
             return true;
         }
+
+        /// <summary>The matrix applied about the fixed point (which stays where it is).</summary>
+        public static DTransform3d FromMatrixAndFixedPoint(DMatrix3d matrix, DPoint3d fixedPoint)
+        {
+            DTransform3d t = new DTransform3d
+            {
+                M00 = matrix.XX, M01 = matrix.XY, M02 = matrix.XZ,
+                M10 = matrix.YX, M11 = matrix.YY, M12 = matrix.YZ,
+                M20 = matrix.ZX, M21 = matrix.ZY, M22 = matrix.ZZ,
+            };
+            DPoint3d moved = t.Multiply(fixedPoint);
+            t.Tx = fixedPoint.X - moved.X;
+            t.Ty = fixedPoint.Y - moved.Y;
+            t.Tz = fixedPoint.Z - moved.Z;
+            return t;
+        }
+
+        public void Multiply(out DPoint3d result, DPoint3d point)
+        {
+            result = Multiply(point);
+        }
     }
 }

@@ -66,5 +66,11 @@ namespace Bentley.GeometryNET
         {
             return new DVector3d(Y * other.Z - Z * other.Y, Z * other.X - X * other.Z, X * other.Y - Y * other.X);
         }
+
+        /// <summary>True when each component differs from the other's by no more than the tolerance.</summary>
+        public bool IsWithinTolerance(DVector3d other, double tolerance)
+        {
+            return System.Math.Abs(X - other.X) <= tolerance && System.Math.Abs(Y - other.Y) <= tolerance && System.Math.Abs(Z - other.Z) <= tolerance;
+        }
     }
 }

@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// This is a utility class that helps with composing ConstraintElement objects. 
     /// </summary>
-    public sealed unsafe class ConstraintElementConstructor
+    public sealed unsafe partial class ConstraintElementConstructor
         {
         private ConstraintElementConstructor()
             {

@@ -39,6 +39,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     {
         Increment = 0,              // By increment.
         EqualDistance = 1,          // By equal distance.
+        ByChord = 2,                // By chord length.
     }
 
     /// <summary>

@@ -165,7 +165,19 @@ namespace Bentley.ECObjects.UI
         /// <summary>A named editor kind for a property (the pane shows every kind as text).</summary>
         public static IECInstance CreateExtendedType(string name)
         {
-            return CreateAttribute("ExtendedType", Pair("Name", name));
+            return CreateAttribute("ExtendedType", Pair("Name", name), Pair("TypeConverter", null), Pair("WinFormUIEditor", null));
+        }
+
+        /// <summary>Names the type converter of an extended type (kept on its attribute).</summary>
+        public static void SetExtendedTypeTypeConverter(IECInstance extendedType, Type converterType)
+        {
+            extendedType.GetPropertyValue("TypeConverter").StringValue = converterType.AssemblyQualifiedName;
+        }
+
+        /// <summary>Names the WinForms editor of an extended type (kept on its attribute).</summary>
+        public static void SetExtendedTypeWinFormUIEditor(IECInstance extendedType, Type editorType)
+        {
+            extendedType.GetPropertyValue("WinFormUIEditor").StringValue = editorType.AssemblyQualifiedName;
         }
 
         public static void SetExtendedType(IECProperty property, IECInstance extendedType)
