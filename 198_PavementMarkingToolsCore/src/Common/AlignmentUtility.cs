@@ -1,3 +1,4 @@
+extern alias PlaceBlockGroupCore;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Runtime;
@@ -125,7 +126,7 @@ namespace Common
     {
       SortedDictionary<string, Alignment> alignments = new SortedDictionary<string, Alignment>();
       if (includeEmptyName) alignments.Add("", null);
-      using (new WaitCursor(false, false))
+      using (new PlaceBlockGroupCore::Common.WaitCursor(false, false))
       using (Transaction tr = Database.TransactionManager.StartTransaction())
       {
         ObjectIdCollection alignmentIds = Database.GetCivilAlignmentIds();
@@ -294,7 +295,7 @@ namespace Common
           {
             // string that gets set from the promptForEntity function
             string entityMessage = "Select an alignment";
-            SelectedEntity selectedEntity = PromptForEntityEndingEventHandler.GetEntity(doc, tr, entityMessage);
+            var selectedEntity = PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.GetEntity(doc, tr, entityMessage);
 
             if (selectedEntity == null)
             {

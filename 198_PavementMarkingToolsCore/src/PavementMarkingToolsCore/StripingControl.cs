@@ -1,3 +1,4 @@
+extern alias PlaceBlockGroupCore;
 using System;
 using System.Linq;
 using System.Collections.Generic;
@@ -887,7 +888,7 @@ namespace PavementMarkingToolsCore
             using (Transaction trans = Active.Database.TransactionManager.StartTransaction())
             {
                 //The objective of this method is to zero in on a given entity but if the entity is invalid during the PromptForSelection then this will a contain a null object.
-                var selectedStripeSection = PromptForEntityEndingEventHandler.GetEntity(Active.Document, trans, "Select a stripe.");
+                var selectedStripeSection = PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.GetEntity(Active.Document, trans, "Select a stripe.");
                 //If for some reason that is null then moving forward to what is now the else statement
                 if (selectedStripeSection == null)
                 {

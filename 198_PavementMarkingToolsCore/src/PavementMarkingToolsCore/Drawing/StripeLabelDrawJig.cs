@@ -1,3 +1,4 @@
+extern alias PlaceBlockGroupCore;
 using System;
 using System.Linq;
 using System.Windows;
@@ -186,7 +187,7 @@ namespace PavementMarkingToolsCore.Drawing
 				using (Transaction tr = db.TransactionManager.StartTransaction())
 				{
                     // The pick is done within this transaction, so SelectedObject is opened by tr.
-                    SelectedEntity se = PromptForEntityEndingEventHandler.GetEntity(doc,tr,"Select a stripe.");
+                    var se = PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.GetEntity(doc,tr,"Select a stripe.");
                     if (se == null)
                     {
                         Active.InfoMessage("No entity selected, or selected entity could not be processed.");
@@ -208,7 +209,7 @@ namespace PavementMarkingToolsCore.Drawing
 					curve.Highlight();
 					// The leader starts at the point on the stripe nearest to where the user
 					// picked, not at the raw pick point.
-					Point3d p = curve.GetClosestPointTo(Drawing.PromptForEntityEndingEventHandler.PickedPoint, false);
+					Point3d p = curve.GetClosestPointTo(PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.PickedPoint, false);
 
                     // This defaults to the drawing's current text style with size 0 when the
                     // setting does not resolve to a style.

@@ -1,3 +1,4 @@
+extern alias PlaceBlockGroupCore;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
@@ -554,7 +555,7 @@ namespace PavementMarkingToolsCore.Drawing
                     {
                         // Select centerline model element
                         string message = "Select an alignment";
-                        SelectedEntity se = PromptForEntityEndingEventHandler.GetEntity(doc, tr, message);
+                        var se = PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.GetEntity(doc, tr, message);
                         if (se == null)
                         {
                             Active.InfoMessage("No entity selected, or selected entity could not be processed.");
@@ -621,7 +622,7 @@ namespace PavementMarkingToolsCore.Drawing
                         // Select centerline model element
 
                         string message = "Select an object";
-                        SelectedEntity se = PromptForEntityEndingEventHandler.GetEntity(doc, tr, message);
+                        var se = PlaceBlockGroupCore::Common.PromptForEntityEndingEventHandler.GetEntity(doc, tr, message);
                         if (se == null)
                         {
                             Active.InfoMessage("No entity selected, or selected entity could not be processed.");
