@@ -146,7 +146,7 @@ namespace PELTELIN.ClearELS
 
             while (Elements.MoveNext())
             {
-                Element element = Elements.Current;
+                Element element = (Element)Elements.Current;
                 // Each element is rewritten individually so its new level is saved.
                 element.Level = oTmpLevel; 
                 element.Redraw();

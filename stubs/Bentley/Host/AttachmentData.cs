@@ -17,6 +17,11 @@ namespace Bentley.Host
         public DesignData Design { get; set; }
         public bool ElementsVisible { get; set; } = true;
         public bool DisplayFlag { get; set; } = true;
+        public Bentley.Interop.MicroStationDGN.Point3d MasterOrigin { get; set; }
+        public Bentley.Interop.MicroStationDGN.Point3d ReferenceOrigin { get; set; }
+        public bool TrueScale { get; set; } = true;
+        /// <summary>The attachment's other settings by name (absent ones have their default).</summary>
+        public Dictionary<string, object> Settings { get; } = new Dictionary<string, object>();
 
         /// <summary>The attachments of a model, in the order they were made.</summary>
         public static List<AttachmentData> Of(ModelData model)

@@ -10,6 +10,7 @@ namespace Bentley.MicroStation
         public delegate void ReloadEventHandler(AddIn sender, ReloadEventArgs eventArgs);
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
         public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
+        public delegate void UnloadingEventHandler(AddIn sender, UnloadingEventArgs eventArgs);
 
         /// <summary>A load of the add-in while it is loaded: the new load's command line (when the host hands it on).</summary>
         public class ReloadEventArgs : EventArgs
@@ -36,6 +37,8 @@ namespace Bentley.MicroStation
         public event ReloadEventHandler ReloadEvent;
         public event UnloadedEventHandler UnloadedEvent;
         public event NewDesignFileEventHandler NewDesignFileEvent;
+        /// <summary>Raised when the add-in is asked to unload, before OnUnloading.</summary>
+        public event UnloadingEventHandler UnloadingEvent;
 
         /// <summary>Raises the design file event on every loaded add-in of this API (after a file opens as the active one).</summary>
         internal static void RaiseNewDesignFile()
@@ -63,7 +66,9 @@ namespace Bentley.MicroStation
 
         void IHostedAddIn.Unload()
         {
-            OnUnloading(new UnloadingEventArgs());
+            UnloadingEventArgs unloading = new UnloadingEventArgs();
+            UnloadingEvent?.Invoke(this, unloading);
+            OnUnloading(unloading);
             UnloadedEvent?.Invoke(this, new UnloadedEventArgs());
         }
     }

@@ -49,10 +49,21 @@ namespace Bentley.Host.Com
                 Description = Description ?? string.Empty,
                 Design = design,
                 DisplayFlag = DisplayImmediately,
+                MasterOrigin = MasterOrigin,
+                ReferenceOrigin = ReferenceOrigin,
+                TrueScale = TrueScale,
             };
             List.Add(attachment);
             HostRuntime.Print("Reference attached: " + attachment.Path + " as " + attachment.LogicalName);
             return new AttachmentObject(attachment);
+        }
+
+        public Attachment AddCoincident1(string FileSpecification, string ModelName, string LogicalName, string Description, MsdAddAttachmentFlags Flags)
+        {
+            Point3d zero = new Point3d();
+            Attachment attachment = Add(FileSpecification, ModelName, LogicalName, Description, ref zero, ref zero, true,
+                (Flags & MsdAddAttachmentFlags.msdAddAttachmentElementsVisible) != 0);
+            return attachment;
         }
 
         public void Remove(object AttachmentSpecifier)

@@ -5,9 +5,13 @@ namespace Bentley.Host.Com
 {
     internal sealed class LevelObject : Level
     {
-        internal LevelObject(LevelData data)
+        private readonly DesignData design;
+
+        /// <summary>A level of the design file (the active file when none is given).</summary>
+        internal LevelObject(LevelData data, DesignData design = null)
         {
             Data = data;
+            this.design = design;
         }
 
         internal LevelData Data { get; }
@@ -31,6 +35,21 @@ namespace Bentley.Host.Com
         public void set_IsDisplayedInView(View View, bool Value)
         {
             LevelDisplay.SetDisplayed(Data, View.Index, Value);
+        }
+
+        public bool IsInUse
+        {
+            get
+            {
+                DesignData file = design ?? HostRuntime.ActiveDesign;
+                return file != null && System.Linq.Enumerable.Contains(file.UsedLevels(), Data);
+            }
+        }
+
+        /// <summary>The stand-in has no display setting beyond the level's own per-view display.</summary>
+        public bool get_IsEffectivelyDisplayedInView(View View)
+        {
+            return get_IsDisplayedInView(View);
         }
     }
 }

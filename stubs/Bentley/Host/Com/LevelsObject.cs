@@ -28,13 +28,22 @@ namespace Bentley.Host.Com
 
         public System.Collections.IEnumerator GetEnumerator()
         {
-            return design.Levels.Select(l => (Level)new LevelObject(l)).GetEnumerator();
+            return design.Levels.Select(l => (Level)new LevelObject(l, design)).GetEnumerator();
         }
 
         public Level Find(string NameOrCode, Level LevelAfter = null)
         {
             LevelData level = design.FindLevel(NameOrCode) ?? design.Levels.Find(l => l.Id.ToString() == NameOrCode);
-            return level == null ? null : new LevelObject(level);
+            return level == null ? null : new LevelObject(level, design);
+        }
+
+        public int Count
+        {
+            get { return design.Levels.Count; }
+        }
+
+        public void Rewrite()
+        {
         }
     }
 }

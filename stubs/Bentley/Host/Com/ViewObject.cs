@@ -35,6 +35,12 @@ namespace Bentley.Host.Com
             set { State.Extents = new Bentley.GeometryNET.DPoint3d(value.X, value.Y, value.Z); }
         }
 
+        public bool IsOpen
+        {
+            get { return State.On; }
+            set { State.On = value; }
+        }
+
         /// <summary>The stand-in draws nothing; the view shows its area as it is.</summary>
         public void Redraw()
         {

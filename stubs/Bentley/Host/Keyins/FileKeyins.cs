@@ -66,7 +66,7 @@ namespace Bentley.Host.Keyins
             HostRuntime.Print("File property " + words[0] + " = " + value);
         }
 
-        private static void Save(DesignData design)
+        internal static void Save(DesignData design)
         {
             design.RevisionCount++;
             design.DateLastSaved = DateTime.Now;

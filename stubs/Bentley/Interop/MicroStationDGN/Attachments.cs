@@ -38,5 +38,8 @@ namespace Bentley.Interop.MicroStationDGN
 
 		/// <summary>Attaches the model of the design file under the logical name (the origins are not used by the stand-in).</summary>
 		Attachment Add(string FileSpecification, string ModelName, string LogicalName, string Description, ref Point3d MasterOrigin, ref Point3d ReferenceOrigin, bool TrueScale = true, bool DisplayImmediately = true);
+
+		/// <summary>Attaches the model of the design file coincident (both origins zero), shown unless the flags leave ElementsVisible out.</summary>
+		Attachment AddCoincident1(string FileSpecification, string ModelName, string LogicalName, string Description, MsdAddAttachmentFlags Flags);
 	}
 }

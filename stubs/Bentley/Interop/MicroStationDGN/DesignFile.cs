@@ -154,6 +154,25 @@ namespace Bentley.Interop.MicroStationDGN
             get { return Models; }
         }
 
+        /// <summary>A new level of that name; an ArgumentException when the file has one.</summary>
+        public Level AddNewLevel(string LevelName)
+        {
+            if (Data.FindLevel(LevelName) != null)
+                throw new ArgumentException("Level " + LevelName + " already exists");
+            return new Bentley.Host.Com.LevelObject(Data.AddLevel(LevelName), Data);
+        }
+
+        /// <summary>Removes the level; an InvalidOperationException when an element is on it.</summary>
+        public void DeleteLevel(Level Level)
+        {
+            LevelData level = Data.FindLevel(Level.Name);
+            if (level == null)
+                return;
+            if (System.Linq.Enumerable.Contains(Data.UsedLevels(), level))
+                throw new InvalidOperationException("Level " + level.Name + " is in use");
+            Data.Levels.Remove(level);
+        }
+
         /// <summary>Writes the file to its path in the stand-in's format.</summary>
         public void Save()
         {

@@ -1,5 +1,5 @@
-// Stand-in for the host's COM scan criteria (Bentley.Interop.MicroStationDGN.ElementScanCriteria): which element types a
-// model scan returns. Every element of the stand-in is visible and drawn, so IncludeOnlyVisible and ExcludeNonGraphical
+// Stand-in for the host's COM scan criteria (Bentley.Interop.MicroStationDGN.ElementScanCriteria): which element types
+// and levels a model scan returns. Every element of the stand-in is visible and drawn, so IncludeOnlyVisible and ExcludeNonGraphical
 // leave all of them in.
 using System.Collections.Generic;
 using Bentley.Host.Com;
@@ -9,6 +9,23 @@ namespace Bentley.Interop.MicroStationDGN
     public class ElementScanCriteria
     {
         private HashSet<string> types;
+        private HashSet<string> levels;
+
+        public void ExcludeAllLevels()
+        {
+            levels = new HashSet<string>(System.StringComparer.OrdinalIgnoreCase);
+        }
+
+        public void IncludeLevel(Level Level)
+        {
+            if (levels != null)
+                levels.Add(Level.Name);
+        }
+
+        internal bool AcceptsLevel(string level)
+        {
+            return levels == null || levels.Contains(level);
+        }
 
         public void ExcludeAllTypes()
         {

@@ -14,3 +14,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("CONNECTQCInspector")]
 [assembly: InternalsVisibleTo("DalvoLor")]
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
+[assembly: InternalsVisibleTo("PELTELIN.ClearELS")]

@@ -10,5 +10,11 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         public string KeyName { get; }
+
+        /// <summary>The system's name (its key name).</summary>
+        public string Name
+        {
+            get { return KeyName; }
+        }
     }
 }

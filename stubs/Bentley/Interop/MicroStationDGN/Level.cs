@@ -11,5 +11,11 @@ namespace Bentley.Interop.MicroStationDGN
         bool get_IsDisplayedInView(View View);
 
         void set_IsDisplayedInView(View View, bool Value);
+
+        /// <summary>Whether an element of its file is on the level.</summary>
+        bool IsInUse { get; }
+
+        /// <summary>Whether the level shows in the view, all display settings taken together.</summary>
+        bool get_IsEffectivelyDisplayedInView(View View);
     }
 }

@@ -140,7 +140,7 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>The model's elements that the criteria accept, in model order.</summary>
         public ElementEnumerator Scan(ElementScanCriteria ScanCriteria = null)
         {
-            return new ElementEnumerator(Data.Elements.Where(e => ScanCriteria == null || ScanCriteria.Accepts(e.Type))
+            return new ElementEnumerator(Data.Elements.Where(e => ScanCriteria == null || (ScanCriteria.Accepts(e.Type) && ScanCriteria.AcceptsLevel(e.Level)))
                 .Select(Bentley.Host.Com.ElementObject.From).ToList());
         }
 

@@ -8,5 +8,7 @@ namespace Bentley.Interop.MicroStationDGN
         Point3d Origin { get; set; }
         Point3d Extents { get; set; }
         void Redraw();
+        /// <summary>Whether the view window is open (on).</summary>
+        bool IsOpen { get; set; }
     }
 }

@@ -1,0 +1,7 @@
+// Stand-in for the host's COM enumeration Bentley.Interop.MicroStationDGN.MsdNestOverrides (values named by the parts that use it).
+namespace Bentley.Interop.MicroStationDGN
+{
+    public enum MsdNestOverrides
+    {
+    }
+}
