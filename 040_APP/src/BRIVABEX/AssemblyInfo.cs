@@ -6,3 +6,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.Adhocs")]
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
 [assembly: InternalsVisibleTo("RefTools.net")]
+[assembly: InternalsVisibleTo("Peltelin.Landscape.net")]

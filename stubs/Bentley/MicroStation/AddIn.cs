@@ -26,7 +26,7 @@ namespace Bentley.MicroStation
         /// <summary>The add-in's answer to an unload request (Ok unless it sets Cancel; ExitImmediately unloads as Ok does).</summary>
         public class UnloadingEventArgs : EventArgs
         {
-            public enum Response { Ok = 0, Cancel = 1, ExitImmediately = 2 }
+            public enum Response { Ok = 0, Cancel = 1, ExitImmediately = 2, Unload = Ok }
 
             public Response ResponseCode { get; set; }
         }

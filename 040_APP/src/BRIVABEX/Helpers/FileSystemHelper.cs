@@ -140,5 +140,28 @@ namespace BRIVABEX.Helpers
 	
 
 
+		
+		/// <summary>
+		/// The project folder of a path (075 calls it): the first folder, from the path's own up, that holds a
+		/// sub folder named marker; the path itself, unchanged, when none does.
+		/// </summary>
+		internal static string GetProjectRoot(string path, string marker)
+			{
+			try
+				{
+				DirectoryInfo folder = Directory.Exists(path) ? new DirectoryInfo(path) : new FileInfo(path).Directory;
+				for (; folder != null; folder = folder.Parent)
+					{
+					if (Directory.Exists(Path.Combine(folder.FullName, marker)))
+						{
+						return folder.FullName;
+						}
+					}
+				}
+			catch
+				{
+				}
+			return path;
+			}
 		}
 	}

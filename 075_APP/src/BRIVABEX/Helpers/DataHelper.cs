@@ -3,14 +3,9 @@ using System.Data;
 
 namespace BRIVABEX.Helpers
 {
-	internal class DataHelper
+	internal static class DataHelper
 	{
-		internal DataHelper()
-		{
-
-		}
-
-		internal static void AddNewDataColumn(System.Data.DataTable dt, string name, string datatype)
+		internal static void AddNewDataColumn(this System.Data.DataTable dt, string name, string datatype)
 		{
 			System.Data.DataColumn dc = new System.Data.DataColumn();
 			// datatype must be a type name Type.GetType resolves, such as "System.Int32".

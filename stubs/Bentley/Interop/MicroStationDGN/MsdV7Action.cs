@@ -14,8 +14,14 @@ namespace Bentley.Interop.MicroStationDGN
 		AskUser,
 		UpgradeToV8,
 		/// <summary>
-		/// Workmode is pinned to 3, so the value 2 is skipped; the numbers must match what the
-		/// program expects, so none may be renumbered or reordered.
+		/// Open read-only (075_APP opens other design files so).
+		/// </summary>
+		ReadOnly = 2,
+		/// <summary>The same action under the prefixed name 075 uses.</summary>
+		msdV7ActionReadOnly = ReadOnly,
+		/// <summary>
+		/// Workmode is pinned to 3; the numbers must match what the program expects, so none may be
+		/// renumbered or reordered.
 		/// </summary>
 		Workmode = 3,
 		/// <summary>The same action under the prefixed name 210 uses.</summary>

@@ -7,7 +7,6 @@ using System.Xml;
 using Bentley.Interop.MicroStationDGN;
 
 using BRIVABEX.Helpers;
-using CM.Windows.Forms;
 
 namespace APP.Landscape.Forms
 {
@@ -36,7 +35,7 @@ namespace APP.Landscape.Forms
 		// Required designer variable.
 		private System.ComponentModel.Container components = null;
 
-		internal ToolSettingsForm(APP.Landscape.Application app)
+		internal ToolSettingsForm(APP.Application app)
 		{
 			App = app;
 

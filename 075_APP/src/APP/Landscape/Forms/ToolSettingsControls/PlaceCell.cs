@@ -6,7 +6,6 @@ using System.Reflection;
 using System.Windows.Forms;
 using System.Xml.XPath;
 using Bentley.MicroStation.WinForms;
-using Bentley.MicroStation.WinForms.Adapter;
 using BD = Bentley.Interop.MicroStationDGN;
 
 

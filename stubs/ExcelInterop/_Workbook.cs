@@ -1,0 +1,9 @@
+// Stand-in for the spreadsheet program's COM interface _Workbook (Microsoft.Office.Interop.Excel).
+namespace Microsoft.Office.Interop.Excel
+{
+    public interface _Workbook
+    {
+        Sheets Sheets { get; }
+        string FullName { get; }
+    }
+}

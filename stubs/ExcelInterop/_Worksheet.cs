@@ -1,0 +1,11 @@
+// Stand-in for the spreadsheet program's COM interface _Worksheet (Microsoft.Office.Interop.Excel).
+namespace Microsoft.Office.Interop.Excel
+{
+    public interface _Worksheet
+    {
+        string Name { get; set; }
+        Range Cells { get; }
+        void Activate();
+        void Copy(object Before, object After);
+    }
+}
