@@ -4,5 +4,7 @@ namespace Bentley.Cif.LinearGeometry
 {
     public struct BcCant
     {
+        // The native enumeration of the axis a cant rotates about (values passed through as the engine gives them).
+        public enum RotateAbout : int { }
     }
 }

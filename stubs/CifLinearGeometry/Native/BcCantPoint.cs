@@ -4,5 +4,7 @@ namespace Bentley.Cif.LinearGeometry
 {
     public struct BcCantPoint
     {
+        // The native enumeration of the transition kind of a cant point (values passed through as the engine gives them).
+        public enum TransitionType : int { }
     }
 }

@@ -1,3 +1,5 @@
+using DistanceDefinitionMethod = Bentley.RalmeNo.GeometryModel.SDK.DistanceDefinition.DistanceDefinitionMethod;
+
 namespace Bentley.RalmeNo.GeometryModel.SDK
     {
     /// <summary>This is a class to specify distance along the horizontal for a corridor element.</summary>

@@ -5,6 +5,10 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 {
 	public abstract class ModelEntity : ConsensusItem
 	{
+		protected unsafe ModelEntity(Cif.SDK.ConsensusItem* native) : base(native)
+		{
+		}
+
 		public unsafe DgnPlatformNET.Elements.Element Element
 		{
 			get

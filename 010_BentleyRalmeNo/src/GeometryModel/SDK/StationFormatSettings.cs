@@ -3,7 +3,7 @@ using System;
 
 namespace Bentley.RalmeNo.GeometryModel.SDK
 {
-public class StationFormatSettings : Bentley.RalmeNo.Formatting.IStationFormatSettings, System.IDisposable
+public partial class StationFormatSettings : Bentley.RalmeNo.Formatting.IStationFormatSettings, System.IDisposable
 {
     /// <summary>
     /// Owned native block, freed only through DeleteNative. The double read by DefaultUnitsToMeters

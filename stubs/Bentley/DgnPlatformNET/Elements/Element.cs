@@ -75,6 +75,15 @@ namespace Bentley.DgnPlatformNET.Elements
             return StatusInt.Success;
         }
 
+        /// <summary>The element a native element reference (a handle to the stand-in's element data, as native code holds
+        /// it) stands for; the model reference is the element's own model here.</summary>
+        public static Element GetFromElementRefAndModelRef(IntPtr elementRef, IntPtr modelRef)
+        {
+            if (elementRef == IntPtr.Zero)
+                return null;
+            return FromData((ElementData)System.Runtime.InteropServices.GCHandle.FromIntPtr(elementRef).Target);
+        }
+
         internal static Element FromData(ElementData data)
         {
             Type type = typeof(Element).Assembly.GetType(typeof(Element).Namespace + "." + data.Type + "Element");

@@ -1,0 +1,15 @@
+namespace Bentley.RalmeNo.GeometryModel.SDK
+{
+    /// <summary>
+    /// Side and kind of an end condition exception.
+    /// </summary>
+    public enum EndConditionExceptionsMode
+    {
+        OverrideLeft = 0,
+        OverrideRight = 1,
+        TransitionLeft = 2,
+        TransitionRight = 3,
+        BackboneOnlyLeftSide = 4,
+        BackboneOnlyRightSide = 5,
+    }
+}

@@ -1,0 +1,28 @@
+// The natives the generator halves of the facade call (Generators.cs), declared without bodies like the rest of Module1
+// (those of StationFormatSettings.Native.cs and CivilSDK.cs are in Module1.Natives.cs).
+using System.Runtime.CompilerServices;
+using System.Security;
+
+internal partial class Module1
+{
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.AlignmentAdaptor* GeometricModel_GetAlignments(global::Bentley.Cif.GeometryModel.SDK.GeometricModel* model);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.AlignmentAdaptor* GeometricModel_GetNamedAlignments(global::Bentley.Cif.GeometryModel.SDK.GeometricModel* model);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.NativeCantCollection* GeometricModel_GetCants(global::Bentley.Cif.GeometryModel.SDK.GeometricModel* model);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.NativeCantCollection* Alignment_GetCants(global::Bentley.Cif.GeometryModel.SDK.Alignment* alignment);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.RalmeNo.GeometryModel.SDK.XSCutPoint[] Alignment_GetXSCutPoints(global::Bentley.Cif.GeometryModel.SDK.Alignment* alignment, System.IntPtr modelRef, double distAlong, double leftWidth, double rightWidth, double leftOffset, int whichFeatures, string[] namedSecondaryAlignments);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.NativeCantCollection* Cant_GetProjectedCants(global::Bentley.Cif.GeometryModel.SDK.Cant* cant);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe global::Bentley.Cif.SDK.NativeCantStationPointCollection* Cant_GetStationPoints(global::Bentley.Cif.GeometryModel.SDK.Cant* cant);
+}

@@ -1,0 +1,8 @@
+// Stand-in for the host namespace Bentley.ECObjects.MixedMode.SchemaAccess, which 010 (the civil SDK facade) imports but whose members it does
+// not call: only the namespace is stood in for.
+namespace Bentley.ECObjects.MixedMode.SchemaAccess
+{
+    internal static class NamespaceHolder
+    {
+    }
+}

@@ -1,0 +1,8 @@
+// Stand-in for the civil engine's namespace Bentley.RalmeNo.Geometry.SDK, which the SDK facade (010) imports but whose members it
+// does not call: only the namespace is stood in for.
+namespace Bentley.RalmeNo.Geometry.SDK
+{
+    internal static class NamespaceHolder
+    {
+    }
+}
