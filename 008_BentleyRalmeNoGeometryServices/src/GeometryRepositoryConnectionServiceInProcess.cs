@@ -373,6 +373,35 @@ namespace Bentley.RalmeNo.Geometry.Services
         }
 
         /// <summary>
+        /// Opens the given file with the first provider (in the order the extended parameters' filter gives) whose
+        /// plug-in lists the file's extension; null when none does.
+        /// </summary>
+        /// <param name="location">The file or network location.</param>
+        /// <param name="extendedParameters">
+        /// Extended parameters used to operate the method
+        /// </param>
+        public override GeometryRepositoryConnection Open(string location, IExtendedParameters extendedParameters)
+        {
+            if (location == null)
+                throw Bentley.Exceptions.ThrowingPolicy.Apply(new ArgumentNullException("location"));
+
+            string extension = System.IO.Path.GetExtension(location);
+            foreach (string pluginID in FilterProviderCollection(extendedParameters))
+            {
+                GeometryRepositoryConnectionProvider provider = GetProviderInstance(pluginID);
+                IDictionary<string, string> extensions = provider == null ? null : provider.GeometryIdentifier.ExtensionInfo;
+                if (extensions == null)
+                    continue;
+                foreach (string known in extensions.Keys)
+                {
+                    if (string.Equals(known.TrimStart('*'), extension, StringComparison.OrdinalIgnoreCase))
+                        return Open(pluginID, location, extendedParameters);
+                }
+            }
+            return null;
+        }
+
+        /// <summary>
         /// Opens the given file with the specified plugin.
         /// </summary>
         /// <param name="pluginID">The ID of the ECPlugin whose provider we should use to open the file.</param>

@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.Geometry.Services
         /// The base name must equal the embedded resource name in this assembly. If it does not,
         /// GetString throws MissingManifestResourceException instead of returning null.
         /// </summary>
-        private static ResourceManager s_resourceManager = new ResourceManager(
+        private static System.Resources.ResourceManager s_resourceManager = new System.Resources.ResourceManager(
             resourceName,
             typeof(Resources).Assembly);
 

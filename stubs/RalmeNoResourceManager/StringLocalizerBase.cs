@@ -6,7 +6,7 @@ using System.Resources;
 
 namespace Bentley.RalmeNo.ResourceManager
 {
-    public abstract class StringLocalizerBase
+    public abstract class StringLocalizerBase : IStringLocalizer
     {
         private readonly System.Resources.ResourceManager resources;
 

@@ -1,0 +1,10 @@
+// Stand-in for the host's write side of a named-value store (Bentley.Collections.IAddAndSetNamedValues<T>).
+namespace Bentley.Collections
+{
+    public interface IAddAndSetNamedValues<T>
+    {
+        /// <summary>Adds the value under the name, replacing any value it had.</summary>
+        void Add(string name, T value);
+        T this[string name] { set; }
+    }
+}

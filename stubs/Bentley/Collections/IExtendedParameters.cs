@@ -1,0 +1,8 @@
+// Stand-in for the host's extended parameters of a service call (Bentley.Collections.IExtendedParameters): named values
+// a caller hands along (read through NamedValueAccessor).
+namespace Bentley.Collections
+{
+    public interface IExtendedParameters : IExtendable
+    {
+    }
+}

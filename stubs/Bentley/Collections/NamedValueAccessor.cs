@@ -1,0 +1,64 @@
+// Stand-in for the host's typed accessor of a named value (Bentley.Collections.NamedValueAccessor<TAccessor, TValue>):
+// the value of type TValue kept under the accessor class's full name in a named-value store or an extendable object.
+namespace Bentley.Collections
+{
+    public abstract class NamedValueAccessor<TAccessor, TValue>
+    {
+        public static string Name
+        {
+            get { return typeof(TAccessor).FullName; }
+        }
+
+        public static void SetIn(IAddAndSetNamedValues<object> values, TValue value)
+        {
+            values.Add(Name, value);
+        }
+
+        public static void SetIn(IExtendable extendable, TValue value)
+        {
+            SetIn(extendable.ExtendedDataValueSetter, value);
+        }
+
+        public static bool TryGetFrom(IReadAndRemoveNamedValues<object> values, out TValue value)
+        {
+            return values.TryGetValueAs(Name, out value);
+        }
+
+        public static bool TryGetFrom(IExtendable extendable, out TValue value)
+        {
+            return TryGetFrom(extendable.ExtendedData, out value);
+        }
+
+        public static TValue GetFrom(IReadAndRemoveNamedValues<object> values)
+        {
+            TValue value;
+            TryGetFrom(values, out value);
+            return value;
+        }
+
+        public static TValue GetFrom(IExtendable extendable)
+        {
+            return GetFrom(extendable.ExtendedData);
+        }
+
+        public static bool IsContainedIn(IReadAndRemoveNamedValues<object> values)
+        {
+            return values.ContainsKey(Name);
+        }
+
+        public static bool IsContainedIn(IExtendable extendable)
+        {
+            return IsContainedIn(extendable.ExtendedData);
+        }
+
+        public static bool RemoveFrom(IReadAndRemoveNamedValues<object> values)
+        {
+            return values.Remove(Name);
+        }
+
+        public static bool RemoveFrom(IExtendable extendable)
+        {
+            return RemoveFrom(extendable.ExtendedData);
+        }
+    }
+}
