@@ -1,4 +1,4 @@
-// The natives the generator halves of the facade call (Generators.cs), declared without bodies like the rest of Module1
+// The natives the generator halves of the facade call (Generators.cs, GeometryHelper.cs), declared without bodies like the rest of Module1
 // (those of StationFormatSettings.Native.cs and CivilSDK.cs are in Module1.Natives.cs).
 using System.Runtime.CompilerServices;
 using System.Security;
@@ -25,4 +25,11 @@ internal partial class Module1
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
     internal static extern unsafe global::Bentley.Cif.SDK.NativeCantStationPointCollection* Cant_GetStationPoints(global::Bentley.Cif.GeometryModel.SDK.Cant* cant);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe string GeometryHelper_GetStationFromDistanceAlong(global::Bentley.Cif.GeometryModel.SDK.Alignment* alignment, double distanceAlong);
+
+    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+    internal static extern unsafe double GeometryHelper_ProjectPointOnAlignment(global::Bentley.Cif.GeometryModel.SDK.Alignment* alignment, global::Bentley.GeometryNET.DPoint3d point);
 }
+

@@ -32,6 +32,21 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 
     public abstract partial class Alignment
     {
+        /// <summary>
+        /// The alignment of the connection's geometric models whose element is the given one, or null when the element
+        /// is no alignment there.
+        /// </summary>
+        public static Alignment CreateFromElement(Bentley.RalmeNo.SDK.ConsensusConnection connection, Bentley.DgnPlatformNET.Elements.Element element)
+        {
+            if (null == connection || null == element)
+                return null;
+            foreach (GeometricModel model in connection.GetAllGeometricModels())
+                foreach (Alignment alignment in model.Alignments)
+                    if (alignment.Element != null && alignment.Element.ElementId == element.ElementId)
+                        return alignment;
+            return null;
+        }
+
         internal unsafe Bentley.RalmeNo.SDK.CantCollectionBase _GetCants()
         {
             Bentley.RalmeNo.SDK.CantCollectionBase r = new CantAdaptor(Module1.Alignment_GetCants(GetNativeP()));
