@@ -11,8 +11,9 @@ using System.Xml;
 using System.Xml.Linq;
 
 using Properties = Dralelin.Properties;
+using Exception = System.Exception;
 
-namespace APP.PeltelinSigns 
+namespace SignsCommon
 {
     /// <summary>
     /// Checks whether the user's block library and panel paths still match the defaults under the
@@ -201,6 +202,9 @@ namespace APP.PeltelinSigns
 
             return list;
         }
+
+        /// <summary>The post cell names of the settings file (PostCellNames), as the toolboxes ask for them.</summary>
+        public static List<string> GetPostCellNamesFromXml() => new CheckCellFolderPaths().PostCellNames;
 
         /// <summary>
         /// Returns all the available pole cell names

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
 
-using AppErrors = Common.Errors;
 using logger = Common.LogUtility;
 
 using AcAp = Autodesk.AutoCAD.ApplicationServices.Core.Application;
@@ -10,7 +9,6 @@ using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.GraphicsInterface;
 using CivDb = Autodesk.Civil.DatabaseServices;
-using PlacementGuide;
 using Autodesk.AutoCAD.Runtime;
 using SignsCommon;
 

@@ -14,15 +14,13 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.AutoCAD.Interop;
 using System.Drawing;
 using System.Windows.Threading;
-using Cadmanage;
-using Cadmanage.Properties;
+using Dralelin.Properties;
 using Common;
 using SignsCommon;
 using System.Windows.Controls;
 using System.IO;
-using SignsApp;
 
-using SignsVersion = Cadmanage.Properties;
+using SignsVersion = Dralelin.Properties;
 
 namespace APP.PeltelinSigns
 {

@@ -13,7 +13,6 @@ using Autodesk.Civil;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.DatabaseServices.Styles;
 
-using Dralelin.Common;
 
 using Common;
 
@@ -24,7 +23,6 @@ using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 using Line = Autodesk.AutoCAD.DatabaseServices.Line;
 using Matrix3d = Autodesk.AutoCAD.Geometry.Matrix3d;
 using Polyline = Autodesk.AutoCAD.DatabaseServices.Polyline;
-using SmartRectangle = Dralelin.Common.SmartRectangle;
 
 namespace APP.PeltelinSigns
 {

@@ -8,7 +8,6 @@ using Autodesk.AutoCAD.Runtime;
 using CivDb = Autodesk.Civil.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 
-using PlacementGuide;
 using Common;
 using SignsCommon;
 using logger = Common.LogUtility;
@@ -96,7 +95,7 @@ namespace APP.PeltelinSigns
                     ObjectId alignId = ObjectId.Null;
                     // An alignment already linked to the assembly is reused; the user is asked to
                     // pick one only when none is found.
-                    alignId = PlacementGuide.PlacementGuide.GetAlignment(assemblyName);
+                    alignId = PlacementGuide.GetAlignment(assemblyName);
                     if (alignId.IsNull)
                     {
                         PromptEntityOptions peo = new PromptEntityOptions("Select alignment:");
@@ -176,7 +175,7 @@ namespace APP.PeltelinSigns
 
                 // The third argument is true for panels and false for posts. The last argument is
                 // the user setting for updating the angle during an alignment update.
-                InsertOnAlignmentJig insertOnAlignment = new InsertOnAlignmentJig(panelIds, alignId, true, Dralelin.Properties.Settings.Default.userUpdateAlignmentAngle);
+                PlacementGuide.InsertOnAlignmentJig insertOnAlignment = new PlacementGuide.InsertOnAlignmentJig(panelIds, alignId, true, Dralelin.Properties.Settings.Default.userUpdateAlignmentAngle);
                 string warning = insertOnAlignment.Run(ref pt, ref station, ref offset);
 
                 // A point still at the origin is taken to mean the jig was cancelled or failed, so
@@ -220,7 +219,7 @@ namespace APP.PeltelinSigns
                 string offset = "";
                 Point3d pt = default(Point3d);
 
-                InsertOnAlignmentJig insertOnAlignment = new InsertOnAlignmentJig(postIds, alignId, false, Dralelin.Properties.Settings.Default.userUpdateAlignmentAngle);
+                PlacementGuide.InsertOnAlignmentJig insertOnAlignment = new PlacementGuide.InsertOnAlignmentJig(postIds, alignId, false, Dralelin.Properties.Settings.Default.userUpdateAlignmentAngle);
                 string warning = insertOnAlignment.Run(ref pt, ref station, ref offset);
 
                 // As for panels, a point at the origin means no placement was made.

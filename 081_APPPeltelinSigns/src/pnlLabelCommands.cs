@@ -1081,6 +1081,52 @@ namespace APP.PeltelinSigns
         }
 
         /// <summary>
+        /// Returns the names of all layers. On error it logs and returns an empty list, which makes
+        /// the layer fall back to "0".
+        /// </summary>
+        private static List<string> LayerList()
+        {
+            try
+            {
+                using (Transaction t = Active.Database.TransactionManager.StartOpenCloseTransaction())
+                {
+                    List<string> layerList = new List<string>();
+                    SymbolTable symbolTable = (SymbolTable)t.GetObject(Active.Database.LayerTableId, OpenMode.ForRead);
+                    foreach (ObjectId id in symbolTable)
+                    {
+                        LayerTableRecord record = (LayerTableRecord)t.GetObject(id, OpenMode.ForRead);
+                        layerList.Add(record.Name);
+                    }
+                    t.Commit();
+                    return layerList;
+                }
+            }
+            catch (System.Exception ex) { LogUtility.Log("labelcmds - LayerList: " + ex.Message); }
+            return new List<string>();
+        }
+
+        private static List<string> TextStylesList()
+        {
+            try
+            {
+                using (Transaction t = Active.Database.TransactionManager.StartOpenCloseTransaction())
+                {
+                    List<string> textStyleList = new List<string>();
+                    SymbolTable symbolTable = (SymbolTable)t.GetObject(Active.Database.TextStyleTableId, OpenMode.ForRead);
+                    foreach (ObjectId id in symbolTable)
+                    {
+                        TextStyleTableRecord record = (TextStyleTableRecord)t.GetObject(id, OpenMode.ForRead);
+                        textStyleList.Add(record.Name);
+                    }
+                    t.Commit();
+                    return textStyleList;
+                }
+            }
+            catch (System.Exception ex) { LogUtility.Log("labelcmds - TextStylesList: " + ex.Message); }
+            return new List<string>();
+        }
+
+        /// <summary>
         /// Point select a sign jig for label
         /// </summary>
         public class LabelSelectJig

@@ -1,4 +1,4 @@
-namespace BelneVel;
+namespace SignsCommon;
 
 public class AreaCircle : IAreaCalculation
 {

@@ -34,7 +34,7 @@ namespace BelneVel
         public string PeltelinSignsXmlDocPath
         {
             // Settings file name appended to the application executable folder.
-            get { return ApplicationFolders.AppExecutable + "\\Peltelin.Signs.xml"; }
+            get { return new ApplicationFolders().AppExecutable + "\\Peltelin.Signs.xml"; }
         }
 
         /// <summary>

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// Matched by SignPanel.PanelName on App, ClassName and PanelName. Sizes has no initializer and

@@ -2,7 +2,7 @@ using System;
 using System.Windows;
 using BelneVel.Forms;
 
-namespace BelneVel
+namespace SignsCommon
 {
     internal class PayItemSelectionEvents
     {

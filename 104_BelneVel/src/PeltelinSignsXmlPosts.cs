@@ -4,7 +4,7 @@ using System.Linq;
 using System.Xml;
 using System.Xml.XPath;
 
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// Reads post pay items, state symbology and post defaults from the signs settings XML. Most

@@ -1,4 +1,4 @@
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// One post definition row. SignPost.Option matches on Installation, Mounting, State, SignType

@@ -1,4 +1,4 @@
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// Default selections for a post plus a pay item name and description. The names are lowercase,

@@ -9,7 +9,7 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// One sign face of an assembly, with its block, its size in inches and its area in square

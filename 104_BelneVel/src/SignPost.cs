@@ -8,7 +8,7 @@ using System.Runtime.CompilerServices;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 
-namespace BelneVel
+namespace SignsCommon
 {
     /// <summary>
     /// One support post of an assembly. Its block comes from the first post definition matching its

@@ -76,11 +76,11 @@ namespace BelneVel
             // Each call returns a new signal. Two nested using blocks raise the count to 2, and
             // the value survives until both have been disposed.
             return new ExplicitLifeCycle(
-                OnStart: () =>
+                onConstruction: () =>
                 {
                     IncrementUsageSignalCount();
                 },
-                OnStop: () =>
+                onDisposal: () =>
                 {
                     DecrementUsageSignalCount();
                 });

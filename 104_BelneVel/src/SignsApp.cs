@@ -6,7 +6,7 @@ namespace BelneVel
 	/// Constructing this class sets up logging first, so a failure while creating the shared
 	/// instance can still be written to the log.
 	/// </summary>
-	public class SignsApp
+	public partial class SignsApp
 	{
 		// SINGLETON (SING) VARIABLE(S)
 

@@ -3,7 +3,7 @@ using System.Windows;
 using System.Windows.Controls;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
-namespace BelneVel
+namespace SignsCommon
 {
 	public static class UserControlUtility
 	{

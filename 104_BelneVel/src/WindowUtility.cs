@@ -2,7 +2,7 @@ using System;
 using System.Windows;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
-namespace BelneVel
+namespace SignsCommon
 {
 	public static class WindowUtility
 	{

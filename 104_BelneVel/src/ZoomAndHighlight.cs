@@ -2,9 +2,10 @@ using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
-using BelneVel.Common;
 using System;
 using System.Linq;
+using Properties = Dralelin.Properties;
+using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 
 namespace BelneVel
 {

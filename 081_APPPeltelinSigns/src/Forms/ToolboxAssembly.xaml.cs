@@ -144,13 +144,13 @@ namespace APP.PeltelinSigns.Forms
                 // udpate mode after DataContext
                 PeltelinSigns.Mode = "View";
 
-                Dralelin.Properties.Settings.Default.updateCellPaths = APP3.CheckCellFolderPaths.GetUpdateCellPathsValue;
+                Dralelin.Properties.Settings.Default.updateCellPaths = new APP3.CheckCellFolderPaths().GetUpdateCellPathsValue;
 
                 if (Dralelin.Properties.Settings.Default.updateCellPaths)
                 {
                     bool needsAdjustment = false;
                     // Check if either is not default
-                    if (!APP3.CheckCellFolderPaths.IsCustomGuidePathDefault || !APP3.CheckCellFolderPaths.IsPanelBlockPathDefault || !APP3.CheckCellFolderPaths.IsPostBlockPathDefault)
+                    if (!new APP3.CheckCellFolderPaths().IsCustomGuidePathDefault || !new APP3.CheckCellFolderPaths().IsPanelBlockPathDefault || !new APP3.CheckCellFolderPaths().IsPostBlockPathDefault)
                     {
                         needsAdjustment = true;
                     }
@@ -2905,7 +2905,7 @@ namespace APP.PeltelinSigns.Forms
 
         private void buttonPayItem_Click(object sender, RoutedEventArgs e)
         {
-            BraviLia.PayItemDatabaseWindow payItemDatabase = new BraviLia.PayItemDatabaseWindow("Signing");
+            PayItemDatabaseWindow payItemDatabase = new PayItemDatabaseWindow("Signing");
             payItemDatabase.ShowDialog();
             if (payItemDatabase.DialogResult == true)
             {

@@ -1,6 +1,5 @@
 using Autodesk.AutoCAD.ApplicationServices.Core;
 using Autodesk.AutoCAD.DatabaseServices;
-using Dralelin;
 using Microsoft.Win32;
 using System;
 using System.Globalization;
@@ -13,8 +12,6 @@ using System.Windows.Media;
 using System.Windows.Media.Animation;
 using AcadApp = Autodesk.AutoCAD.ApplicationServices.Application;
 using Autodesk.AutoCAD.Interop;
-using APP.PeltelinSigns.Objects;
-using APP.PeltelinSigns.FileManagers;
 using Autodesk.AutoCAD.Windows;
 using System.Windows.Threading;
 using Autodesk.AutoCAD.Internal;

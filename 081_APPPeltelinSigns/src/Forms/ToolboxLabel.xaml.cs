@@ -1,5 +1,3 @@
-using APP.PeltelinSigns.FileManagers;
-using APP.PeltelinSigns.Objects;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Interop;
 using System;

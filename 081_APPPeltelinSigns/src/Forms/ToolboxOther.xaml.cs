@@ -47,8 +47,8 @@ namespace APP.PeltelinSigns.Forms
         {
             try
             {
-                string l1 = Cadmanage.Properties.Settings.Default.userConnectorLayer;
-                string l2a = Cadmanage.Properties.Settings.Default.userLabelJigLayer;
+                string l1 = Dralelin.Properties.Settings.Default.userConnectorLayer;
+                string l2a = Dralelin.Properties.Settings.Default.userLabelJigLayer;
 
                 // Both lists are cleared first so repeat calls, such as after layers change, do
                 // not add duplicate entries.

@@ -163,8 +163,8 @@ namespace APP.PeltelinSigns.Forms
         private void ShowPanelPostCellPathError(string errormessage,FrameworkElement feLabel,FrameworkElement feTextBox)
         {
             Active.InfoMessage(errormessage);
-            ToolboxCommon.HighlightStep(feLabel, "Foreground.Color");
-            ToolboxCommon.HighlightStep(feTextBox, "(Border.BorderBrush).(SolidColorBrush.Color)");
+            ToolboxCommon.HighlightStep(feLabel, "Foreground.Color", false);
+            ToolboxCommon.HighlightStep(feTextBox, "(Border.BorderBrush).(SolidColorBrush.Color)", false);
         }
 
         private void cbSorting_SelectionChanged(object sender, SelectionChangedEventArgs e)

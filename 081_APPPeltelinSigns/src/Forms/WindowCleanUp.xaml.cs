@@ -1,8 +1,6 @@
-using APP.PeltelinSigns.Common;
 using Autodesk.AutoCAD.ApplicationServices;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
-using PeltelinSignsLibCivil3D;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -1,4 +1,5 @@
-using BelneVel.Properties;
+using Dralelin.Properties;
+using Properties = Dralelin.Properties;
 using System;
 using System.Collections.Generic;
 using System.Windows;

@@ -5,6 +5,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using System.Xml.Serialization;
+using Properties = Dralelin.Properties;
 
 namespace BelneVel.Forms
 {

@@ -8,7 +8,7 @@ using System.Windows.Controls.Primitives;
 using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
 
-namespace BelneVel.Forms
+namespace APP.PeltelinSigns.Forms
 {
     public partial class WindowBlock : Window
     {

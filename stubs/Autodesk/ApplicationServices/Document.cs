@@ -5,7 +5,7 @@ using Autodesk.AutoCAD.EditorInput;
 
 namespace Autodesk.AutoCAD.ApplicationServices
 {
-    public sealed class Document
+    public sealed partial class Document
     {
         internal Document(Database database, string name)
         {
@@ -38,8 +38,13 @@ namespace Autodesk.AutoCAD.ApplicationServices
         /// <summary>Raised by the host as the drawing's file has been read (before plug-ins see the document).</summary>
         public event DrawingOpenEventHandler EndDwgOpen;
 
+        /// <summary>The names of the commands running in this drawing (CMDNAMES), innermost last.</summary>
+        internal readonly System.Collections.Generic.List<string> RunningCommands = new System.Collections.Generic.List<string>();
+
         internal void OnCommand(string globalCommandName, int stage)
         {
+            if (stage == 0) RunningCommands.Add(globalCommandName);
+            else RunningCommands.Remove(globalCommandName);
             var e = new CommandEventArgs(globalCommandName);
             (stage == 0 ? CommandWillStart : stage == 1 ? CommandEnded : CommandCancelled)?.Invoke(this, e);
         }

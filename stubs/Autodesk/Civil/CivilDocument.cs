@@ -10,8 +10,8 @@ namespace Autodesk.Civil.ApplicationServices
 
         public SettingsRoot Settings { get; }
 
-        /// <summary>The drawing's styles (the stand-in's drawings hold no label styles).</summary>
-        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles { get; } = new Autodesk.Civil.DatabaseServices.Styles.StylesRoot();
+        /// <summary>The drawing's styles (its label styles are kept in its named objects dictionary).</summary>
+        public Autodesk.Civil.DatabaseServices.Styles.StylesRoot Styles => new Autodesk.Civil.DatabaseServices.Styles.StylesRoot(database);
 
         private Database database;
         /// <summary>The alignments of the drawing (model space).</summary>

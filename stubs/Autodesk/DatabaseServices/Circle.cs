@@ -18,7 +18,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Vector3d Normal { get => normal; set { RecordChange(); normal = value; } }
         public double Radius { get => radius; set { RecordChange(); radius = value; } }
 
-        public double Diameter => 2 * radius;
+        public double Diameter { get => 2 * radius; set => Radius = value / 2; }
         public double Circumference => 2 * Math.PI * radius;
         public override double Area => Math.PI * radius * radius;
         public override bool Closed => true;

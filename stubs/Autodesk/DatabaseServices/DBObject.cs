@@ -91,7 +91,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Erase(bool erasing)
         {
             RecordChange();
+            bool changed = erased != erasing;
             erased = erasing;
+            if (changed) database?.RaiseObjectErased(this, erasing);
         }
 
         public void UpgradeOpen() => RecordChange();

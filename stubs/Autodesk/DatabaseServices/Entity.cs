@@ -35,10 +35,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         [HostTransient]
-        public short ColorIndex
+        public int ColorIndex
         {
             get => color.ColorIndex;
-            set => Color = Color.FromColorIndex(ColorMethod.ByAci, value);
+            set => Color = Color.FromColorIndex(ColorMethod.ByAci, (short)value);
         }
 
         [HostTransient]

@@ -31,7 +31,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (obj == null) throw new Runtime.Exception(ErrorStatus.NullObjectId);
             if (obj.Database != manager.Database) throw new Runtime.Exception(ErrorStatus.WrongDatabase);
             if (obj.IsErased && !openErased) throw new Runtime.Exception(ErrorStatus.WasErased);
-            if (mode == OpenMode.ForWrite) Record(obj);
+            if (mode == OpenMode.ForWrite) { Record(obj); manager.Database.RaiseObjectOpenedForModify(obj); }
             return obj;
         }
 
@@ -53,6 +53,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
                     if (!outer.recorded.ContainsKey(kv.Key)) outer.recorded.Add(kv.Key, kv.Value);
                 foreach (var o in added)
                     if (!outer.added.Contains(o)) outer.added.Add(o);
+            }
+            else
+            {
+                foreach (var o in new List<DBObject>(recorded.Keys)) if (!o.IsErased) manager.Database.RaiseObjectModified(o);
             }
         }
 

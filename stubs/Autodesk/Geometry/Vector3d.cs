@@ -47,6 +47,19 @@ namespace Autodesk.AutoCAD.Geometry
             return CrossProduct(v).DotProduct(referenceVector) < 0 ? 2 * Math.PI - a : a;
         }
 
+        /// <summary>A vector perpendicular to this one (of the same length, turned about the Z axis; about X for one along Z).</summary>
+        public Vector3d GetPerpendicularVector() =>
+            Math.Abs(X) < 1e-12 && Math.Abs(Y) < 1e-12 ? new Vector3d(0, -Z, Y) : new Vector3d(-Y, X, 0).GetNormal() * Length;
+
+        /// <summary>The angle of this vector projected on the plane, from the plane's X direction (0..2pi).</summary>
+        public double AngleOnPlane(Plane plane)
+        {
+            Vector3d n = plane.Normal.GetNormal();
+            Vector3d projected = this - n * DotProduct(n);
+            Vector3d xAxis = Math.Abs(n.X) < 1e-12 && Math.Abs(n.Y) < 1e-12 ? new Vector3d(1, 0, 0) : new Vector3d(-n.Y, n.X, 0);
+            return xAxis.GetAngleTo(projected, n);
+        }
+
         public bool IsParallelTo(Vector3d v) => CrossProduct(v).Length <= Tolerance.Global.EqualVector * Math.Max(1.0, Length * v.Length);
         public bool IsPerpendicularTo(Vector3d v) => Math.Abs(DotProduct(v)) <= Tolerance.Global.EqualVector * Math.Max(1.0, Length * v.Length);
         public bool IsEqualTo(Vector3d v) => (this - v).Length <= Tolerance.Global.EqualVector;

@@ -1,11 +1,12 @@
 // Stand-in for Autodesk.AutoCAD.Interop.AcadDocument: a drawing as COM clients see it. SendCommand runs its text
-// on the host's command line (a line break or space-ended text ends a command), in this drawing.
+// on the host's command line (a line break or space-ended text ends a command), in this drawing; PostCommand queues
+// it to run after the command now running.
 using System;
 using AutodeskHost;
 
 namespace Autodesk.AutoCAD.Interop
 {
-    public class AcadDocument
+    public class AcadDocument : IAcadDocument
     {
         internal AcadDocument(ApplicationServices.Document document) { Document = document; }
 
@@ -22,6 +23,10 @@ namespace Autodesk.AutoCAD.Interop
             if (SaveChanges is bool save && save) Document.Database.SaveAs(FileName as string ?? Document.Name, DatabaseServices.DwgVersion.Current);
             Document.CloseAndDiscard();
         }
+
+        /// <summary>Queues the text for the command line, to run when the command now running ends (as
+        /// Document.SendStringToExecute does).</summary>
+        public void PostCommand(string Command) => HostSession.Post(Document, Command);
 
         public void SendCommand(string Command)
         {

@@ -6,5 +6,6 @@ namespace Autodesk.AutoCAD.Interop
     {
         internal AcadPreferences() { }
         public AcadPreferencesProfiles Profiles { get; } = new AcadPreferencesProfiles();
+        public AcadPreferencesDisplay Display { get; } = new AcadPreferencesDisplay();
     }
 }

@@ -7,6 +7,9 @@ namespace Autodesk.AutoCAD.Windows
     {
         public string Title { get; set; }
         public List<MenuItem> MenuItems { get; } = new List<MenuItem>();
+        /// <summary>Raised before the menu shows (OnPopup).</summary>
+        public event System.EventHandler Popup;
+        public void OnPopup() => Popup?.Invoke(this, System.EventArgs.Empty);
         public void Dispose() { }
     }
 }

@@ -11,6 +11,8 @@ namespace Autodesk.AutoCAD.Windows
         public string Text { get; set; }
         public Icon Icon { get; set; }
         public bool Enabled { get; set; } = true;
+        /// <summary>The items of this item's submenu.</summary>
+        public System.Collections.Generic.List<MenuItem> MenuItems { get; } = new System.Collections.Generic.List<MenuItem>();
         public bool Visible { get; set; } = true;
         public event EventHandler Click;
         public void PerformClick() => Click?.Invoke(this, EventArgs.Empty);

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 
 namespace Autodesk.AutoCAD.Windows
 {
-    public class PaletteSet
+    public class PaletteSet : Window
     {
         private readonly List<(Palette palette, Control control)> pages = new List<(Palette, Control)>();
         private Form window;
@@ -48,7 +48,7 @@ namespace Autodesk.AutoCAD.Windows
         /// <summary>Adds a WPF page; the stand-in has no WPF renderer, so its page is an empty panel.</summary>
         public Palette AddVisual(string name, System.Windows.Media.Visual visual) => Add(name, new Panel());
 
-        public bool Visible
+        public override bool Visible
         {
             get => Window != null && Window.Visible;
             set
@@ -66,6 +66,17 @@ namespace Autodesk.AutoCAD.Windows
                 }
             }
         }
+
+        /// <summary>Shows the page at the index (the tab of a set of several).</summary>
+        public void Activate(int index)
+        {
+            if (index < 0 || index >= pages.Count) throw new ArgumentOutOfRangeException(nameof(index));
+            ActivePage = index;
+            if (Window?.Controls.Count > 0 && Window.Controls[0] is TabControl tabs) tabs.SelectedIndex = index;
+        }
+
+        /// <summary>The index of the page shown.</summary>
+        public int ActivePage { get; private set; }
 
         private Form Build()
         {
@@ -86,6 +97,7 @@ namespace Autodesk.AutoCAD.Windows
                     tabs.TabPages.Add(page);
                 }
                 f.Controls.Add(tabs);
+                tabs.SelectedIndex = ActivePage;
             }
             f.Activated += (s, e) => Focused?.Invoke(this, new PaletteSetFocusedEventArgs());
             f.Move += (s, e) => PaletteSetMoved?.Invoke(this, new PaletteSetMoveEventArgs(f.Left, f.Top));

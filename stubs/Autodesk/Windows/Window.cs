@@ -9,5 +9,8 @@ namespace Autodesk.AutoCAD.Windows
         internal Window() { }
 
         public IntPtr Handle => IntPtr.Zero;
+
+        /// <summary>Whether the window shows (kept as set; a palette set shows its form).</summary>
+        public virtual bool Visible { get; set; }
     }
 }

@@ -5,5 +5,14 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
     public static partial class Application
     {
         public static void ShowModelessWindow(System.Windows.Window window) => window.Show();
+
+        public static void ShowModelessWindow(System.Windows.Window owner, System.Windows.Window window, bool persistSizeAndPosition)
+        {
+            if (owner != null) window.Owner = owner;
+            window.Show();
+        }
+
+        /// <summary>Shows the window modally; its dialog result.</summary>
+        public static bool? ShowModalWindow(System.Windows.Window window) => window.ShowDialog();
     }
 }

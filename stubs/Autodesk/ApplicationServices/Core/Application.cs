@@ -17,6 +17,9 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             { "PRODUCT", "AutoCAD" },
             { "OSMODE", (short)4133 },
             { "COLORTHEME", (short)0 },
+            { "AUTOSNAP", (short)63 },
+            // The stand-in's screen (Editor.PointToWorld): the 16 by 9 view on 1000 pixels.
+            { "SCREENSIZE", new Autodesk.AutoCAD.Geometry.Point2d(1778, 1000) },
             { "LOGFILENAME", System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Drawing1_1_1_0000.log") },
         };
 
@@ -39,7 +42,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>Prints the alert (the host shows it in a box and waits for OK).</summary>
         public static void ShowAlertDialog(string message) => HostConsole.WriteLine("** " + message);
 
-        /// <summary>Host variables; DWGNAME, DWGPREFIX, CLAYER, TILEMODE and CVPORT come from the active drawing.</summary>
+        /// <summary>Host variables; DWGNAME, DWGPREFIX, CLAYER, TILEMODE, CMDNAMES and CVPORT come from the active drawing.</summary>
         public static object GetSystemVariable(string name)
         {
             var doc = DocumentManager.MdiActiveDocument;
@@ -49,6 +52,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
                 case "DWGPREFIX": return doc == null ? "" : System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(doc.Name)) + System.IO.Path.DirectorySeparatorChar;
                 case "CLAYER": return doc == null ? "0" : ((Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord)doc.Database.Clayer.Target)?.Name ?? "0";
                 case "TILEMODE": return (short)(doc == null || doc.Database.GetHeaderValue("TILEMODE") != "0" ? 1 : 0);
+                case "CMDNAMES": return doc == null ? "" : string.Join("'", doc.RunningCommands);
                 case "CVPORT": return (short)(doc == null || doc.Database.GetHeaderValue("TILEMODE") != "0" ? 2 : 1);
             }
             if (systemVariables.TryGetValue(name, out var v)) return v;

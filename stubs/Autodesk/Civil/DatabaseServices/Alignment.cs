@@ -27,6 +27,7 @@ namespace Autodesk.Civil.DatabaseServices
 
         [AutodeskHost.HostTransient] public double Length => startPoint.DistanceTo(endPoint);
         [AutodeskHost.HostTransient] public double EndingStation => startingStation + Length;
+        [AutodeskHost.HostTransient] public AlignmentEntityCollection Entities => new AlignmentEntityCollection(Length > 0 ? 1 : 0);
 
         /// <summary>The alignment's plan curve: a new line from its start to its end.</summary>
         [AutodeskHost.HostTransient] public override Autodesk.AutoCAD.DatabaseServices.Curve BaseCurve =>

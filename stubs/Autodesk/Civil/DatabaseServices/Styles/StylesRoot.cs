@@ -3,6 +3,8 @@ namespace Autodesk.Civil.DatabaseServices.Styles
 {
     public sealed class StylesRoot
     {
-        public LabelStylesRoot LabelStyles { get; } = new LabelStylesRoot();
+        public StylesRoot() { LabelStyles = new LabelStylesRoot(); }
+        internal StylesRoot(Autodesk.AutoCAD.DatabaseServices.Database db) { LabelStyles = new LabelStylesRoot(db); }
+        public LabelStylesRoot LabelStyles { get; }
     }
 }
