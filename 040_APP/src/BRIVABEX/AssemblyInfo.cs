@@ -7,3 +7,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
 [assembly: InternalsVisibleTo("RefTools.net")]
 [assembly: InternalsVisibleTo("Peltelin.Landscape.net")]
+[assembly: InternalsVisibleTo("Peltelin.XS")]

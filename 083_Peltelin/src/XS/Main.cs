@@ -16,12 +16,15 @@ namespace Peltelin.XS
       private bool FormInitialized;
       private System.Windows.Forms.MainMenu reportsMenu;
       private System.Windows.Forms.MenuItem mnuReports;
+      private System.Windows.Forms.MenuItem mnuReportsERSDrainage;
+      private System.Windows.Forms.MenuItem mnuReportsERSEarthwork;
 
       private System.Windows.Forms.MenuItem mnuReportsXSDigitizer;
       private System.Windows.Forms.MenuItem menuItem3;
       private System.Windows.Forms.MenuItem mnuReportsExit;
 
       private System.Windows.Forms.MenuItem mnuHelp;
+      private System.Windows.Forms.MenuItem mnuHelpContents;
       private System.Windows.Forms.MenuItem mnuHelpAbout;
       private System.Windows.Forms.MenuItem menuItem1;
       private System.Windows.Forms.MenuItem mnuUtilitiesPlaceXSCells;
@@ -51,6 +54,8 @@ namespace Peltelin.XS
         System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(Main));
         reportsMenu = new System.Windows.Forms.MainMenu(components);
         mnuReports = new System.Windows.Forms.MenuItem();
+        mnuReportsERSDrainage = new System.Windows.Forms.MenuItem();
+        mnuReportsERSEarthwork = new System.Windows.Forms.MenuItem();
         mnuReportsXSDigitizer = new System.Windows.Forms.MenuItem();
         menuItem3 = new System.Windows.Forms.MenuItem();
         mnuReportsExit = new System.Windows.Forms.MenuItem();
@@ -58,6 +63,7 @@ namespace Peltelin.XS
         menuItem1 = new System.Windows.Forms.MenuItem();
         mnuUtilitiesPlaceXSCells = new System.Windows.Forms.MenuItem();
         mnuHelp = new System.Windows.Forms.MenuItem();
+        mnuHelpContents = new System.Windows.Forms.MenuItem();
         mnuHelpAbout = new System.Windows.Forms.MenuItem();
         SuspendLayout();
         // 
@@ -72,6 +78,8 @@ namespace Peltelin.XS
         // 
         mnuReports.Index = 0;
         mnuReports.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+    mnuReportsERSDrainage,
+    mnuReportsERSEarthwork,
     mnuReportsXSDigitizer,
     menuItem3,
     mnuReportsExit});
@@ -79,18 +87,25 @@ namespace Peltelin.XS
         // 
         // mnuReportsXSDigitizer
         // 
-        mnuReportsXSDigitizer.Index = 0;
+        // The two report menu items (their handlers were there, nothing showed them)
+        mnuReportsERSDrainage.Index = 0;
+        mnuReportsERSDrainage.Text = "ERS &Drainage";
+        mnuReportsERSDrainage.Click += new System.EventHandler(mnuReportsERSDrainage_Click);
+        mnuReportsERSEarthwork.Index = 1;
+        mnuReportsERSEarthwork.Text = "ERS &Earthwork";
+        mnuReportsERSEarthwork.Click += new System.EventHandler(mnuReportsERSEarthwork_Click);
+        mnuReportsXSDigitizer.Index = 2;
         mnuReportsXSDigitizer.Text = "&XS Digitizer";
         mnuReportsXSDigitizer.Click += new System.EventHandler(mnuReportsXSDigitizer_Click);
         // 
         // menuItem3
         // 
-        menuItem3.Index = 1;
+        menuItem3.Index = 3;
         menuItem3.Text = "-";
         // 
         // mnuReportsExit
         // 
-        mnuReportsExit.Index = 2;
+        mnuReportsExit.Index = 4;
         mnuReportsExit.Text = "E&xit";
         mnuReportsExit.Click += new System.EventHandler(mnuReportsExit_Click);
         // 
@@ -111,12 +126,16 @@ namespace Peltelin.XS
         // 
         mnuHelp.Index = 2;
         mnuHelp.MenuItems.AddRange(new System.Windows.Forms.MenuItem[] {
+    mnuHelpContents,
     mnuHelpAbout});
         mnuHelp.Text = "&Help";
         // 
         // mnuHelpAbout
         // 
-        mnuHelpAbout.Index = 0;
+        mnuHelpContents.Index = 0;
+        mnuHelpContents.Text = "&Contents";
+        mnuHelpContents.Click += new System.EventHandler(mnuHelpContents_Click);
+        mnuHelpAbout.Index = 1;
         mnuHelpAbout.Text = "&About";
         mnuHelpAbout.Click += new System.EventHandler(mnuHelpAbout_Click);
         // 

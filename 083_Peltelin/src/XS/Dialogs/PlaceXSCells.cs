@@ -5,7 +5,7 @@ namespace Peltelin.XS.Dialogs
     using System.Drawing;
     using System.Windows.Forms;
     using System.Xml;
-    using Peltelin.XS.Plugins;
+
     using Peltelin.Helpers;
 
 	//
@@ -56,7 +56,7 @@ namespace Peltelin.XS.Dialogs
 		//
 		// Additional private form data elements
 		//
-		internal Application App;
+		internal Peltelin.Application App;
 		/// <summary>
 		/// Stays false until CloseApplication is received. While it is false and the host is
 		/// connected, every user close becomes a request to the host.
@@ -120,7 +120,7 @@ namespace Peltelin.XS.Dialogs
 		//
 		// Constructor
 		//
-		internal PlaceXSCells(Application app) : base()
+		internal PlaceXSCells(Peltelin.Application app) : base()
 		{
 			// Save a reference to the Application component
 			App = app;
