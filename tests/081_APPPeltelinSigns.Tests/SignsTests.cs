@@ -1,0 +1,166 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using Acad;
+using APP.PeltelinSigns;
+using Autodesk.AutoCAD.DatabaseServices;
+using Autodesk.AutoCAD.Geometry;
+using BelneVel;
+using Common;
+using Dralelin.Properties;
+using SignsCommon;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace PeltelinSigns.Tests
+{
+    /// <summary>
+    /// The sign plug-in netloaded into acad.exe's dispatch on a new drawing, with block libraries made for each test
+    /// (a post block, and panel blocks with a FIELD1 attribute). Its toolbox is WPF (which Mono lacks): the assembly
+    /// the toolbox would build is set on the plug-in's state, as the toolbox sets it, and the commands then run
+    /// through the dispatch.
+    /// </summary>
+    public class SignsTests : IDisposable
+    {
+        private static string Plugin => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Peltelin.Signs.dll");
+        private readonly string dir = Path.Combine(Path.GetTempPath(), "signs-" + Guid.NewGuid().ToString("N"));
+        private readonly Queue<string> input = new Queue<string>();
+        private readonly StringWriter output = new StringWriter();
+        private readonly AcadSession session;
+
+        public SignsTests()
+        {
+            Directory.CreateDirectory(dir);
+            MakeLibrary(Path.Combine(dir, "posts.dwg"), ("POST-SINGLE", false));
+            MakeLibrary(Path.Combine(dir, "mutcd.dwg"), ("R1-1", true), ("W1-1", true));
+            var s = Settings.Default;
+            s.userPostBlockLib = Path.Combine(dir, "posts.dwg");
+            s.userPanelBlockFolder = dir + Path.DirectorySeparatorChar;
+            s.userRotation = "Absolute";
+            s.userAngle = 0;
+            s.userActiveAlignmentName = "";
+            s.userConnectOnPlace = false;
+            s.userAssemblyNamePrefix = "SA-";
+
+            session = new AcadSession(() => input.Count > 0 ? input.Dequeue() : null, output);
+            session.Execute("new");
+            session.Execute("netload " + Plugin);
+        }
+
+        public void Dispose()
+        {
+            session.Quit();
+            Directory.Delete(dir, true);
+        }
+
+        private string Run(string command, params string[] answers)
+        {
+            foreach (var a in answers) input.Enqueue(a);
+            int start = output.ToString().Length;
+            session.Execute(command);
+            input.Clear();
+            return output.ToString().Substring(start);
+        }
+
+        /// <summary>A drawing holding the named blocks (a 30 by 30 square; with a FIELD1 attribute when asked).</summary>
+        private static void MakeLibrary(string path, params (string name, bool field)[] blocks)
+        {
+            using (var db = new Database(true, true))
+            {
+                using (var tr = db.TransactionManager.StartTransaction())
+                {
+                    var bt = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForWrite);
+                    foreach (var (name, field) in blocks)
+                    {
+                        var btr = new BlockTableRecord { Name = name };
+                        bt.Add(btr);
+                        tr.AddNewlyCreatedDBObject(btr, true);
+                        foreach (var line in new[] { new Line(new Point3d(0, 0, 0), new Point3d(30, 0, 0)), new Line(new Point3d(30, 0, 0), new Point3d(30, 30, 0)),
+                                                     new Line(new Point3d(30, 30, 0), new Point3d(0, 30, 0)), new Line(new Point3d(0, 30, 0), new Point3d(0, 0, 0)) })
+                        {
+                            btr.AppendEntity(line);
+                            tr.AddNewlyCreatedDBObject(line, true);
+                        }
+                        if (field)
+                        {
+                            var att = new AttributeDefinition { Tag = "FIELD1", TextString = "", Position = new Point3d(15, 15, 0), Height = 2 };
+                            btr.AppendEntity(att);
+                            tr.AddNewlyCreatedDBObject(att, true);
+                        }
+                    }
+                    tr.Commit();
+                }
+                db.SaveAs(path, DwgVersion.Current);
+            }
+        }
+
+        /// <summary>The assembly the toolbox builds: a post (and a stop sign panel when asked), made current.</summary>
+        private static SignAssembly Assembly(string name, bool withPanel)
+        {
+            var assembly = new SignAssembly { Name = name, DisplayName = name };
+            assembly.Post = new SignPost
+            {
+                AssemblyName = name, PayName = "0700-1-11", PayItem = "SINGLE POST SIGN, F&I GM, LESS THAN 12 SF",
+                BlockName = "POST-SINGLE", State = "Proposed", Installation = "Ground", Mounting = "Single Post", SignType = "Single Column", Option = "New",
+            };
+            assembly.Structure = withPanel ? SignAssembly.PanelAndPost : SignAssembly.PostOnly;
+            if (withPanel)
+            {
+                var panel = new SignPanel { AssemblyName = name, Application = "MUTCD", PanelClass = "Regulatory", Row = 1, Column = 1, Front = true, State = "Proposed" };
+                panel.PanelName = "R1-1";
+                panel.PanelSize = "30";
+                panel.Fields[0] = "STOP";
+                panel.PayName = "0700-2-11";
+                panel.PayItem = "SIGN PANEL";
+                assembly.Panels.Add(panel);
+            }
+            APP.PeltelinSigns.PeltelinSigns.Assemblies.Add(assembly);
+            APP.PeltelinSigns.PeltelinSigns.SetCurAssembly(assembly);
+            return assembly;
+        }
+
+        private static List<BlockReference> Blocks()
+        {
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                return ms.Cast<ObjectId>().Where(id => !id.IsErased).Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<BlockReference>().ToList();
+            }
+        }
+
+        private static string Handle(DBObject o) => o.Handle.ToString();
+
+        [Fact]
+        public void Netload_StartsThePluginWithItsSettingsAndCommands()
+        {
+            Assert.NotNull(SignsApp.peltelinSigns);
+            foreach (var c in new[] { "FDOTDRAWPANELENT", "FDOTDRAWPANELFREE", "FDOTDRAWPOSTENT", "FDOTDRAWPOSTFREE", "FDOTCONNECTPANELPOST", "FDOTCONNECTXREF",
+                                      "FDOTGROUPLABEL", "FDOTUNGROUPLABEL", "FDOTUPDATEALIGNMENT", "FDOTPANELLABEL", "FDOTPOSTLABEL", "FDOTPOSTLABELCOUNT",
+                                      "FDOTPANELXDATA", "FDOTPOSTXDATA", "FDOTCONNECTORXDATA" })
+                Assert.Contains(c, session.CommandNames);
+            var settings = APP.PeltelinSigns.PeltelinSigns.appSettings;
+            Assert.Equal(new[] { "Proposed", "Existing", "Remove", "Relocate" }, settings.GetStateNames());
+            Assert.Equal(new[] { "R1-1", "R2-1" }, settings.GetPanelNames("MUTCD", "Regulatory"));
+            Assert.Equal("SIGN-POST-REMOVE", settings.GetPostLayer("remove"));
+            Assert.True(settings.UseGuideSign("Guide"));
+            Assert.Equal(3, settings.postDefs.Count);
+        }
+
+        [Fact]
+        public void DrawPostFree_PlacesThePostBlockWithItsRecordsShownByPostXData()
+        {
+            Assembly("SA-1", false);
+            Run("FDOTDRAWPOSTFREE", "100,50");
+            var post = Blocks().Single();
+            Assert.Equal("POST-SINGLE", post.Name);
+            Assert.Equal("SA-1", APP.PeltelinSigns.PeltelinSigns.GetPostAssemblyNameXrecord(post.ObjectId));
+
+            string shown = Run("FDOTPOSTXDATA", Handle(post));
+            Assert.Contains("SA-1", shown);
+            Assert.Contains("0700-1-11", shown);
+            Assert.Contains("POST-SINGLE", shown);
+        }
+    }
+}
