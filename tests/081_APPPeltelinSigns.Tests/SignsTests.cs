@@ -162,5 +162,95 @@ namespace PeltelinSigns.Tests
             Assert.Contains("0700-1-11", shown);
             Assert.Contains("POST-SINGLE", shown);
         }
+
+        private static ObjectId AddAlignment(string name, Point2d start, Point2d end)
+        {
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForWrite);
+                var align = new Autodesk.Civil.DatabaseServices.Alignment { Name = name, StartPoint = start, EndPoint = end };
+                ObjectId id = ms.AppendEntity(align);
+                tr.AddNewlyCreatedDBObject(align, true);
+                tr.Commit();
+                return id;
+            }
+        }
+
+        private static string AttributeText(BlockReference br)
+        {
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+                return string.Join(",", br.AttributeCollection.Cast<ObjectId>().Select(id => ((AttributeReference)tr.GetObject(id, OpenMode.ForRead)).TextString));
+        }
+
+        [Fact]
+        public void DrawPanelFree_PlacesTheGroupedPanelWithItsFieldsShownByPanelXData()
+        {
+            Assembly("SA-2", true);
+            Run("FDOTDRAWPANELFREE", "40,40");
+            var panel = Blocks().Single();
+            Assert.Equal("R1-1", panel.Name);
+            Assert.Equal("STOP", AttributeText(panel));
+            Assert.Equal("SA-2", APP.PeltelinSigns.PeltelinSigns.GetPanelAssemblyNameXrecord(panel.ObjectId));
+            Assert.Equal("True,1,1", APP.PeltelinSigns.PeltelinSigns.GetPanelPositionXrecord(panel.ObjectId));
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var groups = (DBDictionary)tr.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead);
+                var group = (Group)tr.GetObject(groups.GetAt("SA-2"), OpenMode.ForRead);
+                Assert.Equal(new[] { panel.ObjectId }, group.GetAllEntityIds());
+            }
+
+            string shown = Run("FDOTPANELXDATA", Handle(panel));
+            Assert.Contains("MUTCD", shown);
+            Assert.Contains("Regulatory", shown);
+            Assert.Contains("Stop", shown);
+        }
+
+        [Fact]
+        public void DrawPostOnAlignment_LinksThePostToTheAlignmentAndItsStation()
+        {
+            var alignId = AddAlignment("Main St", new Point2d(0, 0), new Point2d(1000, 0));
+            Assembly("SA-3", false);
+            Run("FDOTDRAWPOSTENT", alignId.Handle.ToString(), "250,20");
+            var post = Blocks().Single();
+            Assert.Equal("Main St", Settings.Default.userActiveAlignmentName);
+            Assert.Equal("Main St", APP.PeltelinSigns.PeltelinSigns.GetAlignmentNameFromSign(post.ObjectId));
+            Assert.Equal("2+50.00", APP.PeltelinSigns.PeltelinSigns.GetStation(post.ObjectId));
+        }
+
+        [Fact]
+        public void ConnectPanelPost_DrawsTheConnectorShownByConnectorXData()
+        {
+            Assembly("SA-4", true);
+            Run("FDOTDRAWPANELFREE", "40,100");
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            var panel = Blocks().Single(b => b.Name == "R1-1");
+            var post = Blocks().Single(b => b.Name == "POST-SINGLE");
+
+            Run("FDOTCONNECTPANELPOST", Handle(panel), Handle(post));
+            Line connector;
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                connector = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Line>().Single();
+            }
+            Assert.True(APP.PeltelinSigns.PeltelinSigns.ContainsXrecord(connector.ObjectId, "Connector"));
+            string shown = Run("FDOTCONNECTORXDATA", Handle(connector));
+            Assert.Contains(Handle(post), shown);
+
+            string again = Run("FDOTCONNECTPANELPOST", Handle(panel), Handle(post));
+            Assert.Contains("already connected", again);
+        }
+
+        [Fact]
+        public void UpdateAlignment_MovesThePostAlongItsAlignmentToTheNewStation()
+        {
+            var alignId = AddAlignment("Main St", new Point2d(0, 0), new Point2d(1000, 0));
+            Assembly("SA-5", false);
+            Run("FDOTDRAWPOSTENT", alignId.Handle.ToString(), "250,20");
+            var post = Blocks().Single();
+
+            Run("FDOTUPDATEALIGNMENT", Handle(post), "", "600,-10");
+            Assert.Equal("6+00.00", APP.PeltelinSigns.PeltelinSigns.GetStation(post.ObjectId));
+        }
     }
 }

@@ -1,7 +1,7 @@
 // Stand-in for Autodesk.AutoCAD.EditorInput.Editor: a document's command line. Messages are printed; each
 // prompt prints its message and reads the next input line (the rest of a typed command line first). An empty
 // line is Enter; "*Cancel*" or the end of input cancels. Points are typed "x,y[,z]", entities by handle
-// (as LIST prints them), selections as handles or ALL until an empty line; SelectAll filters the current space.
+// (as LIST prints them; a point may follow the handle, "1A2 10,20", where the entity was picked), selections as handles or ALL until an empty line; SelectAll filters the current space.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -165,15 +165,18 @@ namespace Autodesk.AutoCAD.EditorInput
             {
                 if (!Read(options, out var text, out var early)) return new PromptEntityResult(early.Status, early.StringResult, ObjectId.Null);
                 if (text.Trim().Length == 0 && options.AllowNone) return new PromptEntityResult(PromptStatus.None, "", ObjectId.Null);
-                var id = FindEntity(text.Trim());
+                var parts = text.Trim().Split(new[] { ' ' }, 2, StringSplitOptions.RemoveEmptyEntries);
+                var id = parts.Length == 0 ? ObjectId.Null : FindEntity(parts[0]);
                 if (id.IsNull) { HostConsole.WriteLine("No entity with handle " + text.Trim() + "."); continue; }
+                var picked = Point3d.Origin;
+                if (parts.Length > 1 && !TryParsePoint(parts[1], out picked)) { HostConsole.WriteLine("Invalid point."); continue; }
                 var t = id.Target.GetType();
                 if (options.allowed.Count > 0 && !options.allowed.Any(a => a.exactMatch ? a.type == t : a.type.IsAssignableFrom(t)))
                 {
                     HostConsole.WriteLine(options.RejectMessage);
                     continue;
                 }
-                return RaisePromptForEntityEnding(new PromptEntityResult(PromptStatus.OK, text, id));
+                return RaisePromptForEntityEnding(new PromptEntityResult(PromptStatus.OK, text, id, picked));
             }
         }
 
