@@ -48,10 +48,10 @@ namespace Bentley.RalmeNo.SDK
         /// Every geometric model of the connection's model. The civil engine that keeps them is native; the host's
         /// design files hold none, so the list is empty.
         /// </summary>
-        public IEnumerable<GeometricModel> GetAllGeometricModels()
+        public GeometricModel[] GetAllGeometricModels()
         {
             CheckNotDisposed();
-            return FindGeometricModels();
+            return FindGeometricModels().ToArray();
         }
 
         /// <summary>

@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 	/// <summary>
 	/// Boolean flags are read directly from the native featurized item and are never cached here.
 	/// </summary>
-	public abstract class FeaturizedModelEntity : NamedModelEntity
+	public abstract partial class FeaturizedModelEntity : NamedModelEntity
 	{
 		protected unsafe FeaturizedModelEntity(Cif.SDK.ConsensusItem* item)
 			: base(item)

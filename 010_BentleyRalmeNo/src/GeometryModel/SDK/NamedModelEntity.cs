@@ -1,9 +1,9 @@
 namespace Bentley.RalmeNo.GeometryModel.SDK
 {
 	/// <summary>
-	/// Adds no members of its own and passes the native item straight to ModelEntity.
+	/// An entity with a name (read from the native item); passes the native item straight to ModelEntity.
 	/// </summary>
-	public abstract class NamedModelEntity : ModelEntity
+	public abstract partial class NamedModelEntity : ModelEntity
 	{
 		protected unsafe NamedModelEntity(Cif.SDK.ConsensusItem* item)
 			: base(item)

@@ -2,7 +2,7 @@ using System;
 
 namespace Bentley.RalmeNo.GeometryModel.SDK
 {
-	public abstract class StationEquation : ModelEntity
+	public abstract partial class StationEquation : ModelEntity
 	{
 		protected internal unsafe StationEquation(Cif.GeometryModel.SDK.StationEquation* native)
 			: base((Cif.SDK.ConsensusItem*)native)

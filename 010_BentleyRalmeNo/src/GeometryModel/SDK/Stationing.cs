@@ -10,7 +10,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
     /// An entity that defines the stationing along either a 
     /// geometry entity or IVariableOffsetWork entity.
     /// </summary>
-    public abstract class Stationing : ModelEntity
+    public abstract partial class Stationing : ModelEntity
     {
         #region Internal/Protected CTORs
 

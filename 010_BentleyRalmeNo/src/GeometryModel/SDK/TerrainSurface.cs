@@ -15,7 +15,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 ///
 ///  See <see cref="Bentley.Cif.GeometryModel.SDK.TerrainSurface"/> in the unmanaged API.
 /// </summary>
-public abstract class TerrainSurface : SurfaceEntity
+public abstract partial class TerrainSurface : SurfaceEntity
     {
         /// <summary>   Constructor intended to be called by internal code who knows what they are doing to get this set up right. </summary>
         ///
