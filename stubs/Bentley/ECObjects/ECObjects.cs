@@ -14,6 +14,25 @@ namespace Bentley.ECObjects
         public static IECType BooleanType { get; } = new ECPrimitiveType("boolean");
         public static IECType StringType { get; } = new ECPrimitiveType("string");
 
+        private static readonly Dictionary<string, IECType> installedTypes = new Dictionary<string, IECType>();
+
+        /// <summary>Registers a value type under its name for the schemas that name it.</summary>
+        public static void AddInstalledType(string typeName, IECType type)
+        {
+            lock (installedTypes)
+                installedTypes[typeName] = type;
+        }
+
+        /// <summary>The value type registered under the name; null when none is.</summary>
+        public static IECType GetInstalledType(string typeName)
+        {
+            lock (installedTypes)
+            {
+                IECType type;
+                return installedTypes.TryGetValue(typeName, out type) ? type : null;
+            }
+        }
+
         public static void AddSchemaLocater(IECSchemaLocater locater)
         {
             if (!locaters.Contains(locater))

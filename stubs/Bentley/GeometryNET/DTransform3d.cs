@@ -26,6 +26,40 @@ namespace Bentley.GeometryNET
             return new DTransform3d { M00 = 1, M11 = 1, M22 = 1, Tx = x, Ty = y, Tz = z };
         }
 
+        public DVector3d RowX
+        {
+            get { return new DVector3d(M00, M01, M02); }
+        }
+
+        public DVector3d RowY
+        {
+            get { return new DVector3d(M10, M11, M12); }
+        }
+
+        public DVector3d RowZ
+        {
+            get { return new DVector3d(M20, M21, M22); }
+        }
+
+        /// <summary>The translation part.</summary>
+        public DPoint3d Translation
+        {
+            get { return new DPoint3d(Tx, Ty, Tz); }
+            set { Tx = value.X; Ty = value.Y; Tz = value.Z; }
+        }
+
+        /// <summary>Sets the matrix row of that index (0 to 2).</summary>
+        public void SetRow(int index, DVector3d row)
+        {
+            switch (index)
+            {
+                case 0: M00 = row.X; M01 = row.Y; M02 = row.Z; break;
+                case 1: M10 = row.X; M11 = row.Y; M12 = row.Z; break;
+                case 2: M20 = row.X; M21 = row.Y; M22 = row.Z; break;
+                default: throw new System.ArgumentOutOfRangeException("index");
+            }
+        }
+
         public DPoint3d Multiply(DPoint3d point)
         {
             return new DPoint3d(

@@ -2,7 +2,7 @@
 // order; Add appends a new (null, or empty struct) value.
 namespace Bentley.ECObjects.Instance
 {
-    public interface IECArrayValue : IECPropertyValue
+    public interface IECArrayValue : IECPropertyValue, IECValueContainer, System.Collections.Generic.IEnumerable<IECPropertyValue>
     {
         int Count { get; }
 

@@ -3,7 +3,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Instance
 {
-    public interface IECInstance
+    public interface IECInstance : IECValueContainer
     {
         IECClass ClassDefinition { get; }
 

@@ -18,5 +18,9 @@ namespace Bentley.ECObjects.Instance
         string XmlStringValue { get; }
         /// <summary>The property's type.</summary>
         IECType Type { get; }
+        /// <summary>What holds the value: its instance, or the struct or array value it is a member of.</summary>
+        IECValueContainer Container { get; }
+        /// <summary>The value's index in its array; -1 for a value that is no array member.</summary>
+        int ArrayIndex { get; }
     }
 }

@@ -5,5 +5,6 @@ namespace Bentley.ECObjects.Lightweight
     {
         no = 0,
         yes = 1,
+        LWIsNullReturnValue_NotNull = no,
     }
 }

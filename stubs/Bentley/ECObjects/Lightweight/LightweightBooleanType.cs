@@ -4,7 +4,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public class LightweightBooleanType : LightweightType
+    public class LightweightBooleanType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
         public delegate bool ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 

@@ -13,8 +13,27 @@ namespace Bentley.ECObjects.Lightweight
         {
         }
 
+        /// <summary>A class whose instances are struct values (isStruct) or whole instances.</summary>
+        public LightweightClass(string name, bool isStruct)
+            : base(name)
+        {
+            IsStruct = isStruct;
+        }
+
+        public LightweightClass(string name, IECClass baseClass)
+            : this(name, baseClass, false)
+        {
+        }
+
+        public LightweightClass(string name, IECClass baseClass, bool isStruct)
+            : this(name, isStruct)
+        {
+            if (baseClass != null)
+                AddBaseClass(baseClass);
+        }
+
         /// <summary>An instance over the given object.</summary>
-        public IECInstance CreateInstance(object instanceData)
+        public virtual IECInstance CreateInstance(object instanceData)
         {
             return new HostLightweightInstance(this, instanceData);
         }

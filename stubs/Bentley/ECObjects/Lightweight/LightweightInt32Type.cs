@@ -4,7 +4,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public class LightweightInt32Type : LightweightType
+    public class LightweightInt32Type : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
         public delegate int ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 

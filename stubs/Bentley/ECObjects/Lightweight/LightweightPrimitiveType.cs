@@ -7,7 +7,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public abstract class LightweightPrimitiveType : LightweightType
+    public abstract class LightweightPrimitiveType : LightweightType, IECLightweightType, IECPrimitiveType
     {
         protected LightweightPrimitiveType(string name)
             : base(name)

@@ -4,7 +4,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public class LightweightStringType : LightweightType
+    public class LightweightStringType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
         public delegate string ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 

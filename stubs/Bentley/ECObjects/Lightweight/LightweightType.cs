@@ -17,6 +17,9 @@ namespace Bentley.ECObjects.Lightweight
         /// <summary>Asked before a value is read; null means never null.</summary>
         public IsNullDelegate IsNullDelegate { get; set; }
 
+        /// <summary>Asked whether a value may be written; null means always writable.</summary>
+        public ReadOnlyDelegate IsReadOnlyDelegate { get; set; }
+
         internal abstract object GetValue(object instanceData, object propertyData, IECPropertyValue propVal);
 
         internal abstract void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value);

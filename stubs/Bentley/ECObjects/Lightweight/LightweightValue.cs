@@ -7,11 +7,11 @@ namespace Bentley.ECObjects.Lightweight
 {
     public class LightweightValue : IECPropertyValue
     {
-        private readonly IECLightweightContainer container;
+        private readonly IECValueContainer container;
         private readonly LightweightProperty property;
-        private readonly int arrayIndex;
+        private int arrayIndex;
 
-        public LightweightValue(IECLightweightContainer container, LightweightProperty property, int arrayIndex)
+        public LightweightValue(IECValueContainer container, LightweightProperty property, int arrayIndex)
         {
             this.container = container;
             this.property = property;
@@ -23,9 +23,15 @@ namespace Bentley.ECObjects.Lightweight
             get { return (LightweightPrimitiveType)property.Type; }
         }
 
-        private object InstanceData
+        /// <summary>The caller's object the container reads its values from.</summary>
+        protected object InstanceData
         {
-            get { return container == null ? null : container.InstanceData; }
+            get { return LightweightContainers.InstanceDataOf(container); }
+        }
+
+        public IECValueContainer Container
+        {
+            get { return container; }
         }
 
         public IECProperty Property
@@ -35,7 +41,7 @@ namespace Bentley.ECObjects.Lightweight
 
         public IECInstance Instance
         {
-            get { return container as IECInstance; }
+            get { return LightweightContainers.InstanceOf(container); }
         }
 
         public string AccessString
@@ -48,7 +54,13 @@ namespace Bentley.ECObjects.Lightweight
             get { return arrayIndex; }
         }
 
-        public bool IsNull
+        /// <summary>Points this value at another member of its array.</summary>
+        public void SetArrayIndex(int index)
+        {
+            arrayIndex = index;
+        }
+
+        public virtual bool IsNull
         {
             get
             {
@@ -57,33 +69,52 @@ namespace Bentley.ECObjects.Lightweight
             }
         }
 
-        public object NativeValue
+        public virtual object NativeValue
         {
             get { return IsNull ? null : PrimitiveType.GetNativeValue(InstanceData, property.PropertyData, arrayIndex, this); }
             set { PrimitiveType.SetNativeValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
         }
 
-        public int IntValue
+        public virtual int IntValue
         {
             get { return PrimitiveType.GetIntValue(InstanceData, property.PropertyData, arrayIndex, this); }
             set { PrimitiveType.SetIntValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
         }
 
-        public double DoubleValue
+        public virtual double DoubleValue
         {
             get { return PrimitiveType.GetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this); }
             set { PrimitiveType.SetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
         }
 
-        public string StringValue
+        public virtual string StringValue
         {
             get { return IsNull ? null : PrimitiveType.GetStringValue(InstanceData, property.PropertyData, arrayIndex, this); }
             set { PrimitiveType.SetStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
         }
 
-        public string XmlStringValue
+        public virtual string XmlStringValue
         {
             get { return IsNull ? null : PrimitiveType.GetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this); }
+            set { PrimitiveType.SetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+        }
+
+        /// <summary>Read-only when the property is, or when the type's read-only check says so.</summary>
+        public virtual bool IsReadOnly
+        {
+            get
+            {
+                if (property.IsReadOnly)
+                    return true;
+                ReadOnlyDelegate isReadOnly = PrimitiveType.IsReadOnlyDelegate;
+                return isReadOnly != null && isReadOnly(InstanceData, property.PropertyData, arrayIndex, this);
+            }
+        }
+
+        public virtual bool TryGetNativeValue(out object nativeValue)
+        {
+            nativeValue = NativeValue;
+            return true;
         }
 
         public IECType Type

@@ -6,7 +6,7 @@ using Bentley.Host.EC;
 
 namespace Bentley.ECObjects.Schema
 {
-    public class ECClass : IECClass
+    public partial class ECClass : IECClass
     {
         private readonly List<IECProperty> properties = new List<IECProperty>();
         private readonly List<IECInstance> attributes = new List<IECInstance>();
@@ -42,7 +42,7 @@ namespace Bentley.ECObjects.Schema
             return attributes.Find(a => a.ClassDefinition.Name == attributeClassName);
         }
 
-        public IECInstance CreateInstance()
+        public virtual IECInstance CreateInstance()
         {
             return new HostECInstance(this);
         }

@@ -1,7 +1,7 @@
 // Stand-in for the host's EC primitive types (double, int, boolean, string) that Bentley.ECObjects.ECObjects hands out.
 namespace Bentley.ECObjects.Schema
 {
-    public sealed class ECPrimitiveType : IECType
+    public sealed class ECPrimitiveType : IECType, IECPrimitiveType
     {
         internal ECPrimitiveType(string name)
         {

@@ -23,5 +23,14 @@ namespace Bentley.ECObjects.Schema
 
         /// <summary>A new instance of the class with every property null.</summary>
         IECInstance CreateInstance();
+
+        /// <summary>The classes this one derives from.</summary>
+        IECClass[] BaseClasses { get; }
+
+        /// <summary>True when this class is the given one or derives from it.</summary>
+        bool Is(IECClass testClass);
+
+        /// <summary>A member of an array of this class at the index.</summary>
+        IECPropertyValue CreateArrayMember(IECArrayValue owningArray, int arrayIndex);
     }
 }

@@ -20,6 +20,16 @@ namespace Bentley.Host.EC
         public IECProperty Property { get; }
         public IECInstance Instance { get; }
 
+        public IECValueContainer Container
+        {
+            get { return Instance; }
+        }
+
+        public int ArrayIndex
+        {
+            get { return -1; }
+        }
+
         public string AccessString
         {
             get { return Property.Name; }
@@ -33,6 +43,16 @@ namespace Bentley.Host.EC
         public IECPropertyValue this[int index]
         {
             get { return items[index]; }
+        }
+
+        public IEnumerator<IECPropertyValue> GetEnumerator()
+        {
+            return items.GetEnumerator();
+        }
+
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
         }
 
         public IECPropertyValue Add()

@@ -20,6 +20,16 @@ namespace Bentley.Host.EC
         public IECProperty Property { get; }
         public IECInstance Instance { get; }
 
+        public IECValueContainer Container
+        {
+            get { return Instance; }
+        }
+
+        public int ArrayIndex
+        {
+            get { return -1; }
+        }
+
         public string AccessString
         {
             get { return Property.Name; }

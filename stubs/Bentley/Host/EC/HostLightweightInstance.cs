@@ -8,7 +8,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed class HostLightweightInstance : IECInstance
+    public sealed class HostLightweightInstance : LightweightInstance
     {
         private readonly Dictionary<string, IECPropertyValue> values = new Dictionary<string, IECPropertyValue>();
 
@@ -18,11 +18,11 @@ namespace Bentley.Host.EC
             InstanceData = instanceData;
         }
 
-        public IECClass ClassDefinition { get; }
+        public override IECClass ClassDefinition { get; }
 
-        public object InstanceData { get; }
+        public override object InstanceData { get; }
 
-        public IECPropertyValue this[string propertyName]
+        public override IECPropertyValue this[string propertyName]
         {
             get
             {
@@ -33,7 +33,7 @@ namespace Bentley.Host.EC
             }
         }
 
-        public IECPropertyValue GetPropertyValue(string propertyName)
+        public override IECPropertyValue GetPropertyValue(string propertyName)
         {
             IECPropertyValue value;
             if (!values.TryGetValue(propertyName, out value))

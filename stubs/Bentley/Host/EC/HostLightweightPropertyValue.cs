@@ -34,6 +34,16 @@ namespace Bentley.Host.EC
             get { return instance; }
         }
 
+        public IECValueContainer Container
+        {
+            get { return instance; }
+        }
+
+        public int ArrayIndex
+        {
+            get { return -1; }
+        }
+
         public string AccessString
         {
             get { return property.Name; }

@@ -1,0 +1,8 @@
+// Stand-in for the host's EC object contract Bentley.ECObjects.IECInvariantDisplayStrings: the parts implement it but call none of its members
+// through it, so it holds none.
+namespace Bentley.ECObjects
+{
+    public interface IECInvariantDisplayStrings
+    {
+    }
+}

@@ -1,0 +1,9 @@
+// Stand-in for the host's struct serializer contract (Bentley.ECObjects.Instance.IECStructSerializer): an object that
+// fills a struct value from itself.
+namespace Bentley.ECObjects.Instance
+{
+    public interface IECStructSerializer
+    {
+        bool PopulateStruct(ref IECStructValue iecStruct);
+    }
+}

@@ -1,0 +1,35 @@
+// Stand-in for the host's lightweight instance (Bentley.ECObjects.Lightweight.LightweightInstance): an instance whose
+// values its property types read from and write to the caller's object (InstanceData), telling its listeners of each
+// changed value and array count.
+using System;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.ECObjects.Lightweight
+{
+    public abstract class LightweightInstance : IECInstance, IECLightweightContainer
+    {
+        public abstract IECClass ClassDefinition { get; }
+
+        public abstract object InstanceData { get; }
+
+        public abstract IECPropertyValue this[string propertyName] { get; }
+
+        public abstract IECPropertyValue GetPropertyValue(string propertyName);
+
+        /// <summary>Raised after a value of the instance changed.</summary>
+        public event EventHandler<ECPropertyValueChangedEventArgs> ECPropertyValueChanged;
+
+        public virtual void OnECPropertyValueChanged(IECPropertyValue propertyValue)
+        {
+            EventHandler<ECPropertyValueChangedEventArgs> handler = ECPropertyValueChanged;
+            if (handler != null)
+                handler(this, new ECPropertyValueChangedEventArgs(propertyValue));
+        }
+
+        public virtual void OnECArrayCountChanged(IECArrayValue arrayValue)
+        {
+            OnECPropertyValueChanged(arrayValue);
+        }
+    }
+}
