@@ -538,9 +538,6 @@ internal partial class Module1
     internal static extern unsafe void AccelerationFormatter_Release(Bentley.Cif.GeometryModel.SDK.AccelerationFormatter* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void ExaggerationSettingsCommonPanel_FillExaggerationValues();
-
-    [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
     internal static extern unsafe void SlopeFormatter_Release(Bentley.Cif.GeometryModel.SDK.SlopeFormatter* p0);
 
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]

@@ -35,10 +35,12 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 
     partial class ExaggerationSettingsCommonPanel
     {
-        private unsafe void FillExaggerationValues()
+        /// <summary>Lists the exaggerations the engine offers in the box.</summary>
+        private void FillExaggerationValues()
         {
-            Module1.ExaggerationSettingsCommonPanel_FillExaggerationValues();
-            GC.KeepAlive(this);
+            m_exaggerationBox.Items.Clear();
+            foreach (double exaggeration in CifGeometryModel.GetExaggerationValues())
+                m_exaggerationBox.Items.Add(exaggeration.ToString());
         }
     }
 
