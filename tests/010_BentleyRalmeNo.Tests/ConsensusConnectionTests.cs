@@ -40,6 +40,16 @@ namespace BentleyRalmeNo.Tests
         }
 
         [Fact]
+        public void ElementOfNoCivilModelIsNoAlignment()
+        {
+            Bentley.DgnPlatformNET.Elements.Element line = Session.Instance.GetActiveDgnModel().GetElements().First();
+            using (ConsensusConnection connection = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
+            {
+                Assert.Null(Alignment.CreateFromElement(connection, line));
+            }
+        }
+
+        [Fact]
         public void ConnectionRefusesUseAfterDisposeAndNoModel()
         {
             ConsensusConnection connection = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef());
