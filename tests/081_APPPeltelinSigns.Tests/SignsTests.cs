@@ -252,5 +252,52 @@ namespace PeltelinSigns.Tests
             Run("FDOTUPDATEALIGNMENT", Handle(post), "", "600,-10");
             Assert.Equal("6+00.00", APP.PeltelinSigns.PeltelinSigns.GetStation(post.ObjectId));
         }
+
+        /// <summary>
+        /// The label commands pick their sign through a jig that shows WPF windows beside the cursor, which Mono can't
+        /// load: the label job behind them (style, note label, text, sign link, placement) is called as they call it.
+        /// </summary>
+        private static bool DrawLabel(List<string> nameOrPayItems, string sizeOrStation, string state, bool isPanel, string assembly, ObjectId signId) =>
+            (bool)typeof(pnlLabelCommands).GetMethod("DrawC3DLabel", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)
+                .Invoke(null, new object[] { nameOrPayItems, sizeOrStation, state, isPanel, false, assembly, ObjectId.Null, signId, new List<ObjectId>() });
+
+        private static Autodesk.Civil.DatabaseServices.NoteLabel Label()
+        {
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                return ms.Cast<ObjectId>().Where(id => !id.IsErased).Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Autodesk.Civil.DatabaseServices.NoteLabel>().Single();
+            }
+        }
+
+        [Fact]
+        public void PanelOnAlignmentAndPostLabel_TheLabelIsLinkedToThePostAndGroupLabelJoinsItToTheAssembly()
+        {
+            var alignId = AddAlignment("Main St", new Point2d(0, 0), new Point2d(1000, 0));
+            Assembly("SA-6", true);
+            Run("FDOTDRAWPANELENT", alignId.Handle.ToString(), "250,60");
+            Run("FDOTDRAWPOSTENT", alignId.Handle.ToString(), "250,20");
+            var panel = Blocks().Single(b => b.Name == "R1-1");
+            var post = Blocks().Single(b => b.Name == "POST-SINGLE");
+            Assert.Equal(new Point3d(235, 45, 0), panel.Position);   // the 30 by 30 panel centred on the picked point
+            Settings.Default.userLabelPostPayItem = true;
+            Settings.Default.userLabelPostStation = true;
+            Settings.Default.userLabelPostState = false;
+            Settings.Default.userLabelPostLayer = "0";
+
+            foreach (var a in new[] { Handle(post) + " 260,40" }) input.Enqueue(a);
+            Assert.True(DrawLabel(new List<string> { "0700-1-11" }, "STA. " + APP.PeltelinSigns.PeltelinSigns.GetStation(post.ObjectId), "", false, "SA-6", post.ObjectId));
+            var label = Label();
+            Assert.Equal(new Point3d(260, 40, 0), label.LabelLocation);
+            Assert.Equal(post.ObjectId, APP.PeltelinSigns.PeltelinSigns.GetLabelSign(label.ObjectId));
+            Assert.Equal(new[] { label.ObjectId }, APP.PeltelinSigns.PeltelinSigns.GetLabels(post.ObjectId));
+            var texts = label.GetTextComponentIds().Cast<ObjectId>().Select(label.GetTextComponentOverride).ToList();
+            Assert.Equal(new[] { "0700-1-11", "STA. 2+50.00" }, texts);
+
+            string grouped = Run("FDOTGROUPLABEL", Handle(label));
+            Assert.Contains("Label added to group.", grouped);
+            Assert.Contains("Label already in group.", Run("FDOTGROUPLABEL", Handle(label)));
+            Assert.Contains("Label removed from group.", Run("FDOTUNGROUPLABEL", Handle(label)));
+        }
     }
 }
