@@ -7,27 +7,14 @@ using System.Collections;
 using System.Security.Permissions;
 
 using System.Xml.XPath;
-using CM.WinForms;
-using CM.WinForms.Helpers;
-using CM.WinForms.Encryption;
 using BRIVABEX.Helpers;
-using CM.Image.ManageUI;
-using CM.WinForms.Components;
-using CM.Image.DarkLight;
-
-
-
 using System.Runtime.InteropServices;
 
 using APP.Versioning;
-
-using APP.Bradelio.Colors;
 using APP.Bradelio.Toolbars;
 using APP.Bradelio.TreeViews;
-using APP.Bradelio.Settings;
 using APP.Bradelio.Browser;
 using APP.Bradelio.TabList;
-using APP.Bradelio.Messages;
 using APP.Bradelio.Keyin;
 using APP.Bradelio.Buttons;
 using APP.Bradelio.AppStarter;

@@ -8,3 +8,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("RefTools.net")]
 [assembly: InternalsVisibleTo("Peltelin.Landscape.net")]
 [assembly: InternalsVisibleTo("Peltelin.XS")]
+[assembly: InternalsVisibleTo("bradelio.ui")]

@@ -9,7 +9,6 @@ using DevComponents.DotNetBar2;
 using APP.Bradelio.Editor.Panels;
 using APP.Bradelio.Editor.Panels.ToolbarPanel;
 using APP.Bradelio.Editor.Panels.TabListEditorPanel;
-using APP.Bradelio.Dialogs;
 using BRIVABEX.Helpers;
 using BRIVABEX.Dialogs;
 

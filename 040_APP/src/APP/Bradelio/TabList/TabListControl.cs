@@ -5,8 +5,6 @@ using System.Windows.Forms;
 using System.Xml;
 
 using BRIVABEX.Helpers;
-using CM.Win;
-
 namespace APP.Bradelio.TabList
 {
 	internal class TabListControl : System.Windows.Forms.UserControl

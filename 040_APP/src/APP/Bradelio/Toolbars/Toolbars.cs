@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Xml;
 using System.Windows.Forms;
 using System.Collections;
-using CM.Win;
 using BRIVABEX.Helpers;
 
 namespace APP.Bradelio.Toolbars

@@ -29,10 +29,10 @@ namespace APP.Bradelio.TreeViews
         internal XmlDocument Doc;
         internal XmlNode DocRootNode;
 
-        private Bradelio.Application.Application App;
+        private APP.Application App;
         private TreeViewForm TreeViewParentForm;
 
-        internal TreeViewControl(Bradelio.Application.Application app, TreeViewForm parent_form)
+        internal TreeViewControl(APP.Application app, TreeViewForm parent_form)
         {
             App = app;
             TreeViewParentForm = parent_form;

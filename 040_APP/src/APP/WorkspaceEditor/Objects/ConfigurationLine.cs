@@ -26,7 +26,8 @@ namespace APP.WorkspaceEditor.Objects
         Undef,
         Ifdef,
         Ifndef,
-        Level
+        Level,
+        Unknown
     }
 
     public enum VariableOperations

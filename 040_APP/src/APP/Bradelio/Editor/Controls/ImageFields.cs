@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
-using APP.Bradelio.Editor.Classes;
 using DevComponents.Editors;
 
 namespace APP.Bradelio.Editor.Controls

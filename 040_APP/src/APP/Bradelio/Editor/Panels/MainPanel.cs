@@ -4,8 +4,6 @@ using System.Drawing;
 using System.IO;
 using DevComponents.DotNetBar;
 using DevComponents.DotNetBar.Controls;
-using APP.Bradelio.Editor.Classes;
-
 namespace APP.Bradelio.Editor.Panels
 {
 	/// <summary>

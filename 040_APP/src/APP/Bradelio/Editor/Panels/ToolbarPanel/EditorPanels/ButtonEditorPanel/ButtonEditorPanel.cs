@@ -7,8 +7,6 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.ButtonEditorPanel
     using System.IO;
 
     using BRIVABEX.Helpers;
-    using CM.Extensions;
-
     using DevComponents.DotNetBar;
     using DevComponents.Editors;
     using DevComponents.AdvTree;

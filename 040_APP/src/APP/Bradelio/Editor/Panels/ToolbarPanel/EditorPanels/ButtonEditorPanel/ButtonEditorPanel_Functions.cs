@@ -6,8 +6,6 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.ButtonEditorPanel
     using System.Xml;
 
     using BRIVABEX.Helpers;
-    using CM.Extensions;
-
     using DevComponents.DotNetBar;
     using DevComponents.Editors;
     using DevComponents.AdvTree;
