@@ -299,5 +299,28 @@ namespace PeltelinSigns.Tests
             Assert.Contains("Label already in group.", Run("FDOTGROUPLABEL", Handle(label)));
             Assert.Contains("Label removed from group.", Run("FDOTUNGROUPLABEL", Handle(label)));
         }
+
+        [Fact]
+        public void SaveAndOpenAssembly_TheAssemblyXmlKeepsPanelsPostAndLabelSettings()
+        {
+            var saved = Assembly("SA-7", true);
+            // The assembly takes its name from the file name after the last backslash (a Windows path; MONO_IOMAP maps it).
+            string file = dir.Replace('/', '\\') + "\\SA-7.xml";
+            Settings.Default.userLabelPostStation = true;
+            using (var driver = new ModalDriver().OnFileDialog(d => file))
+                SignAssembly.XMLSave(saved);
+            Assert.True(File.Exists(Path.Combine(dir, "SA-7.xml")));
+
+            Settings.Default.userLabelPostStation = false;
+            var opened = SignAssembly.XMLOpen(file, true);
+            Assert.Equal("SA-7", opened.Name);
+            Assert.Equal(SignAssembly.PanelAndPost, opened.Structure);
+            Assert.Equal("0700-1-11", opened.Post.PayName);
+            Assert.Equal("POST-SINGLE", opened.Post.BlockName);
+            var panel = opened.Panels.Single();
+            Assert.Equal("R1-1", panel.PanelName);
+            Assert.Equal("Stop", panel.PanelDescription);
+            Assert.True(Settings.Default.userLabelPostStation);   // the label settings come back with loadSettings
+        }
     }
 }
