@@ -7,7 +7,7 @@ using System.Windows.Forms;
 
 namespace DevComponents.DotNetBar
 {
-    public class Bar : Control
+    public class Bar : Control, System.ComponentModel.ISupportInitialize
     {
         private readonly SubItemsCollection items;
 
@@ -108,6 +108,16 @@ namespace DevComponents.DotNetBar
                 }
                 break;
             }
+        }
+    
+        /// <summary>The designer's initialization brackets (nothing is deferred).</summary>
+        public void BeginInit()
+        {
+        }
+
+        public void EndInit()
+        {
+            Invalidate();
         }
     }
 }

@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 namespace DevComponents.DotNetBar
 {
-    public class TabControl : Control
+    public class TabControl : Control, System.ComponentModel.ISupportInitialize
     {
         private readonly TabStrip strip = new TabStrip();
 
@@ -25,6 +25,16 @@ namespace DevComponents.DotNetBar
         public void RecalcLayout()
         {
             PerformLayout();
+        }
+    
+        /// <summary>The designer's initialization brackets (nothing is deferred).</summary>
+        public void BeginInit()
+        {
+        }
+
+        public void EndInit()
+        {
+            Invalidate();
         }
     }
 }
