@@ -322,5 +322,60 @@ namespace PeltelinSigns.Tests
             Assert.Equal("Stop", panel.PanelDescription);
             Assert.True(Settings.Default.userLabelPostStation);   // the label settings come back with loadSettings
         }
+
+        [Fact]
+        public void ContextMenu_OnASignOffersTheAssemblyActionsAndConnectJoinsPanelAndPost()
+        {
+            Assembly("SA-8", true);
+            Run("FDOTDRAWPANELFREE", "40,100");
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            var panel = Blocks().Single(b => b.Name == "R1-1");
+            Active.Editor.SetImpliedSelection(new[] { panel.ObjectId });
+
+            var menu = Autodesk.AutoCAD.ApplicationServices.Application.ObjectContextMenus
+                .Last(m => m.rxClass.Equals(Autodesk.AutoCAD.Runtime.RXObject.GetClass(typeof(BlockReference)))).menu;
+            menu.OnPopup();
+            var signs = menu.MenuItems.Single();
+            Assert.Equal("PELTELIN Signs", signs.Text);
+            Assert.Equal(new[] { "Connect", "Edit", "Highlight", "Label", "View" }, signs.MenuItems.Select(i => i.Text));
+
+            signs.MenuItems.Single(i => i.Text == "Connect").PerformClick();
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                var connector = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Line>().Single();
+                Assert.True(APP.PeltelinSigns.PeltelinSigns.ContainsXrecord(connector.ObjectId, "Connector"));
+            }
+        }
+
+        /// <summary>WindowCleanUp's list and its Remove buttons call CleanUp (the window is WPF): called as they call it.</summary>
+        [Fact]
+        public void CleanUp_FindsAndRemovesTheOrphanedLabelAndItsUnusedStyle()
+        {
+            Assembly("SA-9", false);
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            var post = Blocks().Single();
+            input.Enqueue(Handle(post) + " 60,40");
+            Assert.True(DrawLabel(new List<string> { "0700-1-11" }, "", "", false, "SA-9", post.ObjectId));
+            var label = Label();
+
+            var cleanUpType = typeof(APP.PeltelinSigns.PeltelinSigns).Assembly.GetType("APP.PeltelinSigns.CleanUp");
+            object cleanUp = Activator.CreateInstance(cleanUpType, true);
+            object Call(string name, params object[] args) =>
+                cleanUpType.GetMethod(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(cleanUp, args);
+
+            Assert.Empty((List<ObjectId>)Call("GetOrphanedLabels"));
+            Assert.Empty((List<string>)Call("GetUnusedLabelStyles"));
+            APP.PeltelinSigns.PeltelinSigns.RemoveEnt(post.ObjectId);
+            Assert.Equal(new[] { label.ObjectId }, (List<ObjectId>)Call("GetOrphanedLabels"));
+
+            Call("RemoveLabel", label.ObjectId);
+            Assert.True(label.IsErased);
+            var unused = (List<string>)Call("GetUnusedLabelStyles");
+            Assert.Single(unused);
+            Call("RemoveUnusedLabelStyle", unused[0]);
+            Assert.Empty((List<string>)Call("GetUnusedLabelStyles"));
+            Assert.False(Active.NoteLabelStyles.Contains(unused[0]));
+        }
     }
 }
