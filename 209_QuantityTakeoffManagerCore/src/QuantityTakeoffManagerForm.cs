@@ -4,6 +4,7 @@ using System.Linq;
 using System.Windows.Forms;
 using Autodesk.Civil.DatabaseServices;
 using GalviVio.Data_Classes;
+using Label = System.Windows.Forms.Label;
 
 namespace QuantityTakeoffManagerCore
 {
@@ -18,6 +19,7 @@ namespace QuantityTakeoffManagerCore
         private readonly CheckBox checkBoxIncludeXrefs = new CheckBox { Text = "Include XRefs", Left = 380, Top = 10, Width = 120 };
         private readonly TextBox textBoxPayItemFile = new TextBox { Left = 110, Top = 40, Width = 390 };
         private readonly Button buttonCompute = new Button { Text = "Compute", Left = 510, Top = 38, Width = 90 };
+        private readonly Button buttonQuantitiesBySheet = new Button { Text = "By Sheet...", Left = 510, Top = 8, Width = 90 };
         private readonly DataGridView dataGridViewQuantities = new DataGridView { Left = 10, Top = 70, Width = 590, Height = 240, ReadOnly = true, AllowUserToAddRows = false };
         private readonly ListBox listBoxMessages = new ListBox { Left = 10, Top = 320, Width = 590, Height = 90 };
 
@@ -27,13 +29,14 @@ namespace QuantityTakeoffManagerCore
             ClientSize = new Size(610, 420);
             Controls.Add(new Label { Text = "Alignment:", Left = 10, Top = 13, Width = 95 });
             Controls.Add(new Label { Text = "Pay item file:", Left = 10, Top = 43, Width = 95 });
-            Controls.AddRange(new Control[] { comboBoxAlignments, checkBoxIncludeXrefs, textBoxPayItemFile, buttonCompute, dataGridViewQuantities, listBoxMessages });
+            Controls.AddRange(new Control[] { comboBoxAlignments, checkBoxIncludeXrefs, textBoxPayItemFile, buttonCompute, buttonQuantitiesBySheet, dataGridViewQuantities, listBoxMessages });
             foreach (var column in new[] { "Handle", "Alignment", "Pay Item", "Description", "Quantity", "Unit", "Start Station", "End Station" })
             {
                 dataGridViewQuantities.Columns.Add(column.Replace(" ", ""), column);
             }
             textBoxPayItemFile.Text = QuantityTakeoffManager.DefaultAecMergeFilePath;
             buttonCompute.Click += buttonCompute_Click;
+            buttonQuantitiesBySheet.Click += buttonQuantitiesBySheet_Click;
             InitializeAlignmentsComboBox();
         }
 
@@ -54,6 +57,17 @@ namespace QuantityTakeoffManagerCore
             }
             int index = selected == null ? -1 : comboBoxAlignments.Items.IndexOf(selected);
             comboBoxAlignments.SelectedIndex = index >= 0 ? index : 0;
+        }
+
+        /// <summary>
+        /// The takeoff by sheet (062's QuantitiesBySheetForm, which nothing else opens) on the pay-item file given here.
+        /// </summary>
+        private void buttonQuantitiesBySheet_Click(object sender, EventArgs e)
+        {
+            using (var form = new GalviVio.Forms.QuantitiesBySheetForm(textBoxPayItemFile.Text))
+            {
+                Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form);
+            }
         }
 
         private void buttonCompute_Click(object sender, EventArgs e)

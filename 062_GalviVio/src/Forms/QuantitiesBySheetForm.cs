@@ -9,6 +9,9 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using PELTELIN.CADD.Civil3D;
+using PELTELIN.CADD.Reports.Core.Report_Data_Classes;
+// The missing main class GalviVio is the takeoff engine (209's QuantityTakeoffManager, built here).
+using TakeoffManager = QuantityTakeoffManagerCore.QuantityTakeoffManager;
 
 namespace GalviVio.Forms
 {
@@ -145,8 +148,8 @@ namespace GalviVio.Forms
                         {
                             // A true return from the loader counts as failure. It is logged and
                             // the global error flag is set.
-                            Utilities.WriteToLogFile(GalviVio.LogFilePath, "Unable to Load Pay Item XML File, Aborting Quantity Calculation");
-                            GalviVio.ErrorsFound = true;
+                            Utilities.WriteToLogFile(TakeoffManager.LogFilePath, "Unable to Load Pay Item XML File, Aborting Quantity Calculation");
+                            TakeoffManager.ErrorsFound = true;
                             break;
                         }
 
@@ -154,10 +157,10 @@ namespace GalviVio.Forms
                         if (quantityTakeoffObjectData.PayItemDataList.Count > 0)
                         {
                             // Apply FormulaParameterValues overrides to PayItemList
-                            GalviVio.ApplyFormulaParameterOverrides(quantityTakeoffObjectData);
+                            TakeoffManager.ApplyFormulaParameterOverrides(quantityTakeoffObjectData);
 
                             // Calculate Pay Item Quantities
-                            GalviVio.ComputePayItemQuantities(quantityTakeoffObjectData);
+                            TakeoffManager.ComputePayItemQuantities(quantityTakeoffObjectData);
 
                             // Add Quantity Takeoff Data to Dataset
                             quantityTakeoffData.QuantityTakeoffObjectsList.Add(quantityTakeoffObjectData); 
