@@ -1,3 +1,5 @@
+using Bentley.RalmeNo.Objects.DataAccess;
+
 namespace Bentley.RalmeNo.Objects
 {
     /// <summary>

@@ -7,7 +7,6 @@ using System.Xml.Serialization;
 using Bentley.RalmeNo.Objects.Engine;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Business;
-using Bentley.ECObjects.Convert.Instance;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Persistence;
 using Bentley.ECObjects.Schema;

@@ -2,7 +2,7 @@ using System;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.XML;
 using Bentley.ECObjects.Enumerators;
-using Bentley.ECObjects.ECObjects;
+using static Bentley.ECObjects.ECObjects;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Utils;
 using Bentley.ECObjects.Property;

@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System;
 using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
 namespace Bentley.RalmeNo.Objects.DataAccess
 {
     /// <summary>

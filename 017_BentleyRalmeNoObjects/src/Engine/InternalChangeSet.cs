@@ -14,6 +14,7 @@ namespace Bentley.RalmeNo.Objects.Engine
     using Bentley.EC.Persistence.CustomAttributes;
 
     using Bentley.ECObjects.Instance;
+    using Bentley.ECObjects.Schema;
     using Bentley.RalmeNo.Objects.Data;
  
     using Bentley.ECObjects.Lightweight;

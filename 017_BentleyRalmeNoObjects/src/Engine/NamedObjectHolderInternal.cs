@@ -27,7 +27,7 @@ namespace Bentley.RalmeNo.Objects.Engine
         /// </summary>
         /// <param name="instance">Class object context.</param>
         /// <param name="relation">Relationship descriptor for internal relationship.</param>
-        internal NamedObjectHolderInternal(global::Bentley.ECObjects.Instance.Instance instance, DirectedRelationshipDescriptor relation)
+        internal NamedObjectHolderInternal(Instance instance, DirectedRelationshipDescriptor relation)
             : base(instance, relation)
         {
         }

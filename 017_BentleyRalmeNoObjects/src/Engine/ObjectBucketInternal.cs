@@ -1,4 +1,4 @@
-using Bentley.RalmeNo.Objects.DataAccess.InstanceCache;
+using static Bentley.RalmeNo.Objects.DataAccess.InstanceCache;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;

@@ -1,12 +1,18 @@
 // Stand-in for the host's typed accessor of a named value (Bentley.Collections.NamedValueAccessor<TAccessor, TValue>):
-// the value of type TValue kept under the accessor class's full name in a named-value store or an extendable object.
+// the value of type TValue kept under the accessor class's key name (its [KeyName], else its full name) in a named-value
+// store or an extendable object.
 namespace Bentley.Collections
 {
     public abstract class NamedValueAccessor<TAccessor, TValue>
     {
+        /// <summary>The accessor's [KeyName], else its type's full name.</summary>
         public static string Name
         {
-            get { return typeof(TAccessor).FullName; }
+            get
+            {
+                object[] keys = typeof(TAccessor).GetCustomAttributes(typeof(KeyNameAttribute), false);
+                return keys.Length > 0 ? ((KeyNameAttribute)keys[0]).Name : typeof(TAccessor).FullName;
+            }
         }
 
         public static void SetIn(IAddAndSetNamedValues<object> values, TValue value)

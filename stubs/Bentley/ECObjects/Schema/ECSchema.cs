@@ -20,7 +20,7 @@ namespace Bentley.ECObjects.Schema
         public int VersionMinor { get; }
         public string NamespacePrefix { get; }
 
-        public void AddClass(IECClass ecClass)
+        public virtual void AddClass(IECClass ecClass)
         {
             classes.Add(ecClass);
             ECClass own = ecClass as ECClass;

@@ -1,0 +1,8 @@
+// Stand-in for the host's namespace Bentley.EC.Persistence.Cache, which 017_BentleyRalmeNoObjects imports but whose members it does not
+// call: only the namespace is stood in for.
+namespace Bentley.EC.Persistence.Cache
+{
+    internal static class NamespaceHolder
+    {
+    }
+}

@@ -1,0 +1,37 @@
+// Stand-in for the host's results of an EC query (Bentley.EC.Persistence.QueryResults): the instances found, in order.
+using System.Collections;
+using System.Collections.Generic;
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.EC.Persistence
+{
+    public class QueryResults : IEnumerable<IECInstance>
+    {
+        private readonly List<IECInstance> instances;
+
+        public QueryResults(IEnumerable<IECInstance> instances)
+        {
+            this.instances = new List<IECInstance>(instances);
+        }
+
+        public int Count
+        {
+            get { return instances.Count; }
+        }
+
+        public IECInstance this[int index]
+        {
+            get { return instances[index]; }
+        }
+
+        public IEnumerator<IECInstance> GetEnumerator()
+        {
+            return instances.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+    }
+}

@@ -1,0 +1,16 @@
+// Stand-in for the host's EC relationship class (Bentley.ECObjects.Schema.ECRelationshipClass).
+namespace Bentley.ECObjects.Schema
+{
+    public class ECRelationshipClass : ECClass, IECRelationshipClass
+    {
+        public ECRelationshipClass(string name)
+            : base(name)
+        {
+        }
+
+        public StrengthType Strength { get; set; }
+        public RelatedInstanceDirection StrengthDirection { get; set; } = RelatedInstanceDirection.Forward;
+        public IECRelationshipConstraint Source { get; } = new ECRelationshipConstraint();
+        public IECRelationshipConstraint Target { get; } = new ECRelationshipConstraint();
+    }
+}

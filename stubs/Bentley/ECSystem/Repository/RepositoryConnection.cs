@@ -1,0 +1,18 @@
+// Stand-in for the host's connection to an EC repository (Bentley.ECSystem.Repository.RepositoryConnection): a location
+// opened in a session.
+using Bentley.ECSystem.Session;
+
+namespace Bentley.ECSystem.Repository
+{
+    public class RepositoryConnection
+    {
+        public RepositoryConnection(ECSession session, string location)
+        {
+            Session = session;
+            Location = location;
+        }
+
+        public ECSession Session { get; }
+        public string Location { get; }
+    }
+}
