@@ -1,5 +1,6 @@
 // Stand-in for the spreadsheet program's workbook (Microsoft.Office.Interop.Excel.Workbook): an .xls file held
-// as an NPOI HSSF workbook; every change is written back to the file (the program would show it to be saved).
+// as an NPOI HSSF workbook; every change is written back to the file (the program would show it to be saved),
+// unless it was opened read-only (then Save is refused as the program refuses it).
 using System.IO;
 using NPOI.HSSF.UserModel;
 
@@ -9,10 +10,12 @@ namespace Microsoft.Office.Interop.Excel
     {
         internal readonly HSSFWorkbook Book;
         private readonly Sheets sheets;
+        private readonly bool readOnly;
 
-        internal Workbook(string path)
+        internal Workbook(string path, bool read_only)
         {
             FullName = path;
+            readOnly = read_only;
             using (FileStream stream = new FileStream(path, FileMode.Open, FileAccess.Read))
             {
                 Book = new HSSFWorkbook(stream);
@@ -24,8 +27,17 @@ namespace Microsoft.Office.Interop.Excel
 
         public Sheets Sheets { get { return sheets; } }
 
+        public Sheets Worksheets { get { return sheets; } }
+
+        public void Save()
+        {
+            if (readOnly) throw new IOException("The workbook is open read-only: " + FullName);
+            Write();
+        }
+
         internal void Write()
         {
+            if (readOnly) return;
             using (FileStream stream = new FileStream(FullName, FileMode.Create, FileAccess.Write))
             {
                 Book.Write(stream);

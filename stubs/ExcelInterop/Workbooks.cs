@@ -9,14 +9,23 @@ namespace Microsoft.Office.Interop.Excel
 
         public int Count { get { return open.Count; } }
 
-        /// <summary>Opens the .xls workbook at the path (the other arguments are the program's options).</summary>
+        internal Workbook Active { get { return open.Count == 0 ? null : open[open.Count - 1]; } }
+
+        /// <summary>Opens the .xls workbook at the path (ReadOnly true keeps the file unchanged; the other arguments
+        /// are the program's options).</summary>
         public Workbook Open(string Filename, object UpdateLinks, object ReadOnly, object Format, object Password,
             object WriteResPassword, object IgnoreReadOnlyRecommended, object Origin, object Delimiter, object Editable,
             object Notify, object Converter, object AddToMru, object Local, object CorruptLoad)
         {
-            Workbook book = new Workbook(Filename);
+            Workbook book = new Workbook(Filename, ReadOnly is bool && (bool)ReadOnly);
             open.Add(book);
             return book;
+        }
+
+        /// <summary>Closes every open workbook (their changes are already in their files).</summary>
+        public void Close()
+        {
+            open.Clear();
         }
     }
 }

@@ -28,6 +28,19 @@ namespace Microsoft.Office.Interop.Excel
 
         public Range Cells { get { return new Range(this, 1, 1); } }
 
+        /// <summary>The cell an A1 reference names, or the block between two references.</summary>
+        public Range get_Range(object Cell1, object Cell2)
+        {
+            NPOI.SS.Util.CellReference first = new NPOI.SS.Util.CellReference(System.Convert.ToString(Cell1));
+            Range range = new Range(this, first.Row + 1, first.Col + 1);
+            if (Cell2 is string)
+            {
+                NPOI.SS.Util.CellReference last = new NPOI.SS.Util.CellReference((string)Cell2);
+                range = new Range(this, first.Row + 1, first.Col + 1, last.Row + 1, last.Col + 1);
+            }
+            return range;
+        }
+
         public void Activate()
         {
             Workbook.Book.SetActiveSheet(Index);

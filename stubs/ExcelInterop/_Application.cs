@@ -6,5 +6,9 @@ namespace Microsoft.Office.Interop.Excel
     {
         bool Visible { get; set; }
         Workbooks Workbooks { get; }
+        Workbook ActiveWorkbook { get; }
+        object Parent { get; }
+        int Hwnd { get; }
+        void Quit();
     }
 }

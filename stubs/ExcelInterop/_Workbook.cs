@@ -4,6 +4,8 @@ namespace Microsoft.Office.Interop.Excel
     public interface _Workbook
     {
         Sheets Sheets { get; }
+        Sheets Worksheets { get; }
         string FullName { get; }
+        void Save();
     }
 }

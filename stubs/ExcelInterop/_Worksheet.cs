@@ -7,5 +7,6 @@ namespace Microsoft.Office.Interop.Excel
         Range Cells { get; }
         void Activate();
         void Copy(object Before, object After);
+        Range get_Range(object Cell1, object Cell2);
     }
 }
