@@ -1,6 +1,5 @@
 using System;
 using BentleyApp = Bentley.MicroStation;
-using BentleyApi = Bentley.Internal.MicroStation.General;
 using BentleyComApi = Bentley.Interop.MicroStationDGN;
 using InteropServices = Bentley.MicroStation.InteropServices;
 using System.Windows.Forms;

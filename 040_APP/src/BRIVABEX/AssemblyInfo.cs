@@ -9,3 +9,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.Landscape.net")]
 [assembly: InternalsVisibleTo("Peltelin.XS")]
 [assembly: InternalsVisibleTo("bradelio.ui")]
+[assembly: InternalsVisibleTo("SheetInfo.net")]

@@ -1,9 +1,6 @@
 using System.Windows.Forms;
 using System.IO;
-using Bentley.MicroStation.PrintFoundation;
 using Bentley.Interop.MicroStationDGN;
-using Bentley.MicroStation.PrintManager;
-using Bentley.Geometry;
 using Microsoft.Office.Interop.Excel;
 
 namespace BRIVABEX.Helpers

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Data;
 using System.Xml.Serialization;
-using BRIVABEX.SheetInfo.Data;
 
 namespace BRIVABEX.SheetInfo.ChildForms
 {

@@ -43,7 +43,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 		/// </summary>
 		private System.ComponentModel.Container components = null;
 
-		internal ViewBorderDefDialog(BRIVABEX.SheetInfo.Application app)
+		internal ViewBorderDefDialog(BRIVABEX.Application app)
 		{
 			//
 			// Required for Windows Form Designer support

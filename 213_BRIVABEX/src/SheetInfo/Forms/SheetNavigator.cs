@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using System.Xml;
 using BRIVABEX.Helpers;
 using BRIVABEX.SheetInfo.ChildForms;
-using BRIVABEX.SheetInfo.Updating;
 using BRIVABEX.SheetInfo.Views;
 
 namespace BRIVABEX.SheetInfo.Forms

@@ -7,9 +7,9 @@ namespace BRIVABEX.SheetInfo.Methods._Index
     internal class Create
     {
 
-        internal SheetInfo.Application App;
+        internal BRIVABEX.Application App;
 
-        internal Create(SheetInfo.Application app)
+        internal Create(BRIVABEX.Application app)
         {
             this.App = app;
         }   //  SheetInfo application object

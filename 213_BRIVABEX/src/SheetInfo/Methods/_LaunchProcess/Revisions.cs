@@ -4,7 +4,6 @@ using System.Collections;
 using System.Data;
 using System.Xml;
 using BRIVABEX.Helpers;
-using BRIVABEX.SheetInfo.UI.Forms;
 
 namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
 {

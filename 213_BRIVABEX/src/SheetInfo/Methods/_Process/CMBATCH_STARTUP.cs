@@ -3,7 +3,6 @@ using System.IO;
 using System.Xml;
 using BRIVABEX.SheetInfo;
 using BRIVABEX.Helpers;
-using BRIVABEX.Global;
 using System.Collections;
 using System.Windows.Forms;
 
@@ -14,7 +13,7 @@ namespace BRIVABEX.SheetInfo.Methods._Process
     {
         #region Public methods...
 
-        internal CMBATCH_STARTUP(BRIVABEX.SheetInfo.Application app)
+        internal CMBATCH_STARTUP(BRIVABEX.Application app)
         {
             App = app;
         }
@@ -575,7 +574,7 @@ namespace BRIVABEX.SheetInfo.Methods._Process
         #endregion
 
         #region Fields, methods, & properties...
-        internal BRIVABEX.SheetInfo.Application App;
+        internal BRIVABEX.Application App;
         internal XmlDocument ProcessDoc;
         private System.IO.DirectoryInfo IndexDirectory;
         private ArrayList ModifiedFiles;

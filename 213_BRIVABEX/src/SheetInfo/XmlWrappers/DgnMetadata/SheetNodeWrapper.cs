@@ -3,7 +3,6 @@ using System.Xml;
 using System.Collections;
 
 using Bentley.Interop.MicroStationDGN;
-using BRIVABEX.Global;
 using BRIVABEX.Helpers;
 
 namespace BRIVABEX.SheetInfo.XmlWrappers.DgnMetadata
