@@ -17,8 +17,8 @@ namespace MSCETakeoffManager
         /// overrides it, the override stays for the rest of the session, even for later calls where
         /// the variable is no longer defined.
         /// </summary>
-        private static string AecMergeFilePath = PELTELINConnect2024Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
-        private static string WorkSetsDirectory = PELTELINConnect2024Environment.WorksetsDirectoryReg;
+        private static string AecMergeFilePath = PELTELINConnect2026Environment.OrganizationDirectoryReg + @"PELTELIN\Asset Manager\AECMERGE.xml";
+        private static string WorkSetsDirectory = PELTELINConnect2026Environment.WorksetsDirectoryReg;
   
         public static void LoadPayItemData(List<ElementQuantityData> elementQuantityDataList)
         {

@@ -129,6 +129,12 @@ namespace Bentley.DgnPlatformNET
             return new DgnModel(model);
         }
 
+        /// <summary>Whether the file was opened read-only (a file the host has open for editing is not).</summary>
+        public bool IsReadOnly
+        {
+            get { return document != null && mode == DgnFileOpenMode.ReadOnly; }
+        }
+
         public string GetFileName()
         {
             return Data.Path;

@@ -37,5 +37,12 @@ namespace Bentley.DgnPlatformNET
         {
             return new ModelElementsCollection(Data);
         }
+
+        /// <summary>The model's element of that id; null when it has none.</summary>
+        public Elements.Element FindElementById(ElementId id)
+        {
+            ElementData element = Data.Elements.Find(e => e.Id == (long)id);
+            return element == null ? null : Elements.Element.FromData(element);
+        }
     }
 }

@@ -28,5 +28,11 @@ namespace Bentley.DgnPlatformNET
         {
             get { return data.UorPerMaster; }
         }
+
+        /// <summary>UORs in one meter (the stand-in's master unit is the meter).</summary>
+        public double UorPerMeter
+        {
+            get { return data.UorPerMaster; }
+        }
     }
 }

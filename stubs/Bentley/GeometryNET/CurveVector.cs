@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
 {
-    public class CurveVector : List<CurvePrimitive>, CurveVectorIList, System.IDisposable
+    public partial class CurveVector : List<CurvePrimitive>, CurveVectorIList, System.IDisposable
     {
         public CurveVector()
         {

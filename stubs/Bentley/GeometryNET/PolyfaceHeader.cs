@@ -36,6 +36,24 @@ namespace Bentley.GeometryNET
             return new PolyfaceHeader();
         }
 
+        /// <summary>The mesh's points.</summary>
+        public System.Collections.Generic.IEnumerable<DPoint3d> Point
+        {
+            get { return m_points; }
+        }
+
+        /// <summary>Adds a facet through the points (each point added to the mesh).</summary>
+        internal void AddFacet(System.Collections.Generic.IEnumerable<DPoint3d> points)
+        {
+            var indices = new System.Collections.Generic.List<int>();
+            foreach (DPoint3d point in points)
+            {
+                indices.Add(m_points.Count);
+                m_points.Add(point);
+            }
+            m_facets.Add(indices.ToArray());
+        }
+
         public bool HasFacets
         {
             get { return m_facets.Count > 0; }

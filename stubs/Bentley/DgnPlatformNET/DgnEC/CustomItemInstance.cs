@@ -20,10 +20,7 @@ namespace Bentley.DgnPlatformNET.DgnEC
         {
             this.element = element;
             this.itemType = itemType;
-            ECClass ecClass = new ECClass(itemType.Name);
-            foreach (CustomProperty property in itemType.Properties)
-                ecClass.Add(new ECProperty(property.Name, property.Type == CustomProperty.TypeKind.Double ? ECObjects.ECObjects.DoubleType
-                    : property.Type == CustomProperty.TypeKind.Integer ? ECObjects.ECObjects.IntegerType : ECObjects.ECObjects.StringType));
+            ECClass ecClass = itemType.EcClass ?? itemType.CreateEcClass();
             values = ecClass.CreateInstance();
             foreach (CustomProperty property in itemType.Properties)
             {
@@ -31,6 +28,12 @@ namespace Bentley.DgnPlatformNET.DgnEC
                 values.GetPropertyValue(property.Name).NativeValue =
                     element.Data.Values.TryGetValue(itemType.Name + "." + property.Name, out stored) ? stored : property.DefaultValue;
             }
+        }
+
+        /// <summary>The element the item type is attached to.</summary>
+        public Element Element
+        {
+            get { return element; }
         }
 
         public IECClass ClassDefinition

@@ -65,11 +65,20 @@ namespace Bentley.DgnPlatformNET.DgnEC
             return new System.Collections.Generic.KeyValuePair<string, string>(name, value);
         }
 
-        /// <summary>The instances of the query's classes held in the scope's file.</summary>
+        /// <summary>The instances of the query's classes held in the scope's file, with the item-type instances of those
+        /// classes on the elements of the scope's model.</summary>
         public DgnECInstanceCollection FindInstances(FindInstancesScope scope, Bentley.EC.Persistence.Query.ECQuery query)
         {
-            return new DgnECInstanceCollection(System.Linq.Enumerable.Where(Bentley.Host.DesignSchemas.InstancesOf(scope.ModelRef.RefData.Design),
-                i => System.Linq.Enumerable.Contains(query.SearchClasses, i.ClassDefinition)));
+            Bentley.Host.ModelData model = scope.ModelRef.RefData;
+            System.Collections.Generic.List<IDgnECInstance> found = System.Linq.Enumerable.ToList(System.Linq.Enumerable.Where(
+                Bentley.Host.DesignSchemas.InstancesOf(model.Design), i => System.Linq.Enumerable.Contains(query.SearchClasses, i.ClassDefinition)));
+            foreach (ItemTypeLibrary library in ItemTypeLibrary.WrittenTo(model.Design))
+                foreach (ItemType itemType in library.ItemTypes)
+                    if (itemType.EcClass != null && System.Linq.Enumerable.Contains(query.SearchClasses, itemType.EcClass))
+                        foreach (Bentley.Host.ElementData element in model.Elements)
+                            if (System.Linq.Enumerable.Any(itemType.Properties, p => element.Values.ContainsKey(itemType.Name + "." + p.Name)))
+                                found.Add(new CustomItemInstance(Elements.Element.FromData(element), itemType));
+            return new DgnECInstanceCollection(found);
         }
     }
 }

@@ -9,6 +9,8 @@ namespace Bentley.DgnPlatformNET.DgnEC
     {
         None = 0,
         Standard = 1,
-        CustomAttributes = 2
+        CustomAttributes = 2,
+        UseCache = 4,
+        IncludeMultiple = 8
     }
 }

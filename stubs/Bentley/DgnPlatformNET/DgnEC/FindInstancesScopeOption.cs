@@ -12,5 +12,7 @@ namespace Bentley.DgnPlatformNET.DgnEC
 
         public DgnECHostType HostType { get; }
         public bool SearchReferences { get; }
+        /// <summary>Whether instances on public children (cell members) are found too; the stand-in finds those of every element of the model.</summary>
+        public bool SearchPublicChildren { get; set; }
     }
 }

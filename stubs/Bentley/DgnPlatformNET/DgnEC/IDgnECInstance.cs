@@ -7,5 +7,7 @@ namespace Bentley.DgnPlatformNET.DgnEC
 {
     public interface IDgnECInstance : IECInstance, IEnumerable<IECPropertyValue>
     {
+        /// <summary>The element holding the instance; null for a file's or a model's own properties.</summary>
+        Elements.Element Element { get; }
     }
 }

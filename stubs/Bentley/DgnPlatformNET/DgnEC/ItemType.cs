@@ -1,10 +1,12 @@
-// Stand-in for the host's item type (Bentley.DgnPlatformNET.DgnEC.ItemType): a named list of custom properties in a library.
+// Stand-in for the host's item type (Bentley.DgnPlatformNET.DgnEC.ItemType): a named list of custom properties in a library
+// (enumerated in order); once its library is written, the EC class of its schema.
+using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public class ItemType
+    public class ItemType : IEnumerable<CustomProperty>
     {
         private readonly List<CustomProperty> properties = new List<CustomProperty>();
 
@@ -32,6 +34,29 @@ namespace Bentley.DgnPlatformNET.DgnEC
         public CustomProperty GetPropertyByName(string name)
         {
             return properties.FirstOrDefault(p => p.Name == name);
+        }
+
+        public IEnumerator<CustomProperty> GetEnumerator()
+        {
+            return properties.GetEnumerator();
+        }
+
+        IEnumerator IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+
+        /// <summary>The EC class of the item type in its library's schema (set when the library is written).</summary>
+        internal Bentley.ECObjects.Schema.ECClass EcClass { get; set; }
+
+        /// <summary>A new EC class of the item type's properties (double, integer or string).</summary>
+        internal Bentley.ECObjects.Schema.ECClass CreateEcClass()
+        {
+            Bentley.ECObjects.Schema.ECClass ecClass = new Bentley.ECObjects.Schema.ECClass(Name);
+            foreach (CustomProperty property in properties)
+                ecClass.Add(new Bentley.ECObjects.Schema.ECProperty(property.Name, property.Type == CustomProperty.TypeKind.Double ? ECObjects.ECObjects.DoubleType
+                    : property.Type == CustomProperty.TypeKind.Integer ? ECObjects.ECObjects.IntegerType : ECObjects.ECObjects.StringType));
+            return ecClass;
         }
     }
 }

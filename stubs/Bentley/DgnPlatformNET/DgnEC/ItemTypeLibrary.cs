@@ -56,12 +56,34 @@ namespace Bentley.DgnPlatformNET.DgnEC
             return itemTypes.FirstOrDefault(t => t.Name == name);
         }
 
-        /// <summary>Stores the library in its file (replacing one of the same name).</summary>
+        /// <summary>The libraries written to the file.</summary>
+        public static IEnumerable<ItemTypeLibrary> PopulateListFromFile(DgnFile file)
+        {
+            return file == null ? new ItemTypeLibrary[0] : written.GetOrCreateValue(file.Data).ToArray();
+        }
+
+        /// <summary>The name of the EC schema the library's item types are classes of.</summary>
+        internal string SchemaName
+        {
+            get { return "DgnCustomItemTypes_" + Name; }
+        }
+
+        /// <summary>Stores the library in its file (replacing one of the same name), with its schema (version 1.0, a class
+        /// an item type) among the file's schemas.</summary>
         public bool Write()
         {
             List<ItemTypeLibrary> libraries = written.GetOrCreateValue(file.Data);
             libraries.RemoveAll(l => l.Name == Name);
             libraries.Add(this);
+            Bentley.ECObjects.Schema.ECSchema schema = new Bentley.ECObjects.Schema.ECSchema(SchemaName, 1, 0, "ItemTypes");
+            foreach (ItemType itemType in itemTypes)
+            {
+                itemType.EcClass = itemType.CreateEcClass();
+                schema.AddClass(itemType.EcClass);
+            }
+            List<Bentley.ECObjects.Schema.IECSchema> schemas = DesignSchemas.Of(file.Data);
+            schemas.RemoveAll(s => s.Name == SchemaName);
+            schemas.Add(schema);
             return true;
         }
 

@@ -11,6 +11,11 @@ namespace Bentley.DgnPlatformNET.Elements
     {
         protected internal ComplexShapeElement(ElementData data) : base(data) { }
 
+        public CurveVector GetCurveVector()
+        {
+            return PointsCurve(Data);
+        }
+
         public ComplexShapeElement(DgnModel dgnModel, Element templateElement)
             : base(new ElementData { Type = "ComplexShape", Level = templateElement == null ? HostRuntime.ActiveLevel : templateElement.Data.Level })
         {

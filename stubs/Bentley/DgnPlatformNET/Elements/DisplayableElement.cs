@@ -13,6 +13,22 @@ namespace Bentley.DgnPlatformNET.Elements
     {
         protected internal DisplayableElement(ElementData data) : base(data) { }
 
+        /// <summary>The curve vector through the element's points: a region for the closed kinds (shapes, regions,
+        /// ellipses, grouped holes), an open path otherwise.</summary>
+        internal static CurveVector PointsCurve(ElementData data)
+        {
+            bool closed = data.Type == "Shape" || data.Type == "ComplexShape" || data.Type == "AssocRegionCellHeader"
+                || data.Type == "GroupedHole" || data.Type == "Ellipse";
+            return CurveVector.CreateLinear(data.Points, closed ? CurveVector.BoundaryType.Outer : CurveVector.BoundaryType.Open, false);
+        }
+
+        /// <summary>The element's origin (its first point, a cell's placement point).</summary>
+        public StatusInt GetSnapOrigin(out DPoint3d origin)
+        {
+            origin = Data.Points.Count > 0 ? Data.Points[0] : DPoint3d.Zero;
+            return Data.Points.Count > 0 ? StatusInt.Success : StatusInt.Error;
+        }
+
         public StatusInt CalcElementRange(out DRange3d range)
         {
             ModelData model = Data.Model ?? TargetModel ?? HostRuntime.ActiveModel;

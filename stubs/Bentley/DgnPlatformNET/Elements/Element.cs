@@ -26,6 +26,25 @@ namespace Bentley.DgnPlatformNET.Elements
             get { return new DgnModel(Data.Model); }
         }
 
+        /// <summary>The element's type code (None for a kind without one).</summary>
+        public MSElementType ElementType
+        {
+            get { MSElementType type; return Enum.TryParse(Data.Type, out type) ? type : MSElementType.None; }
+        }
+
+        /// <summary>The complex element the element is a member of; the stand-in's elements stand alone (a cell keeps its
+        /// members within it), so none.</summary>
+        public Element ParentElement
+        {
+            get { return null; }
+        }
+
+        /// <summary>The element's handle in its file (the stand-in's elements are known by their id).</summary>
+        public long ElementHandle
+        {
+            get { return Data.Id; }
+        }
+
         public DgnModelRef DgnModelRef
         {
             get { return DgnModel; }

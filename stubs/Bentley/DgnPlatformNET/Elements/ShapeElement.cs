@@ -9,6 +9,11 @@ namespace Bentley.DgnPlatformNET.Elements
     {
         protected internal ShapeElement(ElementData data) : base(data) { }
 
+        public CurveVector GetCurveVector()
+        {
+            return PointsCurve(Data);
+        }
+
         public ShapeElement(DgnModel dgnModel, Element templateElement, DPoint3d[] points)
             : base(new ElementData { Type = "Shape", Level = templateElement == null ? HostRuntime.ActiveLevel : templateElement.Data.Level })
         {

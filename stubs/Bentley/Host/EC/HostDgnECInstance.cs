@@ -25,6 +25,12 @@ namespace Bentley.Host.EC
                 values.GetPropertyValue(property.Key).NativeValue = property.Value;
         }
 
+        /// <summary>A file's or a model's properties are held by no element.</summary>
+        public Bentley.DgnPlatformNET.Elements.Element Element
+        {
+            get { return null; }
+        }
+
         public IECClass ClassDefinition
         {
             get { return values.ClassDefinition; }

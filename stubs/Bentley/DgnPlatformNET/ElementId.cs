@@ -1,0 +1,28 @@
+// Stand-in for the host's element id (Bentley.DgnPlatformNET.ElementId): an element's number in its file.
+namespace Bentley.DgnPlatformNET
+{
+    public struct ElementId
+    {
+        private readonly long value;
+
+        public ElementId(long value)
+        {
+            this.value = value;
+        }
+
+        public static explicit operator ElementId(long value)
+        {
+            return new ElementId(value);
+        }
+
+        public static explicit operator long(ElementId id)
+        {
+            return id.value;
+        }
+
+        public override string ToString()
+        {
+            return value.ToString(System.Globalization.CultureInfo.InvariantCulture);
+        }
+    }
+}
