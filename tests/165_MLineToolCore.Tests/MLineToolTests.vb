@@ -194,6 +194,9 @@ Public Class MLineToolTests
         Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ZalroRa\Database")
             key.SetValue("Custom", file)
         End Using
+        ' A first run has no saved size and opens the pay-item window 0 by 0, which hangs Mono's X11 driver:
+        ' save one as an earlier run would have.
+        Call New classAppSettings With {.PayItemDialogWidth = 500, .PayItemDialogHeight = 400}.SaveSettings()
         Dim layers As String() = Nothing
         driver.On(Of formPayItemDatabase)(
             Sub(p)
