@@ -20,7 +20,9 @@ using Autodesk.AutoCAD.Internal;
 
 using GalviVio.Data_Classes;
 
-using GalviVio.Quantity_Takeoff_Utilities;
+// The missing main class GalviVio is the takeoff engine (209's QuantityTakeoffManager, built here).
+using TakeoffManager = QuantityTakeoffManagerCore.QuantityTakeoffManager;
+using Point = System.Drawing.Point;
 
 namespace GalviVio
 {
@@ -1061,7 +1063,7 @@ namespace GalviVio
 
             // Any path other than the default counts as legacy, and the user must confirm each
             // run. Cancel stops before validation or any computation.
-            if (_aecMergeFilePath != GalviVio.DefaultAecMergeFilePath)
+            if (_aecMergeFilePath != TakeoffManager.DefaultAecMergeFilePath)
             {
 
                 if (MessageBox.Show("Warning: You are about to run the Quantity Takeoff Manager against a legacy pay item data source." +
@@ -1108,10 +1110,10 @@ namespace GalviVio
                     }
                     
                     // Calculate Takeoff Quantities.
-                    GalviVio.ComputeQuantityTakeoff(_quantityReportsPaletteData, _quantityTakeoffData, "AdhocReport", _currentSelectedPayItems, _aecMergeFilePath);
+                    TakeoffManager.ComputeQuantityTakeoff(_quantityReportsPaletteData, _quantityTakeoffData, "AdhocReport", _currentSelectedPayItems, _aecMergeFilePath);
 
                     // Take Event Messages and write to AutoCAD Event Viewer.
-                    foreach (EventViewerData _eventViewer in GalviVio.EventViewerMessageList)
+                    foreach (EventViewerData _eventViewer in TakeoffManager.EventViewerMessageList)
                     {
 
                         Utilities.WriteToAutoCADEventViewer(_eventViewer.MessageType, _eventViewer.Message);
@@ -1320,13 +1322,13 @@ namespace GalviVio
 
             // The path lives only in this instance's field. Resetting it, or closing AutoCAD,
             // returns later runs to the default file.
-            _aecMergeFilePath = GalviVio.DefaultAecMergeFilePath;
+            _aecMergeFilePath = TakeoffManager.DefaultAecMergeFilePath;
 
             MessageBox.Show("The Pay Item Data Source has been successfully set to default AECMERGE.xml file." +
                                 "\n\n" +
                                 "Default Pay Item File Location:" +
                                 "\n\n" +
-                                GalviVio.DefaultAecMergeFilePath,
+                                TakeoffManager.DefaultAecMergeFilePath,
                                 "Reset Pay Item Datasource", MessageBoxButtons.OK, MessageBoxIcon.Information);
 
         }

@@ -22,11 +22,12 @@ namespace GalviVio
             PELTELIN.CADD.Common.Utilities.WriteToLogFile(logFilePath, message, ex);
 
         /// <summary>
-        /// "12+34.56" (or a plain number) as 1234.56; an empty or unreadable station throws FormatException.
+        /// "12+34.56" or "12+34.56'" (the palettes' station boxes carry the foot mark), or a plain number, as 1234.56;
+        /// an empty or unreadable station throws FormatException.
         /// </summary>
         internal static double ConvertStationToDouble(string station)
         {
-            return double.Parse(station.Trim().Replace("+", ""), NumberStyles.Float, CultureInfo.InvariantCulture);
+            return double.Parse(station.Trim().Replace("+", "").Replace("'", ""), NumberStyles.Float, CultureInfo.InvariantCulture);
         }
 
         /// <summary>1234.567 as "12+34.57".</summary>
@@ -72,6 +73,58 @@ namespace GalviVio
 
             alignments = alignments.OrderBy(x => x.Name).ToList();
             return alignments;
+        }
+
+        /// <summary>
+        /// The palettes' alignment list: "&lt;None&gt;" first (index 0, no alignment), then the drawing's alignments by
+        /// name with their station ranges.
+        /// </summary>
+        internal static List<AlignmentData> GetComboBoxAlignmentData()
+        {
+            List<AlignmentData> alignmentDataList = new List<AlignmentData> { new AlignmentData { Name = "<None>" } };
+            foreach(Alignment alignment in GetAlignments())
+            {
+                alignmentDataList.Add(new AlignmentData
+                {
+                    ObjectId = alignment.ObjectId,
+                    Name = alignment.Name,
+                    StartingStation = alignment.StartingStation,
+                    EndingStation = alignment.EndingStation
+                });
+            }
+            return alignmentDataList;
+        }
+
+        /// <summary>
+        /// Asks the user to pick an alignment in the active drawing; null when the pick is cancelled.
+        /// </summary>
+        internal static Alignment SelectAlignment()
+        {
+            var document = Application.DocumentManager.MdiActiveDocument;
+            var options = new Autodesk.AutoCAD.EditorInput.PromptEntityOptions("\nSelect an Alignment: ");
+            options.SetRejectMessage("\nInvalid selection, Please select an Alignment:");
+            options.AddAllowedClass(typeof(Alignment), true);
+            var result = document.Editor.GetEntity(options);
+            if(result.Status != Autodesk.AutoCAD.EditorInput.PromptStatus.OK)
+            {
+                return null;
+            }
+            using(Transaction tx = document.Database.TransactionManager.StartTransaction())
+            {
+                Alignment alignment = (Alignment)tx.GetObject(result.ObjectId, OpenMode.ForRead);
+                tx.Commit();
+                return alignment;
+            }
+        }
+
+        /// <summary>
+        /// Posts a message to the Civil event viewer of the active drawing, through the host's Civil COM application.
+        /// </summary>
+        internal static void WriteToAutoCADEventViewer(Autodesk.AECC.Interop.Land.AeccEventMessageType messageType, string message)
+        {
+            dynamic acadApplication = Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication;
+            var aeccApplication = (Autodesk.AECC.Interop.UiLand.AeccApplication)acadApplication.GetInterfaceObject("AeccXUiLand.AeccApplication.13.6");
+            ((Autodesk.AECC.Interop.Land.AeccDatabase)aeccApplication.ActiveDocument.Database).AddEvent(messageType, "PELTELIN Takeoff Manager", message);
         }
 
         /// <summary>

@@ -154,6 +154,36 @@ public class QuantityTakeoffManager
     }
 
     /// <summary>
+    /// The takeoff of 062's Quantity Reports palette: the elements on the palette's baseline alignment (every element
+    /// when none is chosen), in attached drawings too when asked, kept where their station range meets the palette's
+    /// stations and their offsets reach into its left/right offsets; only the selected pay items when some are
+    /// selected. The report type names the report the rows are for.
+    /// </summary>
+    public static void ComputeQuantityTakeoff(QuantityReportsPaletteData paletteData, QuantityTakeoffData quantityTakeoffData, string reportType,
+        List<string> selectedPayItemIds, string aecMergeFilePath)
+    {
+        AlignmentData baseline = paletteData.BaselineAlignmentData;
+        bool onAlignment = baseline != null && !string.IsNullOrEmpty(baseline.Name);
+        ComputeQuantityTakeoff(onAlignment ? baseline.Name : "All", paletteData.IncludeXrefFiles, quantityTakeoffData, aecMergeFilePath);
+        quantityTakeoffData.BaselineAlignment = baseline;
+
+        foreach (QuantityTakeoffObjectData element in quantityTakeoffData.QuantityTakeoffObjectsList.ToList())
+        {
+            if (selectedPayItemIds != null && selectedPayItemIds.Count > 0)
+            {
+                element.PayItemDataList.RemoveAll(p => !selectedPayItemIds.Contains(p.PayItemId));
+            }
+            bool inExtents = !onAlignment ||
+                (element.StartStation <= paletteData.EndingStation && element.EndStation >= paletteData.StartingStation &&
+                 element.MaxOffset >= -paletteData.OffsetLeft && element.MinOffset <= paletteData.OffsetRight);
+            if (!inExtents || element.PayItemDataList.Count == 0)
+            {
+                quantityTakeoffData.QuantityTakeoffObjectsList.Remove(element);
+            }
+        }
+    }
+
+    /// <summary>
     /// Returns ids of visible entities carrying "AeccUiQTOEntityPayItemData" xdata from model
     /// space, from each xref's model space when includeXrefs is true, and from blocks in those
     /// spaces after exploding them. Ids from an xref belong to that xref's database, not the active

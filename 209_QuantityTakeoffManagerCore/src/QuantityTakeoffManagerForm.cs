@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using Autodesk.Civil.DatabaseServices;
 using GalviVio.Data_Classes;
 using Label = System.Windows.Forms.Label;
+using PaletteSet = Autodesk.AutoCAD.Windows.PaletteSet;
 
 namespace QuantityTakeoffManagerCore
 {
@@ -20,16 +21,18 @@ namespace QuantityTakeoffManagerCore
         private readonly TextBox textBoxPayItemFile = new TextBox { Left = 110, Top = 40, Width = 390 };
         private readonly Button buttonCompute = new Button { Text = "Compute", Left = 510, Top = 38, Width = 90 };
         private readonly Button buttonQuantitiesBySheet = new Button { Text = "By Sheet...", Left = 510, Top = 8, Width = 90 };
+        private readonly Button buttonPalettes = new Button { Text = "Reports...", Left = 610, Top = 8, Width = 90 };
+        private PaletteSet takeoffPaletteSet;
         private readonly DataGridView dataGridViewQuantities = new DataGridView { Left = 10, Top = 70, Width = 590, Height = 240, ReadOnly = true, AllowUserToAddRows = false };
         private readonly ListBox listBoxMessages = new ListBox { Left = 10, Top = 320, Width = 590, Height = 90 };
 
         public QuantityTakeoffManagerForm()
         {
             Text = "Quantity Takeoff Manager";
-            ClientSize = new Size(610, 420);
+            ClientSize = new Size(710, 420);
             Controls.Add(new Label { Text = "Alignment:", Left = 10, Top = 13, Width = 95 });
             Controls.Add(new Label { Text = "Pay item file:", Left = 10, Top = 43, Width = 95 });
-            Controls.AddRange(new Control[] { comboBoxAlignments, checkBoxIncludeXrefs, textBoxPayItemFile, buttonCompute, buttonQuantitiesBySheet, dataGridViewQuantities, listBoxMessages });
+            Controls.AddRange(new Control[] { comboBoxAlignments, checkBoxIncludeXrefs, textBoxPayItemFile, buttonCompute, buttonQuantitiesBySheet, buttonPalettes, dataGridViewQuantities, listBoxMessages });
             foreach (var column in new[] { "Handle", "Alignment", "Pay Item", "Description", "Quantity", "Unit", "Start Station", "End Station" })
             {
                 dataGridViewQuantities.Columns.Add(column.Replace(" ", ""), column);
@@ -37,6 +40,7 @@ namespace QuantityTakeoffManagerCore
             textBoxPayItemFile.Text = QuantityTakeoffManager.DefaultAecMergeFilePath;
             buttonCompute.Click += buttonCompute_Click;
             buttonQuantitiesBySheet.Click += buttonQuantitiesBySheet_Click;
+            buttonPalettes.Click += buttonPalettes_Click;
             InitializeAlignmentsComboBox();
         }
 
@@ -68,6 +72,22 @@ namespace QuantityTakeoffManagerCore
             {
                 Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(form);
             }
+        }
+
+        /// <summary>
+        /// 062's takeoff palettes (nothing else creates them) in one palette set on the pay-item file given here, their
+        /// alignment lists filled from the active drawing; the set is made once and shown again.
+        /// </summary>
+        private void buttonPalettes_Click(object sender, EventArgs e)
+        {
+            if (takeoffPaletteSet == null)
+            {
+                var quantityReportsPalette = new GalviVio.QuantityReportsPalette(textBoxPayItemFile.Text);
+                quantityReportsPalette.LoadAlignmentComboBoxes();
+                takeoffPaletteSet = new PaletteSet("Quantity Takeoff", new Guid("5C4F0A4E-6B1D-4C3E-9C52-2F9E5D0B7A61"));
+                takeoffPaletteSet.Add("Quantity Reports", quantityReportsPalette);
+            }
+            takeoffPaletteSet.Visible = true;
         }
 
         private void buttonCompute_Click(object sender, EventArgs e)

@@ -28,6 +28,7 @@ namespace Autodesk.AutoCAD.Windows
         /// <summary>The stand-in shows the set floating.</summary>
         public DockSides Dock { get; set; } = DockSides.None;
         public bool KeepFocus { get; set; }
+        public PaletteSetTitleBarLocation TitleBarLocation { get; set; } = PaletteSetTitleBarLocation.Left;
         public bool RolledUp { get; set; }
         public Palette this[int index] => pages[index].palette;
 
@@ -65,6 +66,20 @@ namespace Autodesk.AutoCAD.Windows
                     StateChanged?.Invoke(this, new PaletteSetStateEventArgs(StateEventIndex.Hide));
                 }
             }
+        }
+
+        /// <summary>Moves the set (its window, while shown) to the screen point.</summary>
+        public void SetLocation(Point pt)
+        {
+            Location = pt;
+            if (Window != null) Window.Location = pt;
+        }
+
+        /// <summary>Closes the set's window and its pages.</summary>
+        public void Dispose()
+        {
+            if (window != null && !window.IsDisposed) window.Dispose();
+            window = null;
         }
 
         /// <summary>Shows the page at the index (the tab of a set of several).</summary>
