@@ -19,7 +19,7 @@ namespace SignsCommon
 				// GENERAL (GEN) VARIABLE(S)
 
 				// String containing the name of the current assembly
-				string ASSEMBLY_NAME = "BelneVel";
+				string ASSEMBLY_NAME = "Peltelin.Signs";
 
 				// String containing the name of the theme file to load
 				string THEME_NAME = int.Parse(Convert.ToString(Application.GetSystemVariable("COLORTHEME"))) == 0 ? "ThemeDark.xaml" : "ThemeLight.xaml";
@@ -51,7 +51,7 @@ namespace SignsCommon
 				// GENERAL (GEN) VARIABLE(S)
 
 				// String containing the name of the current assembly
-				string ASSEMBLY_NAME = "BelneVel";
+				string ASSEMBLY_NAME = "Peltelin.Signs";
 
 				// String containing the name of the theme file to load
 				string THEME_NAME = int.Parse(Convert.ToString(Application.GetSystemVariable("COLORTHEME"))) == 0 ? "ThemeDark.xaml" : "ThemeLight.xaml";
