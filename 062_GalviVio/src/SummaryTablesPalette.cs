@@ -5,7 +5,11 @@ using System.IO;
 using GalviVio.Data_Classes;
 using GalviVio.Data_Loaders;
 using Autodesk.Civil.DatabaseServices;
-using SummaryTableDefinitionDataLoader = PELTELIN.CADD.Reports.SummaryTableDefinitionDataLoader;
+using SummaryTableDefinitionDataLoader = PELTELIN.CADD.Reports.Core.Data_Loaders.SummaryTableDefinitionDataLoader;
+// The missing main class GalviVio is the takeoff engine (209's QuantityTakeoffManager, built here).
+using TakeoffManager = QuantityTakeoffManagerCore.QuantityTakeoffManager;
+// The summary rows are 208's loader's (the fuller copy, built here).
+using SummaryTableDataLoader = QuantityTakeoffManager.SummaryTableDataLoader;
 
 namespace GalviVio
 {
@@ -16,11 +20,11 @@ namespace GalviVio
 		/// LocalDirectoryReg is joined without a separator, so it must already end with one for the
 		/// template paths to resolve.
 		/// </summary>
-		private readonly string _templatesDirectory = PELTELIN.CADD.Civil3D.PELTELINAutoCADEnvironment.LocalDirectoryReg + 
+		private readonly string _templatesDirectory = PELTELIN.CADD.Civil3D.Core.PELTELINAutoCADEnvironment.LocalDirectoryReg + 
                                                     @"Data\Templates\XLSX\Summary Reports\";
 
         // Default to PELTELIN's User Projects directory if registry key doesn't exist.
-        private string _fileOutputDirectory = PELTELIN.CADD.Civil3D.PELTELINAutoCADEnvironment.ProjectsDirectoryReg;
+        private string _fileOutputDirectory = PELTELIN.CADD.Civil3D.Core.PELTELINAutoCADEnvironment.ProjectsDirectoryReg;
 
         // Keep track of current pay item template path being used.
         private string _aecMergeFilePath;
@@ -300,11 +304,11 @@ namespace GalviVio
                 SummaryTablesPaletteData summaryTablesPaletteData = this.GetSummaryTablesPaletteData();
 
 				// Compute the quantity takeoff based on user form input.
-                GalviVio.ComputeQuantityTakeoff(summaryTablesPaletteData, 
+                TakeoffManager.ComputeQuantityTakeoff(summaryTablesPaletteData, 
                     quantityTakeOffData, "SummaryTable", dynamicDataFields, this._aecMergeFilePath);
 
                 // Load the template data into an object for later reference.
-                List<PELTELIN.CADD.Reports.SummaryTableData> summaryTablesData = 
+                List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData> summaryTablesData = 
                     SummaryTableDataLoader.GetSummaryTableData(quantityTakeOffData,
                     summaryTablesPaletteData.OutputUpperCase);
 
@@ -333,7 +337,7 @@ namespace GalviVio
 
                     // Standard tables load their definition from the XML alone. Expanded tables
                     // also pass the template workbook to the loader.
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
 					// The CSV is written before the workbook. If the Excel step throws, the CSV
@@ -364,7 +368,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Curb_and_Traffic_Separators " + time + ".xlsx";
                     csvOutputFileName = resultsDir + "Summary_of_Curb_and_Traffic_Separators " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
                     if (summaryTablesPaletteData.CreateCsvFiles)
@@ -391,7 +395,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Ditch_Pavement_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Ditch_Pavement_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -422,7 +426,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Driveways_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Driveways_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -455,7 +459,7 @@ namespace GalviVio
                     // so its output keeps every template column. Mailboxes, Pedestrian
                     // Channelizing Devices, both crash cushion expanded tables and Trench Drain
                     // follow the same pattern.
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -482,7 +486,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Erosion_Control " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Erosion_Control " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -511,7 +515,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Fencing " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Fencing " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -538,7 +542,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_French_Drain_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_French_Drain_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -567,7 +571,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Guardrail_Expanded " + time + ".xlsx";
                     csvOutputFileName = resultsDir + "Summary_of_Guardrail_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
                     if (summaryTablesPaletteData.CreateCsvFiles)
@@ -596,7 +600,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Mailboxes " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Mailboxes " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -623,7 +627,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Misc_Asphalt " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Misc_Asphalt " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData2(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -654,7 +658,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Pavement " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Pavement " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -681,7 +685,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Pedestrian_Longitudinal_Channelizing_Devices " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Pedestrian_Longitudinal_Channelizing_Devices " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -708,7 +712,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Permanent_Crash_Cushions " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Permanent_Crash_Cushions " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -735,7 +739,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Permanent_Crash_Cushions_2019 " + time + ".xlsx";
                     csvOutputFileName = resultsDir + "Summary_of_Permanent_Crash_Cushions_2019 " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -762,7 +766,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Railing_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Railing_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -791,7 +795,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Sidewalk " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Sidewalk " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -820,7 +824,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Temporary_Crash_Cushions " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Temporary_Crash_Cushions " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -847,7 +851,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Trench_Drain_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Trench_Drain_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -876,7 +880,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Turf_and_Prepared_Soil_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Turf_and_Prepared_Soil_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -905,7 +909,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Turnouts_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Turnouts_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -934,7 +938,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Underdrain_Expanded " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Underdrain_Expanded " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.ExpandedSummaryTableDefinitionData expandedtableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData expandedtableDef =
                         SummaryTableDefinitionDataLoader.GetExpandedSummaryTableDefinitionData(templateDefFileName, templateFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -963,7 +967,7 @@ namespace GalviVio
                     excelOutputFileName = resultsDir + "Summary_of_Utility_Adjustments " + time + ".xlsx";
 					csvOutputFileName = resultsDir + "Summary_of_Utility_Adjustments " + time + ".csv";
 
-                    PELTELIN.CADD.Reports.SummaryTableDefinitionData tableDef =
+                    PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDef =
                         SummaryTableDefinitionDataLoader.GetSummaryTableDefinitionData(templateDefFileName);
 
 					if (summaryTablesPaletteData.CreateCsvFiles)
@@ -1080,7 +1084,7 @@ namespace GalviVio
 		private void btnCreateSummaryTables_Click(System.Object sender, System.EventArgs e)
 		{
             // If user is not using default pay item file, prompt before accepting.
-            if (this._aecMergeFilePath != GalviVio.DefaultAecMergeFilePath)
+            if (this._aecMergeFilePath != TakeoffManager.DefaultAecMergeFilePath)
             {
                 // The path check is a plain string comparison. The default file reached through a
                 // path differing in case or separators still counts as legacy and triggers this
@@ -1111,7 +1115,7 @@ namespace GalviVio
 
             // Each logged message goes to the AutoCAD event viewer and into the log text, one
             // message per line.
-            foreach (EventViewerData eventViewerData in GalviVio.EventViewerMessageList)
+            foreach (EventViewerData eventViewerData in TakeoffManager.EventViewerMessageList)
             {
                 Utilities.WriteToAutoCADEventViewer(eventViewerData.MessageType, eventViewerData.Message);
                 builder.Append(eventViewerData.Message);
@@ -1120,20 +1124,20 @@ namespace GalviVio
 
             // The log file is written if either flag is set. With ErrorsFound alone and no
             // messages, the log text is empty.
-            if (GalviVio.ErrorsFound || GalviVio.EventViewerMessageList.Count > 0)
+            if (TakeoffManager.ErrorsFound || TakeoffManager.EventViewerMessageList.Count > 0)
             {
-                PELTELIN.CADD.Common.Utilities.WriteToLogFile(GalviVio.LogFilePath, builder.ToString(), null);
+                PELTELIN.CADD.Common.Utilities.WriteToLogFile(TakeoffManager.LogFilePath, builder.ToString(), null);
                 
                 DialogResult response =
                     MessageBox.Show("Errors Found While Computing Quantity Takeoff!" + '\n' + '\n' +
-                    "The log file can be found at: " + GalviVio.LogFilePath + '\n' + '\n' +
+                    "The log file can be found at: " + TakeoffManager.LogFilePath + '\n' + '\n' +
                     "If you would like to view log file now, please select \"Yes\" below, otherwise select \"No\".",
                     "Compute Quantity Takeoff Errors", MessageBoxButtons.YesNo, MessageBoxIcon.Error);
 
                 if (response == DialogResult.Yes)
                 {
                     // Opens the log with the application associated with its file type.
-                    System.Diagnostics.Process.Start(GalviVio.LogFilePath);
+                    System.Diagnostics.Process.Start(TakeoffManager.LogFilePath);
                 }
             }
 		}
@@ -1175,12 +1179,12 @@ namespace GalviVio
         {
             // Resetting does not check whether the default file exists. It only changes which path
             // the next run uses.
-            this._aecMergeFilePath = GalviVio.DefaultAecMergeFilePath;
+            this._aecMergeFilePath = TakeoffManager.DefaultAecMergeFilePath;
 
             MessageBox.Show("The Pay Item Data Source has been successfully set to default " + 
                 "AECMERGE.xml file." + '\n' + '\n' +
                 "Default Pay Item File Location:" + '\n' + '\n' + 
-                GalviVio.DefaultAecMergeFilePath,
+                TakeoffManager.DefaultAecMergeFilePath,
                 "Reset Pay Item Datasource", MessageBoxButtons.OK, MessageBoxIcon.Information);
         }
 

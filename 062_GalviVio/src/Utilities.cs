@@ -128,6 +128,52 @@ namespace GalviVio
         }
 
         /// <summary>
+        /// Writes a summary table as a comma-separated file: a line of the table's column names, then a line a summary
+        /// row of the table's pay items (every row when the definition names none), each column valued as in the
+        /// table's workbook.
+        /// </summary>
+        internal static void CreateCSVFile(List<SummaryTableData> summaryTablesData, PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDefinition,
+            string csvOutputFilePath)
+        {
+            List<string> payItemIds = tableDefinition.PayItemIdsList.Select(id => id.Trim()).ToList();
+            var expanded = tableDefinition as PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData;
+            var lines = new List<string>
+            {
+                string.Join(",", tableDefinition.SummaryTableColumnDataList.Select(c => CsvField(c.Name))
+                    .Concat(expanded == null ? new string[0] : expanded.PayItemIdLocationDataList.Select(l => CsvField(l.PayItemId))))
+            };
+            foreach (SummaryTableData row in summaryTablesData.Where(r => payItemIds.Count == 0 || payItemIds.Contains(r.PayItemNumber.Trim())))
+            {
+                var fields = tableDefinition.SummaryTableColumnDataList.Select(c => CsvField(Convert.ToString(SummaryColumnValue(row, c), CultureInfo.InvariantCulture)));
+                if (expanded != null)
+                {
+                    fields = fields.Concat(expanded.PayItemIdLocationDataList.Select(l =>
+                        l.PayItemId.Trim() == row.PayItemNumber.Trim() ? row.QuantityP.ToString(CultureInfo.InvariantCulture) : ""));
+                }
+                lines.Add(string.Join(",", fields));
+            }
+            System.IO.File.WriteAllLines(csvOutputFilePath, lines);
+        }
+
+        // A column's value: the row's property named by its source (by its adhoc name for an "Adhoc" source), else by
+        // the column's own name, as the table's workbook takes it.
+        private static object SummaryColumnValue(SummaryTableData row, PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableColumnData column)
+        {
+            foreach (string name in new[] { column.Source == "Adhoc" ? column.Adhoc : column.Source, column.Name.Replace(" ", "") })
+            {
+                var property = typeof(SummaryTableData).GetProperty(name ?? "");
+                if (property != null) return property.GetValue(row, null);
+            }
+            return null;
+        }
+
+        private static string CsvField(string value)
+        {
+            value = value ?? "";
+            return value.IndexOfAny(new[] { ',', '"', '\n' }) >= 0 ? "\"" + value.Replace("\"", "\"\"") + "\"" : value;
+        }
+
+        /// <summary>
         /// Returns the first alignment whose name matches exactly, case included, or null when none
         /// matches or the drawing has no alignments.
         /// </summary>

@@ -154,5 +154,128 @@ namespace PELTELIN.CADD.Reports
         {
             Process.Start(excelFilePath);
         }
+
+        /// <summary>
+        /// Writes the summary rows of the table's pay items (every row when the definition names none) into a copy of
+        /// the template: the definition's columns from column A, one row a summary row from the first worksheet's
+        /// start row to its end row; further rows go on copies of that worksheet named by the worksheet naming (name
+        /// and a suffix counting from its start suffix). A column takes the row's value named by its source (for an
+        /// "Adhoc" source, by its adhoc name; else by the column's own name).
+        /// </summary>
+        public static void CreateExcelFileFromTemplate(List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData> summaryTablesData,
+            PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDefinition,
+            string excelTemplateFilePath, string excelOutputFilePath)
+        {
+            WriteSummaryTable(summaryTablesData, tableDefinition, null, excelTemplateFilePath, excelOutputFilePath);
+        }
+
+        /// <summary>
+        /// As for a standard table; each row's quantity also goes into the column where the template holds its pay
+        /// item id.
+        /// </summary>
+        public static void CreateExcelFileFromTemplate(List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData> summaryTablesData,
+            PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData tableDefinition,
+            string excelTemplateFilePath, string excelOutputFilePath)
+        {
+            WriteSummaryTable(summaryTablesData, tableDefinition, tableDefinition.PayItemIdLocationDataList, excelTemplateFilePath, excelOutputFilePath);
+        }
+
+        /// <summary>
+        /// As for an expanded table whose pay items each name their own column and function: a row's value in its pay
+        /// item's column is the row's value named by that function (its quantity when the row has none of that name).
+        /// </summary>
+        public static void CreateExcelFileFromTemplate2(List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData> summaryTablesData,
+            PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData tableDefinition,
+            string excelTemplateFilePath, string excelOutputFilePath)
+        {
+            WriteSummaryTable(summaryTablesData, tableDefinition, tableDefinition.PayItemIdLocationDataList, excelTemplateFilePath, excelOutputFilePath, true);
+        }
+
+        /// <summary>
+        /// Deletes, on every worksheet, the pay item columns of an expanded table that hold no quantity below the
+        /// pay item id row.
+        /// </summary>
+        public static void RemoveUnusedColumns(PELTELIN.CADD.Reports.Core.Report_Data_Classes.ExpandedSummaryTableDefinitionData tableDefinition, string excelFilePath)
+        {
+            using (ExcelPackage package = new ExcelPackage(new FileInfo(excelFilePath)))
+            {
+                foreach (ExcelWorksheet worksheet in package.Workbook.Worksheets)
+                {
+                    int lastRow = worksheet.Dimension == null ? 0 : worksheet.Dimension.End.Row;
+                    var columns = tableDefinition.PayItemIdLocationDataList
+                        .Select(l => new ExcelAddress(l.Column.Trim() + "1").Start.Column)
+                        .Distinct().OrderByDescending(c => c).ToList();
+                    foreach (int column in columns)
+                    {
+                        int idRow = int.Parse(tableDefinition.PayItemIdLocationDataList.First(l => new ExcelAddress(l.Column.Trim() + "1").Start.Column == column).Row);
+                        bool used = false;
+                        for (int row = idRow + 1; row <= lastRow && !used; row++)
+                        {
+                            used = worksheet.Cells[row, column].Value != null && worksheet.Cells[row, column].Text != "";
+                        }
+                        if (!used)
+                        {
+                            worksheet.DeleteColumn(column);
+                        }
+                    }
+                }
+                package.Save();
+            }
+        }
+
+        /// <summary>The value of a summary row for a table column (see CreateExcelFileFromTemplate).</summary>
+        internal static object SummaryColumnValue(PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData row,
+            PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableColumnData column)
+        {
+            foreach (string name in new[] { column.Source == "Adhoc" ? column.Adhoc : column.Source, column.Name.Replace(" ", "") })
+            {
+                PropertyInfo property = typeof(PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData).GetProperty(name ?? "");
+                if (property != null)
+                {
+                    return property.GetValue(row, null);
+                }
+            }
+            return null;
+        }
+
+        private static void WriteSummaryTable(List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData> summaryTablesData,
+            PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableDefinitionData tableDefinition,
+            List<PELTELIN.CADD.Reports.Core.Report_Data_Classes.PayItemIdLocationData> payItemLocations,
+            string excelTemplateFilePath, string excelOutputFilePath, bool byFunction = false)
+        {
+            File.Copy(excelTemplateFilePath, excelOutputFilePath, true);
+
+            List<string> payItemIds = tableDefinition.PayItemIdsList.Select(id => id.Trim()).ToList();
+            var rows = summaryTablesData.Where(r => payItemIds.Count == 0 || payItemIds.Contains(r.PayItemNumber.Trim())).ToList();
+            int startRow = int.Parse(tableDefinition.WorksheetStartRow1);
+            int rowsPerWorksheet = int.Parse(tableDefinition.WorksheetEndRow1) - startRow + 1;
+
+            using (ExcelPackage package = new ExcelPackage(new FileInfo(excelOutputFilePath)))
+            {
+                ExcelWorksheet first = package.Workbook.Worksheets[tableDefinition.WorksheetName1] ?? package.Workbook.Worksheets[1];
+                int suffix = int.TryParse(tableDefinition.WorksheetNamingStartSuffix, out int start) ? start : 1;
+                ExcelWorksheet worksheet = first;
+                for (int i = 0; i < rows.Count; i++)
+                {
+                    if (i > 0 && i % rowsPerWorksheet == 0)
+                    {
+                        worksheet = package.Workbook.Worksheets.Add(tableDefinition.WorksheetNamingName + (++suffix), first);
+                    }
+                    int row = startRow + i % rowsPerWorksheet;
+                    for (int c = 0; c < tableDefinition.SummaryTableColumnDataList.Count; c++)
+                    {
+                        worksheet.Cells[row, c + 1].Value = SummaryColumnValue(rows[i], tableDefinition.SummaryTableColumnDataList[c]);
+                    }
+                    var location = payItemLocations?.FirstOrDefault(l => l.PayItemId.Trim() == rows[i].PayItemNumber.Trim());
+                    if (location != null)
+                    {
+                        PropertyInfo function = byFunction && !string.IsNullOrEmpty(location.Function)
+                            ? typeof(PELTELIN.CADD.Reports.Core.Report_Data_Classes.SummaryTableData).GetProperty(location.Function) : null;
+                        worksheet.Cells[location.Column.Trim() + row].Value = function != null ? function.GetValue(rows[i], null) : rows[i].QuantityP;
+                    }
+                }
+                package.Save();
+            }
+        }
     }
 }

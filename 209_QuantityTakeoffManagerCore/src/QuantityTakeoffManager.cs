@@ -184,6 +184,20 @@ public class QuantityTakeoffManager
     }
 
     /// <summary>
+    /// The takeoff of 062's Summary Tables palette: the elements on the palette's baseline alignment (every element
+    /// when none is chosen), in attached drawings too when asked. The report type and data fields name what the
+    /// rows are for; every pay item is taken off.
+    /// </summary>
+    public static void ComputeQuantityTakeoff(SummaryTablesPaletteData paletteData, QuantityTakeoffData quantityTakeoffData, string reportType,
+        List<string> dynamicDataFields, string aecMergeFilePath)
+    {
+        AlignmentData baseline = paletteData.BaselineAlignmentData;
+        bool onAlignment = baseline != null && !string.IsNullOrEmpty(baseline.Name);
+        ComputeQuantityTakeoff(onAlignment ? baseline.Name : "All", paletteData.IncludeXrefFiles, quantityTakeoffData, aecMergeFilePath);
+        quantityTakeoffData.BaselineAlignment = baseline;
+    }
+
+    /// <summary>
     /// Returns ids of visible entities carrying "AeccUiQTOEntityPayItemData" xdata from model
     /// space, from each xref's model space when includeXrefs is true, and from blocks in those
     /// spaces after exploding them. Ids from an xref belong to that xref's database, not the active

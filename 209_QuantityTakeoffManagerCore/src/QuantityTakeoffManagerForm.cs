@@ -86,6 +86,9 @@ namespace QuantityTakeoffManagerCore
                 quantityReportsPalette.LoadAlignmentComboBoxes();
                 takeoffPaletteSet = new PaletteSet("Quantity Takeoff", new Guid("5C4F0A4E-6B1D-4C3E-9C52-2F9E5D0B7A61"));
                 takeoffPaletteSet.Add("Quantity Reports", quantityReportsPalette);
+                var summaryTablesPalette = new GalviVio.SummaryTablesPalette(textBoxPayItemFile.Text);
+                summaryTablesPalette.LoadAlignmentComboBoxes();
+                takeoffPaletteSet.Add("Summary Tables", summaryTablesPalette);
             }
             takeoffPaletteSet.Visible = true;
         }

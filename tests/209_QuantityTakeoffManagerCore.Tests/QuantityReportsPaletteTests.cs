@@ -51,7 +51,10 @@ namespace QuantityTakeoffManagerCore.Tests
             var form = Application.OpenForms.OfType<QuantityTakeoffManagerForm>().Last();
             F<TextBox>(form, "textBoxPayItemFile").Text = data.Catalog;
             ModalDriver.Call(form, "buttonPalettes_Click", form, EventArgs.Empty);
-            var palette = Application.OpenForms.OfType<Form>().Where(f => f.Visible).SelectMany(f => f.Controls.OfType<QuantityReportsPalette>()).Single();
+            // The palette set's window: a tab a palette.
+            var palette = Application.OpenForms.OfType<Form>().Where(f => f.Visible)
+                .SelectMany(f => f.Controls.OfType<TabControl>()).SelectMany(t => t.TabPages.Cast<TabPage>())
+                .SelectMany(p => p.Controls.OfType<QuantityReportsPalette>()).Single();
             var alignments = F<ComboBox>(palette, "comboBoxBaselineAlignments");
             Assert.Equal(new[] { "<None>", "CL", "SR" }, alignments.Items.Cast<object>().Select(alignments.GetItemText).ToArray());
             alignments.SelectedIndex = 1;
