@@ -377,5 +377,27 @@ namespace PeltelinSigns.Tests
             Assert.Empty((List<string>)Call("GetUnusedLabelStyles"));
             Assert.False(Active.NoteLabelStyles.Contains(unused[0]));
         }
+
+        /// <summary>Opening a drawing (the document events): its placed assemblies are read back into the plug-in.</summary>
+        [Fact]
+        public void OpenDrawing_ImportsTheAssembliesPlacedInIt()
+        {
+            Assembly("SA-10", true);
+            Run("FDOTDRAWPANELFREE", "40,100");
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            string drawing = Path.Combine(dir, "signs.dwg");
+            Run("SAVEAS " + drawing);
+            APP.PeltelinSigns.PeltelinSigns.Assemblies.Clear();
+
+            Run("OPEN " + drawing);
+            var assembly = APP.PeltelinSigns.PeltelinSigns.Assemblies.Single(a => a.Name == "SA-10");
+            Assert.Equal(SignAssembly.PanelAndPost, assembly.Structure);
+            Assert.Equal("POST-SINGLE", assembly.Post.BlockName);
+            Assert.Equal("0700-1-11", assembly.Post.PayName);
+            var panel = assembly.Panels.Single();
+            Assert.Equal("R1-1", panel.PanelName);
+            Assert.Equal("Stop", panel.PanelDescription);
+            Assert.Equal("30", panel.PanelSize);
+        }
     }
 }
