@@ -389,8 +389,8 @@ namespace APP.PeltelinSigns
         }
 
         /// <summary>
-        /// The direction of the alignment at the point (radians): panels face across it (the direction turned a
-        /// quarter), posts follow it.
+        /// The direction of the alignment at the point nearest it (radians from the X axis). A panel reads left to
+        /// right: where the alignment runs leftwards the panel is turned half a turn.
         /// </summary>
         public static double GetAlignAngle(ObjectId alignId, bool isPanel, Point3d point)
         {
@@ -400,7 +400,8 @@ namespace APP.PeltelinSigns
                 Point3d onAlign = align.GetClosestPointTo(point, false);
                 Vector3d direction = align.GetFirstDerivative(align.GetParameterAtPoint(onAlign));
                 double angle = Vector3d.XAxis.GetAngleTo(direction, Vector3d.ZAxis);
-                return isPanel ? angle + Math.PI / 2.0 : angle;
+                if (isPanel && angle > Math.PI / 2.0 && angle <= 3.0 * Math.PI / 2.0) angle -= Math.PI;
+                return angle;
             }
         }
         #endregion
