@@ -16,53 +16,7 @@ namespace SheetSetOrganizer
 {
     public partial class MainMenu : Form
     {
-        #region Member Variables
-
-        private ToolBarManager toolBarManager;
-        private System.Windows.Forms.ToolStripMenuItem fileToolStripMenuItem;
-        private System.Windows.Forms.ToolStripMenuItem recentProjectsToolStripMenuItem;
-        internal System.Windows.Forms.Label lblSheetsSelectedTotal;
-        public System.Windows.Forms.DataGridView dataGridViewSheets;
-        private System.Windows.Forms.ListView listViewDSTFiles;
-        private System.Windows.Forms.ColumnHeader FilePath;
-        internal System.Windows.Forms.Label lblSheetDisplayedTotal;
-        private System.Windows.Forms.TreeView treeViewComponents;
-        private System.Windows.Forms.ContextMenuStrip contextMenuStrip1;
-        private System.Windows.Forms.ToolStripMenuItem markAsObsoleteToolStripMenuItem;
-        private System.Windows.Forms.ToolStripStatusLabel toolStripStatusLabel1;
-        private System.Windows.Forms.ToolStripMenuItem createNewRevisionToolStripMenuItem;
-        private System.Windows.Forms.ToolStripMenuItem addToCurrentRevisionToolStripMenuItem;
-        public System.Windows.Forms.Button btnSaveChanges;
-        public System.Windows.Forms.ToolStripMenuItem saveChangesToolStripMenuItem;
-        internal System.Windows.Forms.Label lblCurrentRevision;
-        private System.Windows.Forms.ToolStripMenuItem reNumberSheetsToolStripMenuItem;
-        private System.Windows.Forms.OpenFileDialog openForeignFilesDialog;
-        private System.Windows.Forms.ToolBar toolBar;
-        private System.Windows.Forms.ToolStripMenuItem menuViewToolbars;
-        private System.Windows.Forms.DataGridViewCheckBoxColumn MarkedAsObsolete;
-        private System.Windows.Forms.DataGridViewTextBoxColumn SheetNumber;
-        private System.Windows.Forms.DataGridViewComboBoxColumn OriginalComponentName;
-        private System.Windows.Forms.DataGridViewComboBoxColumn ComponentName;
-        private System.Windows.Forms.DataGridViewCheckBoxColumn Signed;
-        private System.Windows.Forms.DataGridViewTextBoxColumn DwgFilePath;
-        private System.Windows.Forms.DataGridViewTextBoxColumn PlotFilePath;
-        private string projectRoot  = "";
-        private bool isRevisedProject = false;
-        private bool isActiveRevision = false;
-        private bool manualSortOrder = false;
-        private int nextAvailableRevisionNumber = 0;
-
-        public ECSO_ProjectData masterProjectData = new ECSO_ProjectData();
-        private List<ECSO_SheetData> masterSheetDataList = new List<ECSO_SheetData>();
-        private List<ECSO_SheetData> cutSheetsDataList = new List<ECSO_SheetData>();
-        private SSOManifestXMLData ssoManifestXMLData = new SSOManifestXMLData();
-        private MRUManager mruManager = new MRUManager(50, "Projects");
-        #endregion
-
-        #region Properties
-
-        public SSOManifestXMLData SSOManifestXMLData { get; set; }
-        #endregion
+        // The members and properties are declared once, in MainMenu.cs (this file's copies of them are merged there).
 
         #region Project Save Changes Back Functions
         /// <summary>

@@ -1,4 +1,4 @@
-namespace SheetSetOrganizer {
+namespace SheetSetOrganizer.Properties {
     
     
     [global::System.Runtime.CompilerServices.CompilerGeneratedAttribute()]

@@ -1,5 +1,4 @@
 using PELTELIN.CADD.Civil3D;
-using PELTELIN.CADD.Common.Helpers;
 using PELTELIN.CADD.Common.Xml;
 using System;
 using System.Collections.Generic;

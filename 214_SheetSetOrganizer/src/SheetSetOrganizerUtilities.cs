@@ -1,5 +1,4 @@
 using PELTELIN.CADD.Civil3D;
-using PELTELIN.CADD.Common.Helpers;
 using System;
 using System.Collections.Generic;
 using System.Linq;
