@@ -171,6 +171,22 @@ namespace BRIVABEX
         // =========================================================================
         // Exit Methods
 
+        /// <summary>
+        /// The navigator view's names for the main form's place and the end of the program (declared nowhere in the
+        /// add-in; 212's exe half holds them): the form is moved off screen while a design file opens and put back.
+        /// </summary>
+        internal System.Drawing.Point MainFormLocation;
+
+        internal void SaveMainFormLocation()
+        {
+            if (MainForm != null) MainFormLocation = MainForm.Location;
+        }
+
+        internal void ExitApplication()
+        {
+            ExitInstance();
+        }
+
         internal void ExitInstance()
         {
             if (HelpForm != null)

@@ -13,7 +13,7 @@ namespace BRIVABEX.Helpers
     /// </summary>
     public class ExcelDocument
     {
-        private Application excelApp;
+        private Microsoft.Office.Interop.Excel.Application excelApp;
         private Workbook Workbook;
         /// <summary>
         /// Cached 0-based copy of the workbook's 1-based sheet collection, so entry i is sheet i+1.

@@ -75,7 +75,7 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
         /// </summary>
         private void ShowProcessingDialog()
         {
-            Application.Run(Dialog);
+            System.Windows.Forms.Application.Run(Dialog);
         }
 
 

@@ -609,7 +609,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 			{
 			}
 
-			Settings settings = App.Settings;
+			ApplicationSettings settings = App.Settings;
 			settings.CreateDigitalSignaturesList(this.cboDigitalSignature.Items);
 			settings.CreateEngineeringRecordList(this.cboEngineeringRecord.Items);
 			App.SheetInfo.PrintOrganizer_CreateAvailablePrintStylesList(this.cboPrintStyle.Items);

@@ -439,7 +439,7 @@ namespace BRIVABEX.SheetInfo.Methods
 
             // Run config file through batch process..
             //  
-            Process p = new System.Diagnostics.Process();
+            System.Diagnostics.Process p = new System.Diagnostics.Process();
             p.EnableRaisingEvents = false;
             p.StartInfo.FileName  = exe_path;
             p.StartInfo.Arguments = batch_parameters;

@@ -12,7 +12,7 @@ namespace BRIVABEX.SheetInfo.Methods
 		internal CMBATCH_STARTUP CMBATCH_STARTUP;
 		internal CMBATCH_PROCESS CMBATCH_PROCESS;
 		internal CMBATCH_FINISH CMBATCH_FINISH;
-		internal Renumbering Renumbering;
+		internal _Process.Renumbering Renumbering;
 		internal SingleDesignFileIndex SingleDesignFileIndex;
 
 		internal System.Xml.XmlNode LogNode;
@@ -30,7 +30,7 @@ namespace BRIVABEX.SheetInfo.Methods
 			CMBATCH_STARTUP = new CMBATCH_STARTUP(app);
 			CMBATCH_PROCESS = new CMBATCH_PROCESS(app);
 			CMBATCH_FINISH = new CMBATCH_FINISH(app);
-			Renumbering = new Renumbering(app);
+			Renumbering = new _Process.Renumbering(app);
 			SingleDesignFileIndex = new SingleDesignFileIndex(app);
 		}
 	}

@@ -542,7 +542,7 @@ namespace BRIVABEX.SheetInfo.Methods
                         // The Version03 sheet template is loaded once per file. Its inner XML
                         // gives every SheetMetadata node the full set of child elements before the
                         // wrapper sets values.
-                        metadata_xml = AssemblyHelper.GetEmbeddedResource("CM.SheetInfo.XmlTemplates.NavigatorIndex.SheetNodeVersion03.xml");
+                        metadata_xml = AssemblyHelper.GetEmbeddedResource("BRIVABEX.SheetInfo.XmlTemplates.NavigatorIndex.SheetNodeVersion03.xml");
                         XmlDocument temp_xmldoc = new XmlDocument();
                         temp_xmldoc.LoadXml(metadata_xml);
                         string new_sheet_metadata_inner_xml = temp_xmldoc.SelectSingleNode("/SheetMetadata").InnerXml;

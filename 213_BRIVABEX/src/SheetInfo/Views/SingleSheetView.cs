@@ -1,15 +1,18 @@
 using System;
-using System.Data;
 using System.Drawing;
 using System.Windows.Forms;
+using System.Xml;
+using BRIVABEX.Helpers;
 
 namespace BRIVABEX
 {
     /// <summary>
-    /// The navigator's Sheet tab (declared nowhere; written from SheetNavigator's calls): a list of the index's sheets
-    /// (SheetMetadata rows of the navigator data set, by display number) and the chosen sheet's fields. The view shows
-    /// the sheet and keeps no edits of its own, so SaveChanges has nothing to save (NO_CHANGES); CANCEL is the answer
-    /// that stops the navigator's tab change.
+    /// The navigator's Sheet tab (declared nowhere; written from its callers: SheetNavigator, ApplicationMessages,
+    /// LaunchProcess and AddEngineeringRecord): the sheets of the active design file (its DgnMetadata, asked of the host
+    /// as LoadDgnMetadataAllModels and read by SheetInfo.LoadDgnMetadataDocument), listed by sheet number, and the chosen
+    /// sheet's fields. GetSheetNodeWrapper wraps the chosen sheet's node for the child forms that change it (they hand
+    /// the whole DgnMetaData back to the host and call RefreshCurrentSheet). The view keeps no edits of its own:
+    /// SaveChanges has nothing to save (NO_CHANGES); CANCEL is the answer that stops the navigator's tab change.
     /// </summary>
     internal class SingleSheetView : UserControl
     {
@@ -18,6 +21,7 @@ namespace BRIVABEX
         internal readonly int CANCEL = 2;
 
         private Application App;
+        internal XmlDocument DgnMetaData;
         internal ComboBox cboSheets;
         internal DataGridView gridFields;
 
@@ -47,23 +51,37 @@ namespace BRIVABEX
             ResumeLayout(false);
         }
 
-        private DataTable Sheets
+        private XmlNodeList SheetNodes
         {
-            get { return App.NavigatorDataSet == null ? null : App.NavigatorDataSet.Tables["SheetMetadata"]; }
+            get { return DgnMetaData == null ? null : DgnMetaData.SelectNodes("/DgnMetadata/SheetMetadata"); }
         }
 
-        /// <summary>Lists the sheets by display number (keep_selection keeps the chosen sheet where it still is).</summary>
-        internal void LoadSheets(bool keep_selection)
+        /// <summary>Reads the active design file's sheets from the host (keep_selection keeps the chosen sheet).</summary>
+        internal void LoadSheets(bool keep_selection = false)
         {
             string selected = keep_selection ? cboSheets.Text : "";
+            string xml = App.SendMessage("LoadDgnMetadataAllModels");
+            DgnMetaData = xml == "" ? null : App.SheetInfo.LoadDgnMetadataDocument(xml);
             cboSheets.Items.Clear();
-            DataTable sheets = Sheets;
+            XmlNodeList sheets = SheetNodes;
             if (sheets != null)
-                foreach (DataRow row in sheets.Rows) cboSheets.Items.Add(Convert.ToString(row["SheetNumberDisplay"]));
+                foreach (XmlNode sheet in sheets) cboSheets.Items.Add(XmlHelper.GetInnerText(sheet, "./SheetNumber"));
             int index = cboSheets.Items.IndexOf(selected);
             if (index < 0 && cboSheets.Items.Count > 0) index = 0;
             cboSheets.SelectedIndex = index;
             if (index < 0) gridFields.Rows.Clear();
+        }
+
+        internal void ClearAll()
+        {
+            DgnMetaData = null;
+            cboSheets.Items.Clear();
+            gridFields.Rows.Clear();
+        }
+
+        internal void RefreshCurrentSheet()
+        {
+            LoadSheets(true);
         }
 
         internal int SaveChanges()
@@ -73,16 +91,24 @@ namespace BRIVABEX
 
         internal void RefreshInterface()
         {
-            LoadSheets(true);
+            cboSheets_SelectedIndexChanged(this, EventArgs.Empty);
+        }
+
+        /// <summary>The chosen sheet's node wrapped for changing it, or null without one.</summary>
+        internal SheetInfo.XmlWrappers.DgnMetadata.SheetNodeWrapper GetSheetNodeWrapper()
+        {
+            XmlNodeList sheets = SheetNodes;
+            if (sheets == null || cboSheets.SelectedIndex < 0 || cboSheets.SelectedIndex >= sheets.Count) return null;
+            return new SheetInfo.XmlWrappers.DgnMetadata.SheetNodeWrapper(App, sheets[cboSheets.SelectedIndex]);
         }
 
         private void cboSheets_SelectedIndexChanged(object sender, EventArgs e)
         {
             gridFields.Rows.Clear();
-            DataTable sheets = Sheets;
-            if (sheets == null || cboSheets.SelectedIndex < 0) return;
-            DataRow row = sheets.Rows[cboSheets.SelectedIndex];
-            foreach (DataColumn column in sheets.Columns) gridFields.Rows.Add(column.ColumnName, Convert.ToString(row[column]));
+            XmlNodeList sheets = SheetNodes;
+            if (sheets == null || cboSheets.SelectedIndex < 0 || cboSheets.SelectedIndex >= sheets.Count) return;
+            foreach (XmlNode field in sheets[cboSheets.SelectedIndex].ChildNodes)
+                if (field.NodeType == XmlNodeType.Element) gridFields.Rows.Add(field.Name, field.InnerText);
         }
     }
 }

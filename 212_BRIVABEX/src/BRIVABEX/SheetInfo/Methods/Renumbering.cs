@@ -10,7 +10,7 @@ namespace BRIVABEX.SheetInfo.Methods
 
 	internal class Renumbering
 	{
-		internal Application App;
+		internal BRIVABEX.Application App;
 
 		internal enum MoveSheetsDirection
 		{
@@ -18,7 +18,7 @@ namespace BRIVABEX.SheetInfo.Methods
 			Subtract
 		}
 
-		internal Renumbering(Application app)
+		internal Renumbering(BRIVABEX.Application app)
 		{
 			App = app;
 		}

@@ -5,7 +5,7 @@ namespace BRIVABEX.SheetInfo.Methods
     /// numbers, and turns the rules in App.SettingsMetaData into component ids and sort keys. Most
     /// methods catch their own exceptions and return a default value.
     /// </summary>
-    internal class SheetInfo
+    internal partial class SheetInfo
     {
         internal Application App;
 

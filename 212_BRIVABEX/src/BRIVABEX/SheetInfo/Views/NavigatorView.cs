@@ -15,7 +15,7 @@ namespace BRIVABEX.SheetInfo.Views
 	/// </summary>
 	internal class NavigatorView : System.Windows.Forms.UserControl
 	{
-		internal Application App;
+		internal BRIVABEX.Application App;
 		internal int CurrentRow = -1;
 		internal string LastRevisionDate = "";
 		internal string LastRevisionBy = "";
@@ -51,7 +51,7 @@ namespace BRIVABEX.SheetInfo.Views
 		private System.Windows.Forms.Button btnEditSheetPrefix;
 		private System.ComponentModel.IContainer components;
 
-		public NavigatorView(Application app)
+		public NavigatorView(BRIVABEX.Application app)
 		{
 			this.App = app;
 

@@ -3,6 +3,7 @@ using System.IO;
 using System.Collections;
 using System.Data;
 using System.Xml;
+using BRIVABEX.Delegates;
 using BRIVABEX.Helpers;
 
 namespace BRIVABEX.SheetInfo.Methods._LaunchProcess

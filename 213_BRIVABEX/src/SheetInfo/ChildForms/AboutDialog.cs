@@ -1,0 +1,75 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace BRIVABEX.SheetInfo.ChildForms
+{
+    /// <summary>
+    /// The navigator's About box (declared nowhere; written from its calls): the add-in's version; OK closes it.
+    /// </summary>
+    internal class AboutDialog : System.Windows.Forms.Form
+    {
+        private Application App;
+        internal Label lblText;
+        internal Button btnOK;
+        internal Button btnCancel;
+
+        internal AboutDialog(Application app)
+        {
+            App = app;
+            lblText = new Label();
+            btnOK = new Button();
+            btnCancel = new Button();
+            SuspendLayout();
+            lblText.Location = new Point(12, 12);
+            lblText.Size = new Size(330, 32);
+            lblText.Name = "lblText";
+            lblText.Text = BRIVABEX.Versioning.VersionInformation.GetFullVersion();
+            btnOK.Location = new Point(186, 80);
+            btnOK.Size = new Size(75, 26);
+            btnOK.Name = "btnOK";
+            btnOK.Text = "&OK";
+            btnOK.Click += new EventHandler(btnOK_Click);
+            btnCancel.Visible = false;
+            btnCancel.Location = new Point(267, 80);
+            btnCancel.Size = new Size(75, 26);
+            btnCancel.Name = "btnCancel";
+            btnCancel.Text = "&Cancel";
+            btnCancel.Click += new EventHandler(btnCancel_Click);
+            AcceptButton = btnOK;
+            CancelButton = btnCancel;
+            ClientSize = new Size(354, 116);
+            Controls.Add(lblText);
+            Controls.Add(btnOK);
+            Controls.Add(btnCancel);
+            FormBorderStyle = FormBorderStyle.FixedToolWindow;
+            ShowInTaskbar = false;
+            StartPosition = FormStartPosition.Manual;
+            Name = "AboutDialog";
+            Text = "About SheetInfo";
+            Activated += new EventHandler(AboutDialog_Activated);
+            Closed += new EventHandler(AboutDialog_Closed);
+            ResumeLayout(false);
+        }
+
+        private void btnOK_Click(object sender, EventArgs e)
+        {
+            Close();
+        }
+
+        private void btnCancel_Click(object sender, EventArgs e)
+        {
+            Close();
+        }
+
+        private void AboutDialog_Activated(object sender, EventArgs e)
+        {
+            App.ChildFormActivated();
+        }
+
+        private void AboutDialog_Closed(object sender, EventArgs e)
+        {
+            App.ChildFormClosed();
+        }
+    }
+}

@@ -1,0 +1,126 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.Serialization;
+using System.Windows.Forms;
+using Bentley.Host;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+// SheetInfo.net: loaded through ustation.exe's mdl load it starts only for a controlling window ("hwnd,flag" as third
+// command-line word) and talks to it by window messages (user32, not to be had here); the tests build the program as
+// Startup builds it, with a dispatcher without its window (host requests answer empty), and feed it the messages.
+public class SheetInfoTests : IDisposable
+{
+    private const BindingFlags Any = BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic;
+    private static string AddIn => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SheetInfo.net.dll");
+    private readonly Ustation.ModalDriver driver = new Ustation.ModalDriver();
+
+    public SheetInfoTests()
+    {
+        Ustation.Ustation.Reset();
+        // The program's own message box: its text is kept and it is answered OK.
+        driver.On<BRIVABEX.Dialogs.MessageBoxEx.MessageBoxEx>(box =>
+        {
+            driver.Messages.Add(box.Text);
+            box.Close("OK");
+        });
+    }
+
+    public void Dispose()
+    {
+        foreach (Form form in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
+            if (form.GetType().Assembly == typeof(BRIVABEX.Application).Assembly) form.Dispose();
+        driver.Dispose();
+        Ustation.Ustation.Reset();
+    }
+
+    private static string Load(string arguments)
+    {
+        TextWriter previous = HostRuntime.Out;
+        var output = new StringWriter();
+        HostRuntime.Out = output;
+        try
+        {
+            HostRuntime.Keyin(("mdl load \"" + AddIn + "\" " + arguments).Trim());
+            var clock = Stopwatch.StartNew();
+            while (clock.ElapsedMilliseconds < 1500 && !output.ToString().Contains("Quit") && !output.ToString().Contains("UNLOAD"))
+            {
+                System.Windows.Forms.Application.DoEvents();
+                System.Threading.Thread.Sleep(10);
+            }
+        }
+        finally { HostRuntime.Out = previous; }
+        return output.ToString();
+    }
+
+    [Fact]
+    public void Load_without_a_controlling_window_quits_an_init_app_session_or_unloads_the_mdl_side()
+    {
+        Assert.Contains("Quit", Load("SHEETINFO 0,1"));
+        Ustation.Ustation.Reset();
+        Assert.Contains("MDL UNLOAD SHEETINFO", Load(""));
+    }
+
+    // The program as Startup builds it, without the messaging window.
+    private static BRIVABEX.Application Build(out BRIVABEX.ApplicationMessages messages)
+    {
+        var app = new BRIVABEX.Application();
+        var addin = FormatterServices.GetUninitializedObject(typeof(BRIVABEX.Application).Assembly.GetType("BRIVABEX.AddInMain"));
+        typeof(BRIVABEX.Application).GetField("AddIn", Any).SetValue(app, addin);
+        app.AssemblyFolderPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/') + "/";
+        app.Renumbering = new BRIVABEX.SheetInfo.Methods.Renumbering(app);
+        app.Revisions = new BRIVABEX.SheetInfo.Methods.Revisions(app);
+        app.SheetInfo = new BRIVABEX.SheetInfo.Methods.SheetInfo(app);
+        app.Index = new BRIVABEX.SheetInfo.Methods.Index(app);
+        app.LaunchProcess = new BRIVABEX.SheetInfo.Methods.LaunchProcess(app);
+        app.Navigator = new BRIVABEX.SheetInfo.Methods.Navigator(app);
+        app.Process = new BRIVABEX.SheetInfo.Methods.Process(app);
+        app.Settings = new BRIVABEX.ApplicationSettings(app);
+        messages = (BRIVABEX.ApplicationMessages)FormatterServices.GetUninitializedObject(typeof(BRIVABEX.ApplicationMessages));
+        messages.App = app;
+        typeof(BRIVABEX.ApplicationMessages).GetField("MessageTimer", Any).SetValue(messages, new Timer());
+        app.InitializeTempFolder(false);
+        app.CreateStartupLog();
+        return app;
+    }
+
+    [Fact]
+    public void Sheet_number_is_read_from_a_sheet_xml()
+    {
+        Build(out var messages);
+        Assert.Equal("B-12", messages.RunMessage("GetSheetNumberFromSheetXml:<SheetMetadata><SheetType>USERVERSION01</SheetType><AdHocPoints><Point><SheetNumber>B-12</SheetNumber></Point></AdHocPoints></SheetMetadata>"));
+        Assert.Equal("", messages.RunMessage("GetSheetNumberFromSheetXml:not xml"));
+    }
+
+    [Fact]
+    public void Dialog_is_deferred_then_the_navigator_shows_and_exit_closes_it()
+    {
+        var app = Build(out var messages);
+        Assert.Equal("", messages.RunMessage("?DIALOG"));
+        var timer = (Timer)typeof(BRIVABEX.ApplicationMessages).GetField("MessageTimer", Any).GetValue(messages);
+        Assert.Equal("MessageTimer_?DIALOG", timer.Tag);
+        timer.Stop();
+        Assert.Null(app.MainForm);
+
+        // The deferred message's replay asks the program for ShowMainForm (through its messaging object, which
+        // needs the window): the dispatcher's own ShowMainForm is what it runs.
+        messages.RunMessage("ShowMainForm");
+        Assert.NotNull(app.MainForm);
+        Assert.True(app.MainForm.Visible, string.Join("|", driver.Messages));
+
+        // Help: the instructions (the embedded help document) and About (the add-in's version).
+        app.MainForm.GetType().GetMethod("mnuHelpContents_Click", Any).Invoke(app.MainForm, new object[] { null, EventArgs.Empty });
+        Assert.True(app.HelpForm.Visible);
+        Assert.StartsWith("SheetInfo Navigator", app.HelpForm.rtbHelp.Text);
+        app.MainForm.GetType().GetMethod("mnuHelpAbout_Click", Any).Invoke(app.MainForm, new object[] { null, EventArgs.Empty });
+        var about = Assert.IsType<BRIVABEX.SheetInfo.ChildForms.AboutDialog>(app.ChildForm);
+        Assert.Equal(BRIVABEX.Versioning.VersionInformation.GetFullVersion(), about.lblText.Text);
+
+        messages.RunMessage("ExitInstance");
+        Assert.True(app.MainForm.IsDisposed || !app.MainForm.Visible);
+    }
+}
