@@ -1,14 +1,14 @@
-// Stand-in for the spreadsheet program's workbook (Microsoft.Office.Interop.Excel.Workbook): an .xls file held
-// as an NPOI HSSF workbook; every change is written back to the file (the program would show it to be saved),
+// Stand-in for the spreadsheet program's workbook (Microsoft.Office.Interop.Excel.Workbook): an .xls or .xlsx file held
+// as an NPOI workbook; every change is written back to the file (the program would show it to be saved),
 // unless it was opened read-only (then Save is refused as the program refuses it).
 using System.IO;
-using NPOI.HSSF.UserModel;
+using NPOI.SS.UserModel;
 
 namespace Microsoft.Office.Interop.Excel
 {
     public class Workbook : _Workbook
     {
-        internal readonly HSSFWorkbook Book;
+        internal readonly IWorkbook Book;
         private readonly Sheets sheets;
         private readonly bool readOnly;
 
@@ -18,7 +18,7 @@ namespace Microsoft.Office.Interop.Excel
             readOnly = read_only;
             using (FileStream stream = new FileStream(path, FileMode.Open, FileAccess.Read))
             {
-                Book = new HSSFWorkbook(stream);
+                Book = WorkbookFactory.Create(stream);
             }
             sheets = new Sheets(this);
         }

@@ -123,4 +123,59 @@ public class SheetInfoTests : IDisposable
         messages.RunMessage("ExitInstance");
         Assert.True(app.MainForm.IsDisposed || !app.MainForm.Visible);
     }
+
+    [Fact]
+    public void Component_index_files_list_each_components_sheets_in_print_order_with_runs_merged()
+    {
+        var app = Build(out var messages);
+        messages.RunMessage("ShowMainForm");
+        string project = Path.Combine(Path.GetTempPath(), "sheetinfo-" + Guid.NewGuid().ToString("N")) + "/";
+        Directory.CreateDirectory(project);
+        try
+        {
+            app.ProjectFolderPath = project;
+            typeof(BRIVABEX.Application).GetField("Instance", Any).SetValue(null, app);
+            var sheets = app.NavigatorDataSet.Tables["SheetMetadata"];
+            var dgns = app.NavigatorDataSet.Tables["DgnMetadata"];
+            var models = app.NavigatorDataSet.Tables["ModelMetadata"];
+            var dgn = dgns.NewRow(); dgn["Filename"] = "ROADWAY\\plan.dgn"; dgns.Rows.Add(dgn);
+            var model = models.NewRow(); model["Dgn_ID"] = dgn["ID"]; model["ModelName"] = "Default"; models.Rows.Add(model);
+            void Sheet(string number, string description, string order, string sequence)
+            {
+                var row = sheets.NewRow();
+                row["Dgn_ID"] = dgn["ID"]; row["Model_ID"] = model["ID"];
+                row["SheetNumber"] = number; row["SheetDescription1"] = description; row["SheetDescription2"] = "";
+                row["SheetPrintOrder"] = order; row["SheetComponent"] = sequence == "1" ? "Roadway" : "Signing";
+                row["SheetComponentSequence"] = sequence;
+                sheets.Rows.Add(row);
+            }
+            Sheet("3", "PLAN-PROFILE", "01.003", "1");
+            Sheet("1", "KEY SHEET", "01.001", "1");
+            Sheet("2", "PLAN-PROFILE", "01.002", "1");
+            Sheet("S-1", "SIGNING PLAN", "02.001", "2");
+
+            var form = new BRIVABEX.SheetInfo.ChildForms.GenerateComponentIndexFiles(app);
+            app.ShowChildForm(form);
+            Assert.Equal(new[] { "Roadway", "Signing" }, form.lstComponents.Items.Cast<object>().Select(o => o.ToString()).OrderBy(n => n));
+            form.lstComponents.SetItemChecked(form.lstComponents.Items.IndexOf("Signing"), false);
+            form.btnGenerate.PerformClick();
+
+            NPOI.SS.UserModel.IWorkbook book;
+            using (var stream = File.OpenRead(Path.Combine(project, "ROADWAY", "ComponentIndex.xlsx")))
+                book = NPOI.SS.UserModel.WorkbookFactory.Create(stream);
+            var sheet = book.GetSheetAt(0);
+            string Text(int row, int col) => sheet.GetRow(row)?.GetCell(col)?.ToString();
+            Assert.Equal("1", Text(1, 0));
+            Assert.Equal("KEY SHEET", Text(1, 1).Trim());
+            Assert.Equal("2 - 3", Text(2, 0));
+            Assert.Equal("PLAN-PROFILE", Text(2, 1).Trim());
+            Assert.Null(Text(3, 0));
+            Assert.False(Directory.Exists(Path.Combine(project, "SIGNING")));
+        }
+        finally
+        {
+            typeof(BRIVABEX.Application).GetField("Instance", Any).SetValue(null, null);
+            try { Directory.Delete(project, true); } catch { }
+        }
+    }
 }
