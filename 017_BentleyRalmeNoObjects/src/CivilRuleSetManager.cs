@@ -93,7 +93,7 @@ namespace Bentley.RalmeNo.Objects
 
        #region Civil RuleSet Persistence
 
-       public static void PersistPresentationRuleSet(RepositoryConnection connection)
+       public static void PersistPresentationRuleSet(Bentley.ECSystem.Repository.RepositoryConnection connection)
            {
            // The schema's presence serves as the marker that the rule set instance has already
            // been written. If the schema exists but the instance was never committed, the instance

@@ -194,7 +194,7 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// RepositoryConnection
 		/// </summary>
-		RepositoryConnection ECConnection { get; }
+		Bentley.ECSystem.Repository.RepositoryConnection ECConnection { get; }
 		/// <summary>
 		/// Access the DataConnection.
 		/// </summary>

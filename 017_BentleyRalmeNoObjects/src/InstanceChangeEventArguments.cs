@@ -20,7 +20,7 @@ namespace Bentley.RalmeNo.Objects
 		/// </summary>
 		/// <param name="connection"></param>
 		/// <param name="changeClassification"></param>
-		public InstanceChangeEventArguments(RepositoryConnection connection, ChangeClassification changeClassification)
+		public InstanceChangeEventArguments(Bentley.ECSystem.Repository.RepositoryConnection connection, ChangeClassification changeClassification)
 			{
 			this.ChangeClassification = changeClassification;
 			this.Connection = connection;
@@ -34,7 +34,7 @@ namespace Bentley.RalmeNo.Objects
 		/// <param name="changeClassification"></param>
 		/// <param name="instanceChangeRecords"></param>
 		/// <param name="relationshipChangeRecords"></param>
-		public InstanceChangeEventArguments(RepositoryConnection connection, ChangeClassification changeClassification,
+		public InstanceChangeEventArguments(Bentley.ECSystem.Repository.RepositoryConnection connection, ChangeClassification changeClassification,
 													 IEnumerable<InstanceChange> instanceChangeRecords,
 													 IEnumerable<RelationshipChange> relationshipChangeRecords)
 			{
@@ -52,7 +52,7 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// Gets the Repository connection.
 		/// </summary>
-		public RepositoryConnection Connection { get; private set; }
+		public Bentley.ECSystem.Repository.RepositoryConnection Connection { get; private set; }
 
 		/// <summary>
 		/// Gets the instance up changes.

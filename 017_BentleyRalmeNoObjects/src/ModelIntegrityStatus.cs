@@ -20,6 +20,7 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// Corrupted instance.
 		/// </summary>
-		IsCorrupted = 3
+		IsCorrupted = 3,
+		Abnormal = IsCorrupted
 	}
 }

@@ -214,7 +214,7 @@ namespace Bentley.RalmeNo.Objects
 
             // The key is set before the class check, so an instance whose class cannot be mapped
             // still has a key.
-            this.ObjectKey = new ObjectKeyInternal ( objectSpace, ecInstanceChangeInfo as ChangeBase );
+            this.ObjectKey = new ObjectKeyInternal ( objectSpace, ecInstanceChangeInfo );
 
             // Returns early when no model class exists, which leaves the type unset, the
             // transaction number at 0 and the hash at 0.
@@ -397,8 +397,8 @@ namespace Bentley.RalmeNo.Objects
 
             // Forward means the described object is the relationship source, and Backward means it
             // is the target.
-            ECObjects.Instance.RelatedInstanceDirection direction = onSourceOfRelationship ?
-                ECObjects.Instance.RelatedInstanceDirection.Forward : ECObjects.Instance.RelatedInstanceDirection.Backward;
+            ECObjects.Schema.RelatedInstanceDirection direction = onSourceOfRelationship ?
+                ECObjects.Schema.RelatedInstanceDirection.Forward : ECObjects.Schema.RelatedInstanceDirection.Backward;
 
             m_objectTracker = objectSpace;
 
@@ -466,9 +466,9 @@ namespace Bentley.RalmeNo.Objects
             {
             // The base action is always Modified for the described object, while the relationship
             // keeps the action that was passed in.
-            ECObjects.Instance.RelatedInstanceDirection direction = onSourceOfRelationship ?
-                ECObjects.Instance.RelatedInstanceDirection.Forward :
-                ECObjects.Instance.RelatedInstanceDirection.Backward;
+            ECObjects.Schema.RelatedInstanceDirection direction = onSourceOfRelationship ?
+                ECObjects.Schema.RelatedInstanceDirection.Forward :
+                ECObjects.Schema.RelatedInstanceDirection.Backward;
 
             m_objectTracker = objectSpace;
 

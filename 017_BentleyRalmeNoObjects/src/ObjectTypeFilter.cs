@@ -28,6 +28,21 @@ namespace Bentley.RalmeNo.Objects
         }
 
         /// <summary>
+        /// True when the filter takes objects of the type: it accepts any type, or the type is (or derives from) one added.
+        /// </summary>
+        protected bool IsValidType(Type type)
+        {
+            if (AcceptAnyType)
+                return true;
+            foreach (Type accepted in m_types)
+            {
+                if (accepted.IsAssignableFrom(type))
+                    return true;
+            }
+            return false;
+        }
+
+        /// <summary>
         /// The types added, in order.
         /// </summary>
         public IEnumerable<Type> GetTypes()

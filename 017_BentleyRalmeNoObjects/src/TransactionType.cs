@@ -16,6 +16,8 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// A redo.
 		/// </summary>
-		Reinstate = 2
+		Reinstate = 2,
+		Virtual = 3,
+		Physical = 4
 	}
 }

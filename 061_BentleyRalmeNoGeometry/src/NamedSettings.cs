@@ -14,6 +14,12 @@ namespace Bentley.RalmeNo
             return ConfigurationManager.IsVariableDefined(name);
         }
 
+        /// <summary>The variable's value; empty when it is not defined.</summary>
+        public static string GetVariable(string name)
+        {
+            return ConfigurationManager.GetVariable(name);
+        }
+
         /// <summary>The variable's value as a distance; the default when it is not defined or not a number.</summary>
         public static double GetDistanceConfigVariableValue(string name, double defaultValue)
         {

@@ -43,7 +43,7 @@ namespace Bentley.RalmeNo.Objects.DataAccess
         /// The location combines file and model, e.g. "site.dgn" and "Design" give
         /// "site.dgn::Design".
         /// </summary>
-        private WorkingRepositoryConnection(string cadFilePath, string modelName, RuleProcessor processor) : this(cadFilePath + "::" + modelName, null, processor)
+        private WorkingRepositoryConnection(string cadFilePath, string modelName, RuleProcessor processor) : this(cadFilePath + "::" + modelName, (IExtendedParameters)null, processor)
         {
         }
         private WorkingRepositoryConnection(bool readOnly, RuleProcessor processor) : base(processor)

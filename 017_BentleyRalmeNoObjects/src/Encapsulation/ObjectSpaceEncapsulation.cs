@@ -482,7 +482,7 @@ namespace Bentley.RalmeNo.Objects.Encapsulation
             get { return RealObjectSpace.ObjectSpace_TempDoNotUse; }
         }
 
-        public RepositoryConnection ECConnection
+        public Bentley.ECSystem.Repository.RepositoryConnection ECConnection
         {
             get { return RealObjectSpace.ECConnection; }
         }

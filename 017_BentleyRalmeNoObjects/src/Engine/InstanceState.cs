@@ -21,5 +21,6 @@ namespace Bentley.RalmeNo.Objects.Engine
 		/// MappingKeyCoding for Instances that were deleted from the Connection, but exist in the Database.
 		/// </summary>
 		Deleted,
+		BulkInserted,
 	}
 }

@@ -86,7 +86,7 @@ namespace Bentley.RalmeNo.Objects.Engine
         //-----------------------------------------------------------
         //  BEGIN
         //-----------------------------------------------------------
-        internal NamedObjectList(Instance instance, DirectedRelationshipDescriptor relation) : base(instance, relation, ListModifiedOption.OnNamedModified)
+        internal NamedObjectList(Instance instance, DirectedRelationshipDescriptor relation) : base(instance, relation, 8)
         {
         }
         //-----------------------------------------------------------

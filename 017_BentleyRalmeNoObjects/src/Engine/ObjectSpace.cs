@@ -619,7 +619,7 @@ namespace Bentley.RalmeNo.Objects.Engine
             }
         }
 
-        public RepositoryConnection ECConnection
+        public Bentley.ECSystem.Repository.RepositoryConnection ECConnection
         {
             get
             {

@@ -74,7 +74,7 @@ namespace Bentley.RalmeNo.Objects.Engine
                 {
                 // The bare instance key is qualified by the owning ObjectSpace before it reaches
                 // that space's data broker.
-                var qualifiedInstanceId = objSpace.GetQualifiedInstanceId(new QualifiedInstanceKeyHolder(InstanceIdHelper.GetObjectKey(descriptor.InstanceID)));
+                var qualifiedInstanceId = objSpace.GetQualifiedInstanceId(new QualifiedInstanceKeyHolder(InstanceIdHelper.GetObjectKey(descriptor.InstanceID), null));
                 objSpace.DataConnection.ObjectSpaceDataBroker.OnRootChangesInternal(qualifiedInstanceId);
                 }
             }

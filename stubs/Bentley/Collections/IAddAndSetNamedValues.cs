@@ -5,6 +5,7 @@ namespace Bentley.Collections
     {
         /// <summary>Adds the value under the name, replacing any value it had.</summary>
         void Add(string name, T value);
+        void Add(System.Collections.Generic.KeyValuePair<string, T> pair);
         T this[string name] { set; }
     }
 }

@@ -4,5 +4,7 @@ namespace Bentley.Collections
 {
     public interface IExtendedParameters : IExtendable
     {
+        /// <summary>Adds the named value, replacing any value it had.</summary>
+        void Add(string name, object value);
     }
 }

@@ -25,6 +25,32 @@ namespace Bentley.Collections
             SetIn(extendable.ExtendedDataValueSetter, value);
         }
 
+        /// <summary>Sets the value on any object (an EC instance, class or property) through its extended data.</summary>
+        public static void SetIn(object owner, TValue value)
+        {
+            SetIn(ExtendedDataStore.WriteSideOf(owner), value);
+        }
+
+        public static bool TryGetFrom(object owner, out TValue value)
+        {
+            return TryGetFrom(ExtendedDataStore.ReadSideOf(owner), out value);
+        }
+
+        public static TValue GetFrom(object owner)
+        {
+            return GetFrom(ExtendedDataStore.ReadSideOf(owner));
+        }
+
+        public static bool IsContainedIn(object owner)
+        {
+            return IsContainedIn(ExtendedDataStore.ReadSideOf(owner));
+        }
+
+        public static bool RemoveFrom(object owner)
+        {
+            return RemoveFrom(ExtendedDataStore.ReadSideOf(owner));
+        }
+
         public static bool TryGetFrom(IReadAndRemoveNamedValues<object> values, out TValue value)
         {
             return values.TryGetValueAs(Name, out value);

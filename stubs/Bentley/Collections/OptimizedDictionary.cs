@@ -43,6 +43,17 @@ namespace Bentley.Collections
             return false;
         }
 
+        public TValue GetValueAs<TValue>(string name, TValue defaultValue)
+        {
+            TValue value;
+            return TryGetValueAs(name, out value) ? value : defaultValue;
+        }
+
+        void IAddAndSetNamedValues<T>.Add(KeyValuePair<string, T> pair)
+        {
+            this[pair.Key] = pair.Value;
+        }
+
         public TValue GetValueAs<TValue>(string name)
         {
             return (TValue)(object)this[name];

@@ -13,6 +13,60 @@ namespace Bentley.ECObjects
         public static IECType IntegerType { get; } = new ECPrimitiveType("int");
         public static IECType BooleanType { get; } = new ECPrimitiveType("boolean");
         public static IECType StringType { get; } = new ECPrimitiveType("string");
+        public static IECType LongType { get; } = new ECPrimitiveType("long");
+        public static IECType DateTimeType { get; } = new ECPrimitiveType("dateTime");
+        public static IECType PointType { get; } = new ECPrimitiveType("point3d");
+        public static IECType BinaryType { get; } = new ECPrimitiveType("binary");
+
+        /// <summary>A schema's full name: Name.MM.mm.</summary>
+        public static string FormatFullSchemaName(string schemaName, int versionMajor, int versionMinor)
+        {
+            return string.Format(System.Globalization.CultureInfo.InvariantCulture, "{0}.{1:00}.{2:00}", schemaName, versionMajor, versionMinor);
+        }
+
+        public static string FormatFullSchemaName(IECSchema schema)
+        {
+            return FormatFullSchemaName(schema.Name, schema.VersionMajor, schema.VersionMinor);
+        }
+
+        /// <summary>The name and version of a schema file named Name.MM.mm.ecschema.xml (version 0.0 when it has none).</summary>
+        public static SchemaFileInfo SchemaInfoFromFilePath(string path)
+        {
+            string name = System.IO.Path.GetFileName(path);
+            const string suffix = ".ecschema.xml";
+            if (name.EndsWith(suffix, System.StringComparison.OrdinalIgnoreCase))
+                name = name.Substring(0, name.Length - suffix.Length);
+            string[] parts = name.Split('.');
+            int major, minor;
+            if (parts.Length >= 3 && int.TryParse(parts[parts.Length - 2], out major) && int.TryParse(parts[parts.Length - 1], out minor))
+                return new SchemaFileInfo(string.Join(".", parts, 0, parts.Length - 2), major, minor);
+            return new SchemaFileInfo(name, 0, 0);
+        }
+
+        /// <summary>Splits "alias:name" (a name without alias gives a null short name).</summary>
+        public static void ParseClassName(out string alias, out string shortName, string name)
+        {
+            int colon = name.IndexOf(':');
+            if (colon < 0)
+            {
+                alias = name;
+                shortName = null;
+                return;
+            }
+            alias = name.Substring(0, colon);
+            shortName = name.Substring(colon + 1);
+        }
+
+        public static void RemoveSchemaLocater(IECSchemaLocater locater)
+        {
+            locaters.Remove(locater);
+        }
+
+        /// <summary>The schema of that name in any version the locaters have.</summary>
+        public static IECSchema LocateSchema(string schemaName, SchemaMatchType matchType, IECSchema parentSchema, object context)
+        {
+            return LocateSchema(schemaName, 0, 0, matchType, parentSchema, context);
+        }
 
         private static readonly Dictionary<string, IECType> installedTypes = new Dictionary<string, IECType>();
 

@@ -9,5 +9,6 @@ namespace Bentley.Logging
         LOG_INFO,
         LOG_DEBUG,
         LOG_TRACE,
+        DEBUG = LOG_DEBUG,
     }
 }

@@ -23,6 +23,11 @@ namespace Bentley.PowerPlatform
             get { return ProductNames_ProductName; }
         }
 
+        public static string ProductNames_ShortMarketingName
+        {
+            get { return ProductNames_ProductName; }
+        }
+
         public static string ProductVersion
         {
             get { return typeof(Resx).Assembly.GetName().Version.ToString(); }

@@ -72,6 +72,11 @@ namespace Bentley.EC.Persistence
             Add(instance, ChangeSetElementState.Deleted);
         }
 
+        public bool IsMarkedForDeletion(IECInstance instance)
+        {
+            return GetState(instance) == ChangeSetElementState.Deleted;
+        }
+
         public bool Remove(IECInstance instance)
         {
             order.Remove(instance);

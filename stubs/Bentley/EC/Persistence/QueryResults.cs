@@ -5,13 +5,23 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.EC.Persistence
 {
-    public class QueryResults : IEnumerable<IECInstance>
+    public class QueryResults : IEnumerable<IECInstance>, System.IDisposable
     {
         private readonly List<IECInstance> instances;
 
         public QueryResults(IEnumerable<IECInstance> instances)
         {
             this.instances = new List<IECInstance>(instances);
+        }
+
+        /// <summary>Every instance found (the stand-in keeps them in one page).</summary>
+        public IEnumerable<IECInstance> ElementsInAllPages
+        {
+            get { return instances; }
+        }
+
+        public void Dispose()
+        {
         }
 
         public int Count

@@ -39,6 +39,11 @@ namespace Bentley.ECObjects.Instance
         {
             get { return -1; }
         }
+        public ECValueList ContainedValues
+        {
+            get { return ECValueList.Of(this); }
+        }
+
 
         public virtual bool IsFixedSize
         {

@@ -3,7 +3,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Instance
 {
-    public interface IECPropertyValue
+    public interface IECPropertyValue : IECValue
     {
         IECProperty Property { get; }
         IECInstance Instance { get; }
@@ -22,5 +22,7 @@ namespace Bentley.ECObjects.Instance
         IECValueContainer Container { get; }
         /// <summary>The value's index in its array; -1 for a value that is no array member.</summary>
         int ArrayIndex { get; }
+        /// <summary>The values this one holds: an array's members, a struct's values; none for a primitive.</summary>
+        ECValueList ContainedValues { get; }
     }
 }

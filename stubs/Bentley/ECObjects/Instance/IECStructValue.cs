@@ -2,7 +2,7 @@
 // holding a value for each property of its class.
 namespace Bentley.ECObjects.Instance
 {
-    public interface IECStructValue : IECPropertyValue
+    public interface IECStructValue : IECPropertyValue, IECValueContainer
     {
         IECPropertyValue this[string propertyName] { get; }
     }

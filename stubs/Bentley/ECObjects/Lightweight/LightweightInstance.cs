@@ -11,7 +11,7 @@ namespace Bentley.ECObjects.Lightweight
     {
         public abstract IECClass ClassDefinition { get; }
 
-        public abstract object InstanceData { get; }
+        public abstract object InstanceData { get; set; }
 
         public abstract IECPropertyValue this[string propertyName] { get; }
 

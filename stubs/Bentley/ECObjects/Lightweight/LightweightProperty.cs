@@ -12,6 +12,13 @@ namespace Bentley.ECObjects.Lightweight
             PropertyData = propertyData;
         }
 
+        /// <summary>A property of any lightweight value type (a struct or array type as well).</summary>
+        public LightweightProperty(string name, IECType type, object propertyData)
+            : base(name, type)
+        {
+            PropertyData = propertyData;
+        }
+
         public object PropertyData { get; }
 
         /// <summary>A read-only property's value cannot be edited in a property pane.</summary>

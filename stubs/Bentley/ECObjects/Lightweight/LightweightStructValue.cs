@@ -44,6 +44,11 @@ namespace Bentley.ECObjects.Lightweight
         {
             get { return arrayIndex; }
         }
+        public ECValueList ContainedValues
+        {
+            get { return ECValueList.Of(this); }
+        }
+
 
         public IECType Type
         {

@@ -53,6 +53,11 @@ namespace Bentley.ECObjects.Lightweight
         {
             get { return arrayIndex; }
         }
+        public ECValueList ContainedValues
+        {
+            get { return ECValueList.Of(this); }
+        }
+
 
         /// <summary>Points this value at another member of its array.</summary>
         public void SetArrayIndex(int index)

@@ -14,6 +14,30 @@ namespace Bentley.ECObjects.Schema
 
         public RelatedInstanceDirection RelatedDirection { get; }
 
+        /// <summary>True when the relationship embeds the related instances (embedding strength in this direction).</summary>
+        public bool Embeds
+        {
+            get { return RelationshipClass.Strength == StrengthType.Embedding && RelationshipClass.StrengthDirection == RelatedDirection; }
+        }
+
+        /// <summary>True when the relationship holds the related instances (holding strength in this direction).</summary>
+        public bool Holds
+        {
+            get { return RelationshipClass.Strength == StrengthType.Holding && RelationshipClass.StrengthDirection == RelatedDirection; }
+        }
+
+        /// <summary>True when instances of the class may stand at this end of the relationship (where it starts).</summary>
+        public bool RelateeSupportClass(IECClass ecClass)
+        {
+            IECRelationshipConstraint near = RelatedDirection == RelatedInstanceDirection.Forward ? RelationshipClass.Source : RelationshipClass.Target;
+            foreach (IECRelationshipConstraintClass allowed in near.GetClasses())
+            {
+                if (ecClass.Is(allowed.Class) || (!near.IsPolymorphic && allowed.Class == ecClass))
+                    return true;
+            }
+            return false;
+        }
+
         /// <summary>The same relationship taken the other way.</summary>
         public DirectedRelationship ConstructInverse()
         {

@@ -7,10 +7,30 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Schema
 {
-    public partial class ECClass
+    public partial class ECClass : Bentley.Collections.IExtendable
     {
-        private readonly List<IECClass> baseClasses = new List<IECClass>();
+        private Bentley.Collections.OptimizedDictionary<object> extendedData;
+
+        public Bentley.Collections.IReadAndRemoveNamedValues<object> ExtendedData
+        {
+            get { return Bentley.Collections.OptimizedDictionary<object>.GetToReadAndRemoveNamedValues(extendedData); }
+        }
+
+        public Bentley.Collections.IAddAndSetNamedValues<object> ExtendedDataValueSetter
+        {
+            get { return Bentley.Collections.OptimizedDictionary<object>.GetToAddAndSetNamedValues(ref extendedData); }
+        }
+
+        protected readonly List<IECClass> m_baseClasses = new List<IECClass>();
         private readonly List<IECClass> derivedClasses = new List<IECClass>();
+
+        /// <summary>A class deriving from the given one.</summary>
+        public ECClass(string name, IECClass baseClass)
+            : this(name)
+        {
+            if (baseClass != null)
+                AddBaseClass(baseClass);
+        }
 
         public string Description { get; set; }
 
@@ -35,7 +55,7 @@ namespace Bentley.ECObjects.Schema
 
         public IECClass[] BaseClasses
         {
-            get { return baseClasses.ToArray(); }
+            get { return m_baseClasses.ToArray(); }
         }
 
         public IECClass[] DerivedClasses
@@ -45,7 +65,7 @@ namespace Bentley.ECObjects.Schema
 
         public bool HasBaseClasses
         {
-            get { return baseClasses.Count > 0; }
+            get { return m_baseClasses.Count > 0; }
         }
 
         public bool HasDerivedClasses
@@ -55,9 +75,9 @@ namespace Bentley.ECObjects.Schema
 
         public void AddBaseClass(IECClass baseClass)
         {
-            if (baseClasses.Contains(baseClass))
+            if (m_baseClasses.Contains(baseClass))
                 return;
-            baseClasses.Add(baseClass);
+            m_baseClasses.Add(baseClass);
             ECClass own = baseClass as ECClass;
             if (own != null)
                 own.AddDerivedClass(this);
@@ -77,13 +97,13 @@ namespace Bentley.ECObjects.Schema
                 return false;
             if (ReferenceEquals(this, testClass) || (testClass.Name == Name && testClass.Schema == Schema))
                 return true;
-            return baseClasses.Any(b => b.Is(testClass));
+            return m_baseClasses.Any(b => b.Is(testClass));
         }
 
         /// <summary>Calls the method for each base class (and theirs when recursive); true when it stopped the walk.</summary>
         public bool TraverseBaseClasses(TraverseBaseClassesDelegate traverseMethod, bool recursive, object arg)
         {
-            foreach (IECClass baseClass in baseClasses)
+            foreach (IECClass baseClass in m_baseClasses)
             {
                 if (traverseMethod(baseClass, arg))
                     return true;
@@ -120,7 +140,7 @@ namespace Bentley.ECObjects.Schema
             if (!includeBaseClassProperties)
                 return properties.ToArray();
             List<IECProperty> all = new List<IECProperty>();
-            foreach (IECClass baseClass in baseClasses)
+            foreach (IECClass baseClass in m_baseClasses)
             {
                 ECClass own = baseClass as ECClass;
                 IEnumerable<IECProperty> inherited = own != null ? own.Properties(true) : baseClass;
@@ -207,7 +227,7 @@ namespace Bentley.ECObjects.Schema
         public IECInstance[] GetCustomAttributes()
         {
             List<IECInstance> all = new List<IECInstance>(attributes);
-            foreach (IECClass baseClass in baseClasses)
+            foreach (IECClass baseClass in m_baseClasses)
             {
                 ECClass own = baseClass as ECClass;
                 if (own == null)
@@ -287,7 +307,7 @@ namespace Bentley.ECObjects.Schema
                 && (schemaName == null || a.ClassDefinition.Schema == null || a.ClassDefinition.Schema.Name == schemaName));
             if (found != null)
                 return found;
-            foreach (IECClass baseClass in baseClasses)
+            foreach (IECClass baseClass in m_baseClasses)
             {
                 ECClass own = baseClass as ECClass;
                 found = own == null ? null : own.FindInherited(className, schemaName);

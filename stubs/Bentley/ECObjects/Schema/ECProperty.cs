@@ -27,6 +27,17 @@ namespace Bentley.ECObjects.Schema
             attributes.Add(attribute);
         }
 
+        public IECInstance GetCustomAttributes(string schemaName, string attributeClassName)
+        {
+            return attributes.Find(a => a.ClassDefinition.Name == attributeClassName
+                && (a.ClassDefinition.Schema == null || a.ClassDefinition.Schema.Name == schemaName));
+        }
+
+        public IECInstance[] GetCustomAttributes()
+        {
+            return attributes.ToArray();
+        }
+
         public IECInstance GetCustomAttributes(string attributeClassName)
         {
             return attributes.Find(a => a.ClassDefinition.Name == attributeClassName);

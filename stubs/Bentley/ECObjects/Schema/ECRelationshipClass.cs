@@ -8,6 +8,13 @@ namespace Bentley.ECObjects.Schema
         {
         }
 
+        public ECRelationshipClass(string name, IECRelationshipClass baseClass)
+            : base(name)
+        {
+            if (baseClass != null)
+                AddBaseClass(baseClass);
+        }
+
         public StrengthType Strength { get; set; }
         public RelatedInstanceDirection StrengthDirection { get; set; } = RelatedInstanceDirection.Forward;
         public IECRelationshipConstraint Source { get; } = new ECRelationshipConstraint();

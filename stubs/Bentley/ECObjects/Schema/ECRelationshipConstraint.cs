@@ -10,7 +10,7 @@ namespace Bentley.ECObjects.Schema
         private readonly List<IECClass> classes = new List<IECClass>();
         private readonly List<IECInstance> attributes = new List<IECInstance>();
 
-        public Cardinality Cardinality { get; set; } = Cardinality.ZeroN;
+        public RelationshipCardinality Cardinality { get; set; } = new RelationshipCardinality(StandardCardinality.ZeroN);
         public bool IsPolymorphic { get; set; } = true;
         public string RoleLabel { get; set; }
 
@@ -34,6 +34,11 @@ namespace Bentley.ECObjects.Schema
         {
             attributes.RemoveAll(a => a.ClassDefinition.Name == attribute.ClassDefinition.Name);
             attributes.Add(attribute);
+        }
+
+        public IECInstance[] GetCustomAttributes()
+        {
+            return attributes.ToArray();
         }
 
         public IECInstance GetCustomAttributes(string attributeClassName)

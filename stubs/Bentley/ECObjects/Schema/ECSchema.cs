@@ -28,6 +28,52 @@ namespace Bentley.ECObjects.Schema
                 own.Schema = this;
         }
 
+        private readonly List<IECSchema> references = new List<IECSchema>();
+        private readonly List<Bentley.ECObjects.Instance.IECInstance> attributes = new List<Bentley.ECObjects.Instance.IECInstance>();
+
+        public string FullName
+        {
+            get { return ECObjects.FormatFullSchemaName(Name, VersionMajor, VersionMinor); }
+        }
+
+        public void AddReferencedSchema(IECSchema schema)
+        {
+            if (!references.Contains(schema))
+                references.Add(schema);
+        }
+
+        public IECSchema[] GetReferencedSchemas()
+        {
+            return references.ToArray();
+        }
+
+        public void SetCustomAttribute(Bentley.ECObjects.Instance.IECInstance attribute)
+        {
+            attributes.RemoveAll(a => a.ClassDefinition.Name == attribute.ClassDefinition.Name);
+            attributes.Add(attribute);
+        }
+
+        public Bentley.ECObjects.Instance.IECInstance GetCustomAttributes(string attributeClassName)
+        {
+            return attributes.Find(a => a.ClassDefinition.Name == attributeClassName);
+        }
+
+        /// <summary>The class of that name; null when the schema has none.</summary>
+        public IECClass GetClass(string className)
+        {
+            return this[className];
+        }
+
+        public IEnumerator<IECClass> GetEnumerator()
+        {
+            return classes.GetEnumerator();
+        }
+
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
+        {
+            return GetEnumerator();
+        }
+
         public IECClass[] GetClasses()
         {
             return classes.ToArray();

@@ -21,6 +21,12 @@ namespace Bentley.ECObjects.Schema
             get { return relationships; }
         }
 
+        /// <summary>What the analysis knows of a class.</summary>
+        public ECClassDescriptor GetClassDescriptor(IECClass ecClass)
+        {
+            return new ECClassDescriptor(ecClass, GetRelationships(ecClass));
+        }
+
         /// <summary>The relationships the class takes part in, each directed from the class to its related end.</summary>
         public IList<DirectedRelationship> GetRelationships(IECClass ecClass)
         {

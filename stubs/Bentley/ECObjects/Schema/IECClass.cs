@@ -30,6 +30,20 @@ namespace Bentley.ECObjects.Schema
         /// <summary>True when this class is the given one or derives from it.</summary>
         bool Is(IECClass testClass);
 
+        bool IsStruct { get; set; }
+        bool IsDomainClass { get; set; }
+        bool IsCustomAttribute { get; set; }
+        bool HasBaseClasses { get; }
+        string Description { get; set; }
+
+        /// <summary>Every custom attribute of the class and its base classes.</summary>
+        IECInstance[] GetCustomAttributes();
+
+        void AddBaseClass(IECClass baseClass);
+
+        /// <summary>The class's properties, with the base classes' ones when asked.</summary>
+        IEnumerable<IECProperty> Properties(bool includeBaseClassProperties);
+
         /// <summary>A member of an array of this class at the index.</summary>
         IECPropertyValue CreateArrayMember(IECArrayValue owningArray, int arrayIndex);
     }

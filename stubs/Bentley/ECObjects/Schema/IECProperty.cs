@@ -16,5 +16,11 @@ namespace Bentley.ECObjects.Schema
 
         /// <summary>The custom attribute whose class has that name; null when none is set.</summary>
         IECInstance GetCustomAttributes(string attributeClassName);
+
+        /// <summary>The custom attribute of that class in that schema; null when none is set.</summary>
+        IECInstance GetCustomAttributes(string schemaName, string attributeClassName);
+
+        /// <summary>Every custom attribute set on the property.</summary>
+        IECInstance[] GetCustomAttributes();
     }
 }

@@ -6,7 +6,7 @@ namespace Bentley.ECObjects.Schema
 {
     public interface IECRelationshipConstraint
     {
-        Cardinality Cardinality { get; set; }
+        RelationshipCardinality Cardinality { get; set; }
         bool IsPolymorphic { get; set; }
         string RoleLabel { get; set; }
         void AddClass(IECClass ecClass);
@@ -14,5 +14,6 @@ namespace Bentley.ECObjects.Schema
         void ClearClasses();
         void SetCustomAttribute(IECInstance attribute);
         IECInstance GetCustomAttributes(string attributeClassName);
+        IECInstance[] GetCustomAttributes();
     }
 }

@@ -185,6 +185,12 @@ namespace Bentley.ECObjects.UI
             property.SetCustomAttribute(extendedType);
         }
 
+        /// <summary>Marks a property the pane does not show.</summary>
+        public static void HideProperty(IECProperty property)
+        {
+            property.SetCustomAttribute(CreateAttribute("HideProperty"));
+        }
+
         /// <summary>Marks a property whose change makes the pane read every value again.</summary>
         public static void SetRequiresReload(IECProperty property)
         {

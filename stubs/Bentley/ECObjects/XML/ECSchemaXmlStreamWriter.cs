@@ -9,15 +9,26 @@ namespace Bentley.ECObjects.XML
 {
     public class ECSchemaXmlStreamWriter : IDisposable
     {
-        private readonly XmlWriter writer;
+        private readonly Stream stream;
+        private XmlWriter writer;
 
         public ECSchemaXmlStreamWriter(Stream stream)
         {
-            writer = XmlWriter.Create(stream, new XmlWriterSettings { Indent = true });
+            this.stream = stream;
+        }
+
+        /// <summary>Written without indentation when set before the first schema.</summary>
+        public bool Unformatted { get; set; }
+
+        public void Serialize(IECSchema schema)
+        {
+            Write(schema);
         }
 
         public void Write(IECSchema schema)
         {
+            if (writer == null)
+                writer = XmlWriter.Create(stream, new XmlWriterSettings { Indent = !Unformatted });
             writer.WriteStartElement("ECSchema");
             writer.WriteAttributeString("schemaName", schema.Name);
             writer.WriteAttributeString("version", schema.VersionMajor.ToString("00") + "." + schema.VersionMinor.ToString("00"));
@@ -41,7 +52,9 @@ namespace Bentley.ECObjects.XML
 
         public void Close()
         {
-            writer.Close();
+            if (writer != null)
+                writer.Close();
+            stream.Close();
         }
 
         public void Dispose()

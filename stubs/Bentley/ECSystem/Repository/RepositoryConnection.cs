@@ -14,5 +14,8 @@ namespace Bentley.ECSystem.Repository
 
         public ECSession Session { get; }
         public string Location { get; }
+
+        /// <summary>The plug-in and location the connection was opened for.</summary>
+        public RepositoryIdentifier RepositoryIdentifier { get; set; }
     }
 }

@@ -30,6 +30,11 @@ namespace Bentley.Host.EC
             get { return -1; }
         }
 
+        public ECValueList ContainedValues
+        {
+            get { return ECValueList.Of(this); }
+        }
+
         public string AccessString
         {
             get { return Property.Name; }

@@ -20,7 +20,7 @@ namespace Bentley.Host.EC
 
         public override IECClass ClassDefinition { get; }
 
-        public override object InstanceData { get; }
+        public override object InstanceData { get; set; }
 
         public override IECPropertyValue this[string propertyName]
         {

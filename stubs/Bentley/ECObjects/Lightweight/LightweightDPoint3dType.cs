@@ -1,0 +1,34 @@
+// Stand-in for the host's lightweight point property type (Bentley.ECObjects.Lightweight.LightweightDPoint3dType): values read
+// and written by the delegates it is made with.
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.ECObjects.Lightweight
+{
+    public class LightweightDPoint3dType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
+    {
+        public delegate Bentley.GeometryNET.DPoint3d ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+
+        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, Bentley.GeometryNET.DPoint3d value);
+
+        private readonly ValueDelegate getter;
+        private readonly SetDelegate setter;
+
+        public LightweightDPoint3dType(ValueDelegate getter, SetDelegate setter)
+            : base("point3d")
+        {
+            this.getter = getter;
+            this.setter = setter;
+        }
+
+        internal override object GetValue(object instanceData, object propertyData, IECPropertyValue propVal)
+        {
+            return getter(instanceData, propertyData, -1, propVal);
+        }
+
+        internal override void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value)
+        {
+            if (setter != null)
+                setter(instanceData, propertyData, -1, propVal, (Bentley.GeometryNET.DPoint3d)value);
+        }
+    }
+}
