@@ -34,13 +34,13 @@ namespace SheetSetOrganizer
                 this.Refresh();
 
                 ProjectValidator pv = new ProjectValidator();
-                List<ValidationErrorReportData> errorList = pv.ValidateBeforeSaving(masterSheetDataList);
+                List<SheetSetOrganizerCore.ValidationErrorReportData> errorList = pv.ValidateBeforeSaving(masterSheetDataList);
 
                 if (errorList.Count == 0)
                 {
                     try
                     {
-                        using (ECSOAutoCADConnector acadConnector = new ECSOAutoCADConnector(Settings.Default.ShowLayoutTabs))
+                        using (ECSOAutoCADConnector acadConnector = new ECSOAutoCADConnector(Properties.Settings.Default.ShowLayoutTabs))
                         {
                             // Saving needs an AutoCAD session this connector starts itself. An
                             // instance already running blocks the save, and the user gets false
@@ -504,7 +504,7 @@ namespace SheetSetOrganizer
             masterSheetDataList.Sort();
 
             ProjectValidator pv = new ProjectValidator();
-            List<ValidationErrorReportData> errorList = pv.ValidateBeforePlotting(masterSheetDataList);
+            List<SheetSetOrganizerCore.ValidationErrorReportData> errorList = pv.ValidateBeforePlotting(masterSheetDataList);
             if (errorList.Count == 0)
             {
                 try
@@ -528,7 +528,7 @@ namespace SheetSetOrganizer
             masterSheetDataList.Sort();
 
             ProjectValidator pv = new ProjectValidator();
-            List<ValidationErrorReportData> errorList = pv.ValidateBeforeFileCreation(masterSheetDataList);
+            List<SheetSetOrganizerCore.ValidationErrorReportData> errorList = pv.ValidateBeforeFileCreation(masterSheetDataList);
             if (errorList.Count == 0)
             {
                 try
@@ -552,7 +552,7 @@ namespace SheetSetOrganizer
             masterSheetDataList.Sort();
 
             ProjectValidator pv = new ProjectValidator();
-            List<ValidationErrorReportData> errorList = pv.ValidateBeforeSaving(masterSheetDataList);
+            List<SheetSetOrganizerCore.ValidationErrorReportData> errorList = pv.ValidateBeforeSaving(masterSheetDataList);
             if (errorList.Count == 0)
             {
                 try

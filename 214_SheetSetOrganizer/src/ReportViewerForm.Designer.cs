@@ -21,7 +21,7 @@ namespace SheetSetOrganizer
             else if (reportName == "Out-of-Date Plot Files Report") { outOfDatePlotFilesList = sheetDataListIn; }
         }
 
-        public ReportViewerForm(List<ValidationErrorReportData> validationErrorReportDataListIn)
+        public ReportViewerForm(List<SheetSetOrganizerCore.ValidationErrorReportData> validationErrorReportDataListIn)
         {
             InitializeComponent();
             reportName = "Validation Error Report";
@@ -46,7 +46,7 @@ namespace SheetSetOrganizer
         private List<ECSO_SheetData> allSheetsDataList = new List<ECSO_SheetData>();
         private List<ECSO_SheetData> missingPlotFilesList = new List<ECSO_SheetData>();
         private List<ECSO_SheetData> outOfDatePlotFilesList = new List<ECSO_SheetData>();
-        private List<ValidationErrorReportData> validationErrorReportDataList = new List<ValidationErrorReportData>();
+        private List<SheetSetOrganizerCore.ValidationErrorReportData> validationErrorReportDataList = new List<SheetSetOrganizerCore.ValidationErrorReportData>();
         private List<PlottedSheetsReportData> plottedSheetsReportDataList = new List<PlottedSheetsReportData>();
         private List<PlottedSheetsErrorReportData> plottedSheetsErrorReportDataList = new List<PlottedSheetsErrorReportData>();
 

@@ -14,7 +14,7 @@ namespace SheetSetOrganizer
     /// </summary>
     public class UserSettingsForm : Form
     {
-        private Settings appSettings = Settings.Default;
+        private Properties.Settings appSettings = Properties.Settings.Default;
         public string _defaultProjectDirectory;
         private IContainer components = null;
         public UserSettingsForm()
