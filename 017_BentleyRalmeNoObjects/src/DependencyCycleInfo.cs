@@ -32,6 +32,13 @@ namespace Bentley.RalmeNo.Objects
 			/// ReferenceReload means the references are being reloaded from one file to another.
 			/// </summary>
 			ReferenceReload	=	3,
+
+			/// <summary>
+			/// Deferred resolution (migration of the changes a previous session left)
+			/// </summary>
+			ResolveDeferred	=	4,
+
+			Mode1	=	Persisting,
             } private ProcessingMode m_mode;
 
         /// <summary>

@@ -1851,7 +1851,7 @@ namespace Bentley.RalmeNo.Objects
                     PickHierarchyHide(rel.RelationshipClass.Target) && rel.RelatedDirection == RelatedInstanceDirection.Backward);
             }
 
-        public static bool IsMandatory(DirectedRelationship rel)
+        public static bool IsMandatory(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -1877,7 +1877,7 @@ namespace Bentley.RalmeNo.Objects
         /// flag and Backward uses the Target end's flag. This pairing is the opposite of
         /// IsMandatory and IsOrdered.
         /// </summary>
-        public static bool IsDependency(DirectedRelationship rel)
+        public static bool IsDependency(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -1899,7 +1899,7 @@ namespace Bentley.RalmeNo.Objects
                     target && rel.RelatedDirection == RelatedInstanceDirection.Backward);
             }
 
-        public static bool IsDependencyForwarder(DirectedRelationship rel)
+        public static bool IsDependencyForwarder(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -1921,7 +1921,7 @@ namespace Bentley.RalmeNo.Objects
                     target && rel.RelatedDirection == RelatedInstanceDirection.Backward);
             }
         
-        public static bool IsDependencyHierarchy(DirectedRelationship rel)
+        public static bool IsDependencyHierarchy(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -1965,7 +1965,7 @@ namespace Bentley.RalmeNo.Objects
                     target && rel.RelatedDirection == RelatedInstanceDirection.Backward);
             }
 
-        public static bool IsChangeSubstitute(DirectedRelationship rel)
+        public static bool IsChangeSubstitute(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -2051,7 +2051,7 @@ namespace Bentley.RalmeNo.Objects
             return retVal;
             }
 
-        public static bool IsDependencyTarget(DirectedRelationship rel)
+        public static bool IsDependencyTarget(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -2072,7 +2072,7 @@ namespace Bentley.RalmeNo.Objects
                     target && rel.RelatedDirection == RelatedInstanceDirection.Backward);
             }
 
-        public static bool IsSelectedPropagationDependencyTarget(DirectedRelationship rel)
+        public static bool IsSelectedPropagationDependencyTarget(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -2099,7 +2099,7 @@ namespace Bentley.RalmeNo.Objects
         /// sequence is empty. Use the other overload, or check for items, to test whether any
         /// target was set. Forward reads the Source end and Backward reads the Target end.
         /// </summary>
-        public static bool IsSelectedDependencyTarget(DirectedRelationship rel, out IEnumerable<DirectedRelationship> relation)
+        public static bool IsSelectedDependencyTarget(this DirectedRelationship rel, out IEnumerable<DirectedRelationship> relation)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));
@@ -2130,7 +2130,7 @@ namespace Bentley.RalmeNo.Objects
         /// This is a direct, uncached test of the same field. The end read depends on direction, as
         /// in the other overload, and the end must carry the constraint extension attribute.
         /// </summary>
-        public static bool IsSelectedDependencyTarget(DirectedRelationship rel)
+        public static bool IsSelectedDependencyTarget(this DirectedRelationship rel)
             {
             var constraintHolder = rel.RelatedDirection == RelatedInstanceDirection.Forward
                                        ? rel.RelationshipClass.Source
@@ -2139,7 +2139,7 @@ namespace Bentley.RalmeNo.Objects
             return ((string)customAttributes["IsSelectedDependencyTargetRelationName"].NativeValue) != "";
             }
 
-        public static bool IsDependencyPresentation(DirectedRelationship rel)
+        public static bool IsDependencyPresentation(this DirectedRelationship rel)
             {
             if (rel == null)
                 throw new ArgumentNullException(nameof(rel));

@@ -20,6 +20,10 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// A circular dependency was detected.
 		/// </summary>
-		CircularDependency = 3
+		CircularDependency = 3,
+		Ok = Accepted,
+		CheckStopped = Stopped,
+		ExceptionEncountered = 4,
+		LoopSequence = 5
 	}
 }

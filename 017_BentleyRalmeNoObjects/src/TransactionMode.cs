@@ -10,12 +10,17 @@ namespace Bentley.RalmeNo.Objects
     /// </summary>
     DirectCommit = 0,
     /// <summary>
-    /// No member has the value 1, so casting 1 to this enum yields an undefined value.
+    /// Commit synchronously, queuing the notifications.
+    /// </summary>
+    Synchrone = 1,
+    /// <summary>
+    /// Transient processing, nothing committed.
     /// </summary>
     Transient    = 2,
     /// <summary>
     /// Queue all the commits and send them back to AO to commit after all processing is done.
     /// </summary>
-    Dynamics     = 3
+    Dynamics     = 3,
+    Dynamic      = Dynamics
   }
 }

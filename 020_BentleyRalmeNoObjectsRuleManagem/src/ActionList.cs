@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections;
 using Bentley.Logging;
+using Bentley.ECObjects.Instance;
 
 namespace Bentley.RalmeNo.Objects.RuleManagement
 {
@@ -92,7 +93,7 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
             if (ObjectSpace.IsObjectDeleted(chgDescr.ObjectKey))
                 return true;
 
-            ICollection interesteds = new ArrayList();
+            IList interesteds = new ArrayList();
             // On the first wave of deferred resolution, a change that is not a substitute change
             // queues only synchronizable rules that are older than the changed object, and it does
             // not queue the changed rule itself.

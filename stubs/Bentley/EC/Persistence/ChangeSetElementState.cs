@@ -9,6 +9,7 @@ namespace Bentley.EC.Persistence
         Unset = Unknown,
         New = 1,
         Create = New,
+        Add = New,
         Created = New,
         Inserted = New,
         Modified = 2,
