@@ -10,3 +10,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.XS")]
 [assembly: InternalsVisibleTo("bradelio.ui")]
 [assembly: InternalsVisibleTo("SheetInfo.net")]
+[assembly: InternalsVisibleTo("SheetInfo")]

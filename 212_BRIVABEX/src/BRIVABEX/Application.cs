@@ -9,7 +9,7 @@ using BRIVABEX.Helpers;
 
 namespace BRIVABEX
 {
-  internal class Application
+  internal partial class Application
   {
     #region Data Members
 
@@ -70,6 +70,7 @@ namespace BRIVABEX
     {
       StartupForm = startup_form;
       StartupArgs = startup_form.Arguments;
+      Instance = this;
     }
 
     internal void CloseMicroStation()

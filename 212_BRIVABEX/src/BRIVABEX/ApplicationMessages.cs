@@ -1,11 +1,8 @@
 using System;
 using System.Xml;
 using BRIVABEX.Dialogs.WorkingDialog;
-using BRIVABEX.Utilities;
-using BRIVABEX.SheetInfo.Navigator._MessageListener;
 using BRIVABEX.Messaging;
 using BRIVABEX.Dialogs;
-using BRIVABEX.Utilities.MicroStation;
 
 namespace BRIVABEX
 {
