@@ -247,6 +247,9 @@ namespace SheetSetOrganizer
             string extension = Path.GetExtension(filePath);
             return new ECSO_SheetData
             {
+                // Foreign sheets are listed under the "Foreign Sheets" entry of the sheet sets list, whose path is
+                // the manifest's.
+                DstFilePath = projectRoot + "\\_meta_info\\SheetSetOrganizer.xml",
                 IsForeignSheet = true,
                 AllowPlotting = false,
                 PlotFilePath = filePath.Substring(0, filePath.Length - extension.Length),

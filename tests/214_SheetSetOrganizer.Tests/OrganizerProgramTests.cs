@@ -14,8 +14,43 @@ namespace SheetSetOrganizer.Tests
     /// The older organizer program run from its Main: each test answers the main window once it is shown (through
     /// the window's own message loop), then closes it, which ends Main.
     /// </summary>
-    public class OrganizerProgramTests
+    public class OrganizerProgramTests : IDisposable
     {
+        // A project folder: the _meta_info files a valid structure needs, a sheet set file, and the organizer's manifest
+        // with one foreign sheet (FOREIGN-1.PDF, sheet F-1).
+        private readonly string project = Path.Combine(Path.GetTempPath(), "SSO214-" + Guid.NewGuid().ToString("N"));
+
+        public OrganizerProgramTests()
+        {
+            Directory.CreateDirectory(Path.Combine(project, "_meta_info"));
+            File.WriteAllText(Path.Combine(project, "_meta_info", "projectId.xml"), "<ProjectId/>");
+            File.WriteAllText(Path.Combine(project, "_meta_info", "manifest.xml"), "<Manifest/>");
+            File.WriteAllText(Path.Combine(project, "ROADWAY.dst"), "");
+            File.WriteAllText(Path.Combine(project, "FOREIGN-1.PDF"), "%PDF-1.4");
+            var manifest = new PELTELIN.CADD.Common.SSOManifestXMLData();
+            manifest.ForeignSheets.ForeignSheetsList.Add(new PELTELIN.CADD.Common.SSOManifestXMLData.ForeignSheetXMLData
+            {
+                FilePath = @".\FOREIGN-1.PDF", SheetNumber = "F-1", SheetTitle = "SURVEY", SheetName = "F-1 SURVEY", SheetDescription = "SURVEY DATA", ComponentRefId = "1", ComponentName = "Roadway Plans"
+            });
+            using (var utilities = new PELTELIN.CADD.Common.SSOManifestXMLUtilities())
+                utilities.SerializeSSOManifestXMLFile(manifest, Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml"));
+        }
+
+        public void Dispose()
+        {
+            try { Directory.Delete(project, true); } catch (IOException) { }
+        }
+
+        /// <summary>File › Recent Projects › the project folder, then the sheet sets list's "Foreign Sheets" checked.</summary>
+        private void OpenProject(MainMenu form)
+        {
+            var item = new ToolStripMenuItem(project);
+            ModalDriver.Call(form, "recentProjectsToolStripMenuItem_DropDownItemClicked", form, new ToolStripItemClickedEventArgs(item));
+            F<ListView>(form, "listViewDSTFiles").Items["Foreign Sheets"].Checked = true;
+        }
+
+        private static string[] SheetNumbers(MainMenu form) =>
+            F<DataGridView>(form, "dataGridViewSheets").Rows.Cast<DataGridViewRow>().Select(r => Convert.ToString(r.Cells["SheetNumber"].Value)).ToArray();
         private static readonly Assembly Program = typeof(SheetSetOrganizer.MainMenu).Assembly;
 
         /// <summary>Runs Main; the action gets the shown main window and its driver, and the window is closed after it.</summary>
@@ -59,6 +94,105 @@ namespace SheetSetOrganizer.Tests
             Assert.False(plotEnabled);
             Assert.True(openEnabled);
             Assert.NotEmpty(title);
+        }
+    
+        [Fact]
+        public void OpenProject_ReportsTheSheetSetsCannotBeExtracted_AndShowsTheManifestsForeignSheets()
+        {
+            string[] sheets = null;
+            bool plotEnabled = false;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                sheets = SheetNumbers(form);
+                plotEnabled = F<ToolStripMenuItem>(form, "allSheetsToolStripMenuItem").Enabled;
+                Assert.StartsWith("Unable to Extract Sheet Set File Data", driver.Messages[0]);
+                Assert.StartsWith("Project: " + project + " Succesfully Loaded!", driver.Messages[1]);
+            });
+            // The host's sheet sets are reached through the connector, which can't start here; the foreign sheet stays.
+            Assert.Equal(new[] { "F-1" }, sheets);
+            Assert.True(plotEnabled);
+        }
+
+        [Fact]
+        public void ImportForeignSheets_AddsThePickedFilesToTheManifestAndTheGrid()
+        {
+            File.WriteAllText(Path.Combine(project, "FOREIGN-2.PDF"), "%PDF-1.4");
+            string[] sheets = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                driver.OnFileDialog(d => Path.Combine(project, "FOREIGN-2.PDF"));
+                driver.On<ImportForeignSheetsForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    var grid = f.Controls.OfType<DataGridView>().Single();
+                    grid.Rows[0].Cells["SheetNumber"].Value = "F-2";
+                    grid.Rows[0].Cells["SheetTitle"].Value = "BORINGS";
+                    ModalDriver.Call(f, "btnImport_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "importForeignSheetsToolStripMenuItem_Click", form, EventArgs.Empty);
+                sheets = SheetNumbers(form);
+            });
+            Assert.Equal(new[] { "F-1", "F-2" }, sheets.OrderBy(n => n).ToArray());
+            var manifest = File.ReadAllText(Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml"));
+            Assert.Contains("BORINGS", manifest);
+            Assert.Contains("FOREIGN-2.PDF", manifest);
+        }
+
+        [Fact]
+        public void AllSheetsReport_ListsTheProjectsSheets()
+        {
+            string[] rows = null;
+            string error = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "allSheetsReportToolStripMenuItem_Click", form, EventArgs.Empty);
+                var report = Application.OpenForms.OfType<ReportViewerForm>().Single();
+                var viewer = F<Microsoft.Reporting.WinForms.ReportViewer>(report, "SheetSetReportViewer");
+                error = viewer.ErrorMessage;
+                rows = viewer.Grid.Rows.Cast<DataGridViewRow>().Select(r => Convert.ToString(r.Cells["SheetNumber"].Value)).ToArray();
+            });
+            Assert.Equal("", error);
+            Assert.Equal(new[] { "F-1" }, rows);
+        }
+
+        [Fact]
+        public void CreateProjectIndexXML_WritesTheSheetsIntoProjectIndexXml()
+        {
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "createProjectIndexXMLToolStripMenuItem_Click", form, EventArgs.Empty);
+                Assert.StartsWith("ProjectIndex.xml Successfully Created!", driver.Messages.Last());
+            });
+            string index = File.ReadAllText(Path.Combine(project, "ProjectIndex.xml"));
+            Assert.Contains("F-1", index);
+            Assert.Contains("FOREIGN-1", index);
+        }
+
+        [Fact]
+        public void PlotAllSheets_WithOnlyForeignSheets_FindsNothingToPlot()
+        {
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "plotMissingFilesToolStripMenuItem_Click", form, EventArgs.Empty);
+                Assert.Equal("No Sheets with Missing Plot Files Found!", driver.Messages.Last());
+            });
+        }
+
+        [Fact]
+        public void LegendAndAbout_OpenTheirWindows()
+        {
+            string[] titles = null;
+            RunProgram((form, driver) =>
+            {
+                ModalDriver.Call(form, "legendToolStripMenuItem_Click", form, EventArgs.Empty);
+                ModalDriver.Call(form, "aboutToolStripMenuItem_Click", form, EventArgs.Empty);
+                titles = Application.OpenForms.Cast<Form>().Where(f => f is LegendForm || f is AboutBox).Select(f => f.GetType().Name).OrderBy(n => n).ToArray();
+            });
+            Assert.Equal(new[] { "AboutBox", "LegendForm" }, titles);
         }
     }
 }
