@@ -26,6 +26,8 @@ namespace SheetSetOrganizer.Tests
             File.WriteAllText(Path.Combine(project, "_meta_info", "projectId.xml"), "<ProjectId/>");
             File.WriteAllText(Path.Combine(project, "_meta_info", "manifest.xml"), "<Manifest/>");
             File.WriteAllText(Path.Combine(project, "ROADWAY.dst"), "");
+            PELTELIN.CADD.Common.Xml.ProjectPropertiesXmlData.SerializeProjectPropertiesXMLFile(new PELTELIN.CADD.Common.Xml.ProjectPropertiesXmlData(),
+                Path.Combine(project, "_meta_info", "ProjectProperties.xml"));
             File.WriteAllText(Path.Combine(project, "FOREIGN-1.PDF"), "%PDF-1.4");
             var manifest = new PELTELIN.CADD.Common.SSOManifestXMLData();
             manifest.ForeignSheets.ForeignSheetsList.Add(new PELTELIN.CADD.Common.SSOManifestXMLData.ForeignSheetXMLData
@@ -193,6 +195,73 @@ namespace SheetSetOrganizer.Tests
                 titles = Application.OpenForms.Cast<Form>().Where(f => f is LegendForm || f is AboutBox).Select(f => f.GetType().Name).OrderBy(n => n).ToArray();
             });
             Assert.Equal(new[] { "AboutBox", "LegendForm" }, titles);
+        }
+
+        [Fact]
+        public void CreateSheetIndexHTML_WritesSheetndxWithTheSheets_AndViewShowsWhyItCannotOpenIt()
+        {
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "createSheetIndexHTMLToolStripMenuItem_Click", form, EventArgs.Empty);
+                Assert.Equal("sheetndx.htm Successfully Created!", driver.Messages.Last());
+                ModalDriver.Call(form, "viewSheetIndexHTMLToolStripMenuItem_Click", form, EventArgs.Empty);
+                // No program opens documents here: the failure is reported.
+                Assert.StartsWith("Unable to open sheetndx.htm!", driver.Messages.Last());
+            });
+            string index = File.ReadAllText(Path.Combine(project, "sheetndx.htm"));
+            Assert.Contains("F-1", index);
+        }
+
+        [Fact]
+        public void ViewProjectPDF_ReportsAMissingFile()
+        {
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "viewProjectPDFDocumentToolStripMenuItem_Click", form, EventArgs.Empty);
+                Assert.StartsWith("Project.pdf not found!", driver.Messages.Last());
+            });
+        }
+
+        [Fact]
+        public void ValidateProjectFiles_PassesForCompleteSheets_AndReportsABlankSheetName()
+        {
+            string[] errors = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                ModalDriver.Call(form, "validateProjectFilesToolStripMenuItem_Click", form, EventArgs.Empty);
+                Assert.Equal("Project Files Successfully Validated!\n", driver.Messages.Last());
+
+                var sheet = (PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)F<DataGridView>(form, "dataGridViewSheets").Rows[0].DataBoundItem;
+                sheet.SheetName = "";
+                ModalDriver.Call(form, "validateProjectFilesToolStripMenuItem_Click", form, EventArgs.Empty);
+                var report = Application.OpenForms.OfType<ReportViewerForm>().Single();
+                errors = F<Microsoft.Reporting.WinForms.ReportViewer>(report, "SheetSetReportViewer").Grid.Rows.Cast<DataGridViewRow>()
+                    .Select(r => Convert.ToString(r.Cells["SheetNumber"].Value)).ToArray();
+            });
+            Assert.Contains("F-1", errors);
+        }
+
+        [Fact]
+        public void EditForeignSheets_SavesTheEditedTitleIntoTheManifest()
+        {
+            string[] titles = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                driver.On<ForeignSheetsEditorForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    var grid = f.Controls.OfType<DataGridView>().Single();
+                    grid.Rows[0].Cells["SheetTitle"].Value = "SURVEY CONTROL";
+                    ModalDriver.Call(f, "btnSave_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "editForeignSheetsToolStripMenuItem_Click", form, EventArgs.Empty);
+                titles = F<DataGridView>(form, "dataGridViewSheets").Rows.Cast<DataGridViewRow>().Select(r => Convert.ToString(r.Cells["SheetTitle"].Value)).ToArray();
+            });
+            Assert.Equal(new[] { "SURVEY CONTROL" }, titles);
+            Assert.Contains("SURVEY CONTROL", File.ReadAllText(Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml")));
         }
     }
 }
