@@ -31,19 +31,19 @@ Partial Public Class DrawBlockGroupForm
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
-    Friend WithEvents LabelEntitySelected As Label
+    Friend WithEvents LabelEntitySelected As System.Windows.Forms.Label
     Friend WithEvents GroupBoxSelectEntity As GroupBox
     Friend WithEvents GroupBoxBlockPlacementRange As GroupBox
     Friend WithEvents GroupBoxSpacingAndAngle As GroupBox
     Friend WithEvents GroupBoxJustification As GroupBox
-    Friend WithEvents LabelSpacing As Label
+    Friend WithEvents LabelSpacing As System.Windows.Forms.Label
     Friend WithEvents ButtonInformation As Button
     Friend WithEvents DropDownDownstreamBlockScale As ComboBox
     Friend WithEvents DropDownCenterBlockScale As ComboBox
     Friend WithEvents DropDownUpstreamBlockScale As ComboBox
-    Friend WithEvents Label2 As Label
-    Friend WithEvents Label1 As Label
-    Friend WithEvents Label3 As Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents HelpProvider1 As HelpProvider
     Friend WithEvents CheckBoxGroupingEnabled As CheckBox
     Friend WithEvents ToolTipUpStreamBlock As ToolTip
@@ -53,10 +53,10 @@ Partial Public Class DrawBlockGroupForm
     Friend WithEvents FileToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents OpenToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents SaveToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents LabelAssociateAlignment As Label
+    Friend WithEvents LabelAssociateAlignment As System.Windows.Forms.Label
     Friend WithEvents ButtonRefreshAlignments As Button
     Friend WithEvents ComboBoxAssociateAlignment As ComboBox
-    Friend WithEvents Label4 As Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents btnSavePattern As Button
     Friend WithEvents btnLoadPattern As Button
     Friend WithEvents CheckBoxEnablePickStyle As CheckBox
@@ -76,11 +76,12 @@ Partial Public Class DrawBlockGroupForm
     Public settings As AppSettings
     ''' <summary>
     ''' There is one collection and one selected block per slot: upstream, center and downstream.
-    ''' Each is Nothing until filled.
+    ''' The collections start empty (BlckGrp opens the form without any); the selected blocks are
+    ''' Nothing until filled.
     ''' </summary>
-    Dim UpstreamBlockCollection As DataObject.Blocks
-    Dim CenterBlockCollection As DataObject.Blocks
-    Dim DownstreamBlockCollection As DataObject.Blocks
+    Dim UpstreamBlockCollection As New DataObject.Blocks
+    Dim CenterBlockCollection As New DataObject.Blocks
+    Dim DownstreamBlockCollection As New DataObject.Blocks
     Dim UpstreamSelectedBlock As DataObject.Block
     Dim CenterSelectedBlock As DataObject.Block
     Dim DownstreamSelectedBlock As DataObject.Block

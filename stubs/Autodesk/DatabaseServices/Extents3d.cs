@@ -5,10 +5,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public struct Extents3d
     {
-        public Extents3d(Point3d min, Point3d max) { MinPoint = min; MaxPoint = max; }
+        public Extents3d(Point3d min, Point3d max) { minPoint = min; maxPoint = max; }
 
-        public Point3d MinPoint { get; private set; }
-        public Point3d MaxPoint { get; private set; }
+        private Point3d minPoint, maxPoint;
+        public Point3d MinPoint => minPoint;
+        public Point3d MaxPoint => maxPoint;
 
         public static bool operator ==(Extents3d a, Extents3d b) => a.MinPoint == b.MinPoint && a.MaxPoint == b.MaxPoint;
         public static bool operator !=(Extents3d a, Extents3d b) => !(a == b);
@@ -18,8 +19,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         /// <summary>Grows this box to hold the other.</summary>
         public void AddExtents(Extents3d other)
         {
-            MinPoint = new Point3d(System.Math.Min(MinPoint.X, other.MinPoint.X), System.Math.Min(MinPoint.Y, other.MinPoint.Y), System.Math.Min(MinPoint.Z, other.MinPoint.Z));
-            MaxPoint = new Point3d(System.Math.Max(MaxPoint.X, other.MaxPoint.X), System.Math.Max(MaxPoint.Y, other.MaxPoint.Y), System.Math.Max(MaxPoint.Z, other.MaxPoint.Z));
+            minPoint = new Point3d(System.Math.Min(MinPoint.X, other.MinPoint.X), System.Math.Min(MinPoint.Y, other.MinPoint.Y), System.Math.Min(MinPoint.Z, other.MinPoint.Z));
+            maxPoint = new Point3d(System.Math.Max(MaxPoint.X, other.MaxPoint.X), System.Math.Max(MaxPoint.Y, other.MaxPoint.Y), System.Math.Max(MaxPoint.Z, other.MaxPoint.Z));
         }
 
         /// <summary>The box around the eight corners moved by the matrix.</summary>
@@ -35,7 +36,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 hi = first ? p : new Point3d(System.Math.Max(hi.X, p.X), System.Math.Max(hi.Y, p.Y), System.Math.Max(hi.Z, p.Z));
                 first = false;
             }
-            MinPoint = lo; MaxPoint = hi;
+            minPoint = lo; maxPoint = hi;
         }
     }
 }

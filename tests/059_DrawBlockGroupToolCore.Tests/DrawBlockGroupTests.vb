@@ -1,0 +1,311 @@
+Imports Acad
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports DrawBlockGroupToolCore
+Imports Microsoft.Win32
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' BlckGrp typed into acad.exe's dispatch over a drawing with a line 0,0-100,0, the pay-item database (HKCU ZalroRa
+''' Database\Custom) and block library (PELTELIN2025.C3D.Local\Data\Blocks\signs.dwg: STOP, YIELD) made for the test.
+''' Editor prompts the form's handlers raise read the test's queued lines.
+''' </summary>
+Public Class DrawBlockGroupTests
+    Implements IDisposable
+
+    Private Const DatabaseKey As String = "Software\VB and VBA Program Settings\ZalroRa\Database"
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "blk059-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Drawing As String
+    Private ReadOnly PayItems As String
+    Private ReadOnly Input As New Queue(Of String)
+    Private ReadOnly Output As New StringWriter()
+    Private ReadOnly OldCustom As Object
+    Private ReadOnly OldLocal As String = Environment.GetEnvironmentVariable("PELTELIN2025.C3D.Local")
+    Private LineHandle As String
+    Private Shared ReadOnly Plugin As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DrawBlockGroupToolCore.dll")
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(Dir, "Data", "Blocks"))
+        Drawing = Path.Combine(Dir, "site.dwg")
+        PayItems = Path.Combine(Dir, "PayitemDB.xml")
+        SaveLibrary(Path.Combine(Dir, "Data", "Blocks", "signs.dwg"))
+        SaveDrawing()
+        File.WriteAllText(PayItems,
+            "<PayitemDatabase Title=""db""><Category Title=""Signing""><Category Title=""Signs"">" &
+            "<PayItem><Attributes><Id>700-1</Id><Description>STOP SIGN</Description><Layer>PAY_Sign</Layer><Block>STOP</Block>" &
+            "<BlockLibrary>signs.dwg</BlockLibrary></Attributes></PayItem>" &
+            "<PayItem><Attributes><Id>700-2</Id><Description>YIELD SIGN</Description><Layer>PAY_Sign</Layer><Block>YIELD</Block>" &
+            "<BlockLibrary>signs.dwg</BlockLibrary></Attributes></PayItem>" &
+            "<PayItem><Attributes><Id>700-3</Id><Description>NO BLOCK</Description></Attributes></PayItem>" &
+            "</Category></Category></PayitemDatabase>")
+        Using key = Registry.CurrentUser.CreateSubKey(DatabaseKey)
+            OldCustom = key.GetValue("Custom")
+            key.SetValue("Custom", PayItems)
+        End Using
+        Environment.SetEnvironmentVariable("PELTELIN2025.C3D.Local", Dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Dispose()
+        Next
+        DrawBlockGroupTool.Commands.IsWindowRunning = False
+        DrawBlockGroupForm.CurveEntity = Nothing
+        Using key = Registry.CurrentUser.CreateSubKey(DatabaseKey)
+            If OldCustom Is Nothing Then key.DeleteValue("Custom", False) Else key.SetValue("Custom", OldCustom)
+        End Using
+        Environment.SetEnvironmentVariable("PELTELIN2025.C3D.Local", OldLocal)
+        Directory.Delete(Dir, True)
+    End Sub
+
+    Private Shared Sub SaveLibrary(file As String)
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                For Each b In {"STOP", "YIELD"}
+                    Dim btr As New BlockTableRecord With {.Name = b}
+                    bt.Add(btr)
+                    btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
+                Next
+                tr.Commit()
+            End Using
+            db.SaveAs(file, DwgVersion.Current)
+        End Using
+    End Sub
+
+    Private Sub SaveDrawing()
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim lt = CType(tr.GetObject(db.LayerTableId, OpenMode.ForWrite), LayerTable)
+                Dim layer As New LayerTableRecord With {.Name = "PAY_Sign"}
+                lt.Add(layer)
+                tr.AddNewlyCreatedDBObject(layer, True)
+                Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                Dim line As New Line(New Point3d(0, 0, 0), New Point3d(100, 0, 0))
+                ms.AppendEntity(line)
+                tr.AddNewlyCreatedDBObject(line, True)
+                LineHandle = line.Handle.ToString()
+                tr.Commit()
+            End Using
+            db.SaveAs(Drawing, DwgVersion.Current)
+        End Using
+    End Sub
+
+    Private Function NextLine() As String
+        Return If(Input.Count > 0, Input.Dequeue(), Nothing)
+    End Function
+
+    ''' <summary>Opens the drawing and types BlckGrp; returns the modeless form it shows.</summary>
+    Private Function Open() As DrawBlockGroupForm
+        For Each l In {"OPEN " & Drawing, "NETLOAD " & Plugin, "BlckGrp"}
+            Input.Enqueue(l)
+        Next
+        Dim session As New AcadSession(AddressOf NextLine, Output)
+        Using driver As New ModalDriver()
+            session.Run()
+            Assert.Empty(driver.Messages)
+        End Using
+        Assert.Null(session.LastError)
+        Return Application.OpenForms.OfType(Of DrawBlockGroupForm)().Single()
+    End Function
+
+    Private Shared Function Fld(Of T)(form As Object, name As String) As T
+        Return ModalDriver.Field(Of T)(form, "_" & name)
+    End Function
+
+    ''' <summary>Browse for a block: the pay-item window's Signs item, OK (the side's box checked first).</summary>
+    Private Sub Browse(form As DrawBlockGroupForm, Optional side As String = "Center", Optional pick As String = "BLOCK - 700-1 - STOP SIGN")
+        If side <> "Center" Then Fld(Of CheckBox)(form, "CheckboxEnable" & side & "Block").Checked = True
+        Using driver As New ModalDriver()
+            driver.OnFileDialog(Function(d) PayItems)
+            driver.On(Of PayItemDatabaseWindow)(
+                Sub(w)
+                    Dim tree = Fld(Of TreeView)(w, "TreeViewPayItems")
+                    tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = pick)
+                    ModalDriver.Call(w, "ButtonOK_Click", Nothing, EventArgs.Empty)
+                End Sub)
+            ModalDriver.Call(form, "BrowseForBlock_Event", Fld(Of Button)(form, "ButtonBrowseFor" & side & "Block"), EventArgs.Empty)
+            Assert.Empty(driver.Messages)
+        End Using
+    End Sub
+
+    Private Sub SelectLine(form As DrawBlockGroupForm)
+        Input.Enqueue(LineHandle)
+        ModalDriver.Call(form, "ButtonSelectEntity_Click", Nothing, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Draw Block Group; returns the message boxes it showed.</summary>
+    Private Function Draw(form As DrawBlockGroupForm) As List(Of String)
+        Using driver As New ModalDriver()
+            ModalDriver.Call(form, "ButtonDrawBlockGroup_Click", Nothing, EventArgs.Empty)
+            Return driver.Messages
+        End Using
+    End Function
+
+    Private Function References() As List(Of BlockReference)
+        Dim db = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
+            Return ms.Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of BlockReference)().ToList()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub DrawBlockGroup_PlacesTheCenterBlockAlongTheLineWithItsPayItemData()
+        Dim form = Open()
+        Browse(form)
+        Assert.Equal("STOP", CType(Fld(Of ComboBox)(form, "DropDownCenterBlock").SelectedItem, DataObject.Block).BlockName)
+        SelectLine(form)
+        Assert.Equal("(0, 0, 0)", Fld(Of TextBox)(form, "TextBoxBeginPoint").Text)
+        Assert.Equal("(100, 0, 0)", Fld(Of TextBox)(form, "TextBoxEndPoint").Text)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "25"
+        Assert.Empty(Draw(form))
+        Dim refs = References()
+        Assert.Equal({0.0, 25.0, 50.0, 75.0, 100.0}, refs.Select(Function(r) r.Position.X).OrderBy(Function(x) x).ToArray())
+        Assert.All(refs, Sub(r)
+                             Assert.Equal("STOP", r.Name)
+                             Assert.Equal("PAY_Sign", r.Layer)
+                             Dim values = r.XData.AsArray().Select(Function(v) v.Value.ToString()).ToArray()
+                             Assert.Equal("ZalroRa", values(0))
+                             Assert.Contains("PayItem=700-1", values)
+                         End Sub)
+        Assert.Contains("Blocks Placement Complete.", Output.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub BeginAndEndPoints_ArePickedOntoTheLineAndBoundThePlacement()
+        Dim form = Open()
+        Browse(form)
+        SelectLine(form)
+        Input.Enqueue("20,3")
+        ModalDriver.Call(form, "ButtonSelectBeginPoint_Click", Nothing, EventArgs.Empty)
+        Input.Enqueue("80,-2")
+        ModalDriver.Call(form, "ButtonSelectEndPoint_Click", Nothing, EventArgs.Empty)
+        Assert.Equal("(20, 0, 0)", Fld(Of TextBox)(form, "TextBoxBeginPoint").Text)
+        Assert.Equal("(80, 0, 0)", Fld(Of TextBox)(form, "TextBoxEndPoint").Text)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "30"
+        Assert.Empty(Draw(form))
+        Assert.Equal({20.0, 50.0, 80.0}, References().Select(Function(r) r.Position.X).OrderBy(Function(x) x).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Offset_PlacesTheBlocksOnTheSidePicked()
+        Dim form = Open()
+        Browse(form)
+        SelectLine(form)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "50"
+        Fld(Of TextBox)(form, "TextBoxCenterBlockOffset").Text = "5"
+        Input.Enqueue("40,-9")
+        Assert.Empty(Draw(form))
+        Dim refs = References()
+        Assert.Equal(3, refs.Count)
+        Assert.All(refs, Sub(r) Assert.Equal(-5.0, r.Position.Y, 6))
+    End Sub
+
+    <Fact>
+    Public Sub UpstreamAndDownstreamBlocks_ArePlacedWithTheCenterBlocks()
+        Dim form = Open()
+        Browse(form)
+        Browse(form, "Upstream", "BLOCK - 700-2 - YIELD SIGN")
+        Browse(form, "Downstream", "BLOCK - 700-2 - YIELD SIGN")
+        SelectLine(form)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "50"
+        Fld(Of TextBox)(form, "TextBoxUpstreamBlockSpacing").Text = "5"
+        Fld(Of TextBox)(form, "TextBoxDownstreamBlockSpacing").Text = "3"
+        Assert.Empty(Draw(form))
+        Dim refs = References()
+        ' Each center block gets the upstream block 5 after it and the downstream block 3 before it, where the line
+        ' has room; the next group starts the spacing amount past the last upstream block.
+        Assert.Equal({"STOP@0", "YIELD@5", "YIELD@52", "STOP@55", "YIELD@60"},
+                     refs.OrderBy(Function(r) r.Position.X).Select(Function(r) r.Name & "@" & r.Position.X.ToString()).ToArray())
+        Assert.All(refs, Sub(r) Assert.Equal(0.0, r.Position.Y, 6))
+    End Sub
+
+    <Fact>
+    Public Sub Draw_ReportsWhatIsMissingAndPlacesNothing()
+        Dim form = Open()
+        Assert.Contains("There is no object \ alignment selected.", Draw(form).Single())
+        SelectLine(form)
+        Assert.Contains("There is not center block selected.", Draw(form).Single())
+        Browse(form)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "0"
+        Assert.Contains("Spacing amount cannot be zero.", Draw(form).Single())
+        Assert.Empty(References())
+    End Sub
+
+    <Fact>
+    Public Sub Pattern_SavedThenLoadedIntoANewWindowRestoresTheBlockAndOffset()
+        Dim form = Open()
+        Browse(form)
+        Fld(Of TextBox)(form, "TextBoxCenterBlockOffset").Text = "2.5"
+        Dim file = Path.Combine(Dir, "pattern.xml")
+        Using driver As New ModalDriver()
+            driver.OnFileDialog(Function(d) file)
+            ModalDriver.Call(form, "btnSavePattern_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Contains("<BlockName>STOP</BlockName>", IO.File.ReadAllText(file))
+        form.Close()
+        form.Dispose()
+        DrawBlockGroupTool.Commands.IsWindowRunning = False
+        form = Open()
+        Using driver As New ModalDriver()
+            driver.OnFileDialog(Function(d) file)
+            ModalDriver.Call(form, "btnLoadPattern_Click", Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal("STOP", CType(Fld(Of ComboBox)(form, "DropDownCenterBlock").SelectedItem, DataObject.Block).BlockName)
+        Assert.Equal("2.5", Fld(Of TextBox)(form, "TextBoxCenterBlockOffset").Text)
+        SelectLine(form)
+        Fld(Of TextBox)(form, "TextBoxCenterBlockOffset").Text = "0"
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "100"
+        Assert.Empty(Draw(form))
+        Assert.All(References(), Sub(r) Assert.Contains("PayItem=700-1", r.XData.AsArray().Select(Function(v) v.Value.ToString())))
+    End Sub
+
+    <Fact>
+    Public Sub PayItemWindow_ListsBlockItemsFiltersThemAndTakesTheSelectedItemsGroup()
+        Open()
+        Using driver As New ModalDriver(), w As New PayItemDatabaseWindow()
+            w.Show()
+            Dim tree = Fld(Of TreeView)(w, "TreeViewPayItems")
+            Dim items = Function() tree.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray()
+            Assert.Equal({"BLOCK - 700-1 - STOP SIGN", "BLOCK - 700-2 - YIELD SIGN"}, items())
+            Fld(Of TextBox)(w, "TextBoxSearch").Text = "yield"
+            ModalDriver.Call(w, "ButtonSearch_Click", Nothing, EventArgs.Empty)
+            Assert.Equal({"BLOCK - 700-2 - YIELD SIGN"}, items())
+            ModalDriver.Call(w, "ButtonOK_Click", Nothing, EventArgs.Empty)
+            Assert.Equal({"Nothing selected. Please select a block."}, driver.Messages)
+            tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+            ModalDriver.Call(w, "ButtonOK_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(DialogResult.OK, w.DialogResult)
+            Assert.Equal({"YIELD"}, w.BlockCollection.Cast(Of DataObject.Block)().Select(Function(b) b.BlockName).ToArray())
+            Assert.Equal("700-2", w.SelectedBlock.BlockId)
+            Assert.Equal(Path.Combine(Dir, "Data\Blocks\signs.dwg"), w.SelectedBlock.BlockLibraryFilePath)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Information_OpensTheInformationWindowOnce()
+        Dim form = Open()
+        ModalDriver.Call(form, "ButtonInformation_Click", Nothing, EventArgs.Empty)
+        Assert.Single(Application.OpenForms.OfType(Of InformationForm)())
+        Assert.False(Fld(Of Button)(form, "ButtonInformation").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingDrawings_ResetsTheWindow()
+        Dim form = Open()
+        Browse(form)
+        SelectLine(form)
+        Dim other = Path.Combine(Dir, "other.dwg")
+        Using db As New Database(True, True)
+            db.SaveAs(other, DwgVersion.Current)
+        End Using
+        Dim session As New AcadSession(AddressOf NextLine, Output)
+        session.Execute("OPEN " & other)
+        Assert.Null(DrawBlockGroupForm.CurveEntity)
+        Assert.Equal(0, Fld(Of ComboBox)(form, "DropDownCenterBlock").Items.Count)
+        Assert.Equal("", Fld(Of Label)(form, "LabelEntitySelected").Text)
+    End Sub
+End Class
