@@ -172,6 +172,11 @@ Public Class DrawBlockGroupTests
                              Assert.Contains("PayItem=700-1", values)
                          End Sub)
         Assert.Contains("Blocks Placement Complete.", Output.ToString())
+        Dim db = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim apps = CType(tr.GetObject(db.RegAppTableId, OpenMode.ForRead), RegAppTable)
+            Assert.True(apps.Has("ZalroRa") AndAlso apps.Has("AeccUiQTOEntityPayItemData") AndAlso apps.Has("AeccUiQTOPayItemFormulaParameters"))
+        End Using
     End Sub
 
     <Fact>
