@@ -259,19 +259,10 @@ namespace SheetSetOrganizer
       List<ECSO_SheetData> sheetDataList = new List<ECSO_SheetData>();
       DialogResult result = DialogResult.None;
 
-      if (dataGridViewSheets.SelectedRows.Count == 1)
+      // This part's sheet editor takes one sheet or several (the newer organizer's single-sheet editor works on its
+      // own window).
+      if (dataGridViewSheets.SelectedRows.Count > 0)
       {
-        //open single edit form
-        //
-        var sheetData = (ECSO_SheetData)dataGridViewSheets.SelectedRows[0].DataBoundItem;
-        var singleEditForm = new SingleEditForm(sheetData);
-        sheetDataList.Add(sheetData);
-        result = singleEditForm.ShowDialog();
-      }
-      else if (dataGridViewSheets.SelectedRows.Count > 1)
-      {
-        //open Multi-edit form
-        //
         foreach (DataGridViewRow row in dataGridViewSheets.SelectedRows)
         {
           sheetDataList.Add((ECSO_SheetData)row.DataBoundItem);
@@ -817,6 +808,8 @@ namespace SheetSetOrganizer
         foreach (DataGridViewRow row in dataGridViewSheets.SelectedRows)
         {
           ECSO_SheetData sheetData = (ECSO_SheetData)row.DataBoundItem;
+          // A foreign sheet's file is its own: it has no drawing to name a plot file after.
+          if (sheetData.IsForeignSheet) continue;
           UpdatePlottedFileInfo(sheetData);
         }
 

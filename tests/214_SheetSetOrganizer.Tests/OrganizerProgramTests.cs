@@ -263,5 +263,48 @@ namespace SheetSetOrganizer.Tests
             Assert.Equal(new[] { "SURVEY CONTROL" }, titles);
             Assert.Contains("SURVEY CONTROL", File.ReadAllText(Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml")));
         }
+
+        [Fact]
+        public void EditSelectedSheets_AppliesTheTickedFieldsToTheSheet()
+        {
+            string title = null;
+            bool saveEnabled = false;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                grid.Rows[0].Selected = true;
+                driver.On<MultiEditForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    var fields = F<ListView>(f, "dgListView");
+                    fields.Items.Cast<ListViewItem>().Single(i => i.Text == "SheetTitle").Checked = true;
+                    F<TextBox>(f, "txtSheetTitle").Text = "SURVEY CONTROL";
+                    ModalDriver.Call(f, "btnApply_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "editSelectedSheetsToolStripMenuItem_Click", form, EventArgs.Empty);
+                title = ((PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)grid.Rows[0].DataBoundItem).SheetTitle;
+                saveEnabled = form.btnSaveChanges.Enabled;
+            });
+            Assert.Equal("SURVEY CONTROL", title);
+            Assert.True(saveEnabled);
+        }
+
+        [Fact]
+        public void UserSettings_ShowsOnlyTheTickedColumns()
+        {
+            string[] visible = null;
+            RunProgram((form, driver) =>
+            {
+                driver.On<UserSettingsForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    foreach (CheckBox box in F<GroupBox>(f, "groupBoxSheetColumnDisplay").Controls)
+                        box.Checked = (string)box.Tag == "SheetNumber" || (string)box.Tag == "SheetTitle";
+                    ModalDriver.Call(f, "btnApply_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "userSettingsToolStripMenuItem_Click", form, EventArgs.Empty);
+                visible = F<DataGridView>(form, "dataGridViewSheets").Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.Name).ToArray();
+            });
+            Assert.Equal(new[] { "SheetNumber", "SheetTitle" }, visible);
+        }
     }
 }
