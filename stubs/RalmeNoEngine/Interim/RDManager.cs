@@ -1,12 +1,12 @@
-// Stand-in, until 026_BentleyCivilRoadwayDesigner is built, for its Bentley.Civil.RoadwayDesigner.RDManager (the roadway
-// designer dispatch that forwards to a registered implementation), with the two calls the SDK facade's Corridor makes.
-// No implementation is registered here, so nothing is found. When 026 is in All.sln, 010 references it and this file
-// goes.
+// Stand-in, until 026_BentleyCivilRoadwayDesigner's RDManager has GetXSCutPoints, for that dispatch (it forwards to a
+// registered implementation), with the two calls the SDK facade's Corridor makes. No implementation is registered here,
+// so nothing is found. Internal (seen by the SDK facade only), so it never clashes with 026's; when 026 has the call,
+// 010 references 026 and this file goes.
 using System.Collections.Generic;
 
 namespace Bentley.Civil.RoadwayDesigner
 {
-    public sealed class RDManager
+    internal sealed class RDManager
     {
         private static RDManager s_rdManager;
 
