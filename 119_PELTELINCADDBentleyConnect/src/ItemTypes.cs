@@ -2,13 +2,13 @@ namespace PELTELIN.CADD.Bentley.Connect
 {
     using System.Collections.Generic;
     using System.Linq;
-    using Bentley.DgnPlatformNET.DgnEC;
-    using Bentley.DgnPlatformNET;
-    using Bentley.ECObjects.Instance;
-    using Bentley.ECObjects.Schema;
-    using Bentley.MstnPlatformNET;
-    using Bentley.EC.Persistence.Query;
-    using Bentley.EC.Persistence.Operators;
+    using global::Bentley.DgnPlatformNET.DgnEC;
+    using global::Bentley.DgnPlatformNET;
+    using global::Bentley.ECObjects.Instance;
+    using global::Bentley.ECObjects.Schema;
+    using global::Bentley.MstnPlatformNET;
+    using global::Bentley.EC.Persistence.Query;
+    using global::Bentley.EC.Persistence.Operators;
     using System;
 
     public class ItemTypes
@@ -69,7 +69,7 @@ namespace PELTELIN.CADD.Bentley.Connect
         {
             var schemaNames = new List<string>();
 
-            var dgnECManager = Bentley.DgnPlatformNET.DgnEC.DgnECManager.Manager;
+            var dgnECManager = global::Bentley.DgnPlatformNET.DgnEC.DgnECManager.Manager;
             // The discovered schema list is cast through object to List<string>; this only
             // succeeds when the returned object is that exact type at runtime.
             schemaNames = (List<string>)(object)dgnECManager.DiscoverSchemasForModel(Session.Instance.GetActiveDgnModel(), ReferencedModelScopeOption.None, false);
@@ -109,12 +109,12 @@ namespace PELTELIN.CADD.Bentley.Connect
             query.SelectClause.SelectAllProperties = true;
 
             // Find all instances
-            DgnECManager dgnECManager = Bentley.DgnPlatformNET.DgnEC.DgnECManager.Manager;
+            DgnECManager dgnECManager = global::Bentley.DgnPlatformNET.DgnEC.DgnECManager.Manager;
             DgnModelRef activeModel = Session.Instance.GetActiveDgnModelRef();
 
             // The flag passed in decides whether attached references are searched along with the
             // active model.
-            var scopeOptions = new FindInstancesScopeOption(Bentley.DgnPlatformNET.DgnEC.DgnECHostType.All, includeReferences);
+            var scopeOptions = new FindInstancesScopeOption(global::Bentley.DgnPlatformNET.DgnEC.DgnECHostType.All, includeReferences);
             // Also searches public child elements, so item types attached to children of complex
             // elements are included.
             scopeOptions.SearchPublicChildren = true;
@@ -148,11 +148,11 @@ namespace PELTELIN.CADD.Bentley.Connect
             bool includeUnloaded = true;
 
             var activeModel = Session.Instance.GetActiveDgnModelRef();
-            var scopeOptions = new FindInstancesScopeOption(Bentley.DgnPlatformNET.DgnEC.DgnECHostType.All, includeUnloaded);
+            var scopeOptions = new FindInstancesScopeOption(global::Bentley.DgnPlatformNET.DgnEC.DgnECHostType.All, includeUnloaded);
             FindInstancesScope scope = FindInstancesScope.CreateScope(activeModel, scopeOptions);
             // Looks up version 1.0 of the schema with LatestCompatible matching, so a newer
             // compatible version of the same schema is also accepted.
-            var foundSchema = DgnECManager.Manager.LocateSchemaInScope(scope, searchName, 1, 0, Bentley.ECObjects.Schema.SchemaMatchType.LatestCompatible);
+            var foundSchema = DgnECManager.Manager.LocateSchemaInScope(scope, searchName, 1, 0, global::Bentley.ECObjects.Schema.SchemaMatchType.LatestCompatible);
 
             return foundSchema;
         }
