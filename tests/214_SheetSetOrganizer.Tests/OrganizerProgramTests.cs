@@ -306,5 +306,35 @@ namespace SheetSetOrganizer.Tests
             });
             Assert.Equal(new[] { "SheetNumber", "SheetTitle" }, visible);
         }
+
+        [Fact]
+        public void MoveUp_MovesTheSelectedSheetBeforeThePreviousOneOfItsComponent()
+        {
+            File.WriteAllText(Path.Combine(project, "FOREIGN-2.PDF"), "%PDF-1.4");
+            var manifestPath = Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml");
+            using (var utilities = new PELTELIN.CADD.Common.SSOManifestXMLUtilities())
+            {
+                var manifest = utilities.DeserializeSSOManifestXMLFile(manifestPath);
+                manifest.ForeignSheets.ForeignSheetsList.Add(new PELTELIN.CADD.Common.SSOManifestXMLData.ForeignSheetXMLData
+                {
+                    FilePath = @".\FOREIGN-2.PDF", SheetNumber = "F-2", SheetTitle = "BORINGS", SheetName = "F-2 BORINGS", SheetDescription = "BORING DATA",
+                    ComponentRefId = "1", ComponentName = "Roadway Plans"
+                });
+                utilities.SerializeSSOManifestXMLFile(manifest, manifestPath);
+            }
+            string[] before = null, after = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                before = SheetNumbers(form);
+                grid.ClearSelection();
+                grid.Rows.Cast<DataGridViewRow>().Single(r => Convert.ToString(r.Cells["SheetNumber"].Value) == "F-2").Selected = true;
+                ModalDriver.Call(form, "moveUpToolStripMenuItem_Click", form, EventArgs.Empty);
+                after = SheetNumbers(form);
+            });
+            Assert.Equal(new[] { "F-1", "F-2" }, before);
+            Assert.Equal(new[] { "F-2", "F-1" }, after);
+        }
     }
 }
