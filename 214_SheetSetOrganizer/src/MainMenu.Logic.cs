@@ -808,8 +808,6 @@ namespace SheetSetOrganizer
         foreach (DataGridViewRow row in dataGridViewSheets.SelectedRows)
         {
           ECSO_SheetData sheetData = (ECSO_SheetData)row.DataBoundItem;
-          // A foreign sheet's file is its own: it has no drawing to name a plot file after.
-          if (sheetData.IsForeignSheet) continue;
           UpdatePlottedFileInfo(sheetData);
         }
 
@@ -825,6 +823,9 @@ namespace SheetSetOrganizer
 
     public void UpdatePlottedFileInfo(ECSO_SheetData sheetData)
     {
+      // A foreign sheet's file is its own: it has no drawing to name a plot file after.
+      if (sheetData.IsForeignSheet) return;
+
       //refresh component ref id
       //
       UpdateComponentReferenceId(sheetData);

@@ -97,7 +97,13 @@ namespace SheetSetOrganizerCore
         /// Reports each sheet whose new number would give a name that already exists in the same
         /// sheet set and component. No sheet is renamed here.
         /// </summary>
-        public List<ValidationErrorReportData> ValidateBeforeRenumbering(List<ECSO_SheetData> sheetDataListIn, string dstFilePath, string componentName, string prefix, decimal startingNumber, decimal increment)
+        public List<ValidationErrorReportData> ValidateBeforeRenumbering(List<ECSO_SheetData> sheetDataListIn, string dstFilePath, string componentName, string prefix, decimal startingNumber, decimal increment) =>
+            ValidateBeforeRenumbering(mainForm.MasterSheetDataList, sheetDataListIn, dstFilePath, componentName, prefix, startingNumber, increment);
+
+        /// <summary>
+        /// As above, against the given project sheets (the older organizer program (214) hands in its own window's).
+        /// </summary>
+        public List<ValidationErrorReportData> ValidateBeforeRenumbering(List<ECSO_SheetData> projectSheetDataList, List<ECSO_SheetData> sheetDataListIn, string dstFilePath, string componentName, string prefix, decimal startingNumber, decimal increment)
         {
 
             List<string> originalNames = new List<string>();
@@ -105,7 +111,7 @@ namespace SheetSetOrganizerCore
             // Existing names come from the master list. The DST path is matched without regard to
             // case and the component name exactly. These names include the sheets being
             // renumbered, so a new name equal to any of their current names is also reported.
-            foreach (ECSO_SheetData sDataRef in mainForm.MasterSheetDataList)
+            foreach (ECSO_SheetData sDataRef in projectSheetDataList)
             {
                 if (sDataRef.DstFilePath.ToUpper() == dstFilePath.ToUpper())
                 {

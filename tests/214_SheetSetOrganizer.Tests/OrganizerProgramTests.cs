@@ -307,8 +307,8 @@ namespace SheetSetOrganizer.Tests
             Assert.Equal(new[] { "SheetNumber", "SheetTitle" }, visible);
         }
 
-        [Fact]
-        public void MoveUp_MovesTheSelectedSheetBeforeThePreviousOneOfItsComponent()
+        /// <summary>A second foreign sheet (FOREIGN-2.PDF, sheet F-2) in the same component, in the manifest.</summary>
+        private void AddSecondForeignSheet()
         {
             File.WriteAllText(Path.Combine(project, "FOREIGN-2.PDF"), "%PDF-1.4");
             var manifestPath = Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml");
@@ -322,6 +322,12 @@ namespace SheetSetOrganizer.Tests
                 });
                 utilities.SerializeSSOManifestXMLFile(manifest, manifestPath);
             }
+        }
+
+        [Fact]
+        public void MoveUp_MovesTheSelectedSheetBeforeThePreviousOneOfItsComponent()
+        {
+            AddSecondForeignSheet();
             string[] before = null, after = null;
             RunProgram((form, driver) =>
             {
@@ -335,6 +341,31 @@ namespace SheetSetOrganizer.Tests
             });
             Assert.Equal(new[] { "F-1", "F-2" }, before);
             Assert.Equal(new[] { "F-2", "F-1" }, after);
+        }
+
+        [Fact]
+        public void ReNumberSheets_NumbersTheSelectedSheetsFromTheStartWithThePrefix()
+        {
+            AddSecondForeignSheet();
+            string[] numbers = null, names = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                grid.SelectAll();
+                driver.On<ReNumberSheetsForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    F<TextBox>(f, "txtPrefix").Text = "G";
+                    F<NumericUpDown>(f, "numericUpDownStarting").Value = 10;
+                    F<NumericUpDown>(f, "numericUpDownIncrement").Value = 5;
+                    ModalDriver.Call(f, "btnReNumber_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "reNumberSheetsToolStripMenuItem_Click", form, EventArgs.Empty);
+                numbers = SheetNumbers(form);
+                names = grid.Rows.Cast<DataGridViewRow>().Select(r => Convert.ToString(r.Cells["SheetName"].Value)).ToArray();
+            });
+            Assert.Equal(new[] { "G-10", "G-15" }, numbers);
+            Assert.Equal(new[] { "G-10 SURVEY", "G-15 BORINGS" }, names);
         }
     }
 }
