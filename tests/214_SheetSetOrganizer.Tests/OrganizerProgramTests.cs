@@ -367,5 +367,26 @@ namespace SheetSetOrganizer.Tests
             Assert.Equal(new[] { "G-10", "G-15" }, numbers);
             Assert.Equal(new[] { "G-10 SURVEY", "G-15 BORINGS" }, names);
         }
+
+        [Fact]
+        public void EditSelectedCells_WritesTheValueIntoTheSelectedSheetsColumn()
+        {
+            string title = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                grid.Rows[0].Selected = true;
+                driver.On<CellEditForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    F<TextBox>(f, "txtValue").Text = "CONTROL SURVEY";
+                    ModalDriver.Call(f, "btnApply_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "editSelectedCellsToolStripMenuItem_DropDownItemClicked", form,
+                    new ToolStripItemClickedEventArgs(new ToolStripMenuItem("Sheet Title")));
+                title = ((PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)grid.Rows[0].DataBoundItem).SheetTitle;
+            });
+            Assert.Equal("CONTROL SURVEY", title);
+        }
     }
 }
