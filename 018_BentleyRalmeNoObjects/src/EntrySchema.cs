@@ -6,7 +6,7 @@ using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Standards;
-using Bentley.ECObjects.ECObjectsException;
+using static Bentley.ECObjects.ECObjectsException;
 
 namespace Bentley.RalmeNo.Objects
     {

@@ -5,7 +5,7 @@ using System.Diagnostics;
 
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
-using Bentley.ECObjects.ECObjectsException;
+using static Bentley.ECObjects.ECObjectsException;
 using Bentley.ECObjects.Lightweight;
 
 namespace Bentley.RalmeNo.Objects

@@ -3,7 +3,7 @@ using Bentley.ECObjects;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Instance;
-using Bentley.ECObjects.ECObjectsException;
+using static Bentley.ECObjects.ECObjectsException;
 using Bentley.GeometryNET;
 
 namespace Bentley.RalmeNo.Objects

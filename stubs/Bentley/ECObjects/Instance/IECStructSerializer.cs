@@ -5,5 +5,7 @@ namespace Bentley.ECObjects.Instance
     public interface IECStructSerializer
     {
         bool PopulateStruct(ref IECStructValue iecStruct);
+        /// <summary>Reads the object's values back from the struct value.</summary>
+        bool LoadFromStruct(IECStructValue iecStruct, object context);
     }
 }

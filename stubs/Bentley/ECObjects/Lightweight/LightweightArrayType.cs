@@ -38,7 +38,7 @@ namespace Bentley.ECObjects.Lightweight
             get { return ElementType; }
         }
 
-        public virtual IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
+        public override IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
         {
             throw new ECObjectsException.UnsupportedOperation("CreateValue of " + Name);
         }

@@ -10,7 +10,10 @@ namespace Bentley.ECObjects.Lightweight
 
         public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, System.DateTime value);
 
+        public delegate bool TryValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, out System.DateTime value);
+
         private readonly ValueDelegate getter;
+        private readonly TryValueDelegate tryGetter;
         private readonly SetDelegate setter;
 
         public LightweightDateTimeType(ValueDelegate getter, SetDelegate setter)
@@ -20,8 +23,20 @@ namespace Bentley.ECObjects.Lightweight
             this.setter = setter;
         }
 
+        /// <summary>A type whose value is read without throwing: a false answer reads as null.</summary>
+        public LightweightDateTimeType(ValueDelegate getter, SetDelegate setter, TryValueDelegate tryGetter)
+            : this(getter, setter)
+        {
+            this.tryGetter = tryGetter;
+        }
+
         internal override object GetValue(object instanceData, object propertyData, IECPropertyValue propVal)
         {
+            if (tryGetter != null)
+            {
+                System.DateTime value;
+                return tryGetter(instanceData, propertyData, -1, propVal, out value) ? (object)value : null;
+            }
             return getter(instanceData, propertyData, -1, propVal);
         }
 

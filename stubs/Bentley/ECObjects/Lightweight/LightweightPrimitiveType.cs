@@ -16,9 +16,12 @@ namespace Bentley.ECObjects.Lightweight
 
         public abstract Type NativeCLRType { get; }
 
+        private string displayLabel;
+
         public virtual string DisplayLabel
         {
-            get { return Name; }
+            get { return displayLabel ?? Name; }
+            set { displayLabel = value; }
         }
 
         public virtual bool IsDisplayLabelDefined
@@ -27,7 +30,7 @@ namespace Bentley.ECObjects.Lightweight
         }
 
         /// <summary>A value of the property in that container, read and written through this type.</summary>
-        public virtual IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
+        public override IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
         {
             return new LightweightValue(container as IECLightweightContainer, property as LightweightProperty, -1);
         }

@@ -20,6 +20,12 @@ namespace Bentley.ECObjects.Lightweight
         /// <summary>Asked whether a value may be written; null means always writable.</summary>
         public ReadOnlyDelegate IsReadOnlyDelegate { get; set; }
 
+        /// <summary>A value of the property in that container, read and written through this type.</summary>
+        public virtual IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
+        {
+            return new LightweightValue(container, property as LightweightProperty, -1);
+        }
+
         internal abstract object GetValue(object instanceData, object propertyData, IECPropertyValue propVal);
 
         internal abstract void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value);

@@ -20,7 +20,12 @@ namespace Bentley.ECObjects.Lightweight
 
         private LightweightPrimitiveType PrimitiveType
         {
-            get { return (LightweightPrimitiveType)property.Type; }
+            get { return property.Type as LightweightPrimitiveType; }
+        }
+
+        private LightweightType PlainType
+        {
+            get { return (LightweightType)property.Type; }
         }
 
         /// <summary>The caller's object the container reads its values from.</summary>
@@ -69,39 +74,55 @@ namespace Bentley.ECObjects.Lightweight
         {
             get
             {
-                IsNullDelegate isNull = PrimitiveType.IsNullDelegate;
+                IsNullDelegate isNull = PlainType.IsNullDelegate;
                 return isNull != null && isNull(InstanceData, property.PropertyData, arrayIndex, this) == LWIsNullReturnValue.yes;
             }
         }
 
         public virtual object NativeValue
         {
-            get { return IsNull ? null : PrimitiveType.GetNativeValue(InstanceData, property.PropertyData, arrayIndex, this); }
-            set { PrimitiveType.SetNativeValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+            get
+            {
+                if (IsNull)
+                    return null;
+                return PrimitiveType != null ? PrimitiveType.GetNativeValue(InstanceData, property.PropertyData, arrayIndex, this) : PlainType.GetValue(InstanceData, property.PropertyData, this);
+            }
+            set
+            {
+                if (PrimitiveType != null)
+                    PrimitiveType.SetNativeValue(InstanceData, property.PropertyData, arrayIndex, this, value);
+                else
+                    PlainType.SetValue(InstanceData, property.PropertyData, this, value);
+            }
         }
 
         public virtual int IntValue
         {
-            get { return PrimitiveType.GetIntValue(InstanceData, property.PropertyData, arrayIndex, this); }
-            set { PrimitiveType.SetIntValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+            get { return PrimitiveType != null ? PrimitiveType.GetIntValue(InstanceData, property.PropertyData, arrayIndex, this) : System.Convert.ToInt32(NativeValue, System.Globalization.CultureInfo.InvariantCulture); }
+            set { if (PrimitiveType != null) PrimitiveType.SetIntValue(InstanceData, property.PropertyData, arrayIndex, this, value); else NativeValue = value; }
         }
 
         public virtual double DoubleValue
         {
-            get { return PrimitiveType.GetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this); }
-            set { PrimitiveType.SetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+            get { return PrimitiveType != null ? PrimitiveType.GetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this) : System.Convert.ToDouble(NativeValue, System.Globalization.CultureInfo.InvariantCulture); }
+            set { if (PrimitiveType != null) PrimitiveType.SetDoubleValue(InstanceData, property.PropertyData, arrayIndex, this, value); else NativeValue = value; }
         }
 
         public virtual string StringValue
         {
-            get { return IsNull ? null : PrimitiveType.GetStringValue(InstanceData, property.PropertyData, arrayIndex, this); }
-            set { PrimitiveType.SetStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+            get
+            {
+                if (IsNull)
+                    return null;
+                return PrimitiveType != null ? PrimitiveType.GetStringValue(InstanceData, property.PropertyData, arrayIndex, this) : System.Convert.ToString(NativeValue, System.Globalization.CultureInfo.InvariantCulture);
+            }
+            set { if (PrimitiveType != null) PrimitiveType.SetStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); else NativeValue = value; }
         }
 
         public virtual string XmlStringValue
         {
-            get { return IsNull ? null : PrimitiveType.GetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this); }
-            set { PrimitiveType.SetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); }
+            get { return IsNull ? null : PrimitiveType != null ? PrimitiveType.GetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this) : StringValue; }
+            set { if (PrimitiveType != null) PrimitiveType.SetXmlStringValue(InstanceData, property.PropertyData, arrayIndex, this, value); else StringValue = value; }
         }
 
         /// <summary>Read-only when the property is, or when the type's read-only check says so.</summary>
@@ -111,7 +132,7 @@ namespace Bentley.ECObjects.Lightweight
             {
                 if (property.IsReadOnly)
                     return true;
-                ReadOnlyDelegate isReadOnly = PrimitiveType.IsReadOnlyDelegate;
+                ReadOnlyDelegate isReadOnly = PlainType.IsReadOnlyDelegate;
                 return isReadOnly != null && isReadOnly(InstanceData, property.PropertyData, arrayIndex, this);
             }
         }

@@ -166,6 +166,12 @@ namespace Bentley.ECObjects.Schema
             return overrideClass != null && overrideClass.Is(this);
         }
 
+        /// <summary>A value of the property in that container (an instance's ordinary value).</summary>
+        public virtual IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
+        {
+            return Bentley.Host.EC.HostECValues.Create(container as IECInstance, property);
+        }
+
         public virtual IECPropertyValue CreateArrayMember(IECArrayValue owningArray, int arrayIndex)
         {
             throw new ECObjectsException.UnsupportedOperation("array members of " + Name);

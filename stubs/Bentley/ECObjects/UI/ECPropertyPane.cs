@@ -15,6 +15,18 @@ namespace Bentley.ECObjects.UI
 {
     public class ECPropertyPane : UserControl
     {
+        /// <summary>The standard extended types a property pane knows (the value of an extended type's "Standard").</summary>
+        public enum PropertyExtendedType
+        {
+            NotSpecial = 0,
+            Distance = 1,
+            Area = 2,
+            VolumeEN = 3,
+            Angle = 4,
+            Direction = 5,
+            Coordinate = 6,
+        }
+
         private static readonly ECPrimitiveType ListType = new ECPrimitiveType("object");
         private readonly DataGridView grid = new DataGridView();
         private ECInstanceListSet instances;

@@ -1,0 +1,8 @@
+// Stand-in for the host's namespace Bentley.ECObjects.Bridge, which 007_BentleyRalmeNoFormatting imports but whose members it does not
+// call: only the namespace is stood in for.
+namespace Bentley.ECObjects.Bridge
+{
+    internal static class NamespaceHolder
+    {
+    }
+}

@@ -1,0 +1,8 @@
+// Stand-in for the host's namespace Bentley.ECObjects.Persistence.Common, which 007_BentleyRalmeNoFormatting imports but whose members it does not
+// call: only the namespace is stood in for.
+namespace Bentley.ECObjects.Persistence.Common
+{
+    internal static class NamespaceHolder
+    {
+    }
+}
