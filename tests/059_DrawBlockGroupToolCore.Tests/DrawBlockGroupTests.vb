@@ -23,6 +23,7 @@ Public Class DrawBlockGroupTests
     Private ReadOnly Output As New StringWriter()
     Private ReadOnly OldCustom As Object
     Private ReadOnly OldLocal As String = Environment.GetEnvironmentVariable("PELTELIN2025.C3D.Local")
+    Private ReadOnly OldConfig As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
     Private LineHandle As String
     Private Shared ReadOnly Plugin As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DrawBlockGroupToolCore.dll")
 
@@ -45,6 +46,8 @@ Public Class DrawBlockGroupTests
             key.SetValue("Custom", PayItems)
         End Using
         Environment.SetEnvironmentVariable("PELTELIN2025.C3D.Local", Dir)
+        ' The pay-item window keeps its size under the user's application data (AppSettings): the test's own folder.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Dir, "config"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -57,6 +60,7 @@ Public Class DrawBlockGroupTests
             If OldCustom Is Nothing Then key.DeleteValue("Custom", False) Else key.SetValue("Custom", OldCustom)
         End Using
         Environment.SetEnvironmentVariable("PELTELIN2025.C3D.Local", OldLocal)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", OldConfig)
         Directory.Delete(Dir, True)
     End Sub
 
@@ -123,6 +127,8 @@ Public Class DrawBlockGroupTests
             driver.On(Of PayItemDatabaseWindow)(
                 Sub(w)
                     Dim tree = Fld(Of TreeView)(w, "TreeViewPayItems")
+                    ' Shown by a failed load (its message box is open): the message is the test's failure.
+                    If tree.Nodes.Count = 0 Then w.Close() : Return
                     tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = pick)
                     ModalDriver.Call(w, "ButtonOK_Click", Nothing, EventArgs.Empty)
                 End Sub)
