@@ -569,7 +569,7 @@ namespace SignsAdminCommon
                 subElements.Reset();
                 while (subElements.MoveNext())
                 {
-                    Bentley.Interop.MicroStationDGN.Element element = subElements.Current;
+                    Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)subElements.Current;
                     // Only graphical text elements that hold at least one data entry region count
                     // as fillable fields.
                     if (!(element.IsGraphical && element.IsTextElement() && element.AsTextElement().DataEntryRegionsCount > 0))

@@ -15,3 +15,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("DalvoLor")]
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
 [assembly: InternalsVisibleTo("PELTELIN.ClearELS")]
+[assembly: InternalsVisibleTo("SignsAdminCommon")]
