@@ -136,6 +136,23 @@ namespace MSCETakeoffManager.Tests
         }
 
         [Fact]
+        public void OpenQuantityDataExtractor_ReportsTheBlankInputOfAMethodThatCannotBeComputed()
+        {
+            File.WriteAllText(Path.Combine(assets, "AECMERGE.xml"), "<PayItemReference>" +
+                PayItem("0706  1  1", "PAINTED STRIPE", "LF", "LENGTH=IIF(QTY>0,QTY*QF,ELEMENT_LENGTH*THICKNESS)", "<Adhoc Name=\"LENGTH\" Value=\"0\"/>") +
+                "</PayItemReference>");
+
+            var shown = Open<QuantityDataExtractorForm>("OpenQuantityDataExtractor", "buttonExtract", "dataGridViewQuantities");
+
+            // The line has no Lift, so THICKNESS is blank: the take-off stops and names the element and the blank input.
+            string message = Assert.Single(shown.messages);
+            Assert.Contains("Pay Item Number: 0706  1  1", message);
+            Assert.Contains("ElementID: 1", message);
+            Assert.Contains("Thickness property is blank", message);
+            Assert.Empty(shown.rows);
+        }
+
+        [Fact]
         public void OpenPayItemValidator_FlagsPayItemsInNeitherCatalog()
         {
             var shown = Open<PayItemValidatorForm>("OpenPayItemValidator", "buttonValidate", "dataGridViewPayItems");

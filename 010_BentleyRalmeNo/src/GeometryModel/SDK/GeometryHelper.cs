@@ -66,6 +66,22 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         }
 
         /// <summary>
+        /// An area in square meters as square master units with the design file's precision.
+        /// </summary>
+        public static string FormatArea(double squareMeters)
+        {
+            return ConvertMeterToMaster(ConvertMeterToMaster(squareMeters)).ToString("F" + GetDesignFilePrecision(), System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>
+        /// A volume in cubic meters as cubic master units with the design file's precision.
+        /// </summary>
+        public static string FormatVolume(double cubicMeters)
+        {
+            return ConvertMeterToMaster(ConvertMeterToMaster(ConvertMeterToMaster(cubicMeters))).ToString("F" + GetDesignFilePrecision(), System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>
         /// A direction (radians counterclockwise from east, as a line gives it) as a bearing: the quadrant's north or
         /// south, the angle from it in degrees, minutes and seconds, then east or west (N 45^00'00" E).
         /// </summary>
