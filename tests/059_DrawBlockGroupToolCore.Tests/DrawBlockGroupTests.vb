@@ -297,6 +297,29 @@ Public Class DrawBlockGroupTests
     End Sub
 
     <Fact>
+    Public Sub PayItemWindow_AsksForTheDatabaseKeepsItsPathAndListsABrowsedDrawingsBlocks()
+        Open()
+        Using key = Registry.CurrentUser.CreateSubKey(DatabaseKey)
+            key.DeleteValue("Custom", False)
+        End Using
+        Dim library = Path.Combine(Dir, "Data", "Blocks", "signs.dwg")
+        Using driver As New ModalDriver(), w As New PayItemDatabaseWindow()
+            driver.OnFileDialog(Function(d) If(TypeOf d Is OpenFileDialog AndAlso d.Filter.StartsWith("Xml"), PayItems, library))
+            w.Show()
+            Using key = Registry.CurrentUser.OpenSubKey(DatabaseKey)
+                Assert.Equal(PayItems, key.GetValue("Custom"))
+            End Using
+            Dim tree = Fld(Of TreeView)(w, "TreeViewPayItems")
+            Assert.Equal({"Signing"}, tree.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            ModalDriver.Call(w, "ButtonBrowse_Click", Nothing, EventArgs.Empty)
+            Dim user = tree.Nodes.Cast(Of TreeNode)().Last()
+            Assert.Equal("User Defined", user.Text)
+            Assert.Equal({"BLOCK - STOP", "BLOCK - YIELD"}, user.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            Assert.Empty(driver.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Information_OpensTheInformationWindowOnce()
         Dim form = Open()
         ModalDriver.Call(form, "ButtonInformation_Click", Nothing, EventArgs.Empty)
