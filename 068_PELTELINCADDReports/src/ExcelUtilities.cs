@@ -113,10 +113,15 @@ namespace PELTELIN.CADD.Reports
             {
                 ExcelWorksheet template = package.Workbook.Worksheets[1];
                 int worksheetCount = Math.Max(1, (sheetNumbers.Count + sheetsPerWorksheet - 1) / sheetsPerWorksheet);
+                // The copies are made from the template before anything is written into it.
+                List<ExcelWorksheet> worksheets = new List<ExcelWorksheet> { template };
+                for (int page = 1; page < worksheetCount; page++)
+                {
+                    worksheets.Add(package.Workbook.Worksheets.Add(tabulationDefinition.WorksheetBaseName + (page + 1), template));
+                }
                 for (int page = 0; page < worksheetCount; page++)
                 {
-                    ExcelWorksheet worksheet = page == 0 ? template
-                        : package.Workbook.Worksheets.Add(tabulationDefinition.WorksheetBaseName + (page + 1), template);
+                    ExcelWorksheet worksheet = worksheets[page];
                     List<string> pageSheets = sheetNumbers.Skip(page * sheetsPerWorksheet).Take(sheetsPerWorksheet).ToList();
                     for (int i = 0; i < pageSheets.Count; i++)
                     {
@@ -254,13 +259,16 @@ namespace PELTELIN.CADD.Reports
             {
                 ExcelWorksheet first = package.Workbook.Worksheets[tableDefinition.WorksheetName1] ?? package.Workbook.Worksheets[1];
                 int suffix = int.TryParse(tableDefinition.WorksheetNamingStartSuffix, out int start) ? start : 1;
+                // The copies are made from the template's worksheet before anything is written into it.
+                List<ExcelWorksheet> worksheets = new List<ExcelWorksheet> { first };
+                for (int page = 1; page * rowsPerWorksheet < rows.Count; page++)
+                {
+                    worksheets.Add(package.Workbook.Worksheets.Add(tableDefinition.WorksheetNamingName + (++suffix), first));
+                }
                 ExcelWorksheet worksheet = first;
                 for (int i = 0; i < rows.Count; i++)
                 {
-                    if (i > 0 && i % rowsPerWorksheet == 0)
-                    {
-                        worksheet = package.Workbook.Worksheets.Add(tableDefinition.WorksheetNamingName + (++suffix), first);
-                    }
+                    worksheet = worksheets[i / rowsPerWorksheet];
                     int row = startRow + i % rowsPerWorksheet;
                     for (int c = 0; c < tableDefinition.SummaryTableColumnDataList.Count; c++)
                     {

@@ -1,6 +1,6 @@
 // Part of the Autodesk host stand-in's program (acad.exe): the command line. Each line is a command, a space
 // is Enter (words after the command name answer its prompts), "(name args...)" calls a LISP function. Host
-// commands: NETLOAD <dll>, NEW [file], OPEN <file>, SAVE, SAVEAS <file>, CLOSE, QUIT, LINE, LAYER, LIST, and the
+// commands: NETLOAD <dll>, NEW [file], OPEN <file>, SAVE, SAVEAS <file>, CLOSE, QUIT, LINE, LAYER, LIST, ERASE, and the
 // corridor runner's ALIGNMENT, SURFACE, SUBASSEMBLY (CorridorRunner);
 // every other name runs the loaded plug-ins' command of that name in the active drawing; "(command "name" ...)"
 // runs a command with its answers. Text a command sends (Document.SendStringToExecute) runs after it. Tests drive the
@@ -139,7 +139,7 @@ namespace Acad
             // The drawing's command events (CommandWillStart, then CommandEnded, or CommandCancelled when it fails).
             var doc = ActiveDocument;
             bool known = commands.TryGetValue(name, out var entry) && !entry.IsLisp
-                         || new[] { "LINE", "LAYER", "LIST", "ALIGNMENT", "SURFACE", "SUBASSEMBLY" }.Contains(name.ToUpperInvariant());
+                         || new[] { "LINE", "LAYER", "LIST", "ERASE", "ALIGNMENT", "SURFACE", "SUBASSEMBLY" }.Contains(name.ToUpperInvariant());
             if (known) HostSession.CommandWillStart(doc, name);
             bool ended = false;
             try
@@ -149,6 +149,7 @@ namespace Acad
                     case "LINE": Line(); ended = true; return;
                     case "LAYER": Layer(); ended = true; return;
                     case "LIST": List(); ended = true; return;
+                    case "ERASE": HostEditCommands.Erase(Active()); ended = true; return;
                     case "ALIGNMENT": CorridorRunner.Alignment(Active()); ended = true; return;
                     case "SURFACE": CorridorRunner.Surface(Active()); ended = true; return;
                     case "SUBASSEMBLY": CorridorRunner.Run(Active()); ended = true; return;
@@ -317,11 +318,12 @@ namespace Acad
         {
             var doc = Active();
             var opt = new PromptKeywordOptions("Enter an option");
-            opt.Keywords.Add("New"); opt.Keywords.Add("Make"); opt.Keywords.Add("Set");
+            opt.Keywords.Add("New"); opt.Keywords.Add("Make"); opt.Keywords.Add("Set"); opt.Keywords.Add("Lock"); opt.Keywords.Add("Unlock");
             var k = doc.Editor.GetKeywords(opt);
             if (k.Status != PromptStatus.OK) return;
             var name = doc.Editor.GetString(new PromptStringOptions("Enter name of layer: ") { AllowSpaces = true });
             if (name.Status != PromptStatus.OK || name.StringResult.Length == 0) return;
+            if (k.StringResult == "Lock" || k.StringResult == "Unlock") { HostEditCommands.LockLayers(doc, name.StringResult, k.StringResult == "Lock"); return; }
             using (var tr = doc.Database.TransactionManager.StartTransaction())
             {
                 var lt = (LayerTable)tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead);

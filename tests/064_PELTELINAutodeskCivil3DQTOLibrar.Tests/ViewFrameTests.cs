@@ -157,13 +157,18 @@ namespace QTOLibrary.Tests
                 Assert.True(layers.Has("ViewFrame-VF-2"));
                 var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead);
                 var onSheet1 = ms.Cast<ObjectId>().Select(id => (Entity)tr.GetObject(id, OpenMode.ForRead)).Where(e => e.Layer == "ViewFrame-C-101").ToList();
-                // The boundary, the SR line's copy and the curb's copy exploded into its two segments (each with the pay item).
+                // The boundary, and of the copies (the curb exploded into its two segments, each with the pay item, and
+                // the SR line) those crossing or inside the boundary: the copies wholly off the sheet are erased.
                 Assert.Contains(onSheet1, e => e is Polyline p && p.Closed && p.NumberOfVertices == 4);
-                Assert.Equal(3, onSheet1.OfType<Line>().Count(l => l.GetXDataForApplication("AeccUiQTOEntityPayItemData") != null));
+                var copies = onSheet1.OfType<Line>().Where(l => l.GetXDataForApplication("AeccUiQTOEntityPayItemData") != null).ToList();
+                Assert.Equal(2, copies.Count);
+                Assert.DoesNotContain(copies, l => l.StartPoint.X >= 1500 && l.EndPoint.X >= 1500);
                 // Only the copies on the sheet's layer along the sheet's alignment are the sheet's pay items.
                 var sheet1Items = frames[0].payitemObjectIds.Cast<ObjectId>().Select(id => (Entity)tr.GetObject(id, OpenMode.ForRead)).ToList();
-                Assert.Equal(2, sheet1Items.Count);
-                Assert.All(sheet1Items, e => Assert.Equal("ViewFrame-C-101", e.Layer));
+                var item = Assert.Single(sheet1Items);
+                Assert.Equal("ViewFrame-C-101", item.Layer);
+                // The drawing's own objects, on the locked layers, stay.
+                Assert.Contains(ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)), o => o is Polyline p && !p.Closed && p.Layer == "0");
                 tr.Commit();
             }
         }

@@ -86,7 +86,8 @@ namespace QuantityTakeoffManagerCore.Tests
         [Fact]
         public void BySheet_TabulatesTheSelectedSheetsPayItemsIntoTheWorkbook()
         {
-            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }));
+            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
+                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
             string[] groups = null;
             using (var driver = new ModalDriver())
             {
@@ -128,9 +129,13 @@ namespace QuantityTakeoffManagerCore.Tests
                 Assert.Equal("Sheet2", worksheets[1].Name);
                 Assert.All(worksheets, w => Assert.Equal("TABULATION OF QUANTITIES", w.Cells["A1"].Text));
                 Assert.Equal(new[] { "C-101", "VF-2" }, worksheets.Select(w => w.Cells["D2"].Text).OrderBy(t => t).ToArray());
+                // A row a pay item (curb, then sod) on each worksheet; each sheet's quantities are those of the copies
+                // clipped to it: the sod lies on C-101, the curb on VF-2.
                 var first = worksheets.Single(w => w.Cells["D2"].Text == "C-101");
-                Assert.Equal(new[] { TakeoffDrawing.Sod, "PERFORMANCE TURF, SOD", "SY", "240" },
-                    new[] { "A3", "B3", "C3", "D3" }.Select(c => first.Cells[c].Text).ToArray());
+                var second = worksheets.Single(w => w.Cells["D2"].Text == "VF-2");
+                Assert.Equal(new[] { TakeoffDrawing.Curb, "CONCRETE CURB", "LF", "" }, new[] { "A3", "B3", "C3", "D3" }.Select(c => first.Cells[c].Text).ToArray());
+                Assert.Equal(new[] { TakeoffDrawing.Sod, "PERFORMANCE TURF, SOD", "SY", "240" }, new[] { "A4", "B4", "C4", "D4" }.Select(c => first.Cells[c].Text).ToArray());
+                Assert.Equal(new[] { "100", "" }, new[] { "D3", "D4" }.Select(c => second.Cells[c].Text).ToArray());
             }
         }
     }
