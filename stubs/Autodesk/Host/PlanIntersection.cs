@@ -21,6 +21,7 @@ namespace AutodeskHost
             {
                 case Line l: list.Add(new Straight { A = l.StartPoint, B = l.EndPoint }); break;
                 case Polyline p: foreach (var (a, b) in p.Segments()) list.Add(new Straight { A = a, B = b }); break;
+                case Polyline2d p2: for (int i = 0; i < (int)p2.EndParam; i++) list.Add(new Straight { A = p2.GetPointAtParameter(i), B = p2.GetPointAtParameter(i + 1) }); break;
                 case Arc a: list.Add(new Round { C = a.Center, R = a.Radius, From = a.StartParam, To = a.EndParam }); break;
                 case Circle c: list.Add(new Round { C = c.Center, R = c.Radius, Full = true }); break;
                 case Autodesk.Civil.DatabaseServices.Entity ce when ce.BaseCurve != null: list.AddRange(Pieces(ce.BaseCurve)); break;
