@@ -3,7 +3,6 @@ using System.Data;
 using Bentley.Interop.MicroStationDGN;
 using Bentley.MicroStation;
 using Bentley.MicroStation.Elements;
-using Bentley.MicroStation.Extensions.InformationModel;
 using Bentley.MicroStation.InteropServices;
 
 namespace App

@@ -102,7 +102,7 @@ namespace App
 
     internal void DeleteLink(Int64 elementID)
     {
-      Bentley.Interop.MicroStationDGN.Element element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
+      Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
       if (element == null) { return; }
 
       // The lock is cleared first so the XData can be deleted and the element rewritten.
@@ -116,7 +116,7 @@ namespace App
 
     internal void DeleteLinkAndGraphics(Int64 elementID, string secondaryIDs)
     {
-      Bentley.Interop.MicroStationDGN.Element element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
+      Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
       if (element == null) { return; }
 
       DeleteElement(element);
@@ -131,7 +131,7 @@ namespace App
         {
           Int64 temp = Int64.Parse(eleids[i]);
           if (temp <= 0) { continue; }
-          element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
+          element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
           if (element == null) { continue; }
           DeleteElement(element);
         }
@@ -156,7 +156,7 @@ namespace App
 
     internal void DeleteGraphics(Int64 elementID, string secondaryIDs)
     {
-      Bentley.Interop.MicroStationDGN.Element element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
+      Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
       DeleteElement(element);
 
       // An empty list returns early, because Split on "" gives one empty entry.
@@ -168,7 +168,7 @@ namespace App
         try
         {
           Int64 temp = Int64.Parse(eleids[i]);
-          element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
+          element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
           DeleteElement(element);
         }
         catch
@@ -181,6 +181,49 @@ namespace App
 
 
 
+
+
+    /// <summary>
+    /// Fits the open views to the range of the link's element and its secondary elements (the IDs that
+    /// are not numbers or not in the model are skipped), with a tenth of the size as margin each side.
+    /// </summary>
+    internal void FitView(Int64 elementID, string secondaryIDs)
+    {
+      List<Bentley.Interop.MicroStationDGN.Range3d> ranges = new List<Bentley.Interop.MicroStationDGN.Range3d>();
+      List<long> ids = new List<long> { elementID };
+      foreach (string id in secondaryIDs.Split(','))
+      {
+        if (long.TryParse(id, out long secondaryID) && secondaryID > 0) { ids.Add(secondaryID); }
+      }
+      foreach (long id in ids)
+      {
+        try
+        {
+          long elemID = id;
+          ranges.Add(AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elemID).Range);
+        }
+        catch
+        {
+        }
+      }
+      if (ranges.Count == 0) { return; }
+
+      double xmin = double.MaxValue, ymin = double.MaxValue, xmax = double.MinValue, ymax = double.MinValue;
+      foreach (Bentley.Interop.MicroStationDGN.Range3d range in ranges)
+      {
+        xmin = Math.Min(xmin, range.Low.X); ymin = Math.Min(ymin, range.Low.Y);
+        xmax = Math.Max(xmax, range.High.X); ymax = Math.Max(ymax, range.High.Y);
+      }
+      double marginX = (xmax - xmin) * 0.1, marginY = (ymax - ymin) * 0.1;
+
+      foreach (Bentley.Interop.MicroStationDGN.View view in AddInMain.ComApp.ActiveDesignFile.Views)
+      {
+        if (!view.IsOpen) { continue; }
+        view.Origin = new Bentley.Interop.MicroStationDGN.Point3d { X = xmin - marginX, Y = ymin - marginY };
+        view.Extents = new Bentley.Interop.MicroStationDGN.Point3d { X = xmax - xmin + 2 * marginX, Y = ymax - ymin + 2 * marginY };
+        view.Redraw();
+      }
+    }
 
 
     internal void ShowTransientBoundingRectangle(Int64 elementID, string secondaryIDs)
@@ -204,7 +247,7 @@ namespace App
       try
       {
         if (elementID <= 0) { return; }
-        Bentley.Interop.MicroStationDGN.Element element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
+        Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
         if (element == null) { return; }
 
         // Takes the native element pointer behind the COM element, which mdlCell_extract needs in
@@ -243,7 +286,7 @@ namespace App
     {
       Bentley.Interop.MicroStationDGN.MsdTransientFlags flags = Bentley.Interop.MicroStationDGN.MsdTransientFlags.msdTransientFlagsFullRangeDisplay;
       // Casting -1 to the view mask sets every bit, so the highlight shows in all views.
-      Bentley.Interop.MicroStationDGN.TransientElementContainer cont = AddInMain.ComApp.CreateTransientElementContainer1(elem, flags, unchecked((Bentley.Interop.MicroStationDGN.MsdViewMask)-1), Bentley.Interop.MicroStationDGN.MsdDrawingMode.msdDrawingModeHilite);
+      Bentley.Interop.MicroStationDGN.TransientElementContainer cont = AddInMain.ComApp.CreateTransientElementContainer1(elem, flags, unchecked((Bentley.Interop.MicroStationDGN.MsdViewMask)(-1)), Bentley.Interop.MicroStationDGN.MsdDrawingMode.msdDrawingModeHilite);
 
       if (transientContainers == null) { transientContainers = new List<Bentley.Interop.MicroStationDGN.TransientElementContainer>(); }
       transientContainers.Add(cont);
@@ -280,7 +323,7 @@ namespace App
     /// </summary>
     internal void ToggleLinkDataLocked(Int64 elementID, string secondaryIDs)
     {
-      Bentley.Interop.MicroStationDGN.Element element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
+      Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref elementID);
       if (element == null) { return; }
 
       LinkedFile linkedFile = Application.Data.GetLinkedFile(elementID);
@@ -298,7 +341,7 @@ namespace App
           {
             Int64 temp = Int64.Parse(eleids[i]);
             if (temp <= 0) { continue; }
-            element = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
+            element = (Bentley.Interop.MicroStationDGN.Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref temp);
             if (element == null) { continue; }
             element.IsLocked = linkedFile.Locked;
             element.Rewrite();
@@ -375,7 +418,7 @@ namespace App
         {
           try
           {
-            Bentley.Interop.MicroStationDGN.ApplicationElement appElem = elemEnum.Current.AsApplicationElement();
+            Bentley.Interop.MicroStationDGN.ApplicationElement appElem = ((Bentley.Interop.MicroStationDGN.Element)elemEnum.Current).AsApplicationElement();
             if (appElem == null) { continue; }
             if (appElem.ApplicationID != 12) { continue; }
             
@@ -437,7 +480,7 @@ namespace App
         {
           try
           {
-            LinkedFile linkedFile = GetLinkedFileFromElement(elemEnum.Current);
+            LinkedFile linkedFile = GetLinkedFileFromElement((Bentley.Interop.MicroStationDGN.Element)elemEnum.Current);
             if (linkedFile == null) { continue; }
 
             Application.Data.AddLinkedFile(linkedFile);

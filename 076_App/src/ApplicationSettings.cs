@@ -1,9 +1,7 @@
 using System.IO;
-using LDM;
 using Bentley.Interop.MicroStationDGN;
 using Bentley.MicroStation;
 using Bentley.MicroStation.Elements;
-using AdvancedDataTools;
 using Bentley.MicroStation.InteropServices;
 
 namespace App

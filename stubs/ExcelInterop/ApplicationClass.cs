@@ -13,7 +13,9 @@ namespace Microsoft.Office.Interop.Excel
 
         public Workbook ActiveWorkbook { get { return workbooks.Active; } }
 
-        public object Parent { get { return this; } }
+        public dynamic Parent { get { return this; } }
+        public bool DisplayAlerts { get; set; } = true;
+        public Application Application { get { return this; } }
 
         public int Hwnd { get { return 0; } }
 

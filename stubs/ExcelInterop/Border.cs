@@ -15,6 +15,9 @@ namespace Microsoft.Office.Interop.Excel
             this.edge = edge;
         }
 
+        /// <summary>The edge's weight (the stand-in draws every edge thin).</summary>
+        public object Weight { get { return XlBorderWeight.xlThin; } set { } }
+
         public object LineStyle
         {
             get { return null; }

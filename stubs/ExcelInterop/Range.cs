@@ -185,5 +185,71 @@ namespace Microsoft.Office.Interop.Excel
             sheet.Workbook.Write();
             return true;
         }
+
+        private int countKind;
+
+        /// <summary>The range's rows (their Count is the number of rows).</summary>
+        public Range Rows { get { return new Range(sheet, Row, Column, lastRow, lastColumn) { countKind = 1 }; } }
+
+        /// <summary>The range's columns (their Count is the number of columns).</summary>
+        public Range Columns { get { return new Range(sheet, Row, Column, lastRow, lastColumn) { countKind = 2 }; } }
+
+        public int Count
+        {
+            get
+            {
+                int rows = lastRow - Row + 1, columns = lastColumn - Column + 1;
+                return countKind == 1 ? rows : countKind == 2 ? columns : rows * columns;
+            }
+        }
+
+        /// <summary>The number format of the range's cells (setting it gives each cell that format).</summary>
+        public object NumberFormat
+        {
+            get { ICell cell = Cell(Row, Column, false); return cell == null ? "General" : cell.CellStyle.GetDataFormatString(); }
+            set
+            {
+                short format = sheet.Workbook.Book.CreateDataFormat().GetFormat(System.Convert.ToString(value));
+                for (int r = Row; r <= lastRow; r++)
+                    for (int c = Column; c <= lastColumn; c++)
+                    {
+                        ICell cell = Cell(r, c, true);
+                        ICellStyle style = sheet.Workbook.Book.CreateCellStyle();
+                        style.CloneStyleFrom(cell.CellStyle);
+                        style.DataFormat = format;
+                        cell.CellStyle = style;
+                    }
+                sheet.Workbook.Write();
+            }
+        }
+
+        /// <summary>The first column's width in characters of the default font.</summary>
+        public object ColumnWidth { get { return sheet.Sheet.GetColumnWidth(Column - 1) / 256.0; } }
+
+        /// <summary>The range's width in points (the columns' widths at 7 pixels a character, 0.75 point a pixel).</summary>
+        public object Width
+        {
+            get
+            {
+                double width = 0;
+                for (int c = Column; c <= lastColumn; c++) width += sheet.Sheet.GetColumnWidth(c - 1) / 256.0 * 7 * 0.75;
+                return width;
+            }
+        }
+
+        /// <summary>The merged block holding the range's first cell (the cell itself when it is in none).</summary>
+        public Range MergeArea
+        {
+            get
+            {
+                for (int i = 0; i < sheet.Sheet.NumMergedRegions; i++)
+                {
+                    NPOI.SS.Util.CellRangeAddress region = sheet.Sheet.GetMergedRegion(i);
+                    if (region.IsInRange(Row - 1, Column - 1))
+                        return new Range(sheet, region.FirstRow + 1, region.FirstColumn + 1, region.LastRow + 1, region.LastColumn + 1);
+                }
+                return new Range(sheet, Row, Column);
+            }
+        }
     }
 }

@@ -35,7 +35,7 @@ namespace Microsoft.Office.Interop.Excel
             return this[Index];
         }
 
-        public object Add(object Before, object After, object Count, object Type)
+        public object Add(object Before, object After, object Count = null, object Type = null)
         {
             string name = "Sheet" + (workbook.Book.NumberOfSheets + 1);
             for (int n = workbook.Book.NumberOfSheets + 1; workbook.Book.GetSheetIndex(name) >= 0; n++) name = "Sheet" + n;

@@ -15,7 +15,7 @@ namespace Microsoft.Office.Interop.Excel
         /// are the program's options).</summary>
         public Workbook Open(string Filename, object UpdateLinks, object ReadOnly, object Format, object Password,
             object WriteResPassword, object IgnoreReadOnlyRecommended, object Origin, object Delimiter, object Editable,
-            object Notify, object Converter, object AddToMru, object Local, object CorruptLoad)
+            object Notify, object Converter = null, object AddToMru = null, object Local = null, object CorruptLoad = null)
         {
             Workbook book = new Workbook(Filename, ReadOnly is bool && (bool)ReadOnly);
             open.Add(book);
@@ -26,6 +26,14 @@ namespace Microsoft.Office.Interop.Excel
         public void Close()
         {
             open.Clear();
+        }
+
+        /// <summary>A new workbook of one empty sheet, in no file until SaveAs.</summary>
+        public Workbook Add(object Template)
+        {
+            Workbook book = new Workbook();
+            open.Add(book);
+            return book;
         }
     }
 }

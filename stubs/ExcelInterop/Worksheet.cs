@@ -60,5 +60,32 @@ namespace Microsoft.Office.Interop.Excel
             Workbook.Book.SetSheetName(Workbook.Book.GetSheetIndex(copy), Sheet.SheetName + " (2)");
             Workbook.Write();
         }
+
+        /// <summary>The block from A1 to the last cell holding a row (at least A1).</summary>
+        public Range UsedRange
+        {
+            get
+            {
+                int rows = Sheet.PhysicalNumberOfRows == 0 ? 1 : Sheet.LastRowNum + 1, columns = 1;
+                for (int r = 0; r < rows; r++)
+                {
+                    IRow row = Sheet.GetRow(r);
+                    if (row != null) columns = System.Math.Max(columns, (int)row.LastCellNum);
+                }
+                return new Range(this, 1, 1, rows, columns);
+            }
+        }
+
+        /// <summary>The sheet's cells, indexed by A1 references (Range["A1", "C3"]).</summary>
+        public SheetRange Range { get { return new SheetRange(this); } }
+
+        public PageSetup PageSetup { get { return new PageSetup(this); } }
+
+        /// <summary>Removes the sheet from its workbook.</summary>
+        public void Delete()
+        {
+            Workbook.Book.RemoveSheetAt(Index);
+            Workbook.Write();
+        }
     }
 }

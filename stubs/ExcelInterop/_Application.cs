@@ -7,7 +7,9 @@ namespace Microsoft.Office.Interop.Excel
         bool Visible { get; set; }
         Workbooks Workbooks { get; }
         Workbook ActiveWorkbook { get; }
-        object Parent { get; }
+        dynamic Parent { get; }
+        bool DisplayAlerts { get; set; }
+        Application Application { get; }
         int Hwnd { get; }
         void Quit();
     }

@@ -7,5 +7,9 @@ namespace Microsoft.Office.Interop.Excel
         Sheets Worksheets { get; }
         string FullName { get; }
         void Save();
+        object ActiveSheet { get; }
+        void SaveAs(object Filename, object FileFormat, object Password, object WriteResPassword, object ReadOnlyRecommended,
+            object CreateBackup, XlSaveAsAccessMode AccessMode, object ConflictResolution, object AddToMru,
+            object TextCodepage, object TextVisualLayout, object Local);
     }
 }

@@ -8,5 +8,8 @@ namespace Microsoft.Office.Interop.Excel
         void Activate();
         void Copy(object Before, object After);
         Range get_Range(object Cell1, object Cell2);
+        Range UsedRange { get; }
+        SheetRange Range { get; }
+        void Delete();
     }
 }

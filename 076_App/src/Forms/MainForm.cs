@@ -1,4 +1,3 @@
-using BELTALOR.Extensions;
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -9,7 +8,6 @@ using System.Windows.Forms;
 using Bentley.Windowing;
 
 using App.Commands;
-using App.ConfigFiles;
 using App.LinkedFiles;
 
 using beltalor = BELTALOR.Helpers;
@@ -413,7 +411,7 @@ namespace App.Forms
 
                     var ap = AddInMain.ComApp.ActiveModelReference;
 
-                    var el = ap.GetElementByID(ref id);
+                    var el = (ustn.Element)ap.GetElementByID(ref id);
                     if (el.IsCellElement())
                     {
                         ustn.Point3d rowPoint = el.AsCellElement().Origin;
@@ -442,7 +440,7 @@ namespace App.Forms
                     long id = (long)rows[i].Cells["ID"].Value;
 
                     ustn.ModelReference mr = AddInMain.ComApp.ActiveModelReference;
-                    ustn.Element el = mr.GetElementByID(ref id);
+                    ustn.Element el = (ustn.Element)mr.GetElementByID(ref id);
 
                     if (el.IsCellElement())
                     {

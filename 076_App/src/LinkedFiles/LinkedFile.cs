@@ -1,7 +1,5 @@
 using System;
 using Bentley.Interop.MicroStationDGN;
-using BELTALOR.LDMSettings.LinkedFiles;
-using BELTALOR.Exceptions;
 
 namespace App.LinkedFiles {
     /// <summary>

@@ -6,5 +6,6 @@ namespace Bentley.MstnPlatformNET
     {
         Application = 0,
         Package = 1,
+        DgnDisplay = 2,
     }
 }

@@ -1004,7 +1004,7 @@ namespace BELTALOR.Helpers
         /// <param name="default_value">default value to return if node not found or error occurs.</param>
         /// <returns>double containing the attribute value.</returns>
         /// <remarks>None</remarks>
-        internal static double GetAttributeValueAsDouble(XmlDocument doc, string xpath, string attribute_name, double default_value)
+        internal static double GetAttributeValueAsDouble(XmlDocument doc, string xpath, string attribute_name, double default_value = 0.0)
         {
             double att_value = default_value;
             try

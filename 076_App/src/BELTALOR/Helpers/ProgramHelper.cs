@@ -201,7 +201,7 @@ namespace BELTALOR.Helpers
         /// Starts a new Excel instance for each call; the workbook is opened without adding it to
         /// the recent-files list.
         /// </summary>
-        public void Load(string filePath, bool readOnly, bool visible)
+        public void Load(string filePath, bool readOnly = false, bool visible = false)
         {
             excelApp = new Excel.Application();
             Workbook = excelApp.Workbooks.Open(filePath, Type.Missing, readOnly, Type.Missing, Type.Missing, Type.Missing, true, Type.Missing, Type.Missing, false, false);

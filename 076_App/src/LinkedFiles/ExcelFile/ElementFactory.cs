@@ -327,7 +327,7 @@ namespace App.LinkedFiles.ExcelFile
                     // Read before rebuilding, because CreateQtyTableElements clears
                     // SecondaryElementIDs on the same object.
                     string secondaryElementIDs = linkedFile.SecondaryElementIDs;
-                    Element found = AddInMain.ComApp.ActiveModelReference.GetElementByID(ref _id);
+                    Element found = (Element)AddInMain.ComApp.ActiveModelReference.GetElementByID(ref _id);
                     if (found == null)
                     {
                         return;
@@ -393,7 +393,7 @@ namespace App.LinkedFiles.ExcelFile
                 {
                     continue;
                 }
-                CellElement cell = enumerator.Current.AsCellElement();
+                CellElement cell = ((Element)enumerator.Current).AsCellElement();
                 if (cell.Description.ToLower().Contains("peltelin.ldm.sheet"))
                 {
                     result.Add(cell);
@@ -460,7 +460,7 @@ namespace App.LinkedFiles.ExcelFile
 
                     var text = CreateTextNode(currentX, currentY, cell);
                     if (text != null)
-                        elements.Add(text);
+                        elements.Add((Element)text);
 
                     // Despite the names, 'top' is the cell to the left in the same row and is used
                     // to extend horizontal lines, while 'left' is the cell above in the same
@@ -579,7 +579,7 @@ namespace App.LinkedFiles.ExcelFile
                 elements.Add(DrawLine(x, y, x + width, y, cell.TopLine));  // top line  
             var text = CreateTextNode(x, y, cell);
             if (text != null)
-                elements.Add(text);
+                elements.Add((Element)text);
 
             return elements.ToArray();
         }

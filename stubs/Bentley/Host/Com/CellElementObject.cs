@@ -12,10 +12,16 @@ namespace Bentley.Host.Com
         private System.Collections.Generic.List<_Element> components;
         private int current = -1;
 
+        /// <summary>The components of cells made from elements (the application's CreateCellElement1), by the cell's data.</summary>
+        internal static readonly System.Runtime.CompilerServices.ConditionalWeakTable<ElementData, System.Collections.Generic.List<_Element>> Made =
+            new System.Runtime.CompilerServices.ConditionalWeakTable<ElementData, System.Collections.Generic.List<_Element>>();
+
         private System.Collections.Generic.List<_Element> Components
         {
             get
             {
+                if (components == null && Made.TryGetValue(Data, out components))
+                    return components;
                 if (components == null)
                 {
                     string name;
@@ -74,6 +80,48 @@ namespace Bentley.Host.Com
         public void ReplaceCurrentElement(_Element NewElement)
         {
             Components[current] = NewElement;
+        }
+
+        /// <summary>The cell's origin in master units.</summary>
+        public Point3d Origin
+        {
+            get
+            {
+                double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+                return new Point3d { X = Data.Points[0].X / uor, Y = Data.Points[0].Y / uor, Z = Data.Points[0].Z / uor };
+            }
+        }
+
+        public string Description
+        {
+            get { string text; return Data.Values.TryGetValue("description", out text) ? text : string.Empty; }
+            set { Set("description", value ?? string.Empty); }
+        }
+
+        /// <summary>The cell's scale (the same in each direction).</summary>
+        public Point3d Scale
+        {
+            get { double s = Data.Values.ContainsKey("scale") ? Data.Number("scale") : 1; return new Point3d { X = s, Y = s, Z = s }; }
+        }
+
+        /// <summary>The cell's rotation in plan by its angle.</summary>
+        public Matrix3d Rotation
+        {
+            get
+            {
+                double a = Data.Number("angle") * System.Math.PI / 180, c = System.Math.Cos(a), s = System.Math.Sin(a);
+                return new Matrix3d { RowX = new Point3d { X = c, Y = -s }, RowY = new Point3d { X = s, Y = c }, RowZ = new Point3d { Z = 1 } };
+            }
+        }
+
+        /// <summary>Maps the cell's own points and those of the components it was made from.</summary>
+        internal override void MapPoints(System.Func<Bentley.GeometryNET.DPoint3d, Bentley.GeometryNET.DPoint3d> map)
+        {
+            base.MapPoints(map);
+            System.Collections.Generic.List<_Element> made;
+            if (Made.TryGetValue(Data, out made))
+                foreach (_Element component in made)
+                    ((ElementObject)component).MapPoints(map);
         }
 
         public int DrawToEnhancedMetafile(int Width, int Height, bool DrawBackGround)

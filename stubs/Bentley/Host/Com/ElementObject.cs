@@ -40,6 +40,7 @@ namespace Bentley.Host.Com
         /// <summary>The stand-in's element type name for a COM element type.</summary>
         internal static string TypeName(MsdElementType type)
         {
+            if (type == MsdElementType.msdElementTypeCellHeader) return "Cell";
             return type.ToString().Replace("msdElementType", string.Empty);
         }
 
@@ -103,6 +104,90 @@ namespace Bentley.Host.Com
             return (TextNodeElement)this;
         }
 
+        public CellElement AsCellElement()
+        {
+            return (CellElement)this;
+        }
+
+        /// <summary>The element as an application element (none of the stand-in's elements is one: null).</summary>
+        public ApplicationElement AsApplicationElement()
+        {
+            return this as ApplicationElement;
+        }
+
+        public void Move(Point3d Offset)
+        {
+            Move(ref Offset);
+        }
+
+        public void RotateAboutZ(Point3d Pivot, double Radians)
+        {
+            RotateAboutZ(ref Pivot, Radians);
+        }
+
+        private const string XDataPrefix = "xdata:";
+
+        /// <summary>The element's XData record of the application (its values kept as text), or null when it has none.</summary>
+        public XDatum[] GetXData(string ApplicationName)
+        {
+            string record;
+            if (!Data.Values.TryGetValue(XDataPrefix + ApplicationName, out record))
+                return null;
+            return System.Array.ConvertAll(record.Split('\u001e'), v => new XDatum { Type = MsdXDatumType.msdXDatumTypeString, Value = v });
+        }
+
+        public void SetXData(string ApplicationName, ref XDatum[] XData)
+        {
+            Set(XDataPrefix + ApplicationName, string.Join("\u001e", System.Array.ConvertAll(XData, d => System.Convert.ToString(d.Value, System.Globalization.CultureInfo.InvariantCulture))));
+        }
+
+        public void DeleteXData(string ApplicationName)
+        {
+            Data.Values.Remove(XDataPrefix + ApplicationName);
+            Pending.Remove(XDataPrefix + ApplicationName);
+        }
+
+        /// <summary>Moves the element's points (master units), and a cell's recorded range and components with them.</summary>
+        public void Move(ref Point3d Offset)
+        {
+            double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+            double dx = Offset.X * uor, dy = Offset.Y * uor, dz = Offset.Z * uor;
+            MapPoints(p => new Bentley.GeometryNET.DPoint3d(p.X + dx, p.Y + dy, p.Z + dz));
+        }
+
+        /// <summary>Turns the element's points about the pivot (master units) in plan.</summary>
+        public void RotateAboutZ(ref Point3d Pivot, double Radians)
+        {
+            double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+            double px = Pivot.X * uor, py = Pivot.Y * uor, c = System.Math.Cos(Radians), s = System.Math.Sin(Radians);
+            MapPoints(p => new Bentley.GeometryNET.DPoint3d(px + (p.X - px) * c - (p.Y - py) * s, py + (p.X - px) * s + (p.Y - py) * c, p.Z));
+            Set("angle", Data.Number("angle") + Radians * 180 / System.Math.PI);
+        }
+
+        /// <summary>Scales the element's points about the origin (master units).</summary>
+        public void ScaleAll(ref Point3d Origin, double ScaleX, double ScaleY, double ScaleZ)
+        {
+            double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
+            double ox = Origin.X * uor, oy = Origin.Y * uor, oz = Origin.Z * uor;
+            MapPoints(p => new Bentley.GeometryNET.DPoint3d(ox + (p.X - ox) * ScaleX, oy + (p.Y - oy) * ScaleY, oz + (p.Z - oz) * ScaleZ));
+            if (Data.Type == "Cell")
+                Set("scale", (Data.Values.ContainsKey("scale") ? Data.Number("scale") : 1) * ScaleX);
+        }
+
+        /// <summary>Maps the element's points (UORs), its recorded range's corners and its components' points.</summary>
+        internal virtual void MapPoints(System.Func<Bentley.GeometryNET.DPoint3d, Bentley.GeometryNET.DPoint3d> map)
+        {
+            for (int i = 0; i < Data.Points.Count; i++)
+                Data.Points[i] = map(Data.Points[i]);
+            string range;
+            if (Data.Values.TryGetValue("range", out range))
+            {
+                double[] r = System.Array.ConvertAll(range.Split(','), v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture));
+                Bentley.GeometryNET.DPoint3d low = map(new Bentley.GeometryNET.DPoint3d(r[0], r[1], 0)), high = map(new Bentley.GeometryNET.DPoint3d(r[2], r[3], 0));
+                Set("range", string.Join(",", System.Array.ConvertAll(new[] { System.Math.Min(low.X, high.X), System.Math.Min(low.Y, high.Y), System.Math.Max(low.X, high.X), System.Math.Max(low.Y, high.Y) }, v => v.ToString("R", System.Globalization.CultureInfo.InvariantCulture))));
+            }
+        }
+
         public long ID
         {
             get { return Data.Model == null ? 0 : Data.Id; }
@@ -114,7 +199,7 @@ namespace Bentley.Host.Com
         /// <summary>The element's kind (msdElementType + the stand-in's type name; 0 when it has no such kind).</summary>
         public MsdElementType Type
         {
-            get { MsdElementType type; return System.Enum.TryParse("msdElementType" + Data.Type, out type) ? type : 0; }
+            get { MsdElementType type; return Data.Type == "Cell" ? MsdElementType.msdElementTypeCellHeader : System.Enum.TryParse("msdElementType" + Data.Type, out type) ? type : 0; }
         }
 
         /// <summary>The model holding the element (null while it is in no model).</summary>

@@ -56,5 +56,26 @@ namespace Bentley.Host.Com
             get { string name; return element.Data.Values.TryGetValue("font", out name) && name.Length > 0 ? new FontObject(name, MsdFontType.msdFontTypeWindowsTrueType) : null; }
             set { element.Set("font", value?.Name ?? string.Empty); }
         }
+
+        /// <summary>Whether the element's text is bold, kept in its values ("bold").</summary>
+        public bool IsBold
+        {
+            get { return element.Data.Values.ContainsKey("bold"); }
+            set { if (value) element.Set("bold", "1"); else element.Data.Values.Remove("bold"); }
+        }
+
+        /// <summary>Whether the element's text is italic, kept in its values ("italic").</summary>
+        public bool IsItalic
+        {
+            get { return element.Data.Values.ContainsKey("italic"); }
+            set { if (value) element.Set("italic", "1"); else element.Data.Values.Remove("italic"); }
+        }
+
+        /// <summary>The element's longest line in characters (0: no limit), kept in its values ("linelength").</summary>
+        public int NodeLineLength
+        {
+            get { return (int)element.Data.Number("linelength"); }
+            set { element.Set("linelength", value); }
+        }
     }
 }

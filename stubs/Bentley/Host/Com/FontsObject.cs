@@ -9,6 +9,18 @@ namespace Bentley.Host.Com
 {
     internal sealed class FontsObject : Fonts
     {
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        public Font this[object Name]
+        {
+            get
+            {
+                Font font = Find(MsdFontType.msdFontTypeWindowsTrueType, Convert.ToString(Name));
+                if (font == null)
+                    throw new ArgumentException("Font " + Name + " not found");
+                return font;
+            }
+        }
+
         public Font Find(MsdFontType Type, string Name, object Source = null)
         {
             if (Type != MsdFontType.msdFontTypeWindowsTrueType || string.IsNullOrEmpty(Name))

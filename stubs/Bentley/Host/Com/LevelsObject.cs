@@ -21,6 +21,12 @@ namespace Bentley.Host.Com
             return level;
         }
 
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        public Level this[object NameOrCode]
+        {
+            get { return Item(System.Convert.ToString(NameOrCode)); }
+        }
+
         public Level Find(object NameOrCode, Level LevelAfter = null)
         {
             return NameOrCode == null ? null : Find(System.Convert.ToString(NameOrCode, System.Globalization.CultureInfo.InvariantCulture), LevelAfter);

@@ -31,7 +31,7 @@ namespace Bentley.Host.Com
 
         internal TextStyleObject Copy()
         {
-            return new TextStyleObject(Name, Height, Width) { NodeLineSpacing = NodeLineSpacing, Justification = Justification, NodeJustification = NodeJustification, Font = Font };
+            return new TextStyleObject(Name, Height, Width) { NodeLineSpacing = NodeLineSpacing, Justification = Justification, NodeJustification = NodeJustification, Font = Font, IsBold = IsBold, IsItalic = IsItalic, NodeLineLength = NodeLineLength };
         }
 
         public string Name { get; }
@@ -41,5 +41,8 @@ namespace Bentley.Host.Com
         public MsdTextJustification Justification { get; set; } = MsdTextJustification.msdTextJustificationLeftBottom;
         public MsdTextJustification NodeJustification { get; set; } = MsdTextJustification.msdTextJustificationLeftTop;
         public Font Font { get; set; }
+        public bool IsBold { get; set; }
+        public bool IsItalic { get; set; }
+        public int NodeLineLength { get; set; }
     }
 }

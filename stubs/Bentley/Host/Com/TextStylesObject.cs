@@ -21,6 +21,12 @@ namespace Bentley.Host.Com
             return style;
         }
 
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        public TextStyle this[object Name]
+        {
+            get { return Item(Convert.ToString(Name)); }
+        }
+
         public TextStyle Find(string Name)
         {
             return TextStyleObject.Of(design, Name);

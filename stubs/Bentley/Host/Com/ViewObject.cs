@@ -35,6 +35,12 @@ namespace Bentley.Host.Com
             set { State.Extents = new Bentley.GeometryNET.DPoint3d(value.X, value.Y, value.Z); }
         }
 
+        /// <summary>The view's rotation (the stand-in's views all look at the plan: none).</summary>
+        public Matrix3d Rotation
+        {
+            get { return new Matrix3d { RowX = new Point3d { X = 1 }, RowY = new Point3d { Y = 1 }, RowZ = new Point3d { Z = 1 } }; }
+        }
+
         public bool IsOpen
         {
             get { return State.On; }

@@ -29,5 +29,11 @@ namespace Bentley.Interop.MicroStationDGN
 		_Element CopyCurrentElement();
 		void ReplaceCurrentElement(_Element NewElement);
 		void Transform(ref Transform3d Transform3d);
+		Point3d Origin { get; }
+		string Description { get; set; }
+		Point3d Scale { get; }
+		Matrix3d Rotation { get; }
+		void Move(ref Point3d Offset);
+		void ScaleAll(ref Point3d Origin, double ScaleX, double ScaleY, double ScaleZ);
 	}
 }

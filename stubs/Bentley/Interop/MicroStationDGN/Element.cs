@@ -51,5 +51,10 @@ namespace Bentley.Interop.MicroStationDGN
 		long MdlElementDescrP(bool Rewrite = false);
 		TextElement AsTextElement();
 		TextNodeElement AsTextNodeElement();
+		CellElement AsCellElement();
+		ApplicationElement AsApplicationElement();
+		XDatum[] GetXData(string ApplicationName);
+		void SetXData(string ApplicationName, ref XDatum[] XData);
+		void DeleteXData(string ApplicationName);
 	}
 }

@@ -15,4 +15,6 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("DalvoLor")]
 [assembly: InternalsVisibleTo("Peltelin.TRNSport")]
 [assembly: InternalsVisibleTo("PELTELIN.ClearELS")]
+[assembly: InternalsVisibleTo("Peltelin.LDM")]
 [assembly: InternalsVisibleTo("SignsAdminCommon")]
+[assembly: InternalsVisibleTo("BrareLor")]

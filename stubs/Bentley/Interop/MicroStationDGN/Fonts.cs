@@ -6,5 +6,9 @@ namespace Bentley.Interop.MicroStationDGN
     {
         /// <summary>The font of that kind and name, or null when the host has none.</summary>
         Font Find(MsdFontType Type, string Name, object Source = null);
+
+        /// <summary>The TrueType font of that name; an ArgumentException when the host has none.</summary>
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        Font this[object Name] { get; }
     }
 }

@@ -12,6 +12,10 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>The level of this name; an ArgumentException when the file has none.</summary>
         Level Item(string NameOrCode);
 
+        /// <summary>The level of this name, as Item.</summary>
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        Level this[object NameOrCode] { get; }
+
         int Count { get; }
 
         /// <summary>Writes the level table to the file (the stand-in keeps levels as they change: nothing to write).</summary>

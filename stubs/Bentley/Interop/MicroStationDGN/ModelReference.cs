@@ -85,6 +85,18 @@ namespace Bentley.Interop.MicroStationDGN
             return (Element)Bentley.Host.Com.ElementObject.From(copy);
         }
 
+        /// <summary>Whether the model's design file is read-only on disk.</summary>
+        public bool IsReadOnly
+        {
+            get { return Data.Design.Path != null && System.IO.File.Exists(Data.Design.Path) && new System.IO.FileInfo(Data.Design.Path).IsReadOnly; }
+        }
+
+        /// <summary>The model's sheet definition (its annotation scale).</summary>
+        public SheetDefinition GetSheetDefinition()
+        {
+            return new SheetDefinition(Data.AnnotationScale);
+        }
+
         public _Element GetElementByID(ref long ElementId)
         {
             long id = ElementId;

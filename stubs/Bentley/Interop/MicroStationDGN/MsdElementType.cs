@@ -4,6 +4,7 @@ namespace Bentley.Interop.MicroStationDGN
 {
     public enum MsdElementType
     {
+        msdElementTypeCellHeader = 2,
         msdElementTypeLine = 3,
         msdElementTypeLineString = 4,
         msdElementTypeShape = 6,
@@ -26,6 +27,7 @@ namespace Bentley.Interop.MicroStationDGN
         msdElementTypeMultiLine = 36,
         msdElementTypeTag = 37,
         msdElementTypeTableEntry = 95,
+        msdElementTypeMicroStation = 66,
         msdElementTypeMeshHeader = 105,
     }
 }

@@ -12,5 +12,6 @@ namespace Bentley.Interop.MicroStationDGN
         msdTransientFlagsDisplayFirst = 8,
         msdTransientFlagsDisplayLast = 16,
         msdTransientFlagsDisplayOnlyForCurrentModel = 32,
+        msdTransientFlagsFullRangeDisplay = 64,
     }
 }

@@ -13,5 +13,7 @@ namespace Bentley.Interop.MicroStationDGN
         int MdlElementDescrP(bool Rewrite = false);
         /// <summary>The node's lines as text elements at the node's origin.</summary>
         ElementEnumerator GetSubElements();
+        void Move(Point3d Offset);
+        void RotateAboutZ(Point3d Pivot, double Radians);
     }
 }

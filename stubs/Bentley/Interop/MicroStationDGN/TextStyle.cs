@@ -15,5 +15,8 @@ namespace Bentley.Interop.MicroStationDGN
         MsdTextJustification NodeJustification { get; set; }
         /// <summary>The style's font (null: the host's default font).</summary>
         Font Font { get; set; }
+        bool IsBold { get; set; }
+        bool IsItalic { get; set; }
+        int NodeLineLength { get; set; }
     }
 }

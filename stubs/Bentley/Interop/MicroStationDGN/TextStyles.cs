@@ -8,5 +8,9 @@ namespace Bentley.Interop.MicroStationDGN
 
         /// <summary>The named style, or null.</summary>
         TextStyle Find(string Name);
+
+        /// <summary>The named style, as Item.</summary>
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
+        TextStyle this[object Name] { get; }
     }
 }

@@ -10,5 +10,6 @@ namespace Bentley.Interop.MicroStationDGN
         void Redraw();
         /// <summary>Whether the view window is open (on).</summary>
         bool IsOpen { get; set; }
+        Matrix3d Rotation { get; }
     }
 }
