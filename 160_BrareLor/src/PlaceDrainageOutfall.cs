@@ -4,6 +4,7 @@ using System.Windows.Forms;
 using Bentley.RalmeNo.GeometryModel.SDK;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.DgnPlatformNET;
+using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;

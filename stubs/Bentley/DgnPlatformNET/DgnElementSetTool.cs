@@ -58,7 +58,7 @@ namespace Bentley.DgnPlatformNET
             DynamicsStarted = true;
         }
 
-        protected void ExitTool()
+        protected virtual void ExitTool()
         {
             DynamicsStarted = false;
             if (HostRuntime.ActiveTool == this)

@@ -20,6 +20,12 @@ namespace Bentley.DgnPlatformNET
             paths = (list ?? string.Empty).Split(';').Select(p => p.Trim()).Where(p => p.Length > 0 && File.Exists(p)).ToList();
         }
 
+        /// <summary>The libraries of MS_DGNLIBLIST, as the older selector names them.</summary>
+        public DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector selector)
+            : this(DgnLibSelector.TextStyles)
+        {
+        }
+
         public IEnumerator<DgnFile> GetEnumerator()
         {
             return paths.Select(p => DgnFile.Create(DgnDocument.CreateForLocalFile(p), DgnFileOpenMode.ReadOnly).DgnFile).GetEnumerator();

@@ -87,6 +87,23 @@ namespace Bentley.DgnPlatformNET.DgnEC
             return true;
         }
 
+        /// <summary>A copy of the library (its item types and their properties) for another file, not yet written.</summary>
+        public ItemTypeLibrary CloneForFile(DgnFile targetFile)
+        {
+            ItemTypeLibrary clone = new ItemTypeLibrary(Name, targetFile);
+            foreach (ItemType itemType in itemTypes)
+            {
+                ItemType copy = clone.AddItemType(itemType.Name);
+                foreach (CustomProperty property in itemType)
+                {
+                    CustomProperty copied = copy.AddProperty(property.Name);
+                    copied.Type = property.Type;
+                    copied.DefaultValue = property.DefaultValue;
+                }
+            }
+            return clone;
+        }
+
         public void Dispose()
         {
         }

@@ -16,5 +16,12 @@ namespace Bentley.Interop.MicroStationDGN
         {
             get { return KeyName; }
         }
+
+        /// <summary>Latitude and longitude of a point in master units: the geographic engine's projection, not stood in
+        /// for here.</summary>
+        public GeoPoint3D LatLongFromMasterUnits(Point3d MasterUnits)
+        {
+            throw new System.NotSupportedException("The geographic engine (" + KeyName + " to latitude/longitude) is not stood in for");
+        }
     }
 }

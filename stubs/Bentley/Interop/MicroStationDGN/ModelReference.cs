@@ -106,6 +106,13 @@ namespace Bentley.Interop.MicroStationDGN
             return Bentley.Host.Com.ElementObject.From(element);
         }
 
+        /// <summary>The geographic coordinate system the model's design file was given (WriteGCS), or null.</summary>
+        public GeographicCoordinateSystem GetGCS(bool Primary = true)
+        {
+            string keyName;
+            return Data.Design.Properties.TryGetValue("GCS", out keyName) && !string.IsNullOrEmpty(keyName) ? new GeographicCoordinateSystem(keyName) : null;
+        }
+
         /// <summary>Gives the model's design file this geographic coordinate system (written to the file when it is saved).</summary>
         public void WriteGCS(GeographicCoordinateSystem GCS, bool PrimaryCoordSys, bool ReprojectData)
         {

@@ -1,6 +1,6 @@
 // Stand-in for the host's COM property reader (Bentley.Interop.MicroStationDGN.PropertyHandler). For a design file it
 // knows the access strings FileSize (bytes on disk), DesignRevisionCount, OriginalFileFormat, Levels, LevelsUsed and
-// Models (counts), all read from the stand-in's DesignData, and the file's further properties (set with setValue); for an element, Priority (its display priority).
+// Models (counts), all read from the stand-in's DesignData, and the file's further properties (set with setValue); for an element, Priority (its display priority) and the properties of its attached item types.
 using System.IO;
 using System.Linq;
 
@@ -26,6 +26,14 @@ namespace Bentley.Interop.MicroStationDGN
             Bentley.Host.Com.ElementObject element = target as Bentley.Host.Com.ElementObject;
             if (element != null)
             {
+                // A property of an item type attached to the element, kept as "<item type>.<property>".
+                string itemKey = System.Linq.Enumerable.FirstOrDefault(element.Data.Values.Keys,
+                    k => k.EndsWith("." + AccessString) && k.IndexOf('.') == k.Length - AccessString.Length - 1);
+                if (itemKey != null)
+                {
+                    selected = element.Data.Values[itemKey];
+                    return true;
+                }
                 // An element's display priority, kept in its "priority" value.
                 if (AccessString != "Priority")
                     return false;
@@ -86,6 +94,12 @@ namespace Bentley.Interop.MicroStationDGN
             selected = Value;
             if (file.Data.Path != null)
                 Bentley.Host.DesignFileFormat.Save(file.Data, file.Data.Path);
+        }
+
+        /// <summary>As setValue (the interop's by-reference form).</summary>
+        public void SetValue(ref object Value)
+        {
+            setValue(Value);
         }
 
         public object GetValue()
