@@ -5,6 +5,7 @@ using System.Globalization;
 using System.Linq;
 using Bentley.ECObjects.UI;
 using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Schema;
 
 namespace Bentley.RalmeNo.Formatting
     {

@@ -1,7 +1,7 @@
 using System;
 
 using Bentley.ECObjects.Instance;
-using Bentley.ECObjects.UI.ECPropertyPane;
+using static Bentley.ECObjects.UI.ECPropertyPane;
 
 namespace Bentley.RalmeNo.Formatting
 {

@@ -10,7 +10,7 @@ using System.ComponentModel;
 using Bentley.ECObjects.Persistence.Common;
 using System.Xml;
 using Bentley.RalmeNo.Objects.Data;
-using Bentley.ECObjects.ECObjectsException;
+using static Bentley.ECObjects.ECObjectsException;
 using Bentley.ECObjects.Bridge;
 
 using Bentley.RalmeNo.Objects;
@@ -209,7 +209,7 @@ namespace Bentley.RalmeNo.Formatting
         /// </summary>
         public IECType GetHeavyweight()
         {
-            ValueProviderAttribute attr = ValueProviderAttribute.GetValueProviderType(typeof(TEntry));
+            Type attr = ValueProviderAttribute.GetValueProviderType(typeof(TEntry));
             ModelLightweightSchema schema = (ModelLightweightSchema)this.RealClass.Schema;
             return schema.GetHeavyweightClass(this.RealClass.Name);
         }

@@ -1,5 +1,6 @@
 using Bentley.ECObjects.Lightweight;
-using Bentley.ECObjects.UI.ECPropertyPane;
+using Bentley.ECObjects.UI;
+using static Bentley.ECObjects.UI.ECPropertyPane;
 using Bentley.ECObjects.Instance;
 
 namespace Bentley.RalmeNo.Formatting

@@ -56,6 +56,16 @@ namespace Bentley.RalmeNo
             }
 
         /// <summary>
+        /// Runs method as ManagedCallBack does, with no cleanup delegate: valueOnException is returned when the method throws
+        /// and the exception is handled (the form the formatting library's values call).
+        /// </summary>
+        public T ManagedCallBack<T> (Func<T> method, T valueOnException, string message = "", [CallerMemberName] string memberName = "",
+            [CallerFilePath] string sourceFilePath = "", [CallerLineNumber] int sourceLineNumber = 0)
+            {
+            return ManagedCallBack<T> (method, null, valueOnException, message, memberName, sourceFilePath, sourceLineNumber);
+            }
+
+        /// <summary>
         /// Runs method as ManagedCallBack does, for a method with no result.
         /// </summary>
         public void ManagedVoidCallBack (VoidDelegate method, VoidDelegate cleanupDelegate = null, string message = "", [CallerMemberName] string memberName = "",

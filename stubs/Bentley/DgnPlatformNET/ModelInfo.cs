@@ -23,6 +23,12 @@ namespace Bentley.DgnPlatformNET
             get { return data.AnnotationScale; }
         }
 
+        /// <summary>The master unit (meters: the stand-in's master units).</summary>
+        public UnitDefinition GetMasterUnit()
+        {
+            return new UnitDefinition(2, 1, 1, "m");
+        }
+
         /// <summary>UORs in one master unit.</summary>
         public double UorPerMaster
         {

@@ -68,6 +68,32 @@ namespace Bentley.ECObjects
             return LocateSchema(schemaName, 0, 0, matchType, parentSchema, context);
         }
 
+        /// <summary>The converters registered for extended types, by the extended type's name.</summary>
+        public static class ExtendedTypeHelper
+        {
+            private static readonly Dictionary<string, System.Type> converters = new Dictionary<string, System.Type>();
+
+            public static void RegisterTypeConverter(string extendedTypeName, System.Type converterType)
+            {
+                lock (converters)
+                    converters[extendedTypeName] = converterType;
+            }
+
+            /// <summary>The converter registered for the extended type; null (or, when asked, an exception) when none is.</summary>
+            public static System.Type LocateTypeConverter(string extendedTypeName, bool throwIfMissing)
+            {
+                lock (converters)
+                {
+                    System.Type converterType;
+                    if (converters.TryGetValue(extendedTypeName, out converterType))
+                        return converterType;
+                }
+                if (throwIfMissing)
+                    throw new System.ArgumentException("No converter is registered for extended type " + extendedTypeName);
+                return null;
+            }
+        }
+
         private static readonly Dictionary<string, IECType> installedTypes = new Dictionary<string, IECType>();
 
         /// <summary>Registers a value type under its name for the schemas that name it.</summary>

@@ -75,6 +75,12 @@ namespace Bentley.ECObjects.Instance
             return Enumerable.Empty<IECPropertyValue>().GetEnumerator();
         }
 
+        /// <summary>The member of the struct value of that name; null when it has none.</summary>
+        public static IECPropertyValue GetPropertyValue(this IECStructValue structValue, string propertyName)
+        {
+            return structValue[propertyName];
+        }
+
         /// <summary>Removes every member of an array value.</summary>
         public static void Clear(this IECArrayValue array)
         {

@@ -9,6 +9,8 @@ namespace Bentley.ECObjects.Lightweight
     {
         ReadOnlyDelegate IsReadOnlyDelegate { get; set; }
         object GetNativeValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+        double GetDoubleValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+        string GetXmlStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
         void SetNativeValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, object value);
         void SetStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, string value);
         void SetXmlStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, string value);

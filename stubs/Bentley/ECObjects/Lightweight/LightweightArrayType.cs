@@ -85,6 +85,16 @@ namespace Bentley.ECObjects.Lightweight
             ElementType.SetNativeValue(instanceData, propertyData, arrayIndex, propVal, value);
         }
 
+        public double GetDoubleValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            return ElementType.GetDoubleValue(instanceData, propertyData, arrayIndex, propVal);
+        }
+
+        public string GetXmlStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            return ElementType.GetXmlStringValue(instanceData, propertyData, arrayIndex, propVal);
+        }
+
         public void SetStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, string value)
         {
             ElementType.SetStringValue(instanceData, propertyData, arrayIndex, propVal, value);

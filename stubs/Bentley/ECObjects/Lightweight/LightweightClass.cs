@@ -32,6 +32,9 @@ namespace Bentley.ECObjects.Lightweight
                 AddBaseClass(baseClass);
         }
 
+        /// <summary>True when no class may derive from this one.</summary>
+        public bool IsFinal { get; set; }
+
         /// <summary>An instance over the given object.</summary>
         public virtual IECInstance CreateInstance(object instanceData)
         {

@@ -20,6 +20,12 @@ namespace Bentley.ECObjects.Lightweight
         /// <summary>Asked whether a value may be written; null means always writable.</summary>
         public ReadOnlyDelegate IsReadOnlyDelegate { get; set; }
 
+        /// <summary>True when the null check says the value is null (never without a null check).</summary>
+        protected bool IsNull(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            return IsNullDelegate != null && IsNullDelegate(instanceData, propertyData, arrayIndex, propVal) == LWIsNullReturnValue.yes;
+        }
+
         /// <summary>A value of the property in that container, read and written through this type.</summary>
         public virtual IECPropertyValue CreateValue(IECProperty property, IECValueContainer container)
         {

@@ -7,7 +7,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Schema
 {
-    public partial class ECClass : Bentley.Collections.IExtendable
+    public partial class ECClass : ECCustomAttributeContainer, Bentley.Collections.IExtendable
     {
         private Bentley.Collections.OptimizedDictionary<object> extendedData;
 
@@ -177,7 +177,7 @@ namespace Bentley.ECObjects.Schema
             throw new ECObjectsException.UnsupportedOperation("array members of " + Name);
         }
 
-        public void Dump(System.IO.TextWriter output, string linePrefix)
+        public override void Dump(System.IO.TextWriter output, string linePrefix)
         {
             output.WriteLine(linePrefix + "Class " + Name);
             foreach (IECProperty property in Properties(true))

@@ -33,6 +33,11 @@ namespace Bentley.ECObjects.Schema
                 && (a.ClassDefinition.Schema == null || a.ClassDefinition.Schema.Name == schemaName));
         }
 
+        public IECInstance GetCustomAttributes(IECClass attributeClass)
+        {
+            return attributeClass == null ? null : GetCustomAttributes(attributeClass.Name);
+        }
+
         public IECInstance[] GetCustomAttributes()
         {
             return attributes.ToArray();

@@ -20,6 +20,9 @@ namespace Bentley.ECObjects.Schema
         /// <summary>The custom attribute of that class in that schema; null when none is set.</summary>
         IECInstance GetCustomAttributes(string schemaName, string attributeClassName);
 
+        /// <summary>The custom attribute of that class; null when none is set.</summary>
+        IECInstance GetCustomAttributes(IECClass attributeClass);
+
         /// <summary>Every custom attribute set on the property.</summary>
         IECInstance[] GetCustomAttributes();
     }

@@ -184,6 +184,7 @@ namespace Bentley.ECObjects.UI
         public static void SetExtendedTypeTypeConverter(IECInstance extendedType, Type converterType)
         {
             extendedType.GetPropertyValue("TypeConverter").StringValue = converterType.AssemblyQualifiedName;
+            ECObjects.ExtendedTypeHelper.RegisterTypeConverter(extendedType["Name"].StringValue, converterType);
         }
 
         /// <summary>Names the WinForms editor of an extended type (kept on its attribute).</summary>

@@ -1,0 +1,15 @@
+using System.ComponentModel;
+
+using Bentley.ECObjects.Instance;
+
+namespace Bentley.RalmeNo.Formatting
+    {
+    /// <summary>
+    /// A type descriptor context that knows the EC property value being converted (BaseECTypeConverter asks it first,
+    /// before the property descriptor).
+    /// </summary>
+    public interface IPropertyProviderTypeDescriptorContext : ITypeDescriptorContext
+        {
+        IECPropertyValue PropertValue { get; }
+        }
+    }

@@ -1,0 +1,18 @@
+// Stand-in for the host's point value kept in the value itself (Bentley.ECObjects.Instance.ECDPoint2dValue).
+using Bentley.ECObjects.Schema;
+
+namespace Bentley.ECObjects.Instance
+{
+    public class ECDPoint2dValue : ECPrimitiveValue
+    {
+        public ECDPoint2dValue(IECProperty property, IECValueContainer container, int arrayIndex)
+            : base(property, container, arrayIndex)
+        {
+        }
+
+        protected override object ToOwnType(object newValue)
+        {
+            return (Bentley.GeometryNET.DPoint2d)newValue;
+        }
+    }
+}
