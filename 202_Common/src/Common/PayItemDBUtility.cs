@@ -1,6 +1,5 @@
 using Bentley.DgnPlatformNET;
 using Common.AECObjects;
-using PlaceBlockGroup;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -8,7 +7,6 @@ using System.Linq;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using Properties = PlaceBlockGroup.Properties;
 
 namespace Common
 {
@@ -19,6 +17,11 @@ namespace Common
         /// </summary>
         public static List<Category> masterListOfCategories = new List<Category>();
         private static PayitemDatabase pid { get; set; }
+
+        /// <summary>
+        /// The AEC merge database the add-ins share (each add-in's own aecdb reads this one).
+        /// </summary>
+        public static AECMergeDatabase aecdb { get; set; }
 
         /// <summary>
         /// The AEC merge reference is loaded before categories are flattened.
@@ -248,7 +251,7 @@ namespace Common
         {
             try
             {
-                var payItem = Program.aecdb.payItems.FirstOrDefault(pitem => pitem.payItemID.ID == payitemnumber);
+                var payItem = aecdb.payItems.FirstOrDefault(pitem => pitem.payItemID.ID == payitemnumber);
                 if (payItem == null)
                 {
                     return "EA";
@@ -324,7 +327,7 @@ namespace Common
         }
 
         /// <summary>
-        /// Replaces the shared Program.aecdb with the file contents; throws on a missing or bad
+        /// Replaces the shared aecdb with the file contents; throws on a missing or bad
         /// file.
         /// </summary>
         private static void SetActiveAECMergeDb(string fullPath)
@@ -332,7 +335,7 @@ namespace Common
             using (TextReader reader = new StreamReader(fullPath))
             {
                 var serializer = new XmlSerializer(typeof(AECMergeDatabase));
-                Program.aecdb = (AECMergeDatabase)serializer.Deserialize(reader);
+                aecdb = (AECMergeDatabase)serializer.Deserialize(reader);
             }
         }
 

@@ -4,5 +4,8 @@ namespace Bentley.DgnPlatformNET
     public static class AccuSnap
     {
         public static bool SnapEnabled { get; set; }
+
+        /// <summary>Whether snapping also locates elements (kept only).</summary>
+        public static bool LocateEnabled { get; set; }
     }
 }

@@ -43,6 +43,28 @@ namespace Bentley.DgnPlatformNET
         {
         }
 
+        /// <summary>The prompt the tool shows (the stand-in prints nothing for it).</summary>
+        protected virtual string GetToolName()
+        {
+            return GetType().Name;
+        }
+
+        /// <summary>Whether the tool changes the located elements in place (true) or works on copies.</summary>
+        protected virtual bool IsModifyOriginal()
+        {
+            return true;
+        }
+
+        protected virtual bool WantDynamics()
+        {
+            return false;
+        }
+
+        /// <summary>Starts element picking for the following data points (the stand-in locates on every data point).</summary>
+        protected void BeginPickElements()
+        {
+        }
+
         protected virtual bool OnResetButton(DgnButtonEvent ev)
         {
             OnRestartTool();

@@ -14,6 +14,12 @@ namespace Bentley.GeometryNET
             X = x; Y = y; Z = z;
         }
 
+        /// <summary>The angle of the vector's projection on the XY plane, from the X axis, counter-clockwise.</summary>
+        public Angle AngleXY
+        {
+            get { return Angle.FromRadians(Math.Atan2(Y, X)); }
+        }
+
         public double Magnitude
         {
             get { return Math.Sqrt(X * X + Y * Y + Z * Z); }

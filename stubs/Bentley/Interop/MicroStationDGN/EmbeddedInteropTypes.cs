@@ -18,3 +18,7 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Peltelin.LDM")]
 [assembly: InternalsVisibleTo("SignsAdminCommon")]
 [assembly: InternalsVisibleTo("BrareLor")]
+[assembly: InternalsVisibleTo("Common")]
+[assembly: InternalsVisibleTo("Signals")]
+[assembly: InternalsVisibleTo("PavementMarkingTool")]
+[assembly: InternalsVisibleTo("PlaceCellGroupORD")]
