@@ -375,7 +375,7 @@ namespace CADDtoGISLevels
                         ElementEnumerator enelm = cell.GetSubElements();
                         while (enelm.MoveNext())
                         {
-                            Element e = enelm.Current;
+                            Element e = (Element)enelm.Current;
                             if (e.IsGraphical &&
                                 e.Level != null &&
                                 e.Level.get_IsEffectivelyDisplayedInView(view) &&
@@ -480,7 +480,7 @@ namespace CADDtoGISLevels
 
                 while (enum2.MoveNext())
                 {
-                    Bentley.Interop.MicroStationDGN.Element elm = enum2.Current;
+                    Bentley.Interop.MicroStationDGN.Element elm = (Bentley.Interop.MicroStationDGN.Element)enum2.Current;
 
                     elements.Add(elm);
                 }

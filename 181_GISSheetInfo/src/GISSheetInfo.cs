@@ -174,7 +174,7 @@ namespace GISSheetInfo
             {
                 if (eeCells.Current.IsCellElement())
                 {
-                    Element currentCell = eeCells.Current;
+                    Element currentCell = (Element)eeCells.Current;
                     PropertyHandler propHander = app.CreatePropertyHandler(currentCell);
                     if (propHander.SelectByAccessString("SheetTitle_Top"))
                     {

@@ -1,7 +1,8 @@
-// Stand-in for the host's document (Bentley.DgnPlatformNET.DgnDocument): the path of a local design file.
+// Stand-in for the host's document (Bentley.DgnPlatformNET.DgnDocument): the path of a local design file (disposing it
+// lets go of nothing more).
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnDocument
+    public class DgnDocument : System.IDisposable
     {
         private DgnDocument(string fileName)
         {
@@ -13,6 +14,10 @@ namespace Bentley.DgnPlatformNET
         public static DgnDocument CreateForLocalFile(string fileName)
         {
             return new DgnDocument(fileName);
+        }
+
+        public void Dispose()
+        {
         }
     }
 }

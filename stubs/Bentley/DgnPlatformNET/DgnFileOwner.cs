@@ -1,8 +1,8 @@
 // Stand-in for the host's owning handle of a design file (Bentley.DgnPlatformNET.DgnFileOwner), as DgnFile.Create
-// returns it.
+// returns it; disposing it releases the file.
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnFileOwner
+    public class DgnFileOwner : System.IDisposable
     {
         internal DgnFileOwner(DgnFile file)
         {
@@ -10,5 +10,10 @@ namespace Bentley.DgnPlatformNET
         }
 
         public DgnFile DgnFile { get; }
+
+        public void Dispose()
+        {
+            DgnFile.Release();
+        }
     }
 }

@@ -17,9 +17,21 @@ namespace Bentley.DgnPlatformNET
             return new ModelInfo(Data);
         }
 
+        /// <summary>The model's name.</summary>
+        public string ModelName
+        {
+            get { return Data.Name; }
+        }
+
         public DgnModelType ModelType
         {
             get { DgnModelType type; return System.Enum.TryParse(Data.Type, true, out type) ? type : DgnModelType.Normal; }
+        }
+
+        /// <summary>The model's design file.</summary>
+        public DgnFile GetDgnFile()
+        {
+            return new DgnFile(Data.Design);
         }
 
         public FileLevelCache GetFileLevelCache()

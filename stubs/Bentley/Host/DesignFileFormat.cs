@@ -36,7 +36,7 @@ namespace Bentley.Host
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0", "celltype", model.CellType));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0", "celltype", model.CellType, "sheetname", model.SheetName));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -96,6 +96,7 @@ namespace Bentley.Host
                         if (f.ContainsKey("is3d")) model.Is3D = f["is3d"] == "1";
                         if (f.ContainsKey("cell")) model.CanBePlacedAsCell = f["cell"] == "1";
                         if (f.ContainsKey("celltype")) model.CellType = f["celltype"];
+                        if (f.ContainsKey("sheetname") && f["sheetname"].Length > 0) model.SheetName = f["sheetname"];
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

@@ -18,6 +18,8 @@ namespace Bentley.Host
         public double UorPerMaster { get; set; } = 10000;
         /// <summary>The factor annotation (text, cells) is enlarged by in this model.</summary>
         public double AnnotationScale { get; set; } = 1;
+        /// <summary>A sheet model's sheet name (null: none set).</summary>
+        public string SheetName { get; set; }
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();
 

@@ -1,34 +1,53 @@
 // Stand-in for the host's COM reference attachment (Bentley.Interop.MicroStationDGN.Attachment): a view of one
-// AttachmentData; its levels are the attached file's; display settings are kept in its Settings.
+// AttachmentData; its levels are the attached file's; display settings are kept in its Settings. As the host's
+// attachment, it is also the model reference of the attached model (its elements are scanned through it).
 using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class AttachmentObject : Attachment
+    internal sealed class AttachmentObject : ModelReference, Attachment
     {
-        internal AttachmentObject(AttachmentData data)
+        internal AttachmentObject(AttachmentData data) : base(AttachedModel(data))
         {
             Data = data;
         }
 
-        internal AttachmentData Data { get; }
+        internal new AttachmentData Data { get; }
+
+        /// <summary>The attached model: the named one, else the file's first; null when the file or model is missing.</summary>
+        private static ModelData AttachedModel(AttachmentData data)
+        {
+            if (data.Design == null)
+                return null;
+            return string.IsNullOrEmpty(data.ModelName) ? System.Linq.Enumerable.FirstOrDefault(data.Design.Models) : data.Design.FindModel(data.ModelName);
+        }
+
+        public bool IsMissingFile
+        {
+            get { return Data.Design == null; }
+        }
+
+        public bool IsMissingModel
+        {
+            get { return AttachedModel(Data) == null; }
+        }
 
         public string LogicalName
         {
             get { return Data.LogicalName; }
         }
 
-        public string Description
+        public new string Description
         {
             get { return Data.Description; }
         }
 
-        public DesignFile DesignFile
+        public new DesignFile DesignFile
         {
             get { return new DesignFile(Data.Design, true); }
         }
 
-        public Levels Levels
+        public new Levels Levels
         {
             get { return new LevelsObject(Data.Design); }
         }
@@ -94,7 +113,7 @@ namespace Bentley.Host.Com
         public bool UsesLights { get { return Get("UsesLights", false); } set { Set("UsesLights", value); } }
         public bool Plot3d { get { return Get("Plot3d", false); } set { Set("Plot3d", value); } }
 
-        public GeographicCoordinateSystem GetGCS(bool Reproject)
+        public new GeographicCoordinateSystem GetGCS(bool Reproject)
         {
             string keyName;
             return Data.Design != null && Data.Design.Properties.TryGetValue("GCS", out keyName) ? new GeographicCoordinateSystem(keyName) : null;

@@ -27,6 +27,12 @@ namespace Bentley.Host.Com
             get { return string.Empty; }
         }
 
+        public bool Plot
+        {
+            get { return LevelDefinition.Of(Data).Plot; }
+            set { LevelDefinition.Of(Data).Plot = value; }
+        }
+
         public bool get_IsDisplayedInView(View View)
         {
             return LevelDisplay.IsDisplayed(Data, View.Index);

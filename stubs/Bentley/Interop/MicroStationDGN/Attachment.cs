@@ -5,6 +5,10 @@ namespace Bentley.Interop.MicroStationDGN
     public interface Attachment
     {
         string LogicalName { get; }
+        /// <summary>The attached model's name (as the model reference the host's attachment also is).</summary>
+        string Name { get; set; }
+        bool IsMissingFile { get; }
+        bool IsMissingModel { get; }
         string Description { get; }
         DesignFile DesignFile { get; }
         Levels Levels { get; }

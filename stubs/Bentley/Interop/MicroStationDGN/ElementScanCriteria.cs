@@ -27,6 +27,13 @@ namespace Bentley.Interop.MicroStationDGN
             return levels == null || levels.Contains(level);
         }
 
+        /// <summary>Back to accepting every type and level.</summary>
+        public void Reset()
+        {
+            types = null;
+            levels = null;
+        }
+
         public void ExcludeAllTypes()
         {
             types = new HashSet<string>();

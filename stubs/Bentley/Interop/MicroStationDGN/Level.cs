@@ -7,6 +7,9 @@ namespace Bentley.Interop.MicroStationDGN
 
         string Description { get; }
 
+        /// <summary>Whether the level's elements plot.</summary>
+        bool Plot { get; set; }
+
         /// <summary>Whether the level shows in the view (the COM property IsDisplayedInView, by view).</summary>
         bool get_IsDisplayedInView(View View);
 

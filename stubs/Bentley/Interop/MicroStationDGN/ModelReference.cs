@@ -23,6 +23,12 @@ namespace Bentley.Interop.MicroStationDGN
             return (global::MicroStationDGN.Element)Bentley.Host.Com.ElementObject.From(last);
         }
 
+        /// <summary>The model's design file.</summary>
+        public DesignFile DesignFile
+        {
+            get { return new DesignFile(Data.Design, Data.Design != HostRuntime.ActiveDesign); }
+        }
+
         /// <summary>The levels of the model's design file.</summary>
         public Levels Levels
         {
@@ -94,7 +100,7 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>The model's sheet definition (its annotation scale).</summary>
         public SheetDefinition GetSheetDefinition()
         {
-            return new SheetDefinition(Data.AnnotationScale);
+            return new SheetDefinition(Data.AnnotationScale) { SheetName = Data.SheetName ?? Data.Name };
         }
 
         public _Element GetElementByID(ref long ElementId)

@@ -6,5 +6,6 @@ namespace Bentley.Interop.MicroStationDGN
     {
         Primary = 0,
         Construction = 2,
+        msdElementClassConstruction = 2,
     }
 }

@@ -1,10 +1,11 @@
 // Stand-in for the host's COM element type enumeration (Bentley.Interop.MicroStationDGN.MsdElementType): the kinds the
-// parts name, with the host's type numbers.
+// parts name, with the host's type numbers (CellHeader also under its short name).
 namespace Bentley.Interop.MicroStationDGN
 {
     public enum MsdElementType
     {
         msdElementTypeCellHeader = 2,
+        CellHeader = 2,
         msdElementTypeLine = 3,
         msdElementTypeLineString = 4,
         msdElementTypeShape = 6,

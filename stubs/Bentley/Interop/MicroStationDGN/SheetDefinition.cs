@@ -1,5 +1,5 @@
 // Stand-in for the host's COM sheet definition (Bentley.Interop.MicroStationDGN.SheetDefinition): a model's annotation
-// scale (the model's "AnnotationScale" property, 1 when unset).
+// scale (the model's "AnnotationScale" property, 1 when unset) and its sheet name.
 namespace Bentley.Interop.MicroStationDGN
 {
     public class SheetDefinition
@@ -10,5 +10,8 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         public double AnnotationScaleFactor { get; set; }
+
+        /// <summary>The sheet's name (its number on a sheet index): the model's sheet name, else the model's name.</summary>
+        public string SheetName { get; set; }
     }
 }

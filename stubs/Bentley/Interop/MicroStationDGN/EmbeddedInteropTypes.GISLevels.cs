@@ -1,0 +1,6 @@
+// The parts that use the host's COM element interfaces kept internal to the stand-in without declaring them (181's
+// GISSheetInfo, 039's CADDtoGISLevels) see them, as EmbeddedInteropTypes.cs lets the declaring parts.
+using System.Runtime.CompilerServices;
+
+[assembly: InternalsVisibleTo("GISSheetInfo")]
+[assembly: InternalsVisibleTo("CADDtoGISLevels")]
