@@ -8,13 +8,6 @@ namespace Bentley.RalmeNo.Data
     }
 }
 
-namespace Bentley.RalmeNo.Graphics.Engine
-{
-    internal static class NamespaceHolder
-    {
-    }
-}
-
 namespace Bentley.RalmeNo.ModelInterface
 {
     internal static class NamespaceHolder

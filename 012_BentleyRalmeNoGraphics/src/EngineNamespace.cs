@@ -1,0 +1,8 @@
+// The graphics engine namespace (Bentley.RalmeNo.Graphics.Engine), which 017_BentleyRalmeNoObjects imports and no part
+// declares: only the namespace is held here, in the graphics assembly's own namespace tree.
+namespace Bentley.RalmeNo.Graphics.Engine
+{
+    internal static class NamespaceHolder
+    {
+    }
+}
