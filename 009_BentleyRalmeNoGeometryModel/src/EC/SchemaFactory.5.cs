@@ -18,7 +18,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
   /// cardinalities, then per-end constraints for mandatory ends, dependencies, change propagation,
   /// ordering, same-model, same-element or same-file scope, and cross-model references.
   /// </summary>
-  public class SchemaFactory : CivilSchemaBuilder
+  public partial class SchemaFactory : CivilSchemaBuilder
     {
 
     /// <summary>
