@@ -13,17 +13,11 @@ namespace Bentley.DgnPlatformNET
     {
         private readonly List<string> paths;
 
-        public DgnLibIterator(DgnLibSelector selector)
+        public DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector selector)
         {
             string list;
             HostRuntime.Variables.TryGetValue("MS_DGNLIBLIST", out list);
             paths = (list ?? string.Empty).Split(';').Select(p => p.Trim()).Where(p => p.Length > 0 && File.Exists(p)).ToList();
-        }
-
-        /// <summary>The libraries of MS_DGNLIBLIST, as the older selector names them.</summary>
-        public DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector selector)
-            : this(DgnLibSelector.TextStyles)
-        {
         }
 
         public IEnumerator<DgnFile> GetEnumerator()

@@ -1,9 +1,12 @@
-// Stand-in for the host's DGN library selector under the platform namespace (Bentley.MstnPlatformNET.DgnLibSelector), as
-// 160 names it: which DGN libraries an iterator walks (the stand-in's iterator walks MS_DGNLIBLIST for each).
+// Stand-in for the host's DGN library kinds (Bentley.MstnPlatformNET.DgnLibSelector) the parts iterate with
+// DgnLibIterator: 160 and 202 name the type under this namespace, 190 names it with both platform namespaces imported.
+// The stand-in's iterator walks MS_DGNLIBLIST for each kind.
 namespace Bentley.MstnPlatformNET
 {
     public enum DgnLibSelector
     {
+        TextStyles,
+        DimStyles,
         Open,
     }
 }
