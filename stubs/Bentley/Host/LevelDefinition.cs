@@ -1,5 +1,5 @@
 // Stand-in for a level's definition in a design file (by-level colour, line style, weight, code, description, plot,
-// overrides), kept beside the stand-in's LevelData.
+// overrides, display and freeze), kept beside the stand-in's LevelData.
 using System.Runtime.CompilerServices;
 
 namespace Bentley.Host
@@ -20,6 +20,9 @@ namespace Bentley.Host
         public uint Weight { get; set; }
         public string Description { get; set; } = string.Empty;
         public bool Plot { get; set; } = true;
+        /// <summary>The level's own display (off hides it everywhere) and freeze.</summary>
+        public bool Displayed { get; set; } = true;
+        public bool Frozen { get; set; }
         public bool OverrideColorOn { get; set; }
         public bool OverrideLineStyleOn { get; set; }
         public bool OverrideWeightOn { get; set; }

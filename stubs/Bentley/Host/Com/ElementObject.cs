@@ -193,6 +193,16 @@ namespace Bentley.Host.Com
             get { return Data.Model == null ? 0 : Data.Id; }
         }
 
+        /// <summary>Whether the element's model is attached to a model of the active file.</summary>
+        public bool IsFromAttachment
+        {
+            get
+            {
+                return Data.Model != null && HostRuntime.ActiveDesign != null && System.Linq.Enumerable.Any(HostRuntime.ActiveDesign.Models,
+                    m => System.Linq.Enumerable.Any(AttachmentData.Of(m), a => a.Design == Data.Model.Design));
+            }
+        }
+
         /// <summary>Whether the element is drawn highlighted (held on this object).</summary>
         public bool IsHighlighted { get; set; }
 

@@ -27,6 +27,28 @@ namespace Bentley.Host.Com
             get { return string.Empty; }
         }
 
+        public int ID
+        {
+            get { return Data.Id; }
+        }
+
+        public bool IsInUseWithinModel(ModelReference Model)
+        {
+            return Model.Data != null && System.Linq.Enumerable.Any(Model.Data.Elements, e => string.Equals(e.Level, Data.Name, System.StringComparison.OrdinalIgnoreCase));
+        }
+
+        public bool IsDisplayed
+        {
+            get { return LevelDefinition.Of(Data).Displayed; }
+            set { LevelDefinition.Of(Data).Displayed = value; }
+        }
+
+        public bool IsFrozen
+        {
+            get { return LevelDefinition.Of(Data).Frozen; }
+            set { LevelDefinition.Of(Data).Frozen = value; }
+        }
+
         public bool Plot
         {
             get { return LevelDefinition.Of(Data).Plot; }
@@ -52,10 +74,10 @@ namespace Bentley.Host.Com
             }
         }
 
-        /// <summary>The stand-in has no display setting beyond the level's own per-view display.</summary>
+        /// <summary>Shown in the view, displayed and not frozen.</summary>
         public bool get_IsEffectivelyDisplayedInView(View View)
         {
-            return get_IsDisplayedInView(View);
+            return get_IsDisplayedInView(View) && IsDisplayed && !IsFrozen;
         }
     }
 }

@@ -9,6 +9,8 @@ namespace Bentley.Interop.MicroStationDGN
         string Name { get; set; }
         bool IsMissingFile { get; }
         bool IsMissingModel { get; }
+        /// <summary>The attached model's elements the criteria accept.</summary>
+        ElementEnumerator Scan(ElementScanCriteria ScanCriteria = null);
         string Description { get; }
         DesignFile DesignFile { get; }
         Levels Levels { get; }

@@ -48,6 +48,12 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Keyin(string.Format(System.Globalization.CultureInfo.InvariantCulture, "point absolute {0:R},{1:R},{2:R}", Point.X, Point.Y, Point.Z));
         }
 
+        /// <summary>A data point (master units) passed by reference, as the host's interop declares it.</summary>
+        public void SendDataPoint(ref Point3d Point, int View = 1)
+        {
+            SendDataPoint(Point, View);
+        }
+
         /// <summary>A data point in a view (the stand-in has one drawing space, so the view is not used).</summary>
         public void SendDataPoint(Point3d Point, View View)
         {

@@ -41,6 +41,8 @@ namespace Bentley.Interop.MicroStationDGN
 
 		/// <summary>The element's id in its model (0 while it is in none).</summary>
 		long ID { get; }
+		/// <summary>Whether the element was read through a reference attachment of the active file.</summary>
+		bool IsFromAttachment { get; }
 		bool IsHighlighted { get; set; }
 		MsdElementType Type { get; }
 		ModelReference ModelReference { get; }

@@ -5,7 +5,17 @@ namespace Bentley.Interop.MicroStationDGN
     {
         string Name { get; }
 
+        /// <summary>The level's number in its file.</summary>
+        int ID { get; }
+
         string Description { get; }
+
+        /// <summary>Whether an element of the model is on the level.</summary>
+        bool IsInUseWithinModel(ModelReference Model);
+
+        /// <summary>The level's own display (off hides it in every view) and freeze.</summary>
+        bool IsDisplayed { get; set; }
+        bool IsFrozen { get; set; }
 
         /// <summary>Whether the level's elements plot.</summary>
         bool Plot { get; set; }
