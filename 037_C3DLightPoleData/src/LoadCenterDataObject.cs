@@ -22,6 +22,8 @@ namespace C3DLightPoleData
         public double latitude { get; set; }
         public double longitude { get; set; }
         public string payItemNumber { get; set; }
+        /// <summary>The Bentley pole manager's (204) element id.</summary>
+        public long elementId { get; set; }
 
 
         /// <summary>

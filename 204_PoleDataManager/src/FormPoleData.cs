@@ -1,4 +1,4 @@
-using LightPoleData;
+using C3DLightPoleData;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

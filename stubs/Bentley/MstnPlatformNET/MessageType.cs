@@ -7,5 +7,7 @@ namespace Bentley.MstnPlatformNET
         Warning,
         Error,
         Debug,
+        /// <summary>An information message (the older name 204 uses), shown as Info.</summary>
+        Information = Info,
     }
 }

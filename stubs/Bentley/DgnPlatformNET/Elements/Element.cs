@@ -105,7 +105,9 @@ namespace Bentley.DgnPlatformNET.Elements
 
         internal static Element FromData(ElementData data)
         {
-            Type type = typeof(Element).Assembly.GetType(typeof(Element).Namespace + "." + data.Type + "Element");
+            // a cell (kind "Cell") is the host's cell header element
+            string kind = data.Type == "Cell" ? "CellHeader" : data.Type;
+            Type type = typeof(Element).Assembly.GetType(typeof(Element).Namespace + "." + kind + "Element");
             if (type == null || !typeof(Element).IsAssignableFrom(type))
                 return new Element(data);
             return (Element)Activator.CreateInstance(type, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, new object[] { data }, null);

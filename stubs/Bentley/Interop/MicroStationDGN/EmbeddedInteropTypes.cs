@@ -22,3 +22,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("Signals")]
 [assembly: InternalsVisibleTo("PavementMarkingTool")]
 [assembly: InternalsVisibleTo("PlaceCellGroupORD")]
+[assembly: InternalsVisibleTo("PoleDataManager")]

@@ -31,6 +31,7 @@ namespace Bentley.Interop.MicroStationDGN
                     k => k.EndsWith("." + AccessString) && k.IndexOf('.') == k.Length - AccessString.Length - 1);
                 if (itemKey != null)
                 {
+                    selectedName = itemKey;
                     selected = element.Data.Values[itemKey];
                     return true;
                 }
@@ -81,6 +82,13 @@ namespace Bentley.Interop.MicroStationDGN
         public void setValue(object Value)
         {
             Bentley.Host.Com.ElementObject element = target as Bentley.Host.Com.ElementObject;
+            if (element != null && selectedName != null && selectedName.Contains("."))
+            {
+                // an item type's property: kept as text
+                element.Data.Values[selectedName] = System.Convert.ToString(Value, System.Globalization.CultureInfo.InvariantCulture);
+                selected = Value;
+                return;
+            }
             if (element != null && selectedName != null)
             {
                 element.Set(selectedName, System.Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture));
