@@ -5,7 +5,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.TerrainModel;
 using Bentley.RalmeNo.Objects.Rule;
 using Bentley.TerrainModelNET;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects.Data;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Repository;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Bentley.RalmeNo.Objects.Rule;
 using Bentley.RalmeNo.Objects;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.TerrainModel;
 using Bentley.TerrainModelNET;
 using Bentley.EC.Persistence;

@@ -3,7 +3,6 @@ using Bentley.GeometryNET.Structs;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.EC;
 using Bentley.RalmeNo.LinearGeometry;
 
 using Bentley.Logging;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.Data;
 using Bentley.RalmeNo.Objects.RuleManagement;

@@ -5,7 +5,7 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.ECObjects.Schema;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Model;
 using Bentley.EC.Persistence;

@@ -5,7 +5,7 @@ using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.ECObjects.Schema;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using System;
 using Bentley.ECSystem;
 using System.Linq;

@@ -1,5 +1,4 @@
 using Bentley.RalmeNo.CadSystem;
-using Bentley.RalmeNo.GeometryModel.Services;
 using Bentley.RalmeNo.GraphicalFiltersModel;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;

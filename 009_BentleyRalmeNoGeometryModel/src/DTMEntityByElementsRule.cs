@@ -6,7 +6,7 @@ using Bentley.GeometryNET;
 using Bentley.RalmeNo.Geometry.ScalableMesh;
 using Bentley.RalmeNo.GeometryModel.RoadwayDesigner;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.RalmeNo.Geometry.ParametricCell;

@@ -11,7 +11,6 @@ using Bentley.EC.Persistence.Query;
 using Bentley.RalmeNo.FormattableQuantity;
 using Bentley.TerrainModelNET.Formats;
 using Bentley.RalmeNo.TerrainModel.ImportExport;
-using Bentley.RalmeNo.GeoCoordinates;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -1,7 +1,7 @@
 namespace Bentley.RalmeNo.GeometryModel
 {
     using Bentley.RalmeNo.Model;
-    using Bentley.RalmeNo.Model.EnhancedRule;
+    using static Bentley.RalmeNo.Model.EnhancedRule;
     using Bentley.RalmeNo.Objects.RuleManagement;
 
     using RuleState = Bentley.RalmeNo.Objects.RuleManagement.RuleState;

@@ -1,4 +1,3 @@
-using Bentley.RalmeNo.Exceptions;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.RuleManagement;

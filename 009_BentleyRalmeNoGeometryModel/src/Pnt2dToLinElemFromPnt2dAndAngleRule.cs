@@ -3,7 +3,6 @@ using System.Reflection;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects.RuleManagement;
-using Bentley.RalmeNo.Serialization;
 using Bentley.ECSystem.Logging;
 using Bentley.GeometryNET;
 using Bentley.Logging;

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects;
 using Bentley.GeometryNET;
 

@@ -2,7 +2,6 @@ using Bentley.RalmeNo;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
-using Bentley.RalmeNo.Exceptions;
 using Bentley.GeometryNET;
 
 namespace Bentley.RalmeNo.GeometryModel

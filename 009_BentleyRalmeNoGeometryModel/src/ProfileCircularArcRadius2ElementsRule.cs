@@ -1,7 +1,6 @@
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Model;
-using Bentley.RalmeNo.Exceptions;
 using Bentley.ECSystem.Logging;
 
 namespace Bentley.RalmeNo.GeometryModel

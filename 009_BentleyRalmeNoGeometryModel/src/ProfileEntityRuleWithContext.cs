@@ -5,7 +5,6 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.RuleManagement;
-using Bentley.RalmeNo.Serialization;
 using Bentley.GeometryNET;
 
 namespace Bentley.RalmeNo.GeometryModel

@@ -1,5 +1,3 @@
-using Bentley.RalmeNo.GeometryModel.Serialization;
-using Bentley.RalmeNo.GeometryModel.Services;
 using Bentley.RalmeNo.Objects.DomainModel;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.RalmeNo.TerrainModel.ImportExport;

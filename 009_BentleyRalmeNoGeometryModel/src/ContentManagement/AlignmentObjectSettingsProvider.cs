@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
-using Bentley.RalmeNo.GeometryModel.Geometry;
 using Tc = Bentley.RalmeNo.ContentManagementModel.ContentManagementModel;
 using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.Formatting;

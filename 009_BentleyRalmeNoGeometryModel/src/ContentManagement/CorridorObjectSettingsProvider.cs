@@ -1,4 +1,3 @@
-using Bentley.RalmeNo.GeometryModel.Geometry;
 using Bentley.RalmeNo.GeometryModel.Rail;
 using Bentley.RalmeNo.GeometryModel.RoadwayDesigner;
 using Bentley.RalmeNo.GeometryModel.Roadway;

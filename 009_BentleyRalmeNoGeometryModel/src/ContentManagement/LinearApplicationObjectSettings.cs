@@ -1,7 +1,6 @@
 using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Geometry.ParametricCell;
-using Bentley.RalmeNo.GeometryModel.LinearGeometry;
 
 namespace Bentley.RalmeNo.GeometryModel.ContentManagement
     {

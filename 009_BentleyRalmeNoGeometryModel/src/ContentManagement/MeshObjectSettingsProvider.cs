@@ -1,4 +1,3 @@
-using Bentley.RalmeNo.GeometryModel.Geometry;
 using Tc = Bentley.RalmeNo.ContentManagementModel.ContentManagementModel;
 using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.Formatting;

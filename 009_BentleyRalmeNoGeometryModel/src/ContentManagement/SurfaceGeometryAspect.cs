@@ -1,5 +1,4 @@
 using Bentley.RalmeNo.ContentManagementModel;
-using Bentley.RalmeNo.GeometryModel.Utilities;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using System;

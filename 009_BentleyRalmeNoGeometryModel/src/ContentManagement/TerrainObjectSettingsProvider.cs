@@ -6,7 +6,6 @@ using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
-using Bentley.RalmeNo.GeometryModel.Geometry;
 using Bentley.RalmeNo.GeometryModel.Rail;
 using Bentley.RalmeNo.GeometryModel.RoadwayDesigner;
 using SCM = Bentley.RalmeNo.ContentManagementModel.ContentManagementModel;

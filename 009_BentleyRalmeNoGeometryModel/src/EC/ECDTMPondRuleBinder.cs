@@ -3,7 +3,7 @@ using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Instance;
 
-using Bentley.TerrainModelNET.DTMPondDesignCriteria;
+using static Bentley.TerrainModelNET.DTMPondDesignCriteria;
 
 using Bentley.RalmeNo.Objects;
 

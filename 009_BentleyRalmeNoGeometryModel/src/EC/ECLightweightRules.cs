@@ -14,7 +14,6 @@ using Bentley.GeometryNET;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.GeometryModel.Elements;
 using Bentley.RalmeNo.GeometryModel.Graphics.Code;
-using Bentley.RalmeNo.GeometryModel.Graphics;
 using Bentley.RalmeNo.LinearGeometry.Schema;
 using Bentley.RalmeNo.GeometryModel.SDK;
 using Bentley.RalmeNo.TMGraphicalFiltersModel;

@@ -2,7 +2,7 @@ using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.Objects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Lightweight;
-using Bentley.TerrainModelNET.DTMPondDesignCriteria;
+using static Bentley.TerrainModelNET.DTMPondDesignCriteria;
 
 namespace Bentley.RalmeNo.GeometryModel.EC
     {

@@ -4,7 +4,6 @@ using Bentley.ECObjects.Lightweight;
 using Bentley.RalmeNo.Objects;
 using System;
 using System.Reflection;
-using Bentley.RalmeNo.Civil;
 using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.Model;
 

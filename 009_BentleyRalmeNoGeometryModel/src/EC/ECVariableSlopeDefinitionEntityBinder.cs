@@ -1,4 +1,3 @@
-using Bentley.RalmeNo.Civil;
 using Bentley.RalmeNo.Objects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;

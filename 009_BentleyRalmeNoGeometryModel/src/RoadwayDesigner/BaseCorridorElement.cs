@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using Bentley.RalmeNo.LinearGeometry;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Model;
 using System.Diagnostics.CodeAnalysis;

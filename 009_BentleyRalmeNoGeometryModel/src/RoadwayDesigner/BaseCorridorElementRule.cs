@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using Bentley.RalmeNo.GeometryModel.Solids;
 using Bentley.RalmeNo.GeometryModel.SuperElevation;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;

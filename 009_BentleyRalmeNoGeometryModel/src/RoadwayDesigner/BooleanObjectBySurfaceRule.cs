@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.GeometryModel;
-using Bentley.RalmeNo.Model.EnhancedRule;
+using static Bentley.RalmeNo.Model.EnhancedRule;
 
 #nullable enable
 

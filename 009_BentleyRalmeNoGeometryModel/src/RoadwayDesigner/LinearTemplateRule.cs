@@ -8,7 +8,6 @@ using Bentley.GeometryNET;
 using System.Xml;
 using Bentley.Exceptions;
 using Bentley.RalmeNo.Geometry.BNA;
-using Bentley.RalmeNo.GeometryModel.LinearGeometry;
 using Bentley.RalmeNo.GeometryModel.ContentManagement;
 
 namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner

@@ -3,7 +3,6 @@ using System;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.RalmeNo.Objects;
-using Bentley.RalmeNo.GeometryModel.Model;
 using Bentley.RalmeNo.Common;
 using Bentley.RalmeNo.GeometryModel.Surface;
 using Bentley.GeometryNET;

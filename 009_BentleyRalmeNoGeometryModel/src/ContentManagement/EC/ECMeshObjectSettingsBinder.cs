@@ -10,7 +10,6 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.Utilities;
 using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.ContentManagementModel.EC;
-using Bentley.RalmeNo.GeometryModel.Geometry;
 
 namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
     {

@@ -9,7 +9,6 @@ using Bentley.GeometryNET;
 using Bentley.RalmeNo.Solids;
 using Bentley.RalmeNo.Objects.ECDataBinder;
 using Bentley.ECObjects.Instance;
-using Bentley.RalmeNo.GeometryModel.Solids;
 using Bentley.RalmeNo.GeometryModel.EC;
 using Bentley.RalmeNo.Geometry.ParametricCell;
 using Bentley.RalmeNo.LinearGeometry;
