@@ -10,7 +10,7 @@ using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
 using Bentley.Interop.MicroStationDGN;
 using Bentley.MstnPlatformNET;
-using Bentley.MstnPlatformNET.InteropServices.Utilities;
+using static Bentley.MstnPlatformNET.InteropServices.Utilities;
 using System;
 using System.Collections.Generic;
 using System.Linq;

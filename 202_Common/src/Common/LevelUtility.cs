@@ -40,7 +40,7 @@ namespace Common
             }
 
             // get only dgnlib levels
-            foreach (MSDGN.DgnFile dlib in new Bentley.MstnPlatformNET.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.ElementStyles))
+            foreach (MSDGN.DgnFile dlib in new MSDGN.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.ElementStyles))
             {
                 using (MSDGN.FileLevelCache flc = dlib.GetLevelCache())
                 {
@@ -88,7 +88,7 @@ namespace Common
 
                 // The active file is searched before the design-file-purpose dgnlibs, so a level
                 // there wins over a dgnlib level with the same name.
-                foreach (var dgnattachment in new Bentley.MstnPlatformNET.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.DesignFilePurpose))
+                foreach (var dgnattachment in new MSDGN.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.DesignFilePurpose))
                 {
                     using (MSDGN.FileLevelCache dlcache = dgnattachment.GetLevelCache())
                     {
@@ -149,7 +149,7 @@ namespace Common
             }
 
             // Load library levels
-            foreach (var dgnattachment in new Bentley.MstnPlatformNET.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.ElementStyles))
+            foreach (var dgnattachment in new MSDGN.DgnLibIterator(Bentley.MstnPlatformNET.DgnLibSelector.ElementStyles))
             {
                 using (MSDGN.FileLevelCache dlcache = dgnattachment.GetLevelCache())//acquire the levels to add to the cell library
                 {

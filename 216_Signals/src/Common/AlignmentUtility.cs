@@ -7,7 +7,7 @@ using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
-using Bentley.MstnPlatformNET.InteropServices.Utilities;
+using static Bentley.MstnPlatformNET.InteropServices.Utilities;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -19,7 +19,7 @@ namespace Common
     /// Finds road alignments by name in the active model and its attached files, and converts
     /// between station labels, distances along an alignment and coordinates in master units.
     /// </summary>
-    public static class AlignmentUtility
+    internal static class AlignmentUtility
     {
         /// <summary>
         /// When true, AlignmentExists answers from AlignmentNames and does not open the drawing, so
@@ -610,7 +610,7 @@ namespace Common
                 // Points are taken every 0.1 m along the alignment. Labels are rounded to
                 // precision 0, so nearby samples share one label.
                 double step = 0.1; // since working in meters, we use a tenth as a step
-                LinearPointCollection linearPoints = alignment.LinearGeometry.StrokeByStep(step);
+                LinearPointCollection linearPoints = alignment.LinearGeometry.StrokeByStep(step, StrokingByStepMethod.Increment);
                 foreach (LinearPoint p in linearPoints)
                 {
                     string st = GetStationFromPoint(alignment, p, precision);

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using Bentley.GeometryNET;
-using MicroStationDGN = Bentley.Interop.MicroStationDGN;
 using Bentley.MstnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.MstnPlatformNET.InteropServices;
@@ -12,8 +11,10 @@ using Bentley.DgnPlatformNET;
 
 namespace Common
 {
+    using MicroStationDGN = Bentley.Interop.MicroStationDGN;
+
     // ReSharper disable once InconsistentNaming
-    public static class ElementUtility
+    internal static class ElementUtility
     {
         #region SetLevel member - sets the level of the element
 

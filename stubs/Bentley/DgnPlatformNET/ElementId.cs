@@ -10,6 +10,12 @@ namespace Bentley.DgnPlatformNET
             this.value = value;
         }
 
+        /// <summary>The id of this number (the host takes it by reference).</summary>
+        public ElementId(ref long value)
+        {
+            this.value = value;
+        }
+
         public static explicit operator ElementId(long value)
         {
             return new ElementId(value);

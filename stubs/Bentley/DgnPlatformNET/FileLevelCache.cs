@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class FileLevelCache : LevelCache
+    public class FileLevelCache : LevelCache, System.IDisposable
     {
         private readonly DesignData design;
 
@@ -19,9 +19,20 @@ namespace Bentley.DgnPlatformNET
             return new LevelHandle(design.FindLevel(name));
         }
 
-        public System.Collections.Generic.IEnumerable<LevelHandle> GetHandles()
+        public LevelHandleCollection GetHandles()
         {
-            return design.Levels.Select(l => new LevelHandle(l)).ToList();
+            return new LevelHandleCollection(design.Levels.Select(l => new LevelHandle(l)).ToList());
+        }
+
+        /// <summary>The number of the file's levels (the stand-in's files have no library levels to add).</summary>
+        public uint GetLevelCount(bool includeLibraryLevels = false)
+        {
+            return (uint)design.Levels.Count;
+        }
+
+        /// <summary>Releases the cache (it holds nothing of its own).</summary>
+        public void Dispose()
+        {
         }
 
         public LevelHandle CreateLevel(string name)

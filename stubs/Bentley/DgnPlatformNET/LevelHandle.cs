@@ -18,6 +18,12 @@ namespace Bentley.DgnPlatformNET
             get { return data != null; }
         }
 
+        /// <summary>Success for a level found, CannotFindLevel for an invalid handle.</summary>
+        public LevelCacheErrorCode Status
+        {
+            get { return data != null ? LevelCacheErrorCode.Success : LevelCacheErrorCode.CannotFindLevel; }
+        }
+
         public LevelId LevelId
         {
             get { return new LevelId(data == null ? -1 : data.Id); }

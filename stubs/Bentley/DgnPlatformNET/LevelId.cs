@@ -9,5 +9,36 @@ namespace Bentley.DgnPlatformNET
         }
 
         internal int Value { get; }
+
+        /// <summary>The id of no level.</summary>
+        public static LevelId Invalid
+        {
+            get { return new LevelId(-1); }
+        }
+
+        public static explicit operator LevelId(int id)
+        {
+            return new LevelId(id);
+        }
+
+        public static bool operator ==(LevelId a, LevelId b)
+        {
+            return a.Value == b.Value;
+        }
+
+        public static bool operator !=(LevelId a, LevelId b)
+        {
+            return a.Value != b.Value;
+        }
+
+        public override bool Equals(object obj)
+        {
+            return obj is LevelId && ((LevelId)obj).Value == Value;
+        }
+
+        public override int GetHashCode()
+        {
+            return Value;
+        }
     }
 }

@@ -17,6 +17,12 @@ namespace Bentley.DgnPlatformNET
             get { return data.Name; }
         }
 
+        /// <summary>The logical name the model is given when attached (the stand-in's models keep none: empty).</summary>
+        public string DefaultRefLogical
+        {
+            get { return string.Empty; }
+        }
+
         /// <summary>The model's annotation scale (host key-in "model set annotationscale").</summary>
         public double AnnotationScaleFactor
         {

@@ -8,5 +8,7 @@ namespace Bentley.MstnPlatformNET
         TextStyles,
         DimStyles,
         Open,
+        ElementStyles,
+        DesignFilePurpose,
     }
 }

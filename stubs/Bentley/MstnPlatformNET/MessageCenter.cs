@@ -9,6 +9,19 @@ namespace Bentley.MstnPlatformNET
 
         private MessageCenter() { }
 
+        /// <summary>The status-bar message (printed when set).</summary>
+        public string StatusMessage
+        {
+            get { return statusMessage; }
+            set
+            {
+                statusMessage = value;
+                HostRuntime.Print("[Status] " + value);
+            }
+        }
+
+        private string statusMessage = string.Empty;
+
         public void ShowMessage(MessageType messageType, string brief, string detailed, MessageAlert alert)
         {
             HostRuntime.Print("[" + messageType + "] " + brief + (string.IsNullOrEmpty(detailed) ? string.Empty : " | " + detailed));

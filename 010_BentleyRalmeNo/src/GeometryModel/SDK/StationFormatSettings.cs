@@ -72,7 +72,7 @@ public void                Dispose()
     System.GC.SuppressFinalize (this);
     }
     }
-public class StationingFormatter : System.IDisposable
+public partial class StationingFormatter : System.IDisposable
 {
     private unsafe global::Bentley.Cif.GeometryModel.SDK.StationingFormatter*  m_nativeFormatterP;
     private Alignment    m_alignment;

@@ -92,6 +92,13 @@ namespace Bentley.Host.Com
             }
         }
 
+        /// <summary>The cell's name (its "name" value, written by Rewrite).</summary>
+        public string Name
+        {
+            get { string text; return Data.Values.TryGetValue("name", out text) ? text : string.Empty; }
+            set { Set("name", value ?? string.Empty); }
+        }
+
         public string Description
         {
             get { string text; return Data.Values.TryGetValue("description", out text) ? text : string.Empty; }

@@ -193,6 +193,18 @@ namespace Bentley.Host.Com
             get { return Data.Model == null ? 0 : Data.Id; }
         }
 
+        public long ID64
+        {
+            get { return ID; }
+        }
+
+        /// <summary>The graphic group number, kept in the element's "graphicGroup" value (written by Rewrite).</summary>
+        public int GraphicGroup
+        {
+            get { string value; return Data.Values.TryGetValue("graphicGroup", out value) ? int.Parse(value, System.Globalization.CultureInfo.InvariantCulture) : 0; }
+            set { Set("graphicGroup", value); }
+        }
+
         /// <summary>Whether the element's model is attached to a model of the active file.</summary>
         public bool IsFromAttachment
         {

@@ -43,6 +43,12 @@ namespace Bentley.Host.Com
             return level == null ? null : new LevelObject(level, design);
         }
 
+        public Level FindByNumber(int LevelNumber)
+        {
+            LevelData level = design.Levels.Find(l => l.Id == LevelNumber);
+            return level == null ? null : new LevelObject(level, design);
+        }
+
         public int Count
         {
             get { return design.Levels.Count; }

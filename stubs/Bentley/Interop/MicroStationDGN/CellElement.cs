@@ -31,6 +31,8 @@ namespace Bentley.Interop.MicroStationDGN
 		void Transform(ref Transform3d Transform3d);
 		Point3d Origin { get; }
 		string Description { get; set; }
+		/// <summary>The cell's name.</summary>
+		string Name { get; set; }
 		Point3d Scale { get; }
 		Matrix3d Rotation { get; }
 		void Move(ref Point3d Offset);

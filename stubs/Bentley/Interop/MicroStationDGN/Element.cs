@@ -41,6 +41,10 @@ namespace Bentley.Interop.MicroStationDGN
 
 		/// <summary>The element's id in its model (0 while it is in none).</summary>
 		long ID { get; }
+		/// <summary>The element's id as a 64-bit number (the same as ID in the stand-in).</summary>
+		long ID64 { get; }
+		/// <summary>The element's graphic group number (0: none).</summary>
+		int GraphicGroup { get; set; }
 		/// <summary>Whether the element was read through a reference attachment of the active file.</summary>
 		bool IsFromAttachment { get; }
 		bool IsHighlighted { get; set; }

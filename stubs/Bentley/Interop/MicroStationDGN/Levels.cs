@@ -18,6 +18,9 @@ namespace Bentley.Interop.MicroStationDGN
 
         int Count { get; }
 
+        /// <summary>The level of this number, or null when the file has none.</summary>
+        Level FindByNumber(int LevelNumber);
+
         /// <summary>Writes the level table to the file (the stand-in keeps levels as they change: nothing to write).</summary>
         void Rewrite();
     }

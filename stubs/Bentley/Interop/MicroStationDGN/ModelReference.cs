@@ -72,6 +72,36 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         /// <summary>The element of this id, the id passed by value.</summary>
+        /// <summary>The element of this 64-bit id (as GetElementByID); a COM error when the model has none.</summary>
+        internal Element GetElementByID64(long ElementId)
+        {
+            return GetElementByID(ElementId);
+        }
+
+        /// <summary>Clears the selection set of elements in this model.</summary>
+        public void UnselectAllElements()
+        {
+            HostRuntime.Selection.RemoveAll(e => e.Model == Data);
+        }
+
+        /// <summary>The logical name the model is given when it is attached (the stand-in's models keep none: empty).</summary>
+        public string DefaultLogicalName
+        {
+            get { return string.Empty; }
+        }
+
+        /// <summary>Whether this model reference is a reference attachment.</summary>
+        public bool IsAttachment
+        {
+            get { return this is Attachment; }
+        }
+
+        /// <summary>This model reference as an attachment (null when it is a model of the file).</summary>
+        public Attachment AsAttachment
+        {
+            get { return this as Attachment; }
+        }
+
         internal Element GetElementByID(long ElementId)
         {
             return (Element)GetElementByID(ref ElementId);
