@@ -7,7 +7,6 @@ using System.Collections.Generic;
 using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
 using Bentley.RalmeNo.LinearGeometry;
-using Transition = Bentley.RalmeNo.LinearGeometry.Transition;
 using TransitionSector = Bentley.RalmeNo.LinearGeometry.ComplexConstructions.TransitionSector;
 using Bentley.RalmeNo.Objects;
 using BLogging = Bentley.Logging;

@@ -3,7 +3,6 @@ using Bentley.RalmeNo.Model.Clone;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
-using SP = Bentley.RalmeNo.Model.StaticProperty;
 
 
 namespace Bentley.RalmeNo.GeometryModel

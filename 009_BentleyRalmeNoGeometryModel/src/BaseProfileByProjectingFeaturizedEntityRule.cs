@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         /// <param name="target">The target entity that is updated by the entity rule.</param>
         /// <param name="owned">When set to true, indicates that the entity rule owns the target element. Intended for use by internal classes only.</param>
-        public override void SetTargetEntity(Model.Geometry2d.LinearEntity2d target, bool owned)
+        public override void SetTargetEntity(LinearEntity2d target, bool owned)
             {
             // The marking below reads TargetProfileEntity rather than the target argument, so it
             // relies on this base call running first.

@@ -5,7 +5,6 @@ using Bentley.RalmeNo.LinearGeometry.Internal;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.DgnPlatformNET;
-using PointType = Bentley.RalmeNo.Geometry.PointType;
 
 using Bentley.GeometryNET;
 #pragma warning disable 1591

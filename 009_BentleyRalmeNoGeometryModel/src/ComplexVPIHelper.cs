@@ -8,7 +8,7 @@ using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
-using VerticalCurveTypeSelection = Bentley.RalmeNo.Model.ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection;
+using VerticalCurveTypeSelection = Bentley.RalmeNo.GeometryModel.ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection;
 using CrestSagSelection = Bentley.RalmeNo.Model.ProfileCurveBetweenElementsRule.CrestSagSelection;
     
 /// <summary>

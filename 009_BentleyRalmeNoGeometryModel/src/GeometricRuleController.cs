@@ -502,7 +502,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// <summary>
     /// Abstract base class which controls the manipulation of geometric entities in user interface and logic.
     /// </summary>
-    public abstract class GeometricRuleController<TRule> : GeometricRuleController where TRule : Bentley.RalmeNo.Model.BaseGeometricRule
+    public abstract class GeometricRuleController<TRule> : GeometricRuleController where TRule : Bentley.RalmeNo.GeometryModel.BaseGeometricRule
     {
         private CivilModel m_civilModel;
         private int m_lastTransactionNumber;

@@ -187,7 +187,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary>
         /// Returns the target entity.
         /// </summary>
-        public override Bentley.RalmeNo.Geometry.GeometricEntity TargetGeometricEntity
+        public override GeometricEntity TargetGeometricEntity
         {
             get { return this.TargetEntity; }
         }

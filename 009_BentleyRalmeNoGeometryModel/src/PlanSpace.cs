@@ -4,7 +4,6 @@ using Bentley.RalmeNo.Objects;
 using System;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
-using GeometryClass = Bentley.RalmeNo.LinearGeometry.GeometryClass;
 using Bentley.RalmeNo.GeometryModel.SuperElevation;
 
 namespace Bentley.RalmeNo.GeometryModel

@@ -5,7 +5,6 @@ using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using static Bentley.RalmeNo.LinearGeometry.LinearUtilities;
 using Point = Bentley.RalmeNo.LinearGeometry.Regression.Point;
-using Vertical = Bentley.RalmeNo.LinearGeometry.Regression.Manager;
 using System.Linq;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.LinearGeometry;

@@ -47,7 +47,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// not reach the rule. The geometry is built once the entries and the solution choice are
         /// in place, because CreateGeometry reads them.
         /// </summary>
-        public ProfileCurveFromElementRule(Bentley.RalmeNo.Model.CivilModel civilModel, ProfileEntity referenceProfile, VerticalCurveParameterEntry vcParameter,  RadiusEntry radius, PointEntry startPoint, PointEntry endPoint, Bentley.RalmeNo.Objects.DeltaZEntry vOffset, Bentley.RalmeNo.Objects.OptionEntry<SolutionSelection> transitionSolution, PointEntry backSnapPoint, Bentley.RalmeNo.Objects.OptionEntry<ProfileCurveGeometry> curveGeometry, Bentley.RalmeNo.Objects.OptionEntry<ElementExtendOrTrimElementOption> truncateOption, BaseProfileEntityFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
+        public ProfileCurveFromElementRule(Bentley.RalmeNo.Model.CivilModel civilModel, ProfileEntity referenceProfile, VerticalCurveParameterEntry vcParameter,  RadiusEntry radius, PointEntry startPoint, PointEntry endPoint, Bentley.RalmeNo.GeometryModel.DeltaZEntry vOffset, Bentley.RalmeNo.Objects.OptionEntry<SolutionSelection> transitionSolution, PointEntry backSnapPoint, Bentley.RalmeNo.Objects.OptionEntry<ProfileCurveGeometry> curveGeometry, Bentley.RalmeNo.Objects.OptionEntry<ElementExtendOrTrimElementOption> truncateOption, BaseProfileEntityFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
             : base(civilModel, referenceProfile, vOffset, new Bentley.RalmeNo.GeometryModel.TransitionDefinition(), curveGeometry, truncateOption, constrainedPointEntity2dFactory)
         {
             if (vcParameter != null)
@@ -68,7 +68,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// Variant with no VC parameter, radius or length. Only the start and end points drive the
         /// curve, which gives the through-point construction.
         /// </summary>
-        public ProfileCurveFromElementRule(Bentley.RalmeNo.Model.CivilModel civilModel, ProfileEntity referenceProfile, PointEntry startPoint, PointEntry endPoint, Bentley.RalmeNo.Objects.DeltaZEntry vOffset, Bentley.RalmeNo.Objects.OptionEntry<SolutionSelection> transitionSolution, PointEntry backSnapPoint, Bentley.RalmeNo.Objects.OptionEntry<ProfileCurveGeometry> curveGeometry, Bentley.RalmeNo.Objects.OptionEntry<ElementExtendOrTrimElementOption> truncateOption, BaseProfileEntityFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
+        public ProfileCurveFromElementRule(Bentley.RalmeNo.Model.CivilModel civilModel, ProfileEntity referenceProfile, PointEntry startPoint, PointEntry endPoint, Bentley.RalmeNo.GeometryModel.DeltaZEntry vOffset, Bentley.RalmeNo.Objects.OptionEntry<SolutionSelection> transitionSolution, PointEntry backSnapPoint, Bentley.RalmeNo.Objects.OptionEntry<ProfileCurveGeometry> curveGeometry, Bentley.RalmeNo.Objects.OptionEntry<ElementExtendOrTrimElementOption> truncateOption, BaseProfileEntityFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
             : base(civilModel, referenceProfile, vOffset, new Bentley.RalmeNo.GeometryModel.TransitionDefinition(), curveGeometry, truncateOption, constrainedPointEntity2dFactory)
         {
             if (startPoint != null)
@@ -81,11 +81,11 @@ namespace Bentley.RalmeNo.GeometryModel
             CreateGeometry(factory, false);
         }
         #region utility functions
-        public virtual Bentley.RalmeNo.Objects.PointEntry EndPoint
+        public virtual Bentley.RalmeNo.GeometryModel.PointEntry EndPoint
         {
             get { return GetEntry((uint)EntryTag.Endpoint) as PointEntry; }
         }
-        public virtual Bentley.RalmeNo.Objects.PointEntry StartPoint
+        public virtual Bentley.RalmeNo.GeometryModel.PointEntry StartPoint
         {
             get { return GetEntry((uint)EntryTag.Startpoint) as PointEntry; }
         }
@@ -101,7 +101,7 @@ namespace Bentley.RalmeNo.GeometryModel
             set { m_solutionSelection = value; }
         }
 
-        public virtual Bentley.RalmeNo.Objects.DistanceEntry Length
+        public virtual Bentley.RalmeNo.GeometryModel.DistanceEntry Length
         {
             get { return GetEntry((uint)EntryTag.LengthEndGrade) as DistanceEntry; }
         }
@@ -115,7 +115,7 @@ namespace Bentley.RalmeNo.GeometryModel
             set { m_isReversed = value; }
         }
         Bentley.RalmeNo.Objects.BoolEntry m_isReversed = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        public virtual Bentley.RalmeNo.Objects.VerticalCurveParameterEntry VCParameter
+        public virtual Bentley.RalmeNo.GeometryModel.VerticalCurveParameterEntry VCParameter
         {
             get { return GetEntry((uint)EntryTag.VCParameterOrRadius) as VerticalCurveParameterEntry; }
         }
@@ -123,11 +123,11 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get { return GetEntry((uint)EntryTag.VCParameterOrRadius) as RadiusEntry; }
         }
-        public virtual Bentley.RalmeNo.Objects.SlopeEntry EndGrade
+        public virtual Bentley.RalmeNo.GeometryModel.SlopeEntry EndGrade
         {
             get { return GetEntry((uint)EntryTag.LengthEndGrade) as SlopeEntry; }
         }
-        public Bentley.RalmeNo.Objects.PointEntry BackComponentSnapPoint
+        public Bentley.RalmeNo.GeometryModel.PointEntry BackComponentSnapPoint
         {
             get { return GetEntry((uint)EntryTag.BackComponentSnapPoint) as PointEntry; }
         }
@@ -135,7 +135,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// Passing null removes the snap point. Passing an entry that is already held changes
         /// nothing.
         /// </summary>
-        public void SetBackComponentSnapPoint(Bentley.RalmeNo.Objects.PointEntry point)
+        public void SetBackComponentSnapPoint(Bentley.RalmeNo.GeometryModel.PointEntry point)
         {
             var entry = GetEntry((uint)EntryTag.BackComponentSnapPoint);
             if ((null == entry) && (null != point))

@@ -377,7 +377,7 @@ namespace Bentley.RalmeNo.GeometryModel
         #endregion Entries
 
         // This function is called in the linearelementmanipulationtool. It is used if this rule is being used in the context of a compound profile element.
-        public void SetLongSectionSpace(Bentley.RalmeNo.LinearGeometry.LongSectionSpace longSectionSpace, BaseProfileEntityFactory factory)
+        public void SetLongSectionSpace(Bentley.RalmeNo.GeometryModel.LongSectionSpace longSectionSpace, BaseProfileEntityFactory factory)
         {
             m_geometricSpace = longSectionSpace;
             // Without a factory, the one from the long section space is used.

@@ -5,7 +5,6 @@ using Bentley.Logging;
 using Bentley.ECSystem.Logging;
 using Bentley.RalmeNo.LinearGeometry;
 
-using GXLinearEntity2d = Bentley.RalmeNo.LinearGeometry.LinearEntity2d;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

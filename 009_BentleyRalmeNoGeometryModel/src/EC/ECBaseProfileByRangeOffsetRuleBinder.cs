@@ -8,7 +8,7 @@ using Bentley.RalmeNo.Formatting ;
 using Bentley.RalmeNo.LinearGeometry ;
 
 using LwProperty      = Bentley.ECObjects.Lightweight.LightweightProperty ;
-using LStartDistance  = Bentley.RalmeNo.Objects.OptionEntry<Bentley.RalmeNo.LinearGeometry.DistanceDefinitionMethod> ;
+using LStartDistance  = Bentley.RalmeNo.Objects.OptionEntry<Bentley.RalmeNo.GeometryModel.DistanceDefinitionMethod> ;
 
 
 

@@ -6,7 +6,7 @@ using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;
 using Bentley.TerrainModelNET;
 using Bentley.TerrainModelNET.Formats;
-using static Bentley.RalmeNo.GeometryModel.EC.DTMImportFilter;
+using static Bentley.RalmeNo.GeometryModel.DTMImportFilter;
 
 
 namespace Bentley.RalmeNo.GeometryModel.EC

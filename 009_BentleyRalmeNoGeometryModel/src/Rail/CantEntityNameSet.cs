@@ -23,7 +23,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         /// Builds the entity and registers it under the name; the result is whatever the base Add
         /// returns, cast back to CantEntity.
         /// </summary>
-        internal CantEntity Add(string name, GeometricModel geomModel, ILinearEntity2dFactory factory, LinearEntity2dInPlan alignment, RalmeNo.LinearGeometry.DistanceDefinition distanceDefintion)
+        internal CantEntity Add(string name, GeometricModel geomModel, ILinearEntity2dFactory factory, LinearEntity2dInPlan alignment, RalmeNo.GeometryModel.DistanceDefinition distanceDefintion)
         {
             CantEntity obj = new CantEntity(geomModel, factory, alignment, distanceDefintion);
             return Add(name, obj) as CantEntity;

@@ -248,7 +248,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 m_templateProperties.Copy(templateProperties);
             }
 
-            public LinearEntity3dEvaluationBucket(Bentley.RalmeNo.Model.LinearEntity3d entity, string featureName, CorridorFeatureType type, GeometryClass geomClass,
+            public LinearEntity3dEvaluationBucket(Bentley.RalmeNo.GeometryModel.LinearEntity3d entity, string featureName, CorridorFeatureType type, GeometryClass geomClass,
                 TemplatePropertiesLinear3D templateProperties)
             {
                 m_reference = entity;
