@@ -328,7 +328,7 @@ namespace Bentley.RalmeNo.GeometryModel
             return isInPoly;
             }
 
-        protected internal override Bentley.RalmeNo.Objects.DTMFeatureUserTagRange UserTagRange
+        protected internal override Bentley.RalmeNo.GeometryModel.DTMFeatureUserTagRange UserTagRange
             {
             get { return DTMFeatureUserTagRange.DTMFeaturesFromClipping; }
             }

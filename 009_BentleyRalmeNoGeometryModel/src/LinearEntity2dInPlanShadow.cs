@@ -1,5 +1,6 @@
 using System;
 using Bentley.Exceptions;
+using Bentley.Exceptions.CodeAnalysis.Annotations;
 using System.Collections.Generic;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;

@@ -1,4 +1,5 @@
 using Bentley.ECSystem.Logging;
+using Bentley.Logging;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;

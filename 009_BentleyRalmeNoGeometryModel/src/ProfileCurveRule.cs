@@ -3,6 +3,7 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.ECSystem.Logging;
+using Bentley.Logging;
 using Bentley.Exceptions;
 using Bentley.GeometryNET;
 using System;

@@ -99,7 +99,6 @@ namespace Bentley.RalmeNo.GeometryModel.IR.EC { internal static class NamespaceH
 namespace Bentley.RalmeNo.GeometryModel.LccController { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.GeometryModel.LinearGeometryConcepts { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.GeometryModel.ModelSpaceData { internal static class NamespaceHolder { } }
-namespace Bentley.RalmeNo.GeometryModel.ObjectConverter { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.GeometryModel.Resources { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.GeometryModel.Roadway { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.Rules { internal static class NamespaceHolder { } }
@@ -158,7 +157,6 @@ namespace Bentley.RalmeNo.Model.Utilities { internal static class NamespaceHolde
 namespace Bentley.RalmeNo.Model.Wrapper { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Modeling.Exceptions { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Modeling.RoadwayDesigner.Interface { internal static class NamespaceHolder { } }
-namespace Bentley.RalmeNo.Objects.Attributes { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Objects.CadSystem { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Objects.ComplexTypes { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Objects.Data.Dao { internal static class NamespaceHolder { } }
