@@ -104,8 +104,9 @@ namespace Bentley.Interop.MicroStationDGN
                 Bentley.Host.DesignFileFormat.Save(file.Data, file.Data.Path);
         }
 
-        /// <summary>As setValue (the interop's by-reference form).</summary>
-        public void SetValue(ref object Value)
+        /// <summary>As setValue (the interop's by-reference form); generic, so that to Visual Basic, where names ignore case,
+        /// it is another overload than setValue.</summary>
+        public void SetValue<T>(ref T Value)
         {
             setValue(Value);
         }
