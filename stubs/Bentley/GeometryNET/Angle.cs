@@ -27,5 +27,25 @@ namespace Bentley.GeometryNET
         {
             return new Angle(radians);
         }
+
+        public double Sin
+        {
+            get { return Math.Sin(Radians); }
+        }
+
+        public double Cos
+        {
+            get { return Math.Cos(Radians); }
+        }
+
+        public static Angle operator *(double scale, Angle angle)
+        {
+            return new Angle(scale * angle.Radians);
+        }
+
+        public static Angle operator *(Angle angle, double scale)
+        {
+            return new Angle(angle.Radians * scale);
+        }
     }
 }

@@ -67,6 +67,23 @@ namespace Bentley.GeometryNET
             return Center + Vector0 * Math.Cos(radians) + Vector90 * Math.Sin(radians);
         }
 
+        public Angle SweepAngle
+        {
+            get { return Sweep; }
+        }
+
+        /// <summary>The angle at the fraction of the sweep (0 the start, 1 the end).</summary>
+        public Angle AngleAtFraction(double fraction)
+        {
+            return Angle.FromRadians(Start.Radians + fraction * Sweep.Radians);
+        }
+
+        /// <summary>The point at the fraction of the sweep (0 the start, 1 the end).</summary>
+        public DPoint3d PointAtFraction(double fraction)
+        {
+            return PointAtAngle(Start.Radians + fraction * Sweep.Radians);
+        }
+
         /// <summary>Arc length: exact for a circle, else by Simpson's rule over the sweep.</summary>
         public double ArcLength()
         {

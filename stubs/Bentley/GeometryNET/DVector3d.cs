@@ -63,6 +63,19 @@ namespace Bentley.GeometryNET
 
         public static readonly DVector3d UnitZ = new DVector3d(0, 0, 1);
 
+        public static readonly DVector3d Zero = new DVector3d(0, 0, 0);
+
+        /// <summary>The X, Y or Z component for index 0, 1 or 2 (any other index taken cyclically).</summary>
+        public double GetComponent(int index)
+        {
+            switch (Geometry.Cyclic3dAxis(index))
+            {
+                case 0: return X;
+                case 1: return Y;
+                default: return Z;
+            }
+        }
+
         public void NegateInPlace()
         {
             X = -X; Y = -Y; Z = -Z;
