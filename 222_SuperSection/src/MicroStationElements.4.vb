@@ -742,8 +742,7 @@ Partial Friend Class MicroStationElements
             ReDim GetIntersectionPoints(1)
 
             'Set functions intersect points
-            GetIntersectionPoints(0) = leftPt
-            GetIntersectionPoints(1) = rightPt
+            GetIntersectionPoints = New cPoint2D() {leftPt, rightPt}
 
 
         Catch ex As Exception

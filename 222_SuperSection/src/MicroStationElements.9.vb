@@ -1,4 +1,4 @@
-Imports MicroStationDGN = Bentley.Interop.MicroStationDGN
+Imports MicroStationDGN
 Imports System.Math
 Partial Friend Class MicroStationElements
 

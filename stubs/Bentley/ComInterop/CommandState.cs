@@ -5,5 +5,6 @@ namespace MicroStationDGN
     public interface CommandState
     {
         void StartDefaultCommand();
+        Bentley.Interop.MicroStationDGN.View LastView { get; }
     }
 }

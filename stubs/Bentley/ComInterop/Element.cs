@@ -4,5 +4,11 @@ namespace MicroStationDGN
 {
     public interface Element : _Element
     {
+        // What 222_SuperSection asks of an element (the stand-in's element objects answer under both names).
+        Bentley.Interop.MicroStationDGN.Level Level { get; set; }
+        bool IsCellElement();
+        bool IsDimensionElement();
+        bool IsTextNodeElement();
+        Bentley.Interop.MicroStationDGN.Range3d Range { get; }
     }
 }

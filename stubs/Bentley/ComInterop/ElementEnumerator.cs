@@ -4,5 +4,8 @@ namespace MicroStationDGN
 {
     public interface ElementEnumerator
     {
+        // What 222_SuperSection walks a cell with.
+        Element Current { get; }
+        bool MoveNext();
     }
 }

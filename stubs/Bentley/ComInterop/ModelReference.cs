@@ -7,5 +7,10 @@ namespace MicroStationDGN
         string Name { get; }
         string Description { get; }
         Element GetLastValidGraphicalElement();
+        // What 222_SuperSection draws with.
+        void AddElement(Element Element);
+        void RemoveElement(Element Element);
+        ElementCache GraphicalElementCache { get; }
+        double UORsPerMasterUnit { get; }
     }
 }

@@ -5,7 +5,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class CellElementObject : ElementObject, CellElement
+    internal sealed partial class CellElementObject : ElementObject, CellElement, global::MicroStationDGN.CellElement
     {
         internal CellElementObject(ElementData data) : base(data) { }
 

@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class DimensionElementObject : ElementObject, DimensionElement
+    internal sealed partial class DimensionElementObject : ElementObject, DimensionElement, global::MicroStationDGN.DimensionElement
     {
         internal DimensionElementObject(ElementData data) : base(data) { }
 

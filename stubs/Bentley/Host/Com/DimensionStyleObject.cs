@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class DimensionStyleObject : DimensionStyle
+    internal sealed partial class DimensionStyleObject : DimensionStyle, global::MicroStationDGN.DimensionStyle
     {
         internal const string Prefix = "DimensionStyle:";
 

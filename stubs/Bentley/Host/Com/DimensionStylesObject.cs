@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class DimensionStylesObject : DimensionStyles
+    internal sealed partial class DimensionStylesObject : DimensionStyles, global::MicroStationDGN.DimensionStyles
     {
         private readonly DesignData design;
 

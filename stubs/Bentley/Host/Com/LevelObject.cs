@@ -3,7 +3,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class LevelObject : Level
+    internal sealed class LevelObject : Level, global::MicroStationDGN.Level
     {
         private readonly DesignData design;
 

@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class LevelsObject : Levels
+    internal sealed class LevelsObject : Levels, global::MicroStationDGN.Levels
     {
         private readonly DesignData design;
 

@@ -3,7 +3,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class LineElementObject : ElementObject, LineElement
+    internal sealed partial class LineElementObject : ElementObject, LineElement, global::MicroStationDGN.LineElement
     {
         internal LineElementObject(ElementData data) : base(data) { }
 

@@ -5,7 +5,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class ShapeElementObject : ElementObject, ShapeElement
+    internal sealed class ShapeElementObject : ElementObject, ShapeElement, global::MicroStationDGN.ShapeElement
     {
         internal ShapeElementObject(ElementData data) : base(data) { }
 

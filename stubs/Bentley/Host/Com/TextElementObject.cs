@@ -3,7 +3,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class TextElementObject : ElementObject, TextElement
+    internal sealed class TextElementObject : ElementObject, TextElement, global::MicroStationDGN.TextElement
     {
         internal TextElementObject(ElementData data) : base(data) { }
 

@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class TextNodeElementObject : ElementObject, TextNodeElement
+    internal sealed class TextNodeElementObject : ElementObject, TextNodeElement, global::MicroStationDGN.TextNodeElement
     {
         internal TextNodeElementObject(ElementData data) : base(data) { }
 

@@ -7,7 +7,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class TextStyleObject : TextStyle
+    internal sealed class TextStyleObject : TextStyle, global::MicroStationDGN.TextStyle
     {
         internal const string Prefix = "TextStyle:";
 

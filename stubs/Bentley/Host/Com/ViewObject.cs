@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class ViewObject : View
+    internal sealed partial class ViewObject : View, global::MicroStationDGN.View
     {
         private readonly DesignData design;
 

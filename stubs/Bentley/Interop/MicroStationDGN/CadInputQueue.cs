@@ -66,6 +66,27 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Print("[" + MdlApplication + "] " + Message);
         }
 
+        void global::MicroStationDGN.CadInputQueue.SendDataPoint(global::MicroStationDGN.Point3d Point, View View)
+        {
+            SendDataPoint(Point, View);
+        }
+
+        /// <summary>
+        /// A data point that locates the element for the active command: at the point given, or, where that is the
+        /// zero point, at the element's first point.
+        /// </summary>
+        void global::MicroStationDGN.CadInputQueue.SendDataPointForLocate(global::MicroStationDGN.Element Element, global::MicroStationDGN.Point3d Point, View View, int Mode)
+        {
+            ElementData data = ((Bentley.Host.Com.ElementObject)Element).Data;
+            Point3d point = Point;
+            if (Point.X == 0 && Point.Y == 0 && Point.Z == 0 && data.Points.Count > 0)
+            {
+                double uor = data.Model == null ? HostRuntime.ActiveModel.UorPerMaster : data.Model.UorPerMaster;
+                point = new Point3d { X = data.Points[0].X / uor, Y = data.Points[0].Y / uor, Z = data.Points[0].Z / uor };
+            }
+            SendDataPoint(point, View);
+        }
+
         public void SendReset()
         {
             HostRuntime.Keyin("reset");

@@ -7,5 +7,6 @@ namespace Bentley.Interop.MicroStationDGN
     internal interface DimensionStyle
     {
         string Name { get; }
+        MsdDimPlacementTextPosition TextPosition { get; set; }
     }
 }

@@ -6,5 +6,6 @@ namespace Bentley.Interop.MicroStationDGN
     {
         /// <summary>The named style; an ArgumentException when the file has none of that name.</summary>
         DimensionStyle Item(string Name);
+        DimensionStyle Find(string Name);
     }
 }

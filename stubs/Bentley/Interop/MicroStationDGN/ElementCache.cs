@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    internal class ElementCache
+    internal class ElementCache : global::MicroStationDGN.ElementCache
     {
         private readonly ModelData model;
 
@@ -15,6 +15,11 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         /// <summary>The element added last to the model, or null when it has none.</summary>
+        global::MicroStationDGN.Element global::MicroStationDGN.ElementCache.GetLastValidElement()
+        {
+            return (global::MicroStationDGN.Element)GetLastValidElement();
+        }
+
         public Element GetLastValidElement()
         {
             ElementData last = model.Elements.LastOrDefault();

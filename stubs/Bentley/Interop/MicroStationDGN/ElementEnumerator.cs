@@ -4,7 +4,7 @@ using System.Collections.Generic;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class ElementEnumerator
+    public class ElementEnumerator : global::MicroStationDGN.ElementEnumerator
     {
         private readonly List<_Element> elements;
         private int index = -1;
@@ -17,6 +17,11 @@ namespace Bentley.Interop.MicroStationDGN
         public _Element Current
         {
             get { return elements[index]; }
+        }
+
+        global::MicroStationDGN.Element global::MicroStationDGN.ElementEnumerator.Current
+        {
+            get { return (global::MicroStationDGN.Element)Current; }
         }
 
         public bool MoveNext()

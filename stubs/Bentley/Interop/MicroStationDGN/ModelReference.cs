@@ -23,6 +23,27 @@ namespace Bentley.Interop.MicroStationDGN
             return (global::MicroStationDGN.Element)Bentley.Host.Com.ElementObject.From(last);
         }
 
+        void global::MicroStationDGN.ModelReference.AddElement(global::MicroStationDGN.Element Element)
+        {
+            AddElement((_Element)Element);
+        }
+
+        void global::MicroStationDGN.ModelReference.RemoveElement(global::MicroStationDGN.Element Element)
+        {
+            RemoveElement((_Element)Element);
+        }
+
+        global::MicroStationDGN.ElementCache global::MicroStationDGN.ModelReference.GraphicalElementCache
+        {
+            get { return GraphicalElementCache; }
+        }
+
+        /// <summary>The model's units of resolution to one master unit.</summary>
+        public double UORsPerMasterUnit
+        {
+            get { return Data.UorPerMaster; }
+        }
+
         /// <summary>The model's design file.</summary>
         public DesignFile DesignFile
         {

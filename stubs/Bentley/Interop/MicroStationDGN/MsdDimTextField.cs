@@ -6,5 +6,6 @@ namespace Bentley.Interop.MicroStationDGN
         msdDimTextFieldPrimaryValue = 0,
         msdDimTextFieldUpperLimit = 1,
         msdDimTextFieldLowerLimit = 2,
+        msdDimTextFieldMain = 3,
     }
 }

@@ -4,6 +4,7 @@ namespace Bentley.Interop.MicroStationDGN
 {
     public enum MsdDimType
     {
+        msdDimTypeSizeArrow = 1,
         msdDimTypeNote = 25,
     }
 }

@@ -2,7 +2,7 @@
 // pattern cell with its row and column spacing, angle and scale.
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class Pattern
+    public class Pattern : global::MicroStationDGN.AreaPattern
     {
         internal Pattern() { }
 

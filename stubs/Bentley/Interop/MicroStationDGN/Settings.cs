@@ -13,6 +13,12 @@ namespace Bentley.Interop.MicroStationDGN
 
         public bool SnapLockEnabled { get; set; }
 
+        /// <summary>The locate tolerance (pixels), the active colour and line weight, and the active line style.</summary>
+        public int LocateTolerance { get; set; } = 10;
+        public int Color { get; set; }
+        public int LineWeight { get; set; }
+        public LineStyle LineStyle { get; set; }
+
         /// <summary>The active level (the host's active level).</summary>
         public Level Level
         {
