@@ -204,7 +204,7 @@ namespace ZalraDex
                 }
 
                 // The cell origin is the leader start, which is the point itself at z 0.
-                Element[] elements = new Element[] { leader, tn };
+                Element[] elements = new Element[] { leader, (Element)tn };
                 CellElement cell = comApp.CreateCellElement1("_RW_Baseline_Coordinates_NE", ref elements, ref cellPoint, true);
 
                 if (this.CheckBoxViewIndependent.IsChecked == true)

@@ -16,7 +16,8 @@ namespace Bentley.DgnPlatformNET
             this.value = value;
         }
 
-        public static explicit operator ElementId(long value)
+        /// <summary>An element's id (a long here) taken as an ElementId, as 193 assigns it.</summary>
+        public static implicit operator ElementId(long value)
         {
             return new ElementId(value);
         }

@@ -46,6 +46,18 @@ namespace Bentley.GeometryNET
             return point + vector;
         }
 
+        /// <summary>The sum of two points taken as vectors.</summary>
+        public static DPoint3d Add(DPoint3d a, DPoint3d b)
+        {
+            return new DPoint3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z);
+        }
+
+        /// <summary>The vector scaled, as a point.</summary>
+        public static DPoint3d Multiply(DVector3d vector, double scale)
+        {
+            return new DPoint3d(vector.X * scale, vector.Y * scale, vector.Z * scale);
+        }
+
         public static DVector3d Subtract(DPoint3d a, DPoint3d b)
         {
             return a - b;

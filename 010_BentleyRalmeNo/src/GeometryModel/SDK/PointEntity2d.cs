@@ -61,8 +61,12 @@ public abstract class PointEntity2d : FeaturizedModelEntity
         /// </summary>
         protected virtual Bentley.GeometryNET.DPoint3d _Coordinates
         {
-        // The base setter discards the value, and Coordinates has no getter, so a point's location
-        // cannot be read back through this class.
+        // The base getter gives the origin and the base setter discards the value, until a subclass
+        // overrides them (as the other accessors).
+        get
+        {
+        return new Bentley.GeometryNET.DPoint3d();
+        }
         set
         {
         }
@@ -98,13 +102,16 @@ public abstract class PointEntity2d : FeaturizedModelEntity
         }
         }
         /// <summary>
-        ///  Setter : The point location
+        ///  The point location (193 reads it)
         /// </summary>
         public Bentley.GeometryNET.DPoint3d Coordinates
         {
+        get
+        {
+        return _Coordinates;
+        }
         set
         {
-        // Write-only: no getter exists, so Coordinates cannot be read back here.
         _Coordinates = value; 
         }
         }

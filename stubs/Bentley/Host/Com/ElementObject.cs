@@ -218,6 +218,9 @@ namespace Bentley.Host.Com
         /// <summary>Whether the element is drawn highlighted (held on this object).</summary>
         public bool IsHighlighted { get; set; }
 
+        /// <summary>Whether snaps find the element (kept on the element object; the stand-in has no snapping).</summary>
+        public bool IsSnappable { get; set; } = true;
+
         /// <summary>The element's kind (msdElementType + the stand-in's type name; 0 when it has no such kind).</summary>
         public MsdElementType Type
         {

@@ -48,6 +48,7 @@ namespace Bentley.Interop.MicroStationDGN
 		/// <summary>Whether the element was read through a reference attachment of the active file.</summary>
 		bool IsFromAttachment { get; }
 		bool IsHighlighted { get; set; }
+		bool IsSnappable { get; set; }
 		MsdElementType Type { get; }
 		ModelReference ModelReference { get; }
 

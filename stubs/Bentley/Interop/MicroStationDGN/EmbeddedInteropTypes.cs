@@ -23,3 +23,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("PavementMarkingTool")]
 [assembly: InternalsVisibleTo("PlaceCellGroupORD")]
 [assembly: InternalsVisibleTo("PoleDataManager")]
+[assembly: InternalsVisibleTo("ZalraDex")]

@@ -23,5 +23,23 @@ namespace Bentley.Interop.MicroStationDGN
         {
             throw new System.NotSupportedException("The geographic engine (" + KeyName + " to latitude/longitude) is not stood in for");
         }
+
+        public GeoPoint3D LatLongFromMasterUnits(ref Point3d MasterUnits)
+        {
+            return LatLongFromMasterUnits(MasterUnits);
+        }
+
+        /// <summary>Latitude and longitude of a point in the system's cartesian units: the geographic engine's, not stood in
+        /// for here.</summary>
+        public GeoPoint3D LatLongFromCartesian(ref Point3d Cartesian)
+        {
+            throw new System.NotSupportedException("The geographic engine (" + KeyName + " to latitude/longitude) is not stood in for");
+        }
+
+        /// <summary>The grid scale factor at a point: the geographic engine's, not stood in for here.</summary>
+        public double GetGridScale(ref GeoPoint3D Point)
+        {
+            throw new System.NotSupportedException("The geographic engine (" + KeyName + " grid scale) is not stood in for");
+        }
     }
 }
