@@ -418,7 +418,7 @@ Public Class classConversionRules
 
         '   Get a list of the data rows in the worksheet
         rows = worksheet.Descendants(Of Row)().
-            Where(Function(r) r.RowIndex > 1).
+            Where(Function(r) r.RowIndex.Value > 1).
             Select(Function(row) row)
 
         ' Starting at the header row means the first data row, row 2, adds no padding.
@@ -502,7 +502,7 @@ Public Class classConversionRules
         DefaultMaterials.Clear()
 
         rows = worksheet.Descendants(Of Row)().
-        Where(Function(r) r.RowIndex > 1).
+        Where(Function(r) r.RowIndex.Value > 1).
         Select(Function(row) row)
 
         blankrow = 1
@@ -577,7 +577,7 @@ Public Class classConversionRules
         PointStyleFeatureDefinitions.Clear()
 
         rows = worksheet.Descendants(Of Row)().
-            Where(Function(r) r.RowIndex > 1).
+            Where(Function(r) r.RowIndex.Value > 1).
             Select(Function(row) row)
 
         blankrow = 1
@@ -658,7 +658,7 @@ Public Class classConversionRules
         DefaultStyles.Clear()
 
         rows = worksheet.Descendants(Of Row)().
-            Where(Function(r) r.RowIndex > 1).
+            Where(Function(r) r.RowIndex.Value > 1).
             Select(Function(row) row)
 
         blankrow = 1
@@ -730,7 +730,7 @@ Public Class classConversionRules
         DefaultStyleConstraintNames.Clear()
 
         rows = worksheet.Descendants(Of Row)().
-            Where(Function(r) r.RowIndex > 1).
+            Where(Function(r) r.RowIndex.Value > 1).
             Select(Function(row) row)
 
         blankrow = 1

@@ -12,7 +12,7 @@ namespace Bentley.InRoads.Sdk.Cogo
     /// with a Project, and the unmananged pointer to the project
     /// will be null.
     /// </summary>
-    public abstract class Alignment : IEnumerable<AlignmentElement>
+    public abstract partial class Alignment : IEnumerable<AlignmentElement>
     {
         /// <summary>
         /// A temporary alignment has a null project pointer.
@@ -50,6 +50,7 @@ namespace Bentley.InRoads.Sdk.Cogo
         /// </summary>
         public unsafe string Style
         {
+            get { return Module1.AlignmentStyle(this.AlignmentPointer); }
             set
             {
                 ALGalign* alignmentPass=this.AlignmentPointer;
