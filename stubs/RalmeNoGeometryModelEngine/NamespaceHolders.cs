@@ -65,14 +65,12 @@ namespace Bentley.RalmeNo.Geometry.Gpr { internal static class NamespaceHolder {
 namespace Bentley.RalmeNo.Geometry.Kernel { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Kernel.EC { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.LinearReferencing { internal static class NamespaceHolder { } }
-namespace Bentley.RalmeNo.Geometry.ParametricCell { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.ParametricCell.EC { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.ParametricCell.Handles { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.ParametricCell.Representations { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Path { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Platform { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Plugin { internal static class NamespaceHolder { } }
-namespace Bentley.RalmeNo.Geometry.ScalableMesh { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.ScalableMesh.Rule { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Services.GeometricConstraints { internal static class NamespaceHolder { } }
 namespace Bentley.RalmeNo.Geometry.Services.LinearGeometry { internal static class NamespaceHolder { } }
