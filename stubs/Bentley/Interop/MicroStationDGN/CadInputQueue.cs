@@ -48,10 +48,11 @@ namespace Bentley.Interop.MicroStationDGN
             HostRuntime.Keyin(string.Format(System.Globalization.CultureInfo.InvariantCulture, "point absolute {0:R},{1:R},{2:R}", Point.X, Point.Y, Point.Z));
         }
 
-        /// <summary>A data point (master units) passed by reference, as the host's interop declares it.</summary>
-        public void SendDataPoint(ref Point3d Point, int View = 1)
+        /// <summary>A data point (master units) passed by reference, as the host's interop declares it; generic, so that to
+        /// Visual Basic (which passes by reference anyway) it is no second overload differing only by ByRef.</summary>
+        public void SendDataPoint<TPoint>(ref TPoint Point, int View = 1) where TPoint : struct
         {
-            SendDataPoint(Point, View);
+            SendDataPoint((Point3d)(object)Point, View);
         }
 
         /// <summary>A data point in a view (the stand-in has one drawing space, so the view is not used).</summary>
