@@ -49,14 +49,16 @@ Public Class classAppProperties
     End Property
 
     ''' <summary>
-    ''' Sets ConversionRules to the standards workbook of the settings (STANDARDS_FILE, under SOFTWARE_ROOT when it is
-    ''' a relative path). Returns Nothing when the workbook exists, else the reason it cannot be used.
+    ''' Sets ConversionRules to the standards workbook of the settings (STANDARDS_FILE; a relative path is under
+    ''' SOFTWARE_ROOT, or beside the add-in when that is empty). Returns Nothing when the workbook exists, else the reason it cannot be used.
     ''' </summary>
     Public Function getConversionRulesPath() As String
         Dim standardsFile As String = My.Settings.STANDARDS_FILE
         If String.IsNullOrEmpty(standardsFile) Then Return "Conversion rules file not set (STANDARDS_FILE)."
-        If Not Path.IsPathRooted(standardsFile) AndAlso Not String.IsNullOrEmpty(My.Settings.SOFTWARE_ROOT) Then
-            standardsFile = Path.Combine(My.Settings.SOFTWARE_ROOT, standardsFile)
+        If Not Path.IsPathRooted(standardsFile) Then
+            Dim root As String = My.Settings.SOFTWARE_ROOT
+            If String.IsNullOrEmpty(root) Then root = Path.GetDirectoryName(GetType(classAppProperties).Assembly.Location)
+            standardsFile = Path.Combine(root, standardsFile)
         End If
         If Not File.Exists(standardsFile) Then Return "Conversion rules file not found - " & standardsFile & "."
         ConversionRules = standardsFile
