@@ -5,11 +5,13 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The plug-in as it is installed: &lt;root&gt;\apps\qcinspector\c3dqcinspectorcore.dll with the
-''' standards data in &lt;root&gt;\standardsData. The code cuts and joins these paths with
-''' backslashes, which stay in file names here, so the plug-in file and the data files are made
-''' under those names; the libraries it uses lie in root/apps/qcinspector, the base folder of an
-''' application domain of its own in which acad's session runs.
+''' The plug-in as it is installed: &lt;root&gt;/apps/qcinspector/C3DQCInspectorCore.dll with its ini file
+''' and the libraries it uses (the base folder of an application domain of its own in which acad's
+''' session runs). MONO_IOMAP maps the backslashes the code joins paths with, but the plug-in finds
+''' its standards files by cutting "apps\qcinspector\c3dqcinspectorcore.dll" off its lower-cased
+''' location, which holds slashes here: nothing is cut, and it reads
+''' &lt;location&gt;standardsData\*.xml, so the data lie in apps/qcinspector/c3dqcinspectorcore.dllstandardsData
+''' too. The standards library cuts its own path at "apps" and reads &lt;root&gt;\standardsdata\*.xml.
 ''' </summary>
 Public Class Installed
     Implements IDisposable
@@ -25,23 +27,18 @@ Public Class Installed
         Directory.CreateDirectory(apps)
         For Each f As String In Directory.GetFiles(bin)
             Dim name As String = Path.GetFileName(f)
-            If name.Equals("C3DQCInspectorCore.dll", StringComparison.OrdinalIgnoreCase) Then
-                File.Copy(f, Root & "/apps\qcinspector\C3DQCInspectorCore.dll")
-            ElseIf name.EndsWith(".dll") OrElse name.EndsWith(".exe") OrElse name.EndsWith(".pdb") Then
-                File.Copy(f, Path.Combine(apps, name))
-            End If
+            If name.EndsWith(".dll") OrElse name.EndsWith(".exe") OrElse name.EndsWith(".pdb") Then File.Copy(f, Path.Combine(apps, name))
         Next
-        File.WriteAllText(Root & "/apps\qcinspector\C3DQCInspectorCore.ini", "[EnvironmentSettings]" & vbLf & "CloseDialogTime=1" & vbLf)
-        For Each xml As String In Directory.GetFiles(Path.Combine(bin, "standardsdata"))
-            ' Read by the plug-in (root + "standardsData\...", a file name here) and by the standards library
-            ' (root + "\standardsdata\...", read as a URI, so the backslashes turn into folder separators).
-            File.Copy(xml, Root & "/standardsData\" & Path.GetFileName(xml), True)
-            Directory.CreateDirectory(Path.Combine(Root, "standardsdata"))
-            File.Copy(xml, Path.Combine(Root, "standardsdata", Path.GetFileName(xml)), True)
+        File.WriteAllText(Path.Combine(apps, "C3DQCInspectorCore.ini"), "[EnvironmentSettings]" & vbLf & "CloseDialogTime=1" & vbLf)
+        For Each data As String In {Path.Combine(apps, "c3dqcinspectorcore.dllstandardsData"), Path.Combine(Root, "standardsdata")}
+            Directory.CreateDirectory(data)
+            For Each xml As String In Directory.GetFiles(Path.Combine(bin, "standardsdata"))
+                File.Copy(xml, Path.Combine(data, Path.GetFileName(xml)))
+            Next
         Next
         Domain = AppDomain.CreateDomain("qc112", Nothing, New AppDomainSetup With {.ApplicationBase = apps})
         Host = CType(Domain.CreateInstanceAndUnwrap(GetType(Runner).Assembly.FullName, GetType(Runner).FullName), Runner)
-        Host.Start(Root & "/apps\qcinspector\C3DQCInspectorCore.dll")
+        Host.Start(Path.Combine(apps, "C3DQCInspectorCore.dll"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -50,9 +47,6 @@ Public Class Installed
             AppDomain.Unload(Domain)
         Catch
         End Try
-        For Each f As String In Directory.GetFiles(Path.GetTempPath())
-            If Path.GetFileName(f).StartsWith(Path.GetFileName(Root) & "\") Then File.Delete(f)
-        Next
         Try
             Directory.Delete(Root, True)
         Catch
