@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Acad
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports CheckBlocks
@@ -62,61 +61,15 @@ Public Class CheckBlocksTests
     End Sub
 
     ''' <summary>
-    ''' Answers what the checker opens, on a timer of the test's thread: message boxes by their first button (their text
-    ''' kept; closing them otherwise leaves Mono's later file dialogs returning unshown), each file dialog with Answer
-    ''' (Nothing cancels it), an About box by closing it.
+    ''' Answers what the checker opens through acad's driver: message boxes by OK (their text kept), each file dialog
+    ''' with Answer (Nothing cancels it), an About box by closing it.
     ''' </summary>
-    Private Class Driver
-        Implements IDisposable
-        Private ReadOnly Owner As CheckBlocksTests
-        Private ReadOnly Seen As New HashSet(Of Form)
-        Private ReadOnly Ticker As New Timer With {.Interval = 30}
-        Public ReadOnly Messages As New List(Of String)
-
-        Public Sub New(owner As CheckBlocksTests)
-            Me.Owner = owner
-            AddHandler Ticker.Tick, AddressOf Tick
-            Ticker.Start()
-        End Sub
-
-        Private Sub Tick(sender As Object, e As EventArgs)
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso Not Seen.Contains(x)).ToList()
-                If f.GetType().Name = "MessageBoxForm" Then
-                    Seen.Add(f)
-                    Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
-                    f.Controls.OfType(Of Button)().First().PerformClick()
-                ElseIf TypeOf f Is AboutBox1 Then
-                    Seen.Add(f)
-                    f.Close()
-                Else
-                    Dim dialog = TryCast(f.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f), FileDialog)
-                    If dialog Is Nothing Then Continue For
-                    Seen.Add(f)
-                    If Owner.Answer Is Nothing Then
-                        Invoke(dialog, "OnClickCancelButton")
-                    Else
-                        ModalDriver.Field(Of ComboBox)(dialog, "fileNameComboBox").Text = Owner.Answer
-                        Invoke(dialog, "OnClickOpenSaveButton")
-                    End If
-                End If
-            Next
-        End Sub
-
-        Private Shared Sub Invoke(dialog As FileDialog, name As String)
-            Dim t As Type = dialog.GetType()
-            Do While t.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic) Is Nothing
-                t = t.BaseType
-            Loop
-            t.GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(dialog, {Nothing, EventArgs.Empty})
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Ticker.Dispose()
-        End Sub
-    End Class
+    Private Function Driver() As ModalDriver
+        Return New ModalDriver().OnFileDialog(Function(dialog) Answer).On(Of AboutBox1)(Sub(f) f.Close())
+    End Function
 
     ''' <summary>Opens the checker through the command and returns its form.</summary>
-    Private Function Open(d As Driver) As formMain
+    Private Function Open(d As ModalDriver) As formMain
         Output = New StringWriter()
         Dim session As New AcadSession(New StringReader("OPEN " & Drawing & vbLf & "NETLOAD " & Plugin & vbLf & "CheckBlocks"), Output)
         session.Run()
@@ -166,7 +119,7 @@ Public Class CheckBlocksTests
 
     <Fact>
     Public Sub Load_ReadsEveryLibraryAndTheExceptionList()
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Open(d)
             Assert.Contains("Open a data file", d.Messages.Single())
         End Using
@@ -180,7 +133,7 @@ Public Class CheckBlocksTests
 
     <Fact>
     Public Sub OpenSigns_ListsMisplacedAndMissingPanelsPostsAndLibraryBlocksNoSignUses()
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Menu(Open(d), "OpenToolStripMenuItem_Click", Write("Peltelin.Signs.xml", Signs))
             Dim regulatory = Node(form, "Sign Panel Categories", "Regulatory")
             Assert.Equal({"Inlet|InletC|Signs.dwg|drainage.dwg|misplaced", "Gone|NOSUCH|Signs.dwg|na|R9-9"}, Rows(form, regulatory))
@@ -199,7 +152,7 @@ Public Class CheckBlocksTests
             "<Category Title=""Signs""><PayItem><Attributes><Id>700-1</Id><Description>SIGN</Description><Block>STOP</Block>" &
             "<BlockLibrary>Drainage.dwg</BlockLibrary></Attributes></PayItem><PayItem><Attributes><Id>700-2</Id><Description>NONE</Description>" &
             "<Block>Lost</Block></Attributes></PayItem></Category></Category></PayitemDatabase>")
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Menu(Open(d), "EntityManagerDataToolStripMenuItem_Click", db)
             Assert.Empty(Rows(form, Node(form, "PELTELIN Entity Manager", "Drainage")))
             Dim signs = Node(form, "PELTELIN Entity Manager", "Drainage", "Signs")
@@ -213,7 +166,7 @@ Public Class CheckBlocksTests
         Dim csv = Write("DrawSignPanelCellFile.csv",
             "header" & vbLf & "CELL LIBRARY = C:\Cells\signs.cel" & vbLf & "DESCRIPTION = Regulatory" & vbLf &
             "STOP,Stop sign" & vbLf & "InletC,Inlet" & vbLf & "GONE,Gone" & vbLf)
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Menu(Open(d), "DrawSignsCSVToolStripMenuItem_Click", csv)
             Assert.Equal({"Inlet|InletC|signs.dwg|drainage.dwg|Regulatory", "Gone|GONE|signs.dwg|na|Regulatory"},
                          Rows(form, Node(form, "Draw Sign Cells", "signs.cel")))
@@ -224,7 +177,7 @@ Public Class CheckBlocksTests
     Public Sub AxiomDumpThenSave_WritesTheReportWithoutExceptedBlocks()
         Dim dump = Write("AxiomDump.csv", "C:\Cells\Signs.cel, STOP ,x" & vbLf & "C:\Cells\Signs.cel,InletC,x" & vbLf & "C:\Cells\Signs.cel,GONE,lib" & vbLf)
         Dim report = Path.Combine(Dir, "report.csv")
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Menu(Open(d), "AxiomCellLibDumpCSVToolStripMenuItem_Click", dump)
             Menu(form, "SaveToolStripMenuItem_Click", report)
         End Using
@@ -240,7 +193,7 @@ Public Class CheckBlocksTests
     <Fact>
     Public Sub OpenSignsThenSave_WritesTheReverseCompare()
         Dim report = Path.Combine(Dir, "signs.csv")
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Menu(Open(d), "OpenToolStripMenuItem_Click", Write("Peltelin.Signs.xml", Signs))
             Menu(form, "SaveToolStripMenuItem_Click", report)
         End Using
@@ -252,7 +205,7 @@ Public Class CheckBlocksTests
 
     <Fact>
     Public Sub Save_WithNothingOpened_SaysNothingToSave()
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Open(d)
             Menu(form, "SaveToolStripMenuItem_Click", Path.Combine(Dir, "never.csv"))
             Assert.Equal("Nothing to save.", d.Messages.Last())
@@ -263,7 +216,7 @@ Public Class CheckBlocksTests
     <Fact>
     Public Sub ExportBlockLibraries_WritesEveryLibraryAndBlock()
         Dim xml = Path.Combine(Dir, "libraries.xml")
-        Using d = New Driver(Me)
+        Using d = Driver()
             Menu(Open(d), "ExportBlockLibrariesToolStripMenuItem_Click", xml)
         End Using
         Dim doc = XDocument.Load(xml)
@@ -273,7 +226,7 @@ Public Class CheckBlocksTests
 
     <Fact>
     Public Sub AboutAndExit()
-        Using d = New Driver(Me)
+        Using d = Driver()
             Dim form = Open(d)
             Menu(form, "AboutToolStripMenuItem_Click", Nothing)
             Menu(form, "ExitToolStripMenuItem_Click", Nothing)
