@@ -67,7 +67,7 @@ Public Class classAppProperties
 
     ''' <summary>
     ''' Sets the processing type for the job about to run: template library lists are template library (XML) work; else
-    ''' the input file decides (.ird/.itl: roadway designer or template library XML; .alg: a COGO alignment project).
+    ''' the input file decides (.ird/.itl: roadway designer or template library XML; .misavan: a COGO alignment project).
     ''' False when the input file is missing or of another type.
     ''' </summary>
     Public Function Activate(ByVal TemplateLibraryLists As Boolean) As Boolean
@@ -80,7 +80,7 @@ Public Class classAppProperties
         Select Case Path.GetExtension(inputFile).ToLower
             Case ".ird", ".itl"
                 ProcessingType = PType.IRDITL
-            Case ".alg"
+            Case ".misavan"
                 ProcessingType = PType.MISAVAN
             Case Else
                 Return False

@@ -150,6 +150,7 @@ Partial Public Class formMain
             With OpenFileDialogStandards
                 If .ShowDialog = Windows.Forms.DialogResult.OK Then
 
+                    AppProperties.ConversionRules = .FileName
                     ConversionRules.LoadConversionRules(AppProperties)
 
                     AppProperties.Form.ToolStripStatusLabel1.Text = "Custom conversion rules Loaded - " & AppProperties.ConversionRules & "."

@@ -89,6 +89,37 @@ namespace PELTELIN.CADD.Reports
         }
 
         /// <summary>
+        /// Writes the records into the named worksheet of a new workbook (an existing file is replaced), as ImportExcel
+        /// reads them back: row 1 holds the public property names of T, one row a record below it. True when the file
+        /// was written.
+        /// </summary>
+        public static bool ExportExcel<T>(List<T> records, string filename, string sheetName)
+        {
+            if (File.Exists(filename))
+            {
+                File.Delete(filename);
+            }
+            PropertyInfo[] properties = typeof(T).GetProperties(BindingFlags.Public | BindingFlags.Instance).Where(p => p.CanRead).ToArray();
+            using (ExcelPackage package = new ExcelPackage(new FileInfo(filename)))
+            {
+                ExcelWorksheet worksheet = package.Workbook.Worksheets.Add(sheetName);
+                for (int column = 0; column < properties.Length; column++)
+                {
+                    worksheet.Cells[1, column + 1].Value = properties[column].Name;
+                }
+                for (int row = 0; row < records.Count; row++)
+                {
+                    for (int column = 0; column < properties.Length; column++)
+                    {
+                        worksheet.Cells[row + 2, column + 1].Value = properties[column].GetValue(records[row], null);
+                    }
+                }
+                package.Save();
+            }
+            return File.Exists(filename);
+        }
+
+        /// <summary>
         /// Writes the tabulation of quantities by sheet into a copy of the template: one row a pay item from the
         /// definition's start row (the definition's columns, by column letter, take the row's fields of the same
         /// name), the sheets across the tabulation columns from their start column with the sheet number in the

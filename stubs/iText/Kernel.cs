@@ -59,7 +59,7 @@ namespace iText.Kernel.Pdf
     /// A PDF document: either read (a PdfReader's pages) or being written (pages copied in, a
     /// layout Document's content and bookmarks, all written out on Close).
     /// </summary>
-    public class PdfDocument
+    public class PdfDocument : IDisposable
     {
         private readonly PdfWriter writer;
         private readonly PdfReader reader;
@@ -123,6 +123,12 @@ namespace iText.Kernel.Pdf
                 copied.Add(i);
             }
             return copied;
+        }
+
+        /// <summary>Closes the document (as Close).</summary>
+        public void Dispose()
+        {
+            Close();
         }
 
         public void Close()

@@ -112,4 +112,94 @@ Public Class ConverterTests
             File.Move(Path.Combine(dir, "rules.xlsx"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuaroLia.Rules.xlsx"))
         End Try
     End Sub
+    <Fact>
+    Public Sub CustomRules_ThenReconvert_UsesTheChosenWorkbook()
+        Dim custom As String = Path.Combine(dir, "custom.xlsx")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuaroLia.Rules.xlsx"), custom)
+        Using document = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Open(custom, True)
+            For Each t As DocumentFormat.OpenXml.Spreadsheet.Text In document.WorkbookPart.SharedStringTablePart.SharedStringTable.Descendants(Of DocumentFormat.OpenXml.Spreadsheet.Text)()
+                If t.Text = "Linear\Centerline" Then t.Text = "Linear\CL Custom"
+            Next
+        End Using
+        Dim converted As String = Nothing
+        Load(Sub(f)
+                 Click(f, "OpenToolStripMenuItem_Click")
+                 Click(f, "ToolStripMenuItemCustomRules_Click")
+                 Click(f, "ReconvertToolStripMenuItem_Click")
+                 For Each item As ListViewItem In List(f, "ListViewChangeList").Items
+                     If item.Text = "CL" Then converted = item.SubItems(2).Text
+                 Next
+             End Sub, Function(d) If(d.Filter IsNot Nothing AndAlso d.Filter.ToLower.Contains("xls"), custom, Sample), Nothing)
+
+        Assert.Equal("Linear\CL Custom", converted)
+    End Sub
+
+    <Fact>
+    Public Sub CreateITLLists_ListsTheLibrariesPoints_AndSavePointsListWritesThem()
+        Dim pointsFile As String = Path.Combine(dir, "points.csv")
+        Load(Sub(f)
+                 Click(f, "ToolStripMenuItemCreateList_Click")
+                 Click(f, "ButtonSavePointsList_Click")
+             End Sub, Function(d) If(TypeOf d Is OpenFileDialog, Sample, pointsFile), Nothing)
+
+        Dim lines As String() = File.ReadAllLines(pointsFile)
+        Assert.True(lines.Length > 1)
+        Assert.Contains(lines, Function(l) l.StartsWith("CL"))
+        Assert.Contains(lines, Function(l) l.StartsWith("LT_DITCH"))
+    End Sub
+
+    <Fact>
+    Public Sub ChangePointData_GivesTheSelectedExceptionThePickedFeatureDefinition()
+        Dim picked As String = Nothing
+        Dim failure As Exception = Nothing
+        Load(Sub(f)
+                 Try
+                     Click(f, "OpenToolStripMenuItem_Click")
+                     Dim exceptions As ListView = List(f, "ListViewPointExceptions")
+                     Dim row As ListViewItem = exceptions.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "LT_DITCH")
+                     ' The exception list is on its own tab, shown as a user picks a row there.
+                     Dim parent As Control = exceptions.Parent
+                     While parent IsNot Nothing
+                         If TypeOf parent Is TabPage Then DirectCast(parent.Parent, TabControl).SelectedTab = DirectCast(parent, TabPage)
+                         parent = parent.Parent
+                     End While
+                     Application.DoEvents()
+                     Dim handle As IntPtr = exceptions.Handle
+                     row.Selected = True
+                     Dim features As ComboBox = DirectCast(f.GetType().GetProperty("ComboBoxFeatureDefinitionsConverted", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(f), ComboBox)
+                     features.SelectedIndex = features.Items.Count - 1
+                     picked = features.Text
+                     Click(f, "ButtonChangePointData_Click")
+                     Click(f, "SaveToolStripMenuItem_Click")
+                 Catch ex As Exception
+                     failure = ex
+                 End Try
+             End Sub, Function(d) Sample, Nothing)
+
+        Assert.Null(failure)
+        Dim saved As New Xml.XmlDocument()
+        saved.Load(Path.Combine(dir, "Sample-New.itl"))
+        Assert.False(String.IsNullOrEmpty(picked))
+        Assert.Equal(picked, saved.SelectSingleNode("//Point[@name='LT_DITCH']/@featureName").Value)
+    End Sub
+
+    <Fact>
+    Public Sub About_ShowsTheAboutBox()
+        Dim shown As String = Nothing
+        Using driver As New ModalDriver()
+            driver.On(Of Form)(Sub(f)
+                                   If f.Name = "AboutBox1" Then
+                                       shown = f.Text
+                                       f.Close()
+                                   ElseIf f.Name = "formMain" Then
+                                       f.BeginInvoke(New Action(Sub()
+                                                                    Click(f, "AboutToolStripMenuItem_Click")
+                                                                    f.Close()
+                                                                End Sub))
+                                   End If
+                               End Sub)
+            Ustation.Ustation.Run("mdl load """ & AddIn & """")
+        End Using
+        Assert.Equal("About QuaroLia", shown)
+    End Sub
 End Class

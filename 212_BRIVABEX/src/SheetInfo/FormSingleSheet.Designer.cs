@@ -1,10 +1,7 @@
 using Bentley.DgnPlatformNET;
-using BentleyInformation;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using static BentleyInformation.BentleyCommands;
-using static BentleyInformation.BentleyReferenceFiles;
 
 namespace SheetInfo
 {

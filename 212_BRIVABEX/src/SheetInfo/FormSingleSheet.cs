@@ -2,12 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Drawing;
-using static BentleyInformation.BentleyCommands;
-using BentleyInformation;
-using static BentleyInformation.BentleyReferenceFiles;
 using Bentley.DgnPlatformNET;
-using static PELTELIN.CADD.Common.Graphics;
-using static PELTELIN.CADD.Common.Automation;
+using PELTELIN.CADD.Common.Core;
 
 namespace SheetInfo
 {

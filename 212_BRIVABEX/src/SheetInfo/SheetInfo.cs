@@ -8,7 +8,6 @@ using System.Text.RegularExpressions;
 
 //Bentley Using statements
 using Bentley.DgnPlatformNET;
-using Bentley.MicroStation.AddIn;
 using Bentley.MstnPlatformNET;
 using Bentley.MstnPlatformNET.InteropServices;
 using Bentley.GeometryNET;
@@ -27,6 +26,9 @@ using Bentley.MstnPlatformNET.Print;
 //PELTELIN Using statements
 using PELTELIN.CADD.Reports;
 using PELTELIN.CADD.Common;
+using CountyData = PELTELIN.CADD.Common.Core.CountyData;
+using Counties = PELTELIN.CADD.Common.Core.Counties;
+using Utilities = Bentley.MstnPlatformNET.InteropServices.Utilities;
 using PELTELIN.CADD.Bentley.Connect;
 
 //Other Using statements
@@ -293,7 +295,7 @@ namespace SheetInfo
             {
                 if (ee.Current.IsCellElement())
                 {
-                    Bentley.Interop.MicroStationDGN.Element element = ee.Current;
+                    Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)ee.Current;
                     Bentley.Interop.MicroStationDGN.PropertyHandler handler = (Bentley.Interop.MicroStationDGN.PropertyHandler)Utilities.ComApp.CreatePropertyHandler(element);
                     if (handler.SelectByAccessString("Financial_Project_Id"))
                     {
@@ -935,7 +937,7 @@ namespace SheetInfo
                 {
                     if (ee.Current.IsCellElement())
                     {
-                        Bentley.Interop.MicroStationDGN.Element element = ee.Current;
+                        Bentley.Interop.MicroStationDGN.Element element = (Bentley.Interop.MicroStationDGN.Element)ee.Current;
                         Bentley.Interop.MicroStationDGN.PropertyHandler handler = (Bentley.Interop.MicroStationDGN.PropertyHandler)Utilities.ComApp.CreatePropertyHandler(element);
 
                         if (handler.SelectByAccessString("Financial_Project_Id"))

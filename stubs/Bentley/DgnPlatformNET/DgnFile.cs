@@ -44,6 +44,22 @@ namespace Bentley.DgnPlatformNET
             }
         }
 
+        /// <summary>The file's models, by index.</summary>
+        public ModelIndexCollection GetModelIndexCollection()
+        {
+            return new ModelIndexCollection(Data);
+        }
+
+        /// <summary>Writes the file's changes to its file (not for a file opened read-only).</summary>
+        public StatusInt ProcessChanges(DgnSaveReason reason, System.DateTime time)
+        {
+            string path = document != null ? document.FileName : Data?.Path;
+            if (Data == null || path == null || (document != null && mode == DgnFileOpenMode.ReadOnly))
+                return StatusInt.Error;
+            DesignFileFormat.Save(Data, path);
+            return StatusInt.Success;
+        }
+
         public void SetFullSaveFlag()
         {
             fullSave = true;

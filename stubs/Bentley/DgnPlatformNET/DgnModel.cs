@@ -39,6 +39,12 @@ namespace Bentley.DgnPlatformNET
             return new FileLevelCache(Data.Design);
         }
 
+        /// <summary>Takes the model's settings; the stand-in's model info is the model's own, so they are set already.</summary>
+        public StatusInt SetModelInfo(ModelInfo modelInfo)
+        {
+            return StatusInt.Success;
+        }
+
         /// <summary>Keeps the model's settings; the stand-in's models hold them in memory already.</summary>
         public StatusInt SaveModelSettings()
         {

@@ -23,6 +23,19 @@ namespace Bentley.DgnPlatformNET
             get { return string.Empty; }
         }
 
+        /// <summary>The model's description.</summary>
+        public string Description
+        {
+            get { return data.Description; }
+            set { data.Description = value; }
+        }
+
+        /// <summary>The model's sheet definition (its sheet name and number).</summary>
+        public SheetDefinition GetSheetDefinition()
+        {
+            return new SheetDefinition(data);
+        }
+
         /// <summary>The model's annotation scale (host key-in "model set annotationscale").</summary>
         public double AnnotationScaleFactor
         {

@@ -36,7 +36,7 @@ namespace Bentley.Host
                 text.AppendLine(Record("level", "id", level.Id.ToString(Inv), "name", level.Name));
             foreach (ModelData model in design.Models)
             {
-                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0", "celltype", model.CellType, "sheetname", model.SheetName));
+                text.AppendLine(Record("model", "name", model.Name, "uor", model.UorPerMaster.ToString("R", Inv), "description", model.Description, "type", model.Type, "is3d", model.Is3D ? "1" : "0", "cell", model.CanBePlacedAsCell ? "1" : "0", "celltype", model.CellType, "sheetname", model.SheetName, "sheetnumber", model.SheetNumber.ToString(Inv), "sheetform", model.SheetFormName, "sheetwidth", model.SheetWidth.ToString("R", Inv), "sheetheight", model.SheetHeight.ToString("R", Inv)));
                 foreach (ElementData element in model.Elements)
                 {
                     List<string> fields = new List<string> { "id", element.Id.ToString(Inv), "type", element.Type, "level", element.Level,
@@ -97,6 +97,10 @@ namespace Bentley.Host
                         if (f.ContainsKey("cell")) model.CanBePlacedAsCell = f["cell"] == "1";
                         if (f.ContainsKey("celltype")) model.CellType = f["celltype"];
                         if (f.ContainsKey("sheetname") && f["sheetname"].Length > 0) model.SheetName = f["sheetname"];
+                        if (f.ContainsKey("sheetnumber")) model.SheetNumber = uint.Parse(f["sheetnumber"], Inv);
+                        if (f.ContainsKey("sheetform")) model.SheetFormName = f["sheetform"];
+                        if (f.ContainsKey("sheetwidth")) model.SheetWidth = double.Parse(f["sheetwidth"], Inv);
+                        if (f.ContainsKey("sheetheight")) model.SheetHeight = double.Parse(f["sheetheight"], Inv);
                         break;
                     case "element":
                         ElementData element = new ElementData { Id = long.Parse(f["id"], Inv), Type = f["type"], Level = f["level"], Model = model };

@@ -20,6 +20,11 @@ namespace Bentley.Host
         public double AnnotationScale { get; set; } = 1;
         /// <summary>A sheet model's sheet name (null: none set).</summary>
         public string SheetName { get; set; }
+        /// <summary>A sheet model's sheet number (its place in the sheet order), its paper form's name and its size in UORs.</summary>
+        public uint SheetNumber { get; set; }
+        public string SheetFormName { get; set; } = string.Empty;
+        public double SheetWidth { get; set; }
+        public double SheetHeight { get; set; }
         public DesignData Design { get; set; }
         public List<ElementData> Elements { get; } = new List<ElementData>();
 

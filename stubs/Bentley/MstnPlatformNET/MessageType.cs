@@ -9,5 +9,7 @@ namespace Bentley.MstnPlatformNET
         Debug,
         /// <summary>An information message (the older name 204 uses), shown as Info.</summary>
         Information = Info,
+        /// <summary>A progress message (212's SheetInfo library shows its progress so), shown as Info.</summary>
+        ProgressInformation = Info,
     }
 }

@@ -11,6 +11,7 @@ namespace Bentley.DgnPlatformNET.DgnEC
         Standard = 1,
         CustomAttributes = 2,
         UseCache = 4,
-        IncludeMultiple = 8
+        IncludeMultiple = 8,
+        IncludeUnsupported = 16
     }
 }

@@ -151,7 +151,18 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>The model's sheet definition (its annotation scale).</summary>
         public SheetDefinition GetSheetDefinition()
         {
-            return new SheetDefinition(Data.AnnotationScale) { SheetName = Data.SheetName ?? Data.Name };
+            return new SheetDefinition(Data.AnnotationScale) { SheetName = Data.SheetName ?? Data.Name, SheetNumber = (int)Data.SheetNumber, FormName = Data.SheetFormName, Width = Data.SheetWidth, Height = Data.SheetHeight };
+        }
+
+        /// <summary>Sets the model's sheet definition (a copy read by GetSheetDefinition) back.</summary>
+        public void SetSheetDefinition(SheetDefinition sheetDefinition)
+        {
+            Data.AnnotationScale = sheetDefinition.AnnotationScaleFactor;
+            Data.SheetName = sheetDefinition.SheetName;
+            Data.SheetNumber = (uint)sheetDefinition.SheetNumber;
+            Data.SheetFormName = sheetDefinition.FormName ?? string.Empty;
+            Data.SheetWidth = sheetDefinition.Width;
+            Data.SheetHeight = sheetDefinition.Height;
         }
 
         public _Element GetElementByID(ref long ElementId)

@@ -6,6 +6,8 @@ namespace Bentley.Interop.MicroStationDGN
     {
         msdElementTypeCellHeader = 2,
         CellHeader = 2,
+        /// <summary>The capitalised name 212's SheetInfo library uses.</summary>
+        MsdElementTypeCellHeader = 2,
         msdElementTypeLine = 3,
         msdElementTypeLineString = 4,
         msdElementTypeShape = 6,

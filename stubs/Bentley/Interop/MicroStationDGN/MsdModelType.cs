@@ -10,5 +10,7 @@ namespace Bentley.Interop.MicroStationDGN
         Normal = 0,
         Sheet = 1,
         Drawing = 2,
+        /// <summary>The sheet type under the capitalised name 212's SheetInfo library uses.</summary>
+        MsdModelTypeSheet = 1,
     }
 }

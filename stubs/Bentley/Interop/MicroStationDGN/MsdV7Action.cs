@@ -29,6 +29,8 @@ namespace Bentley.Interop.MicroStationDGN
 		/// <summary>Open as the file is, asking nothing (the name 051_CreateFileV8i calls it by).</summary>
 		MsdV7ActionNone = 4,
 		/// <summary>The interop's own name of UpgradeToV8 (044_BRIVABEX calls it by).</summary>
-		msdV7ActionUpgradeToV8 = UpgradeToV8
+		msdV7ActionUpgradeToV8 = UpgradeToV8,
+		/// <summary>The name of AskUser 212's SheetInfo library calls it by.</summary>
+		MsdV7ActionAsk = AskUser
 	}
 }

@@ -13,5 +13,11 @@ namespace Bentley.Interop.MicroStationDGN
 
         /// <summary>The sheet's name (its number on a sheet index): the model's sheet name, else the model's name.</summary>
         public string SheetName { get; set; }
+
+        /// <summary>The sheet's number in the sheet order, its paper form's name and its size in UORs.</summary>
+        public int SheetNumber { get; set; }
+        public string FormName { get; set; }
+        public double Width { get; set; }
+        public double Height { get; set; }
     }
 }
