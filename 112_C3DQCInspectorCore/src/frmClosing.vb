@@ -1,5 +1,5 @@
 ''' <summary>
-''' The timed result popup shown when a drawing closes or QCCheck runs: an icon and the result
+''' The timed result popup shown when a drawing (046: a design file) closes or QCCheck runs: an icon and the result
 ''' message. The caller shows it, waits, and disposes it.
 ''' </summary>
 Public Class frmClosing
