@@ -49,12 +49,13 @@ namespace Bentley.SyncXS
 
             LoadLevelNamesFromFile();
 
-            UpdateModelList();
-
             // The model active when the dialog opens becomes the target, and the source list
-            // leaves it out.
+            // leaves it out. It is set before the list is filled: selecting a source fills the
+            // level list, which compares with the target.
             _TargetModel = Bentley.MicroStation.InteropServices.Utilities.ComApp.ActiveModelReference;
             lblTargetModel.Text = _TargetModel.Name;
+
+            UpdateModelList();
         }
 
         private void SyncXSForm_FormClosing(object sender, FormClosingEventArgs e)

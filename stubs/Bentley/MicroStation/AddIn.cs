@@ -11,6 +11,25 @@ namespace Bentley.MicroStation
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);
         public delegate void NewDesignFileEventHandler(AddIn sender, NewDesignFileEventArgs eventArgs);
         public delegate void UnloadingEventHandler(AddIn sender, UnloadingEventArgs eventArgs);
+        public delegate void ModelChangedEventHandler(AddIn sender, ModelChangedEventArgs eventArgs);
+
+        /// <summary>A model made active (or deleted, undeleted), as the newer API's event tells it.</summary>
+        public class ModelChangedEventArgs : EventArgs
+        {
+            public enum ChangeType
+            {
+                Active,
+                Delete,
+                UnDelete,
+            }
+
+            internal ModelChangedEventArgs(ChangeType change)
+            {
+                Change = change;
+            }
+
+            public ChangeType Change { get; }
+        }
 
         /// <summary>A load of the add-in while it is loaded: the new load's command line (when the host hands it on).</summary>
         public class ReloadEventArgs : EventArgs
@@ -30,7 +49,17 @@ namespace Bentley.MicroStation
 
             public Response ResponseCode { get; set; }
         }
-        public class NewDesignFileEventArgs : EventArgs { }
+        /// <summary>A design file opened (the stand-in raises the event for this API after a file opens).</summary>
+        public class NewDesignFileEventArgs : EventArgs
+        {
+            public enum When
+            {
+                BeforeDesignFileClose,
+                AfterDesignFileOpen,
+            }
+
+            public When WhenCode { get; } = When.AfterDesignFileOpen;
+        }
 
         protected AddIn(IntPtr mdlDesc) { }
 
@@ -39,6 +68,14 @@ namespace Bentley.MicroStation
         public event NewDesignFileEventHandler NewDesignFileEvent;
         /// <summary>Raised when the add-in is asked to unload, before OnUnloading.</summary>
         public event UnloadingEventHandler UnloadingEvent;
+        public event ModelChangedEventHandler ModelChangedEvent;
+
+        /// <summary>Raises the model event on every loaded add-in of this API (with the newer API's).</summary>
+        internal static void RaiseModelChanged(ModelChangedEventArgs.ChangeType change)
+        {
+            foreach (LoadedAddIn loaded in HostRuntime.AddIns.ToArray())
+                (loaded.Instance as AddIn)?.ModelChangedEvent?.Invoke((AddIn)loaded.Instance, new ModelChangedEventArgs(change));
+        }
 
         /// <summary>Raises the design file event on every loaded add-in of this API (after a file opens as the active one).</summary>
         internal static void RaiseNewDesignFile()

@@ -93,6 +93,7 @@ namespace Bentley.MstnPlatformNET
         {
             foreach (LoadedAddIn loaded in HostRuntime.AddIns.ToArray())
                 (loaded.Instance as AddIn)?.ModelChangedEvent?.Invoke((AddIn)loaded.Instance, new ModelChangedEventArgs(model, change));
+            Bentley.MicroStation.AddIn.RaiseModelChanged((Bentley.MicroStation.AddIn.ModelChangedEventArgs.ChangeType)change);
         }
 
         /// <summary>Raises the design file event on every loaded add-in (the host calls it as files close and open).</summary>

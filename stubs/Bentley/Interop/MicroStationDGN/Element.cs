@@ -49,6 +49,7 @@ namespace Bentley.Interop.MicroStationDGN
 		bool IsFromAttachment { get; }
 		bool IsHighlighted { get; set; }
 		bool IsSnappable { get; set; }
+		void Move(ref Bentley.Interop.MicroStationDGN.Point3d Offset);
 		MsdElementType Type { get; }
 		ModelReference ModelReference { get; }
 

@@ -24,3 +24,4 @@ using System.Runtime.CompilerServices;
 [assembly: InternalsVisibleTo("PlaceCellGroupORD")]
 [assembly: InternalsVisibleTo("PoleDataManager")]
 [assembly: InternalsVisibleTo("ZalraDex")]
+[assembly: InternalsVisibleTo("SyncXS")]

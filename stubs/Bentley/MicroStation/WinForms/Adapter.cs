@@ -13,6 +13,12 @@ namespace Bentley.MicroStation.WinForms
 
         public object AttachedAddIn { get; private set; }
 
+        /// <summary>Detaches the form from the host (before it is disposed).</summary>
+        public void DetachFromMicroStation()
+        {
+            AttachedAddIn = null;
+        }
+
         /// <summary>Whether the host opens the form by itself when the add-in loads (the stand-in never does).</summary>
         public bool AutoOpen { get; set; }
 
