@@ -9,19 +9,17 @@ namespace PoleDataManager
     internal static class KeyinCommands
     {
         /// <summary>
-        /// Reads the light poles and load centers of the active model into the form's grids (a grid stays unbound when
-        /// none is found) and shows the form, whose reports go to the active design file's folder.
+        /// Reads the light poles and load centers of the active model into the form's grids (the form reads both lists
+        /// back from them) and shows the form, whose reports go to the active design file's folder.
         /// </summary>
         public static void PoleDataManager(string unparsed)
         {
             string folder = Path.GetDirectoryName(Session.Instance.GetActiveDgnFile().GetFileName());
             FormPoleData form = new FormPoleData(folder);
             List<LightPoleDataObject> lightPoles = PoleDataConnector.LoadLightPoleDataFromModel();
-            if (lightPoles.Count > 0)
-                form.dataGridViewLightPoleData.DataSource = lightPoles;
+            form.dataGridViewLightPoleData.DataSource = lightPoles;
             List<LoadCenterDataObject> loadCenters = PoleDataConnector.LoadLoadCenterDataFromModel();
-            if (loadCenters.Count > 0)
-                form.dataGridViewLoadCenter.DataSource = loadCenters;
+            form.dataGridViewLoadCenter.DataSource = loadCenters;
             form.Show();
         }
     }

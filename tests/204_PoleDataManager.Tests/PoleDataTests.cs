@@ -53,7 +53,7 @@ namespace PoleDataManager.Tests
 
         private static string PoleNumber()
         {
-            long id = (long)Session.Instance.GetActiveDgnModel().GetElements().Single().ElementId;
+            long id = (long)Session.Instance.GetActiveDgnModel().GetElements().First().ElementId;
             var app = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp;
             var handler = app.CreatePropertyHandler(app.ActiveModelReference.GetElementByID(ref id));
             return handler.SelectByAccessString("Number") ? (string)handler.GetValue() : null;
@@ -85,6 +85,37 @@ namespace PoleDataManager.Tests
             using (XLWorkbook workbook = new XLWorkbook(report))
                 Assert.Contains(workbook.Worksheets.SelectMany(s => s.CellsUsed()), c => c.GetString() == "LP-9");
             form.Close();
+        }
+
+        /// <summary>Renumber (its dialog answered) numbers the selected poles from the start with the prefix; Label Light
+        /// Poles places a text of the number at the pole; closing with unsaved changes asks, and Yes writes them back.</summary>
+        [Fact]
+        public void RenumberLabelAndSaveWhenClosing()
+        {
+            Ustation.Ustation.Run("PoleDataManager Dialog");
+            FormPoleData form = Application.OpenForms.OfType<FormPoleData>().Single();
+            List<LightPoleDataObject> poles = (List<LightPoleDataObject>)form.dataGridViewLightPoleData.DataSource;
+            form.dataGridViewLightPoleData.Rows[0].Selected = true;
+            using (ModalDriver driver = new ModalDriver().On<FormPoleRenumber>(f => f.BeginInvoke(new Action(() =>
+            {
+                f.textBoxStartNumber.Text = "5";
+                f.textBoxIncrement.Text = "2";
+                f.textBoxPoleNumberPrefix.Text = "P-";
+                ModalDriver.Field<Button>(f, "buttonOK").PerformClick();
+            }))).OnMessageBox(m => DialogResult.Yes))
+            {
+                ModalDriver.Call(form, "renumberLightPolesToolStripMenuItem_Click", null, EventArgs.Empty);
+                Assert.Equal("P-5", poles[0].poleNumber);
+                Assert.Equal("LP-1", PoleNumber());
+
+                ModalDriver.Call(form, "buttonLabelLightPoles_Click", null, EventArgs.Empty);
+                var texts = Session.Instance.GetActiveDgnModel().GetElements().OfType<TextElement>().ToList();
+                Assert.Single(texts);
+
+                form.Close();
+                Assert.StartsWith("You have unsaved light pole", Assert.Single(driver.Messages));
+            }
+            Assert.Equal("P-5", PoleNumber());
         }
     }
 }
