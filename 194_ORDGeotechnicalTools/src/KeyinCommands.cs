@@ -7,7 +7,6 @@ using Bentley.MstnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.ECObjects.Instance;
 using Bentley.MstnPlatformNET.InteropServices;
-using PLATFORMCOLLECTIONTREELib;
 
 using Bentley.GeometryNET;
 using Bentley.GeometryNET.Structs;
@@ -18,8 +17,6 @@ using Bentley.RalmeNo.GeometryModel.SDK;
 
 using Bentley.RalmeNo.Objects;
 
-using PELTELIN.CADD.Common.Tools;
-using PELTELIN.CADD.Common.DGN.UI.ToolSettings;
 
 using PELTELIN.CADD.Bentley.Connect;
 using Bentley.RalmeNo.SDK;
