@@ -117,5 +117,29 @@ namespace PoleDataManager.Tests
             }
             Assert.Equal("P-5", PoleNumber());
         }
+
+        /// <summary>Bulk edit: Select All then Select None clears the boxes; the ticked fields alone are committed to the
+        /// selected poles.</summary>
+        [Fact]
+        public void BulkEditCommitsTheTickedFields()
+        {
+            Ustation.Ustation.Run("PoleDataManager Dialog");
+            FormPoleData form = Application.OpenForms.OfType<FormPoleData>().Single();
+            LightPoleDataObject pole = ((List<LightPoleDataObject>)form.dataGridViewLightPoleData.DataSource).Single();
+            form.dataGridViewLightPoleData.Rows[0].Selected = true;
+            using (new ModalDriver().On<FormBulkLightPole>(f => f.BeginInvoke(new Action(() =>
+            {
+                ModalDriver.Field<Button>(f, "buttonSelectAll").PerformClick();
+                ModalDriver.Field<Button>(f, "buttonSelectNone").PerformClick();
+                ModalDriver.Field<CheckBox>(f, "checkBoxLuminaireAngle").Checked = true;
+                ModalDriver.Field<TextBox>(f, "textBoxLuminaireAngle").Text = "45";
+                ModalDriver.Field<TextBox>(f, "textBoxCircuitNumber").Text = "C9";
+                ModalDriver.Field<Button>(f, "buttonCommit").PerformClick();
+            }))))
+                ModalDriver.Call(form, "updatePropertiesToolStripMenuItem_Click", null, EventArgs.Empty);
+            Assert.Equal("45", pole.luminaireAngle);
+            Assert.Equal("C2", pole.circuitNumber);
+            form.Dispose();
+        }
     }
 }
