@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using Bentley.MstnPlatformNET.InteropServices;
 using SignsAdminCommon;
 using Ustation;
@@ -70,6 +71,23 @@ namespace SignsAdminCommon.Tests
             Assert.Equal("AHEAD", opened.Panels[0].Fields[1]);
             Assert.Equal(new[] { true, true, false, false, false, false }, opened.Panels[0].FieldsUsed);
             Assert.Null(assembly.XMLOpen(Path.Combine(dir, "missing.xml"), false));
+        }
+
+        /// <summary>Copy gives an assembly of its own panels (fields copied, later edits not shared).</summary>
+        [Fact]
+        public void CopyKeepsItsOwnPanels()
+        {
+            SignAssembly assembly = new SignAssembly(logger, settings, Utilities.ComApp, defaults) { Name = "A12" };
+            SignPanel panel = Panel();
+            panel.Fields[0] = "STOP";
+            assembly.Panels.Add(panel);
+
+            SignAssembly copy = assembly.Copy();
+            Assert.Equal("A12", copy.Name);
+            Assert.Equal("R1-1", copy.Panels.Single().BlockName);
+            Assert.Equal("STOP", copy.Panels[0].Fields[0]);
+            copy.Panels[0].Fields[0] = "YIELD";
+            Assert.Equal("STOP", panel.Fields[0]);
         }
     }
 }
