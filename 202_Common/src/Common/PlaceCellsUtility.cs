@@ -17,7 +17,7 @@ namespace Common
     /// Element and ebuilders are static and shared by the build steps of one placement. They are
     /// set at the start of DrawCellGroup and cleared at its end, so placements must not overlap.
     /// </summary>
-    public static class PlaceCellsUtility
+    internal static class PlaceCellsUtility
     {
         private static BlockGroup.ElementBuilders ebuilders;
         static Bentley.Interop.MicroStationDGN.Element Element { get; set; }

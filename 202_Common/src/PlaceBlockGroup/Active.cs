@@ -7,7 +7,7 @@ using Common;
 
 namespace PlaceBlockGroup
 {
-    public static class Active
+    internal static class Active
     {
         public static void InfoMessage(string message)
         {

@@ -10,7 +10,7 @@ namespace PlaceBlockGroup
     /// Locate command that tries to attach the picked line, arc or complex string to conduit
     /// pay-item data as its alignment.
     /// </summary>
-    public class AssocConduitAlignment : ILocateCommandEvents
+    internal class AssocConduitAlignment : ILocateCommandEvents
     {
         public void Accept(Element element, ref Point3d point, View view)
         {
@@ -69,7 +69,7 @@ namespace PlaceBlockGroup
     /// Same flow as AssocConduitAlignment, but attaches the alignment through the traffic pay-item
     /// item types.
     /// </summary>
-    public class AssociateAlignment : ILocateCommandEvents
+    internal class AssociateAlignment : ILocateCommandEvents
     {
         public void Accept(Element element, ref Point3d point, View view)
         {
@@ -123,7 +123,7 @@ namespace PlaceBlockGroup
     /// Locate command that records the name of the picked alignment in the user settings, to be
     /// used later by the panel.
     /// </summary>
-    public class SelectAlignmentCOM : ILocateCommandEvents
+    internal class SelectAlignmentCOM : ILocateCommandEvents
     {
         private static bool DgnAttachmentFilter(Bentley.DgnPlatformNET.DgnAttachment attachment)
         {

@@ -10,7 +10,7 @@ namespace PlaceBlockGroup
 	/// Pairs a built cell with its position in the group, so the matching pay-item data can be
 	/// attached once the cell is written.
 	/// </summary>
-	public class PlaceElement
+	internal class PlaceElement
 	{
 		public PlaceElement(Element element, CellJustification.CellPosition cellPosition)
 		{
@@ -26,7 +26,7 @@ namespace PlaceBlockGroup
 	/// This class contains methods used to determine the correct placemnet of a cell element, along with methods to attach
 	/// the pay item data of the placed cells.
 	/// </summary>
-	public class ElementBuilders
+	internal class ElementBuilders
 	{
 		/// <summary>
 		/// This list is shared with the caller. Cells are added here during CellGenerator and are

@@ -9,7 +9,7 @@ namespace PlaceBlockGroup
     /// <summary>
     /// Class used to show element info on GUI.
     /// </summary>
-    public static class ElementInfoToGUI
+    internal static class ElementInfoToGUI
     {
         /// <summary>
         /// Used to display the alignment name in the Alignment textbox of GUI.

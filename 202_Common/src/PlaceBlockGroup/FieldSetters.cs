@@ -6,7 +6,7 @@ using Common;
 
 namespace PlaceBlockGroup
 {
-    public static class FieldSetters
+    internal static class FieldSetters
     {
         private static Point3d[] GetVerticesFromComplextShape(ComplexShapeElement complexShape)
         {

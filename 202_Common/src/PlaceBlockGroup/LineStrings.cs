@@ -9,7 +9,7 @@ namespace PlaceBlockGroup
     /// contains utilities for extracting line elements from line strings
     /// and finding the closests line to a point
     /// </summary>
-    public class LineStrings
+    internal class LineStrings
     {
         /// <summary>
         /// Extracts lines from a linestring

@@ -5,7 +5,7 @@ namespace PlaceBlockGroup
     using Bentley.ECObjects.Instance;
     using Bentley.ECObjects.Schema;
     using Common;
-    using CellJustification;
+    using static CellJustification;
     using Properties;
     using System;
     using System.Collections.ObjectModel;
@@ -19,7 +19,7 @@ namespace PlaceBlockGroup
     /// PCGITLightPoles and PCGITLoadCenter. CellPosition picks which settings, pay item and block
     /// list Attach uses; the default constructor means Center.
     /// </summary>
-    public class PayItemItemTypes
+    internal class PayItemItemTypes
     {
         private CellPosition CellPosition { get; set; }
         private Common.PayItem PayItem { get; set; }

@@ -12,9 +12,8 @@ using System.Windows.Media;
 using Common;
 using CSBentley = Bentley.Interop.MicroStationDGN;
 using RalmeNoAlignment = Bentley.RalmeNo.GeometryModel.SDK.Alignment;
-using RalmeNoApplication = Bentley.RalmeNo.GeometryModel.SDK.Application;
 using Microsoft.Win32;
-using SelectAlignment = PlaceBlockGroup.SelectAlignment;
+using SelectAlignment = Common.SelectAlignment;
 using PlaceBlockGroup.ProjectWise;
 
 namespace PlaceBlockGroup
@@ -2096,7 +2095,7 @@ namespace PlaceBlockGroup
 		/// </summary>
 		private void ImageAlignment_MouseDown(object sender, MouseButtonEventArgs e)
 		{
-			SelectAlignment.InstallNewInstance(new AlignmentSelected(OnAlignmentSelected));
+			SelectAlignment.InstallNewInstance(new Common.AlignmentSelected(OnAlignmentSelected));
 		}
 
 		private void CellNameTextBox_LostFocus(object sender, RoutedEventArgs e)

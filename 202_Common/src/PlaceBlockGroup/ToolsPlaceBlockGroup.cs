@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Forms;
-using ustation;
 using Bentley.DgnPlatformNET;
 using Bentley.MstnPlatformNET;
 using Bentley.GeometryNET;

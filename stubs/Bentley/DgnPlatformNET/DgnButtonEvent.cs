@@ -6,5 +6,8 @@ namespace Bentley.DgnPlatformNET
     public class DgnButtonEvent
     {
         public DPoint3d Point { get; set; }
+
+        /// <summary>Whether the Control key was held at the button (the stand-in's key-ins hold none).</summary>
+        public bool IsControlKey { get; set; }
     }
 }

@@ -10,11 +10,24 @@ namespace Bentley.DgnPlatformNET
     {
         protected DgnElementSetTool() { }
 
+        /// <summary>A tool with the host's tool name and prompt ids (the stand-in shows neither).</summary>
+        protected DgnElementSetTool(int toolName, int toolPrompt) { }
+
+        /// <summary>The elements the tool works on.</summary>
+        protected ElementAgenda ElementAgenda { get; } = new ElementAgenda();
+
+        /// <summary>Where the tool takes its elements from (the stand-in locates at data points).</summary>
+        protected void SetElementSource(ElementSource source)
+        {
+        }
+
         public bool DynamicsStarted { get; private set; }
 
         public void InstallTool()
         {
             (HostRuntime.ActiveTool as DgnElementSetTool)?.ExitTool();
+            if (!OnInstall())
+                return;
             HostRuntime.ActiveTool = this;
             HostRuntime.Print("Tool installed: " + GetType().Name);
             OnPostInstall();
@@ -36,7 +49,18 @@ namespace Bentley.DgnPlatformNET
         protected HitPath DoLocate(DgnButtonEvent ev, bool newSearch, int complexComponent)
         {
             ElementData element = Locate.Nearest(ev.Point);
-            return element == null ? null : new HitPath(element);
+            if (element == null)
+                return null;
+            HitPath path = new HitPath(element);
+            string cantAcceptReason;
+            // the tool may refuse the located element (the reason is shown)
+            if (!OnPostLocate(path, out cantAcceptReason))
+            {
+                if (!string.IsNullOrEmpty(cantAcceptReason))
+                    HostRuntime.Print(cantAcceptReason);
+                return null;
+            }
+            return path;
         }
 
         protected void SetLocateCursor(bool enableLocate)
@@ -63,6 +87,60 @@ namespace Bentley.DgnPlatformNET
         /// <summary>Starts element picking for the following data points (the stand-in locates on every data point).</summary>
         protected void BeginPickElements()
         {
+        }
+
+        /// <summary>Whether a located element brings its graphic group along (the stand-in locates single elements).</summary>
+        protected virtual bool DoGroups()
+        {
+            return false;
+        }
+
+        /// <summary>Whether the tool asks for a point accepting the located elements.</summary>
+        protected virtual bool NeedAcceptPoint()
+        {
+            return false;
+        }
+
+        /// <summary>Whether a selection set is worked on at a data point.</summary>
+        protected virtual bool NeedPointForSelection()
+        {
+            return false;
+        }
+
+        /// <summary>Whether another element is located after this one.</summary>
+        protected virtual bool WantAdditionalLocate(DgnButtonEvent ev)
+        {
+            return false;
+        }
+
+        /// <summary>Shows the prompt for the next step (the stand-in prints none).</summary>
+        protected virtual void SetupAndPromptForNextAction()
+        {
+        }
+
+        /// <summary>Prepares the located elements for the change; false refuses it.</summary>
+        protected virtual bool SetupForModify(DgnButtonEvent ev, bool isDynamics)
+        {
+            return true;
+        }
+
+        /// <summary>Whether the located element is accepted; the reason when it is not.</summary>
+        protected virtual bool OnPostLocate(HitPath path, out string cantAcceptReason)
+        {
+            cantAcceptReason = string.Empty;
+            return true;
+        }
+
+        /// <summary>Called when the tool is installed; false keeps it from being installed.</summary>
+        protected virtual bool OnInstall()
+        {
+            return true;
+        }
+
+        /// <summary>A modifier key (Ctrl, Shift) went down or up; true when the tool used it.</summary>
+        protected virtual bool OnModifierKeyTransition(bool wentDown, int key)
+        {
+            return false;
         }
 
         protected virtual bool OnResetButton(DgnButtonEvent ev)

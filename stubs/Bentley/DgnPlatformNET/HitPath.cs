@@ -13,6 +13,12 @@ namespace Bentley.DgnPlatformNET
             this.element = element;
         }
 
+        /// <summary>The number of elements on the path (the stand-in locates one element).</summary>
+        public int Count
+        {
+            get { return 1; }
+        }
+
         public Element GetCursorElement()
         {
             return Element.FromData(element);

@@ -16,8 +16,10 @@ namespace Bentley.Host.Com
             if (HostRuntime.ActiveTool != null)
                 HostRuntime.Print("Tool exited: " + HostRuntime.ActiveTool.GetType().Name);
             IPrimitiveCommandEvents primitive = HostRuntime.ActiveTool as IPrimitiveCommandEvents;
+            ILocateCommandEvents locate = HostRuntime.ActiveTool as ILocateCommandEvents;
             HostRuntime.ActiveTool = null;
             primitive?.Cleanup();
+            locate?.Cleanup();
         }
 
         public void StartPrimitive(IPrimitiveCommandEvents CommandHandler, bool UseSameView = false)

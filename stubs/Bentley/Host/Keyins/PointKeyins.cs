@@ -12,6 +12,24 @@ namespace Bentley.Host.Keyins
         private static void Absolute(string unparsed)
         {
             Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents primitive = HostRuntime.ActiveTool as Bentley.Interop.MicroStationDGN.IPrimitiveCommandEvents;
+            Bentley.Interop.MicroStationDGN.ILocateCommandEvents locate = HostRuntime.ActiveTool as Bentley.Interop.MicroStationDGN.ILocateCommandEvents;
+            if (locate != null)
+            {
+                // A locate command (COM): the element at the point, of the criteria's types, is offered to the command.
+                double[] at = unparsed.Trim().Split(',').Select(w => double.Parse(w, CultureInfo.InvariantCulture)).ToArray();
+                var located = new Bentley.Interop.MicroStationDGN.Point3d { X = at[0], Y = at[1], Z = at.Length > 2 ? at[2] : 0 };
+                var locateView = new Bentley.Host.Com.ViewObject(1);
+                var found = new Bentley.Host.Com.CommandStateObject().LocateElement(ref located, locateView, true) as Bentley.Interop.MicroStationDGN.Element;
+                var criteria = Bentley.Interop.MicroStationDGN.CommandStateLocate.ActiveCriteria;
+                bool accepted = false;
+                if (found != null && (criteria == null || criteria.Accepts(found.Type)))
+                    locate.LocateFilter(found, ref located, ref accepted);
+                if (accepted)
+                    locate.Accept(found, ref located, locateView);
+                else
+                    locate.LocateFailed();
+                return;
+            }
             DgnElementSetTool tool = HostRuntime.ActiveTool as DgnElementSetTool;
             if (tool == null && primitive == null) { HostRuntime.Print("Data point: no active tool"); return; }
             double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
