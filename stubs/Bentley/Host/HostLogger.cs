@@ -22,7 +22,8 @@ namespace Bentley.Host
         private int Write(string nameSpace, SEVERITY sev, string msg, object[] args)
         {
             string text = args != null && args.Length > 0 ? string.Format(msg, args) : msg;
-            HostRuntime.Print("[" + (nameSpace ?? Name) + "] " + sev + " " + text);
+            // DEBUG is a second name of LOG_DEBUG, which ToString may give: the level is written by its LOG_ name.
+            HostRuntime.Print("[" + (nameSpace ?? Name) + "] " + (sev == SEVERITY.LOG_DEBUG ? "LOG_DEBUG" : sev.ToString()) + " " + text);
             return 1;
         }
 
