@@ -67,6 +67,17 @@ Public Class ConverterTests
         Return DirectCast(form.GetType().GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(form), ListView)
     End Function
 
+    ''' <summary>Brings the tab holding the list to the front, as a user does before working in it.</summary>
+    Private Shared Sub ShowTab(ByVal list As ListView)
+        Dim parent As Control = list.Parent
+        While parent IsNot Nothing
+            If TypeOf parent Is TabPage Then DirectCast(parent.Parent, TabControl).SelectedTab = DirectCast(parent, TabPage)
+            parent = parent.Parent
+        End While
+        Application.DoEvents()
+        Dim handle As IntPtr = list.Handle
+    End Sub
+
     <Fact>
     Public Sub Open_ConvertsTheTemplateLibraryByTheRules_AndSaveWritesTheNewFile()
         Dim changes As New List(Of String())
@@ -158,13 +169,7 @@ Public Class ConverterTests
                      Dim exceptions As ListView = List(f, "ListViewPointExceptions")
                      Dim row As ListViewItem = exceptions.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "LT_DITCH")
                      ' The exception list is on its own tab, shown as a user picks a row there.
-                     Dim parent As Control = exceptions.Parent
-                     While parent IsNot Nothing
-                         If TypeOf parent Is TabPage Then DirectCast(parent.Parent, TabControl).SelectedTab = DirectCast(parent, TabPage)
-                         parent = parent.Parent
-                     End While
-                     Application.DoEvents()
-                     Dim handle As IntPtr = exceptions.Handle
+                     ShowTab(exceptions)
                      row.Selected = True
                      Dim features As ComboBox = DirectCast(f.GetType().GetProperty("ComboBoxFeatureDefinitionsConverted", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(f), ComboBox)
                      features.SelectedIndex = features.Items.Count - 1
@@ -201,5 +206,22 @@ Public Class ConverterTests
             Ustation.Ustation.Run("mdl load """ & AddIn & """")
         End Using
         Assert.Equal("About QuaroLia", shown)
+    End Sub
+    <Fact>
+    Public Sub ChangeListColumnClick_SortsTheRowsByThatColumn()
+        Dim before As String() = Nothing
+        Dim after As String() = Nothing
+        Load(Sub(f)
+                 Click(f, "OpenToolStripMenuItem_Click")
+                 Dim changes As ListView = List(f, "ListViewChangeList")
+                 before = changes.Items.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
+                 ShowTab(changes)
+                 ' The converted feature definitions' column (the third).
+                 ModalDriver.Call(f, "ListViewChangeList_ColumnClick", changes, New ColumnClickEventArgs(2))
+                 after = changes.Items.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
+             End Sub, Function(d) Sample, Nothing)
+
+        Assert.Equal(New String() {"CL", "LT_EOP", "RT_CURB"}, before)
+        Assert.Equal(New String() {"CL", "RT_CURB", "LT_EOP"}, after)
     End Sub
 End Class

@@ -35,6 +35,8 @@ namespace LinkedDataManager.Tests
             File.WriteAllLines(Notes, new[] { "GENERAL NOTES", "1. Line one", "2. Line two" });
             Ustation.Ustation.Reset();
             Ustation.Ustation.Run("file new \"" + Plan + "\"", "define _PELTELINFile \"" + Plan + "\"");
+            // Each test starts from the user settings template (no saved user settings).
+            File.Delete(Path.Combine((string)ApplicationType.GetMethod("GetTempFolderPath", BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, null), "UserSettings.xml"));
         }
 
         public void Dispose()
@@ -362,6 +364,25 @@ namespace LinkedDataManager.Tests
                 Assert.Equal(Path.Combine(reports, "Drainage.xml"), formType.GetField("SelectedReportPath", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(form));
                 Assert.EndsWith("qty.mdb", (string)formType.GetField("SelectedDatabasePath", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(form));
             }
+        }
+
+        [Fact]
+        public void GridMenu_FitShowsTheLinkInViewOne_LockLocksItsCell()
+        {
+            Start();
+            NewLink(@".\docs\notes.txt", "Notes");
+            Select(0);
+
+            ModalDriver.Call(MainForm, "contextMenu_fitView", null, EventArgs.Empty);
+            ViewState view = ViewState.Of(HostRuntime.ActiveDesign, 1);
+            ElementData cell = Assert.Single(Elements("Cell"));
+            double uor = HostRuntime.ActiveModel.UorPerMaster;
+            Assert.True(view.Origin.X <= cell.Points[0].X / uor && cell.Points[0].X / uor <= view.Origin.X + view.Extents.X);
+            Assert.True(view.Origin.Y <= cell.Points[0].Y / uor && cell.Points[0].Y / uor <= view.Origin.Y + view.Extents.Y);
+
+            ModalDriver.Call(MainForm, "contextMenu_lockToggle", null, EventArgs.Empty);
+            Assert.True(cell.Values.ContainsKey("locked"));
+            Assert.Equal(true, Assert.Single(Grid.Rows.Cast<DataGridViewRow>()).Cells["Locked"].Value);
         }
 }
 }
