@@ -93,6 +93,56 @@ namespace Bentley.RalmeNo.Formatting
             }
 
         /// <summary>
+        /// The EditorCustomAttributes class whose custom attribute marks a property that panes and grids do not show.
+        /// </summary>
+        public static IECClass HidePropertyClass
+            {
+            get
+                {
+                return EditorCustomAttributesSchema.GetClass ("HideProperty");
+                }
+            }
+
+        /// <summary>
+        /// Whether the property is marked as hidden (panes and grids give it no editor or column).
+        /// </summary>
+        public static bool GetHidden (IECProperty property)
+            {
+            return ECPropertyPane.IsHidden (property);
+            }
+
+        /// <summary>
+        /// Whether the property only stores another property's locked state (custom attribute "IsLockProperty").
+        /// </summary>
+        public static bool IsLockProperty (IECProperty property)
+            {
+            return null != property.GetCustomAttributes ("IsLockProperty");
+            }
+
+        /// <summary>
+        /// The value that stores the locked state of this value: the property of the same instance that the value's
+        /// "LockProperty" custom attribute names ("PropertyName"); null when the property has no lock.
+        /// </summary>
+        public static IECPropertyValue GetLockPropertyValue (IECPropertyValue propertyValue)
+            {
+            IECInstance lockAttribute = propertyValue.Property == null ? null : propertyValue.Property.GetCustomAttributes ("LockProperty");
+            if (null == lockAttribute || null == propertyValue.Instance)
+                return null;
+            return propertyValue.Instance.GetPropertyValue (lockAttribute["PropertyName"].StringValue);
+            }
+
+        /// <summary>
+        /// The WinForms UI type editor an extended-type custom attribute names; null when it names none.
+        /// </summary>
+        public static Type GetExtendedTypeWinFormUIEditor (IECInstance extendedType)
+            {
+            IECPropertyValue editor = extendedType.GetPropertyValue ("WinFormUIEditor");
+            if (null == editor || editor.IsNull || string.IsNullOrEmpty (editor.StringValue))
+                return null;
+            return Type.GetType (editor.StringValue);
+            }
+
+        /// <summary>
         /// Create a IECStructInstance for extended type in
         /// EditorCustomAttributes. Presently supports display
         /// or editing of doubles within ExtendedTypeConverters.

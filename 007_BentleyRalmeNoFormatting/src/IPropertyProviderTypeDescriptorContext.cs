@@ -5,10 +5,10 @@ using Bentley.ECObjects.Instance;
 namespace Bentley.RalmeNo.Formatting
     {
     /// <summary>
-    /// A type descriptor context that knows the EC property value being converted (BaseECTypeConverter asks it first,
-    /// before the property descriptor).
+    /// A type descriptor context (or a control standing for one) that knows the EC property value being converted
+    /// (BaseECTypeConverter asks it first, before the property descriptor).
     /// </summary>
-    public interface IPropertyProviderTypeDescriptorContext : ITypeDescriptorContext
+    public interface IPropertyProviderTypeDescriptorContext
         {
         IECPropertyValue PropertValue { get; }
         }

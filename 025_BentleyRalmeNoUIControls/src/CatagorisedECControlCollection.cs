@@ -8,12 +8,13 @@ using System.Drawing;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.UI;
+using Bentley.RalmeNo.Formatting;
 using Bentley.EC.Controls;
 using Bentley.ECObjects.UI.Properties;
 
 using Bentley.UI;
 using Bentley.UI.Controls;
-using Bentley.UI.Controls.WinForms.GroupPanel;
+using Bentley.UI.Controls.WinForms;
 
 using Bentley.ECObjects.Schema;
 

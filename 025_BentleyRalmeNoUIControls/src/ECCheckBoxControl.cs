@@ -2,6 +2,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.EC.Controls;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.UI;
+using Bentley.RalmeNo.Formatting;
 using System;
 using System.ComponentModel;
 using System.Drawing;

@@ -1,7 +1,6 @@
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
-using Bentley.RalmeNo.UI.Controls.Grid;
 using Bentley.ECObjects;
 using Bentley.ECObjects.UI;
 

@@ -11,6 +11,7 @@ using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.UI;
+using Bentley.RalmeNo.Formatting;
 using Bentley.ECObjects;
 using System.Reflection;
 using Bentley.UI;

@@ -9,6 +9,7 @@ using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.UI;
+using Bentley.RalmeNo.Formatting;
 using Bentley.GeometryNET;
 
 namespace Bentley.RalmeNo.UI.Controls

@@ -8,6 +8,7 @@ using Bentley.UI.Controls.WinForms;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.UI;
+using Bentley.RalmeNo.Formatting;
 using Bentley.EC.Controls;
 
 namespace Bentley.RalmeNo.UI.Controls

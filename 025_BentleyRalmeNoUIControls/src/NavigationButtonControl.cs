@@ -462,14 +462,6 @@ namespace Bentley.RalmeNo.UI.Controls
 	} // End NavigationButtonControl
 
 
-		#region NavigationButtonDesigner class
 
-	class	NavigationButtonDesigner : ControlDesigner
-	{
-		public NavigationButtonDesigner()
-			{
-			}
-	 }
- 	#endregion
 
 } // End namespace

@@ -7,10 +7,8 @@ namespace Bentley.RalmeNo.UI.Controls
     using System.Windows.Forms;
     using System.Windows.Forms.Design;
 
-    using ECInstance = Bentley.ECObjects.Instance.ECInstance;
     using IECPropertyValue = Bentley.ECObjects.Instance.IECPropertyValue;
     using ECEnumerablePropertyDescriptor = Bentley.ECObjects.UI.ECEnumerablePropertyDescriptor;
-    using ECPropertyValuesPropertyDescriptor = Bentley.ECObjects.UI.ECPropertyValuesPropertyDescriptor;
 
     /// <summary>
     ///   This class provides a type editor for propertyGrid controls.

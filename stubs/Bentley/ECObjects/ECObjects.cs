@@ -119,7 +119,7 @@ namespace Bentley.ECObjects
                 locaters.Add(locater);
         }
 
-        /// <summary>The schema the registered locaters find for the name, asked highest priority first; null when none has it.</summary>
+        /// <summary>The schema the registered locaters find for the name, asked highest priority first, else the standard schema of that name; null when none has it.</summary>
         public static IECSchema LocateSchema(string schemaName, int versionMajor, int versionMinor, SchemaMatchType matchType, IECSchema parentSchema, object context)
         {
             List<IECSchemaLocater> ordered = new List<IECSchemaLocater>(locaters);
@@ -130,7 +130,7 @@ namespace Bentley.ECObjects
                 if (schema != null)
                     return schema;
             }
-            return null;
+            return Standards.StandardSchemas.Find(schemaName);
         }
     }
 }

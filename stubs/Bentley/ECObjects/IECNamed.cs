@@ -4,5 +4,7 @@ namespace Bentley.ECObjects
     public interface IECNamed
     {
         string Name { get; }
+
+        string DisplayLabel { get; }
     }
 }

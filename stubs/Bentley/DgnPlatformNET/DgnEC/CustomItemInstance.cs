@@ -12,6 +12,9 @@ namespace Bentley.DgnPlatformNET.DgnEC
 {
     public sealed class CustomItemInstance : IDgnECInstance
     {
+        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
+        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
+
         private readonly Element element;
         private readonly ItemType itemType;
         private readonly IECInstance values;

@@ -9,6 +9,9 @@ namespace Bentley.ECObjects.Instance
 {
     public abstract class ECDInstance : IECInstance
     {
+        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
+        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
+
         private readonly Dictionary<string, IECPropertyValue> values = new Dictionary<string, IECPropertyValue>();
 
         protected ECDInstance(IECClass ecClass)

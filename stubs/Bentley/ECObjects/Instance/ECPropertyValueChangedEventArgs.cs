@@ -1,8 +1,7 @@
-// Stand-in for the host's notice of a changed EC value (Bentley.ECObjects.Lightweight.ECPropertyValueChangedEventArgs).
+// Stand-in for the host's notice of a changed EC value (Bentley.ECObjects.Instance.ECPropertyValueChangedEventArgs).
 using System;
-using Bentley.ECObjects.Instance;
 
-namespace Bentley.ECObjects.Lightweight
+namespace Bentley.ECObjects.Instance
 {
     public class ECPropertyValueChangedEventArgs : EventArgs
     {

@@ -12,5 +12,8 @@ namespace Bentley.ECObjects.Instance
 
         /// <summary>The value of that property; null when the class has no such property.</summary>
         IECPropertyValue GetPropertyValue(string propertyName);
+
+        /// <summary>Raised after a value of the instance changed.</summary>
+        event ECPropertyValueChangedHandler ECPropertyValueChanged;
     }
 }

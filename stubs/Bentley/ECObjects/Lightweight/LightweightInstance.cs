@@ -18,11 +18,11 @@ namespace Bentley.ECObjects.Lightweight
         public abstract IECPropertyValue GetPropertyValue(string propertyName);
 
         /// <summary>Raised after a value of the instance changed.</summary>
-        public event EventHandler<ECPropertyValueChangedEventArgs> ECPropertyValueChanged;
+        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
 
         public virtual void OnECPropertyValueChanged(IECPropertyValue propertyValue)
         {
-            EventHandler<ECPropertyValueChangedEventArgs> handler = ECPropertyValueChanged;
+            ECPropertyValueChangedHandler handler = ECPropertyValueChanged;
             if (handler != null)
                 handler(this, new ECPropertyValueChangedEventArgs(propertyValue));
         }

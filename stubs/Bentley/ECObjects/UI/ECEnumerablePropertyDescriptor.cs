@@ -8,7 +8,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.UI
 {
-    public class ECEnumerablePropertyDescriptor : PropertyDescriptor, IEnumerable<IECPropertyValue>
+    public class ECEnumerablePropertyDescriptor : PropertyDescriptor, IEnumerable<IECPropertyValue>, IECPropertyPropertyDescriptor
     {
         private readonly List<IECPropertyValue> values;
 
@@ -57,6 +57,19 @@ namespace Bentley.ECObjects.UI
         public override bool ShouldSerializeValue(object component)
         {
             return false;
+        }
+
+        /// <summary>The property of the values the descriptor covers (the first value's); null when it covers none.</summary>
+        public Bentley.ECObjects.Schema.IECProperty ECProperty
+        {
+            get { return values.Count == 0 ? null : values[0].Property; }
+        }
+
+        /// <summary>The access strings of the values the descriptor covers.</summary>
+        public IEnumerable<string> GetAccessStrings()
+        {
+            foreach (IECPropertyValue value in values)
+                yield return value.AccessString;
         }
 
         public IEnumerator<IECPropertyValue> GetEnumerator()

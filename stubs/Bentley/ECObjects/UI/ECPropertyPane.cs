@@ -43,6 +43,7 @@ namespace Bentley.ECObjects.UI
             grid.Columns[0].ReadOnly = true;
             grid.Columns[1].ReadOnly = readOnly;
             grid.CellEndEdit += (s, e) => WriteRow(e.RowIndex);
+            grid.CurrentCellChanged += (s, e) => OnRowSelected();
             Controls.Add(grid);
         }
 
@@ -50,6 +51,64 @@ namespace Bentley.ECObjects.UI
         public DataGridView Grid
         {
             get { return grid; }
+        }
+
+        /// <summary>Raised when a row is selected: the selected property's value in the first instance.</summary>
+        public event PropertySelectedChangedHandler PropertySelectedChanged;
+
+        /// <summary>Whether the pane merges its saved state (kept, not read here).</summary>
+        public bool MergeState { get; set; }
+
+        /// <summary>The height that shows every row.</summary>
+        public int NaturalHeight
+        {
+            get { return grid.ColumnHeadersHeight + grid.Rows.GetRowsHeight(DataGridViewElementStates.Visible) + 2; }
+        }
+
+        /// <summary>Reads the rows again from the instances.</summary>
+        protected virtual void ReloadInstanceLists()
+        {
+            SetInstanceListSet(instances);
+        }
+
+        public void ReloadProperties()
+        {
+            ReloadInstanceLists();
+        }
+
+        /// <summary>Shows every row's value again.</summary>
+        public void RefreshProperties()
+        {
+            IECInstance first = Instances().FirstOrDefault();
+            if (first == null)
+                return;
+            foreach (DataGridViewRow row in grid.Rows)
+            {
+                IECProperty property = (IECProperty)row.Tag;
+                row.Cells[1].Value = ToDisplay(property, first.GetPropertyValue(property.Name));
+            }
+        }
+
+        /// <summary>The converter type named by the property's extended type; null when it names none.</summary>
+        public static Type GetTypeConverter(IECProperty property)
+        {
+            IECInstance extendedType = property.GetCustomAttributes("ExtendedType");
+            if (extendedType == null || extendedType.GetPropertyValue("TypeConverter") == null || extendedType["TypeConverter"].IsNull)
+                return null;
+            return Type.GetType(extendedType["TypeConverter"].StringValue);
+        }
+
+        /// <summary>A converter of the type GetTypeConverter names; null when it names none.</summary>
+        public static System.ComponentModel.TypeConverter GetTypeConverterInstance(IECProperty property)
+        {
+            Type type = GetTypeConverter(property);
+            return type == null ? null : (System.ComponentModel.TypeConverter)Activator.CreateInstance(type);
+        }
+
+        /// <summary>Whether the property is marked as one the pane does not show.</summary>
+        public static bool IsHidden(IECProperty property)
+        {
+            return property.GetCustomAttributes("HideProperty") != null;
         }
 
         public void SetInstanceListSet(ECInstanceListSet listSet)
@@ -67,6 +126,14 @@ namespace Bentley.ECObjects.UI
                 if (lightweight != null && lightweight.IsReadOnly)
                     grid.Rows[row].ReadOnly = true;
             }
+        }
+
+        private void OnRowSelected()
+        {
+            IECInstance first = Instances().FirstOrDefault();
+            if (grid.CurrentRow == null || grid.CurrentRow.Tag == null || first == null || PropertySelectedChanged == null)
+                return;
+            PropertySelectedChanged(this, new PropertySelectedChangedEventArgs(first.GetPropertyValue(((IECProperty)grid.CurrentRow.Tag).Name)));
         }
 
         private IEnumerable<IECInstance> Instances()
@@ -202,6 +269,13 @@ namespace Bentley.ECObjects.UI
         public static void HideProperty(IECProperty property)
         {
             property.SetCustomAttribute(CreateAttribute("HideProperty"));
+        }
+
+        /// <summary>Marks a property neither the pane nor the table shows (when either flag is set).</summary>
+        public static void HideProperty(IECProperty property, bool hideInPane, bool hideInTable)
+        {
+            if (hideInPane || hideInTable)
+                HideProperty(property);
         }
 
         /// <summary>Marks a property whose change makes the pane read every value again.</summary>

@@ -4,5 +4,7 @@ namespace Bentley.ECObjects.UI
 {
     public interface IECContextMenuProvider
     {
+        /// <summary>The entries the provider adds to a pane's context menu (those already collected are passed in).</summary>
+        IECContextMenuEntry[] GetMenuItems(string requestor, string controlType, bool isEditingValue, object propertyDescriptor, object category, Bentley.ECObjects.Instance.IECPropertyValue propertyValue, object instanceListSet, object control, ContextMenuEntryArray menuItems);
     }
 }

@@ -6,5 +6,8 @@ namespace Bentley.ECObjects.UI
     {
         Include,
         Exclude,
+        Hide,
+        ReadOnly,
+        ReadWrite,
     }
 }

@@ -11,6 +11,9 @@ namespace Bentley.Host.EC
 {
     public sealed class HostDgnECInstance : IDgnECInstance
     {
+        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
+        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
+
         private readonly IECInstance values;
 
         /// <summary>An instance of the class of that name holding the values (in their order).</summary>

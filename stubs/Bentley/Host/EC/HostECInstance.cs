@@ -9,6 +9,9 @@ namespace Bentley.Host.EC
 {
     public sealed class HostECInstance : IECInstance
     {
+        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
+        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
+
         private readonly Dictionary<string, IECPropertyValue> values = new Dictionary<string, IECPropertyValue>();
 
         public HostECInstance(IECClass ecClass)
