@@ -1,10 +1,10 @@
-// Stand-in for the host's XML settings file (Bentley.UI.XmlSettings): entries by section and name, read from the file
+// Stand-in for the host's XML settings file (Bentley.ECObjects.UI.XmlSettings): entries by section and name, read from the file
 // when it exists and written back by SaveSettings (<Settings><Section Name=".."><Entry Name=".." Value=".."/></Section>).
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
 
-namespace Bentley.UI
+namespace Bentley.ECObjects.UI
 {
     public class XmlSettings
     {
