@@ -98,5 +98,28 @@ namespace BrareLor.Tests
                 Assert.True(sheet.Cell("A3").IsEmpty());
             }
         }
+
+        /// <summary>With no alignment chosen the placement stops with its error box after the cell is placed, before the
+        /// item type is attached; Report then writes the headers only.</summary>
+        [Fact]
+        public void PlacementWithoutAlignmentShowsTheErrorAndReportHasHeadersOnly()
+        {
+            using (ModalDriver driver = new ModalDriver())
+            {
+                Ustation.Ustation.Run("BrareLor Dialog", "point absolute 5,5", "reset");
+                Assert.StartsWith("Error occured placing drainage outfall cell", Assert.Single(driver.Messages));
+            }
+            Assert.Single(Session.Instance.GetActiveDgnModel().GetElements());
+
+            string report = Path.Combine(dir, "empty.xlsx");
+            using (new ModalDriver().OnFileDialog(d => report))
+                Ustation.Ustation.Run("BrareLor Report");
+            using (XLWorkbook workbook = new XLWorkbook(report))
+            {
+                IXLWorksheet sheet = workbook.Worksheet("Drainage Outfall");
+                Assert.Equal("Receiving Water:", sheet.Cell("F1").GetString());
+                Assert.True(sheet.Cell("A2").IsEmpty());
+            }
+        }
     }
 }
