@@ -12,6 +12,14 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// A single related object.
 		/// </summary>
-		One = 2
+		One = 2,
+		// The names the civil model's schema factories (016, 011, 024, 009) pass: each is one of the two values above,
+		// which is all the relationship helpers tell apart.
+		Many = Unbounded,
+		ZeroOrMany = Unbounded,
+		ZeroOrManyGraphicHierarchy = Unbounded,
+		ZeroOrManyNative = Unbounded,
+		ZeroOrOne = One,
+		ZeroOne = One
 	}
 }

@@ -514,7 +514,7 @@ namespace Bentley.RalmeNo.Objects
             ecClass.SetCustomAttribute(instance);
             }
 
-        public static void SetClassIsImplicit(IECClass ecClass)
+        public static void SetClassIsImplicit(this IECClass ecClass)
             {
             if (ecClass == null)
                 throw new ArgumentNullException(nameof(ecClass));
@@ -526,7 +526,7 @@ namespace Bentley.RalmeNo.Objects
             ecClass.SetCustomAttribute(instance);
             }
 
-        public static void SetClassIsImplicitBase(IECClass ecClass)
+        public static void SetClassIsImplicitBase(this IECClass ecClass)
             {
             if (ecClass == null)
                 throw new ArgumentNullException(nameof(ecClass));

@@ -10,6 +10,10 @@ namespace Bentley.RalmeNo.Objects
 		/// </summary>
 		None = 0,
 		/// <summary>
+		/// Nothing was repaired (the name the civil model's entities return).
+		/// </summary>
+		NotRepaired = None,
+		/// <summary>
 		/// Repaired successfully.
 		/// </summary>
 		Success = 1,

@@ -24,6 +24,9 @@ namespace Bentley.RalmeNo.Objects
 		Ok = Accepted,
 		CheckStopped = Stopped,
 		ExceptionEncountered = 4,
-		LoopSequence = 5
+		LoopSequence = 5,
+		// The names the civil model's rules return (016, 009).
+		Successful = Accepted,
+		Error = Rejected
 	}
 }

@@ -17,6 +17,10 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
     /// evaluate regardless of the presence of the interest in a transient wave
     /// (but still require the interest event independently from the wave)
     /// </summary>
-    NoTransients
+    NoTransients,
+    /// <summary>
+    /// the name the civil model's deferred rules give (016, 009); the rule manager treats it as Normal
+    /// </summary>
+    Lazy
   }
 }

@@ -816,6 +816,30 @@ namespace Bentley.RalmeNo.ContentManagementModel
         /// <param name="tag">The tag to find the <see cref="SchemaNameClassNamePair"/> identifing the association target entity type for.</param>
         /// <param name="targetType">The <see cref="SchemaNameClassNamePair"/> to write the entity type to.</param>
         /// <returns></returns>
+        public void AddAnnotationGroup(String tag, AnnotationGroup annotationGroup, IEnumerable<OverrideData> dataEnumerable)
+        {
+            if (!CheckAnnotationGroup(tag, annotationGroup))
+                return;
+            AnnotationGroupReference aGroupRef = AddAnnotationGroupInternal(tag, annotationGroup);
+            if (annotationGroup != null)
+                aGroupRef.ApplyOverrides(dataEnumerable);
+        }
+
+        public IEnumerable<RoleSetOverrides> GetRoleSetOverrides(String tag)
+        {
+            AnnotationGroupReference agr = GetAnnotationGroupReference(tag);
+            return agr == null ? Enumerable.Empty<RoleSetOverrides>() : agr.RoleSetOverrides;
+        }
+
+        public Boolean TryGetRoleOverride(AnnotationGroup grp, AnnotationDefinition annotationDefinition, out RoleSetOverrides roleOverride)
+        {
+            foreach (AnnotationGroupReference agr in m_annotationGroupReferences.Cast<AnnotationGroupReference>())
+                if (agr != null && agr.AnnotationGroup == grp && agr.TryGetRoleOverride(annotationDefinition, out roleOverride))
+                    return true;
+            roleOverride = null;
+            return false;
+        }
+
         protected virtual Boolean TryGetAnnotationTargetTypeInternal(String tag, out SchemaNameClassNamePair targetType)
         {
             targetType = null;

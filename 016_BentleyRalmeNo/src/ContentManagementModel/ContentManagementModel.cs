@@ -676,7 +676,7 @@ namespace Bentley.RalmeNo.ContentManagementModel {
                   annotationGroup.Name);
                string description = string.Format(localizer.GetLocalizedString(
                   "AnnotationGroupNotInReferenceModelDetailed"), annotationGroup.Name);
-               NotificationManager.OutputMessage(new NotifyMessageDetails(
+               Bentley.DgnPlatformNET.NotificationManager.OutputMessage(new NotifyMessageDetails(
                   OutputMessagePriority.Warning,message,description, (NotifyTextAttributes)1, OutputMessageAlert.None));
             }
             return null;

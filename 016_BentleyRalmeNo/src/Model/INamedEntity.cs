@@ -2,7 +2,7 @@ using System;
 
 namespace Bentley.RalmeNo.Model
 {
-    public interface INamedEntity
+    public partial interface INamedEntity
     {
         String Name { get; }
         /// <summary>

@@ -5,7 +5,6 @@ using Bentley.DgnPlatformNET.Elements;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
 using Bentley.ECSystem3;
 using Bentley.ECObjects.Instance;
-using ElementList = Bentley.DgnPlatformNET.Elements.ElementList;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Schema.CustomAttribute;
@@ -20,7 +19,7 @@ namespace Bentley.RalmeNo.Model
     /// NamedEntities aren't the source of the name, the named struct
     /// houses all aspects of the name within the NamedEntity.
     /// </remarks>
-    public interface INamedEntity
+    public partial interface INamedEntity
     {
         NamedEntitySet NamedEntitySet { get; } 
     }

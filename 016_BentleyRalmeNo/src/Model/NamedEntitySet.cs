@@ -7,7 +7,6 @@ using Bentley.DgnPlatformNET.Elements;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
 using Bentley.ECSystem3;
 using Bentley.ECObjects.Instance;
-using ElementList = Bentley.DgnPlatformNET.Elements.ElementList;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Schema.CustomAttribute;

@@ -4,7 +4,7 @@ using System.Text;
 using System.Xml.Serialization;
 
 using Bentley.RalmeNo.DomainModel;
-using Bentley.RalmeNo.DomainModel.DomainSchemaBuilder;
+using static Bentley.RalmeNo.DomainModel.DomainSchemaBuilder;
 
 using Bentley.RalmeNo.Model.EC;
 

@@ -1,6 +1,6 @@
 using System;
 using Bentley.RalmeNo.Objects;
-using DM = Bentley.RalmeNo.DomainModel;
+using DM = Bentley.RalmeNo.Model;
 
 namespace Bentley.RalmeNo.Model
     {

@@ -151,6 +151,12 @@ namespace Bentley.DgnPlatformNET
             get { return document != null && mode == DgnFileOpenMode.ReadOnly; }
         }
 
+        /// <summary>The document of the file (its path).</summary>
+        public DgnDocument GetDocument()
+        {
+            return DgnDocument.CreateForLocalFile(GetFileName());
+        }
+
         public string GetFileName()
         {
             return Data.Path;

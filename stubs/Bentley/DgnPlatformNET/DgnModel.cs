@@ -23,6 +23,12 @@ namespace Bentley.DgnPlatformNET
             get { return Data.Name; }
         }
 
+        /// <summary>Whether the model is three-dimensional.</summary>
+        public bool Is3d
+        {
+            get { return Data.Is3D; }
+        }
+
         public DgnModelType ModelType
         {
             get { DgnModelType type; return System.Enum.TryParse(Data.Type, true, out type) ? type : DgnModelType.Normal; }

@@ -5,5 +5,6 @@ namespace Bentley.DgnPlatformNET
     {
         SingleLine = 0,
         MultiLine = 1,
+        Line1 = SingleLine,
     }
 }

@@ -83,14 +83,14 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroupReference__AnnotationGroup__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         return instance.AnnotationGroupHolder;
                     break;
                 // The same Holder field is shared with other owners, so the backward
                 // geometry-aspect side is answered only when it actually points at a
                 // GeometryAspect.
                 case ECRelationships.GeometryAspect__AnnotationGroupReference__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                     {
                         // An undefined reference or a non-GeometryAspect owner gives null, so no
                         // wrong owner type is reported.
@@ -110,12 +110,12 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroupReference__AnnotationGroup__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         instance.AnnotationGroupHolder = holder;
                     break;
                 case ECRelationships.GeometryAspect__AnnotationGroupReference__NamedRelationshipClass.Name:
                     // Setting does not check the owner type; the check applies only when reading.
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         instance.Holder = holder;
                     break;
                 default:
@@ -133,7 +133,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             AnnotationGroupReference thisInstance = instance as AnnotationGroupReference;
             if (!(relation.RelationshipClass.Name == ECRelationships.AnnotationGroupReference__RoleSetOverrides__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return;
 
             thisInstance.RolesList = list;
@@ -146,7 +146,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             AnnotationGroupReference thisInstance = instance as AnnotationGroupReference;
             if (!(relation.RelationshipClass.Name == ECRelationships.AnnotationGroupReference__RoleSetOverrides__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return null;
 
             return thisInstance.RolesList;

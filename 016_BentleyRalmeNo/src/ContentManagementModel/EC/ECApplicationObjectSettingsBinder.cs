@@ -98,7 +98,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             INamedList list = null;
             if (relation.RelationshipClass.Name == ECRelationships.ApplicationObjectSettings__GeometryAspect__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 list = (instance as ApplicationObjectSettings).GeometryAspectList;
 
             return list;
@@ -107,7 +107,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         public static void SetNamedObjectList(object instance, DirectedRelationship relation, INamedList list)
         {
             if (relation.RelationshipClass.Name == ECRelationships.ApplicationObjectSettings__GeometryAspect__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 (instance as ApplicationObjectSettings).GeometryAspectList = list;
         }
 
@@ -119,7 +119,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             IListWithProperties list = null;
             if (relation.RelationshipClass.Name == ECRelationships.ApplicationObjectSettings__GeometryAspect_V2__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 list = (instance as ApplicationObjectSettings).GeometryAspectListNew;
 
             return list;
@@ -128,7 +128,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         public static void SetObjectList(object instance, DirectedRelationship relation, IListWithProperties list)
         {
             if (relation.RelationshipClass.Name == ECRelationships.ApplicationObjectSettings__GeometryAspect_V2__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 (instance as ApplicationObjectSettings).GeometryAspectListNew = list;
         }
 
@@ -140,7 +140,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             IObjectHolder holder = null;
             if (relation.RelationshipClass.Name == ECRelationships.ObjectSettings__ApplicationObjectSettings__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                 return (instance as ApplicationObjectSettings).ParentObjectSettingsHolder;
 
             return holder;
@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         private static void SetObjectHolder(object instance, DirectedRelationship relation, IObjectHolder holder)
         {
             if (relation.RelationshipClass.Name == ECRelationships.ObjectSettings__ApplicationObjectSettings__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                 (instance as ApplicationObjectSettings).ParentObjectSettingsHolder = holder;
         }
 
@@ -161,7 +161,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         private static void SetObjectListHandler(ApplicationObjectSettings instance, DirectedRelationship relation, System.Collections.IList list)
         {
             if (!(relation.RelationshipClass.Name == ECRelationships.GeometryAspect__AnnotationGroupReference__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return;
 
             instance.BindAnnotationGroupReferences(list);
@@ -174,7 +174,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         private static System.Collections.IList GetObjectListHandler(ApplicationObjectSettings instance, DirectedRelationship relation)
         {
             if (!(relation.RelationshipClass.Name == ECRelationships.GeometryAspect__AnnotationGroupReference__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return null;
 
             return instance.GrabAnnotationGroupReferences();

@@ -387,7 +387,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             // AddRelationship2 takes an array of source classes and a single target, the reverse
             // of AddRelationship. Both GeometryAspect and ApplicationObjectSettings can embed an
             // AnnotationGroupReference, whose Target end is mandatory.
-            SetRelationshipConstraintIsMandatory(AddRelationship2(schema, "GeometryAspect__AnnotationGroupReference", StrengthType.Embedding,
+            SetRelationshipConstraintIsMandatory(ECHelpers.AddRelationship2(schema, "GeometryAspect__AnnotationGroupReference", StrengthType.Embedding,
                                                                  new IECClass[]{ ECClassBinder<ECGeometryAspectBinder>.Class,
                                                                                  ECClassBinder<ECApplicationObjectSettingsBinder>.Class }, Cardinality.Many, ECAnnotationGroupReferenceBinder.Class, Cardinality.One).Target);
 

@@ -258,8 +258,8 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
 					{
 					if (val1.IsArray != val2.IsArray)
 						return false;
-					IECValueContainer v1ec = val1.ContainedValues;
-					IECValueContainer v2ec = val2.ContainedValues;
+					var v1ec = val1.ContainedValues;
+					var v2ec = val2.ContainedValues;
 					if (v1ec.Count () != v2ec.Count ())
 						return false;
 					foreach (var v1 in v1ec)
@@ -274,8 +274,8 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
 					{
 					if (val1.IsStruct != val2.IsStruct)
 						return false;
-					IECValueContainer v1ec = val1.ContainedValues;
-					IECValueContainer v2ec = val2.ContainedValues;
+					var v1ec = val1.ContainedValues;
+					var v2ec = val2.ContainedValues;
 					if (v1ec.Count () != v2ec.Count ())
 						return false;
 					foreach (var v1 in v1ec)
@@ -294,7 +294,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
 					{
 					// A kind of value that is neither array, struct nor primitive raises a warning
 					// and counts as equal, so it never marks the object dirty.
-					NotificationManager.OutputMessage (new NotifyMessageDetails (OutputMessagePriority.Warning, "Unsupported Item Type", "Object setting does not support this item type property: " + val1.Type.ToString (), NotifyTextAttributes.Line1, OutputMessageAlert.None));
+					Bentley.DgnPlatformNET.NotificationManager.OutputMessage (new NotifyMessageDetails (OutputMessagePriority.Warning, "Unsupported Item Type", "Object setting does not support this item type property: " + val1.Type.ToString (), NotifyTextAttributes.Line1, OutputMessageAlert.None));
 					return true;
 					}
 				return true;
@@ -368,7 +368,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
 
 					// Lets data stored under the older class name FeatureDefinitionRule in that
 					// schema load as this class.
-					m_class.SetPreviousClassName ("FeatureDefinitionRule", "Bentley_Civil__Model_Base.03.01");
+					ECHelpers.SetPreviousClassName (m_class, "FeatureDefinitionRule", "Bentley_Civil__Model_Base.03.01");
 
 					var intType = new LightweightInt32Type (GetInt32Delegate, SetInt32Delegate);
 					var property = new LightweightProperty (PROP_ObjectSettingsRule_Activate, intType, PropertyIndex.Activate);
@@ -457,7 +457,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
 		protected override void SetupClass (ModelLightweightClass lwClass)
 			{
 			// Lets data stored under the older class name FeatureDefinition load as this class.
-			lwClass.SetPreviousClassName ("FeatureDefinition", "Bentley_Civil__Model_Base.03.01");
+			ECHelpers.SetPreviousClassName (lwClass, "FeatureDefinition", "Bentley_Civil__Model_Base.03.01");
 			lwClass.SetObjectHolderDelegates (SetObjectHolder, GetObjectHolder);
 			lwClass.SetObjectListDelegates (SetObjectListHandler, GetObjectListHandler);
 			}

@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         {
             IObjectHolder holder = null;
             if (relation.RelationshipClass.Name == ECRelationships.Category___Role__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                 return ((Role)instance).ParentCategoryHolder;
 
             return holder;
@@ -97,7 +97,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
         private static void SetObjectHolder(object instance, DirectedRelationship relation, IObjectHolder holder)
         {
             if (relation.RelationshipClass.Name == ECRelationships.Category___Role__NamedRelationshipClass.Name &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                 ((Role)instance).ParentCategoryHolder = holder;
         }
         #endregion
@@ -144,11 +144,11 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroupReference__RoleSetOverrides__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         return (instance as RoleSetOverrides).AnnotationGroupReferenceHolder;
                     break;
                 case ECRelationships.RoleSetOverrides__RoleSet__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         return (instance as RoleSetOverrides).RolesHolder;
                     break;
                 default:
@@ -166,11 +166,11 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroupReference__RoleSetOverrides__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         (instance as RoleSetOverrides).AnnotationGroupReferenceHolder = holder;
                     break;
                 case ECRelationships.RoleSetOverrides__RoleSet__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         (instance as RoleSetOverrides).RolesHolder = holder;
                     break;
                 default:

@@ -56,7 +56,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             // Only the forward RoleSetBase__Role relationship is handled; any other relationship
             // or direction leaves the instance untouched.
             if (!(relation.RelationshipClass.Name == "RoleSetBase__Role" &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return;
 
             // The incoming list is stored as given, so later changes to it show on the instance.
@@ -68,7 +68,7 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             RoleSetBase thisInstance = instance as RoleSetBase;
             // Returns null for every relationship other than forward RoleSetBase__Role.
             if (!(relation.RelationshipClass.Name == "RoleSetBase__Role" &&
-                relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward))
+                relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
                 return null;
 
             return thisInstance.RolesListForDelegates;
@@ -126,11 +126,11 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroup__RoleSet__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         return (instance as RoleSet).AnnotationGroupHolder;
                     break;
                 case ECRelationships.RoleSet__AnnotationDefinition__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         return (instance as RoleSet).AnnotationDefinitionHolder;
                     break;
                 default:
@@ -148,11 +148,11 @@ namespace Bentley.RalmeNo.ContentManagementModel.EC
             switch (relation.RelationshipClass.Name)
             {
                 case ECRelationships.AnnotationGroup__RoleSet__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Backward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         (instance as RoleSet).AnnotationGroupHolder = holder;
                     break;
                 case ECRelationships.RoleSet__AnnotationDefinition__NamedRelationshipClass.Name:
-                    if (relation.RelatedDirection == ECInstances.RelatedInstanceDirection.Forward)
+                    if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                         (instance as RoleSet).AnnotationDefinitionHolder = holder;
                     break;
                 default:

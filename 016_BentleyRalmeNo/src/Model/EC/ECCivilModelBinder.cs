@@ -116,7 +116,7 @@ public sealed class ECCivilModelBinder
       System.Collections.IList enumerable = null;
       if (relation.RelationshipClass.Name == "CivilModel__DataSetModel")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           enumerable = ((CivilModel) instance).DataSetModelList;
           }
@@ -129,7 +129,7 @@ public sealed class ECCivilModelBinder
       {
       if (relation.RelationshipClass.Name == "CivilModel__DataSetModel")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           ((CivilModel) instance).DataSetModelList = list;
           }
@@ -189,7 +189,7 @@ public sealed class ECCivilModelBinder
     private static void SetObjectEnumerableHandler (object instance, Bentley.ECObjects.Schema.DirectedRelationship relation, System.Collections.IList list)
       {
       CivilModel civModel = instance as CivilModel;
-      if (relation.RelationshipClass.Name == "CivilModel__RootFile" && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+      if (relation.RelationshipClass.Name == "CivilModel__RootFile" && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
         {
         civModel.RootFileHolder = list;
         }

@@ -119,7 +119,7 @@ namespace Bentley.RalmeNo.Model.EC
             {
                 return new UnknownSubstitute();
             }
-            protected override void SwitchReferences(Objects.RuleManagement.EnhancedRule.SwitchReferenceDelegate switchReferencesDelegate)
+            protected override void SwitchReferences(EnhancedRule.SwitchReferenceDelegate switchReferencesDelegate)
             { }
         }
     }

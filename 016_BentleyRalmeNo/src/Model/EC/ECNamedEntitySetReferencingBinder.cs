@@ -66,7 +66,7 @@ public class ECNamedEntitySetReferencingBinder : ECClassBinder<ECNamedEntitySetR
       // silently disables this binding.
       if (relation.RelationshipClass.Name == "NamedEntitySetReferencing__NamedEntityReferenced")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           ((NamedEntitySetReferencing) instance).Entities = list;
           }
@@ -82,7 +82,7 @@ public class ECNamedEntitySetReferencingBinder : ECClassBinder<ECNamedEntitySetR
       Bentley.RalmeNo.Objects.INamedList list = null;
       if (relation.RelationshipClass.Name == "NamedEntitySetReferencing__NamedEntityReferenced")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           list = ((NamedEntitySetReferencing) instance).Entities;
           }
@@ -140,7 +140,7 @@ public class ECNamedEntitySetEmbeddingBinder : ECClassBinder<ECNamedEntitySetEmb
       {
       if (relation.RelationshipClass.Name == "NamedEntitySetEmbedding__NamedEntityEmbedded")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           ((NamedEntitySetEmbedding) instance).Entities = list;
           }
@@ -155,7 +155,7 @@ public class ECNamedEntitySetEmbeddingBinder : ECClassBinder<ECNamedEntitySetEmb
       Bentley.RalmeNo.Objects.INamedList list = null;
       if (relation.RelationshipClass.Name == "NamedEntitySetEmbedding__NamedEntityEmbedded")
         {
-        if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+        if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
           {
           list = ((NamedEntitySetEmbedding) instance).Entities;
           }

@@ -274,7 +274,7 @@ namespace Bentley.RalmeNo.Model.EC
             {
             IObjectHolder holder = null;
             // Any other relationship or direction returns null, meaning no holder.
-            if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Reverse))
+            if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Reverse))
                 return (instance as ObjectStatus).CategoryHolder;
 
             return holder;
@@ -289,7 +289,7 @@ namespace Bentley.RalmeNo.Model.EC
         private static void SetObjectHolder (object instance, Bentley.ECObjects.Schema.DirectedRelationship relation, IObjectHolder holder)
             {
             // Sets only the reverse direction; other relationships leave CategoryHolder unchanged.
-            if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Reverse))
+            if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Reverse))
                 (instance as ObjectStatus).CategoryHolder = holder;
             }
 

@@ -76,7 +76,7 @@ namespace Bentley.RalmeNo.Model.EC
       System.Collections.IList    list = null;
       // A relationship name or direction other than the forward category-to-status pair yields
       // null, meaning this binder holds no list for it.
-      if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward))
+      if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
           list  = (instance as ObjectStatusCategory).StatusObjects;
 
       return list;
@@ -91,7 +91,7 @@ namespace Bentley.RalmeNo.Model.EC
     private static void                   SetObjectList (object instance, Bentley.ECObjects.Schema.DirectedRelationship relation, System.Collections.IList list)
       {
       // Any other relationship or direction is ignored, leaving StatusObjects unchanged.
-      if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward))
+      if ((relation.RelationshipClass.Name == REL_ObjectStatusCategory__ObjectStatus) && (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward))
         (instance as ObjectStatusCategory).StatusObjects = list;
       }
 

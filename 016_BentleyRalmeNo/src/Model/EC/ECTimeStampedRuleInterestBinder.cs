@@ -237,19 +237,19 @@ public class ECElementTemplateBinder
         {
         case "RootFile__ElementTemplate":
           {
-          if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+          if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
             rootFile.ElementsTemplates = list;
           break;
           }
         case "RootFile__DimensionStyle":
           {
-          if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+          if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
             rootFile.DimensionStyles = list;
           break;
           }
         case "RootFile__DgnTextStyle":
           {
-          if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+          if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
             rootFile.DgnTextStyles = list;
           break;
           }

@@ -33,6 +33,12 @@ namespace Bentley.ECObjects.Instance
             get { return values.Count; }
         }
 
+        /// <summary>The value of the named member (a struct's property); null when none has that name.</summary>
+        public IECPropertyValue this[string propertyName]
+        {
+            get { return values.FirstOrDefault(v => v != null && v.Property != null && v.Property.Name == propertyName); }
+        }
+
         public IEnumerator<IECPropertyValue> GetEnumerator()
         {
             return values.GetEnumerator();

@@ -1,14 +1,15 @@
 // Stand-in for the host's lightweight binary property type (Bentley.ECObjects.Lightweight.LightweightBinaryType): values read
-// and written by the delegates it is made with.
+// and written by the delegates it is made with (the getter hands the bytes out, the setter takes them by reference, as the
+// civil model's binders write them).
 using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Lightweight
 {
     public class LightweightBinaryType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
-        public delegate byte[] ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+        public delegate void ValueDelegate(out byte[] value, object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 
-        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, byte[] value);
+        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, ref byte[] value);
 
         public delegate bool TryValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, out byte[] value);
 
@@ -37,13 +38,18 @@ namespace Bentley.ECObjects.Lightweight
                 byte[] value;
                 return tryGetter(instanceData, propertyData, -1, propVal, out value) ? (object)value : null;
             }
-            return getter(instanceData, propertyData, -1, propVal);
+            byte[] bytes;
+            getter(out bytes, instanceData, propertyData, -1, propVal);
+            return bytes;
         }
 
         internal override void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value)
         {
             if (setter != null)
-                setter(instanceData, propertyData, -1, propVal, (byte[])value);
+            {
+                byte[] bytes = (byte[])value;
+                setter(instanceData, propertyData, -1, propVal, ref bytes);
+            }
         }
     }
 }

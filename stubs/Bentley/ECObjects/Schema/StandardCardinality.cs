@@ -7,5 +7,6 @@ namespace Bentley.ECObjects.Schema
         ZeroN = 1,
         OneOne = 2,
         OneN = 3,
+        ZeroMany = ZeroN,
     }
 }

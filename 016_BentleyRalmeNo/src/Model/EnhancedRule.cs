@@ -1,0 +1,195 @@
+using System.Collections.Generic;
+using Bentley.EC.Persistence;
+using Bentley.RalmeNo.Objects;
+using Bentley.RalmeNo.Objects.RuleManagement;
+
+namespace Bentley.RalmeNo.Model
+{
+    /// <summary>
+    /// Base of the model's rules: a rule keeps its target entities (the ones it computes) and its reference entities
+    /// (the ones it reads), each under a tag; its interests are the entities it reads, its impact is on its targets.
+    /// The rule manager evaluates it through IModelRule.Evaluate. A component switches a rule's references to other
+    /// entities through SwitchReferences with ReferenceReplacers.
+    /// </summary>
+    public abstract class EnhancedRule : IModelRule, ICheckIntegrityReporter
+    {
+        /// <summary>Called once for each reference a rule can switch to another entity.</summary>
+        public delegate void SwitchReferenceDelegate(ReferenceReplacer replacer);
+
+        /// <summary>Replaces one referenced entity of a rule.</summary>
+        public abstract class ReferenceReplacer
+        {
+            public abstract Entity EntityToReplace { get; }
+
+            public abstract void Replace(Entity newEntity);
+        }
+
+        private sealed class TaggedEntityReplacer : ReferenceReplacer
+        {
+            private readonly EnhancedRule m_rule;
+            private readonly Entity m_entity;
+
+            internal TaggedEntityReplacer(EnhancedRule rule, Entity entity)
+            {
+                m_rule = rule;
+                m_entity = entity;
+            }
+
+            public override Entity EntityToReplace { get { return m_entity; } }
+
+            public override void Replace(Entity newEntity)
+            {
+                m_rule.ReplaceReferenceEntityInternal(m_entity, newEntity);
+            }
+        }
+
+        private readonly SortedDictionary<uint, Entity> m_mandatoryTargets = new SortedDictionary<uint, Entity>();
+        private readonly SortedDictionary<uint, Entity> m_mandatoryReferences = new SortedDictionary<uint, Entity>();
+        private RuleState m_ruleState = RuleState.Activate;
+
+        protected EnhancedRule()
+        {
+        }
+
+        #region Entities
+
+        protected void AddMandatoryTargetEntity(uint tag, Entity entity)
+        {
+            m_mandatoryTargets[tag] = entity;
+        }
+
+        protected void AddMandatoryReferenceEntity(uint tag, Entity entity)
+        {
+            m_mandatoryReferences[tag] = entity;
+        }
+
+        protected T GetTargetEntity<T>(uint tag) where T : Entity
+        {
+            Entity entity;
+            return m_mandatoryTargets.TryGetValue(tag, out entity) ? entity as T : null;
+        }
+
+        protected T GetReferenceEntity<T>(uint tag) where T : Entity
+        {
+            Entity entity;
+            return m_mandatoryReferences.TryGetValue(tag, out entity) ? entity as T : null;
+        }
+
+        /// <summary>The entities the rule reads.</summary>
+        public IEnumerable<Entity> ReferencedEntities
+        {
+            get
+            {
+                foreach (Entity entity in m_mandatoryReferences.Values)
+                    if (entity != null)
+                        yield return entity;
+            }
+        }
+
+        /// <summary>The entities the rule computes.</summary>
+        public IEnumerable<Entity> TargetEntities
+        {
+            get
+            {
+                foreach (Entity entity in m_mandatoryTargets.Values)
+                    if (entity != null)
+                        yield return entity;
+            }
+        }
+
+        /// <summary>Offers each referenced entity to the delegate, which may replace it.</summary>
+        public virtual void SwitchReferences(SwitchReferenceDelegate switchReferencesDelegate)
+        {
+            foreach (Entity entity in new List<Entity>(ReferencedEntities))
+                switchReferencesDelegate(new TaggedEntityReplacer(this, entity));
+        }
+
+        /// <summary>Replaces a referenced entity everywhere the rule holds it.</summary>
+        public void ReplaceReferenceEntity(Entity referencedEntity, Entity newReferenceEntity)
+        {
+            ReplaceReferenceEntityInternal(referencedEntity, newReferenceEntity);
+        }
+
+        protected virtual void ReplaceReferenceEntityInternal(Entity referencedEntity, Entity newReferenceEntity)
+        {
+            foreach (uint tag in new List<uint>(m_mandatoryReferences.Keys))
+                if (ReferenceEquals(m_mandatoryReferences[tag], referencedEntity))
+                    m_mandatoryReferences[tag] = newReferenceEntity;
+        }
+
+        #endregion
+
+        #region Evaluation
+
+        protected abstract RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info);
+
+        RuleEvaluationReport IModelRule.Evaluate(IObjectTracker objectTracker, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo transactionInfo)
+        {
+            return Evaluate(objectTracker, changeEvents, transactionInfo);
+        }
+
+        public virtual IEnumerable<RuleInterestReference> GetInterests()
+        {
+            foreach (Entity entity in ReferencedEntities)
+                yield return new RuleInterestReference(entity);
+        }
+
+        public virtual bool HasImpact(ObjectChangeInfo changeEvents)
+        {
+            return true;
+        }
+
+        public RuleState RuleState
+        {
+            get { return m_ruleState; }
+            set { m_ruleState = value; }
+        }
+
+        public virtual bool CanHaveManyInterests { get { return true; } }
+
+        public IEnumerable<RuleImpactOnTarget> GetImpactOnTargets()
+        {
+            return GetTargetChangesInternal();
+        }
+
+        protected virtual IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
+        {
+            foreach (Entity entity in TargetEntities)
+                yield return new RuleImpactOnTarget(ChangeSetElementState.Modified, entity, false);
+        }
+
+        public virtual EvaluationMode EvaluationMode { get { return EvaluationMode.Normal; } }
+
+        public virtual bool EvaluateOnNew { get { return true; } }
+
+        public virtual bool IsInterestedByPresentationChanges { get { return false; } }
+
+        public virtual bool IsInterestedByChangeForPresentation { get { return false; } }
+
+        public virtual bool EvaluateWhenReadOnly { get { return false; } }
+
+        public virtual ISynchronizableRule AsSynchronizable { get { return this as ISynchronizableRule; } }
+
+        #endregion
+
+        #region Integrity
+
+        protected virtual void CheckIntegrity(ModelIntegrityReport report)
+        {
+        }
+
+        void ICheckIntegrityReporter.CheckIntegrity(ModelIntegrityReport report)
+        {
+            CheckIntegrity(report);
+        }
+
+        public virtual ReparationStatus Repair()
+        {
+            return ReparationStatus.None;
+        }
+
+        public virtual bool IsCertified { get { return true; } }
+
+        #endregion
+    }
+}
