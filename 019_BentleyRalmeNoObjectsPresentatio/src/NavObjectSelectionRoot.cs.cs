@@ -15,7 +15,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
     /// <summary>
     /// Base class for a NavObjectSelectionRoot that provides support for sequences of change.
     /// </summary>
-    public abstract class NavObjectSelectionRoot<T> : TrackableModelTreeNode<T> , Bentley.RalmeNo.Graphics.ISequenceOfChange where T:class {
+    public abstract class NavObjectSelectionRoot<T> : TrackableModelTreeNode<T> , Bentley.RalmeNo.Objects.ISequenceOfChange where T:class {
         public event EventHandler BeforeObjectChangedSequence;
         public event EventHandler AfterObjectChangedSequence;
         protected NavObjectSelectionRoot() { }

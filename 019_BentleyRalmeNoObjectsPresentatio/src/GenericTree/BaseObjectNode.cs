@@ -1,5 +1,5 @@
 using System;
-using Bentley.RalmeNo.Objects.ECHelpers;
+using static Bentley.RalmeNo.Objects.ECHelpers;
 using Bentley.RalmeNo.Objects.Engine;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;

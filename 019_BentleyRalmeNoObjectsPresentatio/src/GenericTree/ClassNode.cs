@@ -1,4 +1,4 @@
-using Bentley.RalmeNo.Objects.ECHelpers;
+using static Bentley.RalmeNo.Objects.ECHelpers;
 using Bentley.RalmeNo.Objects.Engine;
 using System.Collections.Generic;
 using Bentley.ECObjects.Schema;

@@ -1,4 +1,4 @@
-using Bentley.RalmeNo.Objects.ECHelpers;
+using static Bentley.RalmeNo.Objects.ECHelpers;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Color = System.Drawing.Color;

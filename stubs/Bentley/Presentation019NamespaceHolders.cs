@@ -1,0 +1,78 @@
+// Stand-in markers for the host's namespaces that 019_BentleyRalmeNoObjectsPresentatio imports and the stand-in did not yet
+// declare (only the namespaces: the types 019 names in them get files of their own).
+namespace Bentley.ECObjects.Expressions
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.Internal.ECObjects
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.Internal.ECObjects.PerformanceCounting
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.EC.AbstractUI
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.EC.AbstractUI.ObjectBased
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.EC.Controls.ObjectBased
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.EC.Presentation.Image
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.UI.WpfComponents
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.Windowing.Controls
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.DgnPlatformNET.ECSchemaXML
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
+
+namespace Bentley.EC.Plugin
+{
+    internal static class NamespaceHolder019
+    {
+    }
+}
