@@ -13,12 +13,14 @@ namespace Bentley.RalmeNo.Objects
 		/// A single related object.
 		/// </summary>
 		One = 2,
-		// The names the civil model's schema factories (016, 011, 024, 009) pass: each is one of the two values above,
-		// which is all the relationship helpers tell apart.
-		Many = Unbounded,
-		ZeroOrMany = Unbounded,
-		ZeroOrManyGraphicHierarchy = Unbounded,
-		ZeroOrManyNative = Unbounded,
+		// The names the civil model's schema factories (016, 011, 024, 009) pass. The relationship helpers tell only
+		// Unbounded from the rest, and their same-element and same-model checks require the source end of the civil
+		// model's embeddings (given as Many, ZeroOrMany...) to be single: so each of these names is One here.
+		Many = One,
+		List = One,
+		ZeroOrMany = One,
+		ZeroOrManyGraphicHierarchy = One,
+		ZeroOrManyNative = One,
 		ZeroOrOne = One,
 		ZeroOne = One
 	}

@@ -89,6 +89,7 @@ namespace Bentley.Host.EC
                     if (input is string)
                         return bool.Parse((string)input);
                     return System.Convert.ToBoolean(input, CultureInfo.InvariantCulture);
+                case "dateTime": return System.Convert.ToDateTime(input, CultureInfo.InvariantCulture);
                 case "object": return input;
                 default: return System.Convert.ToString(input, CultureInfo.InvariantCulture);
             }
