@@ -79,6 +79,24 @@ namespace Bentley.RalmeNo.CadSystem
         View = 98,
         LevelMask = 99,
         ReferenceAttachment = 100,
-        MeshHeader = 105
+        MeshHeader = 105,
+        // The element kinds a graphical filter keeps (011's Filter.GetSupportedElementTypes), past the DGN types above.
+        Cell = 200,
+        DgnTagElement,
+        Model,
+        ClosedPath,
+        ClosedSolid,
+        ClosedSurface,
+        ClosedFaceted,
+        OpenedPath,
+        Point,
+        DgnTextElement,
+        Surface,
+        Template,
+        Faceted,
+        Shape2D,
+        // 024's terrain filters' kinds.
+        HotspotPoint,
+        AnnotationEntry
         }
     }

@@ -32,6 +32,10 @@ namespace Bentley.RalmeNo.CadSystem
             /// AfterReload
             /// </summary>
             AfterReload,
+            // The changes 024's filter model manager follows.
+            ClientChanged,
+            ObjectSpaceClosed,
+            ObjectSpaceOpened,
             }
 
         /// <summary>

@@ -246,8 +246,8 @@ namespace Bentley.RalmeNo.TMGraphicalFiltersModel
         /// </summary>
         private DTMFilterModelManager()
         {
-            var objectSpaceManager = Bentley.RalmeNo.CadSystem.ServiceManager.Instance.GetService<Bentley.RalmeNo.CadSystem.IObjectSpaceManager>();
-            m_dgnLibModelManager = CadSystem.ServiceManager.Instance.GetService<CadSystem.IDgnLibModelManagerFactory>().Create(new DgnLibModelProvider(this));
+            var objectSpaceManager = Bentley.RalmeNo.ServiceManager.Instance.GetService<Bentley.RalmeNo.CadSystem.IObjectSpaceManager>();
+            m_dgnLibModelManager = ServiceManager.Instance.GetService<CadSystem.IDgnLibModelManagerFactory>().Create(new DgnLibModelProvider(this));
 
             objectSpaceManager.ObjectSpaceChangeEvent += objectSpaceManager_ObjectSpaceChangeEvent;
             if (objectSpaceManager.ObjectSpace != null)
@@ -297,7 +297,7 @@ namespace Bentley.RalmeNo.TMGraphicalFiltersModel
 
           public void RefreshDTMFilterModel()
           {
-               var objectSpaceManager = Bentley.RalmeNo.CadSystem.ServiceManager.Instance.GetService<Bentley.RalmeNo.CadSystem.IObjectSpaceManager>();
+               var objectSpaceManager = Bentley.RalmeNo.ServiceManager.Instance.GetService<Bentley.RalmeNo.CadSystem.IObjectSpaceManager>();
                this.LoadCurrent(false, objectSpaceManager.ObjectSpace);
 
           }

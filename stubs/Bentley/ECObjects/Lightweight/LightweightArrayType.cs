@@ -1,21 +1,22 @@
 // Stand-in for the host's lightweight array type (Bentley.ECObjects.Lightweight.LightweightArrayType): an array of an
-// element type whose count, fixed size, removal and clearing are the caller's delegates on the instance's data.
+// element type whose count, fixed size, removal and clearing are the caller's delegates on the instance's data (declared
+// in the type, each given the instance data, the property data, an index and the array value, as the binders write them).
 using System;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public delegate int CountDelegate(object instanceData, object propertyData, IECArrayValue arrayValue);
-
-    public delegate bool IsFixedSizeDelegate(object instanceData, object propertyData, IECArrayValue arrayValue);
-
-    public delegate void RemoveAtDelegate(object instanceData, object propertyData, int index, IECArrayValue arrayValue);
-
-    public delegate void ClearDelegate(object instanceData, object propertyData, IECArrayValue arrayValue);
-
     public class LightweightArrayType : LightweightType, IECLightweightType, IECArrayType
     {
+        public delegate int CountDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+
+        public delegate bool IsFixedSizeDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+
+        public delegate void RemoveAtDelegate(object instanceData, object propertyData, int index, IECPropertyValue propVal);
+
+        public delegate void ClearDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+
         private readonly CountDelegate countDelegate;
         private readonly IsFixedSizeDelegate isFixedSizeDelegate;
         private readonly RemoveAtDelegate removeAtDelegate;
@@ -47,13 +48,13 @@ namespace Bentley.ECObjects.Lightweight
         public bool IsFixedSize(object instanceData, object propertyData, IECArrayValue arrayValue)
         {
             if (isFixedSizeDelegate != null)
-                return isFixedSizeDelegate(instanceData, propertyData, arrayValue);
+                return isFixedSizeDelegate(instanceData, propertyData, -1, arrayValue);
             return removeAtDelegate == null;
         }
 
         public int GetCount(object instanceData, object propertyData, IECArrayValue arrayValue)
         {
-            return countDelegate == null ? 0 : countDelegate(instanceData, propertyData, arrayValue);
+            return countDelegate == null ? 0 : countDelegate(instanceData, propertyData, -1, arrayValue);
         }
 
         public void RemoveAt(object instanceData, object propertyData, int index, IECArrayValue arrayValue)
@@ -67,7 +68,7 @@ namespace Bentley.ECObjects.Lightweight
         {
             if (clearDelegate != null)
             {
-                clearDelegate(instanceData, propertyData, arrayValue);
+                clearDelegate(instanceData, propertyData, -1, arrayValue);
                 return;
             }
             for (int i = GetCount(instanceData, propertyData, arrayValue) - 1; i >= 0; i--)

@@ -4,7 +4,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public class LightweightStringType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
+    public class LightweightStringType : LightweightType, IECLightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
         public delegate string ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 
@@ -44,6 +44,43 @@ namespace Bentley.ECObjects.Lightweight
         {
             if (setter != null)
                 setter(instanceData, propertyData, -1, propVal, System.Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture));
+        }
+
+        // As an array's element type: the value at an index, through the same delegates.
+        public object GetNativeValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            if (tryGetter != null)
+            {
+                string value;
+                return tryGetter(instanceData, propertyData, arrayIndex, propVal, out value) ? (object)value : null;
+            }
+            return getter(instanceData, propertyData, arrayIndex, propVal);
+        }
+
+        public double GetDoubleValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            return System.Convert.ToDouble(GetNativeValue(instanceData, propertyData, arrayIndex, propVal), System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        public string GetXmlStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
+        {
+            return System.Convert.ToString(GetNativeValue(instanceData, propertyData, arrayIndex, propVal), System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        public void SetNativeValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, object value)
+        {
+            if (setter != null)
+                setter(instanceData, propertyData, arrayIndex, propVal, System.Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture));
+        }
+
+        public void SetStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, string value)
+        {
+            SetNativeValue(instanceData, propertyData, arrayIndex, propVal, value);
+        }
+
+        public void SetXmlStringValue(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, string value)
+        {
+            SetNativeValue(instanceData, propertyData, arrayIndex, propVal, value);
         }
     }
 }

@@ -15,6 +15,12 @@ namespace Bentley.ECSystem.Repository
         public ECSession Session { get; }
         public string Location { get; }
 
+        /// <summary>The name the connection is shown under: its location's file name.</summary>
+        public string DisplayLabel
+        {
+            get { return string.IsNullOrEmpty(Location) ? string.Empty : System.IO.Path.GetFileNameWithoutExtension(Location); }
+        }
+
         /// <summary>The plug-in and location the connection was opened for.</summary>
         public RepositoryIdentifier RepositoryIdentifier { get; set; }
     }
