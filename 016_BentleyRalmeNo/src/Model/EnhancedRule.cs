@@ -134,9 +134,14 @@ namespace Bentley.RalmeNo.Model
                 yield return new RuleInterestReference(entity);
         }
 
-        public virtual bool HasImpact(ObjectChangeInfo changeEvents)
+        protected virtual bool HasImpact(ObjectChangeInfo changeEvents)
         {
             return true;
+        }
+
+        bool IRule.HasImpact(ObjectChangeInfo changeEvents)
+        {
+            return HasImpact(changeEvents);
         }
 
         public RuleState RuleState
@@ -145,7 +150,9 @@ namespace Bentley.RalmeNo.Model
             set { m_ruleState = value; }
         }
 
-        public virtual bool CanHaveManyInterests { get { return true; } }
+        protected virtual bool CanHaveManyInterests { get { return true; } }
+
+        bool IRule.CanHaveManyInterests { get { return CanHaveManyInterests; } }
 
         public IEnumerable<RuleImpactOnTarget> GetImpactOnTargets()
         {
@@ -160,7 +167,9 @@ namespace Bentley.RalmeNo.Model
 
         public virtual EvaluationMode EvaluationMode { get { return EvaluationMode.Normal; } }
 
-        public virtual bool EvaluateOnNew { get { return true; } }
+        protected virtual bool EvaluateOnNew { get { return true; } }
+
+        bool IRule.EvaluateOnNew { get { return EvaluateOnNew; } }
 
         public virtual bool IsInterestedByPresentationChanges { get { return false; } }
 
@@ -183,12 +192,19 @@ namespace Bentley.RalmeNo.Model
             CheckIntegrity(report);
         }
 
-        public virtual ReparationStatus Repair()
+        protected virtual ReparationStatus Repair()
         {
             return ReparationStatus.None;
         }
 
-        public virtual bool IsCertified { get { return true; } }
+        ReparationStatus ICheckIntegrityReporter.Repair()
+        {
+            return Repair();
+        }
+
+        protected virtual bool IsCertified { get { return true; } }
+
+        bool ICheckIntegrityReporter.IsCertified { get { return IsCertified; } }
 
         #endregion
     }
