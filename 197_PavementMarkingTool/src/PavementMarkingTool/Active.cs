@@ -2,7 +2,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace PavementMarkingTool
 {
-    public static class Active
+    internal static class Active
     {
         public static void InfoMessage(string message)
         {

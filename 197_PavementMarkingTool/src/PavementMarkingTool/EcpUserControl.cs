@@ -12,7 +12,6 @@ using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
 using Application = System.Windows.Application;
 using Bentley.MstnPlatformNET.InteropServices;
-using ustation;
 using CheckBox = System.Windows.Controls.CheckBox;
 using Color = System.Windows.Media.Color;
 using Element = Bentley.DgnPlatformNET.Elements.Element;

@@ -7,7 +7,7 @@ using System.Linq;
 
 namespace PavementMarkingTool
 {
-    public static class ElementUtility
+    internal static class ElementUtility
     {
         /// <summary>
         /// Convert the points into a simple line to be used in the pav mark tool

@@ -7,7 +7,6 @@ using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
 using Bentley.MstnPlatformNET.InteropServices;
-using ustation;
 using System.Runtime.ExceptionServices;
 using Bentley.MstnPlatformNET;
 

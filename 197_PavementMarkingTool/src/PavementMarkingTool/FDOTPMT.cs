@@ -13,7 +13,7 @@ namespace PavementMarkingTool
     /// Holds the element types and elements picked for a separation label, one pair per picked
     /// line.
     /// </summary>
-    public class FDOTPMT
+    internal class FDOTPMT
     {
         /// <summary>
         /// Used as an attachment filter so references whose file is missing are passed over.

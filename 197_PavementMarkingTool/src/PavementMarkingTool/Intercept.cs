@@ -7,7 +7,7 @@ namespace PavementMarkingTool
     /// Finds the first point where a crossing line meets an element; when none is found, Point
     /// keeps the value passed to the constructor and Found stays false.
     /// </summary>
-    public class Intercept
+    internal class Intercept
     {
         public Bentley.Interop.MicroStationDGN.Point3d Point { set; get; }
 
@@ -110,7 +110,7 @@ namespace PavementMarkingTool
             {
                 SetInterceptPointFromLineString();
             }
-            else if (ElementType == mainuserform.ElementType.complex)
+            else if (ElementType == mainuserform.ElementType.linecomplex)
             {
                 SetInterceptPointFromLineComplex();
             }
@@ -140,7 +140,7 @@ namespace PavementMarkingTool
 
             // A complex element is searched one sub-element at a time, so InterceptElement is set
             // inside that loop instead.
-            if (elementType != mainuserform.ElementType.complex)
+            if (elementType != mainuserform.ElementType.linecomplex)
             {
                 InterceptElement = Element;
             }

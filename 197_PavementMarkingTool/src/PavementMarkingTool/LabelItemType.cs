@@ -9,7 +9,7 @@ namespace PavementMarkingTool
     /// The "PMTLabel" item type in the pay-item library. It tags a drawn element with one marking's
     /// pay-item data.
     /// </summary>
-    public class LabelItemType : BaseItemType
+    internal class LabelItemType : BaseItemType
     {
         public LabelItemType()
         {

@@ -4,6 +4,7 @@ using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
 using Common;
 using PavementMarkingTool.Properties;
+using Settings = PavementMarkingTool.Properties.Settings;
 using System.Windows;
 using System;
 

@@ -3,7 +3,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace PavementMarkingTool
 {
-    public class LocateLabelStripeCOM : ILocateCommandEvents
+    internal class LocateLabelStripeCOM : ILocateCommandEvents
     {
 
         public void Accept(Element element, ref Point3d point, View view)

@@ -10,11 +10,12 @@ using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Common;
 using Common.AECObjects;
+using ItemTypeHelpers = DalvoLor.ItemTypeHelpers;
 
 
 namespace PavementMarkingTool
 {
-    public class PayItemItemTypes
+    internal class PayItemItemTypes
     {
         BaseItemType baseItemTypeInstance = new baseTypes();
 
@@ -56,7 +57,7 @@ namespace PavementMarkingTool
             // as not having the item.
             if (elem == null) return false;
 
-            Bentley.DgnPlatformNET.Elements.Element element = ElementUtility.GetElement(elem);
+            Bentley.DgnPlatformNET.Elements.Element element = Common.ElementUtility.GetElement(elem);
             if (element == null) return false;
 
             return HasPayItemItemType(element);
@@ -68,7 +69,7 @@ namespace PavementMarkingTool
 
         public static string GetPayItemNumber(Bentley.Interop.MicroStationDGN.Element elem)
         {
-            var dgnElement = ElementUtility.GetElement(elem);
+            var dgnElement = Common.ElementUtility.GetElement(elem);
             return GetPayItemNumber(dgnElement);
         }
 
@@ -89,7 +90,7 @@ namespace PavementMarkingTool
 
         public static string GetPayItemDescription(Bentley.Interop.MicroStationDGN.Element elem)
         {
-            var dgnElement = ElementUtility.GetElement(elem);
+            var dgnElement = Common.ElementUtility.GetElement(elem);
             return GetPayItemDescription(dgnElement);
         }
 
@@ -108,7 +109,7 @@ namespace PavementMarkingTool
 
         public static string GetRpmPayItemDescription(Bentley.Interop.MicroStationDGN.Element elem)
         {
-            var dgnElement = ElementUtility.GetElement(elem);
+            var dgnElement = Common.ElementUtility.GetElement(elem);
             return GetRpmPayItemDescription(dgnElement);
         }
 
@@ -194,7 +195,7 @@ namespace PavementMarkingTool
 
         public bool AttachAlignment(Bentley.Interop.MicroStationDGN.Element dgnElement)
         {
-            var element = ElementUtility.GetElement(dgnElement);
+            var element = Common.ElementUtility.GetElement(dgnElement);
             if (element == null) return false;
 
             var host = new CustomItemHost(element, false);

@@ -13,7 +13,7 @@ namespace PavementMarkingTool
     [AddIn(MdlTaskID = "PavementMarkingTool")]
     public sealed class Program : AddIn
     {
-        public static FDOTPMT fdotpmt;
+        internal static FDOTPMT fdotpmt;
         public static MainForm mainform;         
         
         public static AppSettings settings;

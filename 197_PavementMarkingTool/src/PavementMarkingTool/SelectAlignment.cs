@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace PavementMarkingTool
 {
-    public class SelectAlignment : ILocateCommandEvents
+    internal class SelectAlignment : ILocateCommandEvents
     {
         #region Properties
 
@@ -30,7 +30,7 @@ namespace PavementMarkingTool
                 var bel = Program.ActiveDgnModel.FindElementById(eid);
                 if (null == bel)
                 {
-                    var dgnAttachments = DesignModelUtility.GetFilteredDgnAttachmentsFromActiveDgnModel(DgnAttachmentFilter);
+                    var dgnAttachments = Common.DesignModelUtility.GetFilteredDgnAttachmentsFromActiveDgnModel(DgnAttachmentFilter);
                     foreach (var dgnAttachment in dgnAttachments)
                     {
                         bel = dgnAttachment.GetDgnModel().FindElementById(eid);

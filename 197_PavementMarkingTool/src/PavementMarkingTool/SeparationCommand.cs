@@ -9,7 +9,7 @@ namespace PavementMarkingTool
     ///     while waiting for user input. The command locates the first
     ///     element and then allows the second element to be selected.
     /// </summary>
-    public class SeparationCommand : ILocateCommandEvents
+    internal class SeparationCommand : ILocateCommandEvents
     {
         int ElementCount { get; set; } = 0;
         public void Accept(Element e, ref Point3d Point, View View)

@@ -13,7 +13,7 @@ namespace PavementMarkingTool
     /// Locate command for the striping modes. Which branch runs depends on the StripeUtility
     /// striping method flags and on whether an alignment was given.
     /// </summary>
-    public class StripeCommand : ILocateCommandEvents
+    internal class StripeCommand : ILocateCommandEvents
     {
         private string StartStation { get; set; } = string.Empty;
         private string EndStation { get; set; } = string.Empty;

@@ -5,7 +5,7 @@ namespace PavementMarkingTool
     /// <summary>
     /// Wraps a picked arc so it can be striped later with the view and point it was picked in.
     /// </summary>
-    public class StripeFromArc
+    internal class StripeFromArc
     {
         private ArcElement ArcElement { get; set; }
         private Point3d DataPoint { get; set; }

@@ -7,7 +7,7 @@ namespace PavementMarkingTool
     /// Stripes a complex string, trimming its first and last parts by the start and end buffers
     /// when point buffering is on.
     /// </summary>
-    public class StripeFromComplexString
+    internal class StripeFromComplexString
     {
         private ComplexStringElement ComplexStringElement { get; set; }
         private int ViewIndex { get; set; }

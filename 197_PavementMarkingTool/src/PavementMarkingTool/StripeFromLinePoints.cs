@@ -6,7 +6,7 @@ namespace PavementMarkingTool
     /// <summary>
     /// Stripes one line, cut back at both ends by the buffers when they fit.
     /// </summary>
-    public class StripeFromLinePoints
+    internal class StripeFromLinePoints
     {
         private int ViewIndex { get; set; }
         private LineElement LineElement { get; set; }

@@ -8,7 +8,7 @@ namespace PavementMarkingTool
     /// Stripes a line string, moving its first and last vertices inward by the start and end
     /// buffers.
     /// </summary>
-    public class StripeFromLineString
+    internal class StripeFromLineString
     {
         private int ViewIndex { get; set; }
         private LineElement LineString { get; set; }

@@ -84,6 +84,24 @@ namespace Bentley.DgnPlatformNET
             return false;
         }
 
+        /// <summary>Whether the tool works on a copy of the located elements.</summary>
+        public virtual bool WantMakeCopy()
+        {
+            return false;
+        }
+
+        /// <summary>Whether the accepting data point also identifies the next element.</summary>
+        protected virtual bool AcceptIdentifiesNext()
+        {
+            return false;
+        }
+
+        /// <summary>Whether elements are located under the cursor without a data point (the stand-in has no cursor).</summary>
+        protected virtual bool WantAutoLocate()
+        {
+            return false;
+        }
+
         /// <summary>Starts element picking for the following data points (the stand-in locates on every data point).</summary>
         protected void BeginPickElements()
         {
