@@ -1,4 +1,5 @@
 using System;
+using Bentley.Interop.MicroStationDGN;
 using System.Collections.Generic;
 
 using BlockGroup = PlaceBlockGroup;

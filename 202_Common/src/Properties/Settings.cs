@@ -103,6 +103,38 @@ namespace PlaceBlockGroup.Properties
         }
 
         [global::System.Configuration.UserScopedSetting]
+        [global::System.Configuration.DefaultSettingValue("450")]
+        public double piddialogheight
+        {
+            get { return (double)this["piddialogheight"]; }
+            set { this["piddialogheight"] = value; }
+        }
+
+        [global::System.Configuration.UserScopedSetting]
+        [global::System.Configuration.DefaultSettingValue("100")]
+        public double piddialogleft
+        {
+            get { return (double)this["piddialogleft"]; }
+            set { this["piddialogleft"] = value; }
+        }
+
+        [global::System.Configuration.UserScopedSetting]
+        [global::System.Configuration.DefaultSettingValue("100")]
+        public double piddialogtop
+        {
+            get { return (double)this["piddialogtop"]; }
+            set { this["piddialogtop"] = value; }
+        }
+
+        [global::System.Configuration.UserScopedSetting]
+        [global::System.Configuration.DefaultSettingValue("500")]
+        public double piddialogwidth
+        {
+            get { return (double)this["piddialogwidth"]; }
+            set { this["piddialogwidth"] = value; }
+        }
+
+        [global::System.Configuration.UserScopedSetting]
         [global::System.Configuration.DefaultSettingValue("")]
         public string userCenterCell
         {

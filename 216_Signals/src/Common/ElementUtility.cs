@@ -14,7 +14,7 @@ namespace Common
     using MicroStationDGN = Bentley.Interop.MicroStationDGN;
 
     // ReSharper disable once InconsistentNaming
-    internal static class ElementUtility
+    internal static partial class ElementUtility
     {
         #region SetLevel member - sets the level of the element
 

@@ -22,5 +22,11 @@ namespace Bentley.ECObjects.Schema
             name = valid.ToString();
             return changed;
         }
+
+        /// <summary>The same, the flag asking for the host's compact encoding of each character (the stand-in has one encoding).</summary>
+        public static bool EncodeToValidName(ref string name, bool compact)
+        {
+            return EncodeToValidName(ref name);
+        }
     }
 }

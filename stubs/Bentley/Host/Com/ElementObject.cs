@@ -32,7 +32,7 @@ namespace Bentley.Host.Com
                 case "ComplexString": return new ComplexStringElementObject(data);
                 case "Dimension": return new DimensionElementObject(data);
                 case "Shape": return new ShapeElementObject(data);
-                case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ElementObject(data);
+                case "Arc": return data.Number("Sweep") >= 360 ? new EllipseElementObject(data) : new ArcElementObject(data);
                 default: return new ElementObject(data);
             }
         }
@@ -41,7 +41,9 @@ namespace Bentley.Host.Com
         internal static string TypeName(MsdElementType type)
         {
             if (type == MsdElementType.msdElementTypeCellHeader) return "Cell";
-            return type.ToString().Replace("msdElementType", string.Empty);
+            // The enumeration names some kinds twice: the host's own (msd…) name is the one used.
+            string name = System.Array.Find(System.Enum.GetNames(typeof(MsdElementType)), n => n.StartsWith("msdElementType") && System.Enum.Parse(typeof(MsdElementType), n).Equals(type));
+            return (name ?? type.ToString()).Replace("msdElementType", string.Empty);
         }
 
         public bool IsTextElement()

@@ -16,6 +16,8 @@ namespace Bentley.Interop.MicroStationDGN
 		/// </summary>
 		Never = 0,
 
-		Prompt = 2
+		Prompt = 2,
+		/// <summary>The long name 202's add-in uses.</summary>
+		MsdConversionModePrompt = 2
 	}
 }

@@ -7,6 +7,7 @@ namespace Bentley.Interop.MicroStationDGN
         msdDrawingModeNormal = 0,
         Normal = 0,
         Erase = 1,
+        MsdDrawingModeErase = 1,
         Hilite = 2,
         msdDrawingModeHilite = 2,
         Temporary = 3,

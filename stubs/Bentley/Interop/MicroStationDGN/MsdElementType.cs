@@ -32,5 +32,10 @@ namespace Bentley.Interop.MicroStationDGN
         msdElementTypeTableEntry = 95,
         msdElementTypeMicroStation = 66,
         msdElementTypeMeshHeader = 105,
+        /// <summary>The short names 202's add-in uses.</summary>
+        Line = 3,
+        LineString = 4,
+        ComplexString = 12,
+        Arc = 16,
     }
 }
