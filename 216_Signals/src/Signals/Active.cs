@@ -1,7 +1,7 @@
 using Bentley.Interop.MicroStationDGN;
 namespace Signals
 {
-	public static class Active
+	internal static class Active
 	{
 		public static void InfoMessage(string message)
 		{

@@ -15,6 +15,7 @@ using Bentley.Interop.MicroStationDGN;
 using Bentley.MstnPlatformNET;
 
 using Common;
+using Element = Bentley.DgnPlatformNET.Elements.Element;
 
 
 
@@ -30,7 +31,7 @@ namespace Signals
     /// Base for wrappers that bind one element to one custom item type, named by LibraryName and
     /// TypeName. It reads and writes that item's property values.
     /// </summary>
-    public abstract class BaseItemType
+    internal abstract class BaseItemType
 
     {
 

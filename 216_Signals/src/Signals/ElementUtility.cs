@@ -17,7 +17,7 @@ namespace Signals
     /// Static helpers over the active model, mixing the .NET element API with the COM interop API;
     /// the interop calls always go through ComApp.ActiveModelReference.
     /// </summary>
-    public static class ElementUtility
+    internal static class ElementUtility
     {
         /// <summary>
         /// Sets the level only when the name resolves, but always resets weight, color and line

@@ -2,11 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Bentley.Interop.MicroStationDGN;
-using Signals.Common;
+using Common;
 
 namespace Signals
 {
-    public static class FieldSetters
+    internal static class FieldSetters
     {
         /// <summary>
         /// Collects the start point of each line or arc segment and then repeats the first point to

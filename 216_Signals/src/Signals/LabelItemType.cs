@@ -13,7 +13,7 @@ namespace Signals
     /// Item type "Label" in the "Signals" library, holding the id of the linked signal and the
     /// label's border style.
     /// </summary>
-    public class LabelItemType : BaseItemType
+    internal class LabelItemType : BaseItemType
     {
         public override string LibraryName { get; set; } = "Signals";
         public override string TypeName { get; set; } = "Label";

@@ -208,7 +208,7 @@ namespace Signals
 
     [Serializable()]
     [XmlRoot("SignalPatternDatabase")]
-    public class SignalPatternDatabase
+    internal class SignalPatternDatabase
     {
         private string FileName { get; set; }
 

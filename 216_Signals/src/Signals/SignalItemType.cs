@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
+using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
 using Common;
@@ -17,7 +18,7 @@ namespace Signals
     /// the in-memory SignalTemporaryProperties, otherwise the value comes from the item attached to
     /// the element.
     /// </summary>
-    public class SignalItemType : BaseItemType
+    internal class SignalItemType : BaseItemType
     {
         private SignalTemporaryProperties TemporaryProperties { get; set; }
 

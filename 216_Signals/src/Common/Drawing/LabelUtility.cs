@@ -12,7 +12,7 @@ namespace Common.Drawing
     /// Builds signal pay-item labels as cells: one bordered box per pay item, stacked downward,
     /// with a single multi-line text element.
     /// </summary>
-    public static class LabelUtility
+    internal static class LabelUtility
     {
 
 

@@ -5,7 +5,7 @@ using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
 
 using Common;
-using static Constants;
+using static Signals.Constants;
 
 namespace Signals.Draw
 {

@@ -4,7 +4,6 @@ using System.Threading;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
 
-using Color = Bentley.DgnPlatformNET.Color;
 using Forms = System.Windows.Forms;
 
 namespace Signals.Draw

@@ -7,7 +7,7 @@ using Bentley.GeometryNET;
 
 using Common.Drawing;
 
-using static Constants;
+using static Signals.Constants;
 
 using Forms = System.Windows.Forms;
 

@@ -6,8 +6,8 @@ using System.Windows.Input;
 using Signals.Draw;
 
 using Bentley.RalmeNo.GeometryModel.SDK;
-using Signals.Common;
-using Signals.Common.Drawing;
+using Common;
+using Common.Drawing;
 
 namespace Signals.Forms
 {
@@ -17,7 +17,7 @@ namespace Signals.Forms
         /// Read once, before the constructor body runs, so the panel stays bound to whatever
         /// element was selected when it was built.
         /// </summary>
-        public SignalItemType SignalItemType { get; } = SignalItemType.GetSignal(Draw.EditSignal.SelectedElement);
+        internal SignalItemType SignalItemType { get; } = SignalItemType.GetSignal(Draw.EditSignal.SelectedElement);
 
         public EditSignal()
         {
