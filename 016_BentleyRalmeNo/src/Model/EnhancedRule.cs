@@ -75,7 +75,7 @@ namespace Bentley.RalmeNo.Model
             return m_mandatoryReferences.TryGetValue(tag, out entity) ? entity as T : null;
         }
 
-        /// <summary>The entities the rule reads.</summary>
+        /// <summary>The entities the rule reads: its tagged references and those a derived rule keeps itself.</summary>
         public IEnumerable<Entity> ReferencedEntities
         {
             get
@@ -83,7 +83,59 @@ namespace Bentley.RalmeNo.Model
                 foreach (Entity entity in m_mandatoryReferences.Values)
                     if (entity != null)
                         yield return entity;
+                foreach (Entity entity in InternalReferencedEntities)
+                    if (entity != null)
+                        yield return entity;
             }
+        }
+
+        /// <summary>The entities a derived rule references besides the tagged ones (none here).</summary>
+        protected virtual IEnumerable<Entity> InternalReferencedEntities
+        {
+            get { yield break; }
+        }
+
+        /// <summary>The entities whose change makes the rule synchronize again: what it reads.</summary>
+        protected virtual IEnumerable<Entity> SynchronizableInterest
+        {
+            get { return ReferencedEntities; }
+        }
+
+        /// <summary>Whether the reference to the entity is mandatory: it is one of the rule's tagged references.</summary>
+        protected virtual bool IsReferenceMandatoryInternal(Entity referencedEntity)
+        {
+            return m_mandatoryReferences.ContainsValue(referencedEntity);
+        }
+
+        /// <summary>Whether the rule treats the referenced entity as unchanging (no rule does here).</summary>
+        public virtual bool IsReferencedEntityConstant(Entity entity)
+        {
+            return false;
+        }
+
+        /// <summary>Whether an entry takes part in the evaluation (every entry does here).</summary>
+        protected virtual bool IsEntryActive(Entry entry)
+        {
+            return true;
+        }
+
+        /// <summary>Whether the rule leaves the target out of its impact (none is left out here).</summary>
+        protected virtual bool VetoTarget(Entity target)
+        {
+            return false;
+        }
+
+        /// <summary>Drops a referenced entity from the rule.</summary>
+        public void RemoveReferenceEntity(Entity referencedEntity)
+        {
+            RemoveReferenceEntityInternal(referencedEntity);
+        }
+
+        protected virtual void RemoveReferenceEntityInternal(Entity referencedEntity)
+        {
+            foreach (uint tag in new List<uint>(m_mandatoryReferences.Keys))
+                if (ReferenceEquals(m_mandatoryReferences[tag], referencedEntity))
+                    m_mandatoryReferences.Remove(tag);
         }
 
         /// <summary>The entities the rule computes.</summary>
@@ -97,11 +149,12 @@ namespace Bentley.RalmeNo.Model
             }
         }
 
-        /// <summary>Offers each referenced entity to the delegate, which may replace it.</summary>
+        /// <summary>Offers each tagged reference to the delegate, which may replace it (a derived rule offers its own).</summary>
         public virtual void SwitchReferences(SwitchReferenceDelegate switchReferencesDelegate)
         {
-            foreach (Entity entity in new List<Entity>(ReferencedEntities))
-                switchReferencesDelegate(new TaggedEntityReplacer(this, entity));
+            foreach (Entity entity in new List<Entity>(m_mandatoryReferences.Values))
+                if (entity != null)
+                    switchReferencesDelegate(new TaggedEntityReplacer(this, entity));
         }
 
         /// <summary>Replaces a referenced entity everywhere the rule holds it.</summary>
@@ -162,7 +215,8 @@ namespace Bentley.RalmeNo.Model
         protected virtual IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
         {
             foreach (Entity entity in TargetEntities)
-                yield return new RuleImpactOnTarget(ChangeSetElementState.Modified, entity, false);
+                if (!VetoTarget(entity))
+                    yield return new RuleImpactOnTarget(ChangeSetElementState.Modified, entity, false);
         }
 
         public virtual EvaluationMode EvaluationMode { get { return EvaluationMode.Normal; } }
