@@ -11,7 +11,7 @@ namespace BraviLia
     /// Keeps one template cell per block name for the session. Every caller gets a clone, so the
     /// templates themselves are never placed or changed.
     /// </summary>
-    public static class CellCache
+    internal static class CellCache
     {
         private static Dictionary<string, CellElement> ElementCache { get; set; } = new Dictionary<string, CellElement>();
 

@@ -10,7 +10,7 @@ namespace BraviLia
     /// Copies an assembly together with its panels, labels, label shapes and posts in place, with
     /// an identity transform. The copy gets the next assembly name and a fresh graphic group.
     /// </summary>
-    public class CopyAssemblyOperation
+    internal class CopyAssemblyOperation
     {
         public class Result
         {

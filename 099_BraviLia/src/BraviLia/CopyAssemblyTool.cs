@@ -7,10 +7,10 @@ using Bentley.MstnPlatformNET;
 using Bentley.GeometryNET;
 using Dralelin;
 using Dralelin.Properties;
-using MicroStationDGN = Bentley.Interop.MicroStationDGN;
 
 namespace BraviLia
 {
+    using MicroStationDGN = Bentley.Interop.MicroStationDGN;
     /// <summary>
     /// Element-set tool that picks an assembly, previews a transformed copy under the cursor and
     /// places the copy on the second data point; the original is never modified.

@@ -8,7 +8,6 @@ using Bentley.Interop.MicroStationDGN;
 using Bentley.MstnPlatformNET;
 using Bentley.MstnPlatformNET.InteropServices;
 using Common;
-using StylesUtility;
 using static Bentley.MstnPlatformNET.InteropServices.Utilities;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
 using TextNodeElement = Bentley.DgnPlatformNET.Elements.TextNodeElement;
@@ -19,7 +18,7 @@ using CellElement = Bentley.Interop.MicroStationDGN.CellElement;
 
 namespace BraviLia
 {
-    public static class ElementUtility
+    internal static class ElementUtility
     {
         public static void SetSymbologyByLevel(Element element, string levelName)
         {

@@ -1,16 +1,11 @@
 using System.Collections.Generic;
 using System.Windows;
-using Bentley.MicroStation.WPF;
-using Bentley.UI.Utilities;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
-using Bentley.ECObjects.VBAInterop;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
-using Bentley.UI.Mvvm;
 using Bentley.GeometryNET;
 using Bentley.Interop.MicroStationDGN;
-using PELTELIN_TCADI3D;
 
 namespace BraviLia
 {
@@ -18,7 +13,7 @@ namespace BraviLia
     /// Builds a box (for posts) or oval (for other types) cell outlining a label's text, sized from
     /// the text style and annotation scale.
     /// </summary>
-    public class LabelShapes
+    internal class LabelShapes
     {
        private Point3d point1;
        private Point3d point2;

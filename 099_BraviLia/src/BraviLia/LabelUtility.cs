@@ -11,7 +11,7 @@ using Bentley.MstnPlatformNET;
 
 namespace BraviLia
 {
-    public static class LabelUtility
+    internal static class LabelUtility
     {
         #region Universal methods
 

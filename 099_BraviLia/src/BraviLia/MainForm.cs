@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using BM = Bentley.MstnPlatformNET.WinForms;
 using BW = Bentley.Windowing;
-using MicrostationCommon;
 
 namespace BraviLia
 {

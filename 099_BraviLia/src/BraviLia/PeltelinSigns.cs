@@ -5,7 +5,6 @@ using System.Linq;
 using System.Xml.Linq;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
-using MicroStationDGN = Bentley.Interop.MicroStationDGN;
 using MS = Bentley.MstnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
 using System.ComponentModel;
@@ -15,14 +14,13 @@ using System.Runtime.CompilerServices;
 using APP.PeltelinSigns.Forms;
 using Dralelin.Properties;
 using SignsCommon;
-using SignsCommon.Utility;
-using Common = SignsCommon.Utility.Common;
-using CustomItemHost = Bentley.DgnPlatformNET.CustomItemHost;
+using CustomItemHost = Bentley.DgnPlatformNET.DgnEC.CustomItemHost;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.GeometryModel.SDK;
 
 namespace BraviLia
 {
+    using MicroStationDGN = Bentley.Interop.MicroStationDGN;
     /// <summary>
     /// Static store of the sign assemblies read from the drawing, plus the helpers that find,
     /// rename, highlight and lay out their panels and posts.

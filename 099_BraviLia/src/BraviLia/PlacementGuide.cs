@@ -20,7 +20,7 @@ using Common;
 
 namespace BraviLia
 {
-	public static partial class PlacementGuide
+	internal static partial class PlacementGuide
 	{
 		static public CellElement AssemblyCell { get; set; }
 

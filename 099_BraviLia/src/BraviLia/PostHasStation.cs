@@ -1,9 +1,7 @@
 using System;
 using System.Windows;
 using static BraviLia.PeltelinSigns;
-using DB = BraviLia.Common.PayItemDBUtility;
 using Ex = System.Exception;
-using PayItem = SignsCommon.PayItem;
 
 
 namespace BraviLia

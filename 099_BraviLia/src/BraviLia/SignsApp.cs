@@ -7,7 +7,6 @@ using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
 using Common.AECObjects;
-using Transform = Bentley.GeometryNET.Transform;
 
 namespace BraviLia
 {
@@ -69,13 +68,12 @@ namespace BraviLia
         /// <summary>
         /// Helper method to save the Cell header element when connecting an OH / Pedestal sign post.
         /// </summary>
-        public static Bentley.Interop.MicroStationDGN.CellElement Assembly2ConnectCell { get; set; }
+        internal static Bentley.Interop.MicroStationDGN.CellElement Assembly2ConnectCell { get; set; }
 
 
         public static Bentley.Interop.MicroStationDGN.Application microstation { get; private set; }
 
-        public static AECMergeDatabase aecdb{ get; set;
-        }
+        public static AECMergeDatabase aecdb { get => Common.PayItemDBUtility.aecdb; set => Common.PayItemDBUtility.aecdb = value; }
 
 
 

@@ -8,7 +8,7 @@ namespace BraviLia
     /// Creates the "SignITL" item type library in the active file, or adds any item types and
     /// properties it lacks, and tests elements for the sign item types.
     /// </summary>
-    public static class SignsItemTypeLibrary
+    internal static class SignsItemTypeLibrary
     {
         /// <summary>
         /// This is for Creating and Attaching the ItemType to incoming element;

@@ -2,7 +2,6 @@ using Bentley.RalmeNo.GeometryModel.SDK;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.GeometryNET;
-using Bentley.GeometryNET.Extensions;
 using Bentley.Interop.MicroStationDGN;
 using Bentley.MstnPlatformNET;
 using Bentley.MstnPlatformNET.InteropServices;

@@ -1,4 +1,5 @@
-// Stand-in for the host's text element handler (Bentley.DgnPlatformNET.TextHandlerBase): makes a text element (not yet
+// Stand-in for the host's text element handler (Bentley.DgnPlatformNET.TextHandlerBase, the base of text and text node
+// elements): makes a text element (not yet
 // in a model) from a text block: its string (a text node of its lines when it has more than one), origin, the style's name, height and width, on the active level.
 using System.Globalization;
 using Bentley.DgnPlatformNET.Elements;
@@ -6,9 +7,11 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public static class TextHandlerBase
+    public class TextHandlerBase : DisplayableElement
     {
-        public static Element CreateElement(Element template, TextBlock block)
+        protected internal TextHandlerBase(ElementData data) : base(data) { }
+
+        public static TextHandlerBase CreateElement(Element template, TextBlock block)
         {
             // A block of more than one line (line breaks, or "\r\n" in its text) makes a text node of those lines.
             string[] lines = block.Text.Replace("\r\n", "\n").Split('\n');
@@ -23,7 +26,7 @@ namespace Bentley.DgnPlatformNET
             }
             Element element = Element.FromData(data);
             element.TargetModel = block.Model.Data;
-            return element;
+            return (TextHandlerBase)element;
         }
     }
 }

@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.MstnPlatformNET
 {
-    public abstract class AddIn : IHostedAddIn
+    public abstract partial class AddIn : IHostedAddIn
     {
         public delegate void ReloadEventHandler(AddIn sender, ReloadEventArgs eventArgs);
         public delegate void UnloadedEventHandler(AddIn sender, UnloadedEventArgs eventArgs);

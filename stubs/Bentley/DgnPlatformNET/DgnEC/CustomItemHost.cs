@@ -5,7 +5,7 @@ using Bentley.DgnPlatformNET.Elements;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public class CustomItemHost
+    public partial class CustomItemHost
     {
         private readonly Element element;
 

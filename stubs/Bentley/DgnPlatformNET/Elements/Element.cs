@@ -103,6 +103,9 @@ namespace Bentley.DgnPlatformNET.Elements
             return FromData((ElementData)System.Runtime.InteropServices.GCHandle.FromIntPtr(elementRef).Target);
         }
 
+        /// <summary>The element a native element reference stands for (see GetFromElementRefAndModelRef).</summary>
+        public static Element GetFromElementRef(IntPtr elementRef) => GetFromElementRefAndModelRef(elementRef, IntPtr.Zero);
+
         internal static Element FromData(ElementData data)
         {
             // a cell (kind "Cell") is the host's cell header element

@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class TextElement : DisplayableElement
+    public class TextElement : TextHandlerBase
     {
         protected internal TextElement(ElementData data) : base(data) { }
     }

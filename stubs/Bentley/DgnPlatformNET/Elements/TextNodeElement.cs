@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class TextNodeElement : DisplayableElement
+    public class TextNodeElement : TextHandlerBase
     {
         protected internal TextNodeElement(ElementData data) : base(data) { }
     }
