@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using Bentley.Interop.MicroStationDGN;
 using Dralelin.Properties;
+using Settings = Dralelin.Properties.Settings;
 using Common;
 using SignsCommon;
 

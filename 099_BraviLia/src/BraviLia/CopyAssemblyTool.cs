@@ -7,6 +7,7 @@ using Bentley.MstnPlatformNET;
 using Bentley.GeometryNET;
 using Dralelin;
 using Dralelin.Properties;
+using Settings = Dralelin.Properties.Settings;
 
 namespace BraviLia
 {

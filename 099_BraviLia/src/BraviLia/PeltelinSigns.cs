@@ -5,7 +5,6 @@ using System.Linq;
 using System.Xml.Linq;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
-using MS = Bentley.MstnPlatformNET;
 using Bentley.DgnPlatformNET.DgnEC;
 using System.ComponentModel;
 using System.Windows;
@@ -20,6 +19,7 @@ using Bentley.RalmeNo.GeometryModel.SDK;
 
 namespace BraviLia
 {
+    using MS = Bentley.MstnPlatformNET;
     using MicroStationDGN = Bentley.Interop.MicroStationDGN;
     /// <summary>
     /// Static store of the sign assemblies read from the drawing, plus the helpers that find,
