@@ -8,5 +8,9 @@ namespace Signals
         None = 0,
         Rectangle = 1,
         Oval = 2,
+        // The names the label panel stores and reads for the same three borders.
+        NONE = None,
+        ROUNDED_RECTANGLE = Rectangle,
+        CIRCLE = Oval,
     }
 }

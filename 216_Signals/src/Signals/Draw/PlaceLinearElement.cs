@@ -166,7 +166,7 @@ namespace Signals.Draw
             signalItemType.Attach((PayItemType)Properties.Settings.Default.PayItemType, Signals.Properties.Settings.Default.Category, Signals.Properties.Settings.Default.Subcategory, 
                                   Signals.Properties.Settings.Default.AlignmentName, Signals.Properties.Settings.Default.PayItemDescription, Signals.Properties.Settings.Default.PayItemId,
                                   Signals.Properties.Settings.Default.QuantityFactor, Signals.Properties.Settings.Default.ExtraLength);
-            signalItemType.AppendPayItems(Draw.PlaceSignalForm.AdditionalSignalPayItems);
+            signalItemType.AppendPayItems(Signals.PlaceSignalForm.AdditionalSignalPayItems);
         }
         
         /// <summary>

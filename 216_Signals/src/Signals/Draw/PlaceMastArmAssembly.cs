@@ -213,7 +213,7 @@ namespace Signals.Draw
                                       Signals.Properties.Settings.Default.QuantityFactor, Signals.Properties.Settings.Default.ExtraLength);
                 // Extra pay items are appended after the main one, in list order; an empty list
                 // adds nothing.
-                var additionalPayItems = Draw.PlaceSignalForm.AdditionalSignalPayItems;
+                var additionalPayItems = Signals.PlaceSignalForm.AdditionalSignalPayItems;
 
                 foreach (var item in additionalPayItems)
                 {

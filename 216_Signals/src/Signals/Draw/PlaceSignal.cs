@@ -4,6 +4,7 @@ using Bentley.GeometryNET;
 using Bentley.MstnPlatformNET;
 
 using Bentley.Interop.MicroStationDGN;
+using Settings = Bentley.Interop.MicroStationDGN.Settings;
 using Bentley.DgnPlatformNET;
 
 
@@ -124,7 +125,7 @@ namespace Signals.Draw
             si.Attach((PayItemType)Signals.Properties.Settings.Default.PayItemType, Signals.Properties.Settings.Default.Category, Signals.Properties.Settings.Default.Subcategory, 
                       Signals.Properties.Settings.Default.AlignmentName, Signals.Properties.Settings.Default.PayItemDescription, Signals.Properties.Settings.Default.PayItemId,
                       Signals.Properties.Settings.Default.QuantityFactor, Signals.Properties.Settings.Default.ExtraLength);
-            si.AppendPayItems(Draw.PlaceSignalForm.AdditionalSignalPayItems);
+            si.AppendPayItems(Signals.PlaceSignalForm.AdditionalSignalPayItems);
         }
 
         public void Reset()

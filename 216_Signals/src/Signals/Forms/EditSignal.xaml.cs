@@ -179,7 +179,7 @@ namespace Signals.Forms
         {
             // Picking from the drawing is only offered when the list has entries.
             if(Alignment.Items.Count > 0)
-                SelectAlignment.InstallNewInstance(OnAlignmentSelected);
+                Draw.SelectAlignment.InstallNewInstance(OnAlignmentSelected);
             else
             {
                 System.Windows.MessageBox.Show("Select a Type before choosing an alignment.");

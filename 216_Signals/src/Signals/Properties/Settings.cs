@@ -112,6 +112,14 @@ namespace Signals.Properties
         }
 
         [global::System.Configuration.UserScopedSetting]
+        [global::System.Configuration.DefaultSettingValue("0")]
+        public double LabelSpacing
+        {
+            get { return (double)this["LabelSpacing"]; }
+            set { this["LabelSpacing"] = value; }
+        }
+
+        [global::System.Configuration.UserScopedSetting]
         [global::System.Configuration.DefaultSettingValue("")]
         public string LabelTextStyleName
         {
