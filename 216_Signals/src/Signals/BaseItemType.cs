@@ -16,6 +16,9 @@ using Bentley.MstnPlatformNET;
 
 using Common;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
+using TextNodeElement = Bentley.DgnPlatformNET.Elements.TextNodeElement;
+using ShapeElement = Bentley.DgnPlatformNET.Elements.ShapeElement;
+using ComplexShapeElement = Bentley.DgnPlatformNET.Elements.ComplexShapeElement;
 
 
 

@@ -24,7 +24,7 @@ namespace Signals
             EventManager.RegisterClassHandler(typeof(ListViewItem), UIElement.PreviewGotKeyboardFocusEvent,
                 new RoutedEventHandler((x, _) => (x as ListViewItem).IsSelected = true));
             App = this;
-            Microstation = InteropServices.Utilities.ComApp;
+            Microstation = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp;
             
             // The item types are created or upgraded in the active file at load, before any form
             // or command can read or write them.

@@ -3,6 +3,7 @@ using System.Threading;
 
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
+using Bentley.DgnPlatformNET.DgnEC;
 
 using Common;
 using static Signals.Constants;
