@@ -20,6 +20,14 @@ namespace Bentley.GeometryNET
             };
         }
 
+        /// <summary>The matrix's turn and scale, no translation.</summary>
+        public DTransform3d(DMatrix3d matrix)
+        {
+            M00 = matrix.XX; M01 = matrix.XY; M02 = matrix.XZ; Tx = 0;
+            M10 = matrix.YX; M11 = matrix.YY; M12 = matrix.YZ; Ty = 0;
+            M20 = matrix.ZX; M21 = matrix.ZY; M22 = matrix.ZZ; Tz = 0;
+        }
+
         /// <summary>A move by the given distances (no rotation or scale).</summary>
         public static DTransform3d FromTranslation(double x, double y, double z)
         {
