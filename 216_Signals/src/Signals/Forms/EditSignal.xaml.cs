@@ -81,7 +81,7 @@ namespace Signals.Forms
             {
                 Resources.MergedDictionaries.Add(new ResourceDictionary
                 {
-                    Source = new Uri("pack://application:,,/Signals;component/Forms/ThemeDark.xaml", UriKind.Absolute)
+                    Source = new Uri("pack://application:,,,/Signals;component/Forms/ThemeDark.xaml", UriKind.Absolute)
                 });
             }
         }

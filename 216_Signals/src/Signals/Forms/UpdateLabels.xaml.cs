@@ -60,7 +60,7 @@ namespace Signals.Forms
 		{
 			if (ThemeUtility.IsWindowsInDarkMode())
 			{
-				this.Resources.MergedDictionaries.Add(new ResourceDictionary { Source = new Uri("pack://application:,,/Signals;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
+				this.Resources.MergedDictionaries.Add(new ResourceDictionary { Source = new Uri("pack://application:,,,/Signals;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
 			}
 		}
 		#endregion
