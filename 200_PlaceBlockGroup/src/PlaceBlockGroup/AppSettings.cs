@@ -29,6 +29,11 @@ namespace PlaceBlockGroup
 
         public double PayItemDialogLocation { get; set; }
 
+        /// <summary>The conduit pay items placed before (202's add-in clears and reloads it), as the conduit add-in keeps them.</summary>
+        [XmlArray("ConduitPayItemHistory")]
+        [XmlArrayItem("Conduit")]
+        public System.Collections.Generic.List<Conduits> ConduitPayItemHistory { get; set; } = new System.Collections.Generic.List<Conduits>();
+
 
         
 

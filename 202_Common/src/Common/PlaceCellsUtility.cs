@@ -1,6 +1,7 @@
 using System;
 using Bentley.Interop.MicroStationDGN;
 using System.Collections.Generic;
+using static Bentley.DgnPlatformNET.AttachmentElementQueries;
 
 using BlockGroup = PlaceBlockGroup;
 using Forms = Bentley.Windowing.WindowsForms;

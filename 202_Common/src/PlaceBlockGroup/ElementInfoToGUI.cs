@@ -1,6 +1,7 @@
 using Bentley.Interop.MicroStationDGN;
 using System.Collections.Generic;
 using Common;
+using static Bentley.DgnPlatformNET.DgnAttachmentQueries;
 using Bentley.RalmeNo.SDK.Edit;
 using Bentley.RalmeNo.GeometryModel.SDK;
 
@@ -80,7 +81,7 @@ namespace PlaceBlockGroup
 
             while (complexComponents.MoveNext())
             {
-                Element subelement = complexComponents.Current;
+                Element subelement = (Element)complexComponents.Current;
                 if (subelement.IsGraphical)
                 {
                     //the IsGraphical parameter discards the header element that Line Strings have.

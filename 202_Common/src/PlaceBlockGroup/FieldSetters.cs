@@ -15,7 +15,7 @@ namespace PlaceBlockGroup
             complexComponents.Reset();
             while(complexComponents.MoveNext())
             {
-                Element subelement = complexComponents.Current;
+                Element subelement = (Element)complexComponents.Current;
                 if(subelement.IsLineElement())
                 {
                     points.Add(subelement.AsLineElement().StartPoint);
@@ -58,7 +58,7 @@ namespace PlaceBlockGroup
             subelements.Reset();
             while(subelements.MoveNext())
             {
-                Element subelement = subelements.Current;
+                Element subelement = (Element)subelements.Current;
                 if (subelement.IsComplexShapeElement() && subelement.AsComplexShapeElement().IsClosedElement() && subelement.AsComplexShapeElement().IsHole)
                 {
                     CheckIfBigShapeEnclosesSmallShape(complexShape, subelement.AsComplexShapeElement());
@@ -82,7 +82,7 @@ namespace PlaceBlockGroup
             {
                 // Looks for a closed solid shape that surrounds a closed hole shape, in the same
                 // nested cell.
-                Element subelement = subelements.Current;
+                Element subelement = (Element)subelements.Current;
                 if (subelement.IsComplexShapeElement() &&
                     subelement.AsComplexShapeElement().IsClosedElement() &&
                     !subelement.AsComplexShapeElement().IsHole &&
@@ -100,7 +100,7 @@ namespace PlaceBlockGroup
             subelements.Reset();
             while (subelements.MoveNext())
             {
-                Element subelement = subelements.Current;
+                Element subelement = (Element)subelements.Current;
                 if (subelement.IsCellElement() && IsGroupedHoleElement(subelement.AsCellElement()))
                 {
                     return true;
@@ -115,7 +115,7 @@ namespace PlaceBlockGroup
             subelements.Reset();
             while (subelements.MoveNext())
             {
-                Element subelement = subelements.Current;
+                Element subelement = (Element)subelements.Current;
                 if (subelement.IsTextElement() && subelement.AsTextElement().DataEntryRegionsCount > 0)
                 {
                     return true;
@@ -176,7 +176,7 @@ namespace PlaceBlockGroup
                 cellElement.ResetElementEnumeration();
                 while (cellElement.MoveToNextElement(true, ref ptr))
                 {
-                    Element subElement = cellElement.CopyCurrentElement();
+                    Element subElement = (Element)cellElement.CopyCurrentElement();
                     if (subElement.IsTextElement() && subElement.AsTextElement().DataEntryRegionsCount != 0)
                     {
                         // Only one data entry region is supported. If a cell has more, it is

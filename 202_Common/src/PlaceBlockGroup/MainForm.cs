@@ -14,9 +14,11 @@ namespace PlaceBlockGroup
     public class MainForm : Adapter
     {
         private System.ComponentModel.IContainer components;
-        private System.Windows.Forms.Integration.ElementHost ElementHostMain;
+        // The host panel and the WPF form are typed by what this class needs of them, so that the add-in's Program
+        // (which holds a MainForm) loads where the WPF assemblies are missing; only opening the window needs them.
+        private System.Windows.Forms.Control ElementHostMain;
 
-        public PlaceBlockGroupForm placeBlockGroupForm;
+        public System.ComponentModel.INotifyPropertyChanged placeBlockGroupForm;
 
         private WindowContent windowcontent { get; set; }
 
@@ -35,8 +37,9 @@ namespace PlaceBlockGroup
 
                 this.AutoOpen = false;
 
-                this.placeBlockGroupForm = new PlaceBlockGroupForm();
-                this.ElementHostMain.Child = this.placeBlockGroupForm;
+                PlaceBlockGroupForm form = new PlaceBlockGroupForm();
+                this.placeBlockGroupForm = form;
+                ((System.Windows.Forms.Integration.ElementHost)this.ElementHostMain).Child = form;
                 this.ElementHostMain.Visible = true;
             }
             catch (Exception e)
@@ -56,7 +59,8 @@ namespace PlaceBlockGroup
 
         private void InitializeComponent()
         {
-            this.ElementHostMain = new System.Windows.Forms.Integration.ElementHost();
+            System.Windows.Forms.Integration.ElementHost elementHost = new System.Windows.Forms.Integration.ElementHost();
+            this.ElementHostMain = elementHost;
             this.SuspendLayout();
             //
             // ElementHostMain
@@ -66,7 +70,7 @@ namespace PlaceBlockGroup
             this.ElementHostMain.Name = "ElementHostMain";
             this.ElementHostMain.Size = new System.Drawing.Size(572, 695);
             this.ElementHostMain.TabIndex = 0;
-            this.ElementHostMain.Child = null;
+            elementHost.Child = null;
             //
             // MainForm
             //

@@ -1,6 +1,7 @@
 using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.ECObjects.Schema;
+using static Bentley.DgnPlatformNET.DgnModelGraphicElements;
 
 namespace PlaceBlockGroup
 {

@@ -15,6 +15,7 @@ using RalmeNoAlignment = Bentley.RalmeNo.GeometryModel.SDK.Alignment;
 using Microsoft.Win32;
 using SelectAlignment = Common.SelectAlignment;
 using PlaceBlockGroup.ProjectWise;
+using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
 
 namespace PlaceBlockGroup
 {

@@ -142,7 +142,7 @@ namespace PlaceBlockGroup
         public Program(IntPtr mdlDesc) : base(mdlDesc)
         {
             App = this;
-            microstation = InteropServices.Utilities.ComApp; //Bentley.Interop.MicroStationDGN.Application
+            microstation = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp; //Bentley.Interop.MicroStationDGN.Application
         }
 
         protected override int Run(string[] commandLine)

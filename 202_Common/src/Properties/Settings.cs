@@ -471,7 +471,7 @@ namespace PlaceBlockGroup.Properties
         }
 
         [global::System.Configuration.UserScopedSetting]
-        [global::System.Configuration.DefaultSettingValue("Center Block")]
+        [global::System.Configuration.DefaultSettingValue("Center Cell")]
         public string userJustificationCell
         {
             get { return (string)this["userJustificationCell"]; }

@@ -56,6 +56,8 @@ namespace Bentley.Host
             if (design != null)
                 Bentley.MstnPlatformNET.AddIn.RaiseNewDesignFile(Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.AfterDesignFileOpen);
             if (design != null)
+                Bentley.MstnPlatformNET.Session.Instance.RaiseMasterFileStart(new Bentley.DgnPlatformNET.DgnFile(design));
+            if (design != null)
                 Bentley.MicroStation.AddIn.RaiseNewDesignFile();
         }
 

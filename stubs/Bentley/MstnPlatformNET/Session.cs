@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.MstnPlatformNET
 {
-    public sealed class Session
+    public sealed partial class Session
     {
         public static Session Instance { get; } = new Session();
 

@@ -8,7 +8,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public class ItemTypeLibrary : IDisposable
+    public partial class ItemTypeLibrary : IDisposable
     {
         private static readonly ConditionalWeakTable<DesignData, List<ItemTypeLibrary>> written = new ConditionalWeakTable<DesignData, List<ItemTypeLibrary>>();
         private readonly DgnFile file;

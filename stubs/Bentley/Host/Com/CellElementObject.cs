@@ -72,6 +72,12 @@ namespace Bentley.Host.Com
             return ++current < Components.Count;
         }
 
+        /// <summary>Starts the component enumeration of MoveToNextElement over.</summary>
+        internal void ResetEnumeration()
+        {
+            current = -1;
+        }
+
         public _Element CopyCurrentElement()
         {
             return Components[current];

@@ -21,5 +21,11 @@ namespace Bentley.Interop.MicroStationDGN
             Point3d start = (Point3d)(object)StartPoint, end = (Point3d)(object)EndPoint;
             return CreateLineElement2(Template, ref start, ref end);
         }
+
+        internal CellElement CreateCellElement3<T>(string CellName, T Origin, bool TrueScale = true) where T : struct
+        {
+            Point3d origin = (Point3d)(object)Origin;
+            return CreateCellElement3(CellName, ref origin, TrueScale);
+        }
     }
 }

@@ -32,7 +32,10 @@ namespace Bentley.Interop.MicroStationDGN
         msdElementTypeTableEntry = 95,
         msdElementTypeMicroStation = 66,
         msdElementTypeMeshHeader = 105,
-        /// <summary>The short names 202's add-in uses.</summary>
+        /// <summary>The short and capitalised names 202's add-in uses (no Visual Basic part names these kinds).</summary>
+        MsdElementTypeLine = 3,
+        MsdElementTypeComplexString = 12,
+        MsdElementTypeArc = 16,
         Line = 3,
         LineString = 4,
         ComplexString = 12,

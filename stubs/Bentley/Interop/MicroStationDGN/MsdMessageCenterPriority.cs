@@ -6,6 +6,8 @@ namespace Bentley.Interop.MicroStationDGN
         msdMessageCenterPriorityError = 10,
         msdMessageCenterPriorityWarning = 11,
         msdMessageCenterPriorityInfo = 12,
+        /// <summary>The capitalised name 202's add-in uses (no Visual Basic part names it).</summary>
+        MsdMessageCenterPriorityInfo = 12,
         msdMessageCenterPriorityDebug = 13,
         // The short names of 089_DalvoLor's embedded copy of this enumeration.
         Warning = 11,
