@@ -45,14 +45,14 @@ namespace Common.Tests
             Directory.Delete(dir, true);
         }
 
-        private string Params(long elementId, string spacingStyle, double spacing, double offset, double pointY)
+        private string Params(long elementId, string spacingStyle, double spacing, double offset, double pointY, string angleType = "Relative")
         {
             return "<DrawCellGroup><GraphicGroup>7</GraphicGroup><ElementId>" + elementId + "</ElementId><ViewIndex>1</ViewIndex>" +
                 "<PointX>50</PointX><PointY>" + pointY + "</PointY><PointZ>0</PointZ><BeginBuffer>10</BeginBuffer><Spacing>" + spacing + "</Spacing>" +
                 "<SpacingStyle>" + spacingStyle + "</SpacingStyle><CenterCell>Pole</CenterCell><CenterOffset>" + offset + "</CenterOffset>" +
                 "<SelectedAlignment /><AssocAlignment>false</AssocAlignment><CenterDisplayMember>0649 21 10</CenterDisplayMember>" +
                 "<PayItemDatabaseLocation>" + Path.Combine(dir, "payitemdb.xml") + "</PayItemDatabaseLocation>" +
-                "<AECMergeDatabaseLocation>" + Path.Combine(dir, "AECMERGE.XML") + "</AECMergeDatabaseLocation><AngleType>Relative</AngleType></DrawCellGroup>";
+                "<AECMergeDatabaseLocation>" + Path.Combine(dir, "AECMERGE.XML") + "</AECMergeDatabaseLocation><AngleType>" + angleType + "</AngleType></DrawCellGroup>";
         }
 
         private static ElementData[] Cells()
@@ -89,6 +89,26 @@ namespace Common.Tests
             ElementData cell = Assert.Single(Cells());
             Assert.Equal(50, cell.Points[0].X / uor, 3);
             Assert.Equal(5, cell.Points[0].Y / uor, 3);
+        }
+
+        /// <summary>Each vertex of a line string gets a cell turned along the string there (relative angle); end points
+        /// places one the begin buffer in from each end, turned across the element (perpendicular angle).</summary>
+        [Fact]
+        public void DrawCellGroup_VertexAndEndPointStylesFollowTheElement()
+        {
+            Ustation.Ustation.Run("place linestring 0,10 30,10 30,50");
+            long lineString = HostRuntime.ActiveModel.Elements.Single(e => e.Type == "LineString").Id;
+            double uor = HostRuntime.ActiveModel.UorPerMaster;
+
+            Ustation.Ustation.Run("PlaceCellGroupORD DrawCellGroup " + Params(lineString, "Each Vertex", 20, 0, 0));
+            Assert.Equal(new[] { "0,10,0", "30,10,0", "30,50,90" },
+                Cells().Select(c => Math.Round(c.Points[0].X / uor, 3) + "," + Math.Round(c.Points[0].Y / uor, 3) + "," + Math.Round(c.Number("angle"), 3)));
+
+            foreach (ElementData cell in Cells())
+                HostRuntime.ActiveModel.Elements.Remove(cell);
+            Ustation.Ustation.Run("PlaceCellGroupORD DrawCellGroup " + Params(lineString, "End Points", 20, 0, 0, "Perpendicular"));
+            Assert.Equal(new[] { "10,10", "30,40" },
+                Cells().Select(c => Math.Round(c.Points[0].X / uor, 3) + "," + Math.Round(c.Points[0].Y / uor, 3)));
         }
     }
 }
