@@ -18,6 +18,8 @@ namespace Bentley.Interop.MicroStationDGN
 
 		Prompt = 2,
 		/// <summary>The long name 202's add-in uses.</summary>
-		MsdConversionModePrompt = 2
+		MsdConversionModePrompt = 2,
+		/// <summary>The long name 216's add-in uses.</summary>
+		msdConversionModeAlways = 1
 	}
 }
