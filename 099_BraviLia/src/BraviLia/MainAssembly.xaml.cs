@@ -269,7 +269,7 @@ namespace BraviLia
 
 		private void buttonSave_Click(object sender, RoutedEventArgs e)
 		{
-			new SignAssembly().XMLSave(PeltelinSigns.CurAssembly);
+			SignAssembly.XMLSave(PeltelinSigns.CurAssembly);
 		}
 
 		private void buttonCopy_Click(object sender, RoutedEventArgs e)

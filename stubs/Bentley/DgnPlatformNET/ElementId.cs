@@ -1,7 +1,7 @@
 // Stand-in for the host's element id (Bentley.DgnPlatformNET.ElementId): an element's number in its file.
 namespace Bentley.DgnPlatformNET
 {
-    public struct ElementId
+    public partial struct ElementId
     {
         private readonly long value;
 
