@@ -7,5 +7,7 @@ namespace Bentley.DgnPlatformNET
         Erase = 1,
         Hilite = 2,
         TempDraw = 3,
+        /// <summary>The name 216's add-in draws its dynamics with: a temporary drawing.</summary>
+        TEMPORARY_DYNAMICS = TempDraw,
     }
 }

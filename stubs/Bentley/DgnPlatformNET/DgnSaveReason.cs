@@ -7,6 +7,7 @@ namespace Bentley.DgnPlatformNET
         UserInitiated = 1,
         FileClose = 2,
         FileProcess = 3,
-        AutoSave = 4
+        AutoSave = 4,
+        ApplInitiated = 5
     }
 }

@@ -5,5 +5,6 @@ namespace Bentley.DgnPlatformNET
     {
         NotSpecified = 0,
         Dynamics = 1,
+        OverlayViewSet = 2,
     }
 }

@@ -14,5 +14,8 @@ namespace Bentley.DgnPlatformNET
         Ellipse = 15,
         Arc = 16,
         Text = 17,
+        Curve = 11,
+        BsplineCurve = 27,
+        MultiLine = 36,
     }
 }

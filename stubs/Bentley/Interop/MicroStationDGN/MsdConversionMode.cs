@@ -20,6 +20,7 @@ namespace Bentley.Interop.MicroStationDGN
 		/// <summary>The long name 202's add-in uses.</summary>
 		MsdConversionModePrompt = 2,
 		/// <summary>The long name 216's add-in uses.</summary>
-		msdConversionModeAlways = 1
+		msdConversionModeAlways = 1,
+		msdConversionModePrompt = 2
 	}
 }

@@ -15,5 +15,7 @@ namespace Bentley.Interop.MicroStationDGN
         Xor = 6,
         msdDrawingModeOverlay = 8,
         MsdDrawingModeNormal = 0,
+        /// <summary>The long name 216's add-in uses.</summary>
+        msdDrawingModeErase = 1,
     }
 }
