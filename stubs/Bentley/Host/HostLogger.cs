@@ -19,11 +19,13 @@ namespace Bentley.Host
             return true;
         }
 
+        // The levels by their LOG_ names, in SEVERITY's order (ToString could give a second name such as DEBUG).
+        private static readonly string[] LevelNames = { "LOG_FATAL", "LOG_ERROR", "LOG_WARNING", "LOG_INFO", "LOG_DEBUG", "LOG_TRACE" };
+
         private int Write(string nameSpace, SEVERITY sev, string msg, object[] args)
         {
             string text = args != null && args.Length > 0 ? string.Format(msg, args) : msg;
-            // DEBUG is a second name of LOG_DEBUG, which ToString may give: the level is written by its LOG_ name.
-            HostRuntime.Print("[" + (nameSpace ?? Name) + "] " + (sev == SEVERITY.LOG_DEBUG ? "LOG_DEBUG" : sev.ToString()) + " " + text);
+            HostRuntime.Print("[" + (nameSpace ?? Name) + "] " + LevelNames[(int)sev] + " " + text);
             return 1;
         }
 

@@ -69,22 +69,5 @@ namespace Bentley.DgnPlatformNET.Elements
             Data.Values["dimstyle"] = dimStyle.Name;
             return StatusInt.Success;
         }
-
-        /// <summary>Writes this element over the original's copy in its model.</summary>
-        public StatusInt ReplaceInModel(Element original)
-        {
-            ModelData model = original.Data.Model;
-            int index = model == null ? -1 : model.Elements.IndexOf(original.Data);
-            if (index < 0)
-                return StatusInt.Error;
-            if (!ReferenceEquals(original.Data, Data))
-            {
-                Data.Id = original.Data.Id;
-                Data.Model = model;
-                model.Elements[index] = Data;
-                original.Data.Model = null;
-            }
-            return StatusInt.Success;
-        }
     }
 }

@@ -1,5 +1,5 @@
 // Stand-in for the host's element write-back (Bentley.DgnPlatformNET.Elements.Element.ReplaceInModel) for every element kind:
-// this element's data takes the original's place (and id) in its model, as DimensionElement's own member does.
+// this element's data takes the original's place (and id) in its model.
 using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
