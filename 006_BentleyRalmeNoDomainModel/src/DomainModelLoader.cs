@@ -263,7 +263,7 @@ namespace Bentley.RalmeNo.DomainModel
         {
             foreach (var ecSchema in Schemas)
             {
-                ((ecSchema as ModelLightweightSchema).Reset());
+                (ecSchema as ModelLightweightSchema).Reset();
             }
             // After the schemas are reset, they are handed to the binder again so the persistence
             // layer sees the reset state.
