@@ -1,0 +1,106 @@
+// The manipulator contracts of the presentation library, declared by no file of the part: written here from their
+// callers (ManipulatorContext, ManipulatorControl, ECPropertyControl, ComplexManipulatorBase, TransformManipulatorBase).
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.UI;
+using Bentley.GeometryNET;
+using Bentley.RalmeNo.Graphics;
+
+namespace Bentley.RalmeNo.Objects.Presentation
+{
+    /// <summary>
+    /// What a manipulator control draws with: the purpose of the draw, the utilities, the view and its range.
+    /// ManipulatorContext is the implementation.
+    /// </summary>
+    public interface IManipulatorContext
+    {
+        ManipulatorDrawPurpose DrawPurpose { get; }
+        IManipulatorUtils Utils { get; }
+        IDrawGeom DrawGeom { get; }
+        IViewport Viewport { get; set; }
+        DRange3d Range { get; }
+        bool GetPixelSizeInView(DRange3d range, out int pixelSize);
+        DRange3d MergeRange(DRange3d target, DRange3d add);
+        bool IsRangeValid(DRange3d range);
+        bool IsRangeValidForPerpendicularManipulator(DRange3d range);
+        void DrawSpriteControl(DPoint3d location, ManipulatorControlsSelectState state, ManipulatorSprite manipulatorSprite);
+        void DrawSpriteControl(DPoint3d location, ISprite sprite);
+    }
+
+    /// <summary>
+    /// The host side of the manipulators: sprites, colours and font, AccuDraw set-up and hit tests.
+    /// </summary>
+    public interface IManipulatorUtils
+    {
+        ISprite GetSprite(ManipulatorControlsSelectState selectedState, ManipulatorSprite sprite);
+        void DrawSpriteOutline(IDrawGeom drawGeom, IViewport viewport, DPoint3d location, ISprite sprite);
+        TransparentColor NormalManipulatorColor { get; }
+        TransparentColor ReadOnlyManipulatorColor { get; }
+        TransparentColor SelectedInPropertyPaneManipulatorColor { get; }
+        TransparentColor SelectedManipulatorColor { get; }
+        TransparentColor PassiveManipulatorColor { get; }
+        double ManipulatorFontSize { get; }
+        bool IsInProximity(DPoint3d location, IButtonEvent ev);
+        bool DoQvElemHitTest(QvElem element, IButtonEvent ev);
+    }
+
+    /// <summary>
+    /// A manipulator of one object: the object, the property the property pane selected, whether the host's own
+    /// manipulator is to be used.
+    /// </summary>
+    public interface IObjectManipulator
+    {
+        object ManipulatedObject { get; }
+        void OnPropertySelectedChanged(IECPropertyValue propertyValue, ECEnumerablePropertyDescriptor enumerablePropertyDescriptor);
+        bool GetHonorNativeManipulator();
+    }
+
+    /// <summary>
+    /// The transform a transform manipulator is asked to apply.
+    /// </summary>
+    public interface ITransformInfo
+    {
+    }
+
+    /// <summary>
+    /// Outcome of a drag step.
+    /// </summary>
+    public enum DragErrorStatus
+    {
+        Success = 0,
+        Error = 1,
+    }
+
+    /// <summary>
+    /// Outcome of a transform manipulator's transform.
+    /// </summary>
+    public enum OnTransformStatus
+    {
+        Success = 0,
+        Error = 1,
+    }
+
+    /// <summary>
+    /// Whether the platform's own transform runs before a transform manipulator's.
+    /// </summary>
+    public enum OnPreTransformStatus
+    {
+        Default = 0,
+        PreventDefaultAction = 1,
+    }
+
+    /// <summary>
+    /// The manipulator sprites (icons) the host hands out; 0 is none.
+    /// </summary>
+    public enum ManipulatorSprite
+    {
+        None = 0,
+        PadLockOpen = 1,
+        PadLockClose = 2,
+        Menu = 3,
+        HandDirectionClockWise = 6,
+        HandDirectionCounterClockWise = 7,
+        PositionLock = 8,
+        PositionUnlock = 9,
+        Star = 10,
+    }
+}

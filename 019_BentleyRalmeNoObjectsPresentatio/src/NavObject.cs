@@ -1,0 +1,382 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using Bentley.ECObjects.Instance;
+using Bentley.ECObjects.Lightweight;
+using Bentley.EC.Persistence;
+
+namespace Bentley.RalmeNo.Objects.Presentation
+{
+    /// <summary>
+    /// A node of the navigator's presentation tree: the object it shows (ObjectReference) in the object space and tree
+    /// provider of its root, its parent, its children (asked of GetChildren, the friend providers and the non-graphic
+    /// children), its actions and its EC instance of the NavObject presentation class. Declared by no file of the part:
+    /// written here from its callers and the classes deriving from it.
+    /// </summary>
+    public abstract class NavObject : IActionGenerator, IDisposable
+    {
+        private static PresentationLightweightClass s_navObjectClass;
+
+        private NavObject m_parent;
+        private object m_objectReference;
+        private IObjectSpace m_objectSpace;
+        private string m_treeProviderName;
+        private string m_key;
+        private uint m_sortPriority;
+        private bool m_childrenFilled;
+        private IList<NavObject> m_children;
+        private IECInstance m_ecInstance;
+
+        protected NavObject()
+        {
+        }
+
+        protected NavObject(NavObject parent, object obj)
+        {
+            m_objectReference = obj;
+            if (null != parent)
+            {
+                m_objectSpace = parent.ObjectSpace;
+                m_treeProviderName = parent.TreeProviderName;
+                SetParent(parent);
+            }
+        }
+
+        /// <summary>
+        /// The presentation class of the navigator's nodes (made once).
+        /// </summary>
+        public static LightweightClass GetNavObjectClass()
+        {
+            if (null == s_navObjectClass)
+            {
+                s_navObjectClass = new PresentationLightweightClass("NavObject");
+            }
+            return s_navObjectClass;
+        }
+
+        /// <summary>
+        /// True when the node has made its EC instance.
+        /// </summary>
+        public static bool HasECInstance(NavObject navObject)
+        {
+            return null != navObject && null != navObject.m_ecInstance;
+        }
+
+        /// <summary>
+        /// Binds the node to its object space, key, object, tree provider and parent.
+        /// </summary>
+        public virtual void Initialize(IObjectSpace objectSpace, string name, object obj, string treeName, NavObject parent)
+        {
+            m_objectSpace = objectSpace;
+            m_key = name;
+            m_objectReference = obj;
+            m_treeProviderName = treeName;
+            if (null != parent)
+            {
+                SetParent(parent);
+            }
+            ResetChildrenFilled();
+        }
+
+        public abstract string GetName();
+
+        public virtual void SetName(string newName)
+        {
+        }
+
+        public virtual bool CanBeRenamed()
+        {
+            return false;
+        }
+
+        /// <summary>
+        /// Starts the in-place edit of the node's name in the tree that shows it.
+        /// </summary>
+        public virtual void EditName()
+        {
+            if (CanBeRenamed() && null != EditNameRequested)
+            {
+                EditNameRequested(this, EventArgs.Empty);
+            }
+        }
+
+        /// <summary>
+        /// Raised when the node's name is to be edited in place.
+        /// </summary>
+        public event EventHandler EditNameRequested;
+
+        /// <summary>
+        /// The type of the node as the node pool keys it (the class name by default).
+        /// </summary>
+        public virtual string UniqueTypeName
+        {
+            get { return GetType().Name; }
+        }
+
+        public virtual string IconName
+        {
+            get { return null; }
+        }
+
+        public virtual bool SortChildren
+        {
+            get { return true; }
+        }
+
+        /// <summary>
+        /// Higher values appear closer to the top of the tree.
+        /// </summary>
+        public virtual uint SortPriority
+        {
+            get { return m_sortPriority; }
+            set { m_sortPriority = value; }
+        }
+
+        public virtual bool HasDynamicListOfChildren
+        {
+            get { return false; }
+        }
+
+        public NavObject Parent
+        {
+            get { return m_parent; }
+        }
+
+        public virtual void SetParent(NavObject parent)
+        {
+            m_parent = parent;
+        }
+
+        /// <summary>
+        /// The root of the tree the node belongs to (the node itself for a root).
+        /// </summary>
+        public RootNavObject Root
+        {
+            get
+            {
+                NavObject node = this;
+                while (null != node.m_parent)
+                {
+                    node = node.m_parent;
+                }
+                return node as RootNavObject;
+            }
+        }
+
+        public bool IsRootNode { get; set; }
+
+        public bool InPool { get; set; }
+
+        public int MovedIndex { get; set; }
+
+        public object ObjectReference
+        {
+            get { return m_objectReference; }
+        }
+
+        public string Key
+        {
+            get { return m_key; }
+        }
+
+        public IObjectSpace ObjectSpace
+        {
+            get { return m_objectSpace; }
+        }
+
+        public void SetObjectSpace(IObjectSpace objectSpace)
+        {
+            m_objectSpace = objectSpace;
+        }
+
+        public string TreeProviderName
+        {
+            get { return m_treeProviderName; }
+        }
+
+        /// <summary>
+        /// True when the node's object may show properties.
+        /// </summary>
+        public virtual bool CanHaveProperty
+        {
+            get { return true; }
+        }
+
+        /// <summary>
+        /// The node's instance of the NavObject presentation class (made on first use, over the node).
+        /// </summary>
+        public IECInstance ECInstance
+        {
+            get
+            {
+                if (null == m_ecInstance)
+                {
+                    m_ecInstance = CreateECInstance();
+                }
+                return m_ecInstance;
+            }
+        }
+
+        protected virtual IECInstance CreateECInstance()
+        {
+            return GetNavObjectClass().CreateInstance(this);
+        }
+
+        public virtual bool CanHaveChildren()
+        {
+            return true;
+        }
+
+        /// <summary>
+        /// The objects (or nodes) below this node; none by default.
+        /// </summary>
+        public virtual IEnumerable GetChildren(ChildrenType childrenType)
+        {
+            yield break;
+        }
+
+        /// <summary>
+        /// The nodes below this node that show no object of the object space; none by default.
+        /// </summary>
+        public virtual IList<NavObject> GetNonGraphicChildren(ChildrenType childrenType)
+        {
+            return null;
+        }
+
+        /// <summary>
+        /// Every node below this one: its children (objects turned into pooled nodes through their handlers), the
+        /// friend providers' nodes and the non-graphic children. Explorer children are kept until ResetChildrenFilled.
+        /// </summary>
+        public IList<NavObject> GetAllChildren(ChildrenType childrenType)
+        {
+            if (childrenType == ChildrenType.Explorer && m_childrenFilled && !HasDynamicListOfChildren)
+            {
+                return m_children;
+            }
+
+            List<NavObject> children = new List<NavObject>();
+            if (CanHaveChildren())
+            {
+                uint index = 0;
+                foreach (object child in GetChildren(childrenType))
+                {
+                    NavObject childNode = child as NavObject;
+                    if (null == childNode && null != child)
+                    {
+                        childNode = ObjectHandlerManager.Instance.GetNavObject(TreeProviderName, ObjectSpace, child, this, index);
+                    }
+                    if (null != childNode)
+                    {
+                        if (childNode.Parent != this)
+                        {
+                            childNode.SetParent(this);
+                        }
+                        children.Add(childNode);
+                    }
+                    ++index;
+                }
+
+                if (null != ObjectReference)
+                {
+                    FriendsManager.GetInstance().GetNodesForNavigation(ObjectSpace, this, childrenType, children, ObjectReference);
+                }
+
+                IList<NavObject> nonGraphicChildren = GetNonGraphicChildren(childrenType);
+                if (null != nonGraphicChildren)
+                {
+                    children.AddRange(nonGraphicChildren);
+                }
+            }
+
+            if (childrenType == ChildrenType.Explorer)
+            {
+                m_children = children;
+                m_childrenFilled = true;
+            }
+            return children;
+        }
+
+        /// <summary>
+        /// Forgets the children found so far, so that they are asked for again.
+        /// </summary>
+        public void ResetChildrenFilled()
+        {
+            m_childrenFilled = false;
+            m_children = null;
+        }
+
+        public virtual void SupressRefresh()
+        {
+        }
+
+        /// <summary>
+        /// Called when the node's object was added, changed or deleted: its children are asked for again.
+        /// </summary>
+        public virtual void OnPropertyChange(ChangeSetElementState state)
+        {
+            ResetChildrenFilled();
+        }
+
+        /// <summary>
+        /// The node's own actions; none by default. The result is a status.
+        /// </summary>
+        protected virtual int GetActionList(object navigatorNode, IList<Action> actionList)
+        {
+            return 0;
+        }
+
+        /// <summary>
+        /// The actions common to several nodes; by default the node's own actions.
+        /// </summary>
+        protected virtual int GetMultiActionList(IList<NavObject> nodes, IList<Action> actionList)
+        {
+            return GetActionList(this, actionList);
+        }
+
+        int IActionGenerator.GetActionList(object nodeIn, IList<Action> actionArrayOut)
+        {
+            return GetActionList(nodeIn, actionArrayOut);
+        }
+
+        int IActionGenerator.GetMultiActionList(IList<NavObject> nodesIn, IList<Action> actionArrayOut)
+        {
+            return GetMultiActionList(nodesIn, actionArrayOut);
+        }
+
+        public override string ToString()
+        {
+            return GetName();
+        }
+
+        public void Dispose()
+        {
+            Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+
+        protected virtual void Dispose(bool disposing)
+        {
+            if (disposing && InPool)
+            {
+                NavigatorNodePool.Instance.Remove(this);
+            }
+        }
+    }
+
+    /// <summary>
+    /// The properties of the RootNavObject presentation class (the ids their property data holds).
+    /// </summary>
+    internal enum RootNavObjectProperties
+    {
+        RootName = 1,
+    }
+
+    /// <summary>
+    /// Whether a root's tree shows check boxes.
+    /// </summary>
+    public enum RootNavObjectCheckboxSupport
+    {
+        None,
+        Checkboxes,
+    }
+}
