@@ -8,6 +8,7 @@ using Bentley.GeometryNET;
 using Dralelin;
 using Dralelin.Properties;
 using Settings = Dralelin.Properties.Settings;
+using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
 
 namespace BraviLia
 {

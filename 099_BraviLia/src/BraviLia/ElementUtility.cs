@@ -74,6 +74,26 @@ namespace BraviLia
         /// The centre of the range box in X and Y only; Z stays 0. Each bound is halved before
         /// adding so the sum of two large values cannot overflow.
         /// </summary>
+        /// <summary>
+        /// The centre of the range the elements cover together (an empty list gives the origin).
+        /// </summary>
+        public static DPoint3d FindCenterOfElements(List<Element> elements)
+        {
+            DRange3d total = DRange3d.NullRange;
+            foreach (var element in elements)
+            {
+                DRange3d range;
+                if (element is DisplayableElement displayable && displayable.CalcElementRange(out range) == StatusInt.Success)
+                {
+                    total.Extend(range.Low);
+                    total.Extend(range.High);
+                }
+            }
+            if (total.IsEmpty())
+                return DPoint3d.Zero;
+            return new DPoint3d((total.Low.X + total.High.X) / 2, (total.Low.Y + total.High.Y) / 2, (total.Low.Z + total.High.Z) / 2);
+        }
+
         public static Point3d GetCentroid(long id)
         {
             Point3d centroid;

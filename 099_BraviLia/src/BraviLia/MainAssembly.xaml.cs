@@ -20,6 +20,7 @@ using Cadmanage.Properties;
 using Common;
 using SignsCommon;
 using TextBox = System.Windows.Controls.TextBox;
+using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
 
 namespace BraviLia
 {

@@ -119,8 +119,15 @@ namespace Cadmanage.Properties
         [global::System.Configuration.UserScopedSetting, global::System.Configuration.DefaultSettingValue("")]
         public string userPanelBlockFolder { get => (string)this["userPanelBlockFolder"]; set => this["userPanelBlockFolder"] = value; }
 
-        [global::System.Configuration.UserScopedSetting, global::System.Configuration.DefaultSettingValue("")]
-        public string userPayItemDatabaseLocation { get => (string)this["userPayItemDatabaseLocation"]; set => this["userPayItemDatabaseLocation"] = value; }
+        // The shared Common library's: what the pay-item window sets is what the library's database reads.
+        public string userPayItemDatabaseLocation { get => global::Common.Properties.Settings.Default.userPayItemDatabaseLocation; set => global::Common.Properties.Settings.Default.userPayItemDatabaseLocation = value; }
+
+        // The pay-item window's size (104's window reads them; defaults as 081's settings give them).
+        [global::System.Configuration.UserScopedSetting, global::System.Configuration.DefaultSettingValue("600")]
+        public double PayItemDialogWidth { get => (double)this["PayItemDialogWidth"]; set => this["PayItemDialogWidth"] = value; }
+
+        [global::System.Configuration.UserScopedSetting, global::System.Configuration.DefaultSettingValue("450")]
+        public double PayItemDialogHeight { get => (double)this["PayItemDialogHeight"]; set => this["PayItemDialogHeight"] = value; }
 
         [global::System.Configuration.UserScopedSetting, global::System.Configuration.DefaultSettingValue("")]
         public string userPlaceType { get => (string)this["userPlaceType"]; set => this["userPlaceType"] = value; }

@@ -4,6 +4,7 @@
 using System.Windows;
 using System.Windows.Controls;
 using BraviLia;
+using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
 
 namespace APP.PeltelinSigns.Forms
 {
