@@ -39,6 +39,8 @@ namespace Bentley.RalmeNo.Objects.Presentation
         TransparentColor SelectedManipulatorColor { get; }
         TransparentColor PassiveManipulatorColor { get; }
         double ManipulatorFontSize { get; }
+        /// <summary>Sets AccuDraw up at origin for a manipulator drag (its two flags as the control gives them).</summary>
+        void SetupForAccuDraw(bool enable, bool lockAxes, DPoint3d origin);
         bool IsInProximity(DPoint3d location, IButtonEvent ev);
         bool DoQvElemHitTest(QvElem element, IButtonEvent ev);
     }

@@ -31,6 +31,11 @@ namespace Bentley.RalmeNo.Objects.Presentation
         {
         }
 
+        protected NavObject(NavObject parent, IObjectSpace objectSpace, string name, object obj, string treeProviderName)
+        {
+            Initialize(objectSpace, name, obj, treeProviderName, parent);
+        }
+
         protected NavObject(NavObject parent, object obj)
         {
             m_objectReference = obj;
@@ -174,9 +179,28 @@ namespace Bentley.RalmeNo.Objects.Presentation
             get { return m_objectReference; }
         }
 
-        public string Key
+        /// <summary>
+        /// The name (or key) the node was initialized with.
+        /// </summary>
+        public string Name
         {
             get { return m_key; }
+        }
+
+        /// <summary>
+        /// The key of the node's object as text (empty without an object or object space).
+        /// </summary>
+        public string ObjectReferenceInstanceId
+        {
+            get
+            {
+                if (null == m_objectReference || null == m_objectSpace)
+                {
+                    return string.Empty;
+                }
+                ObjectKey key = ObjectHandlerManager.Instance.GetObjectKeyFromObject(m_objectSpace, m_objectReference);
+                return null == key ? string.Empty : ObjectHandlerManager.Instance.GetObjectKeyAsString(key);
+            }
         }
 
         public IObjectSpace ObjectSpace
@@ -251,7 +275,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         {
             if (childrenType == ChildrenType.Explorer && m_childrenFilled && !HasDynamicListOfChildren)
             {
-                return m_children;
+                return new List<NavObject>(m_children);
             }
 
             List<NavObject> children = new List<NavObject>();
@@ -290,10 +314,158 @@ namespace Bentley.RalmeNo.Objects.Presentation
 
             if (childrenType == ChildrenType.Explorer)
             {
-                m_children = children;
+                m_children = new List<NavObject>(children);
                 m_childrenFilled = true;
             }
             return children;
+        }
+
+        /// <summary>
+        /// True when the explorer children were asked for and are kept.
+        /// </summary>
+        public bool AreChildrenFilled
+        {
+            get { return m_childrenFilled; }
+        }
+
+        /// <summary>
+        /// True when a change of the node's object replaces all its children; false by default.
+        /// </summary>
+        public virtual bool ReplaceChildrenOnChange
+        {
+            get { return false; }
+        }
+
+        /// <summary>
+        /// Adds a child (a node, or an object turned into its pooled node) to the kept explorer children.
+        /// </summary>
+        public void AddAsChild(object child, bool refresh)
+        {
+            AddAsChild(child, refresh, false, -1);
+        }
+
+        /// <summary>
+        /// Adds a child to the kept explorer children; a moved child goes to movedIndex (or stays where it is).
+        /// Nothing is kept while the children were not asked for: they will be found then.
+        /// </summary>
+        public void AddAsChild(object child, bool refresh, bool moved, int movedIndex)
+        {
+            if (!m_childrenFilled || null == child)
+            {
+                return;
+            }
+            NavObject childNode = child as NavObject;
+            if (null == childNode)
+            {
+                childNode = ObjectHandlerManager.Instance.GetNavObject(TreeProviderName, ObjectSpace, child, this, (uint)m_children.Count);
+                if (null == childNode)
+                {
+                    return;
+                }
+            }
+            if (childNode.Parent != this)
+            {
+                childNode.SetParent(this);
+            }
+            int index = m_children.IndexOf(childNode);
+            if (moved && index >= 0 && movedIndex >= 0 && movedIndex < m_children.Count && index != movedIndex)
+            {
+                m_children.RemoveAt(index);
+                m_children.Insert(movedIndex, childNode);
+            }
+            else if (index < 0)
+            {
+                if (moved && movedIndex >= 0 && movedIndex <= m_children.Count)
+                {
+                    m_children.Insert(movedIndex, childNode);
+                }
+                else
+                {
+                    m_children.Add(childNode);
+                }
+            }
+            if (refresh)
+            {
+                RefreshRaw();
+            }
+        }
+
+        /// <summary>
+        /// Removes a child from the kept children and disposes of it.
+        /// </summary>
+        public void RemoveChild(NavObject child)
+        {
+            if (null == child)
+            {
+                return;
+            }
+            UnhookChild(child);
+            child.Dispose();
+        }
+
+        /// <summary>
+        /// Removes a child from the kept children and detaches it, leaving it alive (it may be added elsewhere).
+        /// </summary>
+        public void PartialRemoveChild(NavObject child)
+        {
+            if (null == child)
+            {
+                return;
+            }
+            UnhookChild(child);
+            child.m_parent = null;
+        }
+
+        /// <summary>
+        /// Takes a child out of the kept children.
+        /// </summary>
+        public void UnhookChild(NavObject child)
+        {
+            if (null != m_children)
+            {
+                m_children.Remove(child);
+            }
+        }
+
+        /// <summary>
+        /// Tells the trees showing the node that it changed: the root reloads its navigator tree.
+        /// </summary>
+        public virtual void RefreshRaw()
+        {
+            RootNavObject root = Root;
+            if (null != root && !root.IsTreeUpdateSupressed())
+            {
+                root.ScheduleNavigatorTreeReload();
+            }
+        }
+
+        /// <summary>
+        /// The presentation instances of the node's object's properties (none without an object).
+        /// </summary>
+        public virtual List<IECInstance> GetPropertyList()
+        {
+            List<IECInstance> list = new List<IECInstance>();
+            if (null != m_objectReference && null != m_objectSpace)
+            {
+                ObjectKey key = ObjectHandlerManager.Instance.GetObjectKeyFromObject(m_objectSpace, m_objectReference);
+                if (null != key)
+                {
+                    ECInstanceList properties = ObjectHandlerManager.Instance.GetProperties(m_objectSpace, key);
+                    if (null != properties)
+                    {
+                        list.AddRange(properties);
+                    }
+                }
+            }
+            return list;
+        }
+
+        /// <summary>
+        /// The item types attached to the node's object; none by default.
+        /// </summary>
+        public virtual IEnumerable<IECInstance> GetFriendlyItemTypes()
+        {
+            return new List<IECInstance>();
         }
 
         /// <summary>
