@@ -1,7 +1,7 @@
 // Stand-in for the host's COM data block (Bentley.Interop.MicroStationDGN.DataBlock): bytes read at an offset.
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class DataBlock
+    public partial class DataBlock
     {
         private readonly byte[] bytes;
 
