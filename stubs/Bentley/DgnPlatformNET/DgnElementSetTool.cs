@@ -6,7 +6,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public abstract class DgnElementSetTool
+    public abstract partial class DgnElementSetTool
     {
         protected DgnElementSetTool() { }
 

@@ -9,7 +9,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnTextStyle
+    public partial class DgnTextStyle
     {
         internal const string Prefix = "TextStyle:";
         private readonly Dictionary<TextStyleProperty, double> values = new Dictionary<TextStyleProperty, double>();

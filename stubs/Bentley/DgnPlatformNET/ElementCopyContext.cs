@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class ElementCopyContext : System.IDisposable
+    public partial class ElementCopyContext : System.IDisposable
     {
         private readonly ModelData destination;
 

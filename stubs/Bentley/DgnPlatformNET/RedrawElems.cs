@@ -4,7 +4,7 @@ using Bentley.DgnPlatformNET.Elements;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class RedrawElems
+    public partial class RedrawElems
     {
         public DgnDrawMode DrawMode { get; set; }
 

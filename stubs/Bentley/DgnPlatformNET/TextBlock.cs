@@ -4,7 +4,7 @@ using Bentley.GeometryNET;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class TextBlock
+    public partial class TextBlock
     {
         public TextBlock(DgnTextStyle style, DgnModel model)
         {

@@ -10,5 +10,9 @@ namespace Bentley.DgnPlatformNET
         LineSpacing,
         Slant,
         WidthScaleFactor,
+        /// <summary>Colour and orientation (194).</summary>
+        Color,
+        Orientation,
+        Justification,
     }
 }

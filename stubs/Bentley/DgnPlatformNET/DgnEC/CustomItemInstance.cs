@@ -10,7 +10,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public sealed class CustomItemInstance : IDgnECInstance
+    public sealed partial class CustomItemInstance : IDgnECInstance
     {
         /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
         public event ECPropertyValueChangedHandler ECPropertyValueChanged;
@@ -28,8 +28,11 @@ namespace Bentley.DgnPlatformNET.DgnEC
             foreach (CustomProperty property in itemType.Properties)
             {
                 string stored;
-                values.GetPropertyValue(property.Name).NativeValue =
-                    element.Data.Values.TryGetValue(itemType.Name + "." + property.Name, out stored) ? stored : property.DefaultValue;
+                if (property.IsArray)
+                    LoadArray(property);
+                else
+                    values.GetPropertyValue(property.Name).NativeValue =
+                        element.Data.Values.TryGetValue(itemType.Name + "." + property.Name, out stored) ? stored : property.DefaultValue;
             }
         }
 
@@ -46,12 +49,12 @@ namespace Bentley.DgnPlatformNET.DgnEC
 
         public IECPropertyValue this[string propertyName]
         {
-            get { return values[propertyName]; }
+            get { return Resolve(propertyName) ?? values[propertyName]; }
         }
 
         public IECPropertyValue GetPropertyValue(string propertyName)
         {
-            return values.GetPropertyValue(propertyName);
+            return Resolve(propertyName);
         }
 
         public IEnumerator<IECPropertyValue> GetEnumerator()
@@ -67,10 +70,19 @@ namespace Bentley.DgnPlatformNET.DgnEC
         /// <summary>Keeps the values on the element.</summary>
         public StatusInt WriteChanges()
         {
+            return WriteTo(element);
+        }
+
+        /// <summary>Keeps the values on that element (an array by its members).</summary>
+        internal StatusInt WriteTo(Element target)
+        {
             foreach (CustomProperty property in itemType.Properties)
             {
                 IECPropertyValue value = values.GetPropertyValue(property.Name);
-                element.Data.Values[itemType.Name + "." + property.Name] = value.IsNull ? "" : value.StringValue;
+                if (property.IsArray)
+                    SaveArray(target.Data, property);
+                else
+                    target.Data.Values[itemType.Name + "." + property.Name] = value.IsNull ? "" : value.StringValue;
             }
             return StatusInt.Success;
         }

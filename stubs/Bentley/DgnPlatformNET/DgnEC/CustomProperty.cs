@@ -11,6 +11,8 @@ namespace Bentley.DgnPlatformNET.DgnEC
             Boolean,
             /// <summary>A value of a custom (struct) type of the library.</summary>
             Custom,
+            /// <summary>The name 216_Signals gives the same kind.</summary>
+            Struct = Custom,
         }
 
         internal CustomProperty(string name)

@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public class ItemType : IEnumerable<CustomProperty>
+    public partial class ItemType : IEnumerable<CustomProperty>
     {
         private readonly List<CustomProperty> properties = new List<CustomProperty>();
 
@@ -49,13 +49,12 @@ namespace Bentley.DgnPlatformNET.DgnEC
         /// <summary>The EC class of the item type in its library's schema (set when the library is written).</summary>
         internal Bentley.ECObjects.Schema.ECClass EcClass { get; set; }
 
-        /// <summary>A new EC class of the item type's properties (double, integer or string).</summary>
+        /// <summary>A new EC class of the item type's properties (double, integer or string; struct values and arrays).</summary>
         internal Bentley.ECObjects.Schema.ECClass CreateEcClass()
         {
             Bentley.ECObjects.Schema.ECClass ecClass = new Bentley.ECObjects.Schema.ECClass(Name);
             foreach (CustomProperty property in properties)
-                ecClass.Add(new Bentley.ECObjects.Schema.ECProperty(property.Name, property.Type == CustomProperty.TypeKind.Double ? ECObjects.ECObjects.DoubleType
-                    : property.Type == CustomProperty.TypeKind.Integer ? ECObjects.ECObjects.IntegerType : ECObjects.ECObjects.StringType));
+                ecClass.Add(EcPropertyOf(property));
             return ecClass;
         }
     }

@@ -6,7 +6,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class ArcElement : DisplayableElement
+    public partial class ArcElement : DisplayableElement
     {
         protected internal ArcElement(ElementData data) : base(data) { }
 

@@ -11,6 +11,11 @@ namespace Bentley.Host.Com
             get { return new ViewObject(1); }
         }
 
+        View CommandState.LastView()
+        {
+            return LastView;
+        }
+
         public void StartDefaultCommand()
         {
             if (HostRuntime.ActiveTool != null)

@@ -11,7 +11,7 @@ namespace Bentley.Interop.MicroStationDGN
 	/// to a model.
 	/// </summary>
 	[ComImport, Guid("30E6ED0B-453B-11D5-A93C-00508B4D8FED")]
-	internal interface CellElement : Element, PointElement, ComplexElement, DroppableElement
+	internal partial interface CellElement : Element, PointElement, ComplexElement, DroppableElement
 	{
 		//
 		// Method: Redraw

@@ -34,7 +34,7 @@ namespace Bentley.Interop.MicroStationDGN
 		/// <summary>The element of the active model nearest the point (master units) within the locate tolerance, or null.</summary>
 		_Element LocateElement(ref Point3d Point, View View, bool ReadOnly);
 
-		/// <summary>The view the last data point went to.</summary>
-		View LastView { get; }
+		/// <summary>The view the last data point went to (a method, as 197 and 216 call it; Visual Basic calls it without parentheses).</summary>
+		View LastView();
 	}
 }

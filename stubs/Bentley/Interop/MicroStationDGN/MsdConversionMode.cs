@@ -21,6 +21,9 @@ namespace Bentley.Interop.MicroStationDGN
 		MsdConversionModePrompt = 2,
 		/// <summary>The long name 216's add-in uses.</summary>
 		msdConversionModeAlways = 1,
-		msdConversionModePrompt = 2
+		msdConversionModePrompt = 2,
+		/// <summary>The names 216's add-in passes when it attaches its cell libraries (the stand-in attaches alike).</summary>
+		msdConvertOnlyReferenced = 3,
+		msdConversionModeReferenceFile = 4
 	}
 }

@@ -3,7 +3,7 @@
 // stand-in's Create methods make take the active text style.
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class Settings
+    public partial class Settings
     {
         internal Settings() { }
 
