@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    internal class ElementCache : global::MicroStationDGN.ElementCache
+    internal partial class ElementCache : global::MicroStationDGN.ElementCache
     {
         private readonly ModelData model;
 
