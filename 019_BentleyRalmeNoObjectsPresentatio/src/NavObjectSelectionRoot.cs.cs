@@ -44,7 +44,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         /// group and undo together with the sequence.
         /// </summary>
         public void BeginSequenceOfChanges() {
-            this.TransactionManagerExtension.StartTransactionGroup();
+            TransactionManagerExtension.StartTransactionGroup();
             this.OnBeginSequenceOfChanges();
         }
 
