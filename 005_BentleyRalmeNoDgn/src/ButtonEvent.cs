@@ -39,7 +39,7 @@ namespace Bentley.RalmeNo.Dgn
 
         #region Non-public methods
 
-        private unsafe void Init (Bentley.DPoint3d* rawPoint, int viewIndex)
+        private unsafe void Init (Bentley.GeometryNET.DPoint3d* rawPoint, int viewIndex)
             {
             m_isAltKey = m_isShiftKey = m_isControlKey = false;
             // Native state is initialized before the viewport is looked up by view index in the

@@ -1,5 +1,6 @@
 using Bentley.RalmeNo.CadSystem.Interfaces;
 using Bentley.RalmeNo.Graphics;
+using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
 using System;
 using System.Collections.Generic;

@@ -10,7 +10,7 @@ namespace Bentley.RalmeNo.Dgn
     /// Holds a native cut plane pointer. Disposal releases nothing, so the pointer stays owned by
     /// whoever supplied it.
     /// </summary>
-    public class MstnCutPlane : ICutPlane, IDisposable
+    public partial class MstnCutPlane : ICutPlane, IDisposable
     {
         private unsafe Bentley.DgnPlatform.ICutPlane* m_cutPlane;
 

@@ -11,7 +11,7 @@ namespace Bentley.RalmeNo.Dgn
     /// </summary>
     /// <seealso cref="IElemDisplayParams"/>
     /// <seealso cref="IQvElemMatSymb"/>
-    public class MstnElemDisplayParams : IElemDisplayParams
+    public partial class MstnElemDisplayParams : IElemDisplayParams
         {
         /// <summary>
         /// Pointer to the native display params. This wrapper does not own it, so the caller must

@@ -1,6 +1,7 @@
 using Bentley.RalmeNo.CadSystem;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Objects.Presentation;
+using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;

@@ -69,7 +69,7 @@ namespace Bentley.RalmeNo.Dgn
                 // The loop ends only once each pop has lowered m_popTransformCount.
                 do
                 {
-                    this.PopTransform();
+                    ((ITransformHandler)this).PopTransform();
                 }
                 while (this.m_popTransformCount != 0);
             }

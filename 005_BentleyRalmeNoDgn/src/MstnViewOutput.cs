@@ -12,7 +12,7 @@ namespace Bentley.RalmeNo.Dgn
     /// Adapts a native view output to IViewOutput. It does not own the native pointer, which must
     /// outlive this object.
     /// </summary>
-    internal class MstnViewOutput : IViewOutput
+    internal partial class MstnViewOutput : IViewOutput
         {
         private unsafe Bentley.DgnPlatform.IViewOutput* m_mstnViewOutput;
         public unsafe MstnViewOutput (Bentley.DgnPlatform.IViewOutput* mstnViewOutput)

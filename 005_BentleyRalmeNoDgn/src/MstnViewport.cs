@@ -334,7 +334,7 @@ namespace Bentley.RalmeNo.Dgn
         {
         get
             {
-            ViewRotationTypeNative val = Module1.axn(m_mstnViewport);
+            Graphics.ViewRotationType val = (Graphics.ViewRotationType)Module1.axn(m_mstnViewport);
             GC.KeepAlive(this);
             return val;
             }

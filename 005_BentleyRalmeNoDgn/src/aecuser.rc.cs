@@ -5,7 +5,7 @@ using Bentley.DgnPlatformNET.Elements;
 
 namespace Bentley.RalmeNo.Dgn
 {
-    public class Convert
+    public partial class Convert
     {
 
         /// <summary>
@@ -30,9 +30,9 @@ namespace Bentley.RalmeNo.Dgn
         }
     }
 
-    public class PointDefinitionConverter
+    public partial class PointDefinitionConverter
     {
-        private static unsafe DPoint3d ConvertUORs (Bentley.DgnPlatform.ElementHandle* elem)
+        private static unsafe Bentley.GeometryNET.DPoint3d ConvertUORs (Bentley.DgnPlatform.ElementHandle* elem)
         {
             return global::Module1.GetPointUors(elem);
         }

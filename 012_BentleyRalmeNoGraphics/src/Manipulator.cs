@@ -23,6 +23,19 @@ namespace Bentley.RalmeNo.Graphics
         SelectedInPropertyPane = 2,
         OverlapTest = 3,
         ReadOnly = 5,
-        Passive = 6
+        Passive = 6,
+        /// <summary>
+        /// The selected state as the viewport's symbology names it.
+        /// </summary>
+        Highlighted = Selected,
+        /// <summary>
+        /// The states a control point folds onto the host's two-state control (Hot for Highlight and Hot).
+        /// </summary>
+        NoDisplay = 7,
+        Highlight = 8,
+        Hot = 9,
+        Unselected = 10,
+        Invalid = 11,
+        Inactive = 12
         }
     }

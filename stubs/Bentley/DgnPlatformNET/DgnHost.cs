@@ -2,7 +2,7 @@
 // state lives in Bentley.Host.HostRuntime, so it holds nothing.
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnHost
+    public partial class DgnHost
     {
     }
 }

@@ -1,7 +1,7 @@
 // Stand-in for the host's view (Bentley.DgnPlatformNET.Viewport): the one view the stand-in host has.
 namespace Bentley.DgnPlatformNET
 {
-    public class Viewport
+    public partial class Viewport
     {
         internal Viewport() { }
     }

@@ -1,7 +1,7 @@
 // Stand-in for the host's 3x3 matrix (Bentley.GeometryNET.DMatrix3d): a rotation by its rows.
 namespace Bentley.GeometryNET
 {
-    public struct DMatrix3d
+    public partial struct DMatrix3d
     {
         public double XX, XY, XZ, YX, YY, YZ, ZX, ZY, ZZ;
 

@@ -2,7 +2,7 @@
 // translation, point' = matrix * point + translation.
 namespace Bentley.GeometryNET
 {
-    public struct DTransform3d
+    public partial struct DTransform3d
     {
         public double M00, M01, M02, Tx;
         public double M10, M11, M12, Ty;

@@ -12,5 +12,8 @@ namespace Bentley
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         public static extern void FreeRef(ReleaseMarshaller* marshaller, IRefCounted* native);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public extern void release(IRefCounted* native);
     }
 }
