@@ -28,6 +28,8 @@ namespace Bentley.RalmeNo.Objects.Presentation
         /// <param name="context">Transform context</param>
         /// <returns>Status indicating the result of the transform</returns>
         OnTransformStatus OnTransform(ObjectKey ecTypedkey, ITransformInfo transformInfo, IViewContext context);
+
+        bool OnInitialize(IObjectSpace objectSpace, AgendaOperation agendaOperation, AgendaModify agendaModify);
     }
 
     /// <summary>

@@ -187,7 +187,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
             if (Parent.ParentControl.ShowObjectChecking)
             {
                 color = System.Drawing.Color.Green;// default if all ok
-                if (this.ECClass != null && ECHelpers.ECHelpers.IsClassObsolete(this.ECClass))
+                if (this.ECClass != null && ECHelpers.IsClassObsolete(this.ECClass))
                     color = System.Drawing.Color.OrangeRed;
                 if (m_report != null)
                 {

@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
 
                     // An obsolete class starts as OrangeRed, but any status matched below
                     // overrides it.
-                    if (ECHelpers.ECHelpers.IsClassObsolete(m_ecClass))
+                    if (ECHelpers.IsClassObsolete(m_ecClass))
                         color = System.Drawing.Color.OrangeRed;//obsolete
 
                     // The checks are exclusive, so only one status applies; the All and AtLeastOne
