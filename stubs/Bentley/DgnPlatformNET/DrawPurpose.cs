@@ -5,6 +5,8 @@ namespace Bentley.DgnPlatformNET
     {
         NotSpecified = 0,
         Dynamics = 1,
+        /// <summary>A transient redrawn as it changes (099's copy preview).</summary>
+        TransientChanged = 3,
         OverlayViewSet = 2,
     }
 }

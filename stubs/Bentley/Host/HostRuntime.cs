@@ -45,6 +45,8 @@ namespace Bentley.Host
         {
             if (ActiveDesign != null)
                 Bentley.MstnPlatformNET.AddIn.RaiseNewDesignFile(Bentley.MstnPlatformNET.AddIn.NewDesignFileEventArgs.When.BeforeDesignFileClose);
+            if (ActiveDesign != null && design != null)
+                Bentley.MstnPlatformNET.Session.Instance.RaiseMasterFileChanging(new Bentley.DgnPlatformNET.DgnFile(design));
             ActiveDesign = design;
             ActiveModel = design != null && design.Models.Count > 0 ? design.Models[0] : null;
             Selection.Clear();

@@ -6,6 +6,9 @@ namespace Bentley.MstnPlatformNET
     public enum CellLibraryOptions
     {
         None = 0,
+        /// <summary>3D cells and parametric cells too (099's settings panel; the stand-in's library holds one kind).</summary>
+        Include3d = 64,
+        IncludeParametric = 128,
         FileFormat = 1,
         Type2 = 2,
         FileFormatV8 = 4,

@@ -8,6 +8,8 @@ namespace Bentley.MstnPlatformNET
         TextStyles,
         DimStyles,
         Open,
+        /// <summary>Only the libraries the user selected as active (099's label text styles).</summary>
+        ExclusiveActiveSelectedLibraries,
         ElementStyles,
         DesignFilePurpose,
     }

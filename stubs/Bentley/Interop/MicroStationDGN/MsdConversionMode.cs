@@ -17,6 +17,8 @@ namespace Bentley.Interop.MicroStationDGN
 		Never = 0,
 
 		Prompt = 2,
+		/// <summary>The name 099's settings panel attaches cell libraries with (no conversion, as Never).</summary>
+		msdConversionModeDefault = 0,
 		/// <summary>The long name 202's add-in uses.</summary>
 		MsdConversionModePrompt = 2,
 		/// <summary>The long name 216's add-in uses.</summary>
