@@ -1,4 +1,4 @@
-using Bentley.DgnPlatformNET.CustomProperty;
+using static Bentley.DgnPlatformNET.DgnEC.CustomProperty;
 
 namespace ORDGeotechnicalTools
 {

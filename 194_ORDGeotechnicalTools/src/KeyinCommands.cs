@@ -125,7 +125,7 @@ namespace ORDGeotechnicalTools
                 // The host wraps el1, which is the same object as lineElm1. ScheduleChanges must
                 // run before ReplaceInModel so the item's changes are part of the replaced
                 // element.
-                Bentley.DgnPlatformNET.CustomItemHost customItemHost = new CustomItemHost(el1, false);
+                CustomItemHost customItemHost = new CustomItemHost(el1, false);
                 IDgnECInstance item = customItemHost.GetCustomItem("GeotechData", "ItemType");
                 // An existing item on the element is reused. A new one is applied only when none
                 // is found, so a repeat run does not add a second instance.
@@ -142,7 +142,7 @@ namespace ORDGeotechnicalTools
 
 
 
-                Bentley.DgnPlatformNET.CustomItemHost customItemHost2 = new CustomItemHost(el2, false);
+                CustomItemHost customItemHost2 = new CustomItemHost(el2, false);
                 IDgnECInstance x = customItemHost2.GetCustomItem("GeotechData", "ItemType");
                 if (x == null)
                 {

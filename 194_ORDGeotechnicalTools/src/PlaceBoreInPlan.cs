@@ -7,7 +7,7 @@ using PELTELIN.CADD.Common.Xml;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Bentley.DgnPlatformNET.CustomProperty;
+using static Bentley.DgnPlatformNET.DgnEC.CustomProperty;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.DgnPlatformNET;
 using Bentley.RalmeNo.GeometryModel.SDK;
@@ -19,7 +19,7 @@ using TextElement = Bentley.DgnPlatformNET.Elements.TextElement;
 using Point3d = Bentley.Interop.MicroStationDGN.Point3d;
 using Range3d = Bentley.Interop.MicroStationDGN.Range3d;
 using Level = Bentley.Interop.MicroStationDGN.Level;
-using ItemType = Bentley.DgnPlatformNET.ItemType;
+using ItemType = Bentley.DgnPlatformNET.DgnEC.ItemType;
 using Alignment = Bentley.RalmeNo.GeometryModel.SDK.Alignment;
 
 namespace ORDGeotechnicalTools
@@ -330,7 +330,7 @@ namespace ORDGeotechnicalTools
             ModelReference mRef = Utilities.ComApp.ActiveModelReference;
             Element COMelement;
             long id = (long)txtEleBoreIDText.ElementId;
-            COMelement = mRef.GetElementByID(ref id);
+            COMelement = (Element)mRef.GetElementByID(ref id);
 
             return COMelement;
         }
@@ -374,7 +374,7 @@ namespace ORDGeotechnicalTools
                 Element COMelement;
                 long id = (long)ancel.ElementId;
                 
-                COMelement = mRef.GetElementByID(ref id);
+                COMelement = (Element)mRef.GetElementByID(ref id);
                 comElement = COMelement;
             }
             catch(Exception e)
@@ -394,7 +394,7 @@ namespace ORDGeotechnicalTools
         /// <summary>
         /// The error form is shown only when at least one borehole could not be located.
         /// </summary>
-        private static void ShowDataErrorForm(List<DataErrors> locationErrors)
+        internal static void ShowDataErrorForm(List<DataErrors> locationErrors)
         {
             if (locationErrors.Count > 0)
             {

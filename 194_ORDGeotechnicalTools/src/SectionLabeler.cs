@@ -334,7 +334,7 @@ namespace ORDGeotechnicalTools
 										Bentley.Interop.MicroStationDGN.TextElement textElement = Utilities.ComApp.CreateTextElement1(null, text3, ref point, Utilities.ComApp.Matrix3dIdentity());
 										textElement.TextStyle.Justification = MsdTextJustification.CenterTop;
 										Utilities.ComApp.ActiveModelReference.AddElement(textElement);
-										list3.Add(textElement);
+										list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement);
 									}
 									boreHoleLabelData.headerLabelPlaced = true;
 								}
@@ -390,7 +390,7 @@ namespace ORDGeotechnicalTools
 								text4 = ((!string.IsNullOrEmpty(text)) ? text : " ");
 								Bentley.Interop.MicroStationDGN.TextElement textElement2 = Utilities.ComApp.CreateTextElement1(null, text4, ref point2, ref matrix3dIdentity);
 								Utilities.ComApp.ActiveModelReference.AddElement(textElement2);
-								list3.Add(textElement2);
+								list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement2);
 							}
 							else if (flag2)
 							{
@@ -459,7 +459,7 @@ namespace ORDGeotechnicalTools
 									Bentley.Interop.MicroStationDGN.TextElement textElement3 = Utilities.ComApp.CreateTextElement1(null, text5, ref point4, Utilities.ComApp.Matrix3dIdentity());
 									textElement3.TextStyle.Justification = MsdTextJustification.RightCenter;
 									Utilities.ComApp.ActiveModelReference.AddElement(textElement3);
-									list3.Add(textElement3);
+									list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement3);
 								}
 							}
 							// The new label data is stored only after the cone is processed, so a
@@ -489,7 +489,7 @@ namespace ORDGeotechnicalTools
 						Bentley.Interop.MicroStationDGN.TextElement textElement4 = Utilities.ComApp.CreateTextElement1(null, "GNE", ref point5, Utilities.ComApp.Matrix3dIdentity());
 						textElement4.TextStyle.Justification = MsdTextJustification.CenterTop;
 						Utilities.ComApp.ActiveModelReference.AddElement(textElement4);
-						list3.Add(textElement4);
+						list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement4);
 					}
 				}
 				// All labels placed in this model are grouped under a name stamped with the time,
@@ -534,13 +534,13 @@ namespace ORDGeotechnicalTools
 					List<Bentley.Interop.MicroStationDGN.Element> list2 = new List<Bentley.Interop.MicroStationDGN.Element>();
 					while (elementEnumerator.MoveNext())
 					{
-						Bentley.Interop.MicroStationDGN.Element current = elementEnumerator.Current;
+						Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current;
 						// Text and cells on the water_px, textgeotech or default levels are
 						// removed no matter what their content is. Other items are removed only
 						// when they are one of the three water cells.
 						if (current.Level != null && (current.Level.Name.ToLower() == "water_px" || current.Level.Name.ToLower() == "textgeotech" || current.Level.Name.ToLower() == "default"))
 						{
-							list2.Add(elementEnumerator.Current);
+							list2.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
 							continue;
 						}
 						if (current.Type != MsdElementType.CellHeader)
@@ -554,7 +554,7 @@ namespace ORDGeotechnicalTools
 							Bentley.Interop.MicroStationDGN.CellElement cellElement = (Bentley.Interop.MicroStationDGN.CellElement)(object)current;
 							if (cellElement.Name.ToLower() == "24hr-waterelev" || cellElement.Name.ToLower() == "0hr-waterelev" || cellElement.Name.ToLower() == "seasonhigh-waterelev")
 							{
-								list2.Add(elementEnumerator.Current);
+								list2.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
 							}
 						}
 						catch
@@ -581,8 +581,8 @@ namespace ORDGeotechnicalTools
 		private static Dictionary<IDgnECInstance, Range3d> NetBoreholesVisibleInModel(List<IDgnECInstance> lithograpyElements)
 		{
 			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
-			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", waitOnQueue: false);
-			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", waitOnQueue: false);
+			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
+			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			DgnModelRef activeDgnModelRef = Session.Instance.GetActiveDgnModelRef();
 			FenceParameters fenceParameters = new FenceParameters(activeDgnModelRef, DTransform3d.Identity);
 			FenceManager.InitFromActiveFence(fenceParameters, includeElements: true, includeReferences: false, FenceClipMode.None);
@@ -600,7 +600,7 @@ namespace ORDGeotechnicalTools
 				IList<IDgnECInstance> customItems = customItemHost.CustomItems;
 				foreach (IDgnECInstance item in customItems)
 				{
-					IEnumerable<IECProperty> enumerable = item.ClassDefinition.Properties(inHierarchy: false);
+					IEnumerable<IECProperty> enumerable = item.ClassDefinition.Properties(false);
 					foreach (IECProperty item2 in enumerable)
 					{
 						IECPropertyValue propertyValue = item.GetPropertyValue("BoreholeID");
@@ -615,8 +615,8 @@ namespace ORDGeotechnicalTools
 		public static void Test()
 		{
 			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
-			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", waitOnQueue: false);
-			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", waitOnQueue: false);
+			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
+			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
@@ -624,7 +624,7 @@ namespace ORDGeotechnicalTools
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
-					Bentley.Interop.MicroStationDGN.Element current = contents.Current;
+					Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
 					if (current.Type == MsdElementType.Cone)
 					{
 						list.Add(current);
@@ -636,8 +636,8 @@ namespace ORDGeotechnicalTools
 		private static Dictionary<IDgnECInstance, Range3d> ComBoreholesVisibleInModelxx(List<IDgnECInstance> lithograpyElements)
 		{
 			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
-			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", waitOnQueue: false);
-			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", waitOnQueue: false);
+			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
+			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
@@ -645,7 +645,7 @@ namespace ORDGeotechnicalTools
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
-					list.Add(contents.Current);
+					list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 				}
 				MessageBox.Show("Elements found: " + list.Count);
 			}
@@ -659,8 +659,8 @@ namespace ORDGeotechnicalTools
 			// drawing model. The commands are queued without waiting, so the fence may not yet
 			// reflect them when it is read.
 			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
-			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", waitOnQueue: false);
-			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", waitOnQueue: false);
+			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
+			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			int num = 1;
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
@@ -669,7 +669,7 @@ namespace ORDGeotechnicalTools
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
-					list.Add(contents.Current);
+					list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 				}
 				double uorPerMaster = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
 				foreach (IDgnECInstance lithograpyElement in lithograpyElements)
@@ -757,8 +757,8 @@ namespace ORDGeotechnicalTools
 		private static Dictionary<IDgnECInstance, Range3d> ComBoreholesVisibleInModel2(List<IDgnECInstance> lithograpyElements)
 		{
 			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
-			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", waitOnQueue: false);
-			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", waitOnQueue: false);
+			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
+			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
@@ -766,12 +766,12 @@ namespace ORDGeotechnicalTools
 				List<Bentley.Interop.MicroStationDGN.Element> list = new List<Bentley.Interop.MicroStationDGN.Element>();
 				while (contents.MoveNext())
 				{
-					Bentley.Interop.MicroStationDGN.Element current = contents.Current;
+					Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
 					foreach (IDgnECInstance lithograpyElement in lithograpyElements)
 					{
 						if (current.ID64 == (long)lithograpyElement.Element.ElementId && lithograpyElement.Element.ElementType == MSElementType.Cone)
 						{
-							list.Add(contents.Current);
+							list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 						}
 					}
 				}
@@ -779,10 +779,10 @@ namespace ORDGeotechnicalTools
 				Bentley.Interop.MicroStationDGN.View view = Utilities.ComApp.ActiveModelReference.DesignFile.Views[1];
 				while (contents.MoveNext())
 				{
-					Bentley.Interop.MicroStationDGN.Element current2 = contents.Current;
+					Bentley.Interop.MicroStationDGN.Element current2 = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
 					if (current2.Level != null && current2.Level.get_IsEffectivelyDisplayedInView(view))
 					{
-						list2.Add(contents.Current);
+						list2.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 					}
 				}
 				double uorPerMaster = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;

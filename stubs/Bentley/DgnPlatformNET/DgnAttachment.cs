@@ -5,7 +5,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class DgnAttachment : DgnModelRef
+    public partial class DgnAttachment : DgnModelRef
     {
         internal DgnAttachment(ModelData data, string attachFileName) : base(data)
         {

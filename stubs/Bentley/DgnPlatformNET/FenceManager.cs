@@ -6,7 +6,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public static class FenceManager
+    public static partial class FenceManager
     {
         public static StatusInt DefineByElement(Element element, Viewport viewport)
         {

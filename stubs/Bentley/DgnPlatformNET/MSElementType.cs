@@ -17,5 +17,6 @@ namespace Bentley.DgnPlatformNET
         Curve = 11,
         BsplineCurve = 27,
         MultiLine = 36,
+        Cone = 23,
     }
 }

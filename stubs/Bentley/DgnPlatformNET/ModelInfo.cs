@@ -3,7 +3,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class ModelInfo
+    public partial class ModelInfo
     {
         private readonly ModelData data;
 

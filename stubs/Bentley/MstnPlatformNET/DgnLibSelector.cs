@@ -12,5 +12,7 @@ namespace Bentley.MstnPlatformNET
         ExclusiveActiveSelectedLibraries,
         ElementStyles,
         DesignFilePurpose,
+        /// <summary>Libraries of item types (194).</summary>
+        ItemType,
     }
 }

@@ -11,5 +11,9 @@ namespace Bentley.MstnPlatformNET
         Information = Info,
         /// <summary>A progress message (212's SheetInfo library shows its progress so), shown as Info.</summary>
         ProgressInformation = Info,
+        /// <summary>An overview message (194's progress of placing), shown as Info.</summary>
+        Overview = Info,
+        /// <summary>A progress-bar message (194), shown as Info.</summary>
+        ProgressBar = Info,
     }
 }

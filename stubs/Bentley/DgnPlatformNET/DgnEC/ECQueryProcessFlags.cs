@@ -12,6 +12,8 @@ namespace Bentley.DgnPlatformNET.DgnEC
         CustomAttributes = 2,
         UseCache = 4,
         IncludeMultiple = 8,
-        IncludeUnsupported = 16
+        IncludeUnsupported = 16,
+        /// <summary>Every class (194).</summary>
+        SearchAllClasses = 32
     }
 }

@@ -7,7 +7,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class Element
+    public partial class Element
     {
         protected internal Element(ElementData data)
         {

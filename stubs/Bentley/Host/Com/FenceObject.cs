@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class FenceObject : Fence
+    internal sealed partial class FenceObject : Fence
     {
         public Element CreateElement()
         {

@@ -1,7 +1,8 @@
 // Stand-in host key-ins for drawing models, annotation scale and text styles: "model create drawing <name>" (a model of
 // type Drawing, made active), "model set annotationscale <factor>" and "annotationscale change <factor>" (the active
 // model's annotation scale), "textstyle active <name>" (the active text style, a style of the active file; the name
-// may be given in parts, quoted or not), "fit view [extended]" (the stand-in has no views: reported).
+// may be given in parts, quoted or not), "fit view [extended] [<n>]" (view n, else the
+// selected view, looks at the box of the active model's elements).
 using System.Globalization;
 using System.Linq;
 
@@ -53,7 +54,19 @@ namespace Bentley.Host.Keyins
         [HostKeyin("fit view")]
         private static void FitView(string unparsed)
         {
-            HostRuntime.Print("Fit view: the stand-in host has no views");
+            ModelData model = HostRuntime.ActiveModel;
+            if (model == null) { HostRuntime.Print("No design file open"); return; }
+            int number;
+            string last = KeyinDispatcher.SplitArguments(unparsed).LastOrDefault();
+            ViewState view = last != null && int.TryParse(last, out number) && number >= 1 && number <= 8 ? ViewState.Of(model.Design, number) : ViewState.SelectedOf(model.Design);
+            var points = model.Elements.SelectMany(e => e.Points).ToList();
+            if (points.Count > 0)
+            {
+                double u = model.UorPerMaster;
+                view.Origin = new Bentley.GeometryNET.DPoint3d(points.Min(p => p.X) / u, points.Min(p => p.Y) / u, 0);
+                view.Extents = new Bentley.GeometryNET.DPoint3d(points.Max(p => p.X) / u - view.Origin.X, points.Max(p => p.Y) / u - view.Origin.Y, 0);
+            }
+            HostRuntime.Print("Fit view " + view.Index);
         }
     }
 }

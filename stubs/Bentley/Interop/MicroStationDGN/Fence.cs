@@ -18,5 +18,8 @@ namespace Bentley.Interop.MicroStationDGN
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		[return: MarshalAs(UnmanagedType.Interface)]
 		Bentley.Interop.MicroStationDGN.Element CreateElement();
+		// Whether a fence is defined, and the elements it holds (added for 194).
+		bool IsDefined { get; }
+		ElementEnumerator GetContents(bool InsideOnly = false, bool Overlap = false);
 	}
 }

@@ -2,7 +2,7 @@
 // a coordinate system known by its key name.
 namespace Bentley.Interop.MicroStationDGN
 {
-    public class GeographicCoordinateSystem
+    public partial class GeographicCoordinateSystem
     {
         internal GeographicCoordinateSystem(string keyName)
         {

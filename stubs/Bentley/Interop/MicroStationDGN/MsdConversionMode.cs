@@ -26,6 +26,8 @@ namespace Bentley.Interop.MicroStationDGN
 		msdConversionModePrompt = 2,
 		/// <summary>The names 216's add-in passes when it attaches its cell libraries (the stand-in attaches alike).</summary>
 		msdConvertOnlyReferenced = 3,
-		msdConversionModeReferenceFile = 4
+		msdConversionModeReferenceFile = 4,
+		/// <summary>The name 194 attaches its cell library with (no conversion, as Never).</summary>
+		Default = 0
 	}
 }

@@ -6,6 +6,10 @@ namespace Bentley.Interop.MicroStationDGN
     {
         msdElementTypeCellHeader = 2,
         CellHeader = 2,
+        /// <summary>The short names 194 uses.</summary>
+        Text = 17,
+        TextNode = 7,
+        Cone = 23,
         /// <summary>The capitalised name 212's SheetInfo library uses.</summary>
         MsdElementTypeCellHeader = 2,
         msdElementTypeLine = 3,

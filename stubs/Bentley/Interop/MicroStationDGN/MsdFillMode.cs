@@ -7,5 +7,7 @@ namespace Bentley.Interop.MicroStationDGN
         msdFillModeFilled = 1,
         msdFillModeUseActive = -1,
         msdFillModeFilledOutlined = 2,
+        /// <summary>The short name 194 uses.</summary>
+        NotFilled = 0,
     }
 }

@@ -12,5 +12,9 @@ namespace Bentley.Interop.MicroStationDGN
         msdTextJustificationRightTop = 12,
         msdTextJustificationRightCenter = 13,
         msdTextJustificationRightBottom = 14,
+        /// <summary>The short names 194 uses.</summary>
+        CenterTop = 6,
+        CenterCenter = 7,
+        RightCenter = 13,
     }
 }
