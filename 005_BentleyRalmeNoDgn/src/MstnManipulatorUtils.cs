@@ -21,7 +21,7 @@ namespace Bentley.RalmeNo.Dgn
     /// each ManipulatorSprite id and exposes display preferences kept in an XML file in the
     /// session's preferences directory.
     /// </summary>
-    public class MstnManipulatorUtils : IManipulatorUtils, IPreferencesProvider
+    public partial class MstnManipulatorUtils : IManipulatorUtils, IPreferencesProvider
     {
         /// <summary>
         /// Created on the first read of Instance and reused afterwards. No shown code resets it,
@@ -131,9 +131,9 @@ namespace Bentley.RalmeNo.Dgn
 			unsafe
 			{
 				Bentley.DgnPlatform.ISprite* nativeSprite;
-				// Only Unselected uses the normal sprite; every other select state gets the hot
+				// Only the unselected state (None) uses the normal sprite; every other select state gets the hot
 				// variant.
-				if (selectedState == ManipulatorControlsSelectState.Unselected)
+				if (selectedState == ManipulatorControlsSelectState.None)
 				{
 					nativeSprite = this.GetSprite((int)sprite);
 				}

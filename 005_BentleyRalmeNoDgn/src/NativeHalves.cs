@@ -416,4 +416,37 @@ namespace Bentley.RalmeNo.Dgn
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         private extern void OnDispose();
     }
+
+    public partial class MstnManipulatorUtils
+    {
+        /// <summary>
+        /// Draws the sprite's box (its size around its hot spot, pixels turned into view units by the viewport's scale)
+        /// as a filled shape at the location, as the view context draws a sprite for picking.
+        /// </summary>
+        public virtual void DrawSpriteOutline(IDrawGeom drawGeom, IViewport viewport, DPoint3d location, ISprite sprite)
+        {
+            double scale = viewport.Scale.X;
+            double left = -sprite.HotSpot.X / scale;
+            double bottom = -sprite.HotSpot.Y / scale;
+            double right = (sprite.Size.Width - sprite.HotSpot.X) / scale;
+            double top = (sprite.Size.Height - sprite.HotSpot.Y) / scale;
+            DPoint3d[] corners = new DPoint3d[]
+            {
+                new DPoint3d(location.X + left, location.Y + bottom, location.Z),
+                new DPoint3d(location.X + left, location.Y + top, location.Z),
+                new DPoint3d(location.X + right, location.Y + top, location.Z),
+                new DPoint3d(location.X + right, location.Y + bottom, location.Z),
+            };
+            drawGeom.DrawShape3d(corners, true);
+        }
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public virtual extern void SetupForAccuDraw(bool enable, bool lockAxes, DPoint3d origin);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public virtual extern bool IsInProximity(DPoint3d location, IButtonEvent ev);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        public virtual extern bool DoQvElemHitTest(QvElem element, IButtonEvent ev);
+    }
 }
