@@ -242,7 +242,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             /// The search path is relative to this assembly's folder, one level up, so moving the
             /// assembly changes where the Dgn schemas are found.
             /// </summary>
-            private Bentley.ECObjects.XML.SearchPathSchemaFileLocater m_fileLocator = new Bentley.ECObjects.XML.SearchPathSchemaFileLocater(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(typeof(LocateContext).Assembly.Location), @"..\ECSchemas\Dgn"), false);
+            private Bentley.ECObjects.Schema.SearchPathSchemaFileLocater m_fileLocator = new Bentley.ECObjects.Schema.SearchPathSchemaFileLocater(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(typeof(LocateContext).Assembly.Location), @"..\ECSchemas\Dgn"), false);
 
             public override IECSchema LocateSchema(string schemaName, int versionMajor, int versionMinor, SchemaMatchType matchType)
             {

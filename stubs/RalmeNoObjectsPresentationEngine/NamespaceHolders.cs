@@ -83,3 +83,10 @@ namespace Bentley.RalmeNo.UI.Extensions
     {
     }
 }
+
+namespace Bentley.RalmeNo.Objects.Data.Impl
+{
+    internal static class NamespaceHolder
+    {
+    }
+}

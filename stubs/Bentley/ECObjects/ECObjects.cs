@@ -122,6 +122,9 @@ namespace Bentley.ECObjects
         /// <summary>The schema the registered locaters find for the name, asked highest priority first, else the standard schema of that name; null when none has it.</summary>
         public static IECSchema LocateSchema(string schemaName, int versionMajor, int versionMinor, SchemaMatchType matchType, IECSchema parentSchema, object context)
         {
+            IECSchema contextSchema = (context as SchemaLocaterContext)?.LocateSchema(schemaName, versionMajor, versionMinor, matchType);
+            if (contextSchema != null)
+                return contextSchema;
             List<IECSchemaLocater> ordered = new List<IECSchemaLocater>(locaters);
             ordered.Sort((a, b) => b.GetPriority(context).CompareTo(a.GetPriority(context)));
             foreach (IECSchemaLocater locater in ordered)

@@ -6,7 +6,7 @@ using Bentley.Host.EC;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public class LightweightClass : ECClass
+    public partial class LightweightClass : ECClass
     {
         public LightweightClass(string name)
             : base(name)

@@ -7,11 +7,11 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public abstract class LightweightInstance : IECInstance, IECLightweightContainer
+    public abstract partial class LightweightInstance : IECInstance, IECLightweightContainer
     {
-        public abstract IECClass ClassDefinition { get; }
+        public virtual IECClass ClassDefinition { get; }
 
-        public abstract object InstanceData { get; set; }
+        public virtual object InstanceData { get; set; }
 
         public abstract IECPropertyValue this[string propertyName] { get; }
 

@@ -1,7 +1,7 @@
 // Stand-in for the host's EC relationship class (Bentley.ECObjects.Schema.ECRelationshipClass).
 namespace Bentley.ECObjects.Schema
 {
-    public class ECRelationshipClass : ECClass, IECRelationshipClass
+    public partial class ECRelationshipClass : ECClass, IECRelationshipClass
     {
         public ECRelationshipClass(string name)
             : base(name)
@@ -17,7 +17,7 @@ namespace Bentley.ECObjects.Schema
 
         public StrengthType Strength { get; set; }
         public RelatedInstanceDirection StrengthDirection { get; set; } = RelatedInstanceDirection.Forward;
-        public IECRelationshipConstraint Source { get; } = new ECRelationshipConstraint();
-        public IECRelationshipConstraint Target { get; } = new ECRelationshipConstraint();
+        public virtual IECRelationshipConstraint Source { get; } = new ECRelationshipConstraint();
+        public virtual IECRelationshipConstraint Target { get; } = new ECRelationshipConstraint();
     }
 }

@@ -5,7 +5,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Schema
 {
-    public class ECRelationshipConstraint : IECRelationshipConstraint
+    public partial class ECRelationshipConstraint : IECRelationshipConstraint
     {
         private readonly List<IECClass> classes = new List<IECClass>();
         private readonly List<IECInstance> attributes = new List<IECInstance>();

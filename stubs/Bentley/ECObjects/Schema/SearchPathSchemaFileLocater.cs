@@ -6,7 +6,7 @@ using System.IO;
 
 namespace Bentley.ECObjects.Schema
 {
-    public class SearchPathSchemaFileLocater : IECSchemaLocater
+    public partial class SearchPathSchemaFileLocater : IECSchemaLocater
     {
         private readonly List<string> folders = new List<string>();
 

@@ -14,11 +14,5 @@ namespace Bentley.EC.Persistence.Query
         public IECClass[] SearchClasses { get; }
 
         public SelectCriteria SelectClause { get; } = new SelectCriteria();
-
-        /// <summary>What a query selects of the instances it finds.</summary>
-        public class SelectCriteria
-        {
-            public bool SelectAllProperties { get; set; }
-        }
     }
 }

@@ -1,0 +1,9 @@
+// Stand-in for the host's select clause of an EC query (Bentley.EC.Persistence.Query.SelectCriteria): what a query
+// selects of the instances it finds (019's presentation instances keep one too).
+namespace Bentley.EC.Persistence.Query
+{
+    public class SelectCriteria
+    {
+        public bool SelectAllProperties { get; set; }
+    }
+}

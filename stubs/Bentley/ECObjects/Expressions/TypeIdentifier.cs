@@ -1,0 +1,16 @@
+// Stand-in for the host's identifier of the type declaring expression methods (Bentley.ECObjects.Expressions.TypeIdentifier),
+// for 019's symbol providers.
+using System;
+
+namespace Bentley.ECObjects.Expressions
+{
+    public class TypeIdentifier
+    {
+        public TypeIdentifier(Type type)
+        {
+            Type = type;
+        }
+
+        public Type Type { get; }
+    }
+}
