@@ -1,8 +1,7 @@
 // Stand-in for members of the host's COM interfaces that 099_BraviLia's sign placement calls and the stand-in's
 // interfaces lack: _Element's ID64/AsTextElement/IsChainableElement (the enumerators hand out _Element), Element's
 // Clone (a copy not in a model, with a made cell's components), Transform (its points, master units), chain tests and
-// casts; a text node's Transform and graphic group; a cell's user attribute data (kept on the element under its
-// attribute id); a shape's RotateAboutZ and its crossings with another element in XY; the point of an element's path
+// casts; a text node's Transform (by reference or value) and graphic group; a shape's RotateAboutZ and its crossings with another element in XY; the point of an element's path
 // nearest a point (ProjectPointOnPerpendicular2); a level's element colour (the stand-in's levels keep none: 0);
 // a model's PropagateAnnotationScale (the stand-in's elements keep no annotation scale: nothing changes); a view's
 // ZoomAboutPoint; an attachment's reference-to-master transform (the move from its reference origin to its master
@@ -60,27 +59,8 @@ namespace Bentley.Interop.MicroStationDGN
         extension(TextNodeElement node)
         {
             public void Transform(ref Transform3d Transform3d) { Map((ElementObject)node, Transform3d); }
+            public void Transform<T>(T Transform3d) where T : struct { Map((ElementObject)node, (Transform3d)(object)Transform3d); }
             public int GraphicGroup { get { return ((Element)node).GraphicGroup; } set { ((Element)node).GraphicGroup = value; } }
-        }
-
-        extension(CellElement cell)
-        {
-            public void AddUserAttributeData(int AttributeID, DataBlock Data)
-            {
-                ElementData data = ((ElementObject)cell).Data;
-                string key = "userattr:" + AttributeID, stored;
-                string block = Convert.ToBase64String(Data.Written());
-                data.Values[key] = data.Values.TryGetValue(key, out stored) && stored.Length > 0 ? stored + ";" + block : block;
-            }
-
-            /// <summary>The element's data blocks of the attribute id, in the order added (null when it has none).</summary>
-            public DataBlock[] GetUserAttributeData(int AttributeID)
-            {
-                string stored;
-                if (!((ElementObject)cell).Data.Values.TryGetValue("userattr:" + AttributeID, out stored) || stored.Length == 0)
-                    return null;
-                return stored.Split(';').Select(b => new DataBlock(Convert.FromBase64String(b))).ToArray();
-            }
         }
 
         extension(ShapeElement shape)
