@@ -10,7 +10,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Bentley.RalmeNo.LinearGeometry;
-using SP = Bentley.RalmeNo.Model.StaticProperty;
 
 
 namespace Bentley.RalmeNo.GeometryModel

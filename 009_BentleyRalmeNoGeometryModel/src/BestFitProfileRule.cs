@@ -7,6 +7,7 @@ using Bentley.RalmeNo.Formatting.DialogFormatting;
 using Bentley.GeometryNET;
 using static Bentley.RalmeNo.LinearGeometry.LinearUtilities;
 using ProfileElement = Bentley.RalmeNo.LinearGeometry.ProfileElement;
+using Point = Bentley.RalmeNo.LinearGeometry.Regression.Point;
 using SingleElementVerticalFlags = Bentley.RalmeNo.LinearGeometry.Regression.SingleElementVerticalFlags;
 using VerticalFlags = Bentley.RalmeNo.LinearGeometry.Regression.VerticalFlags;
 

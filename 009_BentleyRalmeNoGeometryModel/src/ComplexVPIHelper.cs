@@ -9,7 +9,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
 using VerticalCurveTypeSelection = Bentley.RalmeNo.GeometryModel.ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection;
-using CrestSagSelection = Bentley.RalmeNo.Model.ProfileCurveBetweenElementsRule.CrestSagSelection;
+using CrestSagSelection = Bentley.RalmeNo.GeometryModel.ProfileCurveBetweenElementsRule.CrestSagSelection;
     
 /// <summary>
 /// Helper class for handling complex of VPIs

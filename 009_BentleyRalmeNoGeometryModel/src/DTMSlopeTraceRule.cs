@@ -8,7 +8,7 @@ using Bentley.GeometryNET;
 using Bentley.Civil;
 using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.TerrainModel.ContentManagement;
-using Component = Bentley.RalmeNo.Objects.RuleManagement.Component;
+using Component = Bentley.RalmeNo.Model.Component;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Geometry;
 using System.Windows.Forms;

@@ -1,4 +1,5 @@
 using Bentley.RalmeNo.Objects;
+using Bentley.RalmeNo.Model;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

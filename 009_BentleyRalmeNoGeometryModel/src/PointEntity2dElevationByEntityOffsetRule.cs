@@ -4,7 +4,6 @@ using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using static Bentley.RalmeNo.LinearGeometry.LinearUtilities;
-using Point = Bentley.RalmeNo.LinearGeometry.Regression.Point;
 using System.Linq;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.LinearGeometry;

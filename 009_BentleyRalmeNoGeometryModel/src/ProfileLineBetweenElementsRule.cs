@@ -6,6 +6,7 @@ using System.Linq;
 using Bentley.RalmeNo.CadSystem.Interfaces;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.RalmeNo.TMGraphicalFiltersModel;
+using Bentley.RalmeNo.Objects;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -6,6 +6,7 @@ using Bentley.RalmeNo.FormattingModel;
 using Bentley.ECSystem;
 using Bentley.Logging;
 using Bentley.GeometryNET;
+using Bentley.RalmeNo.Objects;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -12,6 +12,8 @@ using System.Collections.Generic;
 using GS = Bentley.GeometryNET;
 
 using Bentley.Logging;
+using Bentley.RalmeNo.Model;
+using Bentley.RalmeNo.Objects;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.RuleManagement;
+using Bentley.RalmeNo.Model;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

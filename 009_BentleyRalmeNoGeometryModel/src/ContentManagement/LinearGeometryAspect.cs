@@ -33,7 +33,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
         #region IGeometryAspect Implementation
 
         /// <inheritdoc/>
-        public override void CopyFrom (ContentManagementModel targetModel, GeometryAspect geometryAspect)
+        public override void CopyFrom (ContentManagementModel.ContentManagementModel targetModel, GeometryAspect geometryAspect)
         {
             // The base copy runs first, so the shared template paths are in place before the
             // linear-only templates are added on top of them.

@@ -6,6 +6,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Metadata;
 using Bentley.ECObjects.Schema;
+using Bentley.RalmeNo.Model;
 
 namespace Bentley.RalmeNo.GeometryModel.EC
     {

@@ -1,6 +1,7 @@
 using Bentley.RalmeNo.Objects;
 using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;
+using Bentley.ECObjects.Instance;
 
 namespace Bentley.RalmeNo.GeometryModel.EC
 {

@@ -1,7 +1,6 @@
 using Bentley.RalmeNo.Model;
 using Bentley.ECObjects.Schema;
 
-using static Bentley.RalmeNo.GeometryModel.EC.Schema;
 using static Bentley.RalmeNo.Model.CivilSchemaBuilder;
 using Bentley.RalmeNo.Common;
 

@@ -8,6 +8,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.DomainModel.Utilities.RailToolsCalculator;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
+using Bentley.RalmeNo.Model;
 
 namespace Bentley.RalmeNo.GeometryModel.Rail
     {

@@ -286,10 +286,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             // null.
             Rule.RuleFile = superFileName;
             SuperelevationCalculator sep = new SuperelevationCalculator(Rule);
-            Rule.ESelection=(Bentley.RalmeNo.GeometryModel.SuperElevation.SuperElevationType)(sep.CreationByCorridorSettings.ESelection);
-            Rule.LSelection = (Bentley.RalmeNo.GeometryModel.SuperElevation.ReturnType)(sep.CreationByCorridorSettings.LSelection);
+            Rule.ESelection = sep.CreationByCorridorSettings.ESelection;
+            Rule.LSelection = sep.CreationByCorridorSettings.LSelection;
             Rule.DesignSpeed = sep.CreationByCorridorSettings.DesignSpeed;
-            Rule.PivotMethod = (Bentley.RalmeNo.GeometryModel.SuperElevation.PivotMethodType)(sep.CreationByCorridorSettings.PivotMethod);
+            Rule.PivotMethod = sep.CreationByCorridorSettings.PivotMethod;
             // The engine signals success with a return code of zero.
             return (0 == SuperElevationHelpers.RunEngine(activeObjectSpace, Rule));
         }

@@ -11,7 +11,7 @@ namespace Bentley.RalmeNo.Model
     /// The rule manager evaluates it through IModelRule.Evaluate. A component switches a rule's references to other
     /// entities through SwitchReferences with ReferenceReplacers.
     /// </summary>
-    public abstract class EnhancedRule : IModelRule, ICheckIntegrityReporter
+    public abstract partial class EnhancedRule : IModelRule, ICheckIntegrityReporter
     {
         /// <summary>Called once for each reference a rule can switch to another entity.</summary>
         public delegate void SwitchReferenceDelegate(ReferenceReplacer replacer);
@@ -83,6 +83,8 @@ namespace Bentley.RalmeNo.Model
                 foreach (Entity entity in m_mandatoryReferences.Values)
                     if (entity != null)
                         yield return entity;
+                foreach (Entity entity in NotMandatoryReferencedEntities)
+                    yield return entity;
                 foreach (Entity entity in InternalReferencedEntities)
                     if (entity != null)
                         yield return entity;

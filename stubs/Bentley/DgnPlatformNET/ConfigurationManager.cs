@@ -31,6 +31,7 @@ namespace Bentley.DgnPlatformNET
         public static StatusInt DefineVariable(string name, string value)
         {
             HostRuntime.Variables[name] = value;
+            ConfigurationVariableMonitor.NotifyDefined(name);
             return StatusInt.Success;
         }
     }

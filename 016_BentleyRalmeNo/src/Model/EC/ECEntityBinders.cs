@@ -193,7 +193,7 @@ namespace Bentley.RalmeNo.Model.EC
     /// Binds the abstract FeaturizedEntity class: its geometry aspect and object settings rules, what it represents
     /// and what represents it, and its annotation processing groups.
     /// </summary>
-    public class ECFeaturizedEntityBinder
+    public partial class ECFeaturizedEntityBinder
     {
         private const string CLASS_FeaturizedEntity = "FeaturizedEntity";
         private const string REL_IsRepresentationOf = "FeaturizedEntity__FeaturizedEntity_IsRepresentationOf";

@@ -10,6 +10,7 @@ namespace Bentley.Host.Keyins
             if (words.Count == 0) { HostRuntime.Print("define: variable name expected"); return; }
             HostRuntime.Variables[words[0]] = words.Count > 1 ? words[1] : string.Empty;
             HostRuntime.Print(words[0] + " = " + HostRuntime.Variables[words[0]]);
+            Bentley.DgnPlatformNET.ConfigurationVariableMonitor.NotifyDefined(words[0]);
         }
     }
 }
