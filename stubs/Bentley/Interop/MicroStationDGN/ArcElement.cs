@@ -2,7 +2,7 @@
 // in master units; internal, as the COM Element it extends. Bentley.Host.Com.ArcElementObject implements it.
 namespace Bentley.Interop.MicroStationDGN
 {
-    internal interface ArcElement : Element
+    internal interface ArcElement : Element, ChainableElement
     {
         Point3d CenterPoint { get; }
         Point3d StartPoint { get; }
