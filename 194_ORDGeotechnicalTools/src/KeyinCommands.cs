@@ -21,6 +21,7 @@ using Bentley.RalmeNo.Objects;
 using PELTELIN.CADD.Bentley.Connect;
 using Bentley.RalmeNo.SDK;
 using Bentley.RalmeNo.SDK.Edit;
+using KeyStationPoint = Bentley.RalmeNo.GeometryModel.KeyStationPoint;
 
 
 namespace ORDGeotechnicalTools
@@ -76,8 +77,8 @@ namespace ORDGeotechnicalTools
 
             // Two key-station points are built, but they are not added to the list kl.
             var kl = alignment.AddKeyStationList("MyEventPoints");
-            var kp1 = new KeyStationPoint(100.0, 10.0, "Point1");
-            var kp2 = new KeyStationPoint(200.0, -10.0, "Point2");
+            var kp1 = new KeyStationPoint(100.0, 10.0, "Point1", KeyStationPoint.KeyStationMethod.StationOffset);
+            var kp2 = new KeyStationPoint(200.0, -10.0, "Point2", KeyStationPoint.KeyStationMethod.StationOffset);
 
 
             var xx = alignment.KeyStationSetList;
