@@ -372,7 +372,7 @@ namespace BraviLia
                 {
                     if (eEnum.Current.IsChainableElement())
                     {
-                        Bentley.Interop.MicroStationDGN.Element el1 = eEnum.Current;
+                        Bentley.Interop.MicroStationDGN.Element el1 = (Bentley.Interop.MicroStationDGN.Element)eEnum.Current;
                         tempalignmentelements.Add(el1.AsChainableElement());
                     }
                 }

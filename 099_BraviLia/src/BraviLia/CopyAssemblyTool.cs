@@ -9,6 +9,7 @@ using Dralelin;
 using Dralelin.Properties;
 using Settings = Dralelin.Properties.Settings;
 using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
+using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
 
 namespace BraviLia
 {
@@ -532,7 +533,7 @@ namespace BraviLia
                 SignsApp.microstation.ActiveModelReference.AddElement(textNode);
                 // The item type is attached after AddElement because the element needs an ID in
                 // the model first; Rewrite then saves the graphic group.
-                SignsItemTypeLibrary.AttachLabelItemType(textNode, this.SourceItemId.ToString(), Settings.Default.userLabelPostPayItem.ToString(), "POSTCOUNT");
+                SignsItemTypeLibrary.AttachLabelItemType((MicroStationDGN.Element)textNode, this.SourceItemId.ToString(), Settings.Default.userLabelPostPayItem.ToString(), "POSTCOUNT");
                 textNode.GraphicGroup = GraphicGroup;
                 textNode.Rewrite();
             }

@@ -4,6 +4,7 @@ namespace BraviLia
     using Bentley.DgnPlatformNET;
     using Bentley.DgnPlatformNET.Elements;
     using Bentley.GeometryNET;
+    using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
 
     // Only pieces of code that are not events (such as dynamics/accepts) or actual use
     // the class as instances but stores all the necessary data with the tool instance.

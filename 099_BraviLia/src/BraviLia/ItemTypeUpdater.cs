@@ -2,6 +2,7 @@ using System;
 using Bentley.DgnPlatformNET;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.DgnPlatformNET.DgnEC;
+using Bentley.ECObjects.Instance;
 using Common;
 
 namespace BraviLia

@@ -16,6 +16,7 @@ using SignsCommon;
 using CustomItemHost = Bentley.DgnPlatformNET.DgnEC.CustomItemHost;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.GeometryModel.SDK;
+using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
 
 namespace BraviLia
 {
@@ -959,7 +960,7 @@ namespace BraviLia
                             if (cellElement != null)
                             {
                                 long elementId = (long)element.ElementId;
-                                MicroStationDGN.Element oCell = SignsApp.microstation.ActiveModelReference.GetElementByID(ref elementId);
+                                MicroStationDGN.Element oCell = (MicroStationDGN.Element)SignsApp.microstation.ActiveModelReference.GetElementByID(ref elementId);
 
                                 if (oCell.IsCellElement())
                                 {
@@ -1023,7 +1024,7 @@ namespace BraviLia
 
             while (enumerator.MoveNext())
             {
-                HighlightElement(FindElement(enumerator.Current));
+                HighlightElement(FindElement((MicroStationDGN.Element)enumerator.Current));
             }
         }
 
@@ -1082,7 +1083,7 @@ namespace BraviLia
             string stationString = string.Empty;
             while (enumerator.MoveNext())
             {
-                Element element = FindElement(enumerator.Current);
+                Element element = FindElement((MicroStationDGN.Element)enumerator.Current);
                 AssemblyItemType assemblyItemType = new AssemblyItemType(element);
                 PostItemType postItemType = new PostItemType(element);
                 LabelItemType labelItemType = new LabelItemType(element);

@@ -627,7 +627,7 @@ namespace BraviLia
 			sub.Reset();
 			while (sub.MoveNext())
 			{
-				var el = sub.Current;
+				var el = (Bentley.Interop.MicroStationDGN.Element)sub.Current;
 				if (el.IsCellElement())
 				{
 					// Only nested cells of the assembly are treated as panels; other sub-elements

@@ -8,6 +8,7 @@ using Bentley.ECObjects.Instance;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.MstnPlatformNET;
 using Element = Bentley.DgnPlatformNET.Elements.Element;
+using Bentley.ECObjects.Schema;
 
 namespace BraviLia
 {

@@ -39,6 +39,13 @@ namespace BraviLia
             set => SetPropertyValue("PanelRotation", value.ToString(System.Globalization.CultureInfo.InvariantCulture));
         }
 
+        /// <summary>Applies the panel item type to the element (PlacementGuide tags each panel of a placed assembly so).</summary>
+        public void Attach(string assemblyName)
+        {
+            AttachItem();
+            AssemblyName = assemblyName;
+        }
+
         /// <summary>Whether a label of the active model labels this panel.</summary>
         public bool HasLabel() => LabelItemType.Query().Exists(l => l.IsPanelLabel && l.Id == ElementId.ToString());
     }

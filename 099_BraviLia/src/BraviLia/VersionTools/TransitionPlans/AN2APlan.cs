@@ -5,6 +5,7 @@
 using System;
 using Bentley.DgnPlatformNET;
 using Common;
+using Bentley.Interop.MicroStationDGN;
 
 namespace BraviLia.VersionTools.TransitionPlans
 {
