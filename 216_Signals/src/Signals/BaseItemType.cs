@@ -123,7 +123,7 @@ namespace Signals
 
             var id = new ElementId(ref ID64);
 
-            element = ElementUtility.FindElementById(id);
+            element = ElementUtility.FindElementById((long)id);
 
             AppliedItem = GetAppliedItem();
 

@@ -20,7 +20,7 @@ namespace Signals
             enumerator.Reset();
             while(enumerator.MoveNext())
             {
-                Element element = enumerator.Current;
+                Element element = (Element)enumerator.Current;
                 if (element.IsLineElement())
                     points.Add(element.AsLineElement().StartPoint);
                 else if (element.IsArcElement())
@@ -62,7 +62,7 @@ namespace Signals
             enumerator.Reset();
             while(enumerator.MoveNext())
             {
-                Element element = enumerator.Current;
+                Element element = (Element)enumerator.Current;
                 if(element.IsComplexShapeElement())
                 {
                     if (element.AsComplexShapeElement().IsClosedElement() && element.AsComplexShapeElement().IsHole)
@@ -85,7 +85,7 @@ namespace Signals
             enumerator.Reset();
             while (enumerator.MoveNext())
             {
-                Element element = enumerator.Current;
+                Element element = (Element)enumerator.Current;
 
                 if (element.IsComplexShapeElement())
                 {
@@ -110,7 +110,7 @@ namespace Signals
             enumerator.Reset();
             while(enumerator.MoveNext())
             {
-                Element element = enumerator.Current;
+                Element element = (Element)enumerator.Current;
                 if(element.IsCellElement())
                 {
                     if (IsGroupedHoleElement(element.AsCellElement()))
@@ -126,7 +126,7 @@ namespace Signals
             enumerator.Reset();
             while(enumerator.MoveNext())
             {
-                Element element = enumerator.Current;
+                Element element = (Element)enumerator.Current;
                 if(element.IsTextElement())
                 {
                     if (element.AsTextElement().DataEntryRegionsCount > 0)
@@ -196,7 +196,7 @@ namespace Signals
                 // then written back with ReplaceCurrentElement.
                 while(cellElement.MoveToNextElement(true, ref index))
                 {
-                    Element element = cellElement.CopyCurrentElement();
+                    Element element = (Element)cellElement.CopyCurrentElement();
                     if(element.IsTextElement())
                     {
                         if(element.AsTextElement().DataEntryRegionsCount == 0)
