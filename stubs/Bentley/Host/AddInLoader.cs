@@ -142,11 +142,23 @@ namespace Bentley.Host
             }
         }
 
-        /// <summary>The assembly's types; those that fail to load (an add-in naming WPF, which Mono lacks) are skipped.</summary>
+        /// <summary>The assembly's types; those that fail to load (an add-in naming WPF, which Mono lacks), or to be
+        /// looked at (a form holding a WPF host as a field, 216's), are skipped.</summary>
         private static Type[] LoadableTypes(Assembly assembly)
         {
-            try { return assembly.GetTypes(); }
-            catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); }
+            Type[] types;
+            try { types = assembly.GetTypes(); }
+            catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }
+            return types.Where(t =>
+            {
+                try
+                {
+                    t.GetCustomAttributes(false);
+                    typeof(IHostedAddIn).IsAssignableFrom(t);
+                    return true;
+                }
+                catch (TypeLoadException) { return false; }
+            }).ToArray();
         }
     }
 }
