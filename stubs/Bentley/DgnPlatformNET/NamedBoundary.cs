@@ -4,7 +4,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET
 {
-    public class NamedBoundary
+    public partial class NamedBoundary
     {
         internal const string NameValue = "NamedBoundary";
         private readonly ElementData data;

@@ -7,6 +7,22 @@ using System.Runtime.InteropServices;
 
 namespace Bentley.DgnPlatformNET
 {
+    public partial class SolidKernelEntity
+    {
+        public static unsafe void* GetNativeISolidKernelEntityP(SolidKernelEntity managed, bool allowNull)
+        {
+            return NativeWrapperHandles.Of(managed, allowNull);
+        }
+    }
+
+    public partial class NamedBoundary
+    {
+        public static unsafe void* GetNativeNamedBoundaryP(NamedBoundary managed, bool allowNull)
+        {
+            return NativeWrapperHandles.Of(managed, allowNull);
+        }
+    }
+
     /// <summary>A group of named boundaries.</summary>
     public class NamedBoundaryGroup
     {
