@@ -1,6 +1,6 @@
 // Stand-in for the host's COM shape vertex accessors get_Vertex/set_Vertex (Bentley.Interop.MicroStationDGN.ShapeElement),
 // for 194_ORDGeotechnicalTools: the shape's vertex of that number (1 for the first) in master units of its model; a
-// vertex set is written into the element at once.
+// vertex set is written into the element at once (the first with the closing vertex, so a closed shape stays closed).
 using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
@@ -19,7 +19,11 @@ namespace Bentley.Interop.MicroStationDGN
         {
             ElementData data = ((Bentley.Host.Com.ElementObject)shape).Data;
             double uor = Uor(data);
-            data.Points[Index - 1] = new Bentley.GeometryNET.DPoint3d(Vertex.X * uor, Vertex.Y * uor, Vertex.Z * uor);
+            Bentley.GeometryNET.DPoint3d point = new Bentley.GeometryNET.DPoint3d(Vertex.X * uor, Vertex.Y * uor, Vertex.Z * uor);
+            int last = data.Points.Count - 1;
+            if (Index == 1 && last > 0 && data.Points[last].Distance(data.Points[0]) == 0)
+                data.Points[last] = point;
+            data.Points[Index - 1] = point;
         }
 
         private static double Uor(ElementData data)
