@@ -1,7 +1,7 @@
 // Stand-in for the host's snap settings (Bentley.DgnPlatformNET.AccuSnap): the stand-in has no cursor, so the flag is kept only.
 namespace Bentley.DgnPlatformNET
 {
-    public static class AccuSnap
+    public static partial class AccuSnap
     {
         public static bool SnapEnabled { get; set; }
 

@@ -2,7 +2,7 @@
 // file, kept in the file's properties as "DimensionStyle:<name>" (made with the host key-in "dimstyle create").
 namespace Bentley.DgnPlatformNET
 {
-    public class DimensionStyle
+    public partial class DimensionStyle
     {
         internal DimensionStyle(string name)
         {

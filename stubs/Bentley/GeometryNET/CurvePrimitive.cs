@@ -5,7 +5,7 @@ using System.Linq;
 
 namespace Bentley.GeometryNET
 {
-    public class CurvePrimitive
+    public partial class CurvePrimitive
     {
         private readonly List<DPoint3d> points;
         private readonly DEllipse3d? arc;

@@ -4,7 +4,7 @@ using System;
 
 namespace Bentley.GeometryNET
 {
-    public struct DEllipse3d
+    public partial struct DEllipse3d
     {
         public DPoint3d Center;
         public DVector3d Vector0;

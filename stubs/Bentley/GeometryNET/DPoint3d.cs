@@ -3,7 +3,7 @@ using System;
 
 namespace Bentley.GeometryNET
 {
-    public struct DPoint3d
+    public partial struct DPoint3d
     {
         public double X;
         public double Y;

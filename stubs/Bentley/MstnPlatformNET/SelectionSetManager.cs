@@ -3,7 +3,7 @@ using Bentley.Host;
 
 namespace Bentley.MstnPlatformNET
 {
-    public static class SelectionSetManager
+    public static partial class SelectionSetManager
     {
         public static void AddElement(Bentley.DgnPlatformNET.Elements.Element element, Bentley.DgnPlatformNET.DgnModelRef modelRef)
         {

@@ -7,7 +7,7 @@ using Bentley.Host;
 
 namespace Bentley.DgnPlatformNET.Elements
 {
-    public class NoteCellHeaderElement : DisplayableElement
+    public partial class NoteCellHeaderElement : DisplayableElement
     {
         protected internal NoteCellHeaderElement(ElementData data) : base(data) { }
 
@@ -30,6 +30,7 @@ namespace Bentley.DgnPlatformNET.Elements
             line.Values["leader"] = "1";
             leader = FromData(line);
             leader.TargetModel = model.Data;
+            Leader = leader;
         }
     }
 }

@@ -4,7 +4,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Bentley.Host.Com
 {
-    internal sealed class TextStylesObject : TextStyles
+    internal sealed partial class TextStylesObject : TextStyles
     {
         private readonly DesignData design;
 

@@ -1,8 +1,9 @@
 // Stand-in for the host's COM application (Bentley.Interop.MicroStationDGN.Application), the vector members
 // 197_PavementMarkingTool's striping calls: a unit vector, point equality, cross products, the signed angle between
-// vectors in plan, a rotation in plan, an arc from its start, centre and end, and the by-value twins of by-reference
+// vectors in plan, a rotation in plan, an arc from its start, centre and end, and the by-value twins (a complex string's too) of by-reference
 // arguments (COM lets either be passed; generic, so each call finds one form and VB callers keep theirs).
 using System;
+using System.Linq;
 using Bentley.Host;
 
 namespace Bentley.Interop.MicroStationDGN
@@ -89,6 +90,25 @@ namespace Bentley.Interop.MicroStationDGN
         {
             Point3d start = (Point3d)(object)StartPoint, center = (Point3d)(object)CenterPoint, end = (Point3d)(object)EndPoint;
             return CreateArcElement1(Template, ref start, ref center, ref end);
+        }
+
+        /// <summary>The by-value twin; an arc among the components enters as 16 chords (the stand-in keeps a complex
+        /// string as its corners).</summary>
+        internal ComplexStringElement CreateComplexStringElement1<T>(T[] Elements) where T : ChainableElement
+        {
+            ChainableElement[] components = Elements.Select(e => e is ArcElement arc ? (ChainableElement)Chords(arc) : e).ToArray();
+            return CreateComplexStringElement1(ref components);
+        }
+
+        private LineElement Chords(ArcElement arc)
+        {
+            Point3d c = arc.CenterPoint;
+            return CreateLineElement1(null, Enumerable.Range(0, 17).Select(i => new Point3d
+            {
+                X = c.X + arc.PrimaryRadius * Math.Cos(arc.StartAngle + arc.SweepAngle * i / 16),
+                Y = c.Y + arc.PrimaryRadius * Math.Sin(arc.StartAngle + arc.SweepAngle * i / 16),
+                Z = c.Z,
+            }).ToArray());
         }
 
         internal ArcElement CreateArcElement3<T>(_Element Template, T StartPoint, T PointOnCurve, T EndPoint) where T : struct

@@ -17,30 +17,35 @@ namespace Bentley.Interop.MicroStationDGN
         {
             /// <summary>The point that far along the line (its ends beyond it).</summary>
             public Point3d PointAtDistance(double Distance) { return PolylineAt(line.GetVertices(), Distance); }
-            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, Matrix3d View) { return Foot(line.GetVertices(), Point); }
-            public Point3d ProjectPointOnPerpendicular(Point3d Point, Matrix3d View) { return Foot(line.GetVertices(), Point); }
-            public Point3d ProjectPointOnPerpendicular2(ref Point3d Point, Matrix3d View) { return Foot(line.GetVertices(), Point); }
-            public Point3d[] GetIntersectionPoints(Element Element, Matrix3d View) { return Intersections(line.GetVertices(), Polyline(Element)); }
-            public void RotateAboutZ(ref Point3d Pivot, double Radians) { ((ElementObject)line).RotateAboutZ(ref Pivot, Radians); }
+            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, ref Matrix3d View) { return Foot(line.GetVertices(), Point); }
+            public Point3d ProjectPointOnPerpendicular<TMatrix>(ref Point3d Point, TMatrix View) where TMatrix : struct { return Foot(line.GetVertices(), Point); }
+            public Point3d ProjectPointOnPerpendicular<TPoint, TMatrix>(TPoint Point, TMatrix View) where TPoint : struct where TMatrix : struct { return Foot(line.GetVertices(), (Point3d)(object)Point); }
+            public Point3d[] GetIntersectionPoints(Element Element, ref Matrix3d View) { return Intersections(line.GetVertices(), Polyline(Element)); }
+            public Point3d[] GetIntersectionPoints<TMatrix>(Element Element, TMatrix View) where TMatrix : struct { return Intersections(line.GetVertices(), Polyline(Element)); }
+            public Point3d ProjectPointOnPerpendicular2<TMatrix>(ref Point3d Point, TMatrix View) where TMatrix : struct { return Foot(line.GetVertices(), Point); }
         }
 
         extension(ArcElement arc)
         {
             public Point3d PointAtDistance(double Distance) { return ArcAt(arc, arc.StartAngle + Math.Sign(arc.SweepAngle) * Distance / arc.PrimaryRadius); }
             /// <summary>The point on the arc's circle nearest the point.</summary>
-            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, Matrix3d View) { return CircleFoot(arc, Point); }
-            public Point3d ProjectPointOnPerpendicular(Point3d Point, Matrix3d View) { return CircleFoot(arc, Point); }
-            public Point3d ProjectPointOnPerpendicular2(ref Point3d Point, Matrix3d View) { return CircleFoot(arc, Point); }
-            public Point3d[] GetIntersectionPoints(Element Element, Matrix3d View) { return Intersections(Stroke(arc), Polyline(Element)); }
+            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, ref Matrix3d View) { return CircleFoot(arc, Point); }
+            public Point3d ProjectPointOnPerpendicular<TMatrix>(ref Point3d Point, TMatrix View) where TMatrix : struct { return CircleFoot(arc, Point); }
+            public Point3d ProjectPointOnPerpendicular<TPoint, TMatrix>(TPoint Point, TMatrix View) where TPoint : struct where TMatrix : struct { return CircleFoot(arc, (Point3d)(object)Point); }
+            public Point3d[] GetIntersectionPoints(Element Element, ref Matrix3d View) { return Intersections(Stroke(arc), Polyline(Element)); }
+            public Point3d[] GetIntersectionPoints<TMatrix>(Element Element, TMatrix View) where TMatrix : struct { return Intersections(Stroke(arc), Polyline(Element)); }
+            public Point3d ProjectPointOnPerpendicular2<TMatrix>(ref Point3d Point, TMatrix View) where TMatrix : struct { return CircleFoot(arc, Point); }
             /// <summary>The arc as a chainable element (it is one).</summary>
             public ArcElement AsChainableElement() { return arc; }
         }
 
         extension(ComplexStringElement chain)
         {
-            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, Matrix3d View) { return Foot(chain.GetVertices(), Point); }
-            public Point3d ProjectPointOnPerpendicular(Point3d Point, Matrix3d View) { return Foot(chain.GetVertices(), Point); }
-            public Point3d[] GetIntersectionPoints(Element Element, Matrix3d View) { return Intersections(chain.GetVertices(), Polyline(Element)); }
+            public Point3d ProjectPointOnPerpendicular(ref Point3d Point, ref Matrix3d View) { return Foot(chain.GetVertices(), Point); }
+            public Point3d ProjectPointOnPerpendicular<TMatrix>(ref Point3d Point, TMatrix View) where TMatrix : struct { return Foot(chain.GetVertices(), Point); }
+            public Point3d ProjectPointOnPerpendicular<TPoint, TMatrix>(TPoint Point, TMatrix View) where TPoint : struct where TMatrix : struct { return Foot(chain.GetVertices(), (Point3d)(object)Point); }
+            public Point3d[] GetIntersectionPoints(Element Element, ref Matrix3d View) { return Intersections(chain.GetVertices(), Polyline(Element)); }
+            public Point3d[] GetIntersectionPoints<TMatrix>(Element Element, TMatrix View) where TMatrix : struct { return Intersections(chain.GetVertices(), Polyline(Element)); }
             /// <summary>The components: lines between the chain's corners.</summary>
             public ElementEnumerator GetSubElements()
             {

@@ -16,5 +16,11 @@ namespace Bentley.Interop.MicroStationDGN
 
         /// <summary>Inserts a vertex (master units) before that index (VerticesCount appends).</summary>
         void InsertVertex(int index, ref Point3d vertex);
+
+        /// <summary>The last vertex (197_PavementMarkingTool reads it where the namespace's extensions are not in scope).</summary>
+        Point3d EndPoint { get; }
+
+        /// <summary>Turns the line about the pivot in plan (197_PavementMarkingTool).</summary>
+        void RotateAboutZ(ref Point3d Pivot, double Radians);
     }
 }
