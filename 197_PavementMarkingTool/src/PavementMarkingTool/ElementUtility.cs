@@ -320,7 +320,7 @@ namespace PavementMarkingTool
             ee.Reset();
             while (ee.MoveNext())
             {
-                Element item = ee.Current;
+                Element item = (Element)ee.Current;
                 // Non-graphical parts of the complex string are skipped.
                 if (!item.IsGraphical)
                     continue;

@@ -111,7 +111,7 @@ namespace PavementMarkingTool
                 return;
             }
 
-            var hitPath = DoLocate(ev, shouldAdjust: true, maximumHits: 1);
+            var hitPath = DoLocate(ev, true, 1);
             if (hitPath == null || hitPath.Count == 0)
             {
                 NotificationManager.OutputPrompt("Please make a selection of an arc.");

@@ -35,7 +35,7 @@ namespace PavementMarkingTool
             elementEnumerator.Reset();
             while (elementEnumerator.MoveNext())
             {
-                var el = elementEnumerator.Current;
+                var el = (Element)elementEnumerator.Current;
                 // Must be set before each helper runs, because the helpers read InterceptElement
                 // rather than Element.
                 InterceptElement = el;

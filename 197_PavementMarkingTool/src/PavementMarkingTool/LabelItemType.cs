@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using Bentley.DgnPlatformNET;
+using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.MstnPlatformNET;
 
@@ -19,7 +20,7 @@ namespace PavementMarkingTool
         {
         }
 
-        public LabelItemType(Bentley.Interop.MicroStationDGN.Element element) : base(element)
+        public LabelItemType(Bentley.Interop.MicroStationDGN.Element element) : base(Common.ElementUtility.GetElement(element))
         {
         }
 

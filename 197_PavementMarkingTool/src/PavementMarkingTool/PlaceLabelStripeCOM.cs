@@ -135,7 +135,7 @@ namespace PavementMarkingTool
 
             while (scan1.MoveNext())
             {
-                var element = scan1.Current;
+                var element = (Element)scan1.Current;
 
                 if (element.IsGraphical && element.IsCellElement())
                 {

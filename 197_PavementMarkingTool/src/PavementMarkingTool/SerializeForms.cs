@@ -21,7 +21,7 @@ namespace PavementMarkingTool
     /// Collects the tool's form settings into a PMTSerialize object, writes them to an XML file the
     /// user picks, and reads such a file back into the forms.
     /// </summary>
-    public class SerializeForms //make a serialze and deserialze pmtSeriailize <so user can a file in xml>
+    public partial class SerializeForms //make a serialze and deserialze pmtSeriailize <so user can a file in xml>
     {
         /// <summary>
         /// This one instance is refilled by each saveUIControls call, so values from an earlier
