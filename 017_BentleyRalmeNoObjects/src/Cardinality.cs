@@ -22,6 +22,13 @@ namespace Bentley.RalmeNo.Objects
 		ZeroOrManyGraphicHierarchy = One,
 		ZeroOrManyNative = One,
 		ZeroOrOne = One,
-		ZeroOne = One
+		ZeroOne = One,
+		ZeroN = One,
+		ZeroToOne = One,
+		ZeroToMany = One,
+		OneToOne = One,
+		OneToMany = One,
+		OptionalToOne = One,
+		OptionalToMany = One
 	}
 }

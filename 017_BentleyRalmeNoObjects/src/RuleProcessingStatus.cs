@@ -27,6 +27,9 @@ namespace Bentley.RalmeNo.Objects
 		LoopSequence = 5,
 		// The names the civil model's rules return (016, 009).
 		Successful = Accepted,
-		Error = Rejected
+		Success = Accepted,
+		Error = Rejected,
+		Failure = Rejected,
+		Failed = Rejected
 	}
 }

@@ -65,14 +65,16 @@ namespace Bentley.RalmeNo.Model
 
         protected T GetTargetEntity<T>(uint tag) where T : Entity
         {
-            Entity entity;
-            return m_mandatoryTargets.TryGetValue(tag, out entity) ? entity as T : null;
+            foreach (Entity entity in GetTargetEntities(tag))
+                return entity as T;
+            return null;
         }
 
         protected T GetReferenceEntity<T>(uint tag) where T : Entity
         {
-            Entity entity;
-            return m_mandatoryReferences.TryGetValue(tag, out entity) ? entity as T : null;
+            foreach (Entity entity in GetReferencedEntities(tag, InterestSelection.Existing, true))
+                return entity as T;
+            return null;
         }
 
         /// <summary>The entities the rule reads: its tagged references and those a derived rule keeps itself.</summary>
@@ -84,6 +86,8 @@ namespace Bentley.RalmeNo.Model
                     if (entity != null)
                         yield return entity;
                 foreach (Entity entity in NotMandatoryReferencedEntities)
+                    yield return entity;
+                foreach (Entity entity in TaggedReferencedEntities)
                     yield return entity;
                 foreach (Entity entity in InternalReferencedEntities)
                     if (entity != null)
@@ -112,7 +116,7 @@ namespace Bentley.RalmeNo.Model
         /// <summary>Whether the rule treats the referenced entity as unchanging (no rule does here).</summary>
         public virtual bool IsReferencedEntityConstant(Entity entity)
         {
-            return false;
+            return IsTaggedReferenceConstant(entity);
         }
 
         /// <summary>Whether an entry takes part in the evaluation (every entry does here).</summary>
@@ -138,6 +142,7 @@ namespace Bentley.RalmeNo.Model
             foreach (uint tag in new List<uint>(m_mandatoryReferences.Keys))
                 if (ReferenceEquals(m_mandatoryReferences[tag], referencedEntity))
                     m_mandatoryReferences.Remove(tag);
+            m_taggedReferences.RemoveAll(reference => ReferenceEquals(reference.Entity, referencedEntity));
         }
 
         /// <summary>The entities the rule computes.</summary>
@@ -148,6 +153,8 @@ namespace Bentley.RalmeNo.Model
                 foreach (Entity entity in m_mandatoryTargets.Values)
                     if (entity != null)
                         yield return entity;
+                foreach (Entity entity in TaggedTargetEntities)
+                    yield return entity;
             }
         }
 
@@ -170,6 +177,7 @@ namespace Bentley.RalmeNo.Model
             foreach (uint tag in new List<uint>(m_mandatoryReferences.Keys))
                 if (ReferenceEquals(m_mandatoryReferences[tag], referencedEntity))
                     m_mandatoryReferences[tag] = newReferenceEntity;
+            ReplaceTaggedEntity(referencedEntity, newReferenceEntity);
         }
 
         #endregion

@@ -1,8 +1,8 @@
 using System.Collections.Generic;
-using Bentley.RalmeNo.Model;
+using Bentley.RalmeNo.ContentManagementModel;
 using Bentley.RalmeNo.ResourceManager;
 
-namespace Bentley.RalmeNo.ContentManagementModel
+namespace Bentley.RalmeNo.Model
 {
     /// <summary>
     /// The feature factory the entity factories use when the caller names none: a new feature gets the factory's object
