@@ -1,5 +1,6 @@
 using Bentley.RalmeNo.GeometryModel;
 using Bentley.RalmeNo.GeometryModel.SDK;
+using KeyStationPoint = Bentley.RalmeNo.GeometryModel.KeyStationPoint;
 
 namespace ORDGeotechnicalTools
 {
