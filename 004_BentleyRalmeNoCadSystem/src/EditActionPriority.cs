@@ -19,6 +19,7 @@ namespace Bentley.RalmeNo.CadSystem
         Delete = 100,
         UserProperties = 50,
         Properties = 0,
+        Default = ElementSpecific,
 
         Lowest = -1000
         }

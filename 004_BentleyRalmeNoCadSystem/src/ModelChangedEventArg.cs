@@ -97,6 +97,7 @@ namespace Bentley.RalmeNo.CadSystem
             /// UndoProperties
             /// </summary>
             UndoProperties,
+            ModelAdded = Create,
             }
 
         /// <summary>

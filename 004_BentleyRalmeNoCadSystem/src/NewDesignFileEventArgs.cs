@@ -23,7 +23,8 @@ namespace Bentley.RalmeNo.CadSystem
             /// BeforeDesignFileClose is 0, so an unset When reads as the close phase.
             /// </summary>
             BeforeDesignFileClose,
-            AfterDesignFileOpen
+            AfterDesignFileOpen,
+            AnticipateChange = BeforeDesignFileClose
             }
 
         /// <summary>

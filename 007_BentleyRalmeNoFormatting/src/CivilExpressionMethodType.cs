@@ -68,6 +68,9 @@ namespace Bentley.RalmeNo.Formatting
         StationAtIntersectionPoint,
 
         /// <summary>Length of some mesh.</summary>
-        MeshLength
+        MeshLength,
+
+        /// <summary>The element at the index along an alignment (019's curve information).</summary>
+        Alignment_StationAtIndex
         }
     }

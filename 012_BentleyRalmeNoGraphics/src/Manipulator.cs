@@ -7,7 +7,12 @@ namespace Bentley.RalmeNo.Graphics
         {
         Unknown = 0,
         Draw = 1,
-        Pick = 2
+        Pick = 2,
+        Update = 3,
+        TestElement = 4,
+        Delete = 5,
+        Prompt = 6,
+        ForSnap = 7
         }
 
     /// <summary>
@@ -36,6 +41,14 @@ namespace Bentley.RalmeNo.Graphics
         Hot = 9,
         Unselected = 10,
         Invalid = 11,
-        Inactive = 12
+        Inactive = 12,
+        /// <summary>
+        /// The names 019's manipulators draw under: a plain control, one that cannot be picked, a locked one, a
+        /// highlighted one.
+        /// </summary>
+        None = Normal,
+        NotPickable = 13,
+        Locked = 14,
+        Hilite = Highlight
         }
     }

@@ -30,6 +30,8 @@ namespace Bentley.RalmeNo.Graphics
         /// <summary>
         /// 127 is kept outside the range of the other justification values.
         /// </summary>
-        NoJustfication = 127
+        NoJustfication = 127,
+        /// <summary>The centre of the text's baseline (019's stacked property texts).</summary>
+        CenterBaseline = 21
         }
     }

@@ -60,6 +60,15 @@ namespace Bentley.RalmeNo.Graphics
         LongSection = 7,
         DynamicCrossSection = 8,
         SuperElevation = 9,
-        LinearAssociatedSpace = 10
+        LinearAssociatedSpace = 10,
+        /// <summary>
+        /// The isometric rotations 019's manipulators are shown in (Isometric is the host's default one).
+        /// </summary>
+        IsoLeft = 11,
+        IsoRight = 12,
+        IsoTopLeft = 13,
+        IsoTopRight = 14,
+        Isometric = IsoLeft,
+        TopView = Top
         }
     }

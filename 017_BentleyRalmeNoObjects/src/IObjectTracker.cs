@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.Objects
 		/// To start dynamic transaction.
 		/// </summary>
 		/// <param name="checkStop">A pointer to a client call back allowing to interrupt processing if nees be.</param>
-		void StartDynamicTransaction(CheckStopProcessingRule checkStop);
+		void StartDynamicTransaction(CheckStopProcessingRule checkStop = null);
 
 		/// <summary>
 		/// To end a dynamic transaction.

@@ -21,6 +21,10 @@ namespace Bentley.RalmeNo.Objects
 		/// Corrupted instance.
 		/// </summary>
 		IsCorrupted = 3,
-		Abnormal = IsCorrupted
+		Abnormal = IsCorrupted,
+		Warning = HasWarning,
+		Corrupt = IsCorrupted,
+		Corrupted = IsCorrupted,
+		Error = IsCorrupted
 	}
 }

@@ -18,5 +18,6 @@ namespace Bentley.RalmeNo.Objects
     /// The object will not be included in the Agenda, but will be invalidated in the set (see Insert/InvalidateEntry() methods) - added as a prethreating process by Ralmeno/RalmeNo.
     /// </summary>
     Invalidate = 2,
+    Include = Insert,
   }
 }

@@ -16,6 +16,9 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// The transaction was interrupted by a circular dependency.
 		/// </summary>
-		InterruptedByCircularDependency = 2
+		InterruptedByCircularDependency = 2,
+		CircularDependency = InterruptedByCircularDependency,
+		Error = 3,
+		NoEdits = 4
 	}
 }

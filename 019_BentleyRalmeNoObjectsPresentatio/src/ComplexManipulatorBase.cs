@@ -526,7 +526,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
 
             // With an identity view rotation, a 3D control counts as near the cursor even when
             // neither of its points is in proximity.
-            if (!control.CursorIsInProximity && control.IsThreeD && vp.ViewRotation == RotMatrixFlags.Identity)
+            if (!control.CursorIsInProximity && control.IsThreeD && vp.ViewRotation == ViewRotationType.Top)
             {
                 control.CursorIsInProximity = true;
             }

@@ -1247,7 +1247,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
 				if (image < 0) // Need to load Image
 				{
 					Size iconSize = new Size(16, 16);
-					Icon icon = ResourceManager.NamedImageManager.Instance.GetIconBySize(imageName, iconSize);
+					Icon icon = Bentley.UI.NamedImageManager.Instance.GetIconBySize(imageName, iconSize);
 					if (icon != null)
 					{
 						treeviewImageList.Images.Add(imageName, icon);
@@ -1821,7 +1821,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
 
                             ModelScanningCriteria scanningCriteria = new ModelScanningCriteria();
                             scanningCriteria.SetScanAllModels();
-                            IObjectSet set = m_objectSpace.GetObjectSet(scanningCriteria, typeFilter);
+                            ObjectSet set = m_objectSpace.GetObjectSet(scanningCriteria, typeFilter);
                             foreach (object mySEEmsElement in set)
 							{
 								ObjectKey key = m_objectSpace.GetObjectKey(mySEEmsElement);

@@ -22,6 +22,8 @@ using Bentley.RalmeNo.UI.Controls;
 
 namespace Bentley.RalmeNo.Objects.Presentation
     {
+    using ECObjects = Bentley.ECObjects.ECObjects;
+
     public partial class ObjectHandlerManager : IHandlerDispatcher, IGraphicBuilder
         { 
 #region Member Variables
@@ -1075,7 +1077,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                         IECInstance replacementInstance = instancesByClass[m_concatenatedClasses[instance.ClassDefinition.Name]];
                         foreach (var propertyValue in instance)
                             {
-                            ECPropertyValue ecPropertyValue = (ECPropertyValue)propertyValue;
+                            IECPropertyValue ecPropertyValue = propertyValue;
                             if (!ecPropertyValue.IsNull && replacementInstance.ClassDefinition.Contains(ecPropertyValue.AccessString) && replacementInstance[ecPropertyValue.AccessString].IsNull)
                                 {
                                 replacementInstance[ecPropertyValue.AccessString].NativeValue = ecPropertyValue.NativeValue;
@@ -2120,12 +2122,12 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     inPlaceAction.DelayDispose = true;
 
                     Size desiredSize = QuickTool.GetImageSizeToUse();
-                    Image desiredImage = NamedImageManager.Instance.GetImageBySize(inPlaceAction.IconName, desiredSize);
+                    Image desiredImage = Bentley.UI.NamedImageManager.Instance.GetImageBySize(inPlaceAction.IconName, desiredSize);
 
                     // A missing icon falls back to the "Warning" image of the same size.
                     if (desiredImage == null)
                         {
-                        desiredImage = NamedImageManager.Instance.GetImageBySize("Warning", desiredSize);
+                        desiredImage = Bentley.UI.NamedImageManager.Instance.GetImageBySize("Warning", desiredSize);
                         }
                     ToolStripItem menuItem;
                     // Actions with children become drop-down buttons with no click handler. Leaf

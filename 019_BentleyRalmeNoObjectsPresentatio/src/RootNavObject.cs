@@ -22,7 +22,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             Initialize(objectSpace, name, null, treeName, null);
         }
 
-        private RepositoryConnection m_connection;
+        private Bentley.ECSystem.Repository.RepositoryConnection m_connection;
 
         private string[] m_appTypes;
 
@@ -122,7 +122,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         /// Binds to the tree lazily. The lookup runs only while no connection is cached, so after
         /// the first match later calls return the cached connection without searching again.
         /// </summary>
-        public RepositoryConnection GetConnection()
+        public Bentley.ECSystem.Repository.RepositoryConnection GetConnection()
         {
             if (null == m_connection && !string.IsNullOrEmpty(TreeId) && null != ObjectHandlerManager.Instance.HandlerProvider.TreeDefinitions)
             {

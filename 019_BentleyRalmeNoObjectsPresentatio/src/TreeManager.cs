@@ -1,4 +1,5 @@
 using Bentley.RalmeNo.ObjectStore;
+using Bentley.ECObjects.Instance;
 
 namespace Bentley.RalmeNo.Objects.Presentation
     {
@@ -121,7 +122,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     // every NavObject related backward to the root, so their trees repopulate.
                     if (!firstTime && NavObject.HasECInstance(root.NavObject))
                         {
-                        foreach (var relatedECInstance in root.NavObject.ECInstance.GetRelationshipInstances().GetRelatedInstances(ObjectHandlerManager.Instance.NavObjectToNavObject, Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward, NavObject.GetNavObjectClass()))
+                        foreach (var relatedECInstance in root.NavObject.ECInstance.GetRelationshipInstances().GetRelatedInstances(ObjectHandlerManager.Instance.NavObjectToNavObject, Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward, NavObject.GetNavObjectClass()))
                             {
                             var lightweightInstance = relatedECInstance as PresentationLightweightInstanceBase;
                             if (null != lightweightInstance)

@@ -261,7 +261,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
          ecImage = null;
          // Images are always looked up at 16 by 16 pixels, whatever size is asked for later.
          System.Drawing.Size size = new System.Drawing.Size (16, 16);
-         System.Drawing.Image image = NamedImageManager.Instance.GetImageBySize (imageName, size);
+         System.Drawing.Image image = Bentley.UI.NamedImageManager.Instance.GetImageBySize (imageName, size);
          if (null != image)
             {
             ecImage = new ECImage ();

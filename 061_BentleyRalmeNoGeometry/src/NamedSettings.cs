@@ -20,6 +20,20 @@ namespace Bentley.RalmeNo
             return ConfigurationManager.GetVariable(name);
         }
 
+        /// <summary>The variable's value with each $(NAME) in it replaced by that variable's expanded value (019).</summary>
+        public static string GetExpandedVariable(string name)
+        {
+            return Expand(ConfigurationManager.GetVariable(name), 0);
+        }
+
+        private static string Expand(string value, int depth)
+        {
+            if (string.IsNullOrEmpty(value) || depth > 32)
+                return value;
+            return System.Text.RegularExpressions.Regex.Replace(value, @"\$\(([^)]+)\)",
+                m => Expand(ConfigurationManager.GetVariable(m.Groups[1].Value), depth + 1));
+        }
+
         /// <summary>The variable's value as a distance; the default when it is not defined or not a number.</summary>
         public static double GetDistanceConfigVariableValue(string name, double defaultValue)
         {

@@ -245,7 +245,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
             if (null != objectAgendaFactory)
             {
                 agenda.Insert(this.ObjectKey);
-                DisplayPath unit = agenda.GetDisplayPath(0);
+                IDisplayPath unit = agenda.GetDisplayPath(0);
 
                 if (unit != null)
                 {

@@ -16,6 +16,7 @@ namespace Bentley.ECObjects
         public static IECType LongType { get; } = new ECPrimitiveType("long");
         public static IECType DateTimeType { get; } = new ECPrimitiveType("dateTime");
         public static IECType PointType { get; } = new ECPrimitiveType("point3d");
+        public static IECType Point2dType { get; } = new ECPrimitiveType("point2d");
         public static IECType BinaryType { get; } = new ECPrimitiveType("binary");
 
         /// <summary>A schema's full name: Name.MM.mm.</summary>
@@ -90,6 +91,17 @@ namespace Bentley.ECObjects
                 }
                 if (throwIfMissing)
                     throw new System.ArgumentException("No converter is registered for extended type " + extendedTypeName);
+                return null;
+            }
+
+            /// <summary>A formatter of the converter registered for the extended type, when that converter is one (019); else null (or an exception, when asked).</summary>
+            public static UI.IECPropertyValueFormatter LocatePropertyValueFormatter(string extendedTypeName, IECProperty property, bool throwIfMissing)
+            {
+                System.Type converterType = LocateTypeConverter(extendedTypeName, throwIfMissing);
+                if (converterType != null && typeof(UI.IECPropertyValueFormatter).IsAssignableFrom(converterType))
+                    return (UI.IECPropertyValueFormatter)System.Activator.CreateInstance(converterType);
+                if (throwIfMissing)
+                    throw new System.ArgumentException("The converter of extended type " + extendedTypeName + " formats no values");
                 return null;
             }
         }

@@ -5,7 +5,7 @@ using System.Drawing;
 
 namespace Bentley.UI
 {
-    public class NamedImageManager
+    public partial class NamedImageManager
     {
         private static readonly NamedImageManager s_instance = new NamedImageManager();
         private readonly Dictionary<string, Image> images = new Dictionary<string, Image>();

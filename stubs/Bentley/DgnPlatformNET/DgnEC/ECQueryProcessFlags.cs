@@ -14,6 +14,9 @@ namespace Bentley.DgnPlatformNET.DgnEC
         IncludeMultiple = 8,
         IncludeUnsupported = 16,
         /// <summary>Every class (194).</summary>
-        SearchAllClasses = 32
+        SearchAllClasses = 32,
+        /// <summary>The element's primary (host) and custom (item) instances (019).</summary>
+        Primary = Standard,
+        Custom = CustomAttributes
     }
 }

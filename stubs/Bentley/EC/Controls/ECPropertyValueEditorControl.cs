@@ -7,7 +7,7 @@ using Bentley.UI.Controls.WinForms;
 
 namespace Bentley.EC.Controls
 {
-    public class ECPropertyValueEditorControl : TypeEditorControl
+    public partial class ECPropertyValueEditorControl : TypeEditorControl
     {
         private IECPropertyValue propertyValue;
 

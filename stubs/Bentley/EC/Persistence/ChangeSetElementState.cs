@@ -1,5 +1,5 @@
 // Stand-in for the host's state of an instance in a change set (Bentley.EC.Persistence.ChangeSetElementState). The parts
-// name the states in several ways; each name is one of the four states.
+// name the states in several ways; each name is one of the five states.
 namespace Bentley.EC.Persistence
 {
     public enum ChangeSetElementState
@@ -17,5 +17,8 @@ namespace Bentley.EC.Persistence
         Deleted = 3,
         Delete = Deleted,
         Removed = Deleted,
+        Added = New,
+        Updated = Modified,
+        Unchanged = 4,
     }
 }

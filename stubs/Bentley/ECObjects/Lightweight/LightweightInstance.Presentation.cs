@@ -1,6 +1,6 @@
 // Stand-in for more of the host's lightweight instance (Bentley.ECObjects.Lightweight.LightweightInstance), for 019's
-// presentation instances: made over a class and the caller's data, its property values enumerated in the class's
-// order, and its relationships (overridable; by default kept in memory beside the instance).
+// presentation instances: made over a class and the caller's data, a named value container whose property values
+// enumerate in the class's order, and its relationships (overridable; by default kept in memory beside the instance).
 using System.Collections;
 using System.Collections.Generic;
 using Bentley.ECObjects.Instance;
@@ -8,7 +8,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Lightweight
 {
-    public abstract partial class LightweightInstance : IEnumerable<IECPropertyValue>
+    public abstract partial class LightweightInstance : IEnumerable<IECPropertyValue>, IECNamedValueContainer
     {
         protected LightweightInstance()
         {

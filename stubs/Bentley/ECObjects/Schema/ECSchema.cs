@@ -3,7 +3,7 @@ using System.Collections.Generic;
 
 namespace Bentley.ECObjects.Schema
 {
-    public class ECSchema : IECSchema
+    public partial class ECSchema : IECSchema
     {
         private readonly List<IECClass> classes = new List<IECClass>();
 

@@ -4,7 +4,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Standards
 {
-    public class DisplayOptions
+    public class DisplayOptions : EncapsulatedECCustomAttribute<Bentley.ECObjects.Schema.IExtensibleMetadata, DisplayOptions>
     {
         public DisplayOptions(bool hidden)
         {
@@ -13,7 +13,7 @@ namespace Bentley.ECObjects.Standards
 
         public bool Hidden { get; }
 
-        public IECInstance CreatePopulatedCustomAttributeInstance()
+        public override IECInstance CreatePopulatedCustomAttributeInstance()
         {
             IECInstance instance = StandardSchemas.Bentley_Standard_CustomAttributes["DisplayOptions"].CreateInstance();
             instance["Hidden"].NativeValue = Hidden;

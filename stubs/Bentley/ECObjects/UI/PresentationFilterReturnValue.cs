@@ -9,5 +9,13 @@ namespace Bentley.ECObjects.UI
         Hide,
         ReadOnly,
         ReadWrite,
+        /// <summary>The filter leaves the property to the next one (019's names follow).</summary>
+        NotHandled,
+        Disabled,
+        None = NotHandled,
+        Allow = Include,
+        False = Exclude,
+        NotDisplayed = Hide,
+        Readonly = ReadOnly,
     }
 }
