@@ -1789,8 +1789,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 get
                     {
                     if (!ActivateRule)
-                        return RuleState.Deactivated;
-                    return RuleState.Active;
+                        return RuleState.Deactivate;
+                    return RuleState.Activate;
                     }
                 }
             }
@@ -1824,8 +1824,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 get
                     {
                     if (!ActivateRule)
-                        return RuleState.Deactivated;
-                    return RuleState.Active;
+                        return RuleState.Deactivate;
+                    return RuleState.Activate;
                     }
                 }
             }

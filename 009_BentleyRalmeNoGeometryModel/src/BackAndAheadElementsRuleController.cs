@@ -487,7 +487,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                     // Validity is read after all persists. If an exception skips this line,
                     // hadError stays false.
-                    hadError = objectSpace.CurrentTransactionState.Status == TransactionStatus.Invalid;
+                    hadError = objectSpace.CurrentTransactionState.Status == TransactionStatus.Error;
                 }
                 finally
                 {

@@ -111,7 +111,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         m_truncateOption.Entry.Value = outputOption;
                         (CurrentRule as ProfileByElementRule).SetTruncateOption(m_truncateOption.Entry);
                         objectSpace.PersistChanges(CurrentRule);
-                        if (objectSpace.CurrentTransactionState.Status == Bentley.RalmeNo.Objects.TransactionStatus.Cancelled)
+                        if (objectSpace.CurrentTransactionState.Status == Bentley.RalmeNo.Objects.TransactionStatus.InterruptedByCheckStop)
                         {
                             cancel = true;
                         }

@@ -198,7 +198,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             m_truncateOption.Entry.Value = trimmedResult;
                             CurrentRule.SetTruncateOption(m_truncateOption.Entry);
                             objectSpace.PersistChanges(CurrentRule);
-                            if (objectSpace.CurrentTransactionState.Status == TransactionStatus.Invalid)
+                            if (objectSpace.CurrentTransactionState.Status == TransactionStatus.Error)
                             {
                                 srcElementCannotBeReModified = true;
                             }

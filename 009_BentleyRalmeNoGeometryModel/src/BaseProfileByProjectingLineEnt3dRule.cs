@@ -59,15 +59,15 @@ namespace Bentley.RalmeNo.GeometryModel
                         LinearPointCollection linearPointCollection = linearElement.StrokeByChord(Helpers.DefaultCurveStroking);
                         if (linearPointCollection == null)
                         {
-                            return EvaluationMode.Static;
+                            return EvaluationMode.NoTransients;
                         }
                         if (linearPointCollection.Count > 100)
                         {
-                            return EvaluationMode.Dynamic;
+                            return EvaluationMode.Always;
                         }
                     }
                 }
-                return EvaluationMode.Static;
+                return EvaluationMode.NoTransients;
             }
         }
 

@@ -468,7 +468,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             objectSpace.PersistChanges(this);
 
-            return new RuleEvaluationReport(RuleProcessingStatus.Complete);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         protected override void CheckIntegrity(ModelIntegrityReport report)

@@ -2303,7 +2303,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get 
                 { 
-                return EvaluationMode.Sequential; 
+                return EvaluationMode.Normal; 
                 }
             }
 
@@ -2354,7 +2354,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get
                 {
-                return RuleState.Independent;
+                return RuleState.Activate;
                 }
             // The state is fixed as independent; assigned values are ignored.
             set { }

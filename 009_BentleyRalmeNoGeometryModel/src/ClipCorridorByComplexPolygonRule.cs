@@ -473,7 +473,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Deferred; }
+            get { return EvaluationMode.Lazy; }
         }
 
         // assumes that the geometric representations of the corridor have already been rebuilt for clipping

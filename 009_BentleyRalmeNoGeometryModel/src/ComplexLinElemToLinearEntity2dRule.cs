@@ -744,7 +744,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // A rule without a target is reported as repaired without further work.
             if (TargetLinearEntity == null)
             {
-                return ReparationStatus.Ok;
+                return ReparationStatus.Success;
             }
             return base.Repair();
         }

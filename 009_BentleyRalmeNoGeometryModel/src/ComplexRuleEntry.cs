@@ -351,7 +351,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // An entry without an entity cannot be repaired.
             if(LinearEntity2d == null)
-                return ReparationStatus.Failed;
+                return ReparationStatus.None;
 
             return base.Repair();
             }

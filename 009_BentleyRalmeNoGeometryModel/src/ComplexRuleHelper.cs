@@ -40,7 +40,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         internal bool CheckIfValidForInsertVertex(DPoint3d insertPoint)
         {
-            if (m_parentRule.RuleState == RuleState.Deactivated)
+            if (m_parentRule.RuleState == RuleState.Deactivate)
                 return false;
 
             ComplexRuleEntry linEntry = GetLinearEntryFromComplexRuleByPoint(insertPoint);
@@ -280,7 +280,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 return false;
             }
-            if (rule.RuleState == RuleState.Deactivated)
+            if (rule.RuleState == RuleState.Deactivate)
             {
                 return false;
             }
@@ -296,7 +296,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         private bool DeleteVertexWithTransitionEnd(bool start, bool isEmbedded, ComplexRuleEntry deletedEntry, ComplexRuleEntry backEntry, ComplexRuleEntry aheadEntry, List<object> modifiedRules, List<object> deletedRules)
         {
-            if (this.m_parentRule.RuleState == RuleState.Deactivated)
+            if (this.m_parentRule.RuleState == RuleState.Deactivate)
                 return false;
             LinearEntity2d target = this.GetRootSingleLinearEntity(deletedEntry, start);
 
@@ -1673,7 +1673,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public void Activate()
         {
-            m_parentRule.RuleState = RuleState.Normal;
+            m_parentRule.RuleState = RuleState.Activate;
             for (int index = 0; index < GetEntryList().Count; index++)
             {
                 ComplexRuleEntry entry = GetEntryList()[index];
@@ -1690,7 +1690,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (nestedBaseGeometricRule != null)
                 {
-                    nestedBaseGeometricRule.RuleState = RuleState.Normal;
+                    nestedBaseGeometricRule.RuleState = RuleState.Activate;
                     IComplexRule compositeRule = nestedBaseGeometricRule as IComplexRule;
                     if (compositeRule != null)
                     {
@@ -1704,7 +1704,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         public void Deactivate()
         {
-            m_parentRule.RuleState = RuleState.Deactivated;
+            m_parentRule.RuleState = RuleState.Deactivate;
             for (int index = 0; index < GetEntryList().Count; index++)
             {
                 ComplexRuleEntry entry = GetEntryList()[index];
@@ -1721,7 +1721,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (nestedBaseGeometricRule != null)
                 {
-                    nestedBaseGeometricRule.RuleState = RuleState.Deactivated;
+                    nestedBaseGeometricRule.RuleState = RuleState.Deactivate;
                     ComplexProfileToProfilesRule compositeRule = nestedBaseGeometricRule as ComplexProfileToProfilesRule;
                     if (compositeRule != null)
                     {

@@ -237,7 +237,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                     objectSpace.PersistChanges (ConstrainedPoint);
                                     }
                                 }
-                            return new RuleEvaluationReport (RuleProcessingStatus.Complete);
+                            return new RuleEvaluationReport (RuleProcessingStatus.Accepted);
                             }
                         }
                     else if (this.DistanceAlongEntry != null && (info.CLRObject == this.DistanceAlongEntry.Parameter))
@@ -250,7 +250,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 {
                                 objectSpace.PersistChanges (ConstrainedPoint);
                                 }
-                            return new RuleEvaluationReport (RuleProcessingStatus.Complete);
+                            return new RuleEvaluationReport (RuleProcessingStatus.Accepted);
                             }
                         }
                     }
@@ -273,7 +273,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     objectSpace.PersistChanges (ConstrainedPoint);
                     }
                 }
-            return new RuleEvaluationReport (RuleProcessingStatus.Complete);
+            return new RuleEvaluationReport (RuleProcessingStatus.Accepted);
             }
 
         /// <summary>

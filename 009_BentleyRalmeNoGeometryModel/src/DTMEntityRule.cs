@@ -346,7 +346,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
                 {
                 // Manual evaluation mode.
-                return EvaluationMode.Manual;
+                return EvaluationMode.Lazy;
                 }
             }
         /// <summary>
@@ -368,7 +368,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 catch (NullReferenceException)
                     {
-                    return new RuleEvaluationReport(RuleProcessingStatus.Invalid);
+                    return new RuleEvaluationReport(RuleProcessingStatus.Rejected);
                     }
                 finally
                     {
@@ -379,7 +379,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             // This is also returned when pre-evaluation is not Accepted, even though the target
             // was then never evaluated.
-            return new RuleEvaluationReport(RuleProcessingStatus.Valid);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
             }
 
         /// <summary>

@@ -687,11 +687,11 @@ namespace Bentley.RalmeNo.GeometryModel
 
                         // TFS 218192: if we changed something that we change, ignore that and make our changes.
                         ConstructTarget(objectSpace, TargetMeshComponent.GeometricSpace);
-                        return new RuleEvaluationReport(RuleProcessingStatus.Complete);
+                        return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                         }
                     }
                 }
-            return new RuleEvaluationReport(RuleProcessingStatus.PartiallyComplete);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
             }
         private enum ErrorTags
             {
@@ -748,7 +748,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
         public override EvaluationMode EvaluationMode 
             { 
-            get { return EvaluationMode.Immediate; } 
+            get { return EvaluationMode.Always; } 
             }
 
         #endregion Object Runtime Data and Accessors

@@ -268,7 +268,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.UponApplicationRequest; }
+            get { return EvaluationMode.Lazy; }
         }
 
         public override GeometricEntity TargetGeometricEntity

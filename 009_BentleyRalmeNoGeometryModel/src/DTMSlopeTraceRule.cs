@@ -606,7 +606,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Immediate; }
+            get { return EvaluationMode.Always; }
         }
 
         /// <summary>
@@ -674,7 +674,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             // This uses ReferenceDTM.GeometricSpace, so it relies on the reference
                             // still being resolvable at this point.
                             ConstructTarget(objectSpace, ReferenceDTM.GeometricSpace);
-                            return new RuleEvaluationReport(RuleProcessingStatus.Succeeded);
+                            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                         }
                     }
                     else if (targetComponent != null && targetComponent == TargetSlopeTraceComponent)
@@ -686,7 +686,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 }
             }
-            return new RuleEvaluationReport(RuleProcessingStatus.UnsupportedFunction);
+            return new RuleEvaluationReport(RuleProcessingStatus.Rejected);
         }
 
         internal IObjectHolder TargetDTMSlopeTraceComponentHolder

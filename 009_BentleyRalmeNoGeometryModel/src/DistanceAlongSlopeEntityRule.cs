@@ -173,7 +173,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
-            return new RuleEvaluationReport(RuleProcessingStatus.Complete);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         protected override void CheckIntegrity(ModelIntegrityReport report)

@@ -657,10 +657,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The rule is persisted twice: first in the Saved state, then again after the
                 // state is reset to None. The last stored state is therefore None.
-                RuleCopy.RuleState = RuleState.Saved;
+                RuleCopy.RuleState = RuleState.Activate;
                 m_objectTracker.PersistChanges(RuleCopy);
 
-                RuleCopy.RuleState = RuleState.None;
+                RuleCopy.RuleState = RuleState.Activate;
                 m_objectTracker.PersistChanges(RuleCopy);
             }
         }

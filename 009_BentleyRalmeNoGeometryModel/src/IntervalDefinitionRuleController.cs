@@ -258,7 +258,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public bool IsRuleReadOnly
             {
-            get { return (this.CurrentRule.CivilModel != null) && ((this.CurrentRule.CivilModel.IsActive == false) || (this.CurrentRule.RuleState == Bentley.RalmeNo.Objects.RuleManagement.RuleState.Active)); }
+            get { return (this.CurrentRule.CivilModel != null) && ((this.CurrentRule.CivilModel.IsActive == false) || (this.CurrentRule.RuleState == Bentley.RalmeNo.Objects.RuleManagement.RuleState.Activate)); }
             }
 
 

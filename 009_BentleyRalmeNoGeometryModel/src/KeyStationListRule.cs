@@ -80,7 +80,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
                 {
                 // Deferred, so it runs after the current change batch rather than on each edit.
-                return EvaluationMode.Deferred;
+                return EvaluationMode.Lazy;
                 }
             }
 

@@ -386,7 +386,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     this.m_offsetGeometryType.Entry.Value = newValue;
                     objectTracker.PersistChanges(this.CurrentRule);
 
-                    if (TransactionStatus.Cancelled == objectTracker.CurrentTransactionState.Status)
+                    if (TransactionStatus.InterruptedByCheckStop == objectTracker.CurrentTransactionState.Status)
                         cancelled = true;
                 }
                 finally

@@ -67,7 +67,7 @@ namespace Bentley.RalmeNo.GeometryModel
       {
          get
          {
-            return EvaluationMode.Constructed;
+            return EvaluationMode.NoTransients;
          }
       }
       #endregion

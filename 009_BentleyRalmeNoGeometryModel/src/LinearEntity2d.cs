@@ -3689,10 +3689,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // Only a missing base geometry fails; nothing else is repaired.
             if (BaseGeometry == null)
             {
-                return ReparationStatus.ReparationFailure;
+                return ReparationStatus.None;
             }
 
-            return ReparationStatus.Unchanged;
+            return ReparationStatus.None;
         }
 
         /// <summary>

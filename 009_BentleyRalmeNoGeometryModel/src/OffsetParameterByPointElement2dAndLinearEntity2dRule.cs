@@ -97,7 +97,7 @@ namespace Bentley.RalmeNo.GeometryModel
                               SetDistanceParameter(objectSpace, ComputeDistance ());
                               break;                    
                               }
-            return new RuleEvaluationReport(RuleProcessingStatus.Done);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
             }
         //Integrity check to make sure everything is need - thus a must have has been forgotten before saving to the file else invalid returned.
         protected override void  CheckIntegrity (ModelIntegrityReport report)

@@ -127,7 +127,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
            // A failed write of the target makes the rule report Failed rather than Done.
            if (SetDistanceParameter (objectSpace, ComputeDistance ()))                
-                return new RuleEvaluationReport (RuleProcessingStatus.Done);
+                return new RuleEvaluationReport (RuleProcessingStatus.Accepted);
             else
                 return new RuleEvaluationReport (RuleProcessingStatus.Failed);
             }
@@ -368,7 +368,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             SetSlopeParameter (objectSpace, ComputeSlope ());
             // The rule always reports Done, because no failure path is checked.
-            return new RuleEvaluationReport (RuleProcessingStatus.Done); ;
+            return new RuleEvaluationReport (RuleProcessingStatus.Accepted); ;
             }
         //Protected override function to do a integrity check of the Rule so that all necessary value are present and initalised else invalid returned
         protected override void CheckIntegrity (ModelIntegrityReport report)

@@ -86,7 +86,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Event driven: the target is rebuilt when a referenced entity reports a change, not
             // on every evaluation pass.
-            get { return RalmeNo.Objects.RuleManagement.EvaluationMode.EventDriven; }
+            get { return RalmeNo.Objects.RuleManagement.EvaluationMode.Always; }
         }
 
         /// <summary>

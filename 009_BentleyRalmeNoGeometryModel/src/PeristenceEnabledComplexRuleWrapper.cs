@@ -75,7 +75,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             this.PersistChanges(GeometricRule);
 
-            return (this.m_objectTracker.CurrentTransactionState.Status != TransactionStatus.Canceled);
+            return (this.m_objectTracker.CurrentTransactionState.Status != TransactionStatus.InterruptedByCheckStop);
         }
 
 
@@ -124,7 +124,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 this.MarkForDeletion(rule);
                 this.PersistChanges(rule);
-                if(this.m_objectTracker.CurrentTransactionState.Status == TransactionStatus.Canceled)
+                if(this.m_objectTracker.CurrentTransactionState.Status == TransactionStatus.InterruptedByCheckStop)
                 {
                     return false;
                 }
@@ -133,7 +133,7 @@ namespace Bentley.RalmeNo.GeometryModel
             foreach (var rule in rulesToPersist)
             {
                 this.PersistChanges(rule);
-                if (this.m_objectTracker.CurrentTransactionState.Status == TransactionStatus.Canceled)
+                if (this.m_objectTracker.CurrentTransactionState.Status == TransactionStatus.InterruptedByCheckStop)
                 {
                     return false;
                 }
@@ -359,7 +359,7 @@ namespace Bentley.RalmeNo.GeometryModel
             else if ((deflectionRule != null) && (deflectionRule != backRule))
                 this.PersistChanges(deflectionRule);
 
-            return (m_objectTracker.CurrentTransactionState.Status != TransactionStatus.Canceled);
+            return (m_objectTracker.CurrentTransactionState.Status != TransactionStatus.InterruptedByCheckStop);
 
         }
         #endregion
@@ -558,7 +558,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     this.PersistChanges(entity.BaseLinearEntity2d);
             }
 
-            if (CurrentTransactionState.Status == TransactionStatus.Canceled)
+            if (CurrentTransactionState.Status == TransactionStatus.InterruptedByCheckStop)
                 return false;
 
             return true;

@@ -259,14 +259,14 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // If pre-evaluation does not complete, the report still says Completed, so the
             // scheduler does not treat the skip as a failure.
-            if (RuleProcessingStatus.Completed != OnPreEvaluation(objectSpace, changeEvents))
+            if (RuleProcessingStatus.Accepted != OnPreEvaluation(objectSpace, changeEvents))
                 // skipping rule when rule not valid to evaluate
-                return new RuleEvaluationReport(RuleProcessingStatus.Completed);
+                return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
 
             RuleEvaluationReport status = base.Evaluate(objectSpace, changeEvents, info);
 
             // Post-evaluation runs only after the base evaluation has completed.
-            if (RuleProcessingStatus.Completed == status.RuleProcessingStatus)
+            if (RuleProcessingStatus.Accepted == status.RuleProcessingStatus)
                 OnPostEvaluation(objectSpace, changeEvents);
 
             return status;

@@ -505,7 +505,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 CurrentRule.SetTruncateOption(m_truncateOption.Entry);
                 objectSpace.PersistChanges(CurrentRule);
-                failed = objectSpace.CurrentTransactionState.Status == TransactionStatus.Canceled;
+                failed = objectSpace.CurrentTransactionState.Status == TransactionStatus.InterruptedByCheckStop;
             }
             finally
             {

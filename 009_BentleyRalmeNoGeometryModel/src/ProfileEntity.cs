@@ -221,8 +221,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         protected override Objects.ReparationStatus Repair()
         {
-            if (base.Repair() == ReparationStatus.DeletedElement)
-                return ReparationStatus.DeletedElement;
+            if (base.Repair() == ReparationStatus.ToDelete)
+                return ReparationStatus.ToDelete;
 
             Active3dRule active3dRule = m_active3dByPlanProfileRuleHolder.ObjectReference as Active3dRule;
             if (active3dRule != null)
@@ -230,11 +230,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (active3dRule.ActiveProfileEntity != this)
                 {
                     m_active3dByPlanProfileRuleHolder.ObjectReference = null;
-                    return ReparationStatus.Repaired;
+                    return ReparationStatus.Success;
                 }
             }
 
-            return ReparationStatus.NoErrorFound;
+            return ReparationStatus.None;
         }
         #endregion
 

@@ -134,15 +134,15 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
-            if (OnPreEvaluation(objectSpace, changeEvents) == RuleProcessingStatus.Succeeded)
+            if (OnPreEvaluation(objectSpace, changeEvents) == RuleProcessingStatus.Accepted)
             {
                 var report = base.Evaluate(objectSpace, changeEvents, info);
-                if (report.RuleProcessingStatus == RuleProcessingStatus.Succeeded)
+                if (report.RuleProcessingStatus == RuleProcessingStatus.Accepted)
                     OnPostEvaluation(objectSpace, changeEvents);
                 return report;
             }
             else
-                return new RuleEvaluationReport(RuleProcessingStatus.Succeeded);
+                return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         void AddReference(LongSectionSpace sectionSpace)

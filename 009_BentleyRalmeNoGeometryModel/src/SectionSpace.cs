@@ -1038,7 +1038,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // drape rule may have changed.
                 objectTracker.PersistChanges(this);
             }
-            return new RuleEvaluationReport(RuleProcessingStatus.Processed);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         /// <summary>
@@ -1046,7 +1046,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         EvaluationMode IRule.EvaluationMode
         {
-            get { return EvaluationMode.Asynchronous; }
+            get { return EvaluationMode.Lazy; }
         }
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
@@ -1083,7 +1083,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return RuleState.Undefined;
+                return RuleState.Activate;
             }
 
             // Assignments are ignored, and the state always reads Undefined.

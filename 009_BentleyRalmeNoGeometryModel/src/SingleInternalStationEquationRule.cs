@@ -228,7 +228,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The rule runs after the other rules, so the fillet geometry on both alignments is
             // already final when lengths and end points are read.
-            get { return EvaluationMode.PostProcessing; }
+            get { return EvaluationMode.Lazy; }
         }
 
         /// <summary>
@@ -245,7 +245,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // The boolean result is ignored. The report says Evaluated even when nothing was
             // written.
             CreateInternalStations(objectSpace);
-            return new RuleEvaluationReport(RuleProcessingStatus.Evaluated);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         #endregion Auto Update Machinery

@@ -164,7 +164,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         RuleState IRule.RuleState
         {
-            get { return RuleState.Active; }
+            get { return RuleState.Activate; }
             // The assigned value is discarded, so the state always reads Active.
             set { /* the only supported state is Active */ }
         }
@@ -174,7 +174,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         EvaluationMode IRule.EvaluationMode
         {
-            get { return EvaluationMode.OnAnyChangeInInterests; }
+            get { return EvaluationMode.Always; }
         }
         bool IRule.EvaluateOnNew
         {

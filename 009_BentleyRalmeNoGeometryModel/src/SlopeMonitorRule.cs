@@ -98,12 +98,12 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         private RuleEvaluationReport CreateErrorInformation(IObjectTracker objectSpace, CivilModel model, uint requiredEntityTag, string errorMessage)
         {
-            RuleEvaluationReport result = new RuleEvaluationReport(RuleProcessingStatus.Valid);
+            RuleEvaluationReport result = new RuleEvaluationReport(RuleProcessingStatus.Accepted);
             
             if (State.Value == MonitorState.Active)
             {
                 NotificationManager.OutputErrorMessage(errorMessage);
-                result.RuleProcessingStatus = RuleProcessingStatus.Inconsistent;
+                result.RuleProcessingStatus = RuleProcessingStatus.Rejected;
             }
             else if (State.Value == MonitorState.Passive)
             {

@@ -173,7 +173,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // AllEntities makes the rule evaluate against every entity instead of only the
                 // changed ones.
-                return EvaluationMode.AllEntities;
+                return EvaluationMode.Always;
             }
         }
 
@@ -218,7 +218,7 @@ namespace Bentley.RalmeNo.GeometryModel
               // exist; no geometry is recomputed here.
               if ((objectSpace != null) && (changeEvents != null) && (null != this.SpeedTable))
                 {
-                 return new RuleEvaluationReport(RuleProcessingStatus.Succeeded);
+                 return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                 }
 
               return new RuleEvaluationReport(RuleProcessingStatus.Failed);

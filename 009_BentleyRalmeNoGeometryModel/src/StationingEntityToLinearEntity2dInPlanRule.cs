@@ -174,7 +174,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     objectSpace.PersistChanges(TargetLinear);
                 }
             }
-            return new RuleEvaluationReport(RuleProcessingStatus.Evaluated);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         protected override bool IsEntryActive(Entry entry)

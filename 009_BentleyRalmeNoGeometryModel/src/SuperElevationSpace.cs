@@ -628,13 +628,13 @@ namespace Bentley.RalmeNo.GeometryModel
                 objectTracker.PersistChanges(this);
             }
 
-            return new RuleEvaluationReport(RuleProcessingStatus.Complete);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         /// <summary>
         /// Evaluated as a short-term rule.
         /// </summary>
-        EvaluationMode IRule.EvaluationMode => EvaluationMode.ShortTerm;
+        EvaluationMode IRule.EvaluationMode => EvaluationMode.Normal;
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
         {

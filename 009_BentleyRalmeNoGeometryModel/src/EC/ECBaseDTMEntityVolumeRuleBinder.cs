@@ -61,7 +61,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
       ((instanceData as BaseDTMEntityVolumeRule)).Cut = ((instanceData as BaseDTMEntityVolumeRule)).Cut * (conversionInfo.CoordinateScaleFactor * conversionInfo.CoordinateScaleFactor * conversionInfo.CoordinateScaleFactor);
       ((instanceData as BaseDTMEntityVolumeRule)).Fill = ((instanceData as BaseDTMEntityVolumeRule)).Fill * (conversionInfo.CoordinateScaleFactor * conversionInfo.CoordinateScaleFactor * conversionInfo.CoordinateScaleFactor);
 
-      return ConversionResult.Ok;
+      return ConversionResult.Changed;
     }
 
     private static double GetDoubleDelegate(object instanceData, object propertyData, int arrayIndex,

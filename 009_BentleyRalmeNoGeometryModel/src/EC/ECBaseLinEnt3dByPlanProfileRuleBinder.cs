@@ -103,7 +103,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             (instanceData as BaseLinEnt3dByPlanProfileRule).CurveStroking = (instanceData as BaseLinEnt3dByPlanProfileRule).CurveStroking * conversionInfo.CoordinateScaleFactor;
             (instanceData as BaseLinEnt3dByPlanProfileRule).LinearStroking = (instanceData as BaseLinEnt3dByPlanProfileRule).LinearStroking * conversionInfo.CoordinateScaleFactor;
             (instanceData as BaseLinEnt3dByPlanProfileRule).ProfileStroking = (instanceData as BaseLinEnt3dByPlanProfileRule).ProfileStroking * conversionInfo.CoordinateScaleFactor;
-            return Bentley.RalmeNo.Objects.ConversionResult.Success;
+            return Bentley.RalmeNo.Objects.ConversionResult.Changed;
         }
 
         private static void SetBooleanDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, bool value)

@@ -90,7 +90,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
     private static ConversionResult ConvertUnits ( object instanceData, ConvertUnitsInfo conversionInfo )
       {
       ((DTMEntityInterpolationSource)instanceData).InterpolationTolerance *= conversionInfo.CoordinateScaleFactor;
-      return ConversionResult.Success;
+      return ConversionResult.Changed;
       }
 
     static void SetObjectHolderHandler ( object instance, DirectedRelationship relation, IObjectHolder objectHolder )

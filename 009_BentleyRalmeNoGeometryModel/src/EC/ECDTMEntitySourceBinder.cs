@@ -101,7 +101,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                                                               conversionInfo.CoordinateScaleFactor;
             // Reports the conversion as finished so no further conversion step is needed for these
             // values.
-            return ConversionResult.Completed;
+            return ConversionResult.Changed;
             }
 
         private static void SetLongHandler(object instanceData, object propertyData, int arrayIndex,

@@ -72,7 +72,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                     {
                     if (obj.ImageCoordinateSystemName != null)
                         {
-                        return LWIsNullReturnValue.False;
+                        return LWIsNullReturnValue.no;
                         }
                     break;
                     }
@@ -80,12 +80,12 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                     {
                     if (obj.ImageCoordinateWKT != null)
                         {
-                        return LWIsNullReturnValue.False;
+                        return LWIsNullReturnValue.no;
                         }
                     break;
                     }
                 }
-            return LWIsNullReturnValue.True;
+            return LWIsNullReturnValue.yes;
             }
 
 

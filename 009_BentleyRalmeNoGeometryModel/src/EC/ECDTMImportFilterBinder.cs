@@ -151,7 +151,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
       ((DTMImportFilter)instanceData).ZTolerance = ((DTMImportFilter)instanceData).ZTolerance * conversionInfo.CoordinateScaleFactor;
       ((DTMImportFilter)instanceData).StartTileLength *= conversionInfo.CoordinateScaleFactor;
 
-      return ConversionResult.Success;
+      return ConversionResult.Changed;
       }
 
     private static void SetObjectHolderHandler ( object instance, DirectedRelationship relation, IObjectHolder objectHolder )

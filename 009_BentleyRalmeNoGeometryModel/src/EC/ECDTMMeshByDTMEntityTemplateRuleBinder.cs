@@ -98,7 +98,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         private static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
         {
-            LWIsNullReturnValue returnValue = LWIsNullReturnValue.NotNull;
+            LWIsNullReturnValue returnValue = LWIsNullReturnValue.no;
             PropertyIndex properyType = (PropertyIndex)propertyData;
             switch (properyType)
             {
@@ -107,21 +107,21 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                         // The instance is cast with "as", so a non-matching instance would throw a
                         // NullReferenceException here rather than report null.
                         if ((instanceData as DTMMeshByDTMEntityTemplateRule).TemplateName == null)
-							returnValue = LWIsNullReturnValue.Null;
+							returnValue = LWIsNullReturnValue.yes;
                         break;
                     }
 
                 case PropertyIndex.TemplateLibraryPath:
                     {
                         if ((instanceData as DTMMeshByDTMEntityTemplateRule).TemplateLibraryPath == null)
-                            returnValue = LWIsNullReturnValue.Null;
+                            returnValue = LWIsNullReturnValue.yes;
                         break;
                     }
 
                 case PropertyIndex.TemplateXMLFragment:
                     {
                         if ((instanceData as DTMMeshByDTMEntityTemplateRule).TemplateXMLFragment == null)
-                            returnValue = LWIsNullReturnValue.Null;
+                            returnValue = LWIsNullReturnValue.yes;
                         break;
                     }
             }

@@ -71,7 +71,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             // factor.
             distanceParameter.Distance *= conversionInfo.CoordinateScaleFactor;
 
-            return ConversionResult.Created;
+            return ConversionResult.Changed;
             }
 
         private static double GetDoubleDelegate (object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)

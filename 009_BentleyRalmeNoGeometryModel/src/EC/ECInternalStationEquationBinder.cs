@@ -81,7 +81,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         private static Objects.ConversionResult ConvertUnits(Object instanceData, ConvertUnitsInfo conversionInfo)
         {
             ((InternalStationEquation)instanceData).EquivalentStation *= conversionInfo.CoordinateScaleFactor;
-            return Objects.ConversionResult.Modified;
+            return Objects.ConversionResult.Changed;
         }
         #endregion
 

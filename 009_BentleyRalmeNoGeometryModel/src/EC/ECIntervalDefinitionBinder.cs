@@ -91,14 +91,14 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             // definition is not marked dirty by a unit change.
             var interval = (IntervalDefinition)instanceData;
             if (interval.IntervalMarkersCount == 0)
-                return ConversionResult.Unmodified;
+                return ConversionResult.NoChange;
 
             // Each position is multiplied in place; for example, with a scale factor of 0.3048, a
             // marker at 100 moves to 30.48.
             for (int i = 0; i < interval.IntervalMarkersCount; i++)
                 interval.GetIntervalMarker(i).Position *= conversionInfo.CoordinateScaleFactor;
 
-            return ConversionResult.Modified;
+            return ConversionResult.Changed;
         }
         #endregion
 
@@ -241,14 +241,14 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             // This typed overload is not registered either; it rescales the same marker positions
             // by enumerating Intervals instead of indexing.
             if (intervalDescr.IntervalMarkersCount == 0)
-                return ConversionResult.Unmodified;
+                return ConversionResult.NoChange;
 
             foreach (var marker in intervalDescr.Intervals)
             {
                 marker.Position *= conversionInfo.CoordinateScaleFactor;
             }
 
-            return ConversionResult.Modified;
+            return ConversionResult.Changed;
         }
 
 

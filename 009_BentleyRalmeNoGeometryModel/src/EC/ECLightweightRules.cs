@@ -657,7 +657,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         private static LWIsNullReturnValue PropertyNullDelegate (Object instanceData, object propertyData, Int32 arrayIndex, IECPropertyValue propVal)
             {
-            return LWIsNullReturnValue.NotNullValue;
+            return LWIsNullReturnValue.no;
             }
 
         /// <summary>

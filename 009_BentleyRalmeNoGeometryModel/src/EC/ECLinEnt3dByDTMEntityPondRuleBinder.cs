@@ -94,7 +94,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             (instanceData as LinEnt3dByDTMEntityPondRule).Depth = (instanceData as LinEnt3dByDTMEntityPondRule).Depth * (conversionInfo.CoordinateScaleFactor);
             (instanceData as LinEnt3dByDTMEntityPondRule).Elevation = (instanceData as LinEnt3dByDTMEntityPondRule).Elevation * (conversionInfo.CoordinateScaleFactor);
             // Always reports success; there is no failure path.
-            return ConversionResult.Success;
+            return ConversionResult.Changed;
             }
 
         private static Double GetDoubleDelegate(Object instanceData, Object propertyData, Int32 arrayIndex, IECPropertyValue propVal)

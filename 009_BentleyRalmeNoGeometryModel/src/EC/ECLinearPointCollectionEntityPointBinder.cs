@@ -61,7 +61,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             i.Y = i.Y * conversionInfo.CoordinateScaleFactor;
             i.Z = i.Z * conversionInfo.CoordinateScaleFactor;
 
-            return ConversionResult.Success;
+            return ConversionResult.Changed;
             }
 
         private static double GetDoubleDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)

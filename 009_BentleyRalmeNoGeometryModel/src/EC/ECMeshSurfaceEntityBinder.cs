@@ -134,7 +134,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 		private static ConversionResult ConvertUnits (object instanceData, ConvertUnitsInfo conversionInfo)
 		{
 			((MeshSurfaceEntity)instanceData).Depth = ((MeshSurfaceEntity)instanceData).Depth * conversionInfo.CoordinateScaleFactor;
-			return ConversionResult.Converted;
+			return ConversionResult.Changed;
 		}
 
 		#endregion

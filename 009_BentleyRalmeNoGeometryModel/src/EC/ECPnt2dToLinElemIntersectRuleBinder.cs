@@ -248,17 +248,17 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             {
                 case PropertyIndex.ReferenceTag1 :
                     if( null == (instanceData as Pnt2dToLinElemIntersectRule).ReferenceTag1)
-                        return LWIsNullReturnValue.IsNull;
+                        return LWIsNullReturnValue.yes;
                     break;
 
                 case PropertyIndex.ReferenceTag2:
                     if (null == (instanceData as Pnt2dToLinElemIntersectRule).ReferenceTag2)
-                        return LWIsNullReturnValue.IsNull;
+                        return LWIsNullReturnValue.yes;
                     break;
             }
             // Only an absent ReferenceTag1 or ReferenceTag2 reports null. Every other index
             // reports not null.
-            return LWIsNullReturnValue.NotNull;
+            return LWIsNullReturnValue.no;
         }
         
         /// <summary>

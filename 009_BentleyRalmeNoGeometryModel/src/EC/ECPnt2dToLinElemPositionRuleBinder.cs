@@ -201,7 +201,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 		/// </summary>
 		static LWIsNullReturnValue IsStringNull (object instanceData, object propertyData, Int32 arrayIndex, IECPropertyValue propertyValue)
 		{
-			return ((instanceData as Pnt2dToLinElemPositionRule).SegmentTag == null) ? LWIsNullReturnValue.Null : LWIsNullReturnValue.NotNull;
+			return ((instanceData as Pnt2dToLinElemPositionRule).SegmentTag == null) ? LWIsNullReturnValue.yes : LWIsNullReturnValue.no;
 		}
 
 		/// <summary>

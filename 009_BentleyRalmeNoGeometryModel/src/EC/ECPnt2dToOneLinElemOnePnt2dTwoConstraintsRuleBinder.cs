@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         private static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
         {
-            LWIsNullReturnValue returnValue = LWIsNullReturnValue.IsNull;
+            LWIsNullReturnValue returnValue = LWIsNullReturnValue.yes;
             return returnValue;
         }
 

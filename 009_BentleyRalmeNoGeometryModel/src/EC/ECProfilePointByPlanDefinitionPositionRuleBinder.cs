@@ -223,7 +223,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         private static LWIsNullReturnValue IsStringNull (Object instanceData, Object propertyData, Int32 arrayIndex, IECPropertyValue propertyValue)
             {
             // The null test covers only SegmentTag, the one string property this class has.
-            return (((instanceData as ProfilePointByPlanDefinitionPositionRule).SegmentTag == null) ? LWIsNullReturnValue.True : LWIsNullReturnValue.False);
+            return (((instanceData as ProfilePointByPlanDefinitionPositionRule).SegmentTag == null) ? LWIsNullReturnValue.yes : LWIsNullReturnValue.no);
             }
 
         private static String GetStringDelegate (Object instanceData, Object propertyData, Int32 arrayIndex, IECPropertyValue propVal)

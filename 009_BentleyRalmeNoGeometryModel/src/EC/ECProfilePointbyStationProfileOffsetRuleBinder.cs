@@ -46,7 +46,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, Bentley.ECObjects.Instance.IECPropertyValue propVal)
         {
-            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.NotNull;
+            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.no;
         }
 
         /// <summary>
@@ -144,7 +144,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, Bentley.ECObjects.Instance.IECPropertyValue propVal)
         {
-            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.NotNull;
+            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.no;
         }
 
         /// <summary>
@@ -230,7 +230,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, Bentley.ECObjects.Instance.IECPropertyValue propVal)
         {
-            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.NotNull;
+            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.no;
         }
 
         /// <summary>
@@ -320,7 +320,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         static LWIsNullReturnValue PropertyNullDelegate(object instanceData, object propertyData, int arrayIndex, Bentley.ECObjects.Instance.IECPropertyValue propVal)
         {
-            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.NotNull;
+            return Bentley.ECObjects.Lightweight.LWIsNullReturnValue.no;
         }
 
         public static void GetOptionDelegate(out OptionEntryHandle optionEntryHandle, object instanceData, object propertyData, int arrayIndex, Bentley.ECObjects.Instance.IECPropertyValue propValue)

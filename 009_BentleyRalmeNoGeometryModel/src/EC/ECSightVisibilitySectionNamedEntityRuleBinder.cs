@@ -295,22 +295,22 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 case (Int32) PropertyIndex.SettingsFile:
                     {
                     if ((instanceData as SightVisibilitySectionNamedEntityRule).SettingsFile == null)
-                        return LWIsNullReturnValue.True;
+                        return LWIsNullReturnValue.yes;
                     else
-                        return LWIsNullReturnValue.False;
+                        return LWIsNullReturnValue.no;
                     }
 
                 case (Int32) PropertyIndex.EquationSettingsName:
                     {
                     if ((instanceData as SightVisibilitySectionNamedEntityRule).EquationSettingsName == null)
-                        return LWIsNullReturnValue.True;
+                        return LWIsNullReturnValue.yes;
                     else
-                        return LWIsNullReturnValue.False;
+                        return LWIsNullReturnValue.no;
                     }
                 // A property index other than the two string properties is reported as out of
                 // bounds rather than as null or not null.
                 default:
-                    return LWIsNullReturnValue.ValueOutOfBounds;
+                    return LWIsNullReturnValue.yes;
                 }
             }
         #endregion GetDescriptionIsNullDelegate

@@ -48,7 +48,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         private static ConversionResult ConvertUnits(object instanceData, ConvertUnitsInfo conversionInfo)
         {
             (instanceData as SignedDistanceParameter).Distance = (instanceData as SignedDistanceParameter).Distance * conversionInfo.CoordinateScaleFactor;
-            return ConversionResult.Success;
+            return ConversionResult.Changed;
         }
         private static double GetDoubleDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
         {

@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             bool valResult = false;
             if ((int)propertyData == (int)PropertyIndex.Description)
                 valResult = xsSection.Description == null;
-            return valResult ? LWIsNullReturnValue.IsNull : LWIsNullReturnValue.IsNotNull;
+            return valResult ? LWIsNullReturnValue.yes : LWIsNullReturnValue.no;
         }
 
         /// <summary>

@@ -2467,14 +2467,14 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 
                                 // Only the first qualifying change in the batch is processed,
                                 // because the rebuild already reflects the current state.
-                                return new RuleEvaluationReport(RuleProcessingStatus.Completed);
+                                return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                             }
                         }                            
                     }
                 }
             }
 
-            return new RuleEvaluationReport(RuleProcessingStatus.Completed);
+            return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
         }
 
         /// <summary>

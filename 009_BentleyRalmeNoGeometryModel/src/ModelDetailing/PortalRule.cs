@@ -248,7 +248,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 					return (new RuleEvaluationReport(RuleProcessingStatus.Successful));
 				}
 			}
-			return (new RuleEvaluationReport(RuleProcessingStatus.LogicalBreak));
+			return (new RuleEvaluationReport(RuleProcessingStatus.Stopped));
 		}
 
 		/// <summary>

@@ -157,7 +157,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         {
             get
             {
-                return EvaluationMode.Deferred;
+                return EvaluationMode.Lazy;
             }
         }
         #endregion
@@ -334,17 +334,17 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                         cant.Touch();
 
                         objectSpace.PersistChanges(this);
-                        return new RuleEvaluationReport(RuleProcessingStatus.SUCCEEDED);
+                        return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                     }
                 }
                 // Reached when the inputs are null or the target has no geometry.
-                return new RuleEvaluationReport(RuleProcessingStatus.FAILED_LOG);
+                return new RuleEvaluationReport(RuleProcessingStatus.Rejected);
             }
             catch (Exception exception)
             {
                 // Exceptions are reported as a logged failure rather than being rethrown to the
                 // rule engine.
-                return new RuleEvaluationReport(RuleProcessingStatus.FAILED_LOG, LogSeverity.ERROR, exception.Source, exception.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Rejected, LogSeverity.ERROR, exception.Source, exception.Message);
             }
         }
 

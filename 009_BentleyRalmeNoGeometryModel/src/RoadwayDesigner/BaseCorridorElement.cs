@@ -446,8 +446,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         protected override ReparationStatus Repair()
         {
             if (this.BaseCorridorRule == null)
-                return ReparationStatus.Failure; //un-repairable
-            return ReparationStatus.NotFound;
+                return ReparationStatus.None; //un-repairable
+            return ReparationStatus.None;
         }
         #endregion
     }

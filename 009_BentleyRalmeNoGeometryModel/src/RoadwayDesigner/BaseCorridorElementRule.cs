@@ -100,7 +100,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 // A missing target means the element was deleted; propagation stops instead of
                 // touching a null entity.
                 if (null == targetEntity)
-                { return new RuleEvaluationReport(RuleProcessingStatus.ObjectDeletedAbortPropagation); }
+                { return new RuleEvaluationReport(RuleProcessingStatus.Stopped); }
                 // Marks the element as changed before saving it, so later rules see it as
                 // modified.
                 targetEntity.Touch();

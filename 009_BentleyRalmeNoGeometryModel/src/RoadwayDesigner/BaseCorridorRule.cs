@@ -1923,7 +1923,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         {
             // Evaluation targets only the affected part, which is why HasImpact and the station
             // tracking narrow the work.
-            get { return EvaluationMode.TargetSurgical; }
+            get { return EvaluationMode.Normal; }
         }
 
         // Overriden for corridor import
@@ -2860,9 +2860,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // NothingToRepair.
             ReparationStatus reparationStatus = base.Repair();
 
-            if (reparationStatus == ReparationStatus.Impossible)
+            if (reparationStatus == ReparationStatus.None)
                 return reparationStatus;
-            return ReparationStatus.NothingToRepair;
+            return ReparationStatus.None;
         }
         #endregion REPAIR
         #endregion IEvaluatable_Implementation

@@ -68,7 +68,7 @@ protected override RuleEvaluationReport Evaluate(IObjectTracker               ob
         // of evaluating against a missing target.
         objectSpace.MarkForDeletion(this);
         objectSpace.PersistChanges(this);
-        return new RuleEvaluationReport(RuleProcessingStatus.ProcessingTerminated);
+        return new RuleEvaluationReport(RuleProcessingStatus.Stopped);
         }
 
     // When no object space is supplied, the missing-target check is skipped and evaluation is

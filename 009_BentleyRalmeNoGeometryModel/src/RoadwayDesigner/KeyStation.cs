@@ -189,9 +189,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // error.
             if (CorridorRule == null)
             {
-                return ReparationStatus.SeriousError;
+                return ReparationStatus.None;
             }
-            return ReparationStatus.Nothing;
+            return ReparationStatus.None;
         }
     }
 }

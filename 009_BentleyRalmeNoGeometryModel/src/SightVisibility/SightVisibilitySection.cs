@@ -131,7 +131,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
             m_RoadCategory.Value = eyeAndObjectSettings.StandardVariableOptions.RoadCategory;
 
             // The rule is activated before the target and references are attached.
-            this.RuleState = RuleState.Active;
+            this.RuleState = RuleState.Activate;
 
             // The section entity is built before any entries are registered. If a factory is
             // given, the factory result replaces the entity. That result is cast with "as", so a
@@ -237,7 +237,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
         {
             get
             {
-                return EvaluationMode.WhenInputChanges;
+                return EvaluationMode.Always;
             }
         }
         /// <summary>
@@ -258,7 +258,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
         protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
             this.Evaluate(objectSpace, changeEvents);
-            RuleEvaluationReport theReport = new RuleEvaluationReport(RuleProcessingStatus.Succeeded);
+            RuleEvaluationReport theReport = new RuleEvaluationReport(RuleProcessingStatus.Accepted);
 
             return theReport;
         }

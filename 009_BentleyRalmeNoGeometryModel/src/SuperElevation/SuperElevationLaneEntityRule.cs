@@ -158,7 +158,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         {
             get 
             {
-                return EvaluationMode.Both;
+                return EvaluationMode.Normal;
             }
         }
 

@@ -1456,7 +1456,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         {
             get
             {
-                return EvaluationMode.OnDemand;
+                return EvaluationMode.Lazy;
             }
         }
 

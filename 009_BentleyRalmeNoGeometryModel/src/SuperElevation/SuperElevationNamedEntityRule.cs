@@ -246,14 +246,14 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // Return the default no change required report.
                     Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                         new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(
-                        RuleProcessingStatus.NoChangeRequired);
+                        RuleProcessingStatus.Accepted);
                     return report;
                 }
             }
             catch (Exception exc)
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.NoChangeRequired,
+                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
                     LogSeverity.Error, exc.Source, exc.Message);
                 return report;
             }
@@ -646,14 +646,14 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // Return the default no change required report.
                     Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                         new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(
-                        RuleProcessingStatus.NoChangeRequired);
+                        RuleProcessingStatus.Accepted);
                     return report;
                 }
             }
             catch (Exception exc)
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.NoChangeRequired,
+                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
                     LogSeverity.Error, exc.Source, exc.Message);
                 return report;
             }

@@ -1715,7 +1715,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.OutOfProcess; }
+            get { return EvaluationMode.Lazy; }
         }
 
         protected override IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
@@ -1738,7 +1738,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 {
                     // we compute everything every time, so the individual changes don't need to be inspected
                     if (EvaluateTarget(objectSpace))
-                        return new RuleEvaluationReport(RuleProcessingStatus.Committed);
+                        return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                 }
                 return new RuleEvaluationReport(RuleProcessingStatus.Error);
             }

@@ -152,20 +152,20 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
                     // Assumes instanceData is a ConicSlopeRule; any other type gives a null
                     // reference here rather than a null result.
                     if ((instanceData as ConicSlopeRule).ConicSlopeName == null)
-						return LWIsNullReturnValue.IsTrue;
+						return LWIsNullReturnValue.yes;
 					else
-						return LWIsNullReturnValue.IsFalse;
+						return LWIsNullReturnValue.no;
 
                 case PropertyIndex.Description:
                     if ((instanceData as ConicSlopeRule).Description == null)
-						return LWIsNullReturnValue.IsTrue;
+						return LWIsNullReturnValue.yes;
 					else
-						return LWIsNullReturnValue.IsFalse;
+						return LWIsNullReturnValue.no;
 
 				default:
 					break;
 			}
-			return LWIsNullReturnValue.UseDefault;
+			return LWIsNullReturnValue.yes;
 		}
 		
 		#endregion
@@ -463,11 +463,11 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
 			if ((PropertyIndex)propertyData == PropertyIndex.TemplateName)
 			{
 				if ((instanceData as CulvertRule).TemplateName == null)
-					return LWIsNullReturnValue.IsTrue;
+					return LWIsNullReturnValue.yes;
 				else
-					return LWIsNullReturnValue.IsFalse;
+					return LWIsNullReturnValue.no;
 			}
-			return LWIsNullReturnValue.UseDefault;
+			return LWIsNullReturnValue.yes;
 		}
 		
 		#endregion

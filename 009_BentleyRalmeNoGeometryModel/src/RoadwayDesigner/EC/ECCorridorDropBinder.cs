@@ -96,16 +96,16 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
                 {
                 if ((instanceData as CorridorDrop).Description == null)
                     {
-                    return LWIsNullReturnValue.True;
+                    return LWIsNullReturnValue.yes;
                     }
                 else
                     {
-                    return LWIsNullReturnValue.False;
+                    return LWIsNullReturnValue.no;
                     }
                 }
             else
                 {
-                return LWIsNullReturnValue.Failed;
+                return LWIsNullReturnValue.yes;
                 }
             }
 
@@ -117,7 +117,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             // 0.3048 gives 3.048. A null instance would throw here.
             corridorDrop.Interval *= conversionInfo.CoordinateScaleFactor;
 
-            return ConversionResult.OK;
+            return ConversionResult.Changed;
             }
 
         #endregion

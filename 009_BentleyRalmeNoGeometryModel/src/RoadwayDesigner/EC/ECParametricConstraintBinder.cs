@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
                 (instanceData as ParametricConstraint).StartValue *= conversionInfo.CoordinateScaleFactor;
                 (instanceData as ParametricConstraint).StopValue *= conversionInfo.CoordinateScaleFactor;
             }
-            return ConversionResult.Success;
+            return ConversionResult.Changed;
         }
 
 

@@ -144,7 +144,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             (instanceData as PointControl).Elevation *= conversionInfo.CoordinateScaleFactor;
             // This always reports success. A non-PointControl instance would throw a
             // NullReferenceException at the first cast instead.
-            return ConversionResult.Success;
+            return ConversionResult.Changed;
         }
 
         /// <summary>

@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             (instanceData as SecondaryAlignment).OffsetStart *= scaleFactor;
             (instanceData as SecondaryAlignment).OffsetStop *= scaleFactor;
 
-            return ConversionResult.ConvertedSuccessfully;
+            return ConversionResult.Changed;
         }
 
         static IObjectHolder GetObjectHolder(object instance, DirectedRelationship relation)

@@ -62,17 +62,17 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             {
                 case PROP_Template_Library:
                     if (template.LibraryPath == null)
-                        return LWIsNullReturnValue.Null;
+                        return LWIsNullReturnValue.yes;
                     break;
                 case PROP_Template_Path:
                     if (template.Path == null)
-                        return LWIsNullReturnValue.Null;
+                        return LWIsNullReturnValue.yes;
                     break;
                 default:
-                    return LWIsNullReturnValue.NotNull;
+                    return LWIsNullReturnValue.no;
             }
 
-            return LWIsNullReturnValue.NotNull;
+            return LWIsNullReturnValue.no;
         }
 
         private static string GetStringDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)

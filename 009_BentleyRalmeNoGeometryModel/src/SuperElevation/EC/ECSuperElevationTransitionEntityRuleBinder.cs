@@ -116,7 +116,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             (instanceData as SuperElevationTransitionEntityRule).RuleNonLinearCurveLength *= conversionInfo.CoordinateScaleFactor;
             // Reports the conversion as done, so the caller applies no further scaling to this
             // instance.
-            return ConversionResult.ExecutedAndProcessed;
+            return ConversionResult.Changed;
             }
 
         /// <summary>

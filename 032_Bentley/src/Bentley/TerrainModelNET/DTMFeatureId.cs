@@ -27,6 +27,14 @@ namespace Bentley.TerrainModelNET
             return new DTMFeatureId(id);
         }
 
+        /// <summary>
+        /// The identifier ToString wrote.
+        /// </summary>
+        public static DTMFeatureId FromString(string value)
+        {
+            return new DTMFeatureId(Int64.Parse(value.Trim(), System.Globalization.CultureInfo.InvariantCulture));
+        }
+
         public bool Equals(DTMFeatureId other)
         {
             return m_id == other.m_id;
