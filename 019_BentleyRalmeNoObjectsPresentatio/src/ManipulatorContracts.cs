@@ -57,14 +57,6 @@ namespace Bentley.RalmeNo.Objects.Presentation
     }
 
     /// <summary>
-    /// A manipulator control that decides itself whether a button event hits it.
-    /// </summary>
-    public interface ILocateControl
-    {
-        bool Locate(IButtonEvent ev);
-    }
-
-    /// <summary>
     /// The transform a transform manipulator is asked to apply.
     /// </summary>
     public interface ITransformInfo
