@@ -63,11 +63,11 @@ namespace Bentley.RalmeNo.GeometryModel
             AddMandatoryReferenceEntity((uint)ReferenceTag.ReferencedElement, elementReference);
             // Each value entry is stored as a shallow copy, so later edits to the caller's entry
             // object do not reach this rule unless they go through a setter.
-            AddEntry((uint)MemberTag.Interval, interval.ShallowCopy());
-            AddEntry((uint)MemberTag.StartDistance, startDistance.ShallowCopy());
-            AddEntry((uint)MemberTag.EndDistance, endDistance.ShallowCopy());
-            AddEntry((uint)MemberTag.Offset, offset.ShallowCopy());
-            AddEntry((uint)MemberTag.Rotation, rotation.ShallowCopy());
+            AddEntry((uint)EntryTag.Interval, interval.ShallowCopy());
+            AddEntry((uint)EntryTag.StartDistance, startDistance.ShallowCopy());
+            AddEntry((uint)EntryTag.EndDistance, endDistance.ShallowCopy());
+            AddEntry((uint)EntryTag.Offset, offset.ShallowCopy());
+            AddEntry((uint)EntryTag.Rotation, rotation.ShallowCopy());
             // Number of points, spacing, start method and cardinal flag are kept by reference, not
             // copied, unlike the tagged entries above.
             m_numberOfPoints = numOfPoints;
@@ -82,61 +82,61 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // If the entry is absent it is added; otherwise it is replaced only when a different
             // entry object is passed, so passing the stored entry again does nothing.
-            if (GetEntry((uint)MemberTag.Interval) == null)
+            if (GetEntry((uint)EntryTag.Interval) == null)
             {
-                AddEntry((uint)MemberTag.Interval, value.ShallowCopy());
+                AddEntry((uint)EntryTag.Interval, value.ShallowCopy());
                 return;
             }
 
             if (Interval != value)
-                ReplaceEntry((uint)MemberTag.Interval, Interval, value.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.Interval, Interval, value.ShallowCopy());
         }
         public void SetStartDistance(DistanceAlongEntry value)
         {
-            if (GetEntry((uint)MemberTag.StartDistance) == null)
+            if (GetEntry((uint)EntryTag.StartDistance) == null)
             {
-                AddEntry((uint)MemberTag.StartDistance, value.ShallowCopy());
+                AddEntry((uint)EntryTag.StartDistance, value.ShallowCopy());
                 return;
             }
 
             if (StartDistance!= value)
-                ReplaceEntry((uint)MemberTag.StartDistance, StartDistance, value.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.StartDistance, StartDistance, value.ShallowCopy());
         }
 
         public void SetEndDistance(DistanceAlongEntry value)
         {
-            if (GetEntry((uint)MemberTag.EndDistance) == null)
+            if (GetEntry((uint)EntryTag.EndDistance) == null)
             {
-                AddEntry((uint)MemberTag.EndDistance, value.ShallowCopy());
+                AddEntry((uint)EntryTag.EndDistance, value.ShallowCopy());
                 return;
             }
 
             if (EndDistance!= value)
-                ReplaceEntry((uint)MemberTag.EndDistance, EndDistance, value.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndDistance, EndDistance, value.ShallowCopy());
         }
 
         public void SetEndPoint(PointEntry endPoint)
         {
-            if (GetEntry((uint)MemberTag.EndPoint) == null)
+            if (GetEntry((uint)EntryTag.EndPoint) == null)
             {
-                AddEntry((uint)MemberTag.EndPoint, endPoint.ShallowCopy());
+                AddEntry((uint)EntryTag.EndPoint, endPoint.ShallowCopy());
                 return;
             }
 
             if (EndPoint != endPoint)
-                ReplaceEntry((uint)MemberTag.EndPoint, EndPoint, endPoint.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPoint, EndPoint, endPoint.ShallowCopy());
         }
 
         public void SetStartPoint(PointEntry startPoint)
         {
-            if (GetEntry((uint)MemberTag.StartPoint) == null)
+            if (GetEntry((uint)EntryTag.StartPoint) == null)
             {
-                AddEntry((uint)MemberTag.StartPoint, startPoint.ShallowCopy());
+                AddEntry((uint)EntryTag.StartPoint, startPoint.ShallowCopy());
                 return;
             }
 
             if (StartPoint != startPoint)
-                ReplaceEntry((uint)MemberTag.StartPoint, StartPoint, startPoint.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.StartPoint, StartPoint, startPoint.ShallowCopy());
         }
 
         public void SetCardinalPoint(bool val)
@@ -155,21 +155,21 @@ namespace Bentley.RalmeNo.GeometryModel
        
         public OffsetEntry Offset
         {
-            get { return (OffsetEntry)GetEntry((uint)MemberTag.Offset); }
+            get { return (OffsetEntry)GetEntry((uint)EntryTag.Offset); }
             // This setter writes a field that the getter never reads, so it has no effect on
             // Offset; use SetOffset to change the stored entry.
             set { m_offset = value; }
         }
         public void SetOffset(OffsetEntry value)
         {
-            if (GetEntry((uint)MemberTag.Offset) == null)
+            if (GetEntry((uint)EntryTag.Offset) == null)
             {
-                AddEntry((uint)MemberTag.Offset, value.ShallowCopy());
+                AddEntry((uint)EntryTag.Offset, value.ShallowCopy());
                 return;
             }
 
             if (Offset != value)
-                ReplaceEntry((uint)MemberTag.Offset, Offset, value.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.Offset, Offset, value.ShallowCopy());
         }
         public OptionEntry<EqualSpacePointAlongElementSpacingOption> Spacing
         {
@@ -189,14 +189,14 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public void SetRotation( DirectionEntry rotationEntry)
         {
-            if (GetEntry((uint)MemberTag.Rotation) == null)
+            if (GetEntry((uint)EntryTag.Rotation) == null)
             {
-                AddEntry((uint)MemberTag.Rotation, rotationEntry.ShallowCopy());
+                AddEntry((uint)EntryTag.Rotation, rotationEntry.ShallowCopy());
                 return;
             }
 
             if (Rotation != rotationEntry)
-                ReplaceEntry((uint)MemberTag.Rotation, Rotation, rotationEntry.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.Rotation, Rotation, rotationEntry.ShallowCopy());
         }
 
 

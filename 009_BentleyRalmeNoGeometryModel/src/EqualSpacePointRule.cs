@@ -36,10 +36,10 @@ namespace Bentley.RalmeNo.GeometryModel
                                     DirectionEntry rotation)
         {
           
-            AddEntry((uint)MemberTag.StartPoint, startPnt2d.ShallowCopy());
-            AddEntry((uint)MemberTag.EndPoint, endPnt2d.ShallowCopy());
-            AddEntry((uint)MemberTag.Interval, interval.ShallowCopy());
-            AddEntry((uint)MemberTag.Rotation, rotation.ShallowCopy());
+            AddEntry((uint)EntryTag.StartPoint, startPnt2d.ShallowCopy());
+            AddEntry((uint)EntryTag.EndPoint, endPnt2d.ShallowCopy());
+            AddEntry((uint)EntryTag.Interval, interval.ShallowCopy());
+            AddEntry((uint)EntryTag.Rotation, rotation.ShallowCopy());
             m_numberOfPoints = numOfPoints;
 
             CreateTarget(factory);
@@ -47,39 +47,39 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public void SetEndPoint(PointEntry endPoint)
         {
-            if (GetEntry((uint)MemberTag.EndPoint) == null)
+            if (GetEntry((uint)EntryTag.EndPoint) == null)
             {
-                AddEntry((uint)MemberTag.EndPoint, endPoint.ShallowCopy());
+                AddEntry((uint)EntryTag.EndPoint, endPoint.ShallowCopy());
                 return;
             }
 
             // Replaced only when a different entry object is passed.
             if (EndPoint != endPoint)
-                ReplaceEntry((uint)MemberTag.EndPoint, EndPoint, endPoint.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPoint, EndPoint, endPoint.ShallowCopy());
         }
 
         public void SetStartPoint(PointEntry startPoint)
         {
-            if (GetEntry((uint)MemberTag.StartPoint) == null)
+            if (GetEntry((uint)EntryTag.StartPoint) == null)
             {
-                AddEntry((uint)MemberTag.StartPoint, startPoint.ShallowCopy());
+                AddEntry((uint)EntryTag.StartPoint, startPoint.ShallowCopy());
                 return;
             }
 
             if (StartPoint != startPoint)
-                ReplaceEntry((uint)MemberTag.StartPoint, StartPoint, startPoint.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.StartPoint, StartPoint, startPoint.ShallowCopy());
         }
         
         public void SetRotation(DirectionEntry rotationEntry)
         {
-            if (GetEntry((uint)MemberTag.Rotation) == null)
+            if (GetEntry((uint)EntryTag.Rotation) == null)
             {
-                AddEntry((uint)MemberTag.Rotation, rotationEntry.ShallowCopy());
+                AddEntry((uint)EntryTag.Rotation, rotationEntry.ShallowCopy());
                 return;
             }
 
             if (Rotation != rotationEntry)
-                ReplaceEntry((uint)MemberTag.Rotation, Rotation, rotationEntry.ShallowCopy());
+                ReplaceEntry((uint)EntryTag.Rotation, Rotation, rotationEntry.ShallowCopy());
         }
 
         

@@ -115,13 +115,13 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 switch (relation.RelationshipClass.Name)
                 {
                     case "BaseGeometricRule__ConstrainedPointEntity2dRule_Owner":
-                        if (baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward)
+                        if (baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         {
                             return baseConstrainedPointOwnerRule.ContrainedPointsList;
                         }
                         break;
                     case "BaseGeometricRule__ConstrainedPointEntity2dRule_NotMandatoryOwner":
-                        if (!baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward)
+                        if (!baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         {
                             return baseConstrainedPointOwnerRule.ContrainedPointsList;
                         }
@@ -150,13 +150,13 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                         // The setter applies the same OwnerIsMandatory and direction test as the
                         // getter. That way a list is written only through the relationship that
                         // also reads it back.
-                        if (baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward)
+                        if (baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         {
                             baseConstrainedPointOwnerRule.ContrainedPointsList = list;
                         }
                         break;
                     case "BaseGeometricRule__ConstrainedPointEntity2dRule_NotMandatoryOwner":
-                        if (!baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward)
+                        if (!baseConstrainedPointOwnerRule.OwnerIsMandatory && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
                         {
                             baseConstrainedPointOwnerRule.ContrainedPointsList = list;
                         }

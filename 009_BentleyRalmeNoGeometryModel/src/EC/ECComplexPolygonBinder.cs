@@ -35,7 +35,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             IList ret = null;
             // Only the forward direction from the polygon exposes its linear entity list; the
             // reverse direction returns null.
-            if (relation.RelationshipClass.Name == ("ComplexPolygon__LinearEntity") && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+            if (relation.RelationshipClass.Name == ("ComplexPolygon__LinearEntity") && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 ret = (instance as ComplexPolygon).LinearEntityList;
 
             return ret;
@@ -44,7 +44,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             {
             // Same relationship and direction test as the getter, so a list is only set where one
             // can be read.
-            if (relation.RelationshipClass.Name == ("ComplexPolygon__LinearEntity") && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+            if (relation.RelationshipClass.Name == ("ComplexPolygon__LinearEntity") && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 (instance as ComplexPolygon).LinearEntityList = list;
             }
 

@@ -42,7 +42,7 @@ internal static class ECIntervalDefinitionRuleBinder
       if ("LinearEntity2d__IntervalDefinitionRule" == relation.RelationshipClass.Name)
          {
          RelatedInstanceDirection direction = relation.RelatedDirection;
-           if (direction == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward )
+           if (direction == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward )
                {
                return (instance as IntervalDefinitionRule).ElementToTrimHolder;
                }
@@ -60,7 +60,7 @@ internal static class ECIntervalDefinitionRuleBinder
       if ("LinearEntity2d__IntervalDefinitionRule" == relation.RelationshipClass.Name)
       {
       RelatedInstanceDirection direction = relation.RelatedDirection;
-      if (direction == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward)
+      if (direction == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward)
           {
           (instance as IntervalDefinitionRule).ElementToTrimHolder = holder;
           }

@@ -148,7 +148,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 // attached-space list. The backward direction and every other relationship return
                 // null.
                 if (relation.RelationshipClass.Name == "AttachedLinearAssociatedSpace__LinearAssociatedSpace" &&
-                    relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+                    relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                 {
                     result = linearAssociatedSpace.AttachedSpaceList;
                 }
@@ -168,7 +168,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         {
             LinearAssociatedSpace linearAssociatedSpace = instance as LinearAssociatedSpace;
             if (linearAssociatedSpace != null)
-                if (relation.RelationshipClass.Name == "AttachedLinearAssociatedSpace__LinearAssociatedSpace" && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+                if (relation.RelationshipClass.Name == "AttachedLinearAssociatedSpace__LinearAssociatedSpace" && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
                     linearAssociatedSpace.AttachedSpaceList = list;
         }	//	SetObjectList
 

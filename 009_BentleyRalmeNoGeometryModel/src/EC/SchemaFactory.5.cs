@@ -208,8 +208,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
       // This call and the next pass in the two interval relationships created above, so both must
       // already exist before this point. Moving this block above them, or dropping either of them,
       // would leave these dependency-target settings with nothing to point at.
-      rClLinear2dRuleIntervalRelationship.Source.SetRelationshipConstraintIsSelectedDependencyTarget (rClLinear2dIntervalRelationship, Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward);
-      rClLinear2dRuleIntervalRelationship.Source.SetRelationshipConstraintIsSelectedDependencyTarget (rClLinear2dIntervalPoolRelationship, Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward);
+      rClLinear2dRuleIntervalRelationship.Source.SetRelationshipConstraintIsSelectedDependencyTarget (rClLinear2dIntervalRelationship, Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward);
+      rClLinear2dRuleIntervalRelationship.Source.SetRelationshipConstraintIsSelectedDependencyTarget (rClLinear2dIntervalPoolRelationship, Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward);
 
       // This is implicit and embedding. Its intervals are dependencies of the definition, and a
       // definition may have none.

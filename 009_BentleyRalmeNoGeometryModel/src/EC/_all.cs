@@ -44,7 +44,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 {
                 // Only the forward direction of this relationship maps to the point list; every
                 // other relationship or direction returns null.
-                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward == relation.RelatedDirection)
+                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward == relation.RelatedDirection)
                     {
                     list = entity.KeyStationPointList;
                     }
@@ -59,7 +59,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             if (null != entity)
                 {
                 // A list for any other relationship or direction is dropped without an error.
-                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward == relation.RelatedDirection)
+                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward == relation.RelatedDirection)
                     {
                     entity.KeyStationPointList = list;
                     }
@@ -345,7 +345,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             if (null != point)
                 {
                 // Points see the same relationship from the reverse side, as their parent holder.
-                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Instance.RelatedInstanceDirection.Reverse == relation.RelatedDirection)
+                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Schema.RelatedInstanceDirection.Reverse == relation.RelatedDirection)
                     {
                     return point.ParentHolder;
                     }
@@ -358,7 +358,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             KeyStationPoint point = instance as KeyStationPoint;
             if (null != point)
                 {
-                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Instance.RelatedInstanceDirection.Reverse == relation.RelatedDirection)
+                if (relation.RelationshipClass.Name == "KeyStationList__KeyStationPoint" && Bentley.ECObjects.Schema.RelatedInstanceDirection.Reverse == relation.RelatedDirection)
                     {
                     point.ParentHolder = holder;
                     }

@@ -33,9 +33,6 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         private IObjectHolder m_targetSuperElevationSectionNamedEntityHolder = new ObjectHolder();
         private IObjectHolder m_superElevationNamedEntitySetHolder = new ObjectHolder();
         private IObjectHolder m_partialHorizontalRuleHolder = new ObjectHolder();
-        private CivilModel m_civilModel;
-        private DistanceAlongEntry m_startDistance;
-        private DistanceAlongEntry m_endDistance;
         private string m_ruleFile = string.Empty;
         private string m_designSpeed = string.Empty;
         private string m_pivotMethod = string.Empty;
@@ -53,13 +50,13 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         }
 
         internal SuperElevationSectionNamedEntityRule(PlanSpace geometricSpace, CivilModel civilModel, LinearEntity2d reference, DistanceDefinition disDef, string name, IFeatureFactory featureFactory)
+            : base(civilModel)
         {
-            m_civilModel = civilModel;
             AddMandatoryReferenceEntity((uint)ReferenceTag.BaseHorizontal, reference);
             if (disDef != null)
             {
-                m_startDistance = disDef.StartDistance;
-                m_endDistance = disDef.EndDistance;
+                AddEntry((uint)EntryTag.StartDistance, disDef.StartDistance);
+                AddEntry((uint)EntryTag.EndDistance, disDef.EndDistance);
             }
 
             // The partial horizontal is the base between the section's distances, a featurized element of the plan.
@@ -106,14 +103,16 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             get { return GetReferenceEntity<LinearEntity2d>((uint)ReferenceTag.BaseHorizontal); }
         }
 
+        /// <summary>The rule making the partial horizontal (its reference is the base horizontal).</summary>
+        public LinElemToLinElemStartEndDistanceRule BaseLinEnt2dRule
+        {
+            get { return m_partialHorizontalRuleHolder.ObjectReference as LinElemToLinElemStartEndDistanceRule; }
+        }
+
         /// <summary>The base between the section's start and end distances.</summary>
         public LinearEntity2d PartialHorizontal
         {
-            get
-            {
-                LinElemToLinElemStartEndDistanceRule rule = m_partialHorizontalRuleHolder.ObjectReference as LinElemToLinElemStartEndDistanceRule;
-                return rule == null ? null : rule.TargetLinearEntity;
-            }
+            get { return BaseLinEnt2dRule == null ? null : BaseLinEnt2dRule.TargetLinearEntity; }
         }
 
         internal IObjectHolder TargetSuperElevationSectionNamedEntityHolder
@@ -141,7 +140,11 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         /// <summary>The section's start along the base (its distance entry); NaN without one.</summary>
         public double AdjustedStartDistance
         {
-            get { return m_startDistance != null ? m_startDistance.Value : double.NaN; }
+            get
+            {
+                DistanceAlongEntry entry = GetEntry((uint)EntryTag.StartDistance) as DistanceAlongEntry;
+                return entry != null ? entry.Value : double.NaN;
+            }
         }
 
         /// <summary>The section's start along the base's extended stationing.</summary>
@@ -153,7 +156,11 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         /// <summary>The section's end along the base (its distance entry); NaN without one.</summary>
         public double AdjustedEndDistance
         {
-            get { return m_endDistance != null ? m_endDistance.Value : double.NaN; }
+            get
+            {
+                DistanceAlongEntry entry = GetEntry((uint)EntryTag.EndDistance) as DistanceAlongEntry;
+                return entry != null ? entry.Value : double.NaN;
+            }
         }
 
         /// <summary>The section's end along the base's extended stationing.</summary>
@@ -180,7 +187,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             SuperElevationNamedEntitySet set = SuperElevationNameSet;
             if (set == null)
                 return null;
-            SuperElevationNamedEntity super = new SuperElevationNamedEntity(m_civilModel, type, side, insideEdgeOffset, width,
+            SuperElevationNamedEntity super = new SuperElevationNamedEntity(CivilModel, type, side, insideEdgeOffset, width,
                 startDistance, stopDistance, normalCrossSlope, BaseHorizontal as LinearEntity2dInPlan);
             return set.Add(name, super);
         }

@@ -229,5 +229,33 @@ namespace Bentley.RalmeNo.Model
         }
 
         #endregion
+        #region Object statuses
+
+        private readonly SortedDictionary<uint, KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus>> m_objectStatuses =
+            new SortedDictionary<uint, KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus>>();
+
+        /// <summary>Records a message of the kind (error, warning, information) under the tag, replacing the one there.</summary>
+        public ObjectStatus AddObjectStatus(string applicationId, ObjectStatusCategory.ObjectStatusCategoryType errorType, uint errorTag, string objectName, string shortMessage, string longMessage)
+        {
+            ObjectStatus status = new ObjectStatus(applicationId, objectName, shortMessage, longMessage, errorTag);
+            m_objectStatuses[errorTag] = new KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus>(errorType, status);
+            return status;
+        }
+
+        /// <summary>Drops the message under the tag.</summary>
+        public void RemoveObjectStatus(uint errorTag)
+        {
+            m_objectStatuses.Remove(errorTag);
+        }
+
+        /// <summary>The messages of the kind the rule holds.</summary>
+        public IEnumerable<ObjectStatus> GetObjectStatuses(ObjectStatusCategory.ObjectStatusCategoryType errorType)
+        {
+            foreach (KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus> status in m_objectStatuses.Values)
+                if (status.Key == errorType)
+                    yield return status.Value;
+        }
+
+        #endregion
     }
 }

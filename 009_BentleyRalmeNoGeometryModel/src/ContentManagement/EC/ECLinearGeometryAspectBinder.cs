@@ -48,7 +48,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 				case "LinearGeometryAspect__PlanArcElementTemplate":
 				{
 					// Only the aspect-to-template direction owns a holder on this instance.
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						return ((LinearGeometryAspect)instance).PlanArcElementTemplateHolder;
 					}
@@ -56,7 +56,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 				}
 				case "LinearGeometryAspect__PlanSpiralElementTemplate":
 				{
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						return ((LinearGeometryAspect)instance).PlanSpiralElementTemplateHolder;
 					}
@@ -64,7 +64,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 				}
 				case "LinearGeometryAspect__ProfileIntersectionElementTemplate":
 				{
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						return ((LinearGeometryAspect)instance).ProfileIntersectionElementTemplateHolder;
 					}
@@ -84,7 +84,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 			{
 				case "LinearGeometryAspect__PlanArcElementTemplate":
 				{
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						((LinearGeometryAspect)instance).PlanArcElementTemplateHolder = holder;
 						return;
@@ -93,7 +93,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 				}
 				case "LinearGeometryAspect__PlanSpiralElementTemplate":
 				{
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						((LinearGeometryAspect)instance).PlanSpiralElementTemplateHolder = holder;
 						return;
@@ -102,7 +102,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 				}
 				case "LinearGeometryAspect__ProfileIntersectionElementTemplate":
 				{
-					if (relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Forward)
+					if (relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Forward)
 					{
 						((LinearGeometryAspect)instance).ProfileIntersectionElementTemplateHolder = holder;
 						return;

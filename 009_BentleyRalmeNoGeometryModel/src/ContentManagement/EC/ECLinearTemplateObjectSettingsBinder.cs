@@ -3,6 +3,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.ECObjects;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Lightweight;
+using Bentley.ECObjects.Schema;
 
 namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 {

@@ -450,7 +450,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             // null.
             if (null != (instance as SuperElevationTransitionEntityRule)
                 && relation.RelationshipClass.Name == "SuperElevationTransition__SuperElevationTransitionRule"
-                && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward
+                && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward
                 )
                 {
                 return (instance as SuperElevationTransitionEntityRule).TargetSuperElevationTransitionEntityHolder;
@@ -470,7 +470,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             // that was set could not be read back.
             if (null != (instance as SuperElevationTransitionEntityRule)
                 && relation.RelationshipClass.Name == "SuperElevationTransition__SuperElevationTransitionRule"
-                && relation.RelatedDirection == Bentley.ECObjects.Instance.RelatedInstanceDirection.Backward
+                && relation.RelatedDirection == Bentley.ECObjects.Schema.RelatedInstanceDirection.Backward
                 )
                 {
                 (instance as SuperElevationTransitionEntityRule).TargetSuperElevationTransitionEntityHolder = holder;
