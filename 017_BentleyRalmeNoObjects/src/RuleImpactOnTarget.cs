@@ -38,6 +38,14 @@ namespace Bentley.RalmeNo.Objects
             m_canBeReference = canBeReference;
             }
 
+        /// <summary>
+        /// Constructing based on change information, for a change of application data.
+        /// </summary>
+        public RuleImpactOnTarget ( ChangeSetElementState action, object obj )
+            : this ( action, obj, false )
+            {
+            }
+
         public object       CLRObject       { get { return m_clrObject; } }
         public bool         IsOnPresentation { get { return m_modificationQualifier == ModificationQualifiers.Presentation; } }
         public bool         CanBeReference { get { return m_canBeReference; } }

@@ -83,6 +83,11 @@ namespace Bentley.RalmeNo.Model
         /// </summary>
         /// <param name="prefix"></param>
         /// <param name="suffix"></param>
+        public string GetNextAvailableName(string prefix)
+        {
+            return GetNextAvailableName(prefix, null);
+        }
+
         public string GetNextAvailableName(string prefix, string suffix)
         {
             return m_entityList.GetNextAvailableName(prefix, suffix);
