@@ -5,6 +5,7 @@ using Bentley.GeometryNET;
 using Bentley.RalmeNo.Geometry;
 
 using Bentley.RalmeNo.LinearGeometry;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

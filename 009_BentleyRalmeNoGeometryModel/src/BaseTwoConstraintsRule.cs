@@ -2,6 +2,7 @@ using System;
 using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
   {

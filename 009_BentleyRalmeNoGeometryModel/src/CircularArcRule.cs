@@ -9,6 +9,7 @@ using Bentley.RalmeNo.Objects.Data;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.ECSystem;
 using Bentley.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
     {

@@ -16,6 +16,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.EC.Persistence;
 using System.Threading;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Geometry;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

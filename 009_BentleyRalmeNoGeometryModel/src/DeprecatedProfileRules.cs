@@ -7,6 +7,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.ECObjects;
 using Bentley.Logging;
 using Bentley.ECSystem.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

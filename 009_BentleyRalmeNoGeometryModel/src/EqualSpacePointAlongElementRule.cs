@@ -7,6 +7,7 @@ using Bentley.GeometryNET;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -6,6 +6,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.GeometryNET;
 using System;
 using System.Collections.Generic;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
     {

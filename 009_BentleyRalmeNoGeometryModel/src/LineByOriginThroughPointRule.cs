@@ -4,6 +4,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Geometry;
 using Bentley.ECSystem.Logging;
 using Bentley.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -12,6 +12,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
 using Bentley.RalmeNo.Formatting;
 using Bentley.Logging;
+using Helper = Bentley.RalmeNo.LinearGeometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -6,6 +6,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.GeometryNET;
 using Bentley.Logging;
 using Bentley.ECSystem.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -14,6 +14,7 @@ using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
 using Bentley.RalmeNo.Dgn;
 
 using Bentley.RalmeNo.Objects.RuleManagement;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

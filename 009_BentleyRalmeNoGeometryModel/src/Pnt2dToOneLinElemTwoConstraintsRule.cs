@@ -9,6 +9,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.CadSystem.Interfaces;
 
 using Bentley.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -5,6 +5,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.GeometryNET;
 using Bentley.Logging;
 using System;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -6,6 +6,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Geometry;
 using Bentley.GeometryNET;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -4,6 +4,7 @@ using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
 using System;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -7,6 +7,7 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
     {

@@ -8,6 +8,7 @@ using Bentley.RalmeNo.Objects.RuleManagement;
 using Bentley.ECSystem.Logging;
 using Bentley.GeometryNET;
 using Bentley.Logging;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

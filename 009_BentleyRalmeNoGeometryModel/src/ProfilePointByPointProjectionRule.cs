@@ -3,6 +3,7 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.GeometryNET;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -4,6 +4,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.LinearGeometry;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

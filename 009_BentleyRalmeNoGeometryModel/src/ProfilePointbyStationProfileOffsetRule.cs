@@ -7,6 +7,7 @@ using Bentley.RalmeNo.LinearGeometry;
 using Bentley.GeometryNET;
 
 using Entity = Bentley.RalmeNo.Model.Entity;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 
 

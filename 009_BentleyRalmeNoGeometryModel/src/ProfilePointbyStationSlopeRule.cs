@@ -5,6 +5,7 @@ using Bentley.RalmeNo.Geometry;
 using Bentley.Logging;
 using Bentley.ECSystem.Logging;
 using Bentley.RalmeNo.LinearGeometry;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 
 namespace Bentley.RalmeNo.GeometryModel

@@ -21,6 +21,7 @@ using Bentley.RalmeNo.TerrainModel.ImportExport;
 using Bentley.RalmeNo.GraphicalFilters;
 using Bentley.RalmeNo.TMGraphicalFilters;
 using Bentley.RalmeNo.CadSystem.Interfaces;
+using Helper = Bentley.RalmeNo.LinearGeometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 {

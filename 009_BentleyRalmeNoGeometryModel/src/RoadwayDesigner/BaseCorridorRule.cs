@@ -18,6 +18,7 @@ using Bentley.ECObjects.Instance;
 using Bentley.GeometryNET;
 using System.Xml;
 using Bentley.RalmeNo.Objects.Data;
+using Helper = Bentley.RalmeNo.Geometry.Helper;
 
 namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 {

@@ -257,5 +257,36 @@ namespace Bentley.RalmeNo.Model
         }
 
         #endregion
+        #region References by tag
+
+        /// <summary>Puts the new entity under the tag in place of the old one (or, with no old one, as the tag's reference).</summary>
+        protected void ReplaceReferenceEntity(uint tag, Entity referencedEntity, Entity newReferenceEntity)
+        {
+            Entity mandatory;
+            if (m_mandatoryReferences.TryGetValue(tag, out mandatory) && (referencedEntity == null || ReferenceEquals(mandatory, referencedEntity)))
+            {
+                m_mandatoryReferences[tag] = newReferenceEntity;
+                return;
+            }
+            foreach (TaggedEntity reference in m_taggedReferences)
+                if (reference.Tag == tag && ReferenceEquals(reference.Entity, referencedEntity))
+                {
+                    reference.Entity = newReferenceEntity;
+                    return;
+                }
+            if (newReferenceEntity != null)
+                m_mandatoryReferences[tag] = newReferenceEntity;
+        }
+
+        /// <summary>Drops the entity referenced under the tag (every reference of the tag when none is named).</summary>
+        protected void RemoveReferenceEntity(uint tag, Entity referencedEntity)
+        {
+            Entity mandatory;
+            if (m_mandatoryReferences.TryGetValue(tag, out mandatory) && (referencedEntity == null || ReferenceEquals(mandatory, referencedEntity)))
+                m_mandatoryReferences.Remove(tag);
+            m_taggedReferences.RemoveAll(reference => reference.Tag == tag && (referencedEntity == null || ReferenceEquals(reference.Entity, referencedEntity)));
+        }
+
+        #endregion
     }
 }

@@ -110,7 +110,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>Adds the point (measured on the collection's element, projected on it when asked) in its place along it.</summary>
         public unsafe void InsertPoint(DPoint3d point, bool projectOnElement)
         {
-            IBcLinearEl* element = m_Element == null ? null : m_Element.NativeElement;
+            IBcLinearEl* element = m_Element == null ? null : m_Element.GetNativeElement();
             NativeProfileGeometry.InsertPoint(m_linearPointsP, element, point, projectOnElement);
             GC.KeepAlive(this);
         }
@@ -120,14 +120,6 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             NativeProfileGeometry.SetRangeByParam(m_linearPointsP, startParameter, endParameter);
             GC.KeepAlive(this);
-        }
-    }
-
-    public abstract partial class LinearElement
-    {
-        internal unsafe IBcLinearEl* NativeElement
-        {
-            get { return getBcLinearEl(); }
         }
     }
 
