@@ -49,17 +49,28 @@ namespace Bentley.Host.Com
         {
             Transform3d t = Transform3d;
             double uor = Data.Model == null ? (HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster) : Data.Model.UorPerMaster;
-            for (int i = 0; i < Data.Points.Count; i++)
+            // A cell in a model keeps its place there until Rewrite: the object's points are held.
+            if (Data.Model != null && HeldPoints == null)
+                HeldPoints = new System.Collections.Generic.List<Bentley.GeometryNET.DPoint3d>(Data.Points);
+            System.Collections.Generic.List<Bentley.GeometryNET.DPoint3d> points = Data.Model != null ? HeldPoints : Data.Points;
+            for (int i = 0; i < points.Count; i++)
             {
-                double x = Data.Points[i].X / uor, y = Data.Points[i].Y / uor, z = Data.Points[i].Z / uor;
-                Data.Points[i] = new Bentley.GeometryNET.DPoint3d(
+                double x = points[i].X / uor, y = points[i].Y / uor, z = points[i].Z / uor;
+                points[i] = new Bentley.GeometryNET.DPoint3d(
                     (t.RowX.X * x + t.RowX.Y * y + t.RowX.Z * z + t.TranslationX) * uor,
                     (t.RowY.X * x + t.RowY.Y * y + t.RowY.Z * z + t.TranslationY) * uor,
                     (t.RowZ.X * x + t.RowZ.Y * y + t.RowZ.Z * z + t.TranslationZ) * uor);
             }
             double scale = System.Math.Sqrt(t.RowX.X * t.RowX.X + t.RowY.X * t.RowY.X);
+            double angle = System.Math.Atan2(t.RowY.X, t.RowX.X) * 180 / System.Math.PI;
+            if (Data.Model != null)
+            {
+                Pending["scale"] = (Held("scale") * scale).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
+                Pending["angle"] = (Held("angle") + angle).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
+                return;
+            }
             Set("scale", Data.Number("scale") * scale);
-            Set("angle", Data.Number("angle") + System.Math.Atan2(t.RowY.X, t.RowX.X) * 180 / System.Math.PI);
+            Set("angle", Data.Number("angle") + angle);
         }
 
         public ElementEnumerator GetSubElements()

@@ -13,7 +13,37 @@ namespace Bentley.Host.Com
             Pending = new Dictionary<string, string>(data.Values);
         }
 
-        internal ElementData Data { get; }
+        internal ElementData Data { get; private set; }
+
+        /// <summary>Makes the object stand for another element (the copy AddElement adds of an element already in a model).</summary>
+        internal void Rebind(ElementData data)
+        {
+            Data = data;
+            Pending.Clear();
+            foreach (KeyValuePair<string, string> value in data.Values)
+                Pending[value.Key] = value.Value;
+            HeldPoints = null;
+        }
+
+        /// <summary>The element's points as changed through this object while it is in a model, written by Rewrite (null: none held).</summary>
+        internal List<Bentley.GeometryNET.DPoint3d> HeldPoints { get; set; }
+
+        /// <summary>A new element (in no model) as the object now stands: its held points and its values as changed.</summary>
+        internal ElementData CopyAsChanged()
+        {
+            ElementData copy = new ElementData { Type = Data.Type, Level = Data.Level };
+            copy.Points.AddRange(HeldPoints ?? Data.Points);
+            foreach (KeyValuePair<string, string> value in Pending)
+                copy.Values[value.Key] = value.Value;
+            return copy;
+        }
+
+        /// <summary>A number value as changed through this object.</summary>
+        internal double Held(string name)
+        {
+            string text;
+            return Pending.TryGetValue(name, out text) ? double.Parse(text, System.Globalization.CultureInfo.InvariantCulture) : Data.Number(name);
+        }
 
         /// <summary>The element's values as changed through this object, written by Rewrite.</summary>
         protected Dictionary<string, string> Pending { get; }
@@ -308,6 +338,12 @@ namespace Bentley.Host.Com
         {
             foreach (KeyValuePair<string, string> value in Pending)
                 Data.Values[value.Key] = value.Value;
+            if (HeldPoints != null)
+            {
+                Data.Points.Clear();
+                Data.Points.AddRange(HeldPoints);
+                HeldPoints = null;
+            }
         }
 
         /// <summary>The element's level (a level of no file, or the Default level, while the element is in no model).</summary>

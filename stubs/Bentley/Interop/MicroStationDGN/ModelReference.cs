@@ -77,6 +77,10 @@ namespace Bentley.Interop.MicroStationDGN
         public void AddElement(_Element Element)
         {
             Bentley.Host.Com.ElementObject element = (Bentley.Host.Com.ElementObject)Element;
+            // An element already in a model is added again as a new element, as the object now stands (216's signal tool
+            // adds its one cell at each data point); the object then stands for the new element.
+            if (element.Data.Model != null)
+                element.Rebind(element.CopyAsChanged());
             Data.Add(element.Data);
             element.AddedToModel();
         }
