@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     Variable variable = new Variable(rVar.Name, rVar.Value, rVar.Description);
 
                     //Parse Strings:  If this is a runtimevariable string, parse it, and add the value directly to the variable table
-                    if (rVar.Type == RuntimeVariable.VariableType.String)
+                    if (rVar.Type == VariableType.StringVariable)
                     {
                         m_varTable.AddStringVariable(rVar.Name, rVar.Value);
                     }

@@ -44,7 +44,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 m_isFixedLength = true;
                 string length = m_xmlElement.GetAttribute("length");
-                m_length = Convert.ToDouble(length, System.Globalization.CultureInfo.InvariantCulture);
+                m_length = System.Convert.ToDouble(length, System.Globalization.CultureInfo.InvariantCulture);
             }
         }
 

@@ -870,7 +870,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 						 templateDrop.StopStation  <= startStation )
 						continue;
 						
-					System.Collections.IList templateNames = TemplateHelpers.GetTemplatePointNames ( templateDrop.Template.Value, true );
+					System.Collections.ICollection templateNames = TemplateHelpers.GetTemplatePointNames ( templateDrop.Template.Value, true );
 										
 					foreach ( string templatePoint in templateNames )
 					{
@@ -903,7 +903,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 		{
 			if ( transition != null && list != null )
 			{
-				IList<SuperElevationTransitionEntityRule> nameRules = transition.GetRuleReferences<SuperElevationTransitionEntityRule>();
+				IList<SuperElevationTransitionEntityRule> nameRules = new List<SuperElevationTransitionEntityRule>(transition.GetRuleReferences<SuperElevationTransitionEntityRule>());
 			
 				foreach ( SuperElevationTransitionEntityRule rule in nameRules )
 				{
@@ -930,7 +930,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 		{
 			if ( super != null && list != null )
 			{
-				IList<SuperElevationTransitionEntityRule> nameRules = super.GetRuleReferences<SuperElevationTransitionEntityRule>();
+				IList<SuperElevationTransitionEntityRule> nameRules = new List<SuperElevationTransitionEntityRule>(super.GetRuleReferences<SuperElevationTransitionEntityRule>());
 			
 				foreach ( SuperElevationTransitionEntityRule rule in nameRules )
 				{
@@ -2600,9 +2600,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 			m_pivotGap   = 0.0005;
 			
 			IFormatSettingsProvider provider = FormatSettingsManager.Instance ["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"];
-			if ( provider != null && provider.GetSettings() != null && ((IECValueContainer)provider.GetSettings()).GetPropertyValue ( "StationPrecision" ) != null )
+			if ( provider != null && provider.GetSettings() != null && provider.GetSettings().GetPropertyValue ( "StationPrecision" ) != null )
 			{
-				int stationPrecision = ((IECValueContainer)provider.GetSettings()).GetPropertyValue ( "StationPrecision" ).IntValue;
+				int stationPrecision = provider.GetSettings().GetPropertyValue ( "StationPrecision" ).IntValue;
 
 				// The gap is half of one unit in the last displayed station digit, so that the
 				// stations on either side of a pivot swap still format differently. For example,
@@ -2619,7 +2619,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
 			// The provider is read here without the null check used above. The gap is then
 			// converted from master units to meters with the factor from the format settings.
-			double masterUnitsToMeters = ((IECValueContainer)provider.GetSettings())["MasterUnitsToMeters"].DoubleValue;
+			double masterUnitsToMeters = provider.GetSettings()["MasterUnitsToMeters"].DoubleValue;
 			m_pivotGap				   *= masterUnitsToMeters;
 
 			if ( sections != null )

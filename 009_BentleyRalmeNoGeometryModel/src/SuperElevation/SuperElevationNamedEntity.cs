@@ -1681,7 +1681,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
             if (objectSpace != null)
             {
-                List<PointControlRule> pointControlRules = GetRuleReferences<PointControlRule>();
+                List<PointControlRule> pointControlRules = new List<PointControlRule>(GetRuleReferences<PointControlRule>());
 
                 foreach (PointControlRule pctrlRule in pointControlRules)
                 {
@@ -1710,7 +1710,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
             if ((objectSpace != null) && (corridorRule != null))
             {
-                List<PointControlRule> pointControlRules = GetRuleReferences<PointControlRule>();
+                List<PointControlRule> pointControlRules = new List<PointControlRule>(GetRuleReferences<PointControlRule>());
 
                 foreach (PointControlRule pctrlRule in pointControlRules)
                 {

@@ -1462,7 +1462,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
         protected override IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
         {
-            yield return new RuleImpactOnTarget(EC.Persistence.ChangeSetElementState.Deleted, TargetSuperElevation, false, false);
+            yield return new RuleImpactOnTarget(Bentley.EC.Persistence.ChangeSetElementState.Deleted, TargetSuperElevation, false, false);
         }
 
         /// <summary>
@@ -1495,16 +1495,16 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                                     if (change.EmbeddedObjectChange.ObjectType.IsSubclassOf(typeof(LinearEntity)) == true ||
                                         change.EmbeddedObjectChange.ObjectType == typeof(SlopeEntry))
                                     {
-                                        if (change.EmbeddedObjectChange.Action == EC.Persistence.ChangeSetElementState.Deleted)
+                                        if (change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted)
                                         {
                                             isModified = true;
                                         }
                                     }
                                     else if (change.EmbeddedObjectChange.ObjectType == typeof(SuperElevationTransitionEntity))
                                     {
-                                        if (change.EmbeddedObjectChange.Action == EC.Persistence.ChangeSetElementState.Deleted ||
-                                            change.EmbeddedObjectChange.Action == EC.Persistence.ChangeSetElementState.Inserted ||
-                                            change.EmbeddedObjectChange.Action == EC.Persistence.ChangeSetElementState.Modified)
+                                        if (change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted ||
+                                            change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Inserted ||
+                                            change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified)
                                         {
                                             isModified = true;
                                         }
@@ -1516,9 +1516,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                                     {
                                         if (change.RelationshipChangeInfo != null)
                                         {
-                                            if (change.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.Deleted ||
-                                                change.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.Inserted ||
-                                                change.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.Modified)
+                                            if (change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted ||
+                                                change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Inserted ||
+                                                change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified)
                                             {
                                                 isModified = true;
                                                 continue;

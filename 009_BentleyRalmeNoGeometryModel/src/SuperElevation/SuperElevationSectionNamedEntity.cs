@@ -290,8 +290,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             Rule.LSelection = sep.CreationByCorridorSettings.LSelection;
             Rule.DesignSpeed = sep.CreationByCorridorSettings.DesignSpeed;
             Rule.PivotMethod = sep.CreationByCorridorSettings.PivotMethod;
-            // The engine signals success with a return code of zero.
-            return (0 == SuperElevationHelpers.RunEngine(activeObjectSpace, Rule));
+            return SuperElevationHelpers.RunEngine(activeObjectSpace, Rule);
         }
         public bool AddLanesByTemplate(Template template)
         {

@@ -198,7 +198,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             if (SuperElevationNameSet == null)
                 return null;
             foreach (SuperElevationNamedEntity super in SuperElevationNameSet.SuperElevations)
-                if (Math.Abs(super.InsideEdgeOffset - insideEdgeOffset) < Base.__TOL__ && Math.Abs(super.OutsideEdgeOffset - outsideEdgeOffset) < Base.__TOL__)
+                if (Math.Abs(super.InsideEdgeOffset - insideEdgeOffset) < LinearGeometry.Base.__TOL__ && Math.Abs(super.OutsideEdgeOffset - outsideEdgeOffset) < LinearGeometry.Base.__TOL__)
                     return super;
             return null;
         }

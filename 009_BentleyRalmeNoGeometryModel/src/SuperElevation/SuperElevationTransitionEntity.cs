@@ -603,15 +603,13 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // in all four cases.
                     if (PivotType == PivotEdgeType.LeftEdge)
                     {
-                        // The two enums are compared through their int values. This works only
-                        // while their LeftSide numbers agree.
-                        if ((int)ParentSuperElevation.SideOfCenterline == (int)SideOfInPlanCenterline.LeftSide)
+                        if ((int)ParentSuperElevation.SideOfCenterline == (int)Bentley.RalmeNo.Geometry.Side.Left)
                             return ParentSuperElevation.InsideEdgeOffset;
 
                         return ParentSuperElevation.OutsideEdgeOffset;
                     }
 
-                    if ((int)ParentSuperElevation.SideOfCenterline == (int)SideOfInPlanCenterline.LeftSide)
+                    if ((int)ParentSuperElevation.SideOfCenterline == (int)Bentley.RalmeNo.Geometry.Side.Left)
                         return ParentSuperElevation.OutsideEdgeOffset;
 
                     return ParentSuperElevation.InsideEdgeOffset;
@@ -634,13 +632,13 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // return.
                     if (PivotType == PivotEdgeType.LeftEdge)
                     {
-                        if ((int)ParentSuperElevation.SideOfCenterline == (int)SideOfInPlanCenterline.LeftSide)
+                        if ((int)ParentSuperElevation.SideOfCenterline == (int)Bentley.RalmeNo.Geometry.Side.Left)
                             return ParentSuperElevation.OutsideEdgeOffset;
 
                         return ParentSuperElevation.InsideEdgeOffset;
                     }
 
-                    if ((int)ParentSuperElevation.SideOfCenterline == (int)SideOfInPlanCenterline.LeftSide)
+                    if ((int)ParentSuperElevation.SideOfCenterline == (int)Bentley.RalmeNo.Geometry.Side.Left)
                         return ParentSuperElevation.InsideEdgeOffset;
 
                     return ParentSuperElevation.OutsideEdgeOffset;

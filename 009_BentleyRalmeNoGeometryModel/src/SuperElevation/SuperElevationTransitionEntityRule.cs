@@ -1762,7 +1762,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 ReferenceDistanceEntry.Value = AdjustedEndDistance;
 
             // set the compute flag so that the computation enters
-            TargetSuperElevationTransition.ParentSuperElevationSection.BeginCompute();
+            TargetSuperElevationTransition.ParentSuperElevationSection.BeginCompute(false);
             // Set the name of the target superelevation transition
             TargetSuperElevationTransition.UpdateName();
 

@@ -52,7 +52,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 // Rounding values are parsed invariant-culture and made positive. Zero, empty or
                 // missing means no rounding. Text that does not parse throws a FormatException.
-                m_crossSlopeRoundingValue = Math.Abs(Convert.ToDouble(unitType, System.Globalization.CultureInfo.InvariantCulture));
+                m_crossSlopeRoundingValue = Math.Abs(System.Convert.ToDouble(unitType, System.Globalization.CultureInfo.InvariantCulture));
             }
             else
             {
@@ -63,7 +63,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             unitType = m_xmlElement.GetAttribute("stationRoundingValue");
             if (unitType != null && unitType.Length > 0)
             {
-                m_stationRoundingValue = Math.Abs(Convert.ToDouble(unitType, System.Globalization.CultureInfo.InvariantCulture));
+                m_stationRoundingValue = Math.Abs(System.Convert.ToDouble(unitType, System.Globalization.CultureInfo.InvariantCulture));
             }
             else
             {
@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             // Get the CrossSlope rounding value
             if (!string.IsNullOrEmpty(crossSlopeRV))
             {
-                m_crossSlopeRoundingValue = Math.Abs(Convert.ToDouble(crossSlopeRV, System.Globalization.CultureInfo.InvariantCulture));
+                m_crossSlopeRoundingValue = Math.Abs(System.Convert.ToDouble(crossSlopeRV, System.Globalization.CultureInfo.InvariantCulture));
             }
             else
             {
@@ -87,7 +87,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             // Get the Station rounding value
             if (!string.IsNullOrEmpty(stationRV))
             {
-                m_stationRoundingValue = Math.Abs(Convert.ToDouble(stationRV, System.Globalization.CultureInfo.InvariantCulture));
+                m_stationRoundingValue = Math.Abs(System.Convert.ToDouble(stationRV, System.Globalization.CultureInfo.InvariantCulture));
             }
             else
             {

@@ -165,7 +165,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // Only the backward end of the lane-entity relationship has a holder here; every
                 // other relationship or direction gets null.
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevationLaneEntity__SuperElevationLaneEntityRule")
+                if (relation.RelationshipClass.Name == "SuperElevationLaneEntity__SuperElevationLaneEntityRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Backward)
                         return targetObj.TargetSuperElevationLaneEntityHolder;
@@ -181,7 +181,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // This mirrors GetObjectHolder, and a holder for any other relationship or
                 // direction is ignored.
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevationLaneEntity__SuperElevationLaneEntityRule")
+                if (relation.RelationshipClass.Name == "SuperElevationLaneEntity__SuperElevationLaneEntityRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Backward)
                         targetObj.TargetSuperElevationLaneEntityHolder = holder;

@@ -64,7 +64,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // The entity is the forward end of the entity-to-rule relationship; only that end
                 // has a holder.
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevation__SuperElevationRule")
+                if (relation.RelationshipClass.Name == "SuperElevation__SuperElevationRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                         return targetObj.SuperElevationNamedEntityRuleHolder;
@@ -78,7 +78,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             SuperElevationNamedEntity targetObj = instance as SuperElevationNamedEntity;
             if (null != targetObj)
             {
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevation__SuperElevationRule")
+                if (relation.RelationshipClass.Name == "SuperElevation__SuperElevationRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                         targetObj.SuperElevationNamedEntityRuleHolder = holder;

@@ -76,7 +76,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // The entity is the forward end of the section-to-rule relationship; only that end
                 // has a holder.
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevationSection__SuperElevationSectionRule")
+                if (relation.RelationshipClass.Name == "SuperElevationSection__SuperElevationSectionRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                         return targetObj.SuperElevationSectionNamedEntityRuleHolder;
@@ -90,7 +90,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             SuperElevationSectionNamedEntity targetObj = instance as SuperElevationSectionNamedEntity;
             if (null != targetObj)
             {
-                if (((IECNamed)relation.RelationshipClass).Name == "SuperElevationSection__SuperElevationSectionRule")
+                if (relation.RelationshipClass.Name == "SuperElevationSection__SuperElevationSectionRule")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                         targetObj.SuperElevationSectionNamedEntityRuleHolder = holder;

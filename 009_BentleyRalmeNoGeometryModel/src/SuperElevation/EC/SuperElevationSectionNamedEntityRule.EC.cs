@@ -156,7 +156,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // The rule links backward to its section, forward to its name set, and to a
                 // partial horizontal rule.
-                switch (((IECNamed)relation.RelationshipClass).Name)
+                switch (relation.RelationshipClass.Name)
                 {
                     case "SuperElevationSection__SuperElevationSectionRule":
                         if (relation.RelatedDirection == RelatedInstanceDirection.Backward)
@@ -180,7 +180,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             SuperElevationSectionNamedEntityRule targetObj = instance as SuperElevationSectionNamedEntityRule;
             if (null != targetObj)
             {
-                switch (((IECNamed)relation.RelationshipClass).Name)
+                switch (relation.RelationshipClass.Name)
                 {
                     case "SuperElevationSection__SuperElevationSectionRule":
                         if (relation.RelatedDirection == RelatedInstanceDirection.Backward)

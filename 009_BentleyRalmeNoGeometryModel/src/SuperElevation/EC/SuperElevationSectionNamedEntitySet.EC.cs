@@ -42,7 +42,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             {
                 // Only the backward end, from the set to its geometric model, has a holder; every
                 // other relationship or direction gets null.
-                if (((IECNamed)relation.RelationshipClass).Name == "GeometricModel__SuperElevationSectionNameSet")
+                if (relation.RelationshipClass.Name == "GeometricModel__SuperElevationSectionNameSet")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Backward)
                         return targetObj.ParentHolder;
@@ -57,7 +57,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation.EC
             if (null != targetObj)
             {
                 // A holder for any other relationship or direction is dropped without notice.
-                if (((IECNamed)relation.RelationshipClass).Name == "GeometricModel__SuperElevationSectionNameSet")
+                if (relation.RelationshipClass.Name == "GeometricModel__SuperElevationSectionNameSet")
                 {
                     if (relation.RelatedDirection == RelatedInstanceDirection.Backward)
                         targetObj.ParentHolder = holder;
