@@ -7,7 +7,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed class HostECArrayValue : IECArrayValue
+    public sealed partial class HostECArrayValue : IECArrayValue, System.Collections.ICollection
     {
         private readonly List<IECPropertyValue> items = new List<IECPropertyValue>();
 
