@@ -42,7 +42,11 @@ namespace PavementMarkingTool
         /// <summary>
         /// Data Base from Renvoto cif file. Holds EC data to associate a payitem with AEC adhoc data
         /// </summary>
-        public static AECMergeDatabase aecdb { get; set; }
+        public static AECMergeDatabase aecdb
+        {
+            get { return Common.PayItemDBUtility.aecdb; }
+            set { Common.PayItemDBUtility.aecdb = value; }
+        }
 
         public static GuiMode guimode { get; set; }
         
