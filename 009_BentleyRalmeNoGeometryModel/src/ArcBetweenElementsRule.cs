@@ -27,7 +27,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             public static GeometryTag BackTransitionTangent
             {
-                get { return GeometryTag.InitializeTag(ref s_backTransitionTangent, TAG_BackTransitionTangent, CurveSetComponent.BackTransitionTangent); }
+                get { return GeometryTag.InitializeTag(ref s_backTransitionTangent, TAG_BackTransitionTangent, CurveSetComponent.BackTransitionTangentLine); }
             }
             public static GeometryTag Curve
             {
@@ -39,7 +39,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             public static GeometryTag AheadTransitionTangent
             {
-                get { return GeometryTag.InitializeTag(ref s_aheadTransitionTangent, TAG_AheadTransitionTangent, CurveSetComponent.AheadTransitionTangent); }
+                get { return GeometryTag.InitializeTag(ref s_aheadTransitionTangent, TAG_AheadTransitionTangent, CurveSetComponent.AheadTransitionTangentLine); }
             }
             public static GeometryTag AheadTransitionAheadSpiral
             {

@@ -1135,13 +1135,13 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Reversing the reference direction swaps which side the offset lies on. Any value
             // other than LeftHand becomes LeftHand.
-            if (this.BackOffset.Side == Bentley.RalmeNo.Geometry.Side.LeftHand)
+            if (this.BackOffset.Side == Bentley.RalmeNo.Geometry.Side.Left)
             {
-                this.BackOffset.Side = Bentley.RalmeNo.Geometry.Side.RightHand;
+                this.BackOffset.Side = Bentley.RalmeNo.Geometry.Side.Right;
             }
             else
             {
-                this.BackOffset.Side = Bentley.RalmeNo.Geometry.Side.LeftHand;
+                this.BackOffset.Side = Bentley.RalmeNo.Geometry.Side.Left;
             }
         }
 
@@ -1152,13 +1152,13 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // This flips the ahead offset side in the same way as the back one. Any value other
             // than LeftHand becomes LeftHand.
-            if (this.AheadOffset.Side == Bentley.RalmeNo.Geometry.Side.LeftHand)
+            if (this.AheadOffset.Side == Bentley.RalmeNo.Geometry.Side.Left)
             {
-                this.AheadOffset.Side = Bentley.RalmeNo.Geometry.Side.RightHand;
+                this.AheadOffset.Side = Bentley.RalmeNo.Geometry.Side.Right;
             }
             else
             {
-                this.AheadOffset.Side = Bentley.RalmeNo.Geometry.Side.LeftHand;
+                this.AheadOffset.Side = Bentley.RalmeNo.Geometry.Side.Left;
             }
         }
 

@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // Strokes the whole element at a fixed length step first, which gives the base point
             // set for straight parts.
-            LinearPointCollection ret = linear.StrokeByStep(linearStroke, StrokingByStepMethod.Length);
+            LinearPointCollection ret = linear.StrokeByStep(linearStroke, StrokingByStepMethod.Increment);
             // A curve stroke of zero or less skips chord stroking, leaving only the length-step
             // points.
             if (curveStroke > 0)

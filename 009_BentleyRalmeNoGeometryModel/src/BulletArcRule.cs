@@ -567,7 +567,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			double direction = Math.Sign(offsetFromStartElement.ProjectPointOnPerpendicular(targetPoint).Offset);
 			Hand startHand = Hand.Clockwise;
 			if (FilletType.Value == FilletMethod.Loop)
-				startHand = Hand.Counterclockwise;
+				startHand = Hand.CounterClockwise;
 
 			startFlow += (direction) * (Math.PI / 2);
 
@@ -622,7 +622,7 @@ namespace Bentley.RalmeNo.GeometryModel
 				spinDirection = Hand.Clockwise;
 			}
 			else
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 			
 			double transitionRadius = AheadTransitionRadius.Value;
 			// Transition radii under one thousandth are treated as absent, and no construction is
@@ -694,7 +694,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			// spin direction
 			Hand spinDirection;
 			if (FilletType.Value == FilletMethod.Loop)
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 			else
 				spinDirection = Hand.Clockwise;
 
@@ -775,7 +775,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			}
 			else
 			{
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 			}
 
 			double transitionRadius = AheadTransitionRadius.Value;
@@ -865,7 +865,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			double sweepProduct = 0.0;
 			if (FilletType.Value == FilletMethod.Loop)
 			{
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 				bulge = -1.0;
 			}
 			else
@@ -926,7 +926,7 @@ namespace Bentley.RalmeNo.GeometryModel
 				}
 			}
 			if (sweepProduct < 0 ||
-				(spinDirection == Hand.Counterclockwise) && Math.Abs(secondElement.SweepAngle) > Math.PI)
+				(spinDirection == Hand.CounterClockwise) && Math.Abs(secondElement.SweepAngle) > Math.PI)
 				return null;
 
 			return ComplexConstructions.Util.ConstructSolution(false, false, offsetFromStartElement, offsetFromEndElement,
@@ -947,7 +947,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			double bulge = 1.0;
 			if (FilletType.Value == FilletMethod.Loop)
 			{
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 				bulge = -1.0;
 			}
 			else
@@ -1058,7 +1058,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			double bulge = 1.0;
 			if (FilletType.Value == FilletMethod.Loop)
 			{
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 				bulge = -1.0;
 			}
 			else
@@ -1175,7 +1175,7 @@ namespace Bentley.RalmeNo.GeometryModel
 				bulge = -1.0;
 			}
 			else
-				spinDirection = Hand.Counterclockwise;
+				spinDirection = Hand.CounterClockwise;
 
 			// Initial transition element offset from tangent point
 			double transitionRadius = AheadTransitionRadius.Value;

@@ -61,7 +61,7 @@ namespace Bentley.RalmeNo.GeometryModel
             SetEntries1();
         }
 
-        public ChamferRuleController(IObjectTracker objectSpace, ChamferRule chamferRule) : base(objectSpace, chamferRule,SpiralType.BiQuadratic)
+        public ChamferRuleController(IObjectTracker objectSpace, ChamferRule chamferRule) : base(objectSpace, chamferRule,SpiralType.Biquadratic)
         {
             // The finally block makes sure every holder is non-null even if copying from the rule
             // throws, so SetPassiveEntries can dereference them.

@@ -2268,7 +2268,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     if (!GeometricComponent.DropGeometricComponent(objectTracker, this))
                         {
                         return new RuleEvaluationReport(RuleProcessingStatus.Failure,
-                                                    LogSeverity.Fatal,
+                                                    LogSeverity.Critical,
                                                     StringLocalizer.Instance.GetLocalizedString("UnableToDrop"),
                                                     StringLocalizer.Instance.GetLocalizedString("ComponentIsNested"));
                         }

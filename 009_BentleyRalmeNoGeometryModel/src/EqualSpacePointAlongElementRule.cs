@@ -298,7 +298,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             // Example: length 100 with 5 points gives a step of 25, so points fall
                             // at 0, 25, 50, 75 and 100.
                             var intervalValue = linearElementInput.Length / (this.m_numberOfPoints.Value - 1);
-                            pointCollection = linearElementInput.StrokeByStep(intervalValue, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                            pointCollection = linearElementInput.StrokeByStep(intervalValue, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
                         }
                     }
                     CircularArc circular = linearElementInput as CircularArc;
@@ -334,7 +334,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Stroking starts from the first point that lies on a whole multiple of the
                     // interval in station terms.
                     DPoint3d evenStationPoint = GetEvenStationPoint(s.StartStation, linearElementInput);
-                    pointCollection = linearElementInput.ExtendOrTrimBeginByPoint(evenStationPoint).StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                    pointCollection = linearElementInput.ExtendOrTrimBeginByPoint(evenStationPoint).StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
                     // With cardinal points on, the element start is added as well when it does not
                     // itself fall on station zero.
                     if (s.StartStation != 0d && this.CardinalPoint.Value)
@@ -346,7 +346,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
                 else
                 {
-                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
                 }
                 DeleteLastPointIfNotValid(ref pointCollection, linearElementInput, Interval.Value);
             }
@@ -357,7 +357,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     foreach (var element in linearComplex.GetSubLinearElements())
                     {
-                        var pointsByStep = element.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                        var pointsByStep = element.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
 
                         // Consecutive segments share their joint point, so the previous segment's
                         // last point is dropped before merging to avoid a duplicate.
@@ -377,7 +377,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
                 else
                 {
-                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
                 }
 
                 DeleteLastPointIfNotValid(ref pointCollection, linearElementInput, Interval.Value);
@@ -387,7 +387,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 CircularArc circular = linearElementInput as CircularArc;
                 if (circular != null)
                 {
-                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, StrokingByStepMethod.LessThanStep);
+                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, StrokingByStepMethod.EqualDistance);
                 }
                 var linearComplex = linearElementInput as LinearComplex;
                 if (linearComplex != null)
@@ -396,7 +396,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                         foreach (var element in (linearElementInput as LinearComplex).GetSubLinearElements())
                         {
-                            var pointsByStep = element.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.LessThanStep);
+                            var pointsByStep = element.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.EqualDistance);
 
                             if (pointCollection != null && pointCollection.Count > 0)
                             {
@@ -412,13 +412,13 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                     else
                     {
-                        pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.LessThanStep);
+                        pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.EqualDistance);
                     }
                 }
 
                 if (circular == null && linearComplex == null)
                 {
-                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.LessThanStep);
+                    pointCollection = linearElementInput.StrokeByStep(Interval.Value, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.EqualDistance);
                     // The first spacing actually produced is stored as the interval; this needs at
                     // least two points in the collection.
                     Interval.Value = Helper.DistanceBetweenPoints(pointCollection[0], pointCollection[1]);
@@ -451,7 +451,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     List<DPoint3d> pointCollection = null;
                     // Stroking at half the length gives start, middle and end; removing index 2
                     // before index 0 keeps the indices valid and leaves only the middle point.
-                    pointCollection = StrokeByStep(element, element.Length / 2, StrokingByStepMethod.AtStep);
+                    pointCollection = StrokeByStep(element, element.Length / 2, StrokingByStepMethod.Increment);
                     pointCollection.RemoveAt(2);
                     pointCollection.RemoveAt(0);
                     points.InsertPoint(pointCollection[0], false);                    
@@ -461,7 +461,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // The interval passed in is the full length, so half of it strokes exactly three
                 // points; the same ordered removal leaves the midpoint.
-                points = linearElement.StrokeByStep(intervalValue / 2, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.AtStep);
+                points = linearElement.StrokeByStep(intervalValue / 2, Bentley.RalmeNo.LinearGeometry.StrokingByStepMethod.Increment);
                 points.DeletePointByIndex(2);
                 points.DeletePointByIndex(0);
             }
@@ -541,7 +541,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         LinearPoint standBeforePoint = pointCollection[pointCollection.Count - 2];
                         // On an arc the gap is measured as arc length between the last two points,
                         // not chord length, so it compares to the interval along the curve.
-                        var centerLinePre = CircularArc.Create4(standBeforePoint.Coordinates, lastPoint.Coordinates, closed.Radius, Hand.Counterclockwise).Length;
+                        var centerLinePre = CircularArc.Create4(standBeforePoint.Coordinates, lastPoint.Coordinates, closed.Radius, Hand.CounterClockwise).Length;
                         var centerLine = Math.Abs(centerLinePre) - Math.Abs(interval);
                         var compareTolerance = .001;
                         if ( Math.Abs(centerLine) > compareTolerance)

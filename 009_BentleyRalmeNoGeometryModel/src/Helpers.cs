@@ -831,7 +831,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 case PointSelectionOption.StrokeByTolerance:
                     {
-                    lpColl = element.StrokeByStep (linearStroking, StrokingByStepMethod.ByTolerance);
+                    lpColl = element.StrokeByStep (linearStroking, StrokingByStepMethod.ByChord);
                     if (curveStroking > 0.0)
                         lpColl = element.StrokeByChord (curveStroking, lpColl);
                     }
@@ -841,7 +841,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     lpColl = element.StrokeByDistances (new double[] { 0.0, element.Length });
                     break;
 
-                case PointSelectionOption.EndPoints:
+                case PointSelectionOption.Ends:
                     lpColl = element.StrokeByEndPoints ();
                     break;
 

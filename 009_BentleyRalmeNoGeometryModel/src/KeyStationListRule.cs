@@ -130,7 +130,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             catch (Exception ex)
                 {
-                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Error, ex.Source, ex.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Critical, ex.Source, ex.Message);
                 }
             }
 

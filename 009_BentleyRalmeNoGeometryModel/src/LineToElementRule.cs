@@ -47,7 +47,7 @@ namespace Bentley.RalmeNo.GeometryModel
             private static GeometryTag s_backTransition;
             public static GeometryTag BackTransition
             {
-                get { return GeometryTag.InitializeTag(ref s_backTransition, TAG_BackTransition, CurveSetComponent.BackTransitionCurve); }
+                get { return GeometryTag.InitializeTag(ref s_backTransition, TAG_BackTransition, CurveSetComponent.BackTransition); }
             }
 
             private static GeometryTag s_line;

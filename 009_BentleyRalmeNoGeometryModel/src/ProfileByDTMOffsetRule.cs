@@ -447,7 +447,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             ProfileElement profile = null;
 
-            if (this.ElementPointSelectionOption.Value == PointSelectionOption.EndPoints)
+            if (this.ElementPointSelectionOption.Value == PointSelectionOption.Ends)
             {
                 // The two DrapeLinear calls differ only in their first flag, which triangle
                 // draping sets false. The interval option then keeps the same triangle breaks and
@@ -624,7 +624,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         private IEnumerable<Tuple<LinearPoint, LinearPoint>> GetIntervals(SurfaceElement surfaceElement, LinearElement refElement)
         {
-            var pts = refElement.GetLinearPointCollectionBySelection(PointSelectionOption.EndPoints, 0, Helpers.DefaultCurveStroking, Helpers.DefaultCurveStroking, Helpers.DefaultPointToPointTolerance);
+            var pts = refElement.GetLinearPointCollectionBySelection(PointSelectionOption.Ends, 0, Helpers.DefaultCurveStroking, Helpers.DefaultCurveStroking, Helpers.DefaultPointToPointTolerance);
             // Separate cells in a complex mark stretches that are covered by terrain, so every gap
             // between cells stays a gap in the interval profile.
             var linearCell = surfaceElement.DrapeLinear(pts, false, true);

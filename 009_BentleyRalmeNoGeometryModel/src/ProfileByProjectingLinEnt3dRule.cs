@@ -477,7 +477,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                         // Project to force "DefaultStroking", to account for possible changes in toProjectGeometry's OMS 
                         // (which will cause different LinStroking)
-                        thisPointsOnPlan = ToProjectReferenceLinearEntity3d.ParentActiveLinearEntity2dInPlan.PlanGeometry.GetLinearPointCollectionBySelection(PointSelectionOption.EndPoints, Helpers.DefaultLinearStroking, Helpers.DefaultCurveStroking, Helpers.DefaultCurveStroking, Helpers.DefaultPointToPointTolerance);
+                        thisPointsOnPlan = ToProjectReferenceLinearEntity3d.ParentActiveLinearEntity2dInPlan.PlanGeometry.GetLinearPointCollectionBySelection(PointSelectionOption.Ends, Helpers.DefaultLinearStroking, Helpers.DefaultCurveStroking, Helpers.DefaultCurveStroking, Helpers.DefaultPointToPointTolerance);
                         projectedPointsOnPlan = ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan.ActiveLinearPointCollection;
                     }
                     else
@@ -525,7 +525,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 refGeom = Helpers.ExtendElement(refGeom, ref shiftX, ref shiftY);
             }
 
-            LinearPointCollection refPointsOnPlan = refGeom.GetLinearPointCollectionBySelection(PointSelectionOption.AllVertices, 0, 0, 0, Helpers.DefaultPointToPointTolerance);
+            LinearPointCollection refPointsOnPlan = refGeom.GetLinearPointCollectionBySelection(PointSelectionOption.All, 0, 0, 0, Helpers.DefaultPointToPointTolerance);
             double startDst = 0, endDst = 0;
             LinearPoint startPoint = thisPointsOnPlan.LinearElement.StartPoint,
                     endPoint = thisPointsOnPlan.LinearElement.EndPoint;
@@ -893,7 +893,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // still project; with cutting, the unextended reference is used.
                     if (!IsNeedsCutting)
                         refGeom = Helpers.ExtendElement(refGeom);
-                    LinearPointCollection refPointsOnPlan = refGeom.GetLinearPointCollectionBySelection(PointSelectionOption.AllVertices, 0, 0, 0, Helpers.DefaultPointToPointTolerance);
+                    LinearPointCollection refPointsOnPlan = refGeom.GetLinearPointCollectionBySelection(PointSelectionOption.All, 0, 0, 0, Helpers.DefaultPointToPointTolerance);
                     if (IsNeedsCutting)
                     {
                         DPoint3d startPt = ReferenceGeometry.GetPointAtDistanceOffset(StartDistance.Value, 0).Coordinates;

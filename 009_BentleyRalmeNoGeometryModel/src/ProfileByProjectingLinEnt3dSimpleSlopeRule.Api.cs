@@ -343,7 +343,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Centroid selection gives a flat profile at a single elevation; every other option
             // projects by segments.
-            if (ElementPointSelectionOption.Value == PointSelectionOption.PO_Centroid)
+            if (ElementPointSelectionOption.Value == PointSelectionOption.Centroid)
             {
                 return ConstructTargetCentroidMethod();
             }

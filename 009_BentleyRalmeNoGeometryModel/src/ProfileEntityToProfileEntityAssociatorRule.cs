@@ -220,7 +220,7 @@ namespace Bentley.RalmeNo.GeometryModel
             DPoint3d associationPoint = new DPoint3d();
             DPoint3d referencePointMaxOfst = new DPoint3d();
             DPoint3d associationPointMaxOfst = new DPoint3d();
-            foreach (LinearPoint linearPoint in referenceProfile.ProfileGeometry.StrokeByStep(0.1, StrokingByStepMethod.AtStep))
+            foreach (LinearPoint linearPoint in referenceProfile.ProfileGeometry.StrokeByStep(0.1, StrokingByStepMethod.Increment))
             {
                 foreach (LinearPoint ptWithUnSignedOffset in associationProfile.Geometry.ProjectPointOnPerpendicularAll(linearPoint.Coordinates))
                 {

@@ -166,7 +166,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 }
 
-            LinearPointCollection rangePointCollection = lineRange.GetLinearPointCollectionBySelection(PointSelectionOption.BothEndPoints, 0.0, 0.0,
+            LinearPointCollection rangePointCollection = lineRange.GetLinearPointCollectionBySelection(PointSelectionOption.Ends, 0.0, 0.0,
                                                                           Helpers.DefaultCurveStroking,
                                                                           Helpers.DefaultPointToPointTolerance);
 

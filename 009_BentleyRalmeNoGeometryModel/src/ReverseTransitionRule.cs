@@ -27,7 +27,7 @@ namespace Bentley.RalmeNo.GeometryModel
         public static class Tags
         {
             private static GeometryTag s_backTaper;
-            public static GeometryTag BackTaper { get { return GeometryTag.InitializeTag(ref s_backTaper, TAG_BackTaper, LinearGeometry.CurveSetComponent.LeadingTaper); } }
+            public static GeometryTag BackTaper { get { return GeometryTag.InitializeTag(ref s_backTaper, TAG_BackTaper, LinearGeometry.CurveSetComponent.BackTaper); } }
         
             private static GeometryTag s_backTransition;
             public static GeometryTag BackTransition { get { return GeometryTag.InitializeTag(ref s_backTransition, TAG_BackTransition, LinearGeometry.CurveSetComponent.LeadingTransition); } }
@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.GeometryModel
             public static GeometryTag AheadTransition { get { return GeometryTag.InitializeTag(ref s_aheadTransition, TAG_AheadTransition, LinearGeometry.CurveSetComponent.TrailingTransition); } }
 
             private static GeometryTag s_aheadTaper;
-            public static GeometryTag AheadTaper { get { return GeometryTag.InitializeTag(ref s_aheadTaper, TAG_AheadTaper, LinearGeometry.CurveSetComponent.TrailingTaper); } }
+            public static GeometryTag AheadTaper { get { return GeometryTag.InitializeTag(ref s_aheadTaper, TAG_AheadTaper, LinearGeometry.CurveSetComponent.AheadTaper); } }
         
         }
 

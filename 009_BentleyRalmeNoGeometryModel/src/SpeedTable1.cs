@@ -229,7 +229,7 @@ namespace Bentley.RalmeNo.GeometryModel
               // Exceptions become a Failed report carrying the source and message instead of
               // propagating.
               return new RuleEvaluationReport(RuleProcessingStatus.Failed,
-                                              LogSeverity.Error,
+                                              LogSeverity.Critical,
                                               e.Source,
                                               e.Message);
               }

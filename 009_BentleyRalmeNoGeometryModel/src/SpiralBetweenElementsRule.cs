@@ -53,14 +53,14 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Each tag is created lazily into its static field on first access and reused
                     // afterwards.
                     return GeometryTag.InitializeTag
-                        (ref s_backTransition, TAG_BackTransition, CurveSetComponent.BackTransitionCurve);
+                        (ref s_backTransition, TAG_BackTransition, CurveSetComponent.BackTransition);
                 }
             }
             public static GeometryTag AheadTransition
             {
                 get { 
                     return GeometryTag.InitializeTag
-                        (ref s_aheadTransition, TAG_AheadTransition, CurveSetComponent.AheadTransitionCurve);
+                        (ref s_aheadTransition, TAG_AheadTransition, CurveSetComponent.AheadTransition);
                 }
             }
             public static GeometryTag IntermediateElement

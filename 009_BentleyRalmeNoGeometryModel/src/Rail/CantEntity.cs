@@ -858,17 +858,17 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                 // that OnLinear of VirtualLength lies before the element change and the rest after
                 // it. For example, OnLinear 0.5 and VirtualLength 5 put points at -2.5 and +2.5
                 // around the change.
-                if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.LinearTransition && transition == ICantPoint.TransitionType.CurvedTransition
+                if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.Linear && transition == ICantPoint.TransitionType.Circular
                     && this.VirtualLength > ComparisonHelpers.STATION_TOLERANCE)
                     {
                     InsertVirtualTransition (elements, prev, this.OnLinear, point, 1.0 - this.OnLinear, designSpeed);
                     }
-                else if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.CurvedTransition && transition == ICantPoint.TransitionType.LinearTransition
+                else if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.Circular && transition == ICantPoint.TransitionType.Linear
                     && this.VirtualLength > ComparisonHelpers.STATION_TOLERANCE)
                     {
                     InsertVirtualTransition (elements, prev, (1.0 - this.OnLinear), point, this.OnLinear, designSpeed);
                     }
-                else if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.CurvedTransition && transition == ICantPoint.TransitionType.CurvedTransition
+                else if (elementsAreDifferent && prevTransition == ICantPoint.TransitionType.Circular && transition == ICantPoint.TransitionType.Circular
                     && this.VirtualLength> ComparisonHelpers.STATION_TOLERANCE)
                     {
                     InsertVirtualTransition (elements, prev, 0.5, point, 0.5, designSpeed);
@@ -943,16 +943,16 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             CantStationPoint p3 = CreateFromLinearPoint (elements, point2, designSpeed);
 
             p0.SetStation (point2.DistanceAlong - (p1 * VirtualLength), this.Geometry);
-            p0.Transition = ICantPoint.TransitionType.TransitionToCircular;
+            p0.Transition = ICantPoint.TransitionType.Circular;
             AddPoint (p0);
 
             // Insert punctual change between arc and tangent when level goes to zero
-            if (p0.Curvature != Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable
-                && p3.Curvature != Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable
+            if (p0.Curvature != Bentley.RalmeNo.LinearGeometry.CurvatureBend.None
+                && p3.Curvature != Bentley.RalmeNo.LinearGeometry.CurvatureBend.None
                 && p0.Curvature != p3.Curvature)
                 {
                 CantStationPoint p = CreateFromLinearPoint (elements, point2, designSpeed);
-                p.Transition = ICantPoint.TransitionType.TransitionToCircular;
+                p.Transition = ICantPoint.TransitionType.Circular;
                 p.Cant = 0;
                 AddPoint (p);
                 }
@@ -1011,34 +1011,34 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         private ICantPoint.TransitionType GetTransitionTypeOfElement (LinearElement element)
             {
             if (element == null)
-                return ICantPoint.TransitionType.Notset;
+                return ICantPoint.TransitionType.None;
             else if (element is Spiral)
                 {
                 switch ((element as Spiral).SpiralType)
                     {
                     case SpiralType.PritatorSpiral:
                         return ICantPoint.TransitionType.FiveChordSpiral;
-                    case SpiralType.BiQuadratic:
-                        return ICantPoint.TransitionType.SemiCubicSpiral;
+                    case SpiralType.Biquadratic:
+                        return ICantPoint.TransitionType.Cubic;
                     case SpiralType.WesternAustralianModified:
                         return ICantPoint.TransitionType.WAModifiedSpiral;
                     case SpiralType.XSE:
-                        return ICantPoint.TransitionType.XCubicSpiral;
+                        return ICantPoint.TransitionType.Cubic;
                     case SpiralType.Polynomial:
-                        return ICantPoint.TransitionType.AASHTOSpiral;                        
+                        return ICantPoint.TransitionType.Clothoid;                        
                     case SpiralType.MinimumTransition:
                         return ICantPoint.TransitionType.PIASpiral;
                     case SpiralType.ParabolicTangentBlending:
                         return ICantPoint.TransitionType.BritishMinTransitionSpiral;
                     default:
-                        return ICantPoint.TransitionType.ClothoidSpiral;
+                        return ICantPoint.TransitionType.Clothoid;
                     }
                 }
             else if (element is CircularArc)
                 {
-                return ICantPoint.TransitionType.CurvedTransition;
+                return ICantPoint.TransitionType.Circular;
                 }
-            return ICantPoint.TransitionType.LinearTransition;
+            return ICantPoint.TransitionType.Linear;
             }
 
         private CurvatureBend GetCurvatureType (double curvature)
@@ -1048,7 +1048,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             else if (curvature > 0)
                 return CurvatureBend.Right;
 
-            return CurvatureBend.NotApplicable;
+            return CurvatureBend.None;
             }
 
         /// <summary>
@@ -1082,7 +1082,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             {
             if (cantPoint.Transition == ICantPoint.TransitionType.FiveChordSpiral)
                 return true;
-            else if (cantPoint.Transition == ICantPoint.TransitionType.ClothoidSpiral)
+            else if (cantPoint.Transition == ICantPoint.TransitionType.Clothoid)
                 return true;
 
             return false;
@@ -1362,7 +1362,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                 if (cantRanges.Count == 0)
                     {
                     // If no ranges, we need to add two to cover geometry
-                    cantRanges.Add(new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.StartPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.EndPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), -1));
+                    cantRanges.Add(new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.StartPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.EndPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), -1));
                     }
                  else
                     {
@@ -1370,11 +1370,11 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                     // DISTANCE_TOLERANCE.
                     if (cantRanges.First().StartPoint.Station > this.Geometry.StartPoint.DistanceAlong + ComparisonHelpers.STATION_TOLERANCE)
                         {
-                        cantRanges.Insert(0, new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.StartPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(cantRanges.First().StartPoint.Station), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), -1));
+                        cantRanges.Insert(0, new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.StartPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(cantRanges.First().StartPoint.Station), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), -1));
                         }
                     if (cantRanges.Last().EndPoint.Station < this.Geometry.EndPoint.DistanceAlong - ComparisonHelpers.DISTANCE_TOLERANCE)
                         {
-                        cantRanges.Add(new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(cantRanges.Last().EndPoint.Station), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.EndPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.NotApplicable, ICantPoint.TransitionType.Notset, this.Geometry), -1));
+                        cantRanges.Add(new CantRange(CantStationPoint.Create(this.CreateConstrainedPoint(cantRanges.Last().EndPoint.Station), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), CantStationPoint.Create(this.CreateConstrainedPoint(this.Geometry.EndPoint), 0, Bentley.RalmeNo.LinearGeometry.CurvatureBend.None, ICantPoint.TransitionType.None, this.Geometry), -1));
                         }
                     }
                 }     

@@ -344,7 +344,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             {
                 // Exceptions are reported as a logged failure rather than being rethrown to the
                 // rule engine.
-                return new RuleEvaluationReport(RuleProcessingStatus.Rejected, LogSeverity.ERROR, exception.Source, exception.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Rejected, LogSeverity.Critical, exception.Source, exception.Message);
             }
         }
 

@@ -254,7 +254,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                 new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Error, exc.Source, exc.Message);
+                    LogSeverity.Critical, exc.Source, exc.Message);
                 return report;
             }
 
@@ -280,14 +280,14 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             // pivot follows this control line's side.
             if (!MirrorAll)
             {
-                if (this.SideOfCenterlineEntry.Value == Side.RightSide)
+                if (this.SideOfCenterlineEntry.Value == Side.Right)
                 {
                     pivotEdgeType = PivotEdgeType.RightEdge;
                 }
             }
             else
             {
-                if (adjacentElevation.SideOfCenterline == Side.RightSide)
+                if (adjacentElevation.SideOfCenterline == Side.Right)
                 {
                     pivotEdgeType = PivotEdgeType.RightEdge;
                 }
@@ -654,7 +654,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                 new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Error, exc.Source, exc.Message);
+                    LogSeverity.Critical, exc.Source, exc.Message);
                 return report;
             }
 
@@ -689,7 +689,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
                 PivotEdgeType pivotEdgeType = PivotEdgeType.LeftEdge;
                 // The pivot follows the adjacent section's side, not this shoulder's own side.
-                if (adjacentElevation.SideOfCenterline == Side.RightSide)
+                if (adjacentElevation.SideOfCenterline == Side.Right)
                 {
                     pivotEdgeType = PivotEdgeType.RightEdge;
                 }

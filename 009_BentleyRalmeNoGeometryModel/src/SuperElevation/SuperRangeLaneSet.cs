@@ -52,9 +52,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         {
             if (m_laneSet.Count == 0)
             {
-                m_dLeftRangeOffset = (lane.Side == Bentley.RalmeNo.Geometry.Side.LEFT) ? lane.OutsideEdgeOffset : lane.InsideEdgeOffset;
+                m_dLeftRangeOffset = (lane.Side == Bentley.RalmeNo.Geometry.Side.Left) ? lane.OutsideEdgeOffset : lane.InsideEdgeOffset;
             }
-            m_dRightLaneOffset = (lane.Side == Bentley.RalmeNo.Geometry.Side.RIGHT) ? lane.OutsideEdgeOffset : lane.InsideEdgeOffset;
+            m_dRightLaneOffset = (lane.Side == Bentley.RalmeNo.Geometry.Side.Right) ? lane.OutsideEdgeOffset : lane.InsideEdgeOffset;
 
             m_laneSet.Add(lane);
 
@@ -71,7 +71,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 SuperElevationHelpers.LaneInfo oldLane = m_laneSet[counter];
 
-                if (oldLane.Side == Bentley.RalmeNo.Geometry.Side.LEFT)
+                if (oldLane.Side == Bentley.RalmeNo.Geometry.Side.Left)
                 {
                     // With method "6", every left lane moves the pivot to its inside edge, so the
                     // pivot ends at the innermost left lane.
@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         break;
                     }
                 }
-                else if (oldLane.Side == Bentley.RalmeNo.Geometry.Side.RIGHT)
+                else if (oldLane.Side == Bentley.RalmeNo.Geometry.Side.Right)
                 {
                     // Right lanes do not break out of the loop under method "6", so the pivot ends
                     // at the inside edge of the last right lane.
@@ -141,12 +141,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
                 foreach (SuperElevationHelpers.LaneInfo lane in LaneSet)
                 {
-                    if (lane.Side == Bentley.RalmeNo.Geometry.Side.LEFT)
+                    if (lane.Side == Bentley.RalmeNo.Geometry.Side.Left)
                     {
                         numLanesLeft += IsHalfLane(lane) ? 0.5 : 1.0;
                     }
                     
-                    if (lane.Side == Bentley.RalmeNo.Geometry.Side.RIGHT)
+                    if (lane.Side == Bentley.RalmeNo.Geometry.Side.Right)
                     {
                         numLanesRight += IsHalfLane(lane) ? 0.5 : 1.0;
                     }
@@ -180,7 +180,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 SuperElevationHelpers.LaneInfo newLane = new SuperElevationHelpers.LaneInfo(LaneSet[counter]);
                 if (0.5 * (newLane.InsideEdgeOffset + newLane.OutsideEdgeOffset) < PivotOffset)
                 {
-                    newLane.Side = Bentley.RalmeNo.Geometry.Side.LEFT;
+                    newLane.Side = Bentley.RalmeNo.Geometry.Side.Left;
                     
                     if (newLane.Pivot != PivotEdgeType.RightEdge)
                     {
@@ -190,7 +190,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 }
                 else
                 {
-                    newLane.Side = Bentley.RalmeNo.Geometry.Side.RIGHT;
+                    newLane.Side = Bentley.RalmeNo.Geometry.Side.Right;
                     if (newLane.Pivot != PivotEdgeType.LeftEdge)
                     {
                         newLane.NormalCrossSlope = -newLane.NormalCrossSlope;
@@ -239,7 +239,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 }
                 else
                 {
-                    if (newLane.Side == Bentley.RalmeNo.Geometry.Side.LEFT)
+                    if (newLane.Side == Bentley.RalmeNo.Geometry.Side.Left)
                     {
                         newLane.Pivot = PivotEdgeType.RightEdge;
                     }

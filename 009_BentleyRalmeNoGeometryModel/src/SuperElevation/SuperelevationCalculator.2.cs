@@ -881,7 +881,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // A further sign flip for an outside lane whose pivot is on its own outer
                     // edge. Methods 1, 3 and 4, on the sides handled above, are excluded so the
                     // flip is not applied twice.
-                    if (outsideLane.Pivot == PivotEdgeType.LeftEdge && outsideLane.Side == Side.LEFT || outsideLane.Pivot == PivotEdgeType.RightEdge && outsideLane.Side == Side.RIGHT)
+                    if (outsideLane.Pivot == PivotEdgeType.LeftEdge && outsideLane.Side == Side.Left || outsideLane.Pivot == PivotEdgeType.RightEdge && outsideLane.Side == Side.Right)
                     {
                         if (pivotMethod != "1")
                         {

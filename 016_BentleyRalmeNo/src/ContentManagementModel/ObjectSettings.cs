@@ -86,6 +86,13 @@ namespace Bentley.RalmeNo.ContentManagementModel
             return ApplicationObjectSettings.OfType<T>().FirstOrDefault();
         }
 
+        /// <summary>The application settings of the given type, when the object settings hold them.</summary>
+        public bool TryGetApplicationObjectSettings<T>(out T settings) where T : ApplicationObjectSettings
+        {
+            settings = GetApplicationObjectSettings<T>();
+            return settings != null;
+        }
+
         /// <summary>Whether one of the application settings has a provider for the given domain type.</summary>
         public bool ContainsApplicationDomainType(Type type)
         {

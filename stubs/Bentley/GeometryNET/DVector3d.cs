@@ -3,7 +3,7 @@ using System;
 
 namespace Bentley.GeometryNET
 {
-    public struct DVector3d
+    public partial struct DVector3d
     {
         public double X;
         public double Y;

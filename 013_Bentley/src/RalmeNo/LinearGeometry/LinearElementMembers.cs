@@ -46,7 +46,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             GC.KeepAlive(this);
             return new LinearPoint(coordinates, distanceAlong, offset, tangentVector, new Curvature(curvature), parameter,
                 chordDistance, subComponentIndex, isOnExtension, pointOnExtension, distanceOnExtension,
-                offsetOnExtension);
+                offsetOnExtension) { LinearElement = m_Element };
         }
 
         private unsafe void ReleaseOnDispose()

@@ -29,6 +29,8 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
 
         public DPoint3d Coordinates { get; set; }
+        /// <summary>The element the point was measured on (when it came from one).</summary>
+        public LinearElement LinearElement { get; set; }
         public double DistanceAlong { get; set; }
         public double Offset { get; set; }
         public DVector3d TangentVector { get; set; }

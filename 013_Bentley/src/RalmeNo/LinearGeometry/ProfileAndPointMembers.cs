@@ -138,3 +138,57 @@ namespace Bentley.RalmeNo.LinearGeometry
         internal static extern unsafe void SetRangeByParam(IBcLinearElPointArray* points, double startParameter, double endParameter);
     }
 }
+
+namespace Bentley.RalmeNo.LinearGeometry
+{
+    public unsafe partial class LineString3d
+    {
+        public int VerticesCount
+        {
+            get { return Vertices.Length; }
+        }
+
+        public DPoint3d Vertex(int index)
+        {
+            return Vertices[index];
+        }
+
+        /// <summary>The vertices in plan (elevation 0).</summary>
+        public DPoint3d[] Vertices2d
+        {
+            get
+            {
+                DPoint3d[] vertices = Vertices;
+                for (int i = 0; i < vertices.Length; i++)
+                    vertices[i] = new DPoint3d(vertices[i].X, vertices[i].Y, 0.0);
+                return vertices;
+            }
+        }
+    }
+
+    public partial class ProfileLineString
+    {
+        public int VerticesCount
+        {
+            get { return GetVertices().Length; }
+        }
+
+        public DPoint3d Vertex(int index)
+        {
+            return GetVertices()[index];
+        }
+    }
+
+    public partial class LinearComplex
+    {
+        public int SubLinearElementsCount
+        {
+            get { return GetSubLinearElements().Length; }
+        }
+
+        public LinearElement GetSubLinearElementAtIndex(int index)
+        {
+            return GetSubLinearElements()[index];
+        }
+    }
+}
