@@ -99,7 +99,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			:
 			base(civilModel)
 			{
-			constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.BackConstrainedPoint, this, backElementReference, default(DPoint3d), true);
+			constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.BackConstrainedPoint, this, backElementReference, default(DPoint3d), true);
 
 			AddEntry((uint)EntryTag.BackOffset, backOffset.ShallowCopy());
 			m_extendOrTrimHelper = new ElementExtendOrTrimHelper(new Accessor(this));
@@ -121,7 +121,7 @@ namespace Bentley.RalmeNo.GeometryModel
 		/// <value>The back element constrained point.</value>
 		public ConstrainedPointEntity2d BackElementConstrainedPoint
 			{
-			get { return GetContrainedPoint((uint)TargetTag.BackConstrainedPoint); }
+			get { return GetContrainedPoint((int)TargetTag.BackConstrainedPoint); }
 			}
 
 		/// <summary>
@@ -301,7 +301,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			if (twoDSpace != null)
 				{
 				twoDSpace.GetConstrainedPointEntity2dFactory()
-						 .CreateConstrainedPointEntity2d((uint)TargetTag.BackConstrainedPoint, this, newBackElement, default(DPoint3d), true);
+						 .CreateConstrainedPointEntity2d((int)TargetTag.BackConstrainedPoint, this, newBackElement, default(DPoint3d), true);
 				}
 
 			if (reverse)

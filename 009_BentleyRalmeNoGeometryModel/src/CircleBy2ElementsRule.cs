@@ -24,8 +24,8 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Both constrained points start at the origin; derived rules set them from the
             // constructed arc.
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((uint)TargetTag.ConstrainedPoint1), this, refElement1, new DPoint3d(), true);
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((uint)TargetTag.ConstrainedPoint2), this, refElement2, new DPoint3d(), true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((int)TargetTag.ConstrainedPoint1), this, refElement1, new DPoint3d(), true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((int)TargetTag.ConstrainedPoint2), this, refElement2, new DPoint3d(), true);
             // The side given by the caller replaces the default of Left.
             m_side = side;
         }
@@ -48,12 +48,12 @@ namespace Bentley.RalmeNo.GeometryModel
         #region Internal properties
         internal ConstrainedPointEntity2d EndPoint
         {
-            get { return GetContrainedPoint(((uint)TargetTag.ConstrainedPoint2)); }
+            get { return GetContrainedPoint(((int)TargetTag.ConstrainedPoint2)); }
         }
 
         internal ConstrainedPointEntity2d StartPoint
         {
-            get { return GetContrainedPoint(((uint)TargetTag.ConstrainedPoint1)); }
+            get { return GetContrainedPoint(((int)TargetTag.ConstrainedPoint1)); }
         }
         #endregion
 

@@ -51,7 +51,7 @@ namespace Bentley.RalmeNo.GeometryModel
             AddEntry(((uint)EntryTag.EndPoint), endPnt2d.ShallowCopy());
             // The constrained point starts at the origin and only gets real coordinates once a
             // circle is constructed.
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((uint)TargetTag.ConstrainedPoint), this, refElement, new DPoint3d(), true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(((int)TargetTag.ConstrainedPoint), this, refElement, new DPoint3d(), true);
             // Runs after the entries and constrained point exist, since targets are built from
             // them.
             ConstructTargets(factory);
@@ -66,7 +66,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         public ConstrainedPointEntity2d ReferencePoint
         {
-            get { return GetContrainedPoint(((uint)TargetTag.ConstrainedPoint)); }
+            get { return GetContrainedPoint(((int)TargetTag.ConstrainedPoint)); }
         }
         public PointEntry ThruPoint
         {

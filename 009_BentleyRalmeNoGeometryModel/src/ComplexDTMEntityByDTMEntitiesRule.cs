@@ -581,7 +581,7 @@ namespace Bentley.RalmeNo.GeometryModel {
         private int m_index = -1; // temporary used during serialization.
 
         internal ComplexDTMToDTMEntityRuleEntry(IRule rule, ComplexDTMEntityByDTMEntitiesRule.MergeAppendEnum mergeAppendOption, int index)
-            : base((uint) ComplexDTMEntityByDTMEntitiesRule.ReferenceTags.ReferenceElement) {
+            : base((int) ComplexDTMEntityByDTMEntitiesRule.ReferenceTags.ReferenceElement) {
             m_mergeAppendOption = mergeAppendOption;
             m_index = index;
             m_rule = rule;

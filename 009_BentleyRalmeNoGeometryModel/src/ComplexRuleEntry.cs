@@ -111,7 +111,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
 
         internal ComplexRuleEntry(IRule rule, DirectionEnum direction, int index, int elementTag) 
-            : base((uint)ReferenceTags.ReferenceElement)
+            : base((int)ReferenceTags.ReferenceElement)
             { m_direction = direction; m_index = index; m_rule = rule; m_elementTag = elementTag; }
         internal ComplexRuleEntry() {}
 

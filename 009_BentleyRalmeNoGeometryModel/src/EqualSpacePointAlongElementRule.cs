@@ -60,7 +60,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The constrained point is created first because ReferenceElement and ConstrainedPoint
             // both read the element back through it; CreateTarget at the end needs both in place.
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ConstrainedPoint, this, elementReference, new DPoint3d(0.0, 0.0, 0.0), true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.ConstrainedPoint, this, elementReference, new DPoint3d(0.0, 0.0, 0.0), true);
             AddMandatoryReferenceEntity((uint)ReferenceTag.ReferencedElement, elementReference);
             // Each value entry is stored as a shallow copy, so later edits to the caller's entry
             // object do not reach this rule unless they go through a setter.
@@ -210,7 +210,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         public ConstrainedPointEntity2d ConstrainedPoint
         {
-            get { return GetContrainedPoint((uint)TargetTag.ConstrainedPoint); }
+            get { return GetContrainedPoint((int)TargetTag.ConstrainedPoint); }
         }
 
 

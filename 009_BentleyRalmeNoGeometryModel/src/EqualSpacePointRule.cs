@@ -92,7 +92,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         public ConstrainedPointEntity2d ConstrainedPoint
         {
-            get { return GetContrainedPoint((uint)TargetTag.ConstrainedPoint); }
+            get { return GetContrainedPoint((int)TargetTag.ConstrainedPoint); }
         }
 
         /// <summary>

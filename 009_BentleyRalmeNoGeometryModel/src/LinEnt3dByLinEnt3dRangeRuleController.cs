@@ -301,10 +301,10 @@ namespace Bentley.RalmeNo.GeometryModel
         private void InitializeNullEntries()
         {
             if (m_startDistance == null)
-                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_endDistance == null)
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_startDistanceMethod == null)
                 m_startDistanceMethod = new OptionEntryHolder<OptionEntry<DistanceDefinitionMethod>>(new OptionEntry<DistanceDefinitionMethod>(DistanceDefinitionMethod.EntireElement));
@@ -370,7 +370,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 { m_startDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)(CurrentRule as LinEnt3dByLinEnt3dRangeRule).StartDistance.ShallowCopy()); }
             }
             else
-                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_endDistanceMethod.Entry.Value == DistanceDefinitionMethod.GivenDistance)
             {
@@ -384,11 +384,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 
             else if (CurrentRule is LinEnt3dByPlanProfileRangeRule)
             {
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry((CurrentRule as LinEnt3dByPlanProfileRangeRule).ReferenceLinearEntity2dInPlan.BaseGeometry.Length, UnitBasis.Meters));
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry((CurrentRule as LinEnt3dByPlanProfileRangeRule).ReferenceLinearEntity2dInPlan.BaseGeometry.Length));
             }
             else
             {
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry((CurrentRule as LinEnt3dByLinEnt3dRangeRule).ReferenceLinearEntity3d.BaseGeometry.Length, UnitBasis.Meters));
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry((CurrentRule as LinEnt3dByLinEnt3dRangeRule).ReferenceLinearEntity3d.BaseGeometry.Length));
             }
             // Method holders are rebuilt last so they wrap the rule's current option entries.
             if (CurrentRule is LinEnt3dByPlanProfileRangeRule)

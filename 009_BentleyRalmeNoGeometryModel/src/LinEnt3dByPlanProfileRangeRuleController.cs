@@ -324,10 +324,10 @@ namespace Bentley.RalmeNo.GeometryModel
         private void InitializeNullEntries()
         {
             if (m_startDistance == null)
-                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_endDistance == null)
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_startDistanceMethod == null)
                 m_startDistanceMethod = new OptionEntryHolder<OptionEntry<DistanceDefinitionMethod>>(new OptionEntry<DistanceDefinitionMethod>(DistanceDefinitionMethod.EntireElement));
@@ -365,12 +365,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (m_startDistanceMethod.Entry.Value != DistanceDefinitionMethod.EntireElement)
                     m_startDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentLinEnt3dRule.StartDistance.ShallowCopy());
                 else
-                    m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                    m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
                 if (m_endDistanceMethod.Entry.Value == DistanceDefinitionMethod.GivenDistance)
                     m_endDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentLinEnt3dRule.EndDistance.ShallowCopy());
                 else
-                    m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(CurrentLinEnt3dRule.ReferenceLinearEntity3d.PlanGeometry.Length, UnitBasis.Meters));
+                    m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(CurrentLinEnt3dRule.ReferenceLinearEntity3d.PlanGeometry.Length));
 
                 // Method holders are rebuilt after the distances so that they wrap the rule's
                 // current option entries.
@@ -383,12 +383,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (m_startDistanceMethod.Entry.Value != DistanceDefinitionMethod.EntireElement)
                     m_startDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentPlanProfileRule.StartDistance.ShallowCopy());
                 else
-                    m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, UnitBasis.Meters));
+                    m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
                 if (m_endDistanceMethod.Entry.Value == DistanceDefinitionMethod.GivenDistance)
                     m_endDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentPlanProfileRule.EndDistance.ShallowCopy());
                 else
-                    m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(CurrentPlanProfileRule.ReferenceLinearEntity2dInPlan.BaseGeometry.Length, UnitBasis.Meters));
+                    m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(CurrentPlanProfileRule.ReferenceLinearEntity2dInPlan.BaseGeometry.Length));
 
                 m_startDistanceMethod = new OptionEntryHolder<OptionEntry<DistanceDefinitionMethod>>(CurrentPlanProfileRule.StartDistanceMethod);
                 m_endDistanceMethod = new OptionEntryHolder<OptionEntry<DistanceDefinitionMethod>>(CurrentPlanProfileRule.EndDistanceMethod);

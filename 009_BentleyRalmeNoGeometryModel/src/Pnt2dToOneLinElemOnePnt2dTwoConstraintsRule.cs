@@ -102,7 +102,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // at the entered station.
                     LinearPoint linearPoint = linElemExtern2d.BaseGeometry.GetPointAtDistanceOffset(stationValue, 0);
 
-                    constrainedPointFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ConstrainedPointOne,
+                    constrainedPointFactory.CreateConstrainedPointEntity2d((int)TargetTag.ConstrainedPointOne,
                                                                                         this,
                                                                                         linElemExtern2d, linearPoint);
                 }
@@ -207,7 +207,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public void SetStation(double station)
         {
-            UpdateConstrainedPoint((uint)TargetTag.ConstrainedPointOne, station);
+            UpdateConstrainedPoint((int)TargetTag.ConstrainedPointOne, station);
         }
 
         private Bentley.Logging.ILogger Log
@@ -226,7 +226,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return GetContrainedPoint((uint)TargetTag.ConstrainedPointOne);
+                return GetContrainedPoint((int)TargetTag.ConstrainedPointOne);
             }
         }
 

@@ -142,7 +142,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public ConstrainedPointEntity2d StationPoint
         {
-            get { return GetContrainedPoint((uint)TargetTag.StationPoint); }
+            get { return GetContrainedPoint((int)TargetTag.StationPoint); }
         }
         /// <summary>
         /// Attribute ReferenceLinearElement
@@ -225,7 +225,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // station.
             if (StationPoint != null)
             {
-                UpdateConstrainedPoint((uint)TargetTag.StationPoint, station);
+                UpdateConstrainedPoint((int)TargetTag.StationPoint, station);
             }
             else
             {
@@ -273,7 +273,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // gone ReferenceLinearElement can no longer find the line through it.
                     LinearEntity tempReferenceLinearElement = ReferenceLinearElement;
                     ConstrainedPointEntity2d tempStationPoint = StationPoint;
-                    RemoveConstrainedPointByTag((uint)TargetTag.StationPoint);
+                    RemoveConstrainedPointByTag((int)TargetTag.StationPoint);
 
                     AddEntry((uint)EntryTags.DistanceAlongEntry, stationEntry);
                     AddNotMandatoryReferenceEntity((uint)ReferenceTag.ReferencedLinearElement, tempReferenceLinearElement, false);

@@ -65,7 +65,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // ReferencedElement reads the profile back through this point, so it must exist before
             // ConstructTargets.
             constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(
-                (uint)TargetTag.ConstrainedPoint
+                (int)TargetTag.ConstrainedPoint
                 , this
                 , referenceProfile
                 , new Bentley.GeometryNET.DPoint3d()
@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return GetContrainedPoint((uint)TargetTag.ConstrainedPoint);
+                return GetContrainedPoint((int)TargetTag.ConstrainedPoint);
             }
         }
 

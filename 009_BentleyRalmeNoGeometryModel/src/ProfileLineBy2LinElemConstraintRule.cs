@@ -51,10 +51,10 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The first constrained point serves as the rule's origin point; the second is created
             // only to be looked up by its tag.
-            ConstrainedPointEntity2d origin = constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ConstrainedPoint1, this, element1, nearestPoint1, true);
+            ConstrainedPointEntity2d origin = constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.ConstrainedPoint1, this, element1, nearestPoint1, true);
             SetTargetOriginPoint(origin);
 
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ConstrainedPoint2, this, element2, nearestPoint2, true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.ConstrainedPoint2, this, element2, nearestPoint2, true);
 
             AddEntry((uint)EntryTag.OffsetToFirst, offsetToFirst);
             AddEntry((uint)EntryTag.AngleToFirst, angleToFirst);
@@ -89,8 +89,8 @@ namespace Bentley.RalmeNo.GeometryModel
         public AngleEntry AngleToFirst { get { return (AngleEntry)GetEntry((uint)EntryTag.AngleToFirst); } }
         public double OffsetToSecondValue { get { return ((OffsetEntry)GetEntry((uint)EntryTag.OffsetToSecond)).Value; } }
         public OffsetEntry AheadOffset { get { return (OffsetEntry)GetEntry((uint)EntryTag.OffsetToSecond); } }
-        public ConstrainedPointEntity2d EndPoint { get { return GetContrainedPoint((uint)TargetTag.ConstrainedPoint2); } }
-        public ConstrainedPointEntity2d StartPoint { get { return GetContrainedPoint((uint)TargetTag.ConstrainedPoint1); } }
+        public ConstrainedPointEntity2d EndPoint { get { return GetContrainedPoint((int)TargetTag.ConstrainedPoint2); } }
+        public ConstrainedPointEntity2d StartPoint { get { return GetContrainedPoint((int)TargetTag.ConstrainedPoint1); } }
         public double AngleToSecondValue { get { return AngleToSecond.Value; } }
         public AngleEntry AngleToSecond { get { return (AngleEntry)GetEntry((uint)EntryTag.AngleToSecond); } }
 

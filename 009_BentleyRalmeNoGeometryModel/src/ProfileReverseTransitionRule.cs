@@ -222,10 +222,10 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             //Since it has to be the first used for constructing the target element and we use it
             //in a specific way we need to initiaize the back/ahead constrained point here.
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.BackConstrainedPoint, this, backElementReference, default, true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.BackConstrainedPoint, this, backElementReference, default, true);
             // Both constrained points must exist before any entry is added, since building the
             // target element uses them first.
-            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((uint)TargetTag.AheadConstrainedPoint, this, aheadElementReference, default, true);
+            constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.AheadConstrainedPoint, this, aheadElementReference, default, true);
 
             // Entries are stored as shallow copies under their own tags. The end point, length,
             // slope and tangent length all share one tag.

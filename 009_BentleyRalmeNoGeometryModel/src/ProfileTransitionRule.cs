@@ -94,7 +94,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The constrained point created here is what BackElement returns, so the back element
             // reference lives only in that point, not in a field.
-            constrainedPointFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ReferenceConstrainedPoint, this, backElementReference, new DPoint3d(), true);
+            constrainedPointFactory.CreateConstrainedPointEntity2d((int)TargetTag.ReferenceConstrainedPoint, this, backElementReference, new DPoint3d(), true);
 
             // Offsets are stored as shallow copies, so the caller's entry is not the one the rule
             // keeps.
@@ -128,7 +128,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                                      OptionEntry<ElementExtendOrTrimElementOption> truncateOption,
                                                      IConstrainedPointEntity2dFactory constrainedPointFactory) : base(civilModel)
         {
-             constrainedPointFactory.CreateConstrainedPointEntity2d((uint)TargetTag.ReferenceConstrainedPoint, this, backElementReference, new DPoint3d(), true);
+             constrainedPointFactory.CreateConstrainedPointEntity2d((int)TargetTag.ReferenceConstrainedPoint, this, backElementReference, new DPoint3d(), true);
 
             base.AddEntry((uint)EntryTag.BackOffset, backOffset.ShallowCopy());
 
@@ -164,7 +164,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return GetContrainedPoint((uint)TargetTag.ReferenceConstrainedPoint);
+                return GetContrainedPoint((int)TargetTag.ReferenceConstrainedPoint);
             }
         }
 
@@ -480,7 +480,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             var rootSpace = this.ConstrainedPoint.GeometricSpace as TwoDSpace;
             if(rootSpace != null)
-                rootSpace.GetConstrainedPointEntity2dFactory().CreateConstrainedPointEntity2d((uint)TargetTag.ReferenceConstrainedPoint, this, newBackElement, new DPoint3d(), true);
+                rootSpace.GetConstrainedPointEntity2dFactory().CreateConstrainedPointEntity2d((int)TargetTag.ReferenceConstrainedPoint, this, newBackElement, new DPoint3d(), true);
 
             if (reverse)
                 UpdateOnReversedReference();

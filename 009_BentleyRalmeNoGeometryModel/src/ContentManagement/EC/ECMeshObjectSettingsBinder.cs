@@ -280,14 +280,14 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 
             // Only the forward direction is stored. A reverse-direction call for the same
             // relationship is dropped.
-            if (relationshipName == ECMeshObjectSettings.Rel_MeshObjectSettings__ReplacedGeometryAspect)
+            if (relationshipName == Constants.REL_MeshObjectSettings__ReplacedGeometryAspect)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     ((MeshObjectSettings)instance).ReplacedGeometryAspectHolder = holder;
                     }
                 }
-            else if (relationshipName == ECMeshObjectSettings.Rel_MeshObjectSettings__NotReplacedGeometryAspect)
+            else if (relationshipName == Constants.REL_MeshObjectSettings__NotReplacedGeometryAspect)
                 {
                 // The NotReplaced relationship is stored in the
                 // RemovedAndReplacedGeometryAspectHolder property, and GetObjectHolder reads it
@@ -306,14 +306,14 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 
             string relationshipName = relation.RelationshipClass.Name;
 
-            if (relationshipName == ECMeshObjectSettings.Rel_MeshObjectSettings__ReplacedGeometryAspect)
+            if (relationshipName == Constants.REL_MeshObjectSettings__ReplacedGeometryAspect)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     holder = ((MeshObjectSettings)instance).ReplacedGeometryAspectHolder;
                     }
                 }
-            else if (relationshipName == ECMeshObjectSettings.Rel_MeshObjectSettings__NotReplacedGeometryAspect)
+            else if (relationshipName == Constants.REL_MeshObjectSettings__NotReplacedGeometryAspect)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {

@@ -53,21 +53,21 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 
             // Names are compared to the ECProfileGeometryAspect constants as exact, case-sensitive
             // strings.
-            if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileCurveElementTemplate)
+            if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileCurveElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     holder = ((ProfileGeometryAspect)instance).ProfileCurveElementTemplateHolder;
                     }
                 }
-            else if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileProjectionElementTemplate)
+            else if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileProjectionElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     holder = ((ProfileGeometryAspect)instance).ProfileProjectionElementTemplateHolder;
                     }
                 }
-            else if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileIntersectionElementTemplate)
+            else if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileIntersectionElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
             {
             string relationshipName = relation.RelationshipClass.Name;
 
-            if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileCurveElementTemplate)
+            if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileCurveElementTemplate)
                 {
                 // The reverse direction is ignored, so only the aspect-side end keeps the holder.
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
@@ -93,14 +93,14 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
                     ((ProfileGeometryAspect)instance).ProfileCurveElementTemplateHolder = holder;
                     }
                 }
-            else if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileProjectionElementTemplate)
+            else if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileProjectionElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     ((ProfileGeometryAspect)instance).ProfileProjectionElementTemplateHolder = holder;
                     }
                 }
-            else if (relationshipName == ECProfileGeometryAspect.Rel_ProfileGeometryAspect__ProfileIntersectionElementTemplate)
+            else if (relationshipName == Constants.REL_ProfileGeometryAspect__ProfileIntersectionElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {

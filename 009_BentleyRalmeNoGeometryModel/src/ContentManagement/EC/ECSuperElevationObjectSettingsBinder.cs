@@ -130,14 +130,14 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
 
             string relationshipName = relation.RelationshipClass.Name;
 
-            if (relationshipName == ECSuperElevationObjectSettings.Rel_SuperElevationObjectSettings__LeftSideElementTemplate)
+            if (relationshipName == Constants.REL_SuperElevationObjectSettings__LeftSideElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
                     holder = ((SuperElevationObjectSettings)instance).LeftSideElementTemplateHolder;
                     }
                 }
-            else if (relationshipName == ECSuperElevationObjectSettings.Rel_SuperElevationObjectSettings__RightSideElementTemplate)
+            else if (relationshipName == Constants.REL_SuperElevationObjectSettings__RightSideElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
@@ -154,7 +154,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
             {
             string relationshipName = relation.RelationshipClass.Name;
 
-            if (relationshipName == ECSuperElevationObjectSettings.Rel_SuperElevationObjectSettings__LeftSideElementTemplate)
+            if (relationshipName == Constants.REL_SuperElevationObjectSettings__LeftSideElementTemplate)
                 {
                 // Only the forward end stores a holder.
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
@@ -162,7 +162,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement.EC
                     ((SuperElevationObjectSettings)instance).LeftSideElementTemplateHolder = holder;
                     }
                 }
-            else if (relationshipName == ECSuperElevationObjectSettings.Rel_SuperElevationObjectSettings__RightSideElementTemplate)
+            else if (relationshipName == Constants.REL_SuperElevationObjectSettings__RightSideElementTemplate)
                 {
                 if (relation.RelatedDirection == RelatedInstanceDirection.Forward)
                     {
