@@ -369,10 +369,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 report.AddLog(true, this, " : Missing AheadOffset.");
 
             // A transition entry is required only when that side's definition method is not None.
-            if (AheadTransitionDefinitionMethod.Value != TransitionRuleDefinitionMethod.None && AheadTransitionEntry == null)
+            if (AheadTransitionDefinitionMethod.Value != TransitionDefinitionMethod.None && AheadTransitionEntry == null)
                 report.AddLog(true, this, " : Missing AheadTransitionEntry.");
 
-            if (BackTransitionDefinitionMethod.Value != TransitionRuleDefinitionMethod.None && BackTransitionEntry == null)
+            if (BackTransitionDefinitionMethod.Value != TransitionDefinitionMethod.None && BackTransitionEntry == null)
                 report.AddLog(true, this, " : Missing BackTransitionEntry.");
 
             // The transition radii are checked only for a radius-driven rule. Through-point rules
@@ -390,8 +390,8 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return (BackTransitionAheadSpiralDefinitionMethod.Value != TransitionRuleDefinitionMethod.None ||
-                        AheadTransitionBackSpiralDefinitionMethod.Value != TransitionRuleDefinitionMethod.None);
+                return (BackTransitionAheadSpiralDefinitionMethod.Value != TransitionDefinitionMethod.None ||
+                        AheadTransitionBackSpiralDefinitionMethod.Value != TransitionDefinitionMethod.None);
             }
         }
         internal override bool IsInfiniteRadiusAtEnd
@@ -417,7 +417,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // A spiral ahead of the back transition means the start does not meet the arc at
                 // an infinite radius, whatever the curve type or solution selection.
-                if (BackTransitionAheadSpiralDefinitionMethod.Value != TransitionRuleDefinitionMethod.None)
+                if (BackTransitionAheadSpiralDefinitionMethod.Value != TransitionDefinitionMethod.None)
                     return false;
 
                 SolutionSelection solSelection = this.m_solutionSelection.Value;
@@ -438,7 +438,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The ahead end is never flipped by the solution selection, so only the spiral
                 // check and the curve type decide it.
-                if (AheadTransitionBackSpiralDefinitionMethod.Value != TransitionRuleDefinitionMethod.None)
+                if (AheadTransitionBackSpiralDefinitionMethod.Value != TransitionDefinitionMethod.None)
                     return false;
 
                 return isReverse;

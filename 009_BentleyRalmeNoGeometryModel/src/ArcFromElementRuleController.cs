@@ -1297,7 +1297,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // reads an invalid solution.
                 if (null == CurrentRule ||
                     null == CurrentRule.TargetLinearEntity ||
-                    CurrentRule.TargetLinearEntity.State != Bentley.RalmeNo.Objects.RuleManagement.State.Valid)
+                    CurrentRule.TargetLinearEntity.State != Bentley.RalmeNo.GeometryModel.State.Valid)
                     return null;
 
                 return CurrentRule.TargetLinearEntity.BaseGeometry;

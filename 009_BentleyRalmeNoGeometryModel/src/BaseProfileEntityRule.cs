@@ -49,7 +49,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             ProfileElement pl = new ProfileLine(new DPoint3d(), new DPoint3d());
             ret.AssignGeometry(pl);
-            ret.State = Objects.State.UnDefined;
+            ret.State = Bentley.RalmeNo.GeometryModel.State.UnDefined;
         }
         else
             ret.AssignGeometry(geometry);
@@ -73,7 +73,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             ProfileEntity element = null;
             element = factory.CreateProfileEntity(geometry) as ProfileEntity;
-            element.State = Objects.State.UnDefined;
+            element.State = Bentley.RalmeNo.GeometryModel.State.UnDefined;
 
             // Both factory branches always apply this rule's GeometryClass, whereas the template
             // path does so only when WantToOverrideGeommetryClass is set.

@@ -1096,7 +1096,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                         if (rule.AssociatedProfileEntityInComplexLongSectionSpace != null)
                         {
-                            rule.AssociatedProfileEntityInComplexLongSectionSpace.State = Bentley.RalmeNo.Model.State.Invalid;
+                            rule.AssociatedProfileEntityInComplexLongSectionSpace.State = Bentley.RalmeNo.GeometryModel.State.Invalid;
                             rule.AssociatedProfileEntityInComplexLongSectionSpace.GeometryClass = GeometryClass.Construction;
                             evaluated = true;
                         }

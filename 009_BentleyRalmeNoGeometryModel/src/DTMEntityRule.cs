@@ -139,7 +139,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if(dtm != null)
                 {
                 dtmEntity.AssignDTM(dtm);
-                dtmEntity.State = Bentley.RalmeNo.Model.State.Valid;
+                dtmEntity.State = Bentley.RalmeNo.GeometryModel.State.Valid;
                 }
             else
                 {
@@ -151,7 +151,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     dtm = new Bentley.TerrainModelNET.DTM();
                     dtmEntity.AssignDTM(dtm);
                     }
-                dtmEntity.State = Bentley.RalmeNo.Model.State.Invalid;
+                dtmEntity.State = Bentley.RalmeNo.GeometryModel.State.Invalid;
                 }
             }
 

@@ -680,7 +680,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // Construction-class geometry is returned only when the criteria
                                 // allow construction objects. The same filter is applied to every
                                 // other yielded entity kind that carries a geometry class.
-                                if (GeometryClassType.Physical == activeEntity.GeometryClass ||
+                                if (Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == activeEntity.GeometryClass ||
                                     selectionCriteria.AllowConstructionObjects)
                                     yield return activeEntity;
                                 }
@@ -689,7 +689,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 {
                                 if(profileEntity != activeEntity)
                                     {
-                                    if (GeometryClassType.Physical == profileEntity.GeometryClass ||
+                                    if (Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == profileEntity.GeometryClass ||
                                         selectionCriteria.AllowConstructionObjects)
                                         yield return profileEntity;
                                     }
@@ -752,7 +752,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                         // Representations that are not GeometricEntity have no
                                         // geometry class, so they pass the Physical or
                                         // construction filter unconditionally.
-                                        if(null == ge || GeometryClassType.Physical == ge.GeometryClass ||
+                                        if(null == ge || Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == ge.GeometryClass ||
                                             selectionCriteria.AllowConstructionObjects)
                                             yield return representation;
                                         }
@@ -844,7 +844,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                     Type type2 = surfaceEntity.GetType();
                                     if (type2 == type || type2.IsSubclassOf(type))
                                         {
-                                        if (GeometryClassType.Physical == surfaceEntity.GeometryClass ||
+                                        if (Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == surfaceEntity.GeometryClass ||
                                             selectionCriteria.AllowConstructionObjects)
                                             yield return surfaceEntity;
                                         }
@@ -861,7 +861,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                     Type type2 = linearEntity.GetType();
                                     if (type2 == type || type2.IsSubclassOf(type))
                                         {
-                                        if (GeometryClassType.Physical == linearEntity.GeometryClass ||
+                                        if (Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == linearEntity.GeometryClass ||
                                             selectionCriteria.AllowConstructionObjects)
                                             yield return linearEntity;
                                         }
@@ -930,7 +930,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                     Type type2 = pointEntity.GetType();
                                     if (type2 == type || type2.IsSubclassOf(type))
                                         {
-                                        if (GeometryClassType.Physical == pointEntity.GeometryClass ||
+                                        if (Bentley.RalmeNo.GeometryModel.GeometryClass.Normal == pointEntity.GeometryClass ||
                                             selectionCriteria.AllowConstructionObjects)
                                             yield return pointEntity;
                                         }

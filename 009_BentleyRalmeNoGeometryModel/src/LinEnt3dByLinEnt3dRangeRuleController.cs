@@ -419,7 +419,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // Null unless a rule exists and its target is in the Valid state, so no geometry
                 // is returned from a target in any other state.
-                if (CurrentRule == null || CurrentRule.TargetLinearEntity3d == null || CurrentRule.TargetLinearEntity3d.State != RalmeNo.Geometry.ParametricCell.State.Valid)
+                if (CurrentRule == null || CurrentRule.TargetLinearEntity3d == null || CurrentRule.TargetLinearEntity3d.State != Bentley.RalmeNo.GeometryModel.State.Valid)
                     return null;
                 else
                 { return CurrentRule.TargetLinearEntity3d.BaseGeometry; }

@@ -237,7 +237,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             if (BackTransitionDefinitionMethod.Value != TransitionDefinitionMethod.None)
             {
-                if (TargetLinearEntity.State == Bentley.RalmeNo.Model.State.Valid)
+                if (TargetLinearEntity.State == Bentley.RalmeNo.GeometryModel.State.Valid)
                 {
                     if(TargetLinearEntity.BaseGeometry != null)
                         return GetBackTransitionGeometry(TargetLinearEntity.BaseGeometry);
@@ -400,7 +400,7 @@ namespace Bentley.RalmeNo.GeometryModel
         public Line GetLineGeometry()
         {
             // An invalid target yields no line, even if geometry is present.
-            if (TargetLinearEntity.State != Bentley.RalmeNo.Model.State.Valid)
+            if (TargetLinearEntity.State != Bentley.RalmeNo.GeometryModel.State.Valid)
                 return null;
             LinearElement baseGeometry = TargetLinearEntity.BaseGeometry;
             LinearComplex srcTargetComplex = baseGeometry as LinearComplex;

@@ -382,8 +382,8 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override void PostEvaluateTarget(ProfileElement geometry)
         {
             // Restore the state of the profile entity.
-            if (TargetProfileEntity != null && TargetProfileEntity.State == Objects.State.Invalid)
-                TargetProfileEntity.State = Objects.State.UnDefined;
+            if (TargetProfileEntity != null && TargetProfileEntity.State == Bentley.RalmeNo.GeometryModel.State.Invalid)
+                TargetProfileEntity.State = Bentley.RalmeNo.GeometryModel.State.UnDefined;
         }
 
         /// <summary>

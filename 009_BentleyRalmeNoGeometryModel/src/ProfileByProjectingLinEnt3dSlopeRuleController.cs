@@ -645,14 +645,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (m_startDistanceMethod.Entry.Value == DistanceDefinitionMethod.EntireElement)
                 {
                     m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(
-                                                                CurrentRule.StartDistance.Value + CurrentRule.EndLength.Value,
-                                                                DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                                                                CurrentRule.StartDistance.Value + CurrentRule.EndLength.Value));
                 }
                 else
                 {
                     m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(CurrentRule.EndLength
-                                                                            .Value,
-                                                                DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                                                                            .Value));
                 }
             }
             else
@@ -666,8 +664,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                                             CurrentRule.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan
                                                                 .AdjustDistanceAlongThisToDistanceAlongBase(
                                                                     CurrentRule.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan
-                                                                        .BaseIntervalExtendedGeometry.Length),
-                                                            DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                                                                        .BaseIntervalExtendedGeometry.Length)));
                 }
 
 
@@ -686,8 +683,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     m_startDistance = new EntryHolder<DistanceAlongEntry>(
                             new DistanceAlongEntry(
                                 CurrentRule.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan
-                                    .AdjustDistanceAlongThisToDistanceAlongBase(0.0),
-                                DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                                    .AdjustDistanceAlongThisToDistanceAlongBase(0.0)));
             }
             else
             {
@@ -733,10 +729,10 @@ namespace Bentley.RalmeNo.GeometryModel
                     new OptionEntry<SlopeDefinitionMethod>(SlopeDefinitionMethod.Crossfall));
 
             if (m_startDistance == null)
-                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_endDistance == null)
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0, DistanceDefinitionOption.ReferenceParentLinearEntity3d));
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(0.0));
 
             if (m_endLength == null)
                 m_endLength = new EntryHolder<DistanceEntry>(new DistanceEntry(0.0));

@@ -91,13 +91,13 @@ namespace Bentley.RalmeNo.GeometryModel
       // place.
       if(geometry == null)
       {
-        this.TargetProfileEntity.State = Objects.State.Invalid;
+        this.TargetProfileEntity.State = Bentley.RalmeNo.GeometryModel.State.Invalid;
         return;
       }
 
       // Geometry is assigned only when the entity has none or holds geometry that differs from the
       // new one.
-      this.TargetProfileEntity.State = Objects.State.Valid;
+      this.TargetProfileEntity.State = Bentley.RalmeNo.GeometryModel.State.Valid;
       if (null == this.TargetProfileEntity.BaseGeometry)
           this.TargetProfileEntity.AssignGeometry (geometry);
 

@@ -6,9 +6,9 @@ namespace Bentley.ECObjects.Lightweight
 {
     public class LightweightDPoint3dType : LightweightType, Bentley.ECObjects.Schema.IECPrimitiveType
     {
-        public delegate Bentley.GeometryNET.DPoint3d ValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
+        public delegate void ValueDelegate(out Bentley.GeometryNET.DPoint3d value, object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal);
 
-        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, Bentley.GeometryNET.DPoint3d value);
+        public delegate void SetDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, ref Bentley.GeometryNET.DPoint3d value);
 
         public delegate bool TryValueDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal, out Bentley.GeometryNET.DPoint3d value);
 
@@ -37,13 +37,18 @@ namespace Bentley.ECObjects.Lightweight
                 Bentley.GeometryNET.DPoint3d value;
                 return tryGetter(instanceData, propertyData, -1, propVal, out value) ? (object)value : null;
             }
-            return getter(instanceData, propertyData, -1, propVal);
+            Bentley.GeometryNET.DPoint3d point;
+            getter(out point, instanceData, propertyData, -1, propVal);
+            return point;
         }
 
         internal override void SetValue(object instanceData, object propertyData, IECPropertyValue propVal, object value)
         {
             if (setter != null)
-                setter(instanceData, propertyData, -1, propVal, (Bentley.GeometryNET.DPoint3d)value);
+            {
+                Bentley.GeometryNET.DPoint3d point = (Bentley.GeometryNET.DPoint3d)value;
+                setter(instanceData, propertyData, -1, propVal, ref point);
+            }
         }
     }
 }
