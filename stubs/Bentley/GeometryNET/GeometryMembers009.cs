@@ -1,0 +1,119 @@
+// Stand-in for the host geometry library's point, vector and angle members the civil geometry model
+// (009_BentleyRalmeNoGeometryModel) calls: point equality, Set, FromXY/FromXYZ and squared distances, the 2D vector's
+// normalization, dot and cross products and scaling, angle sum, PI and radian normalization. Extension members, so the
+// structs themselves are untouched.
+using System;
+
+namespace Bentley.GeometryNET
+{
+    public static class GeometryMembers009
+    {
+        extension(DPoint3d)
+        {
+            /// <summary>Exact equality of the three coordinates.</summary>
+            public static bool operator ==(DPoint3d left, DPoint3d right)
+            {
+                return left.X == right.X && left.Y == right.Y && left.Z == right.Z;
+            }
+
+            public static bool operator !=(DPoint3d left, DPoint3d right)
+            {
+                return !(left == right);
+            }
+
+            public static DPoint3d FromXY(double x, double y)
+            {
+                return new DPoint3d(x, y, 0.0);
+            }
+
+            public static DPoint3d FromXYZ(double x, double y, double z)
+            {
+                return new DPoint3d(x, y, z);
+            }
+        }
+
+        extension(ref DPoint3d point)
+        {
+            public void Set(double x, double y, double z)
+            {
+                point.X = x;
+                point.Y = y;
+                point.Z = z;
+            }
+        }
+
+        extension(DPoint3d point)
+        {
+            public double DistanceSquared(DPoint3d other)
+            {
+                double dx = point.X - other.X, dy = point.Y - other.Y, dz = point.Z - other.Z;
+                return dx * dx + dy * dy + dz * dz;
+            }
+
+            public double DistanceSquaredXY(DPoint3d other)
+            {
+                double dx = point.X - other.X, dy = point.Y - other.Y;
+                return dx * dx + dy * dy;
+            }
+        }
+
+        extension(DVector2d)
+        {
+            public static DVector2d Multiply(double scale, DVector2d vector)
+            {
+                return new DVector2d(scale * vector.X, scale * vector.Y);
+            }
+        }
+
+        extension(ref DVector2d vector)
+        {
+            /// <summary>Scales the vector to unit length (a zero vector stays zero).</summary>
+            public void NormalizeInPlace()
+            {
+                double magnitude = Math.Sqrt(vector.X * vector.X + vector.Y * vector.Y);
+                if (magnitude == 0.0)
+                    return;
+                vector.X /= magnitude;
+                vector.Y /= magnitude;
+            }
+        }
+
+        extension(DVector2d vector)
+        {
+            public double DotProduct(DVector2d other)
+            {
+                return vector.X * other.X + vector.Y * other.Y;
+            }
+
+            public double CrossProduct(DVector2d other)
+            {
+                return vector.X * other.Y - vector.Y * other.X;
+            }
+        }
+
+        extension(Angle)
+        {
+            public static Angle operator +(Angle left, Angle right)
+            {
+                return Angle.FromRadians(left.Radians + right.Radians);
+            }
+
+            public static Angle PI => Angle.FromRadians(Math.PI);
+
+            /// <summary>The same direction in [0, 2π).</summary>
+            public static double NormalizeRadiansToPositive(double radians)
+            {
+                double twoPi = 2.0 * Math.PI;
+                double value = radians % twoPi;
+                return value < 0.0 ? value + twoPi : value;
+            }
+
+            /// <summary>The same direction in (-π, π].</summary>
+            public static double NormalizeRadiansAroundZero(double radians)
+            {
+                double value = NormalizeRadiansToPositive(radians);
+                return value > Math.PI ? value - 2.0 * Math.PI : value;
+            }
+        }
+    }
+}
