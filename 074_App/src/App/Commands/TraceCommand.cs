@@ -87,7 +87,7 @@ namespace App.Commands
             {
                 controller.RewindChain();
                 controller.DrawChain();
-                controller.DrawCircle(AddInMain.ComApp.CommandState.LastView);
+                controller.DrawCircle(AddInMain.ComApp.CommandState.LastView());
             }
             catch (Exception ex)
             {
