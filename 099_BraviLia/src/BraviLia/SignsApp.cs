@@ -30,9 +30,10 @@ namespace BraviLia
         internal static PeltelinSigns peltelinSigns = null;
 
         /// <summary>
-        /// MainForm to hold the Microstation DockForm
+        /// MainForm to hold the Microstation DockForm (typed as the form it is, so the add-in loads where the WPF
+        /// assemblies its panels host are missing; only opening it needs them).
         /// </summary>
-        public static MainForm mainForm;
+        public static Form mainForm;
 
 
         public SignsApp(System.IntPtr mdlDesc)
@@ -137,7 +138,7 @@ namespace BraviLia
         {
             // Modify handling is switched off before the form closes.
             ModifyEventEnabled = false;
-            mainForm.CloseCompletely();
+            ((MainForm)mainForm).CloseCompletely();
         }
 
         public static SignsApp Instance()
