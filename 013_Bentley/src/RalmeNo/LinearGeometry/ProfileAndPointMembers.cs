@@ -115,6 +115,37 @@ namespace Bentley.RalmeNo.LinearGeometry
             GC.KeepAlive(this);
         }
 
+        /// <summary>The elevation at the parameter, interpolated between the points on either side (as GetZAtDistance).</summary>
+        public double GetZAtParameter(double parameter)
+        {
+            int count = Count;
+            if (count == 0)
+                return double.NaN;
+            LinearPoint previous = Item(0);
+            if (parameter <= previous.Parameter)
+                return previous.Coordinates.Z;
+            for (int i = 1; i < count; i++)
+            {
+                LinearPoint next = Item(i);
+                if (parameter <= next.Parameter)
+                {
+                    double span = next.Parameter - previous.Parameter;
+                    if (span <= 0.0)
+                        return next.Coordinates.Z;
+                    return previous.Coordinates.Z + (parameter - previous.Parameter) / span * (next.Coordinates.Z - previous.Coordinates.Z);
+                }
+                previous = next;
+            }
+            return previous.Coordinates.Z;
+        }
+
+        /// <summary>Keeps the points between the two distances along the element.</summary>
+        public unsafe void SetRangeByDistances(double startDistance, double endDistance)
+        {
+            NativeProfileGeometry.SetRangeByDistances(m_linearPointsP, startDistance, endDistance);
+            GC.KeepAlive(this);
+        }
+
         /// <summary>Keeps the points between the two parameters of the element.</summary>
         public unsafe void SetRangeByParam(double startParameter, double endParameter)
         {
@@ -133,6 +164,9 @@ namespace Bentley.RalmeNo.LinearGeometry
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern unsafe void InsertPoint(IBcLinearElPointArray* points, IBcLinearEl* element, DPoint3d point, bool projectOnElement);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe void SetRangeByDistances(IBcLinearElPointArray* points, double startDistance, double endDistance);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern unsafe void SetRangeByParam(IBcLinearElPointArray* points, double startParameter, double endParameter);
