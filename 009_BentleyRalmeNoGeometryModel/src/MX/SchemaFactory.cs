@@ -60,7 +60,7 @@ namespace Bentley.RalmeNo.GeometryModel.MX
         {
             // Every binder class that MX instances use must be added here, or those instances
             // cannot be read.
-            schema.AddClass(ECMasterStringAssociatorRuleBinder.Class);
+            schema.AddClass(EC.ECMasterStringAssociatorRuleBinder.Class);
         }
 
         /// <summary>

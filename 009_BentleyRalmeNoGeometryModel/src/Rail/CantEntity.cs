@@ -662,7 +662,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         /// </summary>
         public bool LookupSpeedAtStation (IList<SpeedSection> sections, double station, ref double speed, ref int index)
             {
-            SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, station, out index);
+            SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, station, ref index);
             if (section != null && section.DesignSpeeds != null && section.DesignSpeedList.Count > 0)
                 {
                 SpeedSection nextSection = null;
@@ -818,7 +818,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             if (lp != null)
                 {
                 int index = 0;
-                SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, lp.DistanceAlong, out index);
+                SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, lp.DistanceAlong, ref index);
                 if (section != null)
                     {
                     SpeedSection nextSection = null;
@@ -834,7 +834,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
 
         private void AddCantPoint (LinearPoint point, LinearPoint prev, IList<SpeedSection> sections, LinearElement [] elements, ref int index)
             {
-            SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, point.DistanceAlong, out index);
+            SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, point.DistanceAlong, ref index);
             if (section != null && section.DesignSpeeds != null && section.DesignSpeedList.Count > 0)
                 {
                 SpeedSection nextSection = null;
@@ -890,7 +890,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                 {
                 IList<SpeedSection> sections = SpeedSections;
                 int index = 0;
-                SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, lp.DistanceAlong, out index);
+                SpeedSection section = GeometryModel.SpeedTable.LookupSpeedAtStation (sections, lp.DistanceAlong, ref index);
                 if (section != null)
                     {
                     SpeedSection nextSection = null;

@@ -465,7 +465,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         if (entity != null)
                         {
                             XmlElement aliasEle = doc.CreateElement("Alias");
-                            aliasEle.SetAttribute("aliasName", entity.Name);
+                            aliasEle.SetAttribute("aliasName", ((INamedEntity)entity).Name);
                             // Keys are dynamic instance ids from the tracker. SetTargetAliasesXML
                             // resolves them back through InstanceIdHelper.
                             aliasEle.SetAttribute("key", objectTracker.GetDynamicInstanceId(objectTracker.GetObjectKey(entity)));
@@ -1364,7 +1364,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         {
             get
             {
-                IEnumerable<Entity> results = GetReferencedEntities((uint)ReferenceTag.ExternalReferences, InterestSelection.All, true);
+                IEnumerable<Entity> results = GetReferencedEntities((uint)ReferenceTag.ExternalReferences, InterestSelection.SelectAll, true);
                 foreach (Entity entity in results)
                 {
                     if (entity != null)
@@ -2476,7 +2476,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
     //-------------------------------------------------------------------------
     private void SetSettings(IObjectTracker objectSpace)
         {
-            IECValueContainer lengthFormatSettings = FormatSettingsManager.Instance["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"].GetSettings();
+            IECInstance lengthFormatSettings = FormatSettingsManager.Instance["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"].GetSettings();
             double lengthOfDegreeOfCurveUnitConversionInForm = lengthFormatSettings["DegreeOfCurveLength"].DoubleValue;
 
             // Precedence: full corridor settings, then linear template settings, then fixed

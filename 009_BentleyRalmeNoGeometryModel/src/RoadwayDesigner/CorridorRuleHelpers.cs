@@ -36,7 +36,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     TemplateDrop td = cd as TemplateDrop;
                     if (td != null)
                     {
-                        List<string> templatePointNames = TemplateHelpers.GetTemplatePointNames(td.Template.Value, onlyGetSuperelevationPoints);
+                        List<string> templatePointNames = new List<string>(System.Linq.Enumerable.Cast<string>(TemplateHelpers.GetTemplatePointNames(td.Template.Value, onlyGetSuperelevationPoints)));
                         //Iterate through each point name and add the point to a SortedDictionary (we only
                         //want unique, non-repeating, sorted names)
                         foreach (string pointName in templatePointNames)
@@ -57,7 +57,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         if (endConditionException.Mode.Value == EndConditionExceptionsMode.OverrideLeft ||
                             endConditionException.Mode.Value == EndConditionExceptionsMode.OverrideRight)
                         {
-                            List<string> templatePointNames = TemplateHelpers.GetTemplatePointNames(endConditionException.Value, onlyGetSuperelevationPoints);
+                            List<string> templatePointNames = new List<string>(System.Linq.Enumerable.Cast<string>(TemplateHelpers.GetTemplatePointNames(endConditionException.Value, onlyGetSuperelevationPoints)));
                             foreach (string pointName in templatePointNames)
                             {
                                 sortedPointNameDictionary[pointName] = pointName;
@@ -365,7 +365,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             SortedList<string,LinearEntity3d> final3dLinearEntities = new SortedList<string,LinearEntity3d>();
             
             //get the final 3d linear entities
-            List<LinearEntity3d> finalEntities = corridor.GetFinalLinearEntities();
+            List<LinearEntity3d> finalEntities = new List<LinearEntity3d>(corridor.GetFinalLinearEntities());
             foreach(LinearEntity3d entity3d in finalEntities)
             {
                 // Null and unnamed entities are skipped. A repeated name makes SortedList.Add

@@ -273,7 +273,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             double meterConversion = 1;
             if (bIsImperial)
             {
-                meterConversion = BCConversion.USfootToMeter(1);
+                meterConversion = LinearGeometry.BCConversion.USfootToMeter(1);
             }
 
             // Writing uses double.ToString in the current culture. The separator is refreshed here
@@ -791,7 +791,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             double meterConversion = 1;
             if (bIsImperial)
             {
-                meterConversion = BCConversion.USfootToMeter(1);
+                meterConversion = LinearGeometry.BCConversion.USfootToMeter(1);
             }            
 
             // Parsing below goes through ConvertToDouble, which needs the separator for the
@@ -1370,7 +1370,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                     foreach (TemplatePoint parent in children)
                     {
-                        TemplatePoint[] childrenPoints = template.GetChildren(parent.Name);
+                        TemplatePoint[] childrenPoints = template.GetChildren(parent.Name).ToArray();
                         foreach (TemplatePoint t in childrenPoints)
                         {
                             double distance = t.GetHorizontalOffset;

@@ -70,7 +70,7 @@ namespace Bentley.RalmeNo.Model
             return null;
         }
 
-        protected T GetReferenceEntity<T>(uint tag) where T : Entity
+        protected T GetReferenceEntity<T>(uint tag) where T : class
         {
             foreach (Entity entity in GetReferencedEntities(tag, InterestSelection.Existing, true))
                 return entity as T;

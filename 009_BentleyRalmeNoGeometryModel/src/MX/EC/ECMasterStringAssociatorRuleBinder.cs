@@ -40,9 +40,9 @@ namespace Bentley.RalmeNo.GeometryModel.MX.EC
                     // The class derives from the rule associator base class, and Create is the
                     // factory used to make instances from EC data.
                     m_class = Bentley.RalmeNo.Objects.ModelLightweightClass.Create
-                        <GeometryModel.MasterStringAssociatorRule>
+                        <MX.MasterStringAssociatorRule>
                         (CLASS_MasterStringAssociatorRule,
-                        Bentley.RalmeNo.Model.EC.ECRuleAssociatorBaseBinder.Class, GeometryModel.MasterStringAssociatorRule.Create);
+                        Bentley.RalmeNo.Model.EC.ECRuleAssociatorBaseBinder.Class, MX.MasterStringAssociatorRule.Create);
                 }
 
                 return m_class;

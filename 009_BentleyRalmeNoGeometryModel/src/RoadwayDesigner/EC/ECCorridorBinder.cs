@@ -53,7 +53,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
         /// </summary>
         static ObjectSnapShot GetSnapShot(object obj)
         {
-            EC.Corridor ent = (EC.Corridor)obj;
+            Corridor ent = (Corridor)obj;
 
             return new SnapShot(ent.TouchCount);
         }
@@ -353,7 +353,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             /// </summary>
             public override bool IsDifferent(object obj)
             {
-                EC.Corridor ent = (EC.Corridor)obj;
+                Corridor ent = (Corridor)obj;
                 if (m_touchCount != ent.TouchCount)
                     return true;
 
@@ -365,7 +365,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
             /// </summary>
             public override void RestoreObjectFrom(object obj)
             {
-                EC.Corridor ent = (EC.Corridor)obj;
+                Corridor ent = (Corridor)obj;
 
                 ent.TouchCount = m_touchCount;
             }
