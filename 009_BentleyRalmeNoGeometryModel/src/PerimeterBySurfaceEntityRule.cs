@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
+using Bentley.GeometryNET;
 
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Formatting;
