@@ -147,5 +147,31 @@ namespace Signals.Tests
             Assert.Contains("Tool installed: EditSignal", output);
             Assert.Null(Draw.EditSignal.SelectedElement);
         }
+
+        /// <summary>Save Pattern: the place panel's choices (as a temporary signal) are saved under the name in the
+        /// standards folder's SignalDatabase.xml, with their pay items, and found again by that name.</summary>
+        [Fact]
+        public void SignalPatternDatabase_SavesThePanelChoicesUnderTheName()
+        {
+            string file = Path.Combine(dir, "SignalDatabase.xml");
+            File.WriteAllText(file, "<SignalPatternDatabase />");
+            Ustation.Ustation.Run("mdl load \"" + AddIn + "\"");
+            Set("SignalDatabaseLocation", "");
+            SignalItemType signal = SignalItemType.CreateTemporary(new SignalTemporaryProperties
+            {
+                PayItemType = PayItemType.TrafficSignals, Category = "Signals", SubCategory = "Heads", CellName = "SignalHead", RotationAngle = 45,
+                PayItemNumber = "0653 1 11", PayItemDescription = "SIGNAL HEAD", QuantityFactor = 2,
+                PayItems = { new SignalPayItem { PayItemNumber = "0653 1 11", QuantityFactor = 2 }, new SignalPayItem { PayItemNumber = "0653 1 12", QuantityFactor = 1 } },
+            });
+
+            Assert.Equal(System.Windows.Forms.DialogResult.OK, SignalPatternDatabase.Instance.SaveSignalPattern("Corner", signal));
+
+            string saved = File.ReadAllText(file);
+            Assert.Contains("<Name>Corner</Name>", saved);
+            Assert.Contains("<CellName>SignalHead</CellName>", saved);
+            SignalPattern pattern = SignalPatternDatabase.Instance.GetPattern("Corner");
+            Assert.Equal(new[] { "0653 1 11", "0653 1 12" }, pattern.PayItems.Select(p => p.PayItemNumber));
+            Assert.Equal(45, pattern.RotationAngle);
+        }
     }
 }

@@ -208,7 +208,7 @@ namespace Signals
 
     [Serializable()]
     [XmlRoot("SignalPatternDatabase")]
-    internal class SignalPatternDatabase
+    public class SignalPatternDatabase
     {
         private string FileName { get; set; }
 
@@ -225,7 +225,7 @@ namespace Signals
         /// Overwriting keeps the existing entry in place and replaces its fields and pay items.
         /// Choosing No returns Cancel and writes nothing.
         /// </summary>
-        public DialogResult SaveSignalPattern(string patternName, SignalItemType signalItemType)
+        internal DialogResult SaveSignalPattern(string patternName, SignalItemType signalItemType)
         {
             // GetPattern matches by substring, so saving "A" can find and overwrite a pattern
             // named "AB". Line 322 then renames it to "A".
