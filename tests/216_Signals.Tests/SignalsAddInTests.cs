@@ -173,5 +173,24 @@ namespace Signals.Tests
             Assert.Equal(new[] { "0653 1 11", "0653 1 12" }, pattern.PayItems.Select(p => p.PayItemNumber));
             Assert.Equal(45, pattern.RotationAngle);
         }
+
+        /// <summary>A linear pay item (conduit): the tool takes data points and, at reset, places the line string through
+        /// them with the signal item type holding the chosen pay item.</summary>
+        [Fact]
+        public void PlaceLinearElement_PlacesTheLineStringAtReset()
+        {
+            LoadWithSignalChosen();
+            Set("PayItemType", (int)PayItemType.Conduit);
+
+            Draw.PlaceLinearElement.InstallNewInstance();
+            Ustation.Ustation.Run("point absolute 0,0", "point absolute 30,0");
+            Assert.DoesNotContain(HostRuntime.ActiveModel.Elements, e => e.Type == "LineString");
+            Ustation.Ustation.Run("point absolute 30,40", "reset");
+
+            ElementData conduit = Assert.Single(HostRuntime.ActiveModel.Elements, e => e.Type == "LineString");
+            double uor = HostRuntime.ActiveModel.UorPerMaster;
+            Assert.Equal(new[] { "0,0", "30,0", "30,40" }, conduit.Points.Select(p => Math.Round(p.X / uor, 3) + "," + Math.Round(p.Y / uor, 3)));
+            Assert.Equal("0653 1 11", conduit.Values["Signal.PayItems[0].PayItemNumber"]);
+        }
     }
 }
