@@ -192,5 +192,21 @@ namespace Signals.Tests
             Assert.Equal(new[] { "0,0", "30,0", "30,40" }, conduit.Points.Select(p => Math.Round(p.X / uor, 3) + "," + Math.Round(p.Y / uor, 3)));
             Assert.Equal("0653 1 11", conduit.Values["Signal.PayItems[0].PayItemNumber"]);
         }
+
+        /// <summary>Select Item (a linear pay item): the picked line takes the signal item type with the chosen pay item.</summary>
+        [Fact]
+        public void AttachItemTypeElement_GivesThePickedLineThePayItem()
+        {
+            LoadWithSignalChosen();
+            Set("PayItemType", (int)PayItemType.Cable);
+            Ustation.Ustation.Run("place line 0,0 10,0");
+
+            Draw.AttachItemTypeElement.InstallNewInstance();
+            Ustation.Ustation.Run("point absolute 5,0");
+
+            ElementData line = Assert.Single(HostRuntime.ActiveModel.Elements, e => e.Type == "Line");
+            Assert.Equal("0653 1 11", line.Values["Signal.PayItems[0].PayItemNumber"]);
+            Assert.Equal("Signals", line.Values["Signal.Category"]);
+        }
     }
 }
