@@ -437,7 +437,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 if (changeInfo.CLRObject == PlanElement && changeInfo.IsOnRelationship
                     && changeInfo.RelationshipChangeInfo.RelationClass.Name == "LinearEntity2dInPlan__LinearEntity3d_Active"
-                    && changeInfo.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.DeletedInDataset)
+                    && changeInfo.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.DeletedInDataset)
                 {
                     objectTracker.MarkForDeletion(PlanElement);
                     objectTracker.PersistChanges(PlanElement);
@@ -486,7 +486,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // triggered without acting or misses the deletion.
             if (changeInfo.CLRObject == PlanElement && changeInfo.IsOnRelationship
                     && changeInfo.RelationshipChangeInfo.RelationClass.Name == "LinearEntity2dInPlan__LinearEntity3d_Active"
-                    && changeInfo.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.DeletedInDataset)
+                    && changeInfo.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.DeletedInDataset)
             {
                 return true;
             }

@@ -21,7 +21,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // Registers the class with the schema. The factory lambda lets the schema build
                 // instances through the protected default constructor. The returned relationship
                 // object is not used afterwards.
-                modelRelationshipClass<AngleEntry> angleParameterRelationship = ModelRelationshipInfoInstance.AddClass<AngleEntry>(schema, (() => new AngleEntry()));
+                var angleParameterRelationship = ModelRelationshipInfoInstance.AddClass<AngleEntry>(schema, (() => new AngleEntry()));
             }
 
             /// <summary>

@@ -2203,7 +2203,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // A point group deleted through a relationship always counts as relevant, whatever the
             // base rule decides.
-            if (changeInfo.CLRObject is PointGroup && changeInfo.Action == EC.Persistence.ChangeSetElementState.Deleted && changeInfo.IsOnRelationship)
+            if (changeInfo.CLRObject is PointGroup && changeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted && changeInfo.IsOnRelationship)
             {
                 return true;
             }
@@ -2234,7 +2234,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // Only events whose action is Deleted are handled here. Every branch below runs
                 // under that condition, including the ones that re-add or replace geometry.
-                if (changeInfo.Action == EC.Persistence.ChangeSetElementState.Deleted)
+                if (changeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted)
                 {
                     object obj = changeInfo.CLRObject;
                     if (!doneObjects.Contains(obj))
@@ -2319,7 +2319,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             // A relationship added to this rule means the rule itself was
                             // attached, for example when it is pasted. Its entities may then carry
                             // UndefinedFeatureId and need to be stored after the loop.
-                            if (changeInfo.IsOnRelationship && changeInfo.RelationshipChangeInfo.Action == EC.Persistence.ChangeSetElementState.Added)
+                            if (changeInfo.IsOnRelationship && changeInfo.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Added)
                             {
                                 // We should store possibly undefined features when the rule has been pasted
                                 storeUndefined = true;

@@ -18,7 +18,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="schema">Schema to register the class to.</param>
         internal static void Register(IECSchema schema)
         {
-            modelRelationshipClass<DirectionEntry> directionParameterRelationship = ModelRelationshipInfoInstance.AddClass<DirectionEntry>(schema, (() => new DirectionEntry()));
+            var directionParameterRelationship = ModelRelationshipInfoInstance.AddClass<DirectionEntry>(schema, (() => new DirectionEntry()));
         }
 
         /// <summary>

@@ -448,7 +448,7 @@ namespace Bentley.RalmeNo.GeometryModel
             string valueAsString = FormattingProvidersManager.Instance["{FBC1D0E6-22FA-4219-B464-4A605CBABD3C}"].FormatValue(valueInMeter, 0);
 
             // Get the master unit symbol from the format settings
-            IECValueContainer formatSetting = FormatSettingsManager.Instance["{FBC1D0E6-22FA-4219-B464-4A605CBABD3C}"].GetSettings();
+            IECInstance formatSetting = FormatSettingsManager.Instance["{FBC1D0E6-22FA-4219-B464-4A605CBABD3C}"].GetSettings();
             string masterUnitSymbol = formatSetting["MasterUnitSymbol"].StringValue;
 
             // The final message, include the Distance and the master unit symbol.

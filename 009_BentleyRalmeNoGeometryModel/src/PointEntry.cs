@@ -25,7 +25,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="schema">Schema to register the 2D Point Eentity ECC class to.</param>
         internal static void Register(IECSchema schema)
         {
-            modelRelationshipClass<PointEntry> topParameterRelationship = ModelRelationshipInfoInstance.AddClass<PointEntry>(schema,
+            var topParameterRelationship = ModelRelationshipInfoInstance.AddClass<PointEntry>(schema,
                                                                        (() => new PointEntry()));
 
         }

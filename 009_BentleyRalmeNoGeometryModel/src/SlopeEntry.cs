@@ -24,7 +24,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="schema">Schema to register the class to.</param>
         internal static void Register(IECSchema schema)
         {
-            modelRelationshipClass<SlopeEntry> slopeParameterRelationship = ModelRelationshipInfoInstance.AddClass<SlopeEntry>(schema, (() => new SlopeEntry()));
+            var slopeParameterRelationship = ModelRelationshipInfoInstance.AddClass<SlopeEntry>(schema, (() => new SlopeEntry()));
             // Adds the Format property to the schema class, so each instance stores a format
             // alongside its slope.
             slopeParameterRelationship.AddProperty(PROP_Format, ECObjects.ECObjects.IntegerType);
