@@ -52,6 +52,17 @@ namespace Bentley.RalmeNo.Model
                 m_ownedTargets[owned] = newTargetEntity;
         }
 
+        /// <summary>Puts the new target in place of the old one under whichever tag holds it.</summary>
+        public void ReplaceTargetEntity(Entity targetEntity, Entity newTargetEntity)
+        {
+            foreach (KeyValuePair<uint, Entity> target in new List<KeyValuePair<uint, Entity>>(m_mandatoryTargets))
+                if (ReferenceEquals(target.Value, targetEntity))
+                    ReplaceTargetEntity(target.Key, targetEntity, newTargetEntity);
+            foreach (TaggedEntity target in m_taggedTargets.ToArray())
+                if (ReferenceEquals(target.Entity, targetEntity))
+                    ReplaceTargetEntity(target.Tag, targetEntity, newTargetEntity);
+        }
+
         /// <summary>Whether the rule owns the target (it was added as an owned one).</summary>
         protected bool IsTargetOwned(Entity target)
         {

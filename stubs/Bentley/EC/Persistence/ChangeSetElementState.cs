@@ -19,6 +19,9 @@ namespace Bentley.EC.Persistence
         Removed = Deleted,
         Added = New,
         Updated = Modified,
+        Update = Modified,
+        Changed = Modified,
+        DeletedInDataset = Deleted,
         Unchanged = 4,
     }
 }
