@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// A factory class that creates <see cref="ProfileCircularArc"/> objects closely matching with VBA CRV Collection methods:
     /// </summary>
-    public class ProfileCircularArcConstructor
+    public partial class ProfileCircularArcConstructor
     {
         /// <summary>
         /// Creates an instance of <see cref="ProfileCircularArc"/> given starting and ending points and a radius.

@@ -5,6 +5,6 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// <summary>
     /// A factory class that creates <see cref="ProfileLine"/> objects closely matching with VBA CRV Collection methods:
     /// </summary>
-    public class ProfileLineConstructor
+    public partial class ProfileLineConstructor
     { }
 }
