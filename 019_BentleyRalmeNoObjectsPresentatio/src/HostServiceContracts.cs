@@ -11,8 +11,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
     /// </summary>
     public enum InputQueuePosition
     {
-        Front,
-        End,
+        End = 1,
     }
 
     /// <summary>

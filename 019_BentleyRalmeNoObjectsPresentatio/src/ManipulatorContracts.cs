@@ -8,7 +8,7 @@ using Bentley.RalmeNo.Graphics;
 namespace Bentley.RalmeNo.Objects.Presentation
 {
     /// <summary>
-    /// What a manipulator control draws with: the purpose of the draw, the utilities, the view and its range.
+    /// What a manipulator control draws with: the purpose of the draw, the utilities, the geometry drawer and the view.
     /// ManipulatorContext is the implementation.
     /// </summary>
     public interface IManipulatorContext
@@ -16,14 +16,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         ManipulatorDrawPurpose DrawPurpose { get; }
         IManipulatorUtils Utils { get; }
         IDrawGeom DrawGeom { get; }
-        IViewport Viewport { get; set; }
-        DRange3d Range { get; }
-        bool GetPixelSizeInView(DRange3d range, out int pixelSize);
-        DRange3d MergeRange(DRange3d target, DRange3d add);
-        bool IsRangeValid(DRange3d range);
-        bool IsRangeValidForPerpendicularManipulator(DRange3d range);
-        void DrawSpriteControl(DPoint3d location, ManipulatorControlsSelectState state, ManipulatorSprite manipulatorSprite);
-        void DrawSpriteControl(DPoint3d location, ISprite sprite);
+        IViewport Viewport { get; }
     }
 
     /// <summary>
@@ -73,12 +66,10 @@ namespace Bentley.RalmeNo.Objects.Presentation
     }
 
     /// <summary>
-    /// Outcome of a transform manipulator's transform.
+    /// Outcome of a transform manipulator's transform (no file names a value).
     /// </summary>
     public enum OnTransformStatus
     {
-        Success = 0,
-        Error = 1,
     }
 
     /// <summary>
@@ -86,23 +77,14 @@ namespace Bentley.RalmeNo.Objects.Presentation
     /// </summary>
     public enum OnPreTransformStatus
     {
-        Default = 0,
         PreventDefaultAction = 1,
     }
 
     /// <summary>
-    /// The manipulator sprites (icons) the host hands out; 0 is none.
+    /// The manipulator sprites (icons) the host hands out, by id (005 maps 1 to 3 and 6 to 10; 0 is none); no file
+    /// names a value.
     /// </summary>
     public enum ManipulatorSprite
     {
-        None = 0,
-        PadLockOpen = 1,
-        PadLockClose = 2,
-        Menu = 3,
-        HandDirectionClockWise = 6,
-        HandDirectionCounterClockWise = 7,
-        PositionLock = 8,
-        PositionUnlock = 9,
-        Star = 10,
     }
 }

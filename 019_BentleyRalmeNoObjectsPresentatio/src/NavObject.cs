@@ -95,20 +95,12 @@ namespace Bentley.RalmeNo.Objects.Presentation
         }
 
         /// <summary>
-        /// Starts the in-place edit of the node's name in the tree that shows it.
+        /// Starts the in-place edit of the node's name in the tree that shows it: the host's navigator, which is not
+        /// rebuilt here (no tree of the part edits labels), so nothing starts.
         /// </summary>
         public virtual void EditName()
         {
-            if (CanBeRenamed() && null != EditNameRequested)
-            {
-                EditNameRequested(this, EventArgs.Empty);
-            }
         }
-
-        /// <summary>
-        /// Raised when the node's name is to be edited in place.
-        /// </summary>
-        public event EventHandler EditNameRequested;
 
         /// <summary>
         /// The type of the node as the node pool keys it (the class name by default).
@@ -549,6 +541,5 @@ namespace Bentley.RalmeNo.Objects.Presentation
     public enum RootNavObjectCheckboxSupport
     {
         None,
-        Checkboxes,
     }
 }

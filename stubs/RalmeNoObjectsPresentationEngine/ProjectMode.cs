@@ -5,6 +5,5 @@ namespace Bentley.RalmeNo.CadSystem
     public enum ProjectMode
     {
         Off = 0,
-        On = 1,
     }
 }

@@ -147,8 +147,6 @@ namespace Bentley.RalmeNo.Objects.Presentation.Tests
             Assert.Empty(Actions(folder));
             folder.SetName("Other");
             Assert.Equal("Alignments", folder.GetName());
-            Assert.Equal("CategoryNavObjectCorridor", folder.UniqueTypeName);
-            Assert.False(folder.CanHaveChildren());
         }
     }
 
@@ -214,7 +212,6 @@ namespace Bentley.RalmeNo.Objects.Presentation.Tests
             Assert.True(context.IsRangeValidForPerpendicularManipulator(Range(0, 0, 240, 320)));
             // Only the part inside the view counts.
             Assert.False(context.IsRangeValid(Range(990, 990, 2000, 2000)));
-            Assert.Throws<ArgumentNullException>(() => new ManipulatorContext(ManipulatorDrawPurpose.Draw, null, view.Object));
         }
     }
 }

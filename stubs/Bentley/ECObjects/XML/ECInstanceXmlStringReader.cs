@@ -23,9 +23,15 @@ namespace Bentley.ECObjects.XML
             string schemaFullName = (string)root.Attribute(ECInstanceXmlStringWriter.SchemaAttribute);
             SchemaFileInfo info = ECObjects.SchemaInfoFromFilePath(schemaFullName ?? "");
             IECSchema schema = ECObjects.LocateSchema(info.SchemaName, info.VersionMajor, info.VersionMinor, SchemaMatchType.Exact, null, null);
+            return Deserialize(xml, root, schema, "schema " + schemaFullName);
+        }
+
+        /// <summary>The instance of the root's class in schema (named as schemaText where there is none).</summary>
+        internal static IECInstance Deserialize(string xml, XElement root, IECSchema schema, string schemaText)
+        {
             IECClass ecClass = schema == null ? null : schema[root.Name.LocalName];
             if (ecClass == null)
-                throw new InvalidDataException("No class " + root.Name.LocalName + " in schema " + schemaFullName);
+                throw new InvalidDataException("No class " + root.Name.LocalName + " in " + schemaText);
             using (MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes(xml)))
             using (ECInstanceXmlStreamReader reader = new ECInstanceXmlStreamReader(stream))
                 return reader.Deserialize(ecClass);
