@@ -47,6 +47,18 @@ namespace Bentley.RalmeNo.Model
 
         ModelRelationshipInfoInstance IModelRelationshipInfoHolder.Info { get { return m_info; } }
 
+        /// <summary>A double a derived relation keeps on its relationship info (0 when never written).</summary>
+        protected double GetDoubleProperty(string accessString)
+        {
+            object val = m_info.GetProperty(accessString);
+            return null == val ? 0d : (double)val;
+        }
+
+        protected void SetDoubleProperty(string accessString, double val)
+        {
+            m_info.AddProperty(accessString, val);
+        }
+
         /// <summary>The entity at the other end of the relation.</summary>
         public Entity ReferencedEntity
         {
