@@ -72,3 +72,26 @@ namespace Bentley.RalmeNo.LinearGeometry
         private static extern unsafe int CreateTangentLines(IBcLinearEl* element1, IBcLinearEl* element2, IBcLinearEl** solutions, int maxSolutions);
     }
 }
+
+namespace Bentley.RalmeNo.LinearGeometry
+{
+    public partial class ProfileParabolaConstructor
+    {
+        /// <summary>The vertical parabola through the start, end and thru points (x along, y elevation).</summary>
+        public static ProfileParabola createParabolaByEndPtsAndThruPoint(DPoint3d startPoint, DPoint3d endPoint, DPoint3d thruPoint)
+        {
+            return ProfileParabola.Create3(startPoint, endPoint, thruPoint);
+        }
+
+        /// <summary>
+        /// The vertical parabola from the start to the end point whose tangents meet at the VPI: it passes through the
+        /// midpoint of its tangent polygon (a quarter of each end and half the VPI).
+        /// </summary>
+        public static ProfileParabola createParabolaByEndPtsAndVpiPoint(DPoint3d startPoint, DPoint3d endPoint, DPoint3d vpi)
+        {
+            DPoint3d thruPoint = new DPoint3d(0.25 * startPoint.X + 0.5 * vpi.X + 0.25 * endPoint.X,
+                0.25 * startPoint.Y + 0.5 * vpi.Y + 0.25 * endPoint.Y, 0.0);
+            return ProfileParabola.Create3(startPoint, endPoint, thruPoint);
+        }
+    }
+}
