@@ -117,7 +117,7 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
                                     // there if missing, so every copied role name exists in the
                                     // project.
                                     var role = targetModel.GetRoleAndAddIfNotExist(sourceRoleSetOverride.Name);
-                                    targetRoleSetOverride.Add(role);
+                                    targetRoleSetOverride.AddRole(role);
                                 }
                             }
                         }

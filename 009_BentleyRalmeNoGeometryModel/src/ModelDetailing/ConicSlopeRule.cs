@@ -1341,9 +1341,9 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
                 // measured along line 2, so the cone follows the new crossing angle.
                 double endOffset = m_isReverseDir2 ? (m_origOffset[1] - m_axisShort[0]) : (m_origOffset[1] + m_axisShort[0]);
 
-                LinearPoint endPoint1 = ReferenceLine2.BaseGeometry.GetPointAtDistanceOffset(endOffset, 0);
+                LinearPoint endPointOnLine2 = ReferenceLine2.BaseGeometry.GetPointAtDistanceOffset(endOffset, 0);
 
-                DPoint3d endPts1 = new DPoint3d(endPoint1.PointOnExtension.X, endPoint1.PointOnExtension.Y, 0);
+                DPoint3d endPts1 = new DPoint3d(endPointOnLine2.PointOnExtension.X, endPointOnLine2.PointOnExtension.Y, 0);
 
                 CalcaluteCSlopeAngle(orgPoint, starPts, endPts1);
             }

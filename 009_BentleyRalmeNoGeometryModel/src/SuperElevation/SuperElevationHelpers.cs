@@ -764,7 +764,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 			supers.Sort ( new SuperElevationNamedEntitySet.SuperelevationSorter() );
 			foreach ( SuperElevationNamedEntity super in supers )
 			{
-				if ( super.Type == SuperElevationType.Linear )
+				if ( super.Type == SuperElevationType.Primary )
 				{
 					LinearElement	baseEdge			= super.BaseHorizontal.PlanGeometry.GetPartialByDistances ( super.StartDistance, super.EndDistance );
 					
@@ -1683,7 +1683,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 						// linear lanes as input.
 						foreach ( SuperElevationNamedEntity super in rule.SuperElevationNameSet )
 						{
-							if ( super.Type == SuperElevationType.Linear )
+							if ( super.Type == SuperElevationType.Primary )
 								objectSpace.PersistChanges ( super.Rule );
 						}
 					}

@@ -1159,7 +1159,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                             slope = insideNCS;
                             cType = RDSuperPointType.NormalCrown;
                         }
-                        else if (superTransition.PointType.Value == RDSuperPointType.NormalCrown && startInsideLaneRotationWithOutside && superTransition.OverlapAdjustmentType == SuperElevationOverlapAdjustmentType.Standard)
+                        else if (superTransition.PointType.Value == RDSuperPointType.NormalCrown && startInsideLaneRotationWithOutside && superTransition.OverlapAdjustmentType == SuperElevationOverlapAdjustmentType.None)
                         {
                             distance = superTransition.Distance;
                             slope = insideNCS;

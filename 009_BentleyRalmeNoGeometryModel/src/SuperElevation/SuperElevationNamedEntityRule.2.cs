@@ -1628,13 +1628,13 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 // A point control defined by a given super station but with no entry gets one made
                 // from its current station so it can be moved.
                 if (startEntry == null &&
-                    startMethod == DistanceDefinitionMethod.GivenSuperStation)
+                    startMethod == DistanceDefinitionMethod.Calculated)
                 {
                     startEntry = new DistanceAlongEntry(pc.StartStation);
                 }
 
                 if (endEntry == null && 
-                    endMethod == DistanceDefinitionMethod.GivenSuperStation)
+                    endMethod == DistanceDefinitionMethod.Calculated)
                 {
                     endEntry = new DistanceAlongEntry(pc.StopStation);
                 }

@@ -696,7 +696,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 calculationUnits = "US survey foot";
             }
-            else if (Units.LengthUnit == UnitType.Meter)
+            else if (Units.LengthUnit == UnitType.Meters)
             {
                 calculationUnits = "meter";
             }
@@ -1580,22 +1580,22 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     {
                         if (ComparisonHelpers.StationsNearEqual(thisTransition.Distance, prevTransition.Distance))
                         {
-                            if (thisTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.Simple)
+                            if (thisTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.None)
                             {
                                 thisTransition.Distance = prevTransition.Distance - .001;
                             }
-                            else if (prevTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.Simple)
+                            else if (prevTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.None)
                             {
                                 prevTransition.Distance = thisTransition.Distance + .001;
                             }
                         }
                         else if (ComparisonHelpers.StationsNearEqual(thisTransition.Distance, nextTransition.Distance))
                         {
-                            if (thisTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.Simple)
+                            if (thisTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.None)
                             {
                                 thisTransition.Distance = nextTransition.Distance + .001;
                             }
-                            else if (nextTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.Simple)
+                            else if (nextTransition.DistanceConstraintType == SuperElevationDistanceConstraintType.None)
                             {
                                 nextTransition.Distance = thisTransition.Distance - .001;
                             }
@@ -2072,7 +2072,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         calculation.customStations = new List<TransitionDataHolder>();
                         foreach (TransitionDataHolder h in standardTransitionList)
                         {
-                            if (h.SuperType == RDSuperPointType.UserCreated)
+                            if (h.SuperType == RDSuperPointType.UndefinedType)
                             {
                                 calculation.customStations.Add(h);
                             }
@@ -2122,7 +2122,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         CustomKeyStations.AddCustomStations(standardTransitionList, m_logWriter);
                         foreach (TransitionDataHolder h in standardTransitionList)
                         {
-                            if (h.SuperType == RDSuperPointType.UserCreated)
+                            if (h.SuperType == RDSuperPointType.UndefinedType)
                             {
                                 calculation.customStations.Add(h);
                             }
