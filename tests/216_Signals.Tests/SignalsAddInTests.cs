@@ -208,5 +208,30 @@ namespace Signals.Tests
             Assert.Equal("0653 1 11", line.Values["Signal.PayItems[0].PayItemNumber"]);
             Assert.Equal("Signals", line.Values["Signal.Category"]);
         }
+
+        /// <summary>Place Label: a data point picks a signal, the next places its label there: a cell of an oval border and
+        /// the pay-item numbers as text (in the label style), with the label item type naming the signal.</summary>
+        [Fact]
+        public void PlaceLabel_LabelsThePickedSignalWithItsPayItems()
+        {
+            LoadWithSignalChosen();
+            Ustation.Ustation.Run("textstyle create Label 0.5 0.5");
+            Set("LabelTextStyleName", "Label");
+            Set("LabelBorderStyle", (uint)BorderStyle.Oval);
+            Set("LabelSpacing", 1.5);
+            Set("LabelLayer", "Default");
+            Program.Microstation.CommandState.StartPrimitive(new Draw.PlaceSignal(), false);
+            Ustation.Ustation.Run("point absolute 10,20");
+            ElementData signal = Assert.Single(HostRuntime.ActiveModel.Elements, e => e.Type == "Cell");
+
+            Draw.PlaceLabel.InstallNewInstance();
+            Ustation.Ustation.Run("point absolute 10,20", "point absolute 40,60");
+
+            ElementData label = Assert.Single(HostRuntime.ActiveModel.Elements, e => e.Type == "Cell" && e.Values["name"] == "SignalLabel");
+            Assert.Equal(signal.Id.ToString(), label.Values["Label.Id"]);
+            var members = CellChildren.Of(label);
+            Assert.Contains(members, m => m.Type == "ComplexShape");
+            Assert.Contains(members, m => TextData.Lines(m).Contains("0653 1 11"));
+        }
     }
 }

@@ -42,8 +42,8 @@ namespace Bentley.Host.Com
         }
 
         /// <summary>
-        /// Moves the cell's origin by the transform (master units) and scales and turns it by the transform's matrix, held
-        /// for Rewrite.
+        /// Moves the cell's origin (and its recorded range) by the transform (master units) and scales and turns it by the
+        /// transform's matrix; a cell in a model holds them for Rewrite.
         /// </summary>
         public void Transform(ref Transform3d Transform3d)
         {
@@ -63,14 +63,36 @@ namespace Bentley.Host.Com
             }
             double scale = System.Math.Sqrt(t.RowX.X * t.RowX.X + t.RowY.X * t.RowY.X);
             double angle = System.Math.Atan2(t.RowY.X, t.RowX.X) * 180 / System.Math.PI;
+            string range = TransformedRange(Data.Model != null && Pending.ContainsKey("range") ? Pending["range"] : (Data.Values.ContainsKey("range") ? Data.Values["range"] : null), t, uor);
             if (Data.Model != null)
             {
                 Pending["scale"] = (Held("scale") * scale).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
                 Pending["angle"] = (Held("angle") + angle).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
+                if (range != null)
+                    Pending["range"] = range;
                 return;
             }
             Set("scale", Data.Number("scale") * scale);
             Set("angle", Data.Number("angle") + angle);
+            if (range != null)
+                Set("range", range);
+        }
+
+        /// <summary>The cell's recorded range (UORs) moved by the transform: the box of its turned corners.</summary>
+        private static string TransformedRange(string range, Transform3d t, double uor)
+        {
+            if (range == null)
+                return null;
+            double[] r = System.Array.ConvertAll(range.Split(','), v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture) / uor);
+            double[] xs = new double[4], ys = new double[4];
+            double[][] corners = { new[] { r[0], r[1] }, new[] { r[2], r[1] }, new[] { r[2], r[3] }, new[] { r[0], r[3] } };
+            for (int i = 0; i < 4; i++)
+            {
+                xs[i] = (t.RowX.X * corners[i][0] + t.RowX.Y * corners[i][1] + t.TranslationX) * uor;
+                ys[i] = (t.RowY.X * corners[i][0] + t.RowY.Y * corners[i][1] + t.TranslationY) * uor;
+            }
+            return string.Join(",", System.Array.ConvertAll(new[] { System.Linq.Enumerable.Min(xs), System.Linq.Enumerable.Min(ys), System.Linq.Enumerable.Max(xs), System.Linq.Enumerable.Max(ys) },
+                v => v.ToString("R", System.Globalization.CultureInfo.InvariantCulture)));
         }
 
         public ElementEnumerator GetSubElements()
