@@ -392,21 +392,21 @@ namespace Bentley.RalmeNo.GeometryModel
             if(m_startMethod == null)
                 m_startMethod = new OptionEntryHolder<OptionEntry<StartMethod>>(new OptionEntry<StartMethod>(StartMethod.StartStop));
             if (m_interval == null)
-                m_interval = new EntryHolder<DistanceEntry>(new DistanceEntry());
+                m_interval = new EntryHolder<DistanceEntry>(DistanceEntry.Create());
             if (m_startDistance == null)
-                m_startDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry());
+                m_startDistance = new EntryHolder<DistanceAlongEntry>(DistanceAlongEntry.Create());
             if (m_endDistance == null)
-                m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry());
+                m_endDistance = new EntryHolder<DistanceAlongEntry>(DistanceAlongEntry.Create());
             if (m_offset == null)
-                m_offset = new EntryHolder<OffsetEntry>(new OffsetEntry());
+                m_offset = new EntryHolder<OffsetEntry>(OffsetEntry.Create());
             if (m_elevation == null)
-                m_elevation = new EntryHolder<SignedDistanceEntry>(new SignedDistanceEntry());
+                m_elevation = new EntryHolder<SignedDistanceEntry>(SignedDistanceEntry.Create());
             if(m_elevationMode == null)
                 m_elevationMode = new OptionEntryHolder<OptionEntry<ElevationMode>>(new OptionEntry<ElevationMode>(ElevationMode.None));
             if (m_rotationMode == null)
                 m_rotationMode = new OptionEntryHolder<OptionEntry<RotationMode>>(new OptionEntry<RotationMode>(RotationMode.None));
             if (m_rotation == null)
-                m_rotation = new EntryHolder<DirectionEntry>(new DirectionEntry());
+                m_rotation = new EntryHolder<DirectionEntry>(DirectionEntry.Create());
             if(m_isCardinalPoint == null)
                 m_isCardinalPoint = new BoolEntryHolder(new BoolEntry(false));
         }

@@ -21,7 +21,7 @@ namespace Bentley.RalmeNo.GeometryModel
             switch (sourceSpace.GeometricSpaceType)
             {
                 //Plan to World
-                case GeometricSpaceType.TwoDSpace:
+                case GeometricSpaceType.PlanSpace:
                     convertedPosition = sourceCoordinates; 
                     if (defaultElevation != 0d)
                         convertedPosition.Z = defaultElevation;
@@ -89,7 +89,7 @@ namespace Bentley.RalmeNo.GeometryModel
             switch (targetSpace.GeometricSpaceType)
             {
                 //World to Plan
-                case GeometricSpaceType.TwoDSpace:
+                case GeometricSpaceType.PlanSpace:
                     convertedPosition = worldCoordinates;
                     convertedPosition.Z = 0.0d;
                     break;

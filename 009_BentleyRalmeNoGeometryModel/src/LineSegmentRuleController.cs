@@ -224,7 +224,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // unlisted state the definition is left empty.
                 switch (CurrentRule.LineRule.ReverseStatus)
                 {
-                    case LineRule.ReverseStatusState.NoReverse:
+                    case LineRule.ReverseStatusState.None:
                         CurrentRule.SetLineRule(originRule);
                         segment.SetStartPositionByPoint(StartPoint.Entry);
                         segment.SetEndPositionByDistance(m_signedDistance.Entry);
@@ -277,7 +277,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     CurrentRule.LineRule.CivilModel, StartPoint.Entry, m_direction.Entry);
                 switch (CurrentRule.LineRule.ReverseStatus)
                 {
-                    case LineRule.ReverseStatusState.NoReverse:
+                    case LineRule.ReverseStatusState.None:
                         CurrentRule.SetLineRule(originRule);
                         segment.SetStartPositionByPoint(StartPoint.Entry);
                         segment.SetEndPositionByDistance(m_signedDistance.Entry);
@@ -350,7 +350,7 @@ namespace Bentley.RalmeNo.GeometryModel
             Line line;
             // When the rule is reversed, origin and through point are swapped. This keeps the line
             // running from the model's origin side.
-            if (CurrentRule.LineRule.ReverseStatus == LineRule.ReverseStatusState.NoReverse)
+            if (CurrentRule.LineRule.ReverseStatus == LineRule.ReverseStatusState.None)
             {
                 if (lineRule == null)
                 {

@@ -396,7 +396,7 @@ namespace Bentley.RalmeNo.GeometryModel
               public override void Clip(PolyfaceHeader punch, SurfaceEntityClippingMethod clipMethod, bool heal)
               {
                   bool inside;
-                  if (clipMethod == SurfaceEntityClippingMethod.Inside)
+                  if (clipMethod == SurfaceEntityClippingMethod.Internal)
                       inside = true;
                   else
                       inside = false;

@@ -49,11 +49,11 @@ namespace Bentley.RalmeNo.GeometryModel
             DPoint3d startPoint = reference.BaseGeometry.GetPointAtDistanceOffset(startStation, 0).Coordinates;
             // Both points pass int.MaxValue and the table's SpeedTableRule, so the constrained
             // points belong to the rule and follow the alignment when it changes.
-            ConstrainedPointEntity2d startConstrainedPoint = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, table.SpeedTableRule, reference, startPoint, closeToEnd: false, distanceAlong: startAlongEntry.Parameter);
+            ConstrainedPointEntity2d startConstrainedPoint = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, table.SpeedTableRule, reference, startPoint, false, startAlongEntry.Parameter);
             this.StartStationPointHolder.ObjectReference = StationPoint.Create(startConstrainedPoint);
             // end point
             DPoint3d endPoint = reference.BaseGeometry.GetPointAtDistanceOffset(endStation, 0).Coordinates;
-            ConstrainedPointEntity2d endConstrainedPoint = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, table.SpeedTableRule, reference, endPoint, closeToEnd: false, distanceAlong: endAlongEntry.Parameter);
+            ConstrainedPointEntity2d endConstrainedPoint = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, table.SpeedTableRule, reference, endPoint, false, endAlongEntry.Parameter);
             this.EndStationPointHolder.ObjectReference = StationPoint.Create(endConstrainedPoint);
             }
           // Speed and acceleration are stored even when no station points were created, so a limit

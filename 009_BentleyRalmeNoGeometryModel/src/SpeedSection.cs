@@ -41,8 +41,8 @@ namespace Bentley.RalmeNo.GeometryModel
             // reads 0.0 by fallback and SetStation cannot move it.
             if (station != 0.0)  // don't create a null station
               constrainedPoint = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, table.SpeedTableRule, 
-                                                                        reference, insertPoint, closeToEnd: false,
-                                                                        distanceAlong: nullEntry.Parameter);
+                                                                        reference, insertPoint, false,
+                                                                        nullEntry.Parameter);
 
 
             this.StationPointHolder.ObjectReference = Bentley.RalmeNo.GeometryModel.StationPoint.Create(constrainedPoint);

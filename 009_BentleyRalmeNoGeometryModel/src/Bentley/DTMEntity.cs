@@ -685,7 +685,7 @@ namespace Bentley
                     {
                         // Any clip method other than Inside maps to Include.
                         DTMClippingMethod method = DTMClippingMethod.Inside;
-                        if (clipMethod == SurfaceEntityClippingMethod.Inside)
+                        if (clipMethod == SurfaceEntityClippingMethod.Internal)
                             method = DTMClippingMethod.Inside;
                         else
                             method = DTMClippingMethod.Include;

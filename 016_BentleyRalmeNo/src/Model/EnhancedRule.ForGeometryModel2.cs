@@ -141,6 +141,36 @@ namespace Bentley.RalmeNo.Model
             return ReferencedEntities;
         }
 
+        /// <summary>The entities referenced under the tag that are of the type asked for.</summary>
+        protected IList<T> GetReferenceEntities<T>(uint tag) where T : class
+        {
+            List<T> entities = new List<T>();
+            foreach (Entity entity in GetReferencedEntities(tag, InterestSelection.Existing, true))
+                if (entity is T)
+                    entities.Add(entity as T);
+            return entities;
+        }
+
+        /// <summary>The message kept under the tag; null when there is none.</summary>
+        public ObjectStatus GetObjectStatus(uint tag)
+        {
+            KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus> status;
+            return m_objectStatuses.TryGetValue(tag, out status) ? status.Value : null;
+        }
+
+        /// <summary>Keeps a message made before under the tag, of its category's kind (else of the kind kept there, else an error).</summary>
+        protected void AddObjectStatus(uint tag, ObjectStatus objectStatus)
+        {
+            if (objectStatus == null)
+                return;
+            KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus> previous;
+            ObjectStatusCategory.ObjectStatusCategoryType errorType = m_objectStatuses.TryGetValue(tag, out previous)
+                ? previous.Key : ObjectStatusCategory.ObjectStatusCategoryType.Error;
+            if (objectStatus.Category != null && objectStatus.Category.CategoryType != null)
+                errorType = objectStatus.Category.CategoryType.Value;
+            m_objectStatuses[tag] = new KeyValuePair<ObjectStatusCategory.ObjectStatusCategoryType, ObjectStatus>(errorType, objectStatus);
+        }
+
         /// <summary>Points the entry (kept under the tag) at another entity.</summary>
         public void ReplaceEntryReferencedObject(uint tag, Entry entry, Entity newReferencedObject)
         {

@@ -1,6 +1,6 @@
 // Stand-in for the host geometry library's point, vector and angle members the civil geometry model
 // (009_BentleyRalmeNoGeometryModel) calls: point equality, Set, FromXY/FromXYZ and squared distances, the 2D vector's
-// normalization, dot and cross products and scaling, angle sum, PI and radian normalization. Extension members, so the
+// normalization, dot and cross products and scaling, angle sum, PI and radian normalization (of an angle's radians too). Extension members, so the
 // structs themselves are untouched.
 using System;
 
@@ -113,6 +113,25 @@ namespace Bentley.GeometryNET
             {
                 double value = NormalizeRadiansToPositive(radians);
                 return value > Math.PI ? value - 2.0 * Math.PI : value;
+            }
+        }
+    }
+
+    /// <summary>Radian normalization on an angle's radians (apart from Angle's static forms, which lower to the same signatures).</summary>
+    public static class GeometryMembers009Radians
+    {
+        extension(double radians)
+        {
+            /// <summary>The same direction in [0, 2π).</summary>
+            public double NormalizeRadiansToPositive()
+            {
+                return Angle.NormalizeRadiansToPositive(radians);
+            }
+
+            /// <summary>The same direction in (-π, π].</summary>
+            public double NormalizeRadiansAroundZero()
+            {
+                return Angle.NormalizeRadiansAroundZero(radians);
             }
         }
     }
