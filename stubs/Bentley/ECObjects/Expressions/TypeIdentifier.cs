@@ -1,5 +1,5 @@
 // Stand-in for the host's identifier of the type declaring expression methods (Bentley.ECObjects.Expressions.TypeIdentifier),
-// for 019's symbol providers.
+// for 019's symbol providers (the method symbols take it; nothing reads the type, see MethodSymbol).
 using System;
 
 namespace Bentley.ECObjects.Expressions
@@ -8,9 +8,6 @@ namespace Bentley.ECObjects.Expressions
     {
         public TypeIdentifier(Type type)
         {
-            Type = type;
         }
-
-        public Type Type { get; }
     }
 }

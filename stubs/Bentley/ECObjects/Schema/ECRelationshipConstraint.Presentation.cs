@@ -9,15 +9,10 @@ namespace Bentley.ECObjects.Schema
         {
         }
 
+        /// <summary>An end of relationshipClass (its target end when isTarget); nothing reads either back.</summary>
         public ECRelationshipConstraint(IECRelationshipClass relationshipClass, bool isTarget)
         {
-            RelationshipClass = relationshipClass;
-            IsTarget = isTarget;
         }
-
-        public IECRelationshipClass RelationshipClass { get; }
-
-        public bool IsTarget { get; }
 
         public bool HasClassKeys()
         {
