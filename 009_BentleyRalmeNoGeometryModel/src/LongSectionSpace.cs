@@ -319,7 +319,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The space itself goes into the copy list, so that TargetSpace can find its copy
                 // through the connector.
-                result.Add(m_sectionToCopy);
+                ((ICollection<object>)result).Add(m_sectionToCopy);
 
                 return result;
             }

@@ -89,7 +89,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The space itself is added after its root entities, so the copy yields a new
                 // SuperElevationSpace that TargetSpace can look up.
-                copyList.Add(this.m_sectionToCopy);
+                ((ICollection<object>)copyList).Add(this.m_sectionToCopy);
                 return copyList;
             }
 

@@ -128,7 +128,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 switch ((PropertyIndex) propertyData)
                     {
                     case PropertyIndex.UserTagRange:
-                        return dtmEntity.UserTagRange;
+                        return (long)dtmEntity.UserTagRange;
 
                     case PropertyIndex.UserTag:
                         return dtmEntity.UserTag;
