@@ -16,7 +16,7 @@ namespace SignsCommon
     /// feet. Only some setters raise PropertyChanged. Width, Height, Bottom, Front, BlockName and
     /// the other plain setters change silently, so bound views do not refresh from them.
     /// </summary>
-    public class SignPanel : INotifyPropertyChanged
+    public partial class SignPanel : INotifyPropertyChanged
     {
         private Extents3d blockExtents;
 

@@ -56,6 +56,9 @@ namespace BraviLia
         public static Bentley.RalmeNo.GeometryModel.SDK.Alignment m_al { get; set; }
         public static long m_alignmentElementID { get; set; }
 
+        // The sign settings under the name 104's linked SignPanel reads them by.
+        internal static ApplicationSettings appSettings => SignsApp.appSettings;
+
         public static bool IsSortAssembliesBlocked { get; set; } = false;
         /// <summary>
         /// Pairs setting and clearing IsSortAssembliesBlocked so that a using block can suppress

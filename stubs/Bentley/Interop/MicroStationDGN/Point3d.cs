@@ -9,7 +9,7 @@ namespace Bentley.Interop.MicroStationDGN
 	/// This is a COM point struct with sequential layout, distinct from DPoint3d.
 	/// </summary>
 	[Serializable, StructLayout(LayoutKind.Sequential, Pack = 8), Guid("7B10D1D8-7A13-4AB2-8119-DFB0606C0C56")]
-	public struct Point3d
+	public partial struct Point3d
 	{
 		// Fields
 		public double X;

@@ -2,7 +2,7 @@
 // master units.
 namespace Bentley.Interop.MicroStationDGN
 {
-    public struct Range3d
+    public partial struct Range3d
     {
         public Point3d Low;
         public Point3d High;
