@@ -14,5 +14,15 @@ namespace Bentley.RalmeNo.TerrainModel
             copy.Transform(transform);
             return copy;
         }
+
+        /// <summary>The terrain's triangles as one mesh: the mesh chunks its enumerator gives, joined.</summary>
+        public static PolyfaceHeader CreatePolyface(DTM dtm)
+        {
+            var meshes = new System.Collections.Generic.List<PolyfaceHeader>();
+            using (var enumerator = new DTMMeshEnumerator(dtm))
+                foreach (PolyfaceHeader mesh in enumerator)
+                    meshes.Add(mesh);
+            return PolyfaceHeader.CloneWithTVertexFixup(meshes);
+        }
     }
 }
