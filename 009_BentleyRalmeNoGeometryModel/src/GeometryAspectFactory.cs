@@ -73,7 +73,7 @@ namespace Bentley.RalmeNo.GeometryModel
             m_geometryAspectFactory = delegate (LinearEntity2d entity)
             {
                 // Each application's settings get a chance to set the aspect, in list order.
-                foreach (ApplicationObjectSettings app in objectSettings.ApplicationObjectSettingsList)
+                foreach (ApplicationObjectSettings app in objectSettings.ApplicationObjectSettings)
                 {
                     app.SetAspectForEntity(entity);
                 }

@@ -3041,7 +3041,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             switch (errorType)
                 {
-                case ObjectStatusCategory.ObjectStatusCategoryType.Errors:
+                case ObjectStatusCategory.ObjectStatusCategoryType.Error:
                     errorCategory = geometricModel.CivilModel.ErrorsCategory;
                     break;
 
@@ -3049,7 +3049,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     errorCategory = geometricModel.CivilModel.InformationCategory;
                     break;
 
-                case ObjectStatusCategory.ObjectStatusCategoryType.Warnings:
+                case ObjectStatusCategory.ObjectStatusCategoryType.Warning:
                     errorCategory = geometricModel.CivilModel.WarningsCategory;
                     break;
                 }

@@ -579,7 +579,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
            // Superelevation sections go to their own name set and are not attached to this space
            // through AddEntity.
-           SuperElevationSectionNamedEntityNameSet superNameSet = this.GeometricModel.SuperElevationSectionNamedEntitySet;
+           SuperElevationSectionNamedEntitySet superNameSet = this.GeometricModel.SuperElevationSectionNamedEntitySet;
            if (super != null)
            {
                // A null name gets the next free "Plan-" based name.

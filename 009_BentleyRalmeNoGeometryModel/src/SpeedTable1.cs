@@ -146,7 +146,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The tag is cast to Int16 here but to UInt32 for the reference; both come from the
             // same value 1.
-            get { return GetTargetEntity<SpeedTable>((Int16)TargetTag.SpeedTable); }
+            get { return GetTargetEntity<SpeedTable>((uint)TargetTag.SpeedTable); }
         }
 
         public LinearEntity2dInPlan Alignment

@@ -571,7 +571,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         private void ReverseSpace(IObjectTracker objectSpace)
         {
-            ICollection<LinearEntity2d> linearEntities = GetGeometricEntities<LinearEntity2d>();
+            ICollection<LinearEntity2d> linearEntities = new List<LinearEntity2d>(GetGeometricEntities<LinearEntity2d>());
             foreach (LinearEntity2d linearEntity in linearEntities)
             {
                 linearEntity.Reverse();

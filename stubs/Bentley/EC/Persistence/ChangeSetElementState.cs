@@ -23,5 +23,6 @@ namespace Bentley.EC.Persistence
         Changed = Modified,
         DeletedInDataset = Deleted,
         Unchanged = 4,
+        NotModified = Unchanged,
     }
 }
