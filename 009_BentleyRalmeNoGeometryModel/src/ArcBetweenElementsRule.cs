@@ -99,7 +99,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="factory"></param>
         /// <param name="constrainedPointEntity2dFactory"></param>
         public ArcBetweenElementsRule(CivilModel civilModel, RadiusEntry radius, LinearEntity2d backArcReference, OffsetEntry backOffset, TransitionDefinition backTransitionDefinition, LinearEntity2d aheadArcReference, OffsetEntry aheadOffset, TransitionDefinition aheadTransitionDefinition, OptionEntry<ArcArcTransitionSolution> transitionSolution, OptionEntry<CurveType> curveType, PointEntry backSnapPoint, PointEntry aheadSnapPoint, OptionEntry<TransitionExtendOrTrimElementOption> truncateOption, ILinearEntity2dFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
-            : base(civilModel, radius, backArcReference, backOffset, backTransitionDefinition, aheadArcReference, aheadOffset, aheadTransitionDefinition, new OptionEntry<TransitionSector>(TransitionSector.None), truncateOption, factory, constrainedPointEntity2dFactory)
+            : base(civilModel, radius, backArcReference, backOffset, backTransitionDefinition, aheadArcReference, aheadOffset, aheadTransitionDefinition, new OptionEntry<TransitionSector>(LinearGeometry.ComplexConstructions.TransitionSector.None), truncateOption, factory, constrainedPointEntity2dFactory)
         {
             // Snap points are optional. A null snap point leaves the base class's snap behaviour
             // unchanged for that side.
@@ -135,7 +135,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="factory"></param>
         /// <param name="constrainedPointEntity2dFactory"></param>
         public ArcBetweenElementsRule(CivilModel civilModel, PointEntry thruPoint, LinearEntity2d backArcReference, OffsetEntry backOffset, TransitionDefinition backTransitionDefinition, LinearEntity2d aheadArcReference, OffsetEntry aheadOffset, TransitionDefinition aheadTransitionDefinition, OptionEntry<ArcArcTransitionSolution> transitionSolution, OptionEntry<CurveType> curveType, PointEntry backSnapPoint, PointEntry aheadSnapPoint, OptionEntry<TransitionExtendOrTrimElementOption> truncateOption, ILinearEntity2dFactory factory, IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
-            : base(civilModel, thruPoint, backArcReference, backOffset, backTransitionDefinition, aheadArcReference, aheadOffset, aheadTransitionDefinition, new OptionEntry<TransitionSector>(TransitionSector.None), truncateOption, factory, constrainedPointEntity2dFactory)
+            : base(civilModel, thruPoint, backArcReference, backOffset, backTransitionDefinition, aheadArcReference, aheadOffset, aheadTransitionDefinition, new OptionEntry<TransitionSector>(LinearGeometry.ComplexConstructions.TransitionSector.None), truncateOption, factory, constrainedPointEntity2dFactory)
         {
             if (backSnapPoint != null)
                 SetBackComponentSnapPoint(backSnapPoint);

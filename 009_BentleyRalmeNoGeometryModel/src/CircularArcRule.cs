@@ -329,7 +329,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     // A sweep entry holds a magnitude; Left makes it negative. For example, 1.0
                     // rad with Left gives -1.0.
-                    sweepAngle = ((hand == Hand.Left ? -1 : 1) * ((AngleEntry)EndDirectionEntry).Value);
+                    sweepAngle = ((hand == LinearGeometry.Hand.Left ? -1 : 1) * ((AngleEntry)EndDirectionEntry).Value);
                     }
                 else if (endDefinition == ArcDefinitionMethod.Direction)
                     {
@@ -357,7 +357,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Arc length over radius gives the angle. For example, 50 over a radius of 100
                     // is 0.5 rad, or -0.5 for Left.
                     sweepAngle = ((DistanceEntry)EndDirectionEntry).Value / radius;
-                    sweepAngle *= (hand == Hand.Left ? -1 : 1);
+                    sweepAngle *= (hand == LinearGeometry.Hand.Left ? -1 : 1);
                     }
                 else
                     throw new System.Exception("Unknown End direction method.");
@@ -366,12 +366,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 //in consequence adjust angle to make sure the arc isn't a full circle
                 if (sweepAngle > 0)
                     {
-                    if (hand == Hand.Left)
+                    if (hand == LinearGeometry.Hand.Left)
                         {
                         sweepAngle -= 2 * Math.PI;
                         }
                     }
-                else if (hand == Hand.Right)
+                else if (hand == LinearGeometry.Hand.Right)
                     {
                     sweepAngle = 2 * Math.PI + sweepAngle;
                     }

@@ -689,7 +689,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public TransitionSector GetSector()
             {
-            if (TransitionSector.Value == TransitionSector.UseNearPoint)
+            if (TransitionSector.Value == LinearGeometry.ComplexConstructions.TransitionSector.UseNearPoint)
                 {
                 IFilletConstructor fCons = GetGeometryConstructor();
                 if (Radius != null)
@@ -741,7 +741,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             else
                 {
-                if (TransitionSector.Value == TransitionSector.UseNearPoint)
+                if (TransitionSector.Value == LinearGeometry.ComplexConstructions.TransitionSector.UseNearPoint)
                     return complexConstruct.GetThroughPointSolution(FilletType.Value == FilletMethod.Loop, thruPoint);
                 return complexConstruct.GetThroughPointSolution(FilletType.Value == FilletMethod.Loop, TransitionSector.Value, thruPoint);
                 }
@@ -1025,37 +1025,37 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             switch (inSector)
                 {
-                case TransitionSector.BackSameAheadSame:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadSame:
                     {
-                    return TransitionSector.BackReverseAheadReverse;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadReverse;
                     }
-                case TransitionSector.BackOtherAheadReverse:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackOtherAheadReverse:
                     {
-                    return TransitionSector.BackOtherAheadSame;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackOtherAheadSame;
                     }
-                case TransitionSector.BackOtherAheadSame:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackOtherAheadSame:
                     {
-                    return TransitionSector.BackOtherAheadReverse;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackOtherAheadReverse;
                     }
-                case TransitionSector.BackSameAheadOther:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadOther:
                     {
-                    return TransitionSector.BackReverseAheadOther;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadOther;
                     }
-                case TransitionSector.BackSameAheadReverse:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadReverse:
                     {
-                    return TransitionSector.BackReverseAheadSame;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadSame;
                     }
-                case TransitionSector.BackReverseAheadOther:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadOther:
                     {
-                    return TransitionSector.BackSameAheadOther;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadOther;
                     }
-                case TransitionSector.BackReverseAheadSame:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadSame:
                     {
-                    return TransitionSector.BackSameAheadReverse;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadReverse;
                     }
-                case TransitionSector.BackReverseAheadReverse:
+                case LinearGeometry.ComplexConstructions.TransitionSector.BackReverseAheadReverse:
                     {
-                    return TransitionSector.BackSameAheadSame;
+                    return LinearGeometry.ComplexConstructions.TransitionSector.BackSameAheadSame;
                     }
                 default:
                     return inSector;

@@ -9,5 +9,7 @@ namespace Bentley.RalmeNo.GeometryModel
         Distance = 2,
         TangencyPoint = 3,
         PerpendicularPoint = 4,
+        Tangent = 3,
+        Perpendicular = 4,
     }
 }

@@ -55,7 +55,13 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             ///<summary> TangentAndBackSpiral = 5. </summary>
             TangentAndBackSpiral,
             ///<summary> TangentAndAheadSpiral = 6. </summary>
-            TangentAndAheadSpiral
+            TangentAndAheadSpiral,
+            // The names the geometry model reads.
+            Element2,
+            Both,
+            Intermediate,
+            Error,
+            backElement
         };
 
         // properties

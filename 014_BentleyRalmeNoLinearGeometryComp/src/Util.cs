@@ -266,7 +266,16 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         DirectionAndEndPoint = 2,
         TwoThroughPoints = 3,
         StartPointAndEndPoint = 4,
-        StartPointDirectionRadiusAndThroughPoint = 5
+        StartPointDirectionRadiusAndThroughPoint = 5,
+        // Kinds the geometry model reads.
+        Unknown = 0,
+        ByRadiusAndEnd = 1,
+        ByRadius = 6,
+        ByThru = 7,
+        ArcRadius = 8,
+        ByEndDirectionAndRadius = 9,
+        ByThroughPointAndEnd = 10,
+        ThroughDeltaAngleLengthOut = 11
     }
 
     public enum CurveDrivingParameter
@@ -280,7 +289,12 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         Unspecified = 0,
         None = 1,
         Length = 2,
-        Direction = 3
+        Direction = 3,
+        // Types the geometry model reads.
+        Angle = 4,
+        LinearDistance = 5,
+        MatchParent = 6,
+        Slope = 7
     };
 
     public enum TangentConstructionType
@@ -302,7 +316,12 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         Unspecified = 0,
         Length = 1,
         Deflection = 2,
-        Perpendicular = 3
+        Perpendicular = 3,
+        // The names the geometry model reads.
+        Undeclared = 0,
+        TangentLength = 1,
+        DeflectionAngle = 2,
+        PerpendicularLength = 3
     };
 
     public enum SpiralDrivingParameter
@@ -324,7 +343,12 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         SpiralRL = 0x0080,
         CircularArcDeflection = 0x0100,
         CircularArcDeltaR = 0x0200,
-        CircularArcLength = 0x0400
+        CircularArcLength = 0x0400,
+        // The names the geometry model reads.
+        CurveDeflection = CircularArcDeflection,
+        CurveDeltaR = CircularArcDeltaR,
+        CurveLength = CircularArcLength,
+        Clothoid = 0x0800
     };
     public enum TransitionSide
     {
@@ -332,6 +356,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// None is -1, so that 0 and 1 can be used directly as Left and Right.
         /// </summary>
         None = -1,
+        Undefined = -1,
         Left = 0,
         Right = 1
     };
@@ -346,13 +371,43 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         IndirectNorthEast = 5,
         IndirectSouthEast = 6,
         IndirectSouthWest = 7,
-        IndirectNorthWest = 8
+        IndirectNorthWest = 8,
+        // Sectors and choices the geometry model reads.
+        Normal = 9,
+        Inside = 10,
+        NoSolution = 11,
+        UseNearPoint = 12,
+        InsideInner = 13,
+        InsideInnerReverse = 14,
+        InsideOuter = 15,
+        InsideOuterReverse = 16,
+        OutsideInner = 17,
+        OutsideInnerReverse = 18,
+        OutsideOuter = 19,
+        BackSameAheadSame = 20,
+        BackSameAheadOther = 21,
+        BackSameAheadReverse = 22,
+        BackOtherAheadSame = 23,
+        BackOtherAheadReverse = 24,
+        BackReverseAheadSame = 25,
+        BackReverseAheadOther = 26,
+        BackReverseAheadReverse = 27,
+        CounterclockwiseAheadToBehind = 28,
+        ClockwiseAheadToAhead = 29,
+        CounterclockwiseBehindToBehind = 30,
+        ClockwiseBehindToAhead = 31,
+        CounterclockwiseToBehindAndAhead = 32,
+        ClockwiseToAheadAndAhead = 33,
+        CounterclockwiseAheadAndBehind = 34,
+        ClockwiseToBehindAndBehind = 35
     };
 
     public enum LeftRightSelection
     {
         Left = 0,
-        Right = 1
+        Right = 1,
+        LeftSolution = 0,
+        RightSolution = 1
     };
 
     public enum SolutionSelection

@@ -30,6 +30,33 @@ namespace Bentley.RalmeNo.LinearGeometry
         IntermediateElement = 14,
         SingleSpiral = 15,
         BackTransitionIntermediateElement = 16,
+        // Names the geometry model reads: by position, by curve primitive number, and its own tags.
+        First = 1,
+        Second = 2,
+        Third = 3,
+        Fifth = 5,
+        Sixteenth = 16,
+        CurvePrimitive_11 = 11,
+        CurvePrimitive_12 = 12,
+        CurvePrimitive_13 = 13,
+        BackSpiral = 17,
+        BackTaperToAheadSpiral = 18,
+        CurveTest = 19,
+        VertexCircularArcStart = 20,
+        VertexCircularArcEnd = 21,
+        AheadSpiral = 22,
+        TransitionsCurveVectors = 23,
+        BodyCurveVectors = 24,
+        ProlongingCurveVectors = 25,
+        LineNotchBackTransition = 26,
+        LineNotchMajor = 27,
+        LineToLine = 28,
+        LeadingTransition = 29,
+        SWarpCircular = 30,
+        MainTangent = 31,
+        EWarpCircular = 32,
+        TrailingTransition = 33,
+        IntermediateElementLine = 34,
     };
 
     // For curve set.
@@ -54,6 +81,10 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// above.
         /// </summary>
         ANY = 8191,
+        // Flags and choices the geometry model reads, above the sequence codes.
+        Condensed = 8192,
+        OpenConnectedChain = 16384,
+        Same = 32768,
     }
 
     // For select control points to stack. 
@@ -63,6 +94,26 @@ namespace Bentley.RalmeNo.LinearGeometry
         Vertices    = 2,           // Vertices points (without endpoints).
         Ends        = 3,           // Endpoints only.
         Centroid    = 4,           // Centroid only.
+        // Selections the geometry model reads.
+        Beginning = 5,
+        End = 6,
+        Top = 7,
+        Bottom = 8,
+        First = 9,
+        Last = 10,
+        NoProfile = 11,
+        CurveVertex = 12,
+        Custom = 13,
+        DensifyGeometry = 14,
+        ExactPoints = 15,
+        GivenDistanceRange = 16,
+        MidPoint = 17,
+        PO_IntersectionEnd = 18,
+        StrokeByNumber = 19,
+        StrokeByTolerance = 20,
+        UseSelfAndInterpolated = 21,
+        UseSelfOnly = 22,
+        VerticalProject = 23,
     }
 
     public enum ProfileHighLowPointMode
@@ -77,6 +128,12 @@ namespace Bentley.RalmeNo.LinearGeometry
         None            = 0,        // None.
         Projection      = 1,        // Projection.
         Perpendicular   = 2,        // Perpendicular.
+        // Options the geometry model reads.
+        BackprojectProjectedPoints = 3,
+        BackwardProjectionAllowed = 4,
+        CopyLinearSystem = 5,
+        ToLinear = 6,
+        ToProjectionAtDistanceBeginning = 7,
     }
 
     // Defines the point collection that is computed by the measurement of value along a path.

@@ -13,7 +13,13 @@ namespace Bentley.RalmeNo.LinearGeometry
         CounterClockwise = -1,   // Compass Direction is counterclockwise.
         Clockwise        =  1,   // Compass Direction is clockwise.
         Left             = -1,   // Turning left is counterclockwise.
-        Right            =  1    // Turning right is clockwise.
+        Right            =  1,   // Turning right is clockwise.
+        Minus            = -1,   // Negative sign.
+        Plus             =  1,   // Positive sign.
+        None             =  0,   // No direction.
+        Unknown          =  0,   // No direction.
+        BackLeft         = -2,   // Left of the back element.
+        BackRight        =  2    // Right of the back element.
     }
 
     // Direction of curvature.

@@ -25,6 +25,14 @@ namespace Bentley.RalmeNo.LinearGeometry
         ITCubic = 106,              // Spirals-ITCubic.
         POCubic = 109,              // Cubic Spirals-PO.
         AREMACubic = 110,           // Cubic Spirals-AREMACubic.
+        // Kinds the geometry model reads.
+        BessSingleSpiral = 6,
+        PritatorSpiral = 7,
+        WesternAustralianModified = 8,
+        XSE = 9,
+        Polynomial = 10,
+        MinimumTransition = 11,
+        ParabolicTangentBlending = 12,
     }
 
     // Enumeration used to specify method for decomposing a spiral (complex spiral) into smaller pieces.
@@ -40,6 +48,10 @@ namespace Bentley.RalmeNo.LinearGeometry
         Increment = 0,              // By increment.
         EqualDistance = 1,          // By equal distance.
         ByChord = 2,                // By chord length.
+        // Methods the geometry model reads.
+        AlwaysStrokeEndPoint = 3,
+        Finegrained = 4,
+        SmartBSplineStrokingEvenDistribution = 5,
     }
 
     /// <summary>
