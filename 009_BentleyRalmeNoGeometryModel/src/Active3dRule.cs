@@ -472,7 +472,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         ManagementModel.EvaluationMode ManagementModel.IRule.EvaluationMode
         {
-            get { return Objects.RuleManagement.EvaluationMode.Always; }
+            get { return Objects.RuleManagement.EvaluationMode.Active; }
         }
 
         IEnumerable<RuleImpactOnTarget> ManagementModel.IRule.GetImpactOnTargets()
@@ -506,7 +506,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         ManagementModel.RuleState ManagementModel.IRule.RuleState
         {
-            get { return Objects.RuleManagement.RuleState.Activate; }
+            get { return Objects.RuleManagement.RuleState.Full; }
             set { }
         }
 

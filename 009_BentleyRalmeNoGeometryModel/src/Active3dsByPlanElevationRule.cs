@@ -110,7 +110,7 @@ namespace Bentley.RalmeNo.GeometryModel
             return default(RuleEvaluationReport);
             }
 
-        EvaluationMode IRule.EvaluationMode => EvaluationMode.Always;
+        EvaluationMode IRule.EvaluationMode => EvaluationMode.ImmediateEvaluate;
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
             {
@@ -263,7 +263,7 @@ namespace Bentley.RalmeNo.GeometryModel
             return default(RuleEvaluationReport);
             }
 
-        EvaluationMode IRule.EvaluationMode => EvaluationMode.Always;
+        EvaluationMode IRule.EvaluationMode => EvaluationMode.ImmediateEvaluate;
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
             {

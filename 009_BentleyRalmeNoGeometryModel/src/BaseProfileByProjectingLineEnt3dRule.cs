@@ -59,15 +59,15 @@ namespace Bentley.RalmeNo.GeometryModel
                         LinearPointCollection linearPointCollection = linearElement.StrokeByChord(Helpers.DefaultCurveStroking);
                         if (linearPointCollection == null)
                         {
-                            return EvaluationMode.NoTransients;
+                            return EvaluationMode.Static;
                         }
                         if (linearPointCollection.Count > 100)
                         {
-                            return EvaluationMode.Always;
+                            return EvaluationMode.Dynamic;
                         }
                     }
                 }
-                return EvaluationMode.NoTransients;
+                return EvaluationMode.Static;
             }
         }
 

@@ -2303,7 +2303,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get 
                 { 
-                return EvaluationMode.Normal; 
+                return EvaluationMode.Sequential; 
                 }
             }
 
@@ -2354,7 +2354,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get
                 {
-                return RuleState.Activate;
+                return RuleState.Independent;
                 }
             // The state is fixed as independent; assigned values are ignored.
             set { }

@@ -474,7 +474,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Lazy; }
+            get { return EvaluationMode.Deferred; }
         }
 
         // assumes that the geometric representations of the corridor have already been rebuilt for clipping

@@ -144,7 +144,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // The merge is refused while the composite rule is being modified, and when the
             // absorbed entry's rule is not a composite rule. In both cases nothing has been
             // changed yet.
-            if (null == complexRule || complexRule.RuleState == RuleState.Activate)
+            if (null == complexRule || complexRule.RuleState == RuleState.Modifying)
             {
                 return false;
             }

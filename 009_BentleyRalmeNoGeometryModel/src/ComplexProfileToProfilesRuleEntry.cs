@@ -282,7 +282,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearEntity2d target2 = entry2Merge.LinearEntity2d;
             DirectionEnum direction2 = entry2Merge.Direction;
             IComplexRule complexRule = entry2Merge.GetRule() as IComplexRule;
-            if (complexRule == null || complexRule.RuleState == RuleState.Deactivate)
+            if (complexRule == null || complexRule.RuleState == RuleState.DELETED)
                 return false;
             ProfileLineSegmentRule rule1 = target1.GeometricRule as ProfileLineSegmentRule;
             if (rule1 == null && target1.BaseLinearEntity2d != null)

@@ -202,7 +202,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // between evaluations.
             get
             {
-                return EvaluationMode.Always;
+                return EvaluationMode.ByChange;
             }
         }
 

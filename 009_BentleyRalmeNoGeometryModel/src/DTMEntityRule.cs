@@ -346,7 +346,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
                 {
                 // Manual evaluation mode.
-                return EvaluationMode.Lazy;
+                return EvaluationMode.Manual;
                 }
             }
         /// <summary>

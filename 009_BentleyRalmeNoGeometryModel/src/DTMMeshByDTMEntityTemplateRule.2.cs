@@ -168,7 +168,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// <summary>
     /// New rules evaluate explicitly until SetEvaluationMode changes this.
     /// </summary>
-    private Objects.RuleManagement.EvaluationMode m_mode = Objects.RuleManagement.EvaluationMode.Lazy;
+    private Objects.RuleManagement.EvaluationMode m_mode = Objects.RuleManagement.EvaluationMode.Explicit;
 
     protected DTMPondRule()
       : base()

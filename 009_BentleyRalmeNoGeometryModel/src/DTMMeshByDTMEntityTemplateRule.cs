@@ -748,7 +748,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
         public override EvaluationMode EvaluationMode 
             { 
-            get { return EvaluationMode.Always; } 
+            get { return EvaluationMode.Immediate; } 
             }
 
         #endregion Object Runtime Data and Accessors

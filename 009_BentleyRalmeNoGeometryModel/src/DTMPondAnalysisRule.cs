@@ -268,7 +268,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Lazy; }
+            get { return EvaluationMode.UponApplicationRequest; }
         }
 
         public override GeometricEntity TargetGeometricEntity

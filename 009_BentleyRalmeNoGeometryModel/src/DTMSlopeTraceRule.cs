@@ -606,7 +606,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Always; }
+            get { return EvaluationMode.Immediate; }
         }
 
         /// <summary>

@@ -837,7 +837,7 @@ namespace Bentley.RalmeNo.GeometryModel
             AddDrivenTargetEntity((uint)TargetTags.TargetFlowModelComponent, target);
         }
 
-        public override EvaluationMode EvaluationMode { get { return EvaluationMode.NoTransients; } }
+        public override EvaluationMode EvaluationMode { get { return EvaluationMode.Construct; } }
         public List<DPoint3d[]> FlowLines { get { return m_flowLines; } set { m_flowLines = value; } }
 
         protected override void CheckIntegrity(ModelIntegrityReport report)

@@ -657,10 +657,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The rule is persisted twice: first in the Saved state, then again after the
                 // state is reset to None. The last stored state is therefore None.
-                RuleCopy.RuleState = RuleState.Activate;
+                RuleCopy.RuleState = RuleState.Saved;
                 m_objectTracker.PersistChanges(RuleCopy);
 
-                RuleCopy.RuleState = RuleState.Activate;
+                RuleCopy.RuleState = RuleState.None;
                 m_objectTracker.PersistChanges(RuleCopy);
             }
         }

@@ -239,7 +239,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get 
             {
                 // Evaluated in the final pass.
-                return EvaluationMode.Lazy;
+                return EvaluationMode.Final;
             }
         }        
 

@@ -80,7 +80,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
                 {
                 // Deferred, so it runs after the current change batch rather than on each edit.
-                return EvaluationMode.Lazy;
+                return EvaluationMode.Deferred;
                 }
             }
 
@@ -130,7 +130,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             catch (Exception ex)
                 {
-                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Critical, ex.Source, ex.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Error, ex.Source, ex.Message);
                 }
             }
 

@@ -54,12 +54,12 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary> We do not want this rule (as well as the default construction rule)
         /// to be streamed for we do not want users to be
         /// able to modify/break the 2d/3d model relationship.
-        /// Object is however streamed automatically because we rely on <see cref="EvaluationMode"/> set to <see cref="EvaluationMode.NoTransients"/>. </summary>
+        /// Object is however streamed automatically because we rely on <see cref="EvaluationMode"/> set to <see cref="EvaluationMode.Construction"/>. </summary>
         public override EvaluationMode EvaluationMode
         {
             get
             {
-                return EvaluationMode.NoTransients;
+                return EvaluationMode.Construction;
             }
         }
 

@@ -60,7 +60,7 @@ namespace Bentley.RalmeNo.GeometryModel
       {
          get
          {
-            return EvaluationMode.NoTransients;
+            return EvaluationMode.Constructed;
          }
       }
       #endregion

@@ -78,7 +78,7 @@ namespace Bentley.RalmeNo.GeometryModel
             return GetImpactOnTargets ();
             }
 
-        EvaluationMode IRule.EvaluationMode { get { return EvaluationMode.Always; } }
+        EvaluationMode IRule.EvaluationMode { get { return EvaluationMode.OnChanges; } }
 
         /// <summary>
         /// Decides whether a change must trigger evaluation. Every branch that is not matched

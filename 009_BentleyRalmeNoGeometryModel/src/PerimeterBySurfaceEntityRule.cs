@@ -88,7 +88,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Event driven: the target is rebuilt when a referenced entity reports a change, not
             // on every evaluation pass.
-            get { return RalmeNo.Objects.RuleManagement.EvaluationMode.Always; }
+            get { return RalmeNo.Objects.RuleManagement.EvaluationMode.EventDriven; }
         }
 
         /// <summary>

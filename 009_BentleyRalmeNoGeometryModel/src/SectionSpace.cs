@@ -1046,7 +1046,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         EvaluationMode IRule.EvaluationMode
         {
-            get { return EvaluationMode.Lazy; }
+            get { return EvaluationMode.Asynchronous; }
         }
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
@@ -1083,7 +1083,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return RuleState.Activate;
+                return RuleState.Undefined;
             }
 
             // Assignments are ignored, and the state always reads Undefined.

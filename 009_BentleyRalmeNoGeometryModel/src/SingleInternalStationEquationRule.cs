@@ -228,7 +228,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // The rule runs after the other rules, so the fillet geometry on both alignments is
             // already final when lengths and end points are read.
-            get { return EvaluationMode.Lazy; }
+            get { return EvaluationMode.PostProcessing; }
         }
 
         /// <summary>

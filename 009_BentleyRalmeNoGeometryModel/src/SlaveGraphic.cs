@@ -174,7 +174,7 @@ namespace Bentley.RalmeNo.GeometryModel
         }
         EvaluationMode IRule.EvaluationMode
         {
-            get { return EvaluationMode.Always; }
+            get { return EvaluationMode.OnAnyChangeInInterests; }
         }
         bool IRule.EvaluateOnNew
         {

@@ -173,7 +173,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // AllEntities makes the rule evaluate against every entity instead of only the
                 // changed ones.
-                return EvaluationMode.Always;
+                return EvaluationMode.AllEntities;
             }
         }
 
@@ -229,7 +229,7 @@ namespace Bentley.RalmeNo.GeometryModel
               // Exceptions become a Failed report carrying the source and message instead of
               // propagating.
               return new RuleEvaluationReport(RuleProcessingStatus.Failed,
-                                              LogSeverity.Critical,
+                                              LogSeverity.Error,
                                               e.Source,
                                               e.Message);
               }

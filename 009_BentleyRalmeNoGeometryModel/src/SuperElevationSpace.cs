@@ -634,7 +634,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary>
         /// Evaluated as a short-term rule.
         /// </summary>
-        EvaluationMode IRule.EvaluationMode => EvaluationMode.Normal;
+        EvaluationMode IRule.EvaluationMode => EvaluationMode.ShortTerm;
 
         IEnumerable<RuleImpactOnTarget> IRule.GetImpactOnTargets()
         {

@@ -21,6 +21,12 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
     /// <summary>
     /// the name the civil model's deferred rules give (016, 009); the rule manager treats it as Normal
     /// </summary>
-    Lazy
+    Lazy,
+    /// <summary>
+    /// the other names the civil geometry model's rules give (009); the rule manager treats them as Normal
+    /// </summary>
+    Deferred, Static, Immediate, ImmediateEvaluate, Construction, Constructed, Construct, Active, Dynamic, Sequential,
+    ByChange, Manual, Explicit, UponApplicationRequest, Final, OnChanges, EventDriven, TargetSurgical, Asynchronous,
+    WhenInputChanges, PostProcessing, OnAnyChangeInInterests, AllEntities, Both, OnDemand, OutOfProcess, ShortTerm
   }
 }

@@ -15,7 +15,9 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
   {
     Activate,
     Deactivate,
-    Resolve
+    Resolve,
+    // The other states the civil geometry model's rules give (009); the rule manager treats them as Activate.
+    Full, InUse, Independent, Modifying, DELETED, None, Saved, Undefined
   }
 #pragma warning restore CS1591 // Missing XML comment for publicly visible type or member
   /// <summary>

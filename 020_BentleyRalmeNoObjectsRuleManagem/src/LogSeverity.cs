@@ -8,6 +8,7 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
     /// </summary>
     Information,
     GeometryConstruction,
+    Error,
     Critical
   }
 #pragma warning restore 1591

@@ -345,7 +345,7 @@ namespace Bentley
                         EnhancedRule sourceRule = dtmSource as EnhancedRule;
                         // A rule source that is currently in use does not block manual editing,
                         // even if its own AllowManualEdit is false.
-                        if (sourceRule != null && sourceRule.RuleState == RuleState.Activate) continue;
+                        if (sourceRule != null && sourceRule.RuleState == RuleState.InUse) continue;
 
                         if (dtmSource.AllowManualEdit == false)
                             return false;

@@ -157,7 +157,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         {
             get
             {
-                return EvaluationMode.Lazy;
+                return EvaluationMode.Deferred;
             }
         }
         #endregion
@@ -344,7 +344,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             {
                 // Exceptions are reported as a logged failure rather than being rethrown to the
                 // rule engine.
-                return new RuleEvaluationReport(RuleProcessingStatus.Rejected, LogSeverity.Critical, exception.Source, exception.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Rejected, LogSeverity.Error, exception.Source, exception.Message);
             }
         }
 

@@ -1924,7 +1924,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         {
             // Evaluation targets only the affected part, which is why HasImpact and the station
             // tracking narrow the work.
-            get { return EvaluationMode.Normal; }
+            get { return EvaluationMode.TargetSurgical; }
         }
 
         // Overriden for corridor import

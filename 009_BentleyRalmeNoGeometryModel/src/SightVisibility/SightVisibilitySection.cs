@@ -237,7 +237,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
         {
             get
             {
-                return EvaluationMode.Always;
+                return EvaluationMode.WhenInputChanges;
             }
         }
         /// <summary>

@@ -158,7 +158,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         {
             get 
             {
-                return EvaluationMode.Normal;
+                return EvaluationMode.Both;
             }
         }
 
@@ -203,7 +203,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             }
             catch (Exception e)
             {
-                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Critical, e.Source, e.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Error, e.Source, e.Message);
             }
         }
 

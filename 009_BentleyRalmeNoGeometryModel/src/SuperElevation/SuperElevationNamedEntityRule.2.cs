@@ -1456,7 +1456,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         {
             get
             {
-                return EvaluationMode.Lazy;
+                return EvaluationMode.OnDemand;
             }
         }
 
@@ -1543,7 +1543,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 // Any exception becomes a failed report that carries the exception's source and
                 // message.
-                return new RuleEvaluationReport(RuleProcessingStatus.Failed, LogSeverity.Critical, e.Source, e.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Failed, LogSeverity.Error, e.Source, e.Message);
             }
         }
 

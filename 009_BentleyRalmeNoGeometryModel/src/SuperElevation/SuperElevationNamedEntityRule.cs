@@ -254,7 +254,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                 new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Critical, exc.Source, exc.Message);
+                    LogSeverity.Error, exc.Source, exc.Message);
                 return report;
             }
 
@@ -654,7 +654,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
                 new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Critical, exc.Source, exc.Message);
+                    LogSeverity.Error, exc.Source, exc.Message);
                 return report;
             }
 

@@ -325,7 +325,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             }
             catch (Exception e)
             {
-                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Critical, e.Source, e.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Failure, LogSeverity.Error, e.Source, e.Message);
             }
         }
 

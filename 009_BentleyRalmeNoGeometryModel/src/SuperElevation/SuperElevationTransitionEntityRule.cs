@@ -1715,7 +1715,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
         public override EvaluationMode EvaluationMode
         {
-            get { return EvaluationMode.Lazy; }
+            get { return EvaluationMode.OutOfProcess; }
         }
 
         protected override IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
@@ -1744,7 +1744,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             }
             catch (Exception ex)
             {
-                return new RuleEvaluationReport(RuleProcessingStatus.Error, LogSeverity.Critical, ex.Source, ex.Message);
+                return new RuleEvaluationReport(RuleProcessingStatus.Error, LogSeverity.Error, ex.Source, ex.Message);
             }
         }
 
