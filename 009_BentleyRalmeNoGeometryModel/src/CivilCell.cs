@@ -958,7 +958,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         rule = new PerimeterBySurfaceEntityRule(m_model.CivilModel, this.TargetCivilCell, m_model.ThreeDSpace.GetFeaturizedLinearEntity3dFactory());
                         this.m_targetObjectSpace.PersistChanges(rule);
                         }
-                    rule.TargetLinearEntity3d.GeometryClass = Bentley.RalmeNo.LinearGeometry.GeometryClass.InternalConstruction;
+                    rule.TargetLinearEntity3d.GeometryClass = Bentley.RalmeNo.GeometryModel.GeometryClass.InternalConstruction;
                     yield return rule.TargetLinearEntity3d;
                     }
                 }

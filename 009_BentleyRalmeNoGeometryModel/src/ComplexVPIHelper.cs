@@ -763,7 +763,7 @@ public class ComplexVPIHelper
             {
             // For the first pi in a complex the line to pi rule is just for construction 
             //  only the 2nd to last linetopi rule will be part of final geometry of a complex so set it as construction
-            pi.ProfileLineSegmentRule.TargetProfileEntity.GeometryClass = Bentley.RalmeNo.Objects.Data.GeometryClass.Construction;
+            pi.ProfileLineSegmentRule.TargetProfileEntity.GeometryClass = Bentley.RalmeNo.GeometryModel.GeometryClass.Construction;
             }
         }
 

@@ -478,7 +478,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// </summary>
     public static void AddReferenceModelsToGeometricModelList(GeometricModel geometricModel, List<GeometricModel> geometricModelList)
     {
-      List<GeometricModel> referenceModels = geometricModel.GetReferenceModels();
+      List<GeometricModel> referenceModels = new List<GeometricModel>(geometricModel.GetReferenceModels());
       
       foreach (GeometricModel model in referenceModels)
       {

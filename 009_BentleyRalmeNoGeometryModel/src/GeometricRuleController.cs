@@ -603,7 +603,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
             // We are interested in updates only
-            if (e.TransactionType != TransactionType.Update)
+            if (e.TransactionType != TransactionType.Action)
             {
                 return;
             }
@@ -614,7 +614,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 return;
             }
 
-            Bentley.RalmeNo.Model.GeometricEntity geoEntity = null;
+            Bentley.RalmeNo.GeometryModel.GeometricEntity geoEntity = null;
             // Check wheter the updated object belongs to the rule
             if (this.CurrentRule is BaseProfileEntityRule)
             {

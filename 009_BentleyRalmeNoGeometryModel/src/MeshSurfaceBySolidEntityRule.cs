@@ -104,7 +104,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Subclasses opt in to mark the target as construction geometry.
             if (WantToOverrideGeommetryClass && TargetMeshSurfaceEntity != null)
-                TargetMeshSurfaceEntity.GeometryClass = Bentley.RalmeNo.Geometry.Services.GeometryClass.Construction;
+                TargetMeshSurfaceEntity.GeometryClass = Bentley.RalmeNo.GeometryModel.GeometryClass.Construction;
         }
         // ------------------------------------------------------------------
         /// <summary>

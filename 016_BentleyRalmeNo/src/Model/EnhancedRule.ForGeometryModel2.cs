@@ -118,6 +118,12 @@ namespace Bentley.RalmeNo.Model
             get { return m_mandatoryReferences.ContainsValue(null); }
         }
 
+        /// <summary>Whether a mandatory reference of the rule has no entity (unresolved references read as none).</summary>
+        public bool HasMandatoryReferenceUnresolvedOrNull
+        {
+            get { return HasMandatoryReferenceUnresolved; }
+        }
+
         /// <summary>The entities of the rule's mandatory references.</summary>
         protected IEnumerable<Entity> GetMandatoryReferencedEntities()
         {

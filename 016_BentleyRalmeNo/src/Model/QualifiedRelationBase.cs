@@ -59,6 +59,18 @@ namespace Bentley.RalmeNo.Model
             m_info.AddProperty(accessString, val);
         }
 
+        /// <summary>An integer a derived relation keeps on its relationship info (0 when never written).</summary>
+        protected int GetIntProperty(string accessString)
+        {
+            object val = m_info.GetProperty(accessString);
+            return null == val ? 0 : (int)val;
+        }
+
+        protected void SetIntProperty(string accessString, int val)
+        {
+            m_info.AddProperty(accessString, val);
+        }
+
         /// <summary>The entity at the other end of the relation.</summary>
         public Entity ReferencedEntity
         {
