@@ -1939,7 +1939,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 foreach (EnhancedRule embeddedRule in this.EmbeddedRules)
                     {
-                    if (embeddedRule is Bentley.RalmeNo.GeometryModel.RoadwayDesigner.IIntersectionSelectorPointRule)
+                    if (embeddedRule is Bentley.RalmeNo.GeometryModel.IIntersectionSelectorPointRule)
                         return true;
                     }
                 return false;
