@@ -3,14 +3,12 @@ using Bentley.DgnPlatformNET.DgnEC;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.ECObjects.Schema;
 
-namespace PavementMarkingTool
+namespace PlaceBlockGroup
 {
     /// <summary>
-    /// The "Alignment" property added to pay-item item types made before it existed, and to the
-    /// elements that carry them (the two members 202's add-in has under this name, which its own
-    /// settings keep in that add-in).
+    /// The "Alignment" property added to item types made before it existed, and to the elements that carry them.
     /// </summary>
-    internal static class AssocUtility
+    internal static partial class AssocUtility
     {
         /// <summary>Adds the text property to the item type when it lacks it and writes the library; true only when it
         /// was added.</summary>
