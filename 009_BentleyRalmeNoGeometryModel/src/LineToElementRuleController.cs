@@ -342,11 +342,11 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // The option holder wraps the rule's own option entry rather than a copy, so a
                 // change to the method is seen by the rule directly.
-                BackTransitionDefinitionMethod = new OptionEntryHolder<OptionEntry<Objects.TransitionDefinitionMethod>> (CurrentRule.BackTransitionDefinitionMethod);
+                BackTransitionDefinitionMethod = new OptionEntryHolder<OptionEntry<TransitionDefinitionMethod>> (CurrentRule.BackTransitionDefinitionMethod);
             }
             else
             {
-                BackTransitionDefinitionMethod = new OptionEntryHolder<OptionEntry<Objects.TransitionDefinitionMethod>> (new OptionEntry<TransitionDefinitionMethod> (TransitionDefinitionMethod.None));
+                BackTransitionDefinitionMethod = new OptionEntryHolder<OptionEntry<TransitionDefinitionMethod>> (new OptionEntry<TransitionDefinitionMethod> (TransitionDefinitionMethod.None));
             }
 
             // Only the entry for the stored method is copied. The other method entries stay null

@@ -218,7 +218,7 @@ namespace Bentley.RalmeNo.GeometryModel
             OptionEntry<TransitionExtendOrTrimElementOption> truncateOption,
             BaseProfileEntityFactory factory,
             IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
-            : base(civilModel, backElementReference, backOffset, new Objects.TransitionDefinition(), aheadElementReference, aheadOffset, new Objects.TransitionDefinition(), truncateOption, constrainedPointEntity2dFactory)
+            : base(civilModel, backElementReference, backOffset, new TransitionDefinition(), aheadElementReference, aheadOffset, new TransitionDefinition(), truncateOption, constrainedPointEntity2dFactory)
         {
             //Since it has to be the first used for constructing the target element and we use it
             //in a specific way we need to initiaize the back/ahead constrained point here.

@@ -461,7 +461,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                                         this.SpiralRatio.Value.DecimalRatio,
                                                         this.CommonRadius.Value,
                                                         (this.IntermediateElementLength != null) ? this.IntermediateElementLength.Value : 0,
-                                                        this.FloatingElement.Value,
+                                                        (LCLFromCurveToCurveConstructor.FloatingElement)this.FloatingElement.Value,
                                                         tempSelection);
                     }
                 }

@@ -6,7 +6,7 @@ using System.Security;
 using Bentley.Cif.LinearGeometry;
 using Bentley.GeometryNET;
 
-internal class Module1
+internal partial class Module1
 {
   internal const int ValueRadius = 0;
   internal const int ValueInsideCircleMaxRadius = 1;

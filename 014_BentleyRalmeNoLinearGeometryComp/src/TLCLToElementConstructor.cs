@@ -11,7 +11,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
     /// <summary>
     /// Straight Line Curve Line Transition From Any Element To Curve construtor
     /// </summary>
-    public class TLCLToElementConstructor : IDisposable
+    public partial class TLCLToElementConstructor : IDisposable
     {
         /// <summary>
         /// Logging class

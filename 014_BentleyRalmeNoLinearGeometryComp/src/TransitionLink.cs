@@ -33,12 +33,12 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// <summary>
         /// Spiral native transition value
         /// </summary>
-        public double Value { set { unsafe { GetBcTransitionLink()->SetValue(value); GC.KeepAlive(this); } } }
+        public double Value { get { unsafe { double ret = Module1.GetTransitionLinkValue(GetBcTransitionLink()); GC.KeepAlive(this); return ret; } } set { unsafe { GetBcTransitionLink()->SetValue(value); GC.KeepAlive(this); } } }
 
         /// <summary>
         /// Spiral natively radius
         /// </summary>
-        public double Radius { set { unsafe { GetBcTransitionLink()->SetRadius(value); m_radiusDefined = true; GC.KeepAlive(this); } } }
+        public double Radius { get { unsafe { double ret = Module1.GetTransitionLinkRadius(GetBcTransitionLink()); GC.KeepAlive(this); return ret; } } set { unsafe { GetBcTransitionLink()->SetRadius(value); m_radiusDefined = true; GC.KeepAlive(this); } } }
 
         /// <summary>
         /// Spiral natively radius defined flag

@@ -5,7 +5,7 @@ using Bentley.RalmeNo;
 
 namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
 {
-    public class Util
+    public partial class Util
     {
         #region Constructor
 
@@ -258,6 +258,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         Success,
         NoSolutionFound,
         RangeRatioBeyoudLimit,
+        RangeRatioBeyondLimit = RangeRatioBeyoudLimit,
     };
 
     public enum ArcConstructionType
@@ -300,7 +301,8 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
     public enum TangentConstructionType
     {
         TangentWithThroughPoint = 0,
-        TangentWithDirection = 1
+        TangentWithDirection = 1,
+        Arclength = 2
     }
 
     public enum SpiralParameterType
