@@ -24,5 +24,17 @@ namespace Bentley.RalmeNo.TerrainModel
                     meshes.Add(mesh);
             return PolyfaceHeader.CloneWithTVertexFixup(meshes);
         }
+
+        /// <summary>Gives every feature of the terrain the user tag (the terrain's own edit).</summary>
+        public static void SetUserTagForAllFeatures(DTM dtm, long userTag)
+        {
+            dtm.SetUserTagForAllFeatures(userTag);
+        }
+
+        /// <summary>Turns the terrain's loose points into point features of the user tag, at most the given number of points each.</summary>
+        public static void ConvertPointsToPointFeatures(DTM dtm, long userTag, int maxPointsPerFeature)
+        {
+            dtm.ConvertPointsToPointFeatures(userTag, maxPointsPerFeature);
+        }
     }
 }

@@ -9,7 +9,8 @@ namespace Bentley.TerrainModelNET
     using Bentley.TerrainModel;
 
     /// <summary>
-    /// The DTM's feature point replacement, clipping and difference, as the geometry model's terrain rules call them
+    /// The DTM's feature editing (point replacement, features of several segments, bulk deletion, user tags, point features),
+    /// clipping and difference, as the geometry model's terrain rules call them
     /// (the terrain work is native).
     /// </summary>
     public partial class DTM
@@ -81,6 +82,78 @@ namespace Bentley.TerrainModelNET
             GC.KeepAlive(other);
             return new DTM(delta);
         }
+
+        /// <summary> Adds one feature of the type made of several segments; returns its identifier. </summary>
+        public unsafe DTMFeatureId AddFeatureWithMultipleSegments(IEnumerable<DPoint3d[]> segments, DTMFeatureType featureType, long userTag)
+        {
+            DPoint3d[] points;
+            int[] sizes;
+            FlattenSegments(segments, out points, out sizes);
+            long id;
+            fixed (DPoint3d* p = points)
+            fixed (int* n = sizes)
+            {
+                DTMException.CheckForErrorStatus((int)DTMEditingNative.addFeatureWithMultipleSegments(Handle, (int)featureType, p, n, sizes.Length, userTag, &id));
+            }
+            Changed();
+            return new DTMFeatureId(id);
+        }
+
+        /// <summary> Replaces the feature by the segments; false when the DTM refuses (no such feature). </summary>
+        public unsafe bool TryReplaceFeatureWithMultipleSegments(IEnumerable<DPoint3d[]> segments, DTMFeatureId featureId)
+        {
+            DPoint3d[] points;
+            int[] sizes;
+            FlattenSegments(segments, out points, out sizes);
+            int status;
+            fixed (DPoint3d* p = points)
+            fixed (int* n = sizes)
+            {
+                status = (int)DTMEditingNative.replaceFeatureWithMultipleSegments(Handle, featureId.Id, p, n, sizes.Length);
+            }
+            if (status == 0)
+                Changed();
+            GC.KeepAlive(this);
+            return status == 0;
+        }
+
+        private static void FlattenSegments(IEnumerable<DPoint3d[]> segments, out DPoint3d[] points, out int[] sizes)
+        {
+            if (segments == null)
+                throw ThrowingPolicy.Apply(new ArgumentNullException("segments"));
+            List<DPoint3d> all = new List<DPoint3d>();
+            List<int> counts = new List<int>();
+            foreach (DPoint3d[] segment in segments)
+            {
+                all.AddRange(segment);
+                counts.Add(segment.Length);
+            }
+            points = all.ToArray();
+            sizes = counts.ToArray();
+        }
+
+        /// <summary> Deletes each of the features. </summary>
+        public void BulkDeleteFeaturesByFeatureId(IEnumerable<DTMFeatureId> featureIds)
+        {
+            if (featureIds == null)
+                throw ThrowingPolicy.Apply(new ArgumentNullException("featureIds"));
+            foreach (DTMFeatureId featureId in featureIds)
+                DeleteFeatureById(featureId);
+        }
+
+        /// <summary> Gives every feature of the DTM the user tag. </summary>
+        public unsafe void SetUserTagForAllFeatures(long userTag)
+        {
+            DTMException.CheckForErrorStatus((int)DTMEditingNative.setUserTagForAllFeatures(Handle, userTag));
+            Changed();
+        }
+
+        /// <summary> Turns the DTM's loose points into point features of the user tag, at most the given number of points each. </summary>
+        public unsafe void ConvertPointsToPointFeatures(long userTag, int maxPointsPerFeature)
+        {
+            DTMException.CheckForErrorStatus((int)DTMEditingNative.convertPointsToPointFeatures(Handle, userTag, maxPointsPerFeature));
+            Changed();
+        }
     }
 
     internal static class DTMEditingNative
@@ -100,5 +173,21 @@ namespace Bentley.TerrainModelNET
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
         [SuppressUnmanagedCodeSecurity]
         internal static extern unsafe DTMStatusInt delta(BcDTM* dtm, BcDTM* other, BcDTM** delta);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt addFeatureWithMultipleSegments(BcDTM* dtm, int featureType, DPoint3d* points, int* segmentSizes, int numSegments, long userTag, long* featureId);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt replaceFeatureWithMultipleSegments(BcDTM* dtm, long featureId, DPoint3d* points, int* segmentSizes, int numSegments);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt setUserTagForAllFeatures(BcDTM* dtm, long userTag);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt convertPointsToPointFeatures(BcDTM* dtm, long userTag, int maxPointsPerFeature);
     }
 }
