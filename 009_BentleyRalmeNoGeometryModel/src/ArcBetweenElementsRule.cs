@@ -420,7 +420,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (BackTransitionAheadSpiralDefinitionMethod.Value != TransitionDefinitionMethod.None)
                     return false;
 
-                SolutionSelection solSelection = this.m_solutionSelection.Value;
+                SolutionSelection solSelection = (SolutionSelection)this.m_solutionSelection.Value;
                 // This mirrors the back-end flip in ConstructTarget: with LeftRight or RightLeft
                 // the back end's reverse state is the opposite of the curve type, so the
                 // infinite-radius flag at the start has to follow the same flip.
@@ -457,7 +457,7 @@ namespace Bentley.RalmeNo.GeometryModel
             ICurveComplexConstructionConstructor complexConstruct = GetComplexConstructor(backElement, aheadElement);
             if (complexConstruct != null)
             {
-                SolutionSelection solSelection = m_solutionSelection.Value;
+                SolutionSelection solSelection = (SolutionSelection)m_solutionSelection.Value;
                 bool isReverse = m_curveType.Value == CurveType.ReverseCurve;
 
                 // LeftLeft and RightRight keep the chosen curve type on both ends. LeftRight and
@@ -496,7 +496,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // whenever Radius is null. Loop is requested only for LeftLeft or RightRight
                     // on the double-spiral constructor, or when the single-spiral constructor has
                     // the Loop fillet method.
-                    linearComplex = CalculateThroughPointSolution(complexConstruct, ThruPoint.PointElement.Coordinates, m_solutionSelection.Value,
+                    linearComplex = CalculateThroughPointSolution(complexConstruct, ThruPoint.PointElement.Coordinates, (SolutionSelection)m_solutionSelection.Value,
                          isLoopSolution);
 
                     // Without a solution, retry within the inside circle radius limits.
@@ -508,7 +508,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         if (InsideCircleMaxRadius != 0)
                         {
                             double InsideCircleMinRadius = complexConstruct.InsideCircleMinRadius;
-                            linearComplex = CalculateThroughPointSolution(complexConstruct, ThruPoint.PointElement.Coordinates, m_solutionSelection.Value,
+                            linearComplex = CalculateThroughPointSolution(complexConstruct, ThruPoint.PointElement.Coordinates, (SolutionSelection)m_solutionSelection.Value,
                                 false, InsideCircleMaxRadius, InsideCircleMinRadius);
                         }
                     }

@@ -157,7 +157,7 @@ namespace Bentley.RalmeNo.GeometryModel
             m_curveTypeAtEnd = new OptionEntryHolder<OptionEntry<CurveType>>(CurrentRule.CurveTypeAtEnd);
             
             // Only the loop fillet method maps to true; every other method shows as no loop.
-            m_loop.Value = (CurrentRule.FilletType.Value == FilletMethod.Loop);
+            m_loop.Value = (CurrentRule.FilletType.Value == Bentley.RalmeNo.GeometryModel.FilletMethod.Loop);
         }
 
         private void InitializeNullEntries()
@@ -233,7 +233,7 @@ namespace Bentley.RalmeNo.GeometryModel
                        BackSnap.EntryIfValid, AheadSnap.EntryIfValid, TruncateOption.Entry, m_factory, m_constrainedPointFactory);
                 // The fillet type is set after construction, so the first solve inside the
                 // constructor uses the rule's own default fillet method.
-                CurrentRule.FilletType.Value = m_loop.Value ? FilletMethod.Loop : FilletMethod.Standard;
+                CurrentRule.FilletType.Value = m_loop.Value ? Bentley.RalmeNo.GeometryModel.FilletMethod.Loop : Bentley.RalmeNo.GeometryModel.FilletMethod.Standard;
             }
             else
             {
@@ -248,7 +248,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     curRule.Radius.DistanceParameter.Distance = this.Radius.Entry.DistanceParameter.Distance;  
                 curRule.CurveTypeAtEnd.Value = CurveTypeAtEnd.Entry.Value;
                 curRule.SolutionSelection.Value = TransitionSolution.Entry.Value;
-                curRule.FilletType.Value = m_loop.Value ? FilletMethod.Loop : FilletMethod.Standard;
+                curRule.FilletType.Value = m_loop.Value ? Bentley.RalmeNo.GeometryModel.FilletMethod.Loop : Bentley.RalmeNo.GeometryModel.FilletMethod.Standard;
                 
                 UpdateSwitchableEntries();
             }

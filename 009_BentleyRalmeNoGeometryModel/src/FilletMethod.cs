@@ -7,6 +7,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         Curve = 1,
         NoCurve = 2,
-        Loop = 3
+        Loop = 3,
+        Standard = Curve
     }
 }

@@ -305,7 +305,7 @@ namespace Bentley.RalmeNo.GeometryModel
             ltl.FloatingElem = this.FloatingElement.Value;           
             // A solution that is not a LinearComplex becomes null here and falls through to the
             // error branch below, the same as no solution at all.
-            targetLE = ltl.GetSolution ( m_solutionSelection.Value ) as LinearComplex;
+            targetLE = ltl.GetSolution ( (SolutionSelection)m_solutionSelection.Value ) as LinearComplex;
 
             #region Update transitions definitions
             if (targetLE != null)

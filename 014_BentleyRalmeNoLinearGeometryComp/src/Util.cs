@@ -259,6 +259,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         NoSolutionFound,
         RangeRatioBeyoudLimit,
         RangeRatioBeyondLimit = RangeRatioBeyoudLimit,
+        SmallSpiralTangentAngle,
     };
 
     public enum ArcConstructionType
