@@ -112,7 +112,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // The reference must be valid and already triangulated; otherwise an error status that
             // can be cleared is recorded and no terrain is built.
-            if (ReferenceDTMEntity.State != State.Valid || reference == null || reference.GetDtmState() != DtmState.Tin)
+            if (ReferenceDTMEntity.State != State.Valid || reference == null || reference.GetDtmState() != Bentley.TerrainModelNET.DtmState.Tin)
             {
                 AddObjectStatus("TERRAINMODEL", ObjectStatusCategory.ObjectStatusCategoryType.Error, (uint)ErrorTags.ReferencedTerrainInInvalidState, "DTMEntityByDeltaDTMRule",
                     StringLocalizer.Instance.GetLocalizedString("DeltaReferenceTerrainInvalid"), StringLocalizer.Instance.GetLocalizedString("DeltaReferenceTerrainInvalidDescr")).IsClearable = true;
@@ -164,7 +164,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // Appending can leave the result untriangulated, so it is triangulated again only
                 // when needed.
-                if (composite.GetDtmState() != DtmState.Tin)
+                if (composite.GetDtmState() != Bentley.TerrainModelNET.DtmState.Tin)
                 {
                     TriangulateDTM(composite);
                 }

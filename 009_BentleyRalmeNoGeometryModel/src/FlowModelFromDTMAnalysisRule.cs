@@ -925,7 +925,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 return false;
             if (changeInfo.IsOnRelationship)
             {
-                ECObjects.Schema.ECRelationshipClass changedRelationClass = changeInfo.RelationshipChangeInfo.RelationClass;
+                ECObjects.Schema.IECRelationshipClass changedRelationClass = changeInfo.RelationshipChangeInfo.RelationClass;
                 if (changedRelationClass.Name == "FlowModelFromDTMRule__PointEntity")
                 {
                     if (changeInfo.RelationshipChangeInfo.Action == ChangeSetElementState.Deleted)
@@ -956,7 +956,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 if (changeEvent.IsOnRelationship)
                 {
-                    ECObjects.Schema.ECRelationshipClass changedRelationClass = changeEvent.RelationshipChangeInfo.RelationClass;
+                    ECObjects.Schema.IECRelationshipClass changedRelationClass = changeEvent.RelationshipChangeInfo.RelationClass;
                     if(changedRelationClass.Name =="FlowModelFromDTMRule__PointEntity")
                     {
                         if(changeEvent.RelationshipChangeInfo.Action == ChangeSetElementState.Added)

@@ -202,7 +202,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get
                 {
-                return Base.__TOL__;
+                return LinearGeometry.Base.__TOL__;
                 }
             } // DefaultPointToPointTolerance
 

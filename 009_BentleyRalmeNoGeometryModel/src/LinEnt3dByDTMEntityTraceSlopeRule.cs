@@ -314,7 +314,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
       // Only triangle edge features are collected as candidates; the callback returns true to keep
       // browsing.
-      if (featureInfo.FeatureType == DTMFeatureType.TriangleEdge)
+      if (featureInfo.FeatureType == DTMDynamicFeatureType.TriangleEdge)
       {
         var lineString3d = new LineString3d(featureInfo.FeaturePoints);
         linesTrace.Add(lineString3d);

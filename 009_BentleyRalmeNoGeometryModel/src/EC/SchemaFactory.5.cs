@@ -159,13 +159,13 @@ namespace Bentley.RalmeNo.GeometryModel.EC
       ECHelpers.SetPreviousClassName (rClImportEntitiesEntityRelationship, "ImportedEntities_ImportEntity", "Bentley_Civil__Model_Geometry.02.01");
 
       IECRelationshipClass rClImportedEntityEntityRelationship = schema.AddRelationship ("ImportedEntity__Entity", StrengthType.Embedding,
-    ECImportedEntityBinder.Class, Cardinality.OneToMany, new IECClass[] { ECClassBinder<ECEntityBinder>.Class }, Cardinality.OneToMany);
+    ECImportedEntityBinder.Class, Cardinality.OneToMany, new IECClass[] { ECClassBinder<Model.EC.ECEntityBinder>.Class }, Cardinality.OneToMany);
       // Here the source end is the mandatory one, unlike most relationships in this method, which
       // mark the target mandatory.
       rClImportedEntityEntityRelationship.Source.SetRelationshipConstraintIsMandatory ();
 
       IECRelationshipClass rClGeoEntityToObjectStatus = schema.AddRelationship ("GeometricEntity__ObjectStatus", StrengthType.Embedding,
-      ECClassBinder<ECGeometricEntityBinder>.Class, Cardinality.OneToMany, new IECClass[] { ECObjectStatusBinder.Class }, Cardinality.OneToMany);
+      ECClassBinder<ECGeometricEntityBinder>.Class, Cardinality.OneToMany, new IECClass[] { Model.EC.ECObjectStatusBinder.Class }, Cardinality.OneToMany);
       rClGeoEntityToObjectStatus.Source.SetRelationshipConstraintNoPersistChangePropagation ();
       rClGeoEntityToObjectStatus.Target.SetRelationshipConstraintNoPersistChangePropagation ();
 
@@ -544,7 +544,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
       // The master entity is a dependency that may sit in another model, and persisting a change
       // does not propagate from it.
-      IECRelationshipClass rClSlaveGraphicEntity = schema.AddRelationship ("SlaveGraphic__Entity_Master", StrengthType.Embedding, ECSlaveGraphicBinder.Class, Cardinality.ZeroToOne, new IECClass[] { ECClassBinder<ECEntityBinder>.Class }, Cardinality.OneToMany);
+      IECRelationshipClass rClSlaveGraphicEntity = schema.AddRelationship ("SlaveGraphic__Entity_Master", StrengthType.Embedding, ECSlaveGraphicBinder.Class, Cardinality.ZeroToOne, new IECClass[] { ECClassBinder<Model.EC.ECEntityBinder>.Class }, Cardinality.OneToMany);
       rClSlaveGraphicEntity.Target.SetRelationshipConstraintIsDependency ();
       rClSlaveGraphicEntity.Source.SetRelationshipConstraintIsMandatory ();
       rClSlaveGraphicEntity.Target.SetRelationshipConstraintNoPersistChangePropagation ();
