@@ -1,5 +1,5 @@
-// The construction elements the geometry model's point rules (009) intersect: each constraint on a point (a direction
-// from a point, a delta x/y in a rotated frame, a station or offset along an element, a profile station or offset)
+// The construction elements the geometry model's point rules (009) intersect: each constraint on a point (a distance
+// or direction from a point, a delta x/y in a rotated frame, a station or offset along an element, a profile station or offset)
 // as the line or element on which the point must lie.
 namespace Bentley.RalmeNo.LinearGeometry
 {
@@ -8,6 +8,12 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public sealed unsafe partial class ConstraintElementConstructor
         {
+        /// <summary>The circle of the points at the distance from the point.</summary>
+        public static LinearElement Distance(DPoint3d point, double distance)
+            {
+            return Circle.CreateByCenterRadius(point, distance);
+            }
+
         /// <summary>The (infinite) line through the point in the direction.</summary>
         public static LinearElement Direction(DPoint3d point, double direction)
             {
