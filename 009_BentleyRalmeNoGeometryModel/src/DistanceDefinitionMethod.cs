@@ -9,5 +9,7 @@ namespace Bentley.RalmeNo.GeometryModel
         GivenDistance = 1,
         GivenLength = 2,
         Calculated = 3,
+        // The bounds of the plan geometry (the projecting slope rule reads it).
+        UsingPlanGeometry = 4,
     }
 }

@@ -427,7 +427,7 @@ namespace Bentley.RalmeNo.GeometryModel
             
             // Each stroked point is re-evaluated at the same parameter with the lateral offset
             // applied, so an offset of zero keeps the points on the element.
-            foreach (var point in pointCollection)
+            foreach (LinearPoint point in pointCollection)
             {
                 var offsetLinearPoint = linearElementInput.GetPointAtParameterOffset(point.Parameter, this.Offset.Value);
                 var temPoint = new DPoint3d(offsetLinearPoint.Coordinates.X, offsetLinearPoint.Coordinates.Y, offsetLinearPoint.Coordinates.Z);
@@ -559,7 +559,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearPointCollection pointCollection = element.StrokeByStep(strokeValue, method);
             if (pointCollection != null)
             {
-                foreach (var point in pointCollection)
+                foreach (LinearPoint point in pointCollection)
                 {
                     resoultList.Add(point.Coordinates);
                 }
@@ -572,7 +572,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearPointCollection pointCollection = element.StrokeByDivisor(divisor);
             if (pointCollection != null)
             {
-                foreach (var point in pointCollection)
+                foreach (LinearPoint point in pointCollection)
                 {
                     resoultList.Add(point.Coordinates);
                 }

@@ -862,7 +862,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             var elems = new List<LinearElement>();
 
-            foreach (var e in elem)
+            foreach (LinearElement e in elem)
             {
                 var complex = e as LinearComplex;
                 if (complex != null)

@@ -7,5 +7,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         Parabola = 0,
         ArcOfCircle = 1,
+        // The names the rules and the existing-geometry helper also give the two.
+        VerticalParabola = Parabola,
+        ParabolaPerVcParameter = Parabola,
+        CircularArc = ArcOfCircle,
     }
 }

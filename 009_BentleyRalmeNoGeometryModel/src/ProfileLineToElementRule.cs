@@ -438,7 +438,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 var pFPColl = baseElement.ProjectPointOnTangentAll(endPoint);
                 if(pFPColl == null)
                     return null;
-                foreach (var pFP in pFPColl)
+                foreach (LinearPoint pFP in pFPColl)
                     {
                     // Ahead keeps projections left of the end point and Back those to the right;
                     // if several qualify, the last one in the collection wins.
@@ -535,7 +535,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     var pFPColl = baseElement.ProjectPointOnTangentAll (endPoint);
                     if (pFPColl == null)
                         return null;
-                    foreach(var pFP in pFPColl)
+                    foreach(LinearPoint pFP in pFPColl)
                         {
                         var pointOn = pFP.Coordinates;
                         var length = BCMath.Distance2d(pointOn.X, pointOn.Y, ThruPoint.Value.X, ThruPoint.Value.Y);
@@ -550,7 +550,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 else
                     {
                     // Of several crossings, the one nearest the end point is kept.
-                    foreach (var intersectInfo in intersectionInfos)
+                    foreach (LinearIntersection intersectInfo in intersectionInfos)
                         {
                         var pointOn = intersectInfo.PointOn1.Coordinates;
                         var length = BCMath.Distance2d(pointOn.X, pointOn.Y, endPoint.X, endPoint.Y);
@@ -613,7 +613,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 var pFPColl = baseElement.ProjectPointOnTangentAll(endPoint);
                 if(pFPColl == null)
                     return null;
-                foreach (var pFP in pFPColl)
+                foreach (LinearPoint pFP in pFPColl)
                     {
                     if (m_solutionSelection.Value == SolutionSelection.Ahead && pFP.Coordinates.X < endPoint.X ||
                        m_solutionSelection.Value == SolutionSelection.Back && pFP.Coordinates.X > endPoint.X)
@@ -677,7 +677,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     var pFPColl = baseElement.ProjectPointOnTangentAll(endPoint);
                     if (pFPColl == null)
                         return null;
-                    foreach (var pFP in pFPColl)
+                    foreach (LinearPoint pFP in pFPColl)
                         {
                         var pointOn = pFP.Coordinates;
                         var length = BCMath.Distance2d(pointOn.X, pointOn.Y, ThruPoint.Value.X, ThruPoint.Value.Y);
@@ -691,7 +691,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 else
                     {
-                    foreach (var intersectInfo in intersectionInfos)
+                    foreach (LinearIntersection intersectInfo in intersectionInfos)
                         {
                         var pointOn = intersectInfo.PointOn1.Coordinates;
                         var length = BCMath.Distance2d(pointOn.X, pointOn.Y, endPoint.X, endPoint.Y);

@@ -300,7 +300,7 @@ namespace Bentley.RalmeNo.GeometryModel
                }
 
                DrappedPointList points = new DrappedPointList(null);
-               foreach (var pt in strokeReference)
+               foreach (Bentley.RalmeNo.LinearGeometry.LinearPoint pt in strokeReference)
                {
                   points.Add(pt);
                }

@@ -7,6 +7,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         UnDefined = 0,
         Invalid = 1,
-        Valid = 2
+        Valid = 2,
+        // The states the complex rules also give an entity: made and not yet evaluated, and no longer there.
+        New = 3,
+        NonExistent = 4
     }
 }

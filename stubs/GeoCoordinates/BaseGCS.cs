@@ -9,7 +9,7 @@ using System.Runtime.InteropServices;
 
 namespace Bentley.GeoCoordinatesNET
 {
-    public class BaseGCS : IDisposable
+    public partial class BaseGCS : IDisposable
     {
         private sealed class Definition
         {

@@ -13,6 +13,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
         Italian_SSD = 1,
         AASHTO_2011_SSD = 2,
         Australian_SSD = 3,
-        French_ARP_SSD = 4
+        French_ARP_SSD = 4,
+        Standard_9_71 = 5
     }
 }

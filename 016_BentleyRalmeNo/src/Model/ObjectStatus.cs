@@ -36,7 +36,17 @@ namespace Bentley.RalmeNo.Model
 			/// <summary>
 			/// Microstation should have a Microstation CategoryType
 			/// </summary>
-			Microstation = 4
+			Microstation = 4,
+
+			/// <summary>
+			/// A construction the geometry rules rejected (009)
+			/// </summary>
+			ConstructionRejected = 5,
+
+			/// <summary>
+			/// A problem met while processing terrain data (009)
+			/// </summary>
+			DataProcessing = 6
 		}
 
 		/// <summary>

@@ -51,7 +51,13 @@ namespace Bentley.RalmeNo.LinearGeometry
             ROTATE_ABOUT_OUTSIDE,
             ROTATE_ABOUT_LEFT_RAIL,
             ROTATE_ABOUT_RIGHT_RAIL,
-            ROTATE_ABOUT_FORCE_POSITIVE
+            ROTATE_ABOUT_FORCE_POSITIVE,
+            // The names the geometry model's cant entity gives them.
+            InsideRail = ROTATE_ABOUT_INSIDE,
+            Center = ROTATE_ABOUT_CENTER,
+            OutsideRail = ROTATE_ABOUT_OUTSIDE,
+            Left = ROTATE_ABOUT_LEFT_RAIL,
+            Right = ROTATE_ABOUT_RIGHT_RAIL
         };
 
         /// <summary>

@@ -31,7 +31,12 @@ namespace Bentley.RalmeNo.LinearGeometry
             Sinusoid,
             Cosine,
             HalfCosine,
-            Viennese
+            Viennese,
+            // The spiral kinds the geometry model's cant entity maps spirals to.
+            FiveChordSpiral,
+            WAModifiedSpiral,
+            PIASpiral,
+            BritishMinTransitionSpiral
         }
     }
 }

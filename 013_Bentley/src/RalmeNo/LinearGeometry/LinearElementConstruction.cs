@@ -518,19 +518,19 @@ namespace Bentley.RalmeNo.LinearGeometry
             return Points(NativeLinearGeometry.GetProfileHighLowPoints(getBcLinearEl(), (int)mode, endPoints, ptToPtTolerance));
         }
 
-        /// <summary>Adds points where the profile curves, by chord tolerance.</summary>
-        public void StrokeByProfileChord(double profileStroke)
+        /// <summary>The end points and the points where the profile curves, by chord tolerance.</summary>
+        public LinearPointCollection StrokeByProfileChord(double profileStroke)
         {
-            NativeLinearGeometry.StrokeByProfileChord(getProfiledLinearEl(), profileStroke, null);
-            GC.KeepAlive(this);
+            return StrokeByProfileChord(profileStroke, StrokeByEndPoints());
         }
 
-        /// <summary>Adds to the points those where the profile curves, by chord tolerance.</summary>
-        public void StrokeByProfileChord(double profileStroke, LinearPointCollection points)
+        /// <summary>Adds to the points those where the profile curves, by chord tolerance; gives the points back.</summary>
+        public LinearPointCollection StrokeByProfileChord(double profileStroke, LinearPointCollection points)
         {
             NativeLinearGeometry.StrokeByProfileChord(getProfiledLinearEl(), profileStroke, points.GetNativePointArray());
             GC.KeepAlive(this);
             GC.KeepAlive(points);
+            return points;
         }
 
         private static bool IBcLinearProfiledEl_IsZDefinedAtDistance(IBcProfiledLinearEl* element, double distance, double ptToPtTolerance)

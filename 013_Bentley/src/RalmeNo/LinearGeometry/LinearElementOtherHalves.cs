@@ -360,15 +360,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
     }
 
-    public abstract partial class LinearPrimitive
+    public abstract partial class LinearElement
     {
-        /// <summary>Name of this primitive within the complex it belongs to.</summary>
-        public virtual string TagInComplex { get; set; }
-    }
-
-    public unsafe abstract partial class ProfilePrimitiveElement
-    {
-        /// <summary>Name of this primitive within the complex it belongs to.</summary>
+        /// <summary>Name of this element within the complex it belongs to (the primitives' IPrimitive tag).</summary>
         public virtual string TagInComplex { get; set; }
     }
 

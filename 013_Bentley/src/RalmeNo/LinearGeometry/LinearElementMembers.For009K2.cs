@@ -1,0 +1,186 @@
+// Members of the linear elements the geometry model (009) calls: line string vertices, intersections by index, a
+// point collection made of bare points, a point inserted with projection, the projection of one collection on another,
+// the matches of distances along (and positions) between two versions of an element, stroking at connection points,
+// a complex's curve-set conversion, type and component infos, its sub-element at a parameter, and a text dump of an
+// element. What the native geometry engine computes is declared without bodies below, as the part's other natives.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Runtime.CompilerServices;
+using System.Security;
+using Bentley.Cif.LinearGeometry;
+using Bentley.GeometryNET;
+
+namespace Bentley.RalmeNo.LinearGeometry
+{
+    public unsafe partial class LineString
+    {
+        public int VerticesCount
+        {
+            get { return GetVertices().Length; }
+        }
+
+        public DPoint3d Vertex(int index)
+        {
+            return GetVertices()[index];
+        }
+    }
+
+    public unsafe partial class LinearIntersectionCollection
+    {
+        [IndexerName("Intersections")]
+        public LinearIntersection this[int index] => Item(index);
+    }
+
+    public partial class LinearPointCollection
+    {
+        /// <summary>A collection of the given points, on no element.</summary>
+        public LinearPointCollection(DPoint3d[] points)
+            : this(points, null)
+        {
+        }
+
+        /// <summary>Adds the point in its place along the collection's element (projected on it).</summary>
+        public void InsertPoint(DPoint3d point)
+        {
+            InsertPoint(point, true);
+        }
+
+        /// <summary>The projection of these points on the other collection's polyline and of those back, as the option says.</summary>
+        public unsafe LinearPointProjectionResult Project(LinearPointCollection other, ProjectionBackOption option, bool allowExtension, double tolerance)
+        {
+            IBcLinearElPointArray* onThis;
+            IBcLinearElPointArray* onOther;
+            bool reversed;
+            bool found = NativeLinearElementK2.ProjectPointArrays(m_linearPointsP, other.GetNativePointArray(), (int)option, allowExtension, tolerance,
+                &onThis, &onOther, &reversed);
+            GC.KeepAlive(this);
+            GC.KeepAlive(other);
+            if (!found)
+                return null;
+            return new LinearPointProjectionResult(new LinearPointCollection(onThis, m_Element), new LinearPointCollection(onOther, other.m_Element), reversed);
+        }
+    }
+
+    public abstract partial class LinearElement
+    {
+        /// <summary>The pairs (distance along this, distance along the other) where the two elements' vertices match.</summary>
+        public unsafe IList<DoubleValuePair> GetDistanceAlongMatches(LinearElement other)
+        {
+            return Pairs(other, false);
+        }
+
+        /// <summary>The pairs (position on this, position on the other) where the two elements' vertices match.</summary>
+        public unsafe IList<DoubleValuePair> GetPositionMatches(LinearElement other)
+        {
+            return Pairs(other, true);
+        }
+
+        private unsafe IList<DoubleValuePair> Pairs(LinearElement other, bool byPosition)
+        {
+            var pairs = new List<DoubleValuePair>();
+            if (other == null)
+                return pairs;
+            int count = NativeLinearElementK2.GetMatchCount(getBcLinearEl(), other.getBcLinearEl(), byPosition);
+            if (count > 0)
+            {
+                double[] values1 = new double[count];
+                double[] values2 = new double[count];
+                fixed (double* values1P = values1)
+                fixed (double* values2P = values2)
+                    count = NativeLinearElementK2.GetMatches(getBcLinearEl(), other.getBcLinearEl(), byPosition, values1P, values2P, count);
+                for (int i = 0; i < count; i++)
+                    pairs.Add(new DoubleValuePair(values1[i], values2[i]));
+            }
+            GC.KeepAlive(this);
+            GC.KeepAlive(other);
+            return pairs;
+        }
+
+        /// <summary>The points at the connections of the kinds given.</summary>
+        public unsafe LinearPointCollection StrokeByConnectionPoints(ConnectionPointTypes types)
+        {
+            return Points(NativeLinearElementK2.StrokeByConnectionPoints(getBcLinearEl(), (int)types));
+        }
+
+        /// <summary>Writes the element's kind, length and ends.</summary>
+        public void Dump(TextWriter writer)
+        {
+            writer.WriteLine("{0}: length {1}, start ({2}), end ({3})", GetType().Name, Length,
+                StartPoint.Coordinates, EndPoint.Coordinates);
+        }
+    }
+
+    public unsafe partial class LinearComplex
+    {
+        /// <summary>The complex as a curve set of the given kind.</summary>
+        public LinearElement ConvertToCurveSetComplex(CurveSetType type)
+        {
+            var converted = NativeLinearElementK2.ConvertToCurveSetComplex(getBcLinearEl(), (int)type);
+            GC.KeepAlive(this);
+            return CreateManagedGeometry(converted);
+        }
+
+        /// <summary>The kind of curve set the complex is.</summary>
+        public CurveSetType CurveSetType
+        {
+            get
+            {
+                var type = (CurveSetType)NativeLinearElementK2.GetCurveSetType(getBcLinearEl());
+                GC.KeepAlive(this);
+                return type;
+            }
+        }
+
+        /// <summary>The curve-set info of the component at the index (null for a component without one).</summary>
+        public CurveSetInfo GetCurveSetInfoByIndex(int index)
+        {
+            IPrimitive primitive = GetSubLinearElements()[index] as IPrimitive;
+            return primitive == null ? null : primitive.CurveSetInfo;
+        }
+
+        /// <summary>Gives the component at the index the curve-set info (its tag in the complex with it).</summary>
+        public void SetCurveSetInfoByIndex(int index, CurveSetInfo info)
+        {
+            LinearElement component = GetSubLinearElements()[index];
+            IPrimitive primitive = component as IPrimitive;
+            if (primitive != null)
+                primitive.CurveSetInfo = info;
+            if (info != null && info.TagInComplex != null)
+                component.TagInComplex = info.TagInComplex;
+        }
+
+        /// <summary>The component the parameter of the complex falls in.</summary>
+        public LinearElement GetSubLinearElementAtParameter(double parameter)
+        {
+            var component = NativeLinearElementK2.GetSubElementAtParameter(getBcLinearEl(), parameter);
+            GC.KeepAlive(this);
+            return CreateManagedGeometry(component);
+        }
+    }
+
+    internal static unsafe class NativeLinearElementK2
+    {
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern bool ProjectPointArrays(IBcLinearElPointArray* points, IBcLinearElPointArray* otherPoints, int option, bool allowExtension, double tolerance,
+            IBcLinearElPointArray** onThis, IBcLinearElPointArray** onOther, bool* reversed);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern int GetMatchCount(IBcLinearEl* element, IBcLinearEl* other, bool byPosition);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern int GetMatches(IBcLinearEl* element, IBcLinearEl* other, bool byPosition, double* values1, double* values2, int maxCount);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern IBcLinearElPointArray* StrokeByConnectionPoints(IBcLinearEl* element, int types);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern IBcLinearEl* ConvertToCurveSetComplex(IBcLinearEl* complex, int type);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern int GetCurveSetType(IBcLinearEl* complex);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern IBcLinearEl* GetSubElementAtParameter(IBcLinearEl* complex, double parameter);
+    }
+}
