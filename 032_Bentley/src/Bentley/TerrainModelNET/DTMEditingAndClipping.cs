@@ -10,7 +10,7 @@ namespace Bentley.TerrainModelNET
 
     /// <summary>
     /// The DTM's feature editing (point replacement, features of several segments, bulk deletion, user tags, point features),
-    /// clipping and difference, as the geometry model's terrain rules call them
+    /// clipping, difference, raised copies, grade lines and path traces, as the geometry model's terrain rules call them
     /// (the terrain work is native).
     /// </summary>
     public partial class DTM
@@ -81,6 +81,46 @@ namespace Bentley.TerrainModelNET
             GC.KeepAlive(this);
             GC.KeepAlive(other);
             return new DTM(delta);
+        }
+
+        /// <summary> A copy of the DTM with every point raised by the (signed) value; the DTM itself is left as it is. </summary>
+        public DTM DeltaElevation(double deltaElevation)
+        {
+            DTM copy = Clone();
+            copy.OffsetDeltaElevation(deltaElevation);
+            return copy;
+        }
+
+        /// <summary> The steepest-descent line from the point down the triangulated surface. </summary>
+        public unsafe DPoint3d[] GradeLine(DPoint3d startPoint)
+        {
+            CheckIsTriangulated();
+            DPoint3d[] line = null;
+            DTMException.CheckForErrorStatus((int)DTMEditingNative.gradeLine(Handle, startPoint, points => { line = points; return true; }));
+            GC.KeepAlive(this);
+            return line ?? new DPoint3d[0];
+        }
+
+        /// <summary> Traces a path of the given slope and length from the point, handing its features to the delegate. </summary>
+        public unsafe void TracePath(DPoint3d startPoint, double slope, double length, PathTracingCriteria criteria, DynamicFeaturesBrowsingDelegate hdlP, object oArg = null)
+        {
+            if (hdlP == null)
+                throw ThrowingPolicy.Apply(new ArgumentNullException("hdlP"));
+            CheckIsTriangulated();
+            DTMException.CheckForErrorStatus((int)DTMEditingNative.tracePath(Handle, startPoint, slope, length, criteria, hdlP, oArg));
+            GC.KeepAlive(this);
+        }
+
+        /// <summary> Traces the path of maximum ascent from a point, with no user argument for the delegate. </summary>
+        public void TraceMaximumAscent(double minDepth, DPoint3d startPoint, DynamicFeaturesBrowsingDelegate hdlP)
+        {
+            TraceMaximumAscent(minDepth, startPoint, hdlP, null);
+        }
+
+        /// <summary> Traces the path of maximum descent from a point, with no user argument for the delegate. </summary>
+        public void TraceMaximumDescent(double minDepth, DPoint3d startPoint, DynamicFeaturesBrowsingDelegate hdlP)
+        {
+            TraceMaximumDescent(minDepth, startPoint, hdlP, null);
         }
 
         /// <summary> Adds one feature of the type made of several segments; returns its identifier. </summary>
@@ -156,6 +196,13 @@ namespace Bentley.TerrainModelNET
         }
     }
 
+    /// <summary>
+    /// The criteria of a path trace (the native tracer's defaults).
+    /// </summary>
+    public class PathTracingCriteria
+    {
+    }
+
     internal static class DTMEditingNative
     {
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
@@ -173,6 +220,14 @@ namespace Bentley.TerrainModelNET
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
         [SuppressUnmanagedCodeSecurity]
         internal static extern unsafe DTMStatusInt delta(BcDTM* dtm, BcDTM* other, BcDTM** delta);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt gradeLine(BcDTM* dtm, DPoint3d startPoint, Func<DPoint3d[], bool> browser);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+        [SuppressUnmanagedCodeSecurity]
+        internal static extern unsafe DTMStatusInt tracePath(BcDTM* dtm, DPoint3d startPoint, double slope, double length, PathTracingCriteria criteria, DynamicFeaturesBrowsingDelegate hdlP, object oArg);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
         [SuppressUnmanagedCodeSecurity]
