@@ -20,7 +20,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Registers the class with the schema and supplies a factory so the model can
             // instantiate entries through the protected constructor.
-            ModelRelationshipInfoInstance baseRelationshipInstance = ModelRelationshipInfoInstance.AddClass<VolumeEntry>(
+            var baseRelationshipInstance = ModelRelationshipInfoInstance.AddClass<VolumeEntry>(
                 schema,
                 () => new VolumeEntry());
 

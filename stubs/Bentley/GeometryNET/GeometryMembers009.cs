@@ -1,5 +1,5 @@
 // Stand-in for the host geometry library's point, vector and angle members the civil geometry model
-// (009_BentleyRalmeNoGeometryModel) calls: point equality, Set, FromXY/FromXYZ and squared distances, the 2D vector's
+// (009_BentleyRalmeNoGeometryModel) calls: point equality, scaling, Set, FromXY/FromXYZ and squared distances, the 2D vector's
 // normalization, dot and cross products and scaling, angle sum, PI and radian normalization (of an angle's radians too). Extension members, so the
 // structs themselves are untouched.
 using System;
@@ -19,6 +19,11 @@ namespace Bentley.GeometryNET
             public static bool operator !=(DPoint3d left, DPoint3d right)
             {
                 return !(left == right);
+            }
+
+            public static DPoint3d operator *(double scale, DPoint3d point)
+            {
+                return new DPoint3d(scale * point.X, scale * point.Y, scale * point.Z);
             }
 
             public static DPoint3d FromXY(double x, double y)
