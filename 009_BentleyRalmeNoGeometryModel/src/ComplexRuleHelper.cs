@@ -840,7 +840,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             if (candidateElements.Count > 1)
             {
-                DPoint3d midPoint = Line.CreateLine(startPnt, endPnt).GetPointAtDistanceOffset(startPnt.Distance(endPnt) * 0.5, 0.0).Coordinates;
+                DPoint3d midPoint = Line.CreateByStartEndPoints(startPnt, endPnt).GetPointAtDistanceOffset(startPnt.Distance(endPnt) * 0.5, 0.0).Coordinates;
                 foreach (ComplexRuleEntry candidate in candidateElements)
                 {
                     if (!candidate.LinearEntity2d.BaseGeometry.ProjectPointOnPerpendicular(midPoint).IsOnExtension)

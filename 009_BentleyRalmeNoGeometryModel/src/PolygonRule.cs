@@ -638,7 +638,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         // The reference line lies along the corner bisector, a quarter of the
                         // length of the adjacent segment. For example, a segment of 40 gives a
                         // line of 10.
-                        return new Line(vertex.Coordinates, direction, vertex.Coordinates.DistanceXY(azDirElement0.Coordinates)/4);
+                        return Line.CreateByStartPointDirectionDistance(vertex.Coordinates, direction, vertex.Coordinates.DistanceXY(azDirElement0.Coordinates)/4);
 
                     }
                     if (tag.ToString().Equals("PT" + i.ToString()))

@@ -98,14 +98,12 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public partial class CircularArc
     {
-        /// <summary>Where the tangents at the start and end meet.</summary>
-        public DPoint3d PIPoint
+        /// <summary>Where the tangents at the start and end meet; false (no PI) when they are parallel.</summary>
+        public bool PIPoint(out DPoint3d piPoint)
         {
-            get
-            {
-                LinearPoint start = StartPoint, end = EndPoint;
-                return TangentIntersection.OfDirections(start.Coordinates, start.TangentVector, end.Coordinates, end.TangentVector);
-            }
+            LinearPoint start = StartPoint, end = EndPoint;
+            piPoint = TangentIntersection.OfDirections(start.Coordinates, start.TangentVector, end.Coordinates, end.TangentVector);
+            return Math.Abs(start.TangentVector.X * end.TangentVector.Y - start.TangentVector.Y * end.TangentVector.X) >= Base.__TOL__;
         }
     }
 
