@@ -96,12 +96,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (ParentStationEntity.StationingMethod == StationingEntity.StationingMethodEnum.ByName)
                 {
                     // Builds the parent's whole Stationing on every read.
-                    StationingByName stationing = ParentStationEntity.Stationing as StationingByName;
+                    LinearGeometry.StationingByName stationing = ParentStationEntity.Stationing as LinearGeometry.StationingByName;
                     regionName = stationing.GetStationRegionFromAbsStation(this.AbsoluteStation).RegionName;
                 }
                 else
                 {
-                    StationingByIndex stationing = ParentStationEntity.Stationing as StationingByIndex;
+                    LinearGeometry.StationingByIndex stationing = ParentStationEntity.Stationing as LinearGeometry.StationingByIndex;
                     regionName = stationing.GetStationRegionFromAbsStation(this.AbsoluteStation).RegionIndex.ToString();
                 }
 
