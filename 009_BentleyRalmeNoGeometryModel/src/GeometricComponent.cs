@@ -610,7 +610,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // Construction geometry is returned only when
                                 // AllowConstructionObjects is set. Components and featurized
                                 // entities are never filtered by GeometryClass.
-                                if(surface.GeometryClass == RalmeNo.LinearGeometry.CifGeometryClass.Primary || selectionCriteria.AllowConstructionObjects )
+                                if(surface.GeometryClass == Bentley.RalmeNo.GeometryModel.GeometryClass.Normal || selectionCriteria.AllowConstructionObjects )
                                 {
                                     yield return surface;
                                 }
@@ -627,7 +627,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             Type linearEntityType = linearEntity.GetType();
                             if (linearEntityType == type || linearEntityType.IsSubclassOf(type))
                             {
-                                if (linearEntity.GeometryClass == RalmeNo.LinearGeometry.CifGeometryClass.Primary || selectionCriteria.AllowConstructionObjects)
+                                if (linearEntity.GeometryClass == Bentley.RalmeNo.GeometryModel.GeometryClass.Normal || selectionCriteria.AllowConstructionObjects)
                                 {
                                     yield return linearEntity;
                                 }
@@ -662,7 +662,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 Type solidEntityType = solid.GetType();
                                 if (solidEntityType == type || solidEntityType.IsSubclassOf(type))
                                 {
-                                    if (solid.GeometryClass == RalmeNo.LinearGeometry.CifGeometryClass.Primary || selectionCriteria.AllowConstructionObjects)
+                                    if (solid.GeometryClass == Bentley.RalmeNo.GeometryModel.GeometryClass.Normal || selectionCriteria.AllowConstructionObjects)
                                     {
                                         yield return solid;
                                     }

@@ -14,6 +14,7 @@ using Bentley.DgnPlatformNET;
 using Bentley.ECObjects.Instance;
 using Bentley.TerrainModelNET;
 using Bentley.GeometryNET;
+using BCUtil = Bentley.Cif.LinearGeometry.BCUtil;
 
 namespace Bentley.RalmeNo.GeometryModel
     {

@@ -7,6 +7,7 @@ using Bentley.GeometryNET;
 using Bentley.Logging;
 using Bentley.ECSystem.Logging;
 using Helper = Bentley.RalmeNo.Geometry.Helper;
+using BCUtil = Bentley.Cif.LinearGeometry.BCUtil;
 
 namespace Bentley.RalmeNo.GeometryModel
 {

@@ -308,8 +308,8 @@ namespace Bentley.RalmeNo.GeometryModel
             bool isAheadAndBackDirectionsOpposite = false;
             // Both tangent directions are normalized first so that their absolute difference can
             // be tested against fixed bounds without wrap-around ambiguity.
-            double backPlusAheadDirAvgPi = BCMath.NormalizeAngle(startPos.TangentDirection);
-            double aheadPlusBackDirAvgPi = BCMath.NormalizeAngle(noX.TangentDirection);
+            double backPlusAheadDirAvgPi = LinearGeometry.BCMath.NormalizeAngle(startPos.TangentDirection);
+            double aheadPlusBackDirAvgPi = LinearGeometry.BCMath.NormalizeAngle(noX.TangentDirection);
             double directionDiff = Math.Abs(backPlusAheadDirAvgPi - aheadPlusBackDirAvgPi);
 
             // Directions count as opposite when the normalized tangent directions differ by more
