@@ -47,7 +47,7 @@ namespace Bentley.RalmeNo.GeometryModel
             };
 
         private IObjectHolder m_circleRuleHolder = new ObjectHolder();
-        private OptionEntry<Hand> m_hand = new OptionEntry<Hand>(Hand.Right);
+        private OptionEntry<Hand> m_hand = new OptionEntry<Hand>(LinearGeometry.Hand.Right);
         private OptionEntry<ArcDefinitionMethod> m_startArcDefinition = new OptionEntry<ArcDefinitionMethod>(ArcDefinitionMethod.Direction);
         /// <summary>
         /// A new arc starts with a start direction and a sweep angle as the end method, with right
