@@ -652,9 +652,9 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             if (null != TargetMeshComponent)
                 {
-                yield return new RuleImpactOnTarget(ChangeSetElementState.Modified, TargetMeshComponent, false, false);
+                yield return new RuleImpactOnTarget(Bentley.EC.Persistence.ChangeSetElementState.Modified, TargetMeshComponent, false, false);
                 foreach (MeshSurfaceEntity meshSurface in TargetMeshComponent.GetMeshSurfaceEntities())
-                    yield return new RuleImpactOnTarget(ChangeSetElementState.Modified, meshSurface, false, false);
+                    yield return new RuleImpactOnTarget(Bentley.EC.Persistence.ChangeSetElementState.Modified, meshSurface, false, false);
                 }
             }
         #endregion Impact Assessors
@@ -669,7 +669,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 //TFS #218192 look for a change to the design surface or boundary, since taht means we just changed what is now an overriden change
 
-                if ( info2.Action == ChangeSetElementState.Modified )
+                if ( info2.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified )
                     {
                     object cl = info2.CLRObject;
                     DTMEntity surface = cl as DTMEntity;
