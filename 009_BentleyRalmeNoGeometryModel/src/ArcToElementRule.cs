@@ -491,7 +491,7 @@ namespace Bentley.RalmeNo.GeometryModel
             double endDirection, DPoint3d endPoint, Hand hand, bool  isReverseCurve)
         {              
             Line direction = Line.Create4(endPoint, endDirection);
-            IList<LinearIntersection> intesections = offsetElement.Intersect(direction);
+            LinearIntersectionCollection intesections = offsetElement.Intersect(direction);
             double stationOnOffset = intesections.Item(0).PointOn1.DistanceAlong;
             return null;
 
