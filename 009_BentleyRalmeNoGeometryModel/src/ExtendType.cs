@@ -7,5 +7,8 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         PreserveGeometry = 0,
         Reserved = 1,
+        // The markers' and interval rules' other kinds: no extension, extension along an arc.
+        None = 2,
+        Arc = 3,
     }
 }

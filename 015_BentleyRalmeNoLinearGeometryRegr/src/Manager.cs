@@ -41,7 +41,7 @@ namespace Bentley.RalmeNo.LinearGeometry.Regression
     {
     }
 
-    public sealed class Manager
+    public sealed partial class Manager
     {
         private static readonly Manager s_instance = new Manager();
 

@@ -785,7 +785,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
                     LinearElement [] elements = GetGeometryElements ();
 
                     // Iterate through all points
-                    foreach (var linePoint in this.Geometry.StrokeByConnectionPoints ((ConnectionPointTypes) int.MaxValue))
+                    foreach (LinearPoint linePoint in this.Geometry.StrokeByConnectionPoints ((ConnectionPointTypes) int.MaxValue))
                         {
                         // Only process points between the start and stop station
                         if (linePoint.DistanceAlong > StartStation - ComparisonHelpers.STATION_TOLERANCE &&

@@ -46,7 +46,12 @@ namespace Bentley.RalmeNo.Model
 			/// <summary>
 			/// A problem met while processing terrain data (009)
 			/// </summary>
-			DataProcessing = 6
+			DataProcessing = 6,
+
+			/// <summary>
+			/// A design that does not meet its criteria (009's slope monitor)
+			/// </summary>
+			UnsatisfiedDesign = 7
 		}
 
 		/// <summary>

@@ -28,7 +28,9 @@ namespace Bentley.GeometryNET
 
         public bool Length(out double length)
         {
-            if (arc.HasValue)
+            if (m_child != null)
+                length = m_child.SumOfLengths();
+            else if (arc.HasValue)
                 length = arc.Value.ArcLength();
             else
             {
@@ -46,10 +48,13 @@ namespace Bentley.GeometryNET
             Line = 1,
             LineString = 2,
             Arc = 3,
+            ChildCurveVector = 4,
         }
 
         public CurvePrimitiveType GetCurvePrimitiveType()
         {
+            if (m_child != null)
+                return CurvePrimitiveType.ChildCurveVector;
             if (arc.HasValue)
                 return CurvePrimitiveType.Arc;
             return points.Count == 2 ? CurvePrimitiveType.Line : CurvePrimitiveType.LineString;
@@ -58,7 +63,7 @@ namespace Bentley.GeometryNET
         /// <summary>Adds a line string's points to the list; false for an arc.</summary>
         public bool TryGetLineString(List<DPoint3d> linestring)
         {
-            if (arc.HasValue)
+            if (arc.HasValue || m_child != null)
                 return false;
             linestring.AddRange(points);
             return true;
@@ -96,6 +101,13 @@ namespace Bentley.GeometryNET
         /// <summary>A copy with the points transformed (an arc is the host's and is not transformed here).</summary>
         internal CurvePrimitive Transformed(DTransform3d transform)
         {
+            if (m_child != null)
+            {
+                var child = CurveVector.Create(m_child.GetBoundaryType());
+                child.AddRange(m_child);
+                child.Transform(transform);
+                return new CurvePrimitive(new List<DPoint3d>(), null) { m_child = child };
+            }
             if (arc.HasValue)
                 throw new System.NotSupportedException("Transforming an arc is the host geometry kernel, which the stand-in does not rebuild.");
             return new CurvePrimitive(points.Select(point => transform.Multiply(point)).ToList(), null);

@@ -10,6 +10,7 @@ namespace Bentley.GeometryNET
             CutAndFill = 0,
             CutOnly = 1,
             FillOnly = 2,
+            CutBelowFillAbove = 3,
         }
 
         /// <summary>The mesh a native handle stands for (the stand-in's handles are GC handles of the managed object).</summary>

@@ -121,6 +121,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         All         = 0,         // All high and low points.
         LowOnly     = 1,         // Low points only.
         HighOnly    = 2,         // High points only.
+        AllComponents = 3,       // All high and low points of every component (the geometry model reads it).
     }
 
     public enum ProjectionBackOption

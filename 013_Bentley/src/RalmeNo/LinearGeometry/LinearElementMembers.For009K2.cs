@@ -34,10 +34,17 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public partial class LinearPointCollection
     {
-        /// <summary>A collection of the given points, on no element.</summary>
-        public LinearPointCollection(DPoint3d[] points)
-            : this(points, null)
+        /// <summary>A copy of the collection's points, on the same element.</summary>
+        public unsafe LinearPointCollection(LinearPointCollection other)
+            : this(NativeLinearElementK2.ClonePointArray(other.GetNativePointArray()), other.m_Element)
         {
+            GC.KeepAlive(other);
+        }
+
+        /// <summary>The projection as the option says, extension allowed, at the kernel's tolerance.</summary>
+        public LinearPointProjectionResult Project(LinearPointCollection other, ProjectionBackOption option)
+        {
+            return Project(other, option, true, Base.__TOL__);
         }
 
         /// <summary>Adds the point in its place along the collection's element (projected on it).</summary>
@@ -59,6 +66,53 @@ namespace Bentley.RalmeNo.LinearGeometry
             if (!found)
                 return null;
             return new LinearPointProjectionResult(new LinearPointCollection(onThis, m_Element), new LinearPointCollection(onOther, other.m_Element), reversed);
+        }
+    }
+
+    public unsafe partial class LinearIntersectionCollection
+    {
+        /// <summary>The intersection points (on the first element).</summary>
+        public DPoint3d[] GetVertices()
+        {
+            DPoint3d[] vertices = new DPoint3d[Count];
+            for (int i = 0; i < vertices.Length; i++)
+                vertices[i] = Item(i).PointOn1.Coordinates;
+            return vertices;
+        }
+    }
+
+    public partial class LinearElementCollection
+    {
+        /// <summary>The collection's elements, in order.</summary>
+        public LinearElement[] CreateLinearElement()
+        {
+            var elements = new List<LinearElement>();
+            foreach (LinearElement element in this)
+                elements.Add(element);
+            return elements.ToArray();
+        }
+    }
+
+    public partial class LinearPoint
+    {
+        /// <summary>The plan normal at the point: the tangent turned a quarter turn to the left.</summary>
+        public DVector3d NormalVector
+        {
+            get { return new DVector3d(-TangentVector.Y, TangentVector.X, 0.0); }
+        }
+    }
+
+    public unsafe partial class ProfileCircularArc
+    {
+        /// <summary>The direction from the center to the start point, in [0, 2π).</summary>
+        public double StartDirection
+        {
+            get
+            {
+                DPoint3d center = CenterPoint, start = StartPoint.Coordinates;
+                double direction = Math.Atan2(start.Y - center.Y, start.X - center.X);
+                return direction < 0.0 ? direction + 2.0 * Math.PI : direction;
+            }
         }
     }
 
@@ -108,6 +162,43 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             writer.WriteLine("{0}: length {1}, start ({2}), end ({3})", GetType().Name, Length,
                 StartPoint.Coordinates, EndPoint.Coordinates);
+        }
+    }
+
+    public unsafe abstract partial class ProfiledElement
+    {
+        /// <summary>Adds the element's high and low points (and end points when asked) to the points; gives the points back.</summary>
+        public LinearPointCollection GetHighLowPoints(ProfileHighLowPointMode mode, bool endPoints, LinearPointCollection points)
+        {
+            LinearPointCollection highLow = GetHighLowPoints(mode, endPoints, Base.__TOL__);
+            if (highLow != null)
+                NativeLinearGeometry.Merge(points.GetNativePointArray(), highLow.GetNativePointArray());
+            GC.KeepAlive(points);
+            GC.KeepAlive(highLow);
+            return points;
+        }
+    }
+
+    public unsafe partial class ClosedLineString
+    {
+        /// <summary>A closed line string through the points (closed back to the first).</summary>
+        public ClosedLineString(DPoint3d[] points)
+            : this(NativeLinearElementK2.ClosedLineString(points))
+        {
+        }
+
+        public static ClosedLineString CreateClosedLineString(DPoint3d[] points)
+        {
+            return new ClosedLineString(points);
+        }
+    }
+
+    public unsafe partial class LineString3d
+    {
+        /// <summary>A 3D line string of one segment between the two points.</summary>
+        public LineString3d(DPoint3d startPoint, DPoint3d endPoint)
+            : this(new[] { startPoint, endPoint })
+        {
         }
     }
 
@@ -161,6 +252,20 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     internal static unsafe class NativeLinearElementK2
     {
+        internal static IBcLinearClosedLineString* ClosedLineString(DPoint3d[] points)
+        {
+            if (points == null)
+                throw new ArgumentNullException("points");
+            fixed (DPoint3d* pointsP = points)
+                return CreateClosedLineString(pointsP, points.Length, Base.__TOL__);
+        }
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern IBcLinearClosedLineString* CreateClosedLineString(DPoint3d* points, int count, double tolerance);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern IBcLinearElPointArray* ClonePointArray(IBcLinearElPointArray* points);
+
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern bool ProjectPointArrays(IBcLinearElPointArray* points, IBcLinearElPointArray* otherPoints, int option, bool allowExtension, double tolerance,
             IBcLinearElPointArray** onThis, IBcLinearElPointArray** onOther, bool* reversed);

@@ -8,7 +8,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// parameter, sub-component), its offset, the tangent there and the curvature; a point beyond the element's ends
     /// lies on its extension.
     /// </summary>
-    public class LinearPoint
+    public partial class LinearPoint
     {
         public LinearPoint(DPoint3d coordinates, double distanceAlong, double offset, DVector3d tangentVector,
             Curvature curvature, double parameter, double chordDistance, int subComponentIndex, bool isOnExtension,

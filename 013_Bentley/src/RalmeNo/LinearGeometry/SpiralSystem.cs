@@ -40,6 +40,9 @@ namespace Bentley.RalmeNo.LinearGeometry
     {
         ByChord = 0,                // By chord length.
         ByStep = 1,                 // By step. 
+        // Names the geometry model reads.
+        ByChords = ByChord,
+        HorizontalPObyPO = 2,       // Plan element by plan element.
     }
 
     // Enumeration used to specify method to generate step when stroking by step method.

@@ -1,0 +1,86 @@
+// Stand-in for the host geometry library's members the civil geometry model (009) calls on curves: a primitive that
+// holds a child curve vector (the loops of union and parity regions), a line primitive read as a segment, line
+// strings read into any list, region kinds, a linear vector with the default orientation, and mesh polygons and
+// copies (extension members, PolyfaceHeader itself untouched).
+using System.Collections.Generic;
+
+namespace Bentley.GeometryNET
+{
+    public partial class CurvePrimitive
+    {
+        private CurveVector m_child;
+
+        /// <summary>A primitive holding the source's primitives as its child vector (the source is left empty).</summary>
+        public static CurvePrimitive CreateChildCurveVectorSwapFromSource(CurveVector source)
+        {
+            var child = CurveVector.Create(source.GetBoundaryType());
+            child.AddRange(source);
+            source.Clear();
+            return new CurvePrimitive(new List<DPoint3d>(), null) { m_child = child };
+        }
+
+        /// <summary>The child vector; null for a line string or an arc.</summary>
+        public CurveVector GetChildCurveVector()
+        {
+            return m_child;
+        }
+
+        /// <summary>The segment of a two-point line string; false otherwise.</summary>
+        public bool TryGetLine(ref DSegment3d segment)
+        {
+            if (m_child != null || arc.HasValue || points.Count != 2)
+                return false;
+            segment = new DSegment3d(points[0], points[1]);
+            return true;
+        }
+
+        /// <summary>Adds a line string's points to the list; false for an arc or a child vector.</summary>
+        public bool TryGetLineString(IList<DPoint3d> linestring)
+        {
+            if (m_child != null || arc.HasValue)
+                return false;
+            foreach (DPoint3d point in points)
+                linestring.Add(point);
+            return true;
+        }
+    }
+
+    public partial class CurveVector
+    {
+        public bool IsUnionRegion
+        {
+            get { return GetBoundaryType() == BoundaryType.UnionRegion; }
+        }
+
+        public bool IsParityRegion
+        {
+            get { return GetBoundaryType() == BoundaryType.ParityRegion; }
+        }
+
+        /// <summary>One line string through the points, without forcing the XY orientation.</summary>
+        public static CurveVector CreateLinear(IList<DPoint3d> points, BoundaryType boundaryType)
+        {
+            return CreateLinear(points, boundaryType, false);
+        }
+    }
+
+    public static class PolyfaceHeaderMembers009
+    {
+        extension(PolyfaceHeader mesh)
+        {
+            /// <summary>Adds a facet through the points (normals and parameters are not kept by the stand-in).</summary>
+            public void AddPolygon(IList<DPoint3d> points, IList<DVector3d> normals = null, IList<DPoint2d> parameters = null)
+            {
+                mesh.AddFacet(points);
+            }
+
+            /// <summary>A copy of the mesh's points and facets.</summary>
+            public PolyfaceHeader Clone()
+            {
+                PolyfaceHeader copy = PolyfaceHeader.New();
+                mesh.CopyTo(copy);
+                return copy;
+            }
+        }
+    }
+}
