@@ -31,15 +31,10 @@ namespace Bentley.Interop.MicroStationDGN
         }
 
         /// <summary>The z part of the cross product of the two vectors in XY.</summary>
-        public double Point3dCrossProductXY(ref Point3d Vector1, ref Point3d Vector2)
-        {
-            return Vector1.X * Vector2.Y - Vector1.Y * Vector2.X;
-        }
-
         public double Point3dCrossProductXY<T>(T Vector1, T Vector2) where T : struct
         {
             Point3d v1 = (Point3d)(object)Vector1, v2 = (Point3d)(object)Vector2;
-            return Point3dCrossProductXY(ref v1, ref v2);
+            return v1.X * v2.Y - v1.Y * v2.X;
         }
 
         public Point3d Point3dSubtract<T>(T Point1, T Point2) where T : struct
@@ -88,27 +83,14 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>An arc (not yet in a model) from the start point through the point on it to the end point (master units).</summary>
         internal ArcElement CreateArcElement3(_Element Template, ref Point3d StartPoint, ref Point3d PointOnCurve, ref Point3d EndPoint)
         {
-            double ax = StartPoint.X, ay = StartPoint.Y, bx = PointOnCurve.X, by = PointOnCurve.Y, cx = EndPoint.X, cy = EndPoint.Y;
-            double d = 2 * (ax * (by - cy) + bx * (cy - ay) + cx * (ay - by));
-            if (Math.Abs(d) < 1e-12)
-                throw new ArgumentException("The three points lie on one line");
-            double ux = ((ax * ax + ay * ay) * (by - cy) + (bx * bx + by * by) * (cy - ay) + (cx * cx + cy * cy) * (ay - by)) / d;
-            double uy = ((ax * ax + ay * ay) * (cx - bx) + (bx * bx + by * by) * (ax - cx) + (cx * cx + cy * cy) * (bx - ax)) / d;
-            double start = Math.Atan2(ay - uy, ax - ux), through = Math.Atan2(by - uy, bx - ux), end = Math.Atan2(cy - uy, cx - ux);
+            Point3d u = CircleCentre(StartPoint, PointOnCurve, EndPoint);
+            double start = Math.Atan2(StartPoint.Y - u.Y, StartPoint.X - u.X), through = Math.Atan2(PointOnCurve.Y - u.Y, PointOnCurve.X - u.X), end = Math.Atan2(EndPoint.Y - u.Y, EndPoint.X - u.X);
             Func<double, double> positive = a => (a % (2 * Math.PI) + 2 * Math.PI) % (2 * Math.PI);
             double sweep = positive(end - start);
             // Counter-clockwise unless the point on the curve lies outside that sweep.
             if (positive(through - start) > sweep)
                 sweep -= 2 * Math.PI;
-            double radius = Math.Sqrt((ax - ux) * (ax - ux) + (ay - uy) * (ay - uy)) * Uor;
-            ElementData arc = new ElementData { Type = "Arc", Level = HostRuntime.ActiveLevel };
-            arc.Points.Add(ToUor(new Point3d { X = ux, Y = uy, Z = StartPoint.Z }));
-            arc.SetNumber("Radius1", radius);
-            arc.SetNumber("Radius2", radius);
-            arc.SetNumber("Rotation", 0);
-            arc.SetNumber("Start", start * 180 / Math.PI);
-            arc.SetNumber("Sweep", sweep * 180 / Math.PI);
-            return (ArcElement)Bentley.Host.Com.ElementObject.From(arc);
+            return (ArcElement)Bentley.Host.Com.ElementObject.From(CircularArc(u, StartPoint, start * 180 / Math.PI, sweep * 180 / Math.PI));
         }
 
         /// <summary>A new object of the host's class with that ProgID (the data block is the one the stand-in makes).</summary>

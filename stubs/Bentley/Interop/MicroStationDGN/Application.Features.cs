@@ -11,22 +11,33 @@ namespace Bentley.Interop.MicroStationDGN
         /// <summary>A full ellipse (not yet in a model) through three points of its circle (master units).</summary>
         internal EllipseElement CreateEllipseElement1(_Element Template, ref Point3d Point1, ref Point3d Point2, ref Point3d Point3, MsdFillMode FillMode = MsdFillMode.msdFillModeUseActive)
         {
-            // The centre is where the perpendicular bisectors of the chords meet.
-            double ax = Point1.X, ay = Point1.Y, bx = Point2.X, by = Point2.Y, cx = Point3.X, cy = Point3.Y;
-            double d = 2 * (ax * (by - cy) + bx * (cy - ay) + cx * (ay - by));
+            return (EllipseElement)Bentley.Host.Com.ElementObject.From(CircularArc(CircleCentre(Point1, Point2, Point3), Point1, 0, 360));
+        }
+
+        /// <summary>The centre of the circle through three points in plan, where the perpendicular bisectors of the chords
+        /// meet (at the first point's elevation).</summary>
+        private static Point3d CircleCentre(Point3d a, Point3d b, Point3d c)
+        {
+            double d = 2 * (a.X * (b.Y - c.Y) + b.X * (c.Y - a.Y) + c.X * (a.Y - b.Y));
             if (Math.Abs(d) < 1e-12)
                 throw new ArgumentException("The three points lie on one line");
-            double ux = ((ax * ax + ay * ay) * (by - cy) + (bx * bx + by * by) * (cy - ay) + (cx * cx + cy * cy) * (ay - by)) / d;
-            double uy = ((ax * ax + ay * ay) * (cx - bx) + (bx * bx + by * by) * (ax - cx) + (cx * cx + cy * cy) * (bx - ax)) / d;
-            double radius = Math.Sqrt((ax - ux) * (ax - ux) + (ay - uy) * (ay - uy)) * Uor;
+            double aa = a.X * a.X + a.Y * a.Y, bb = b.X * b.X + b.Y * b.Y, cc = c.X * c.X + c.Y * c.Y;
+            return new Point3d { X = (aa * (b.Y - c.Y) + bb * (c.Y - a.Y) + cc * (a.Y - b.Y)) / d, Y = (aa * (c.X - b.X) + bb * (a.X - c.X) + cc * (b.X - a.X)) / d, Z = a.Z };
+        }
+
+        /// <summary>A circular arc's element about the centre through the point, from the start angle over the sweep
+        /// (degrees; master units in, UORs kept).</summary>
+        private static ElementData CircularArc(Point3d Centre, Point3d OnArc, double Start, double Sweep)
+        {
+            double radius = Math.Sqrt((OnArc.X - Centre.X) * (OnArc.X - Centre.X) + (OnArc.Y - Centre.Y) * (OnArc.Y - Centre.Y)) * Uor;
             ElementData arc = new ElementData { Type = "Arc", Level = HostRuntime.ActiveLevel };
-            arc.Points.Add(ToUor(new Point3d { X = ux, Y = uy, Z = Point1.Z }));
+            arc.Points.Add(ToUor(new Point3d { X = Centre.X, Y = Centre.Y, Z = OnArc.Z }));
             arc.SetNumber("Radius1", radius);
             arc.SetNumber("Radius2", radius);
             arc.SetNumber("Rotation", 0);
-            arc.SetNumber("Start", 0);
-            arc.SetNumber("Sweep", 360);
-            return (EllipseElement)Bentley.Host.Com.ElementObject.From(arc);
+            arc.SetNumber("Start", Start);
+            arc.SetNumber("Sweep", Sweep);
+            return arc;
         }
 
         /// <summary>A complex string (not yet in a model) of the components' points, in order.</summary>

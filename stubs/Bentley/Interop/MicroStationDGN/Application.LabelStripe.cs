@@ -8,15 +8,10 @@ namespace Bentley.Interop.MicroStationDGN
 {
     public partial class Application
     {
-        public Vector3d Vector3dFromPoint3d(ref Point3d Point)
-        {
-            return new Vector3d { X = Point.X, Y = Point.Y, Z = Point.Z };
-        }
-
         public Vector3d Vector3dFromPoint3d<T>(T Point) where T : struct
         {
             Point3d point = (Point3d)(object)Point;
-            return Vector3dFromPoint3d(ref point);
+            return new Vector3d { X = point.X, Y = point.Y, Z = point.Z };
         }
 
         /// <summary>The angle between the two vectors (radians, 0 to pi; 0 when one is zero).</summary>

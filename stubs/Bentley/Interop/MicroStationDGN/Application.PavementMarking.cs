@@ -69,27 +69,13 @@ namespace Bentley.Interop.MicroStationDGN
 
         /// <summary>An arc (not yet in a model) about the centre from the start point to the end point, counter-clockwise
         /// (master units; the end sets only the sweep).</summary>
-        internal ArcElement CreateArcElement1(_Element Template, ref Point3d StartPoint, ref Point3d CenterPoint, ref Point3d EndPoint)
+        internal ArcElement CreateArcElement1<T>(_Element Template, T Start, T Center, T End) where T : struct
         {
+            Point3d StartPoint = (Point3d)(object)Start, CenterPoint = (Point3d)(object)Center, EndPoint = (Point3d)(object)End;
             double start = Math.Atan2(StartPoint.Y - CenterPoint.Y, StartPoint.X - CenterPoint.X);
             double end = Math.Atan2(EndPoint.Y - CenterPoint.Y, EndPoint.X - CenterPoint.X);
             double sweep = ((end - start) % (2 * Math.PI) + 2 * Math.PI) % (2 * Math.PI);
-            double uor = HostRuntime.ActiveModel == null ? 1 : HostRuntime.ActiveModel.UorPerMaster;
-            double radius = Math.Sqrt((StartPoint.X - CenterPoint.X) * (StartPoint.X - CenterPoint.X) + (StartPoint.Y - CenterPoint.Y) * (StartPoint.Y - CenterPoint.Y)) * uor;
-            ElementData arc = new ElementData { Type = "Arc", Level = HostRuntime.ActiveLevel };
-            arc.Points.Add(new Bentley.GeometryNET.DPoint3d(CenterPoint.X * uor, CenterPoint.Y * uor, StartPoint.Z * uor));
-            arc.SetNumber("Radius1", radius);
-            arc.SetNumber("Radius2", radius);
-            arc.SetNumber("Rotation", 0);
-            arc.SetNumber("Start", start * 180 / Math.PI);
-            arc.SetNumber("Sweep", sweep * 180 / Math.PI);
-            return (ArcElement)Bentley.Host.Com.ElementObject.From(arc);
-        }
-
-        internal ArcElement CreateArcElement1<T>(_Element Template, T StartPoint, T CenterPoint, T EndPoint) where T : struct
-        {
-            Point3d start = (Point3d)(object)StartPoint, center = (Point3d)(object)CenterPoint, end = (Point3d)(object)EndPoint;
-            return CreateArcElement1(Template, ref start, ref center, ref end);
+            return (ArcElement)Bentley.Host.Com.ElementObject.From(CircularArc(CenterPoint, StartPoint, start * 180 / Math.PI, sweep * 180 / Math.PI));
         }
 
         /// <summary>The by-value twin; an arc among the components enters as 16 chords (the stand-in keeps a complex
