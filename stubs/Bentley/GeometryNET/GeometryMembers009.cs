@@ -1,5 +1,5 @@
 // Stand-in for the host geometry library's point, vector and angle members the civil geometry model
-// (009_BentleyRalmeNoGeometryModel) calls: point equality, scaling, Set, FromXY/FromXYZ and squared distances, the 2D vector's
+// (009_BentleyRalmeNoGeometryModel) calls: uniform scaling matrix, transform from matrix and translation, point equality, scaling, Set, FromXY/FromXYZ and squared distances, the 2D vector's
 // normalization, dot and cross products and scaling, angle sum, PI and radian normalization (of an angle's radians too). Extension members, so the
 // structs themselves are untouched.
 using System;
@@ -59,6 +59,28 @@ namespace Bentley.GeometryNET
             {
                 double dx = point.X - other.X, dy = point.Y - other.Y;
                 return dx * dx + dy * dy;
+            }
+        }
+
+        extension(DMatrix3d)
+        {
+            /// <summary>The uniform scaling matrix.</summary>
+            public static DMatrix3d Scale(double scale)
+            {
+                return new DMatrix3d(scale, 0, 0, 0, scale, 0, 0, 0, scale);
+            }
+        }
+
+        extension(DTransform3d)
+        {
+            /// <summary>The matrix followed by the translation (the origin goes to the translation).</summary>
+            public static DTransform3d FromMatrixAndTranslation(DMatrix3d matrix, DPoint3d translation)
+            {
+                DTransform3d transform = new DTransform3d(matrix);
+                transform.Tx = translation.X;
+                transform.Ty = translation.Y;
+                transform.Tz = translation.Z;
+                return transform;
             }
         }
 
