@@ -2046,10 +2046,10 @@ namespace Bentley.RalmeNo.GeometryModel
                                             {
                                             if (index != mainIndex)
                                                 {
-                                                var element = cplxComponents[index] as Bentley.RalmeNo.LinearGeometry.CircularArc;
-                                                if (element != null)
+                                                var arcElement = cplxComponents[index] as Bentley.RalmeNo.LinearGeometry.CircularArc;
+                                                if (arcElement != null)
                                                     {
-                                                    allArcsAreLessThan90Degree = System.Math.Abs(element.SweepAngle) <= System.Math.PI / 2.0;
+                                                    allArcsAreLessThan90Degree = System.Math.Abs(arcElement.SweepAngle) <= System.Math.PI / 2.0;
                                                     if (!allArcsAreLessThan90Degree)
                                                         break;  // break out of index loop
                                                     }

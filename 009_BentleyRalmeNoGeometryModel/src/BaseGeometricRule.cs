@@ -68,7 +68,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // EvaluateTarget runs only when pre-evaluation succeeds. Otherwise nothing is
             // evaluated and Success is still returned.
-            if (OnPreEvaluation(objectSpace, changeEvents) == RuleProcessingStatus.Success)
+            if (OnPreEvaluation(objectSpace, changeEvents) == TargetEvaluationStatus.Accepted)
                 {
                 try
                     {

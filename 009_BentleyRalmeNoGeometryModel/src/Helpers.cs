@@ -1622,7 +1622,7 @@ namespace Bentley.RalmeNo.GeometryModel
             else if (null != geometry3d as ProfiledElement)
                 {
                 List<DPoint3d> vertices = GetVertices (geometry3d as ProfiledElement);
-                const Double tolerance = ComparisonHelpers.DISTANCE_TOLERANCE;
+                Double tolerance = ComparisonHelpers.DISTANCE_TOLERANCE;
 
                 // The last vertex is captured before collinear points are removed so that a closed
                 // loop can still be recognised afterwards.

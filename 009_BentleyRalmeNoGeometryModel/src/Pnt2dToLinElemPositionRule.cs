@@ -259,7 +259,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // If pre-evaluation does not complete, the report still says Completed, so the
             // scheduler does not treat the skip as a failure.
-            if (RuleProcessingStatus.Accepted != OnPreEvaluation(objectSpace, changeEvents))
+            if (TargetEvaluationStatus.Accepted != OnPreEvaluation(objectSpace, changeEvents))
                 // skipping rule when rule not valid to evaluate
                 return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
 

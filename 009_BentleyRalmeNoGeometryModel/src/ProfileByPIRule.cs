@@ -370,7 +370,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // The index n follows the list order after TargetEvaluator sorted it by station,
                 // not the order in which the vertices were inserted.
-                ProfileByPIVetextEvaluationStatus errorType = evaluationResult.IsParabolaNotBuiltAt(n) ? ProfileByPIVetextEvaluationStatus.ERRORED : ProfileByPIVetextEvaluationStatus.SUCCESS;
+                ProfileByPIVetextEvaluationStatus errorType = evaluationResult.IsParabolaNotBuiltAt(n) ? ProfileByPIVetextEvaluationStatus.CannotInsertParabola : ProfileByPIVetextEvaluationStatus.Success;
                 this.SetVertexDefinitionConstructionErrorType(n, errorType);
             }
         }

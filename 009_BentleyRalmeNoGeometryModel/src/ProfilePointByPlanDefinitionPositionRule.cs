@@ -135,7 +135,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
-            if (OnPreEvaluation(objectSpace, changeEvents) == RuleProcessingStatus.Accepted)
+            if (OnPreEvaluation(objectSpace, changeEvents) == TargetEvaluationStatus.Accepted)
             {
                 var report = base.Evaluate(objectSpace, changeEvents, info);
                 if (report.RuleProcessingStatus == RuleProcessingStatus.Accepted)

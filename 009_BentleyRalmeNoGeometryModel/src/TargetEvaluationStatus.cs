@@ -7,5 +7,6 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         Accepted = 0,
         Rejected = 1,
+        Clean = Accepted,
     }
 }
