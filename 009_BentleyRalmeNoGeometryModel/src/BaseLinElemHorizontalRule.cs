@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// Completes construction of this instance by providing it with its essential state. 
         /// </summary>
         /// <param name="owned">If true, the created linear entity will be owned by the instance (deleted at disposal).</param>
-        protected void CreateGeometry(ILinearEntity2dFactory factory, bool owned)
+        protected void CreateGeometry(ILinearEntity2dFactory factory, bool owned = false)
         {
             // ConstructTarget runs first. A null result still yields a target: a zero-length
             // placeholder line marked UnDefined.

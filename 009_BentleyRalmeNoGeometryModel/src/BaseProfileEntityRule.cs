@@ -59,7 +59,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// <summary>
     /// On the factory path, a null or zero-length result is replaced by a placeholder entity.
     /// </summary>
-    protected void CreateGeometry(BaseProfileEntityFactory factory, bool owned)
+    protected void CreateGeometry(BaseProfileEntityFactory factory, bool owned = false)
     {
         if (factory == null)
             throw new ArgumentNullException("factory");

@@ -1,7 +1,7 @@
 // Stand-in for the host geometry library's 2D point (Bentley.GeometryNET): a plain value.
 namespace Bentley.GeometryNET
 {
-    public struct DPoint2d
+    public partial struct DPoint2d
     {
         public double X;
         public double Y;

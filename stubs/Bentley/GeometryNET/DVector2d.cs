@@ -1,7 +1,7 @@
 // Stand-in for the host's plane vector (Bentley.GeometryNET.DVector2d).
 namespace Bentley.GeometryNET
 {
-    public struct DVector2d
+    public partial struct DVector2d
     {
         public double X;
         public double Y;

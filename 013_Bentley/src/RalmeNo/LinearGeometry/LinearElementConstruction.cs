@@ -177,7 +177,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
 
         /// <summary>A closed arc as a complex of two half arcs, so it can be measured like an open element.</summary>
-        protected unsafe LinearElement ReplaceClosedArcWithComplex(bool keepDirection)
+        public unsafe LinearElement ReplaceClosedArcWithComplex(bool keepDirection)
         {
             return Managed(NativeLinearGeometry.ReplaceClosedArcWithComplex(getBcLinearEl(), keepDirection));
         }

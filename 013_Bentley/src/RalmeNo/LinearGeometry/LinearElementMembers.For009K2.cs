@@ -118,6 +118,30 @@ namespace Bentley.RalmeNo.LinearGeometry
 
     public abstract partial class LinearElement
     {
+        /// <summary>The points by steps of the value (by increment).</summary>
+        public LinearPointCollection StrokeByStep(double stepValue)
+        {
+            return StrokeByStep(stepValue, StrokingByStepMethod.Increment);
+        }
+
+        /// <summary>The point at the distance along, on the element.</summary>
+        public LinearPoint GetPointAtDistanceOffset(double distance)
+        {
+            return GetPointAtDistanceOffset(distance, 0.0);
+        }
+
+        /// <summary>The centroid, curves stroked at the kernel's tolerance.</summary>
+        public DPoint3d GetCentroid()
+        {
+            return GetCentroid(Base.__TOL__);
+        }
+
+        /// <summary>The plan element of the curve vector.</summary>
+        public static LinearElement CreateFromCurveVector(CurveVector curveVector)
+        {
+            return CreateFromCurveVector(curveVector, false);
+        }
+
         /// <summary>The pairs (distance along this, distance along the other) where the two elements' vertices match.</summary>
         public unsafe IList<DoubleValuePair> GetDistanceAlongMatches(LinearElement other)
         {

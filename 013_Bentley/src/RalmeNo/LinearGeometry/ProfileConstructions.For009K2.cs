@@ -30,6 +30,13 @@ namespace Bentley.RalmeNo.LinearGeometry
                 NativeProfileConstruction.CreateTangentParabolasByPoints(e1, startPoint, endPoint, k, r, n));
         }
 
+        /// <summary>The parabola with its summit (high or low point) at the origin, tangent to the element, through the point.</summary>
+        public static unsafe ProfileParabola CreateTangentParabola(ProfileElement element, DPoint3d summit, DPoint3d point)
+        {
+            return First(NativeProfileConstruction.Solutions<ProfileParabola>(element, null, (e1, e2, r, n) =>
+                NativeProfileConstruction.CreateTangentParabolasBySummit(e1, summit, point, r, n)));
+        }
+
         /// <summary>
         /// The parabola tangent to the element at the tangent point (x along, y elevation) that passes through the thru point
         /// there: y = yT + g (x - xT) + c (x - xT)², g the element's grade at xT, c fitted to the thru point.
@@ -83,12 +90,18 @@ namespace Bentley.RalmeNo.LinearGeometry
                 NativeProfileConstruction.CreateTangentParabolasTwoElementsByLength(e1, e2, length, -1, r, n));
         }
 
-        /// <summary>The two parabolas of an asymmetrical vertical curve between the lines, of the back and ahead lengths.</summary>
-        public static unsafe ProfileParabola[] CreateAsymmetrical(ProfileLine line1, ProfileLine line2, double length1, double length2)
+        /// <summary>
+        /// The asymmetrical vertical curves between the lines of the back and ahead lengths, each a pair of parabolas
+        /// (back, ahead): the first solution and the second one (null when there is only one); null when there is none.
+        /// </summary>
+        public static unsafe Tuple<Tuple<ProfileParabola, ProfileParabola>, Tuple<ProfileParabola, ProfileParabola>> CreateAsymmetrical(ProfileLine line1, ProfileLine line2, double length1, double length2)
         {
             ProfileParabola[] parabolas = NativeProfileConstruction.Solutions<ProfileParabola>(line1, line2, (e1, e2, r, n) =>
                 NativeProfileConstruction.CreateAsymmetricalParabolas(e1, e2, length1, length2, r, n));
-            return parabolas.Length == 2 ? parabolas : null;
+            if (parabolas.Length < 2)
+                return null;
+            return Tuple.Create(Tuple.Create(parabolas[0], parabolas[1]),
+                parabolas.Length < 4 ? null : Tuple.Create(parabolas[2], parabolas[3]));
         }
 
         /// <summary>The parabola with its summit at the origin through the point, over the signed length.</summary>
@@ -221,6 +234,9 @@ namespace Bentley.RalmeNo.LinearGeometry
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern int CreateTangentParabolasByPoints(IBcVLinearEl* element, DPoint3d startPoint, DPoint3d endPoint, double k, IBcVLinearEl** results, int maxCount);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern int CreateTangentParabolasBySummit(IBcVLinearEl* element, DPoint3d summit, DPoint3d point, IBcVLinearEl** results, int maxCount);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern int CreateTangentParabolasByThruPoint(IBcVLinearEl* element, DPoint3d thruPoint, DPoint3d endPoint, IBcVLinearEl** results, int maxCount);
