@@ -91,7 +91,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // entity falls back to the base rule's interest.
             if (entity == StartReferencedElement || entity == EndReferencedElement)
             {
-                return Bentley.RalmeNo.Objects.RuleManagement.GeometricEntityReferencingRule.Linear2dReferenceInterest.BaseGeometryOnly;
+                return Bentley.RalmeNo.GeometryModel.GeometricEntityReferencingRule.Linear2dReferenceInterest.BaseGeometryOnly;
             }
             return base.GetLinear2dReferenceInterest(entity);
         }

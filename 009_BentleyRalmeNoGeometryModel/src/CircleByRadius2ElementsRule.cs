@@ -62,7 +62,7 @@ namespace Bentley.RalmeNo.GeometryModel
             tLCLTFromAnyToAnyConstructor.NearPoint = m_nearestPoint;
             TransitionSector sector = tLCLTFromAnyToAnyConstructor.GetNearPointSector();
             // Superelevation is left out; only the plain geometry matters for the circle.
-            LinearElement linearElement = tLCLTFromAnyToAnyConstructor.GetSolution(includeSuperelevation: false, sector);
+            LinearElement linearElement = tLCLTFromAnyToAnyConstructor.GetSolution(false, sector);
             if (linearElement == null)
                 return null;
             if (linearElement is LinearComplex)

@@ -1528,13 +1528,13 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // TargetElement is non-null here because of the guard at the top, so the point
                 // readout can use it directly.
-                Point3d v = this.TargetElement.StartPoint.Coordinates;
+                DPoint3d v = this.TargetElement.StartPoint.Coordinates;
                 this.m_startPoint.Entry.Value = v;
             }
 
             if (this.m_endPoint != null)
             {
-                Point3d v = this.TargetElement.EndPoint.Coordinates;
+                DPoint3d v = this.TargetElement.EndPoint.Coordinates;
                 this.m_endPoint.Entry.Value = v;
             }
         }

@@ -273,7 +273,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // within 0.1, or the construction is rejected.
                 double eos = spiral.StartDirection + spiral.SweepAngle;
                 double nline = (subGeometry[1] as Line).Direction;
-                if (Bentley.RalmeNo.LinearGeometry.Helpers.BCMath.AnglesNearEqual(eos, nline, .1))
+                if (Bentley.RalmeNo.LinearGeometry.BCMath.AnglesNearEqual(eos, nline, .1))
                     return true;
                 else
                 {

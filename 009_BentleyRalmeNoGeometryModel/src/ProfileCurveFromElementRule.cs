@@ -550,7 +550,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (this.BackComponentSnapPoint != null && this.BackProfileEntity.BaseProfileGeometry is ProfileComplex)
                 {
-                    var rule = this.BackComponentSnapPoint.PointElement.GeometricRule as Bentley.RalmeNo.LinearGeometry.Pnt2dToLinElemPositionRule;
+                    var rule = this.BackComponentSnapPoint.PointElement.GeometricRule as Bentley.RalmeNo.GeometryModel.Pnt2dToLinElemPositionRule;
                     if (null != rule)
                     {
                         m_backReferenceProfile = this.BackElement.GetGeometry(rule.SegmentTag) as LinearGeometry.ProfileElement;

@@ -54,7 +54,7 @@ namespace Bentley.RalmeNo.GeometryModel
         public ProfileElemToProfileElemVariableOffsetRuleController(IObjectTracker objectSpace, ProfileElemToProfileElemVariableOffsetRule rule)
             : base(objectSpace, rule)
         {
-            m_geometricSpace = rule.TargetTwoDSpace as Bentley.RalmeNo.LinearGeometry.LongSectionSpace;
+            m_geometricSpace = rule.TargetTwoDSpace as Bentley.RalmeNo.GeometryModel.LongSectionSpace;
             // The entries are read from the existing rule. The finally block makes sure every
             // holder is non-null afterwards, even if the read fails part-way.
             try
