@@ -342,13 +342,13 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (ReferenceLinearEntity2d == null)
             {
-                report.AddLog(success: false, this, " : Missing ReferenceLinearEntity2d.");
+                report.AddLog(true, this, " : Missing ReferenceLinearEntity2d.");
             }
             if (DeltaZ == null)
             {
-                // This log is written with success true, so a missing DeltaZ is recorded but does
+                // This log is written as not severe, so a missing DeltaZ is recorded but does
                 // not fail the integrity check.
-                report.AddLog(success: true, this, " : Missing DeltaZ.");
+                report.AddLog(false, this, " : Missing DeltaZ.");
             }
         }
     }

@@ -280,9 +280,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 // element. Whichever it is gets swapped to the new half that touches that
                 // neighbour.
                 if(rule.AheadElement == entity)
-                    rule.SwapToNewAheadReference(objectSpace, backRule.TargetLinearEntity);
+                    rule.SwapToNewAheadReference(objectSpace, backRule.TargetLinearEntity, false);
                 else
-                    rule.SwapToNewBackReference(objectSpace, backRule.TargetLinearEntity);
+                    rule.SwapToNewBackReference(objectSpace, backRule.TargetLinearEntity, false);
                 objectSpace.PersistChanges(rule);
                 }
 
@@ -290,9 +290,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 IBackAndAheadElementsRule rule = aheadElement.GeometricRule as IBackAndAheadElementsRule;
                 if(rule.AheadElement == entity)
-                    rule.SwapToNewAheadReference(objectSpace, aheadRule.TargetLinearEntity);
+                    rule.SwapToNewAheadReference(objectSpace, aheadRule.TargetLinearEntity, false);
                 else
-                    rule.SwapToNewBackReference(objectSpace, aheadRule.TargetLinearEntity);
+                    rule.SwapToNewBackReference(objectSpace, aheadRule.TargetLinearEntity, false);
                 objectSpace.PersistChanges(rule);
                 }
 
