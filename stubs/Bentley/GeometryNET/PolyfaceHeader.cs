@@ -2,7 +2,7 @@
 
 namespace Bentley.GeometryNET
 {
-    public class PolyfaceHeader
+    public partial class PolyfaceHeader
     {
         /// <summary>Which sides of a single-sheet cut/fill are kept.</summary>
         public enum ComputeSingleSheetOption

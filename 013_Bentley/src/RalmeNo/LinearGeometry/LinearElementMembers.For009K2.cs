@@ -189,6 +189,50 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
     }
 
+    public partial class LinearPointCollection
+    {
+        /// <summary>The projection of these points on the other collection segment by segment (a pair of collections per segment).</summary>
+        public unsafe LinearPointProjectionBySegmentsResult ProjectBySegments(LinearPointCollection other, double tolerance)
+        {
+            int count = NativeLinearElementK2.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance, null, null, null, 0);
+            var onThis = new IntPtr[Math.Max(count, 0)];
+            var onOther = new IntPtr[onThis.Length];
+            var reversed = new bool[onThis.Length];
+            if (onThis.Length > 0)
+            {
+                fixed (IntPtr* onThisP = onThis)
+                fixed (IntPtr* onOtherP = onOther)
+                fixed (bool* reversedP = reversed)
+                    count = NativeLinearElementK2.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance,
+                        (IBcLinearElPointArray**)onThisP, (IBcLinearElPointArray**)onOtherP, reversedP, onThis.Length);
+            }
+            GC.KeepAlive(this);
+            GC.KeepAlive(other);
+            if (count <= 0)
+                return null;
+            var segmentsOnThis = new LinearPointCollection[count];
+            var segmentsOnOther = new LinearPointCollection[count];
+            for (int i = 0; i < count; i++)
+            {
+                segmentsOnThis[i] = new LinearPointCollection((IBcLinearElPointArray*)onThis[i], m_Element);
+                segmentsOnOther[i] = new LinearPointCollection((IBcLinearElPointArray*)onOther[i], other.m_Element);
+            }
+            Array.Resize(ref reversed, count);
+            return new LinearPointProjectionBySegmentsResult(segmentsOnThis, segmentsOnOther, reversed);
+        }
+    }
+
+    public partial class LinearPointProjectionBySegmentsResult
+    {
+        internal LinearPointProjectionBySegmentsResult(LinearPointCollection[] pointsOnThis, LinearPointCollection[] pointsOnProjected, bool[] isReverse)
+        {
+            m_segPointsOnProjSArray = pointsOnThis;
+            m_segPointsOnPerpArray = pointsOnProjected;
+            m_isReverseArrayAP = isReverse;
+            m_numElPntArrays = pointsOnThis.Length;
+        }
+    }
+
     public unsafe abstract partial class ProfiledElement
     {
         /// <summary>Adds the element's high and low points (and end points when asked) to the points; gives the points back.</summary>
@@ -293,6 +337,10 @@ namespace Bentley.RalmeNo.LinearGeometry
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern bool ProjectPointArrays(IBcLinearElPointArray* points, IBcLinearElPointArray* otherPoints, int option, bool allowExtension, double tolerance,
             IBcLinearElPointArray** onThis, IBcLinearElPointArray** onOther, bool* reversed);
+
+        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
+        internal static extern int ProjectPointArraysBySegments(IBcLinearElPointArray* points, IBcLinearElPointArray* otherPoints, double tolerance,
+            IBcLinearElPointArray** onThis, IBcLinearElPointArray** onOther, bool* reversed, int maxCount);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern int GetMatchCount(IBcLinearEl* element, IBcLinearEl* other, bool byPosition);

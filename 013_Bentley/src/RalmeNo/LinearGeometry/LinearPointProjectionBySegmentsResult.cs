@@ -8,7 +8,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     /// Result of <see cref="LinearPointProjectionSequence"/>.
     /// IEnumerable object that yields points on this element projected perpendicular to another as pair of points.
     /// </summary>
-    public class LinearPointProjectionBySegmentsResult
+    public partial class LinearPointProjectionBySegmentsResult
     {
 
         /// <summary>
