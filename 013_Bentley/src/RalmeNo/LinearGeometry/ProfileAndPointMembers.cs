@@ -54,7 +54,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     public partial class LinearPointCollection
     {
         /// <summary>The profile through the points: each at its distance along (x) and elevation (y).</summary>
-        public ProfileElement Profile
+        public ProfileLineString Profile
         {
             get
             {
