@@ -11,8 +11,8 @@ namespace BraviLia.Tests
 {
     /// <summary>
     /// The sign-assembly add-in (099, task BraviLia) loaded into ustation.exe: its key-ins through the host's dispatch,
-    /// and the jobs the main panel's buttons start (WPF does not run here): saving and opening an assembly, and placing
-    /// its post on the design file.
+    /// and the jobs the main panel starts (WPF does not run here): saving and opening an assembly, and the connector
+    /// transition it runs when it opens.
     /// </summary>
     public class SignsAppTests : IDisposable
     {
