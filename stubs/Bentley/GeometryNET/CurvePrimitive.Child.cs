@@ -1,7 +1,7 @@
 // Stand-in for the host geometry library's members the civil geometry model (009) calls on curves: a primitive that
 // holds a child curve vector (the loops of union and parity regions), a line primitive read as a segment, line
-// strings read into any list, region kinds, a linear vector with the default orientation, and mesh polygons and
-// copies (extension members, PolyfaceHeader itself untouched).
+// strings read into any list, region kinds, adjacent line strings joined, a linear vector with the default orientation,
+// and mesh polygons and copies (extension members).
 using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
@@ -55,6 +55,22 @@ namespace Bentley.GeometryNET
         public bool IsParityRegion
         {
             get { return GetBoundaryType() == BoundaryType.ParityRegion; }
+        }
+
+        /// <summary>Joins each line string with the next one where it starts at the previous one's end (in place).</summary>
+        public void ConsolidateAdjacentPrimitives()
+        {
+            for (int i = Count - 1; i > 0; i--)
+            {
+                var previous = new List<DPoint3d>();
+                var next = new List<DPoint3d>();
+                if (!this[i - 1].TryGetLineString(previous) || !this[i].TryGetLineString(next) || previous.Count == 0 || next.Count == 0
+                    || previous[previous.Count - 1].Distance(next[0]) > 1.0e-10)
+                    continue;
+                previous.AddRange(next.GetRange(1, next.Count - 1));
+                this[i - 1] = CurvePrimitive.CreateLineString(previous);
+                RemoveAt(i);
+            }
         }
 
         /// <summary>One line string through the points, without forcing the XY orientation.</summary>

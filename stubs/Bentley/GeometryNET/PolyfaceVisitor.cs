@@ -1,6 +1,7 @@
 // Stand-in for the host geometry library's mesh visitor (Bentley.GeometryNET.PolyfaceVisitor) that the civil geometry
 // model (009) walks meshes with: face by face over the stand-in mesh's own facets (its points, with the first point
-// repeated NumberWrap times), the face's edge count, its centroid, normal and area, and the faces a ray passes through.
+// repeated NumberWrap times) and their mesh indices, the face's edge count, its centroid, normal and area, and the faces a
+// ray passes through.
 using System;
 using System.Collections.Generic;
 
@@ -11,6 +12,11 @@ namespace Bentley.GeometryNET
         internal int FacetCountInternal
         {
             get { return m_facets.Count; }
+        }
+
+        internal int[] FacetIndices(int facet)
+        {
+            return m_facets[facet];
         }
 
         internal List<DPoint3d> FacetPoints(int facet)
@@ -59,6 +65,21 @@ namespace Bentley.GeometryNET
             if (m_facet + 1 >= m_mesh.FacetCountInternal)
                 return false;
             Load(m_facet + 1);
+            return true;
+        }
+
+        /// <summary>
+        /// The mesh index of the face's point at the position (wrap included) and whether the edge from it is visible
+        /// (the stand-in keeps no hidden edges: always true); false past the face's points.
+        /// </summary>
+        public bool TryGetClientZeroBasedPointIndex(int position, out int zeroBasedIndex, out bool visible)
+        {
+            zeroBasedIndex = -1;
+            visible = true;
+            if (m_facet < 0 || position < 0 || position >= m_points.Count)
+                return false;
+            int[] indices = m_mesh.FacetIndices(m_facet);
+            zeroBasedIndex = indices[position % indices.Length];
             return true;
         }
 
