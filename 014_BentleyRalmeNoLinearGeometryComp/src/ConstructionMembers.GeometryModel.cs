@@ -1,7 +1,7 @@
 // The members of the complex constructions and transition links that the geometry model's rules (009) call: their
-// constructors from the elements they join, the values they are set up with, and their solutions. The construction
-// work is native (the civil engine's constructors), reached through this assembly's Module1, declared without bodies
-// as the other natives are.
+// constructors from the elements they join, the values they are set up with, and their solutions (the S-curve's with
+// both elements adjusted alike). The construction work is native (the civil engine's constructors), reached through
+// this assembly's Module1, declared without bodies as the other natives are.
 using System;
 using System.Runtime.CompilerServices;
 using System.Security;
@@ -212,6 +212,15 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             var element = Module1.GetSideSolution(m_nativePtr.ToPointer(), (int)selection);
             GC.KeepAlive(this);
             return NativeResults.Element(element);
+        }
+    }
+
+    public partial class SCSTSCSFromAnyToAnyConstructor
+    {
+        /// <summary>The solution with both elements adjusted alike (as the profile reverse curves ask for it).</summary>
+        public LinearElement GetSolution(bool sameSide, bool adjustElements)
+        {
+            return GetSolution(sameSide, adjustElements, adjustElements);
         }
     }
 
