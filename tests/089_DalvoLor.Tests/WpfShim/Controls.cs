@@ -1,4 +1,5 @@
-// Test-side stand-ins for the WPF classes 089's WPF user control and window derive from or hold (see the .csproj).
+// Test-side stand-ins for the WPF classes 089's WPF user control and window derive from or hold (see the .csproj), and
+// 216_Signals' Program constructor and place panel (216's tests copy this beside them too).
 namespace System.Windows
 {
     public class Window { }
@@ -12,4 +13,11 @@ namespace System.Windows.Controls
     public class Expander { }
     public class TextBox { }
     public class TreeView { }
+    public class ListView { }
+    public class StackPanel { }
+
+    public class ListViewItem
+    {
+        public bool IsSelected { get; set; }
+    }
 }
