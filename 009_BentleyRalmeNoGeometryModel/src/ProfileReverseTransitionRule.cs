@@ -116,7 +116,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         #endregion
 
-        private Logger m_logger;
+        private RalmeNo.Logger m_logger;
 
         /// <summary>
         /// Default constructor
@@ -929,7 +929,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary>
         /// Retrieves a logger instance. Internally lazy initialized.
         /// </summary>
-        private Logger Log
+        private RalmeNo.Logger Log
         {
             // The logger is created on first use, named after the runtime type.
             get
@@ -938,7 +938,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     return m_logger;
                 }
-                return m_logger = new Logger(GetType().ToString());
+                return m_logger = new RalmeNo.Logger(GetType().ToString());
             }
         }
         #endregion
@@ -1669,7 +1669,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 /// <summary>
                 /// Retrieves a reference to a logger.
                 /// </summary>
-                private Logger Log { get { return m_owner.Log; } }
+                private RalmeNo.Logger Log { get { return m_owner.Log; } }
                 #endregion
 
                 #region Constructors
