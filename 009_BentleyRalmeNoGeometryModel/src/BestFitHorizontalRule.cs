@@ -61,7 +61,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // The option must be set before CreateGeometry, which builds the target through
             // ConstructTarget and branches on it.
             BestFit.Value = BestFitHorizontalOption.SingleElementBestFit;
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         /// <summary>
@@ -78,7 +78,7 @@ namespace Bentley.RalmeNo.GeometryModel
             AddEntry((uint)RuleEntryTag.SpiralLengthRounding, spiralLengthRounding);
             AddEntry((uint)RuleEntryTag.FlatteningRadius, flatteningRadius);
             BestFit.Value = BestFitHorizontalOption.MultiElementBestFit;
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         /// <summary>
@@ -97,7 +97,7 @@ namespace Bentley.RalmeNo.GeometryModel
             AddEntry((uint)RuleEntryTag.SpiralLengthRounding, spiralLengthRounding);
             AddEntry((uint)RuleEntryTag.FlatteningRadius, flatteningRadius);
             BestFit.Value = BestFitHorizontalOption.BestFitByEdges;
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         public LinearEntity ReferenceCenter

@@ -64,7 +64,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Entries must be in place before CreateGeometry, because ConstructTarget reads them.
             SetSegmentDefinition(segDefinition);
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         /// <summary>
@@ -88,7 +88,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                CreateGeometry(template);
+                CreateGeometry(template, false);
             }
         }
 
@@ -376,7 +376,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                startPoint = new PointEntry(startPointEntry);
+                startPoint = new PointEntry(startPointEntry, false);
             }
 
             PointEntity2d endPointEntry = EndPointEntity2d;
@@ -387,7 +387,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                endPoint = new PointEntry(endPointEntry);
+                endPoint = new PointEntry(endPointEntry, false);
             }
 
             SegmentDefinition definition1 = new SegmentDefinition(startPoint, splitPointEntry);

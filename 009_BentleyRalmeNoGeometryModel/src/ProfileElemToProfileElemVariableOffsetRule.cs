@@ -154,7 +154,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             SetDistanceDefinition(distanceDefinition);
 
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
 
@@ -182,7 +182,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // chosen solution direction is in effect when the target is first built.
             m_solutionSelection = reverseSolution;
 
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         /// <summary>
@@ -243,7 +243,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             OffsetMethod.Value = OffsetDefinitionMethod.VariableOffset;
 
-            CreateGeometry(factory);
+            CreateGeometry(factory, false);
         }
 
         /// <summary>

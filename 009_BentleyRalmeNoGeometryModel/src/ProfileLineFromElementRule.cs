@@ -122,7 +122,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Geometry is built only after all entries are added, because ConstructTarget reads
             // them.
-            this.CreateGeometry(factory);
+            this.CreateGeometry(factory, false);
         }
         #endregion
         #region Public Properties
