@@ -1,6 +1,7 @@
 namespace Bentley.RalmeNo.GeometryModel
 	{
 	using Bentley.ECObjects.Instance;
+	using Bentley.GeometryNET;
 	using Bentley.RalmeNo.LinearGeometry;
 	using System;
 	using System.Collections.Generic;
@@ -369,7 +370,7 @@ namespace Bentley.RalmeNo.GeometryModel
 				if (profiledElement != null)
 					return profiledElement.PlanDefinition;
 
-				var resultGeometry = Create2DLineString(this.BaseGeometry);
+				LinearElement resultGeometry = Create2DLineString(this.BaseGeometry);
 				if (resultGeometry != null)
 					{
 					// the input geometry (as vertical profile) is not just a LineString, maybe it is a LinearComplex.
