@@ -8,58 +8,10 @@ namespace PavementMarkingTool
     /// line: its parts from the one nearest the first pick to the one nearest the second, the end
     /// parts cut at the picks' feet; the first pick gives the side.
     /// </summary>
-    public class StripeComplexStringPlacement : IPrimitiveCommandEvents
+    public class StripeComplexStringPlacement : StripeSpanPlacement
     {
-        private Point3d FirstPoint { get; set; }
-        private bool FirstPointEntered { get; set; }
-
-        private int GraphicGroup { get; }
-            = Program.microstation.UpdateGraphicGroupNumber();
-
-        public void Keyin( string Keyin ) { }
-
-        public void DataPoint( ref Point3d point, View view )
+        protected override void DrawSpan( Point3d point, View view, MsdDrawingMode drawMode )
         {
-            if ( !FirstPointEntered )
-            {
-                FirstPoint = point;
-                FirstPointEntered = true;
-                Program.microstation.ShowPrompt( "Select Second Point" );
-                return;
-            }
-
-            Draw( ref point, view, MsdDrawingMode.msdDrawingModeNormal );
-            Program.microstation.CommandState.StartDefaultCommand();
-        }
-
-        public void Reset()
-        {
-            StripeUtility.ClearElementData();
-            Program.microstation.CommandState.StartDefaultCommand();
-        }
-
-        public void Cleanup() { }
-
-        public void Dynamics( ref Point3d point, View view, MsdDrawingMode drawMode )
-        {
-            Draw( ref point, view, drawMode );
-        }
-
-        public void Start()
-        {
-            FirstPointEntered = false;
-            Program.microstation.ShowCommand( "Draw Stripes" );
-            Program.microstation.ShowPrompt( "Select First Point" );
-            Program.microstation.CommandState.StartDynamics();
-        }
-
-        private void Draw( ref Point3d point, View view, MsdDrawingMode drawMode )
-        {
-            if ( !FirstPointEntered || Program.microstation.Point3dEqual( FirstPoint, ref point ) )
-            {
-                return;
-            }
-
             List<Element> elements = ElementUtility.GetElementsFromComplexString(
                 Program.fdotpmt.separation_firstline.AsComplexStringElement(), true );
             int first = elements.IndexOf( ElementUtility.FindClosestElementToPoint( FirstPoint, elements ) );

@@ -6,58 +6,10 @@ namespace PavementMarkingTool
     /// Two-pick tool that stripes a span of the line or line string taken from the separation
     /// first line, bounded by where the picks fall on it; the first pick gives the side.
     /// </summary>
-    public class StripeLinePlacement : IPrimitiveCommandEvents
+    public class StripeLinePlacement : StripeSpanPlacement
     {
-        private Point3d FirstPoint { get; set; }
-        private bool FirstPointEntered { get; set; }
-
-        private int GraphicGroup { get; }
-            = Program.microstation.UpdateGraphicGroupNumber();
-
-        public void Keyin( string Keyin ) { }
-
-        public void DataPoint( ref Point3d point, View view )
+        protected override void DrawSpan( Point3d point, View view, MsdDrawingMode drawMode )
         {
-            if ( !FirstPointEntered )
-            {
-                FirstPoint = point;
-                FirstPointEntered = true;
-                Program.microstation.ShowPrompt( "Select Second Point" );
-                return;
-            }
-
-            Draw( ref point, view, MsdDrawingMode.msdDrawingModeNormal );
-            Program.microstation.CommandState.StartDefaultCommand();
-        }
-
-        public void Reset()
-        {
-            StripeUtility.ClearElementData();
-            Program.microstation.CommandState.StartDefaultCommand();
-        }
-
-        public void Cleanup() { }
-
-        public void Dynamics( ref Point3d point, View view, MsdDrawingMode drawMode )
-        {
-            Draw( ref point, view, drawMode );
-        }
-
-        public void Start()
-        {
-            FirstPointEntered = false;
-            Program.microstation.ShowCommand( "Draw Stripes" );
-            Program.microstation.ShowPrompt( "Select First Point" );
-            Program.microstation.CommandState.StartDynamics();
-        }
-
-        private void Draw( ref Point3d point, View view, MsdDrawingMode drawMode )
-        {
-            if ( !FirstPointEntered || Program.microstation.Point3dEqual( FirstPoint, ref point ) )
-            {
-                return;
-            }
-
             // The vertices between the segments nearest the picks, their ends moved onto the
             // picks' feet on those segments; the pick nearer the string's start comes first, so
             // the span keeps the string's direction.
