@@ -1209,7 +1209,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearEntity2d targetArcEntity = TargetArcEntity;
             if (targetArcEntity != null)
             {
-                TwoDSpace targetSpace = targetArcEntity.GeometricSpace;
+                TwoDSpace targetSpace = targetArcEntity.GeometricSpace as TwoDSpace;
                 // When the target geometry is not a circular arc, every missing point holder is
                 // created at the origin.
                 DPoint3d point = DPoint3d.Zero;
