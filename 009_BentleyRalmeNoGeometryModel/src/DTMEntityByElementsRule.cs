@@ -2350,7 +2350,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         private static List<DPoint3d[]> GetEntityPoints(LinearEntity refLinearEntity, DTMFeatureType featureType, bool closePoints, ProfileType tag)
         {
-            LinearEntity baseGeometry = GetEntityBaseGeometry(refLinearEntity, featureType, (int)tag);
+            Bentley.RalmeNo.LinearGeometry.LinearElement baseGeometry = GetEntityBaseGeometry(refLinearEntity, featureType, (int)tag);
 
             return GetElementPoints(baseGeometry, closePoints);
         }
