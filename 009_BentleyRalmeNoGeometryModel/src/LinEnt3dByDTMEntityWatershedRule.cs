@@ -80,7 +80,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Total area starts at zero and the sump point at the origin, so both outputs exist
             // before any computation.
             AddEntry((uint)EntryTags.TotalArea, new AreaEntry(0.0));
-            AddEntry((uint)EntryTags.SumpPoint,new PointEntry(new PointEntity3d(new Bentley.GeometryNET.DPoint3d()),true));
+            AddEntry((uint)EntryTags.SumpPoint,new PointEntry(PointEntity3d.Create(new Bentley.GeometryNET.DPoint3d()),true));
             // Geometry is built at the end of construction, after all entries exist, because
             // ConstructTarget reads them.
             CreateGeometry(factory, true);

@@ -871,7 +871,7 @@ namespace Bentley.RalmeNo.GeometryModel {
                         planEntity.AssignGeometry(elem);
 
                         // reset rules based on new geometry
-                        if(copyPair.Key is LinearEntity2dInPlan && copyPair.Key.DrivingRule != null) {
+                        if(copyPair.Key is LinearEntity2dInPlan && ((LinearEntity2dInPlan)copyPair.Key).DrivingRule != null) {
                             ComplexRuleEntry.DirectionEnum[] index = null;
                             AddCivilRulesToExistingGeometryHelper.Create(true,true).BuildRuleFromGeometry(this.m_objectTracker, civilModel,
                                       this.m_planSpace.GetLinearEntity2dInPlanFactory(), planEntity,
