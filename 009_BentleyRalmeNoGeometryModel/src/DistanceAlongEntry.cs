@@ -10,7 +10,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// The DistanceAlongEntry class defines a signed distance in a 2D De-Normalized Parameter Database. Seed must exist before the time of use, therefore, there is 
     /// no implicit instantiation of a distance along entry.
     /// </summary>
-    public class DistanceAlongEntry : SignedDistanceEntry
+    public partial class DistanceAlongEntry : SignedDistanceEntry
         {
         /// <summary>
         /// This method Registers the Object in the GeometryModel into the schema.

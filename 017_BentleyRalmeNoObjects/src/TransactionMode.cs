@@ -21,6 +21,10 @@ namespace Bentley.RalmeNo.Objects
     /// Queue all the commits and send them back to AO to commit after all processing is done.
     /// </summary>
     Dynamics     = 3,
-    Dynamic      = Dynamics
+    Dynamic      = Dynamics,
+    /// <summary>
+    /// Objects copied with everything they own into another model (009's long section space copies itself only in it).
+    /// </summary>
+    DeepCopy     = 4
   }
 }

@@ -29,7 +29,7 @@ namespace Bentley.GeometryNET
 
         // The stand-in's own data: the points and, for each facet, the indices of its points (counter-clockwise seen
         // from its front). The host's mesh kernels (clipping, cut/fill, visibility, draping) are not rebuilt.
-        private readonly System.Collections.Generic.List<DPoint3d> m_points = new System.Collections.Generic.List<DPoint3d>();
+        private readonly System.Collections.Generic.List<DPoint3d> m_points = new DPoint3dCollection();
         private readonly System.Collections.Generic.List<int[]> m_facets = new System.Collections.Generic.List<int[]>();
 
         public static PolyfaceHeader New()
