@@ -196,7 +196,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if ((eastEntry.LinearEntity2d.BaseLinearEntity2d != null) && (thisEntityRule != null && thisEntityRule.IsLinearEntityEmbedded(eastEntry.LinearEntity2d.BaseLinearEntity2d)))
                 return GetIndex(eastEntry, startOfEntity, cplxIsReverse);
 
-            ComplexRuleEntry westEntry = thisEntityRule != null ? thisEntityRule.GetLinearEntryFromComplexRuleByPoint(basePoint, false) : null;
+            ComplexRuleEntry westEntry = thisEntityRule != null ? thisEntityRule.GetLinearEntryFromComplexRuleByPoint(basePoint, false, false) : null;
 
             // check for an existing marker to use a position marker
             Pnt2dToLinElemPositionRule markerRule = null;

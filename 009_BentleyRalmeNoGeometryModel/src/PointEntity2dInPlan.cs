@@ -387,7 +387,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 ObjectExtensionMethods.CreateCallback<Pnt2dRelativeRotationRule> createCallback = () => { return new Pnt2dRelativeRotationRule(entity, this); };
                 // The rule is created in the same object space as this point, through the
                 // callback.
-                this.CreateInSameObjectSpace(createCallback);
+                ObjectExtensionMethods.CreateInSameObjectSpace(this, createCallback);
             }
             else if (CurrentRelativeRotationRule != null)
             {
