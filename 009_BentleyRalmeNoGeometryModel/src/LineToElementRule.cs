@@ -630,7 +630,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (TargetLinearEntity.BaseGeometry is LinearComplex)
             {
-                return tag.GetGeometryFromTag(GetValidGeometryTags(), TargetLinearEntity.BaseGeometry as LinearComplex);
+                return GeometryTag.GetGeometryFromTag(tag, GetValidGeometryTags(), TargetLinearEntity.BaseGeometry as LinearComplex);
             }
             else if (tag.Name == TAG_Line)
             {
