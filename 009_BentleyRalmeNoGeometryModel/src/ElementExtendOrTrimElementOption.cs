@@ -7,6 +7,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// TransitionExtendOrTrimElementOption.Back.
         /// </summary>
         None = 1,
-        Back = 2
+        Back = 2,
+        Length = 3
     }
 }
