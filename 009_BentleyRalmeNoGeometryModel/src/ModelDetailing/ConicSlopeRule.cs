@@ -896,7 +896,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
         {
             DefaultFeatureFactory factory = new DefaultFeatureFactory();
 
-            PointEntity3dFactory pointFactory = threeDSpace.GetFeaturizedPointEntity3dFactory(factory);
+            IPointEntity3dFactory pointFactory = threeDSpace.GetFeaturizedPointEntity3dFactory(factory);
             PointEntity3d feature = pointFactory.CreatePointEntity3d(pointElement);
             return feature;
         }
