@@ -5,6 +5,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
     using Bentley.RalmeNo.GeometryModel.CatenaryLine;
     using Bentley.RalmeNo.GeometryModel.Rail;
     using Bentley.RalmeNo.GeometryModel.SuperElevation;
+    using Bentley.RalmeNo.LinearGeometry;
     using Bentley.RalmeNo.Model;
     using Bentley.RalmeNo.Objects;
     using System;

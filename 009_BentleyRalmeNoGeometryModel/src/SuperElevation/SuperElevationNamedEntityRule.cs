@@ -875,7 +875,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                             // station.
                             if (intersections.Count > 0)
                             {
-                                ILinearIntersection intersection = intersections.Item(0);
+                                LinearIntersection intersection = intersections.Item(0);
                                 // DistanceAlong on the first line, which starts at station 0, is
                                 // taken as the station itself.
                                 finalDistance1 = intersection.PointOn1.DistanceAlong;

@@ -155,7 +155,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             SetReferenceSlopeConstraintTransitionEntity2(null);
 
             // Constrain the transition point on the BaseHorizontal
-            LinearReferencePoint point = reference.BaseGeometry.GetPointAtDistanceOffset(distance.Value, 0.0);
+            LinearPoint point = reference.BaseGeometry.GetPointAtDistanceOffset(distance.Value, 0.0);
             // The point is taken on the reference geometry at the entry's distance with zero
             // offset, so it lies on the baseline itself.
             DPoint3d pt = point.Coordinates;
