@@ -6,9 +6,9 @@ namespace Bentley.DgnPlatformNET
 {
     public static class DgnModelRefAttachments
     {
-        public static List<DgnAttachment> GetDgnAttachments(this DgnModelRef modelRef)
+        public static DgnAttachmentCollection GetDgnAttachments(this DgnModelRef modelRef)
         {
-            return modelRef.GetDgnModel().GetDgnAttachments();
+            return new DgnAttachmentCollection(modelRef.GetDgnModel().GetDgnAttachments());
         }
     }
 }
