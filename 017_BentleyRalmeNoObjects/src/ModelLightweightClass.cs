@@ -19,7 +19,7 @@ namespace Bentley.RalmeNo.Objects
     /// <summary>
     /// Type Safe LightweightClass
     /// </summary>
-    public class ModelLightweightClass : TypedLightweightClass
+    public partial class ModelLightweightClass : TypedLightweightClass
     {
         #region Delegates
 
