@@ -7,7 +7,7 @@ namespace Bentley.RalmeNo.Objects
     /// (ecClass.SetPreviousClassName(...)); ECHelpers keeps the static form, which files importing it with using static
     /// call by its simple name.
     /// </summary>
-    public static class ECHelpersClassExtensions
+    public static partial class ECHelpersClassExtensions
     {
         public static void SetPreviousClassName(this IECClass ecClass, string oldClassName, string oldSchemaFullName)
         {

@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.Objects
     /// ECHelpers' relationship helpers in the extension form some schema factories call them in
     /// (schema.AddRelationship(...), constraint.SetRelationshipConstraintIsMandatory()).
     /// </summary>
-    public static class ECHelpersRelationshipExtensions
+    public static partial class ECHelpersRelationshipExtensions
     {
         public static IECRelationshipClass AddRelationship(this IECSchema schema, string relName, StrengthType strength, IECClass sourceClass, Cardinality sourceCardinality, IECClass targetClass, Cardinality targetCardinality)
         {
