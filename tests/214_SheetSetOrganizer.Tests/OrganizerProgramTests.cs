@@ -74,6 +74,10 @@ namespace SheetSetOrganizer.Tests
                 var main = Program.GetType("SheetSetOrganizer.Program").GetMethod("Main", BindingFlags.Static | BindingFlags.NonPublic);
                 main.Invoke(null, new object[] { new string[0] });
             }
+            // The closed windows' fonts are finalized here, while no window draws: libgdiplus once crashed (double free
+            // in GdipDeleteFont) when the finalizer freed them while the next test's window was at work.
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
             if (failure != null) throw new Exception("The main window's handler failed", failure);
         }
 
