@@ -357,7 +357,7 @@ namespace Bentley.RalmeNo.GeometryModel {
 
             // Clears warnings from the previous evaluation so only this run's merge/append error
             // is reported.
-            RemoveObjectStatus((ulong)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing);
+            RemoveObjectStatus((uint)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing);
             CLRDTM targetDTM = null;
 
             // With more than one source on the target, the previous state is restored first and
@@ -463,19 +463,19 @@ namespace Bentley.RalmeNo.GeometryModel {
                 if (errMsg == "MERGEDTMENCLOSESOLDTIN")
                 {
                     AddObjectStatus("DTMMERGEAPPEND", ObjectStatusCategory.ObjectStatusCategoryType.Warning,
-                        (ulong)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
+                        (uint)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
                         StringLocalizer.Instance.GetLocalizedString("MergeAppendError"), StringLocalizer.Instance.GetLocalizedString("MergingTerrainEnclosesTerrain"));
                 }
                 else if (errMsg == "MERGETINSDONOTINTERSECT")
                 {
                     AddObjectStatus("DTMMERGEAPPEND", ObjectStatusCategory.ObjectStatusCategoryType.Warning,
-                        (ulong)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
+                        (uint)ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
                         StringLocalizer.Instance.GetLocalizedString("MergeAppendError"), StringLocalizer.Instance.GetLocalizedString("MergingTerrainsDoNotOverlap"));
                 }
                 else
                 {
                     AddObjectStatus("DTMMERGEAPPEND", ObjectStatusCategory.ObjectStatusCategoryType.Warning,
-                        (ulong) ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
+                        (uint) ObjectStatusCategory.ObjectStatusCategoryType.DataProcessing, TargetDTMEntity.Name,
                         StringLocalizer.Instance.GetLocalizedString("MergeAppendError"),
                         StringLocalizer.Instance.GetLocalizedString("MergingUnknownError"));
                 }

@@ -171,7 +171,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // the result is null.
                     foreach (DTMDynamicFeatureInfo feature in pondCalculation.PondFeatures)
                         {
-                        if (feature.FeatureType == DTMFeatureType.RandomBreakLine)
+                        if (feature.FeatureType == DTMDynamicFeatureType.RandomBreakLine)
                             {
                             ls = new LineString3d (feature.FeaturePoints);
                             break;

@@ -5,7 +5,7 @@ namespace Bentley.TerrainModelNET.Formats
 {
     /// <summary>
     /// Units of the coordinates in a terrain file. Cast to and from the native FileUnit, so both keep
-    /// the same names and values (several names share a value: None, Unknown, NullSubUnit and TERRAIN_MODEL_FILE_UNIT_Undefined; Meters and
+    /// the same names and values (several names share a value: None, Unknown, NullSubUnit, TERRAIN_MODEL_FILE_UNIT_Undefined and Unspecified; Meters and
     /// Meter; SurveyFeet and USsurveyFoot).
     /// </summary>
     public enum FileUnit
@@ -14,6 +14,7 @@ namespace Bentley.TerrainModelNET.Formats
         Unknown = None,
         NullSubUnit = None,
         TERRAIN_MODEL_FILE_UNIT_Undefined = None,
+        Unspecified = None,
         Millimeters = 1,
         Centimeters = 2,
         Meters = 3,

@@ -5,7 +5,7 @@ using Bentley.TerrainModelNET;
 
 namespace Bentley.RalmeNo.TerrainModel
 {
-    public static class CivilDTM
+    public static partial class CivilDTM
     {
         /// <summary>A copy of the terrain with every coordinate transformed; the terrain itself is left as it is.</summary>
         public static DTM GetTransformedDTM(DTM dtm, DTransform3d transform)

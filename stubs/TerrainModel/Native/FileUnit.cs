@@ -8,6 +8,7 @@ namespace Bentley.TerrainModel
         Unknown = None,
         NullSubUnit = None,
         TERRAIN_MODEL_FILE_UNIT_Undefined = None,
+        Unspecified = None,
         Millimeters = 1,
         Centimeters = 2,
         Meters = 3,

@@ -81,6 +81,8 @@ namespace Bentley.TerrainModelNET
         DrainagePond = 5,
         AscentTrace = 6,
         DescentTrace = 7,
+        /// <summary> A pond's boundary line, among the features a pond calculation hands back. </summary>
+        RandomBreakLine = 8,
     }
 
     /// <summary>

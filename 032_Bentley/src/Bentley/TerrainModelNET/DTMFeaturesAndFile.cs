@@ -18,8 +18,8 @@ namespace Bentley.TerrainModelNET
             get { return m_lastModifiedTime; }
         }
 
-        /// <summary> Adds a linear feature of the type through the points; returns its identifier. </summary>
-        public unsafe DTMFeatureId AddLinearFeature(IEnumerable<DPoint3d> points, DTMFeatureType featureType, long userTag)
+        /// <summary> Adds a linear feature of the type through the points (user tag 0 when none is given: no tag); returns its identifier. </summary>
+        public unsafe DTMFeatureId AddLinearFeature(IEnumerable<DPoint3d> points, DTMFeatureType featureType, long userTag = 0)
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
@@ -48,8 +48,8 @@ namespace Bentley.TerrainModelNET
             return new DTMFeatureId(id);
         }
 
-        /// <summary> Adds a point feature of one point. </summary>
-        public DTMFeatureId AddPointFeature(DPoint3d point, long userTag)
+        /// <summary> Adds a point feature of one point (user tag 0 when none is given: no tag). </summary>
+        public DTMFeatureId AddPointFeature(DPoint3d point, long userTag = 0)
         {
             return AddPointFeature(new[] { point }, userTag);
         }
