@@ -372,7 +372,7 @@ namespace Bentley.RalmeNo.GeometryModel {
                     DTMedit = true;
                     // Empty sources are skipped, and the first non-empty one is cloned as the
                     // seed, whatever its option says.
-                    if (item.DTMEntity.State != EvaluationState.Empty) {
+                    if (item.DTMEntity.State != State.Empty) {
 
                         if (firstTriagulatedDTM == null) {
                             firstTriagulatedDTM = item.DTMEntity.DTM.Clone();

@@ -993,8 +993,8 @@ namespace Bentley.RalmeNo.GeometryModel
       LinearEntity2dInPlanShadow shadow = entity as LinearEntity2dInPlanShadow;
 
       if (entity != null &&
-              entity.GeometryClass == GeometricEntityClass.Layout &&
-              entity.State != GeometricEntityState.Deleted &&
+              entity.GeometryClass == GeometryClass.Layout &&
+              entity.State != State.Deleted &&
               intervalCount == 0 &&
               shadow == null)
         return true;

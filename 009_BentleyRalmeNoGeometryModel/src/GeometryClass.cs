@@ -9,5 +9,9 @@ namespace Bentley.RalmeNo.GeometryModel
         Construction = 1,
         InternalConstruction = 2,
         PickableConstruction = 3,
+        /// <summary>
+        /// The layout class: the entities of the design itself, not of construction (the normal class).
+        /// </summary>
+        Layout = Normal,
     }
 }

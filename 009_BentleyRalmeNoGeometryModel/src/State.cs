@@ -10,6 +10,9 @@ namespace Bentley.RalmeNo.GeometryModel
         Valid = 2,
         // The states the complex rules also give an entity: made and not yet evaluated, and no longer there.
         New = 3,
-        NonExistent = 4
+        NonExistent = 4,
+        // The states the geometry model's filters read: deleted, and (a terrain) without data.
+        Deleted = 5,
+        Empty = 6
     }
 }

@@ -38,6 +38,11 @@ namespace Bentley.RalmeNo.Objects
 			/// </summary>
 			ResolveDeferred	=	4,
 
+			/// <summary>
+			/// A full evaluation, not driven by changes (a rule forced to evaluate with no change events)
+			/// </summary>
+			ProcessAll	=	5,
+
 			Mode1	=	Persisting,
             } private ProcessingMode m_mode;
 

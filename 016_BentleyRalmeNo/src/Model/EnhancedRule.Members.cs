@@ -242,10 +242,12 @@ namespace Bentley.RalmeNo.Model
             return status;
         }
 
-        /// <summary>Drops the message under the tag.</summary>
+        /// <summary>Drops the message under the tag (and a geometric one, owned under the negative tag; tag 0 has none).</summary>
         public void RemoveObjectStatus(uint errorTag)
         {
             m_objectStatuses.Remove(errorTag);
+            if (errorTag != 0)
+                RemoveTargetEntities(unchecked((uint)-(int)errorTag));
         }
 
         /// <summary>The messages of the kind the rule holds.</summary>

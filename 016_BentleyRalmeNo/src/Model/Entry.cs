@@ -15,7 +15,7 @@ namespace Bentley.RalmeNo.Model
     /// The design elements derived from Entry class may be time-stamped.
     /// </summary>
     [Serializable]
-    public abstract class Entry : TimeStampedInterest, IAssignable, IEntityHolder
+    public abstract partial class Entry : TimeStampedInterest, IAssignable, IEntityHolder
     {
         private bool m_isHeld = false;
 

@@ -11,7 +11,7 @@ namespace Bentley.RalmeNo.Model
     /// optional name. Link type, index and name are stored as properties of the model relationship info instance, as
     /// TimeStampedInterest stores its tag and time.
     /// </summary>
-    public abstract class QualifiedRelation : IModelRelationshipInfoHolder
+    public abstract partial class QualifiedRelation : IModelRelationshipInfoHolder
     {
         const string PROP_LinkType = "LinkType";
         const string PROP_Index = "Index";

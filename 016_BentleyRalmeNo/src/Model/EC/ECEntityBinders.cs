@@ -280,7 +280,7 @@ namespace Bentley.RalmeNo.Model.EC
         }
     }
 
-    /// <summary>Binds the abstract EnhancedRule class, the base of the model's rules.</summary>
+    /// <summary>Binds the abstract EnhancedRule class, the base of the model's rules (the object space sets and reads a rule's instance id through it).</summary>
     public class ECEnhancedRuleBinder
     {
         private const string CLASS_EnhancedRule = "EnhancedRule";
@@ -291,7 +291,10 @@ namespace Bentley.RalmeNo.Model.EC
             get
             {
                 if (m_class == null)
+                {
                     m_class = ModelLightweightClass.CreateAbstract<EnhancedRule>(CLASS_EnhancedRule);
+                    m_class.SetInstanceIdDelegates((instance, instanceId) => ((EnhancedRule)instance).SetInstanceId(instanceId), instance => ((EnhancedRule)instance).InstanceId);
+                }
                 return m_class;
             }
         }

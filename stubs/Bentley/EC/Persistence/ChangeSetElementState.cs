@@ -22,6 +22,7 @@ namespace Bentley.EC.Persistence
         Update = Modified,
         Changed = Modified,
         DeletedInDataset = Deleted,
+        ChangeSetElementStateDelete = Deleted,
         Unchanged = 4,
         NotModified = Unchanged,
     }
