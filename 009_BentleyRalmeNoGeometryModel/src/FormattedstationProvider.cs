@@ -8,6 +8,7 @@ using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.LinearGeometry;
 
 using Bentley.Exceptions;
+using BCUtil = Bentley.Cif.LinearGeometry.BCUtil;
 
 namespace Bentley.RalmeNo.GeometryModel
     {

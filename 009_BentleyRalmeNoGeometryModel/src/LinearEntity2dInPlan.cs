@@ -1178,7 +1178,10 @@ namespace Bentley.RalmeNo.GeometryModel {
             SetActiveProfileEntityByFactory(profile, factory, true);
         }
 
-        public void SetActiveProfileEntityByFactory(ProfileEntity profile, ILinearEntity3dFactory factory, bool evaluateLinearentity3d) {
+        /// <summary>With overrideProfile false, an active profile the entity already has is kept and nothing is set.</summary>
+        public void SetActiveProfileEntityByFactory(ProfileEntity profile, ILinearEntity3dFactory factory, bool evaluateLinearentity3d = true, bool overrideProfile = true) {
+            if(!overrideProfile && ActiveProfileEntity != null)
+                return;
             SetActiveProfileEntity(profile, /* stroking parameters */ null, factory, evaluateLinearentity3d);
         }
         

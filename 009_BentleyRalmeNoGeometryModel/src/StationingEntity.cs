@@ -438,7 +438,9 @@ namespace Bentley.RalmeNo.GeometryModel
         public enum StationingMethodEnum
         {
             ByName,
-            ByRegion
+            ByRegion,
+            /// <summary>Stations named by their equation's name (the internal station helper's name for ByName).</summary>
+            StationNameIndex = ByName
         }
 
         #endregion

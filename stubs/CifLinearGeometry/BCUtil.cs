@@ -4,7 +4,7 @@ using System;
 
 namespace Bentley.Cif.LinearGeometry
 {
-    public static class BCUtil
+    public static partial class BCUtil
     {
         public static bool EqualDouble(double value1, double value2, double tolerance)
         {

@@ -78,12 +78,12 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
         }
 
         /// <summary>
-        /// Returns null unless the entity is a surface-class mesh whose object settings exist, are
+        /// Returns null unless the entity is a designed (normal-class, not construction) mesh whose object settings exist, are
         /// displayable and hold MeshObjectSettings.
         /// </summary>
         private MeshObjectSettings GetMeshObjectSettingsFromElement(MeshSurfaceEntity entity)
         {
-            if (entity != null && entity.GeometryClass == DesignedGeometryType.Surface)
+            if (entity != null && entity.GeometryClass == Bentley.RalmeNo.GeometryModel.GeometryClass.Normal)
             {
                 ObjectSettings os = entity.ObjectSettings;
                 if (os != null && os.IsDisplayable)

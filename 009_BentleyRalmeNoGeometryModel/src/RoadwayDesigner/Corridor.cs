@@ -3008,7 +3008,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // defaults to not reversed.
             if (profile == null) return false;
 
-            LinearPointCollection points = surfaceEntity.Surface.IntersectWith3dLine(profile);
+            LinearPointCollection points = surfaceEntity.Surface.IntersectWith3dLine(profile, Helpers.DefaultCurveStroking);
             if (points == null) return false;
 
             LinearPoint firstPt = null;

@@ -277,7 +277,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
         public static void AddPointControls(CurveWidening curveWidening, IObjectTracker objectSpace, IList curveInfoArray, IList wideningTable, bool useCant, IList pointControlRules)
         {
-            Dictionary<string, List<TemplatePointData>> templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;
+            TemplatePointData templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;
             ObjectKey baseObjectKey = objectSpace.GetObjectKey(curveWidening.CorridorRule.TargetCorridor);            
             if (baseObjectKey != null)
             {
@@ -510,7 +510,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
         private static void AddControls(CurveWidening curveWidening, IObjectTracker objectSpace, double dWidth, CurveSetInfo crvInfo, IList pointControlRules)
         {
-            Dictionary<string, List<TemplatePointData>> templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;            
+            TemplatePointData templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;            
             ObjectKey baseObjectKey = objectSpace.GetObjectKey(curveWidening.CorridorRule.TargetCorridor);            
             if (baseObjectKey != null)
             {

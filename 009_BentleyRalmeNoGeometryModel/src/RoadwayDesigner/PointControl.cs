@@ -1382,7 +1382,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         // and controlParentName pair, when present.
                         if (Cant != null && Cant.Alignment != null)
                         {
-                            objectKey = objectSpace.GetObjectKey(Cant.Alignment as IObjectEntity);
+                            objectKey = objectSpace.GetObjectKey(Cant.Alignment as Entity);
                             if (objectKey != null)
                             {
                                 xmlEleHVControl.SetAttribute("oidControlParent", objectSpace.GetDynamicInstanceId(objectKey));

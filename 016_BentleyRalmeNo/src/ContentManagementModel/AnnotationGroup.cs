@@ -10,7 +10,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
     /// An annotation group: the annotation definitions drawn together, each with the roles it plays in the group (one
     /// RoleSet a definition, bound to AnnotationGroup__RoleSet), filed under a category.
     /// </summary>
-    public class AnnotationGroup : NamedEntityEmbedded, ICategorized
+    public partial class AnnotationGroup : NamedEntityEmbedded, ICategorized
     {
         private IObjectHolder m_parentCategoryHolder = new ObjectHolder();
         private IList m_roleSets = new ArrayList();
