@@ -29,20 +29,20 @@ namespace Bentley.Cif.LinearGeometry
         {
             int decimals = Math.Max(0, Math.Min(15, precision));
             string sign = station < 0.0 ? "-" : string.Empty;
-            double value = Math.Round(Math.Abs(station), decimals);
+            double value = Math.Round(Math.Abs(station), decimals, MidpointRounding.AwayFromZero);
             double whole = Math.Floor(value / StationLength);
-            double rest = Math.Round(value - whole * StationLength, decimals);
+            double rest = Math.Round(value - whole * StationLength, decimals, MidpointRounding.AwayFromZero);
             if (rest >= StationLength)
             {
                 whole++;
-                rest = Math.Round(rest - StationLength, decimals);
+                rest = Math.Round(rest - StationLength, decimals, MidpointRounding.AwayFromZero);
             }
             if (overrideUnitLengthStation && unitStationLength > 0.0 && unitStationLength < StationLength)
             {
                 while (rest - unitStationLength >= 0.0)
                 {
                     whole++;
-                    rest = Math.Round(rest - unitStationLength, decimals);
+                    rest = Math.Round(rest - unitStationLength, decimals, MidpointRounding.AwayFromZero);
                 }
             }
             string numberFormat = "F" + decimals.ToString(CultureInfo.InvariantCulture);
