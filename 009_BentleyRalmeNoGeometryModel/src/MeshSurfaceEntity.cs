@@ -412,7 +412,7 @@ namespace Bentley.RalmeNo.GeometryModel
                       SurfaceElementResult clip = m_currentClip.GetElement().GetClippedSurface(punch, inside, heal);
                       // A failed or null chained clip is ignored, so the previous successful
                       // result is kept.
-                      if (clip != null && clip.GetStatus() == (Int32)ResultStatus.Success)
+                      if (clip != null && clip.GetStatus() == (Int32)SurfaceElementResult.SurfaceHelperResult.PerformedOK)
                           m_currentClip = clip;
                   }
               }

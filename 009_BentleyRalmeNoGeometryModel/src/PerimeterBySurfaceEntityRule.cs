@@ -70,7 +70,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Unlike the two-argument constructor, this one adds the reference without checking
             // its type and builds the geometry at once, allowing an unevaluated result.
             this.AddMandatoryReferenceEntity((uint)ReferenceTags.SurfaceEntity, surfaceEntity);
-            CreateGeometry(factory, allowUnevaluated: true );
+            CreateGeometry(factory, false);
         }
 
         internal enum ReferenceTags { SurfaceEntity = 1 };
