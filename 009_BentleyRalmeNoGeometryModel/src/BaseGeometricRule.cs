@@ -79,7 +79,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // A null reference raised while evaluating becomes an InculpableFailures
                     // report instead of an exception. Any other exception type still propagates,
                     // after OnPostEvaluation has run.
-                    return new RuleEvaluationReport(RuleProcessingStatus.Rejected);
+                    return new RuleEvaluationReport(RuleProcessingStatus.InculpableFailures);
                     }
                 finally
                     {

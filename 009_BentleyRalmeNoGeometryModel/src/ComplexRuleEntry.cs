@@ -351,7 +351,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // An entry without an entity cannot be repaired.
             if(LinearEntity2d == null)
-                return ReparationStatus.None;
+                return ReparationStatus.Failed;
 
             return base.Repair();
             }

@@ -686,7 +686,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 }
             }
-            return new RuleEvaluationReport(RuleProcessingStatus.Rejected);
+            return new RuleEvaluationReport(RuleProcessingStatus.UnsupportedFunction);
         }
 
         internal IObjectHolder TargetDTMSlopeTraceComponentHolder

@@ -3689,7 +3689,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Only a missing base geometry fails; nothing else is repaired.
             if (BaseGeometry == null)
             {
-                return ReparationStatus.None;
+                return ReparationStatus.ReparationFailure;
             }
 
             return ReparationStatus.None;

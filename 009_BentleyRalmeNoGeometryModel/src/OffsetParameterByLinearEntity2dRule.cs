@@ -62,7 +62,7 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override RuleEvaluationReport Evaluate (IObjectTracker objectSpace, System.Collections.Generic.IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
             {
             // Always reports Repairable and does no check of the referenced source.
-            return new RuleEvaluationReport (RuleProcessingStatus.Rejected);
+            return new RuleEvaluationReport (RuleProcessingStatus.Repairable);
             }
 
         /// <summary>

@@ -20,6 +20,14 @@ namespace Bentley.RalmeNo.Objects
 		/// <summary>
 		/// The object has to be deleted.
 		/// </summary>
-		ToDelete = 2
+		ToDelete = 2,
+		/// <summary>
+		/// The object could not be repaired (the names the civil geometry model's entities return).
+		/// </summary>
+		Failure = 3,
+		Failed = Failure,
+		ReparationFailure = Failure,
+		Impossible = Failure,
+		SeriousError = Failure
 	}
 }

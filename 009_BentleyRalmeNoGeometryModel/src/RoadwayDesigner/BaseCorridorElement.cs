@@ -446,7 +446,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         protected override ReparationStatus Repair()
         {
             if (this.BaseCorridorRule == null)
-                return ReparationStatus.None; //un-repairable
+                return ReparationStatus.Failure; //un-repairable
             return ReparationStatus.None;
         }
         #endregion

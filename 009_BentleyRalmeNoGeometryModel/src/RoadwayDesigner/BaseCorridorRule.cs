@@ -2861,7 +2861,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // NothingToRepair.
             ReparationStatus reparationStatus = base.Repair();
 
-            if (reparationStatus == ReparationStatus.None)
+            if (reparationStatus == ReparationStatus.Impossible)
                 return reparationStatus;
             return ReparationStatus.None;
         }

@@ -189,7 +189,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // error.
             if (CorridorRule == null)
             {
-                return ReparationStatus.None;
+                return ReparationStatus.SeriousError;
             }
             return ReparationStatus.None;
         }
