@@ -171,7 +171,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             get
                 {
                 if (m_class == null)
-                    m_class = ModelLightweightClass.CreateAbstract<Active3dRule>(CLASS_Active3dRule, ECClassBinder<ECEnhancedRuleBinder>.Class);
+                    m_class = ModelLightweightClass.CreateAbstract<Active3dRule>(CLASS_Active3dRule);
                 return m_class;
                 }
             }
@@ -246,7 +246,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             get
                 {
                 if (m_class == null)
-                    m_class = ModelLightweightClass.Create<Active3dByPlanElevationRule>(CLASS_Active3dByPlanElevationRule, ECClassBinder<ECEnhancedRuleBinder>.Class, Active3dByPlanElevationRule.Create);
+                    m_class = ModelLightweightClass.Create<Active3dByPlanElevationRule>(CLASS_Active3dByPlanElevationRule, Active3dByPlanElevationRule.Create);
                 return m_class;
                 }
             }
@@ -261,7 +261,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             get
                 {
                 if (m_class == null)
-                    m_class = ModelLightweightClass.Create<Active3dsByPlanElevationRule>(CLASS_Active3dsByPlanElevationRule, ECClassBinder<ECEnhancedRuleBinder>.Class, Active3dsByPlanElevationRule.Create);
+                    m_class = ModelLightweightClass.Create<Active3dsByPlanElevationRule>(CLASS_Active3dsByPlanElevationRule, Active3dsByPlanElevationRule.Create);
                 return m_class;
                 }
             }

@@ -50,6 +50,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             // catchments, ponds, watersheds and hulls that follow derive 3D linear entities or
             // volumes from terrain models.
             schema.AddClass (ECDTMEntityRuleBinder.Class);
+            schema.AddClass (ECDTMEntitySourceRuleBinder.Class);
             schema.AddClass (ECDTMEntityByClippedDTMEntityRuleBinder.Class);
             schema.AddClass (ECDTMEntityByDeltaDTMRuleBinder.Class);
             schema.AddClass (ECDTMEntityByDeltaPlaneRuleBinder.Class);
@@ -108,6 +109,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass (ECProfileElemToProfileElemVariableOffsetRuleBinder.Class);
             schema.AddClass (ECProfileReverseTransitionRuleBinder.Class);
             schema.AddClass (ECProfileBy2LinearEnt3dTransitionRuleBinder.Class);
+            schema.AddClass (ECProfileCurveBaseRuleBinder.Class);
             schema.AddClass (ECProfileCurve2ThroughPointsRuleBinder.Class);
             schema.AddClass (ECProfileCurve2ThroughPointsVPIRuleBinder.Class);
             schema.AddClass (ECProfileCurve2ThroughPointsStartSlopeRuleBinder.Class);
@@ -120,7 +122,6 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass (ECProfileCurveVCParameter2ElementsRuleBinder.Class);
             schema.AddClass (ECProfileCurveVCParameterElementRuleBinder.Class);
             schema.AddClass (ECProfileCurveThroughPoint2ElementsRuleBinder.Class);
-            schema.AddClass (ECProfileCurveBaseRuleBinder.Class);
             schema.AddClass (ECProfileCurveRuleBinder.Class);
             // This rule registers itself through its own binder instead of passing a class to
             // schema.AddClass, so whatever that Register call adds is part of this method's output
@@ -233,7 +234,6 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass (ECDTMSlopeTraceRuleBinder.Class);
             schema.AddClass (ECDTMSlopeTraceComponentBinder.Class);
             schema.AddClass (ECDTMUserTagBinder.Class);
-            schema.AddClass (ECDTMEntitySourceRuleBinder.Class);
             schema.AddClass (ECDTMEntitySourceBinder.Class);
             schema.AddClass (ECDTMEntityGraphicFilterSourceBinder.Class);
             schema.AddClass (ECDTMEntitySurveySourceBinder.Class);

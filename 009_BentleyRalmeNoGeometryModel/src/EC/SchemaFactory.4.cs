@@ -166,6 +166,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass(ECIntervalDefinitionBinder.ECIntervalMarkerBinder.Class);
 
             schema.AddClass(ECBaseGeometricRuleBinder.Class);
+            schema.AddClass(ECBaseEntity2dRuleBinder.Class);
 
             schema.AddClass(ECBaseLinearEntity2dRuleBinder.Class);
             schema.AddClass(ECBaseLinElemHorizontalRuleBinder.Class);
