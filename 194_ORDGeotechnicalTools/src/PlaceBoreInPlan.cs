@@ -21,6 +21,7 @@ using Range3d = Bentley.Interop.MicroStationDGN.Range3d;
 using Level = Bentley.Interop.MicroStationDGN.Level;
 using ItemType = Bentley.DgnPlatformNET.DgnEC.ItemType;
 using Alignment = Bentley.RalmeNo.GeometryModel.SDK.Alignment;
+using GeometricModel = Bentley.RalmeNo.GeometryModel.SDK.GeometricModel;
 
 namespace ORDGeotechnicalTools
 {
