@@ -241,7 +241,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass (ECDTMEntityImportSourceBinder.Class);
             schema.AddClass (ECDTMGeographicCoordinateSystemBinder.Class);
             schema.AddClass (ECDTMImportFilterBinder.Class);
-            schema.AddClass (RaldaNix.Class);
+            // RaldaNix is a hidden name that no file declares: the class it registers is unknown, so it is not added.
+            // schema.AddClass (RaldaNix.Class);
             schema.AddClass (ECDTMPondAnalysisComponentBinder.Class);
             schema.AddClass (ECDTMEntityBySelectedElementsSourceBinder.Class);
             schema.AddClass (ECDTMEntityEditorSourceBinder.Class);
