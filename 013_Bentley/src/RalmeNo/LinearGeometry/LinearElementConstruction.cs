@@ -691,16 +691,6 @@ namespace Bentley.RalmeNo.LinearGeometry
                 return GetPointAtX(summit.X);
             }
         }
-
-        public LinearElement ExtendOrTrimBeginByParameter(double parameter)
-        {
-            return Managed((IBcLinearEl*)NativeLinearGeometry.ExtendOrTrimByParameter(getBcVLinearEl(), parameter, true));
-        }
-
-        public LinearElement ExtendOrTrimEndByParameter(double parameter)
-        {
-            return Managed((IBcLinearEl*)NativeLinearGeometry.ExtendOrTrimByParameter(getBcVLinearEl(), parameter, false));
-        }
     }
 
     public partial class ProfileParabolaConstructor

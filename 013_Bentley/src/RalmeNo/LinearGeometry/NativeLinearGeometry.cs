@@ -411,9 +411,6 @@ namespace Bentley.RalmeNo.LinearGeometry
         internal static extern unsafe IBcVLinearEl* ExtendOrTrimByPointByVerticalProjection(IBcVLinearEl* element, DPoint3d point, bool atBegin, double tolerance);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
-        internal static extern unsafe IBcVLinearEl* ExtendOrTrimByParameter(IBcVLinearEl* element, double parameter, bool atBegin);
-
-        [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern unsafe IBcLinearElPointArray* GetPointAtParameterOffset(IBcLinearEl* element, double parameter, double offset);
 
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
