@@ -1,7 +1,7 @@
 // Stand-in for the host geometry library's members the civil geometry model (009) calls on curves: a primitive that
-// holds a child curve vector (the loops of union and parity regions), a line primitive read as a segment, line
-// strings read into any list, region kinds, adjacent line strings joined, a linear vector with the default orientation,
-// and mesh polygons and copies (extension members).
+// holds a child curve vector (the loops of union and parity regions), a line primitive read as a segment, region
+// kinds, adjacent line strings joined, a linear vector with the default orientation, and mesh polygons and copies
+// (extension members).
 using System.Collections.Generic;
 
 namespace Bentley.GeometryNET
@@ -31,16 +31,6 @@ namespace Bentley.GeometryNET
             if (m_child != null || arc.HasValue || points.Count != 2)
                 return false;
             segment = new DSegment3d(points[0], points[1]);
-            return true;
-        }
-
-        /// <summary>Adds a line string's points to the list; false for an arc or a child vector.</summary>
-        public bool TryGetLineString(IList<DPoint3d> linestring)
-        {
-            if (m_child != null || arc.HasValue)
-                return false;
-            foreach (DPoint3d point in points)
-                linestring.Add(point);
             return true;
         }
     }

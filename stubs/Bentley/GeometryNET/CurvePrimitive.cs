@@ -60,12 +60,13 @@ namespace Bentley.GeometryNET
             return points.Count == 2 ? CurvePrimitiveType.Line : CurvePrimitiveType.LineString;
         }
 
-        /// <summary>Adds a line string's points to the list; false for an arc.</summary>
-        public bool TryGetLineString(List<DPoint3d> linestring)
+        /// <summary>Adds a line string's points to the list; false for an arc or a child vector.</summary>
+        public bool TryGetLineString(IList<DPoint3d> linestring)
         {
             if (arc.HasValue || m_child != null)
                 return false;
-            linestring.AddRange(points);
+            foreach (DPoint3d point in points)
+                linestring.Add(point);
             return true;
         }
 
