@@ -9,11 +9,6 @@ namespace Bentley.GeometryNET
 {
     public partial class PolyfaceHeader
     {
-        internal int FacetCountInternal
-        {
-            get { return m_facets.Count; }
-        }
-
         internal int[] FacetIndices(int facet)
         {
             return m_facets[facet];
@@ -62,7 +57,7 @@ namespace Bentley.GeometryNET
 
         public bool AdvanceToNextFace()
         {
-            if (m_facet + 1 >= m_mesh.FacetCountInternal)
+            if (m_facet + 1 >= m_mesh.FacetCount)
                 return false;
             Load(m_facet + 1);
             return true;
