@@ -73,10 +73,7 @@ namespace Bentley.GeometryNET
             /// <summary>The smallest range holding the points (the null range for none).</summary>
             public static DRange3d FromArray(DPoint3d[] points)
             {
-                DRange3d range = DRange3d.NullRange;
-                foreach (DPoint3d point in points)
-                    range.Extend(point);
-                return range;
+                return points.Length == 0 ? DRange3d.NullRange : DRange3d.FromPoints(points);
             }
         }
 
