@@ -125,7 +125,7 @@ namespace Bentley.GeometryNET
                 return Angle.FromRadians(left.Radians + right.Radians);
             }
 
-            public static Angle PI => Angle.FromRadians(Math.PI);
+            public static Angle PI => Angle.Pi;
 
             /// <summary>The same direction in [0, 2π).</summary>
             public static double NormalizeRadiansToPositive(double radians)
