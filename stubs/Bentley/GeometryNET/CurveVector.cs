@@ -98,7 +98,8 @@ namespace Bentley.GeometryNET
                     return InOutClassification.Unknown;
                 for (int i = 0, j = ring.Count - 1; i < ring.Count; j = i++)
                 {
-                    if (new DSegmentXY(ring[j], ring[i]).Contains(point))
+                    new DSegment3d(ring[j], ring[i]).ClosestFractionAndPointXY(point, false, out _, out DPoint3d onEdge);
+                    if (onEdge.DistanceXY(point) < 1e-12)
                         return InOutClassification.On;
                     if ((ring[i].Y > point.Y) != (ring[j].Y > point.Y) &&
                         point.X < (ring[j].X - ring[i].X) * (point.Y - ring[i].Y) / (ring[j].Y - ring[i].Y) + ring[i].X)
@@ -120,7 +121,7 @@ namespace Bentley.GeometryNET
                     continue;
                 for (int i = 1; i < line.Count; i++)
                 {
-                    DPoint3d candidate = new DSegmentXY(line[i - 1], line[i]).ClosestPoint(point);
+                    new DSegment3d(line[i - 1], line[i]).ClosestFractionAndPointXY(point, false, out _, out DPoint3d candidate);
                     double distance = candidate.DistanceXY(point);
                     if (distance < bestDistance)
                     {
@@ -148,31 +149,6 @@ namespace Bentley.GeometryNET
         {
             for (int i = 0; i < Count; i++)
                 this[i] = this[i].Transformed(transform);
-        }
-
-        /// <summary>A plan segment: whether a point lies on it, and its nearest point to a given one.</summary>
-        private struct DSegmentXY
-        {
-            private readonly DPoint3d m_start, m_end;
-
-            public DSegmentXY(DPoint3d start, DPoint3d end)
-            {
-                m_start = start;
-                m_end = end;
-            }
-
-            public DPoint3d ClosestPoint(DPoint3d point)
-            {
-                double dx = m_end.X - m_start.X, dy = m_end.Y - m_start.Y, length2 = dx * dx + dy * dy;
-                double t = length2 == 0 ? 0 : ((point.X - m_start.X) * dx + (point.Y - m_start.Y) * dy) / length2;
-                t = System.Math.Max(0, System.Math.Min(1, t));
-                return new DPoint3d(m_start.X + t * dx, m_start.Y + t * dy, m_start.Z + t * (m_end.Z - m_start.Z));
-            }
-
-            public bool Contains(DPoint3d point)
-            {
-                return ClosestPoint(point).DistanceXY(point) < 1e-12;
-            }
         }
     }
 }
