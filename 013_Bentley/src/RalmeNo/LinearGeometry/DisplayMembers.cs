@@ -17,11 +17,6 @@ namespace Bentley.RalmeNo.LinearGeometry
             return CurveVector.CreateFromNative(NativeDisplayGeometry.GetCurveVector(getBcLinearEl()));
         }
 
-        internal unsafe IBcLinearEl* GetNative()
-        {
-            return getBcLinearEl();
-        }
-
         public bool IsProfiledElement()
         {
             return this is ProfiledElement;
@@ -43,7 +38,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>The element clipped to the range between the two corners, as a curve vector ready to draw.</summary>
         public static CurveVector ConvertElementReadyForDraw(LinearElement element, DPoint3d low, DPoint3d high)
         {
-            return CurveVector.CreateFromNative(NativeDisplayGeometry.ConvertElementReadyForDraw(element.GetNative(), low, high));
+            return CurveVector.CreateFromNative(NativeDisplayGeometry.ConvertElementReadyForDraw(element.GetNativeElement(), low, high));
         }
     }
 
