@@ -72,7 +72,14 @@ namespace Bentley.GeometryNET
 
         public CurvePrimitive Clone()
         {
-            return new CurvePrimitive(points == null ? null : new List<DPoint3d>(points), arc);
+            var copy = new CurvePrimitive(points == null ? null : new List<DPoint3d>(points), arc);
+            if (m_child != null)
+            {
+                copy.m_child = CurveVector.Create(m_child.GetBoundaryType());
+                foreach (CurvePrimitive primitive in m_child)
+                    copy.m_child.Add(primitive.Clone());
+            }
+            return copy;
         }
 
         /// <summary>The point at the fraction of a line string's length; false for an arc (the host's arc evaluation is not rebuilt).</summary>
