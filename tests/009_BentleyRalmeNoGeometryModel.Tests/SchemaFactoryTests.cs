@@ -1,31 +1,31 @@
+using System;
 using System.Linq;
 using Bentley.ECObjects.Schema;
+using Bentley.RalmeNo;
+using Bentley.RalmeNo.DomainModel;
+using Bentley.RalmeNo.GeometryModel.EC;
 using Bentley.RalmeNo.Model;
 using Xunit;
 
 namespace GeometryModel.Tests
 {
-    // The "Geometry" schema as a model loader builds it on the civil model: its factory's class groups and relationships.
+    // The geometry model as the domain model manager loads it: its loader, found among the plug-ins as the extension of
+    // the terrain filter model, builds its schemas after the civil, filter group and terrain filter models.
     public class SchemaFactoryTests
     {
-        private class GeometryLoader : ModelLoader
-        {
-            public GeometryLoader() : base(new Bentley.RalmeNo.GeometryModel.EC.SchemaFactory()) { }
-        }
-
         [Fact]
-        public void LoadBuildsTheGeometrySchemaWithEachGroupAndItsRelationships()
+        public void LoadingTheCivilModelBuildsTheGeometrySchemasWithEachGroupAndItsRelationships()
         {
-            // The models the geometry model extends: the civil model and the terrain filters its relationships name.
+            PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
             CivilModelLoader.GetInstance().Load(true);
-            Bentley.RalmeNo.GraphicalFiltersModel.EC.FilterGroupModelLoader.GetInstance().Load(true);
-            Bentley.RalmeNo.TMGraphicalFiltersModel.EC.DTMFilterGroupModelModelLoader.GetInstance().Load(true);
-            var loader = new GeometryLoader();
-            loader.Load(true);
 
-            IECSchema schema = loader.Schemas.Single();
+            string[] loaded = DomainModelLoader.AllLoadedSchemas.Select(s => s.Name).ToArray();
+            string[] geometry = GeometryModelLoader.GetInstance().Schemas.Select(s => s.Name).ToArray();
+            Assert.Equal(new[] { "LW_Geometry", "LW_Geometry_ContentManagement", "LW_ModelDetailing", "LW_MX" }, geometry);
+            Assert.Equal(geometry, loaded.Skip(Array.IndexOf(loaded, "LW_DTMFilterGroups") + 1));
+
+            IECSchema schema = GeometryModelLoader.GetInstance().Schemas.First();
             string[] names = schema.GetClasses().Select(c => c.Name).ToArray();
-            Assert.Equal("LW_Geometry", schema.Name);
             // One class of each group AddDomainClasses adds by name, each registered once.
             foreach (string name in new[] { "GeometricModel", "SpeedTable", "SpeedTableRule", "SuperElevationSectionNamedEntity",
                 "SuperTransitionEntity", "CantEntity", "CantRule", "SightVisibilitySectionNamedEntity", "KeyStationListEntity",
