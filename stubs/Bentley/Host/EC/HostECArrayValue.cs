@@ -7,37 +7,13 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed partial class HostECArrayValue : IECArrayValue, System.Collections.ICollection
+    public sealed partial class HostECArrayValue : HostECValue, IECArrayValue, System.Collections.ICollection
     {
         private readonly List<IECPropertyValue> items = new List<IECPropertyValue>();
 
         public HostECArrayValue(IECInstance instance, ECArrayProperty property)
+            : base(instance, property)
         {
-            Instance = instance;
-            Property = property;
-        }
-
-        public IECProperty Property { get; }
-        public IECInstance Instance { get; }
-
-        public IECValueContainer Container
-        {
-            get { return Instance; }
-        }
-
-        public int ArrayIndex
-        {
-            get { return -1; }
-        }
-
-        public ECValueList ContainedValues
-        {
-            get { return ECValueList.Of(this); }
-        }
-
-        public string AccessString
-        {
-            get { return Property.Name; }
         }
 
         public int Count

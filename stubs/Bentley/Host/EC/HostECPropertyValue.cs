@@ -7,37 +7,13 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed class HostECPropertyValue : IECPropertyValue
+    public sealed class HostECPropertyValue : HostECValue, IECPropertyValue
     {
         private object value;
 
         public HostECPropertyValue(IECInstance instance, IECProperty property)
+            : base(instance, property)
         {
-            Instance = instance;
-            Property = property;
-        }
-
-        public IECProperty Property { get; }
-        public IECInstance Instance { get; }
-
-        public IECValueContainer Container
-        {
-            get { return Instance; }
-        }
-
-        public int ArrayIndex
-        {
-            get { return -1; }
-        }
-
-        public ECValueList ContainedValues
-        {
-            get { return ECValueList.Of(this); }
-        }
-
-        public string AccessString
-        {
-            get { return Property.Name; }
         }
 
         public bool IsNull

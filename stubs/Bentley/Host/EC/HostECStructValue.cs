@@ -7,37 +7,18 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed class HostECStructValue : IECStructValue
+    public sealed class HostECStructValue : HostECValue, IECStructValue
     {
         private readonly Dictionary<string, IECPropertyValue> values = new Dictionary<string, IECPropertyValue>();
         private readonly IECClass structClass;
 
         public HostECStructValue(IECInstance instance, IECProperty property, IECClass structClass)
+            : base(instance, property)
         {
-            Instance = instance;
-            Property = property;
             this.structClass = structClass;
         }
 
-        public IECProperty Property { get; }
-        public IECInstance Instance { get; }
-
-        public IECValueContainer Container
-        {
-            get { return Instance; }
-        }
-
-        public int ArrayIndex
-        {
-            get { return -1; }
-        }
-
-        public ECValueList ContainedValues
-        {
-            get { return ECValueList.Of(this); }
-        }
-
-        public string AccessString
+        public override string AccessString
         {
             get { return Property == null ? structClass.Name : Property.Name; }
         }
