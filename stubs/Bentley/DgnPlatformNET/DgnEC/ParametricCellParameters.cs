@@ -1,22 +1,16 @@
 // Stand-in for the host's parameter values of a placed parametric cell (the IDgnECInstance ParametricCellElement.Parameters
 // gives): a double value per parameter definition (access string), read from the cell; WriteTo puts them on a cell.
-using System.Collections;
 using System.Collections.Generic;
 using System.Globalization;
-using System.Linq;
 using Bentley.DgnPlatformNET.Elements;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 
 namespace Bentley.DgnPlatformNET.DgnEC
 {
-    public sealed class ParametricCellParameters : IDgnECInstance
+    public sealed class ParametricCellParameters : Bentley.Host.EC.HostDgnECValueInstance
     {
-        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
-        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
-
         private readonly Element cell;
-        private readonly IECInstance values;
 
         internal ParametricCellParameters(Element cell, IList<ParameterDefinition> definitions)
         {
@@ -29,34 +23,9 @@ namespace Bentley.DgnPlatformNET.DgnEC
                 values.GetPropertyValue(definition.AccessString).DoubleValue = cell.Data.Number(ParametricCellMembers.ParameterPrefix + definition.AccessString);
         }
 
-        public Element Element
+        public override Element Element
         {
             get { return cell; }
-        }
-
-        public IECClass ClassDefinition
-        {
-            get { return values.ClassDefinition; }
-        }
-
-        public IECPropertyValue this[string propertyName]
-        {
-            get { return values[propertyName]; }
-        }
-
-        public IECPropertyValue GetPropertyValue(string propertyName)
-        {
-            return values.GetPropertyValue(propertyName);
-        }
-
-        public IEnumerator<IECPropertyValue> GetEnumerator()
-        {
-            return ClassDefinition.Select(p => values.GetPropertyValue(p.Name)).GetEnumerator();
-        }
-
-        IEnumerator IEnumerable.GetEnumerator()
-        {
-            return GetEnumerator();
         }
 
         /// <summary>Puts the values on the cell.</summary>

@@ -1,21 +1,13 @@
 // Stand-in for the host's EC instance of a design file's or model's own properties (the IDgnECInstance that
 // DgnECManager.GetFileProperties / GetModelProperties give): an instance of a class with one string property a value.
-using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
-using Bentley.DgnPlatformNET.DgnEC;
-using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 
 namespace Bentley.Host.EC
 {
-    public sealed class HostDgnECInstance : IDgnECInstance
+    public sealed class HostDgnECInstance : HostDgnECValueInstance
     {
-        /// <summary>Listeners of value changes (the stand-in tells only a lightweight instance's listeners).</summary>
-        public event ECPropertyValueChangedHandler ECPropertyValueChanged;
-
-        private readonly IECInstance values;
-
         /// <summary>An instance of the class of that name holding the values (in their order).</summary>
         public HostDgnECInstance(string className, IEnumerable<KeyValuePair<string, string>> properties)
         {
@@ -29,34 +21,9 @@ namespace Bentley.Host.EC
         }
 
         /// <summary>A file's or a model's properties are held by no element.</summary>
-        public Bentley.DgnPlatformNET.Elements.Element Element
+        public override Bentley.DgnPlatformNET.Elements.Element Element
         {
             get { return null; }
-        }
-
-        public IECClass ClassDefinition
-        {
-            get { return values.ClassDefinition; }
-        }
-
-        public IECPropertyValue this[string propertyName]
-        {
-            get { return values[propertyName]; }
-        }
-
-        public IECPropertyValue GetPropertyValue(string propertyName)
-        {
-            return values.GetPropertyValue(propertyName);
-        }
-
-        public IEnumerator<IECPropertyValue> GetEnumerator()
-        {
-            return ClassDefinition.Select(p => values.GetPropertyValue(p.Name)).GetEnumerator();
-        }
-
-        IEnumerator IEnumerable.GetEnumerator()
-        {
-            return GetEnumerator();
         }
     }
 }
