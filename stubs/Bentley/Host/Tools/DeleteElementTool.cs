@@ -1,14 +1,11 @@
 // Stand-in for the host's delete-element command: a data point picks the element, a second accepts and deletes it;
 // a reset drops the pick, a second reset ends the command.
 using Bentley.DgnPlatformNET;
-using Bentley.DgnPlatformNET.Elements;
 
 namespace Bentley.Host.Tools
 {
-    internal sealed class DeleteElementTool : DgnElementSetTool
+    internal sealed class DeleteElementTool : PickAndAcceptTool
     {
-        private ElementData picked;
-
         protected override bool OnDataButton(DgnButtonEvent ev)
         {
             if (picked == null)
@@ -21,20 +18,6 @@ namespace Bentley.Host.Tools
             HostRuntime.Print("Deleted " + picked.Type + " " + picked.Id);
             picked = null;
             return true;
-        }
-
-        protected override bool OnResetButton(DgnButtonEvent ev)
-        {
-            if (picked != null)
-                picked = null;
-            else
-                ExitTool();
-            return true;
-        }
-
-        public override StatusInt OnElementModify(Element element)
-        {
-            return StatusInt.Success;
         }
     }
 }

@@ -2,14 +2,11 @@
 // active cell, or, with no active cell, by the library's cell of its own name (keeping origin, scale and angle); a
 // reset drops the pick, a second reset ends the command.
 using Bentley.DgnPlatformNET;
-using Bentley.DgnPlatformNET.Elements;
 
 namespace Bentley.Host.Tools
 {
-    internal sealed class ReplaceCellsTool : DgnElementSetTool
+    internal sealed class ReplaceCellsTool : PickAndAcceptTool
     {
-        private ElementData picked;
-
         protected override bool OnDataButton(DgnButtonEvent ev)
         {
             if (picked == null)
@@ -29,20 +26,6 @@ namespace Bentley.Host.Tools
             }
             picked = null;
             return true;
-        }
-
-        protected override bool OnResetButton(DgnButtonEvent ev)
-        {
-            if (picked != null)
-                picked = null;
-            else
-                ExitTool();
-            return true;
-        }
-
-        public override StatusInt OnElementModify(Element element)
-        {
-            return StatusInt.Success;
         }
     }
 }
