@@ -149,21 +149,26 @@ namespace PavementMarkingToolsCore.Tests
         }
 
         [Fact]
-        public void Striping_DrawsEachFilledSlotOffsetFromTheElementBetweenThePoints()
+        public void Striping_DrawsEachFilledSlotAtThePickedSideAndDistanceBetweenThePoints()
         {
-            ObjectId edge = AddLine(new Point3d(0, 0, 0), new Point3d(200, 0, 0));
+            Curve edge = Curve(AddLine(new Point3d(0, 0, 0), new Point3d(200, 0, 0)));
             Program.Stripe00 = Marking("0711 11 123", "SOLID, WHITE, 6", "PMK_SOLID");
             Program.Stripe02 = Marking("0711 11 124", "SKIP, WHITE, 6", "10-30");
             var plines = new List<Polyline> { new Polyline(), new Polyline(), new Polyline(), new Polyline(), new Polyline(), new Polyline() };
 
-            new DrawStriping(Curve(edge), 6, new Point3d(50, 6, 0), "Main").AddToDrawing(ref plines, new Point3d(10, 0, 0), new Point3d(150, 0, 0));
+            // The offset pick as GetOffsetDistanceFromPointToCurve makes it (its Button parameter is WPF, which Mono
+            // lacks): 10 left of the line at station 150.
+            input.Enqueue("150,10,0");
+            var monitor = new PointMonitorEventHandlers { CurveEntity = edge };
+            double distance = edge.GetDistAtPoint(monitor.GetOffset());
+            new DrawStriping(edge, distance, monitor.LastCursorPoint, "Main").AddToDrawing(ref plines, new Point3d(10, 0, 0), new Point3d(150, 0, 0));
 
             var stripes = Stripes();
             Assert.Equal(2, stripes.Count);
             Assert.All(stripes, s => Assert.Equal(140, s.Length, 6));
-            Assert.Equal(6, Math.Abs(stripes[0].StartPoint.Y), 6);
+            Assert.All(stripes, s => Assert.Equal(10, s.StartPoint.Y, 6));
             var sides = stripes.Select(s => s.XData.AsArray().Select(v => v.Value?.ToString()).First(v => v != null && v.StartsWith("Side="))).ToList();
-            Assert.All(sides, s => Assert.Equal("Side=Right", s));
+            Assert.All(sides, s => Assert.Equal("Side=Left", s));
             Assert.Same(plines[0], stripes.Single(s => s.Handle == plines[0].Handle));
             Assert.Equal(0, plines[1].NumberOfVertices);            // empty slot left as given
         }

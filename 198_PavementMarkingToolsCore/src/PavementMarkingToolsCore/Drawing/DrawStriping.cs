@@ -6,19 +6,18 @@ namespace PavementMarkingToolsCore.Drawing
     /// <summary>
     /// The stripes of the striping panel along a reference curve (Alignment, Element and Points, Draw
     /// Perpendicular): each of the six stripe slots that holds a pay item gets a polyline along the curve between
-    /// the points picked (its end set on the pay item's dash pattern), offset by the distance picked plus the
-    /// spacings of the rows before it.
+    /// the points picked (its end set on the pay item's dash pattern), offset to the side of the point picked
+    /// (LabelPoint) by its distance from the curve plus the spacings of the rows before it (the panel's distance,
+    /// along the curve, is not the offset).
     /// </summary>
     public class DrawStriping
     {
         private readonly Curve curve;
-        private readonly double distance;
         private readonly string alignmentName;
 
         public DrawStriping(Curve curve, double distance, Point3d labelPoint, string alignmentName)
         {
             this.curve = curve;
-            this.distance = distance;
             LabelPoint = labelPoint;
             this.alignmentName = alignmentName ?? string.Empty;
         }
@@ -48,7 +47,9 @@ namespace PavementMarkingToolsCore.Drawing
             using (Active.Document.LockDocument())
             using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
             {
-                double offset = distance;
+                // The offset is the picked point's distance from the curve: left of its direction is negative.
+                Point3d onCurve = curve.GetClosestPointTo(LabelPoint, false);
+                double offset = onCurve.DistanceTo(LabelPoint) * (curve.GetFirstDerivative(onCurve).CrossProduct(LabelPoint - onCurve).Z > 0 ? -1 : 1);
                 for (int i = 0; i < 6; i++)
                 {
                     if (i > 0) offset += RowSpacing(i);
