@@ -86,6 +86,19 @@ Public Class XDataTests
     End Sub
 
     <Fact>
+    Public Sub RemovePayItems_TheOnlyPayItem_LeavesNoPayItemData()
+        Dim h = EntityHandles()
+        Using d = Driver()
+            Run("EMX")
+            PickPayItem("0110  1  1")
+            Type("PELTELIN_EMX_AppendsPayitems", h(0), "")
+            Dim text = Type("PELTELIN_EMX_RemovePayItems", h(0), "", "SAVE")
+            Assert.Contains("Pay item removed from entity.", text)
+        End Using
+        Assert.Empty(Apps(Entities(Drawing)(0)))
+    End Sub
+
+    <Fact>
     Public Sub RemovesAllPayitemData_ClearsEveryPayItemApplication()
         Dim h = EntityHandles()
         Using d = Driver()

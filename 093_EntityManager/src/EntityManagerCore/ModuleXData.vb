@@ -357,12 +357,13 @@ Module moduleXData
                 End If
                 Dim _sPs As New StringPairs
                 ' Replace strips the three apps' data and starts from an empty list; otherwise the
-                ' object's current pairs are the base.
+                ' object's current pairs are the base, and a removal strips the apps after reading them.
+                Dim regappcol() = {"ZalroRa", "AeccUiQTOPayItemFormulaParameters", "AeccUiQTOEntityPayItemData"}
                 If _replace Then            'Erase Xdata
-                    Dim regappcol() = {"ZalroRa", "AeccUiQTOPayItemFormulaParameters", "AeccUiQTOEntityPayItemData"}
                     RemoveXData(_objectId, doc, regappcol)
                 Else
                     _sPs = XDataToStringPairs(GetXDataFromObject(_objectId))
+                    If _remove Then RemoveXData(_objectId, doc, regappcol)
                 End If
                 ' An object with no data becomes primary, which brings the layer move and xrecord
                 ' step below.
