@@ -353,8 +353,9 @@ Public Class formMain
             'need to go through the cnode children and grab all keys from the datatables
             indexes = ""
             ' Collects keys from the node and all its descendants. An untagged parent with
-            ' children "3" and "4 5" yields " 3 4 5 ".
+            ' children "3" and "4 5" yields " 3 4 5 ", trimmed so the list starts with the first index.
             RecurseTree(tNode, indexes)
+            indexes = Trim(indexes)
         End If
 
         If indexes <> "" Then

@@ -264,6 +264,19 @@ Public Class VisualizerTests
     End Sub
 
     <Fact>
+    Public Sub TreeMenu_ZoomToOnAGroupFitsItsPoints()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", site)
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        tree.SelectedNode = FindNode(tree.Nodes, "CgPoints - Field")
+        frm.GetType().GetField("CurrentTreeview", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, tree)
+        Handler(frm, "ZoomToToolStripMenuItem_Click")
+        ' CP1 to CP3 lie at easting 2000 to 2200, northing 5000 to 5100.
+        Dim w As Double() = Window(Plan())
+        Assert.True(w(0) > 1500 AndAlso w(0) <= 2000 AndAlso w(2) >= 2200 AndAlso w(2) < 2700, String.Join(" ", w))
+        Assert.True(w(1) > 4500 AndAlso w(1) <= 5000 AndAlso w(3) >= 5100 AndAlso w(3) < 5600, String.Join(" ", w))
+    End Sub
+
+    <Fact>
     Public Sub Measure_ShowsTheWorldDistanceFromTheClickToTheCursor()
         CallModule("moduleLoadXML", "LoadLandXMLFile", site)
         Dim plane As GraphicsPlane = Plan()
