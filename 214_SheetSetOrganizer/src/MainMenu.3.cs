@@ -479,7 +479,7 @@ namespace SheetSetOrganizer
             foreach (ECSO_SheetData sheetData in masterSheetDataList)
             {
                 String plotFilePath = sheetData.PlotFilePath + sheetData.PlotFileExtension;
-                if (File.Exists(plotFilePath))
+                if (!sheetData.IsForeignSheet && File.Exists(plotFilePath))
                 {
                     // A plot counts as out of date when the drawing was written after the plot
                     // file. Foreign sheets are excluded because they have no drawing of their own
@@ -488,8 +488,7 @@ namespace SheetSetOrganizer
                     DateTime plotLastWriteDate = File.GetLastWriteTime(plotFilePath);
                     if (dxgLastWriteDate.CompareTo(plotLastWriteDate) > 0)
                     {
-                        if (!sheetData.IsForeignSheet)
-                            outofdateSheetsData.Add(sheetData);
+                        outofdateSheetsData.Add(sheetData);
                     }
                 }
             }

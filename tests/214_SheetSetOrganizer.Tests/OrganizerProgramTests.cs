@@ -164,6 +164,28 @@ namespace SheetSetOrganizer.Tests
         }
 
         [Fact]
+        public void OutOfDatePlotFilesReport_ListsTheSheetsPlottedBeforeTheirDrawing_AndPassesOverForeignSheets()
+        {
+            // A sheet of a sheet set (as the connector would extract it) whose drawing was written after its plot file.
+            string dwg = Path.Combine(project, "PLAN-1.dwg"), plot = Path.Combine(project, "PLAN-1");
+            File.WriteAllText(dwg, "");
+            File.WriteAllText(plot + ".pdf", "%PDF-1.4");
+            File.SetLastWriteTime(plot + ".pdf", DateTime.Now.AddHours(-1));
+            string[] rows = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                F<System.Collections.Generic.List<PELTELIN.CADD.Civil3D.Core.ECSO_SheetData>>(form, "masterSheetDataList").Add(
+                    new PELTELIN.CADD.Civil3D.Core.ECSO_SheetData { SheetNumber = "P-1", DwgFilePath = dwg, PlotFilePath = plot, PlotFileExtension = ".pdf" });
+                ModalDriver.Call(form, "outOfDatePlotFilesReportToolStripMenuItem_Click", form, EventArgs.Empty);
+                var report = Application.OpenForms.OfType<ReportViewerForm>().Single();
+                rows = F<Microsoft.Reporting.WinForms.ReportViewer>(report, "SheetSetReportViewer").Grid.Rows.Cast<DataGridViewRow>()
+                    .Select(r => Convert.ToString(r.Cells["SheetNumber"].Value)).ToArray();
+            });
+            Assert.Equal(new[] { "P-1" }, rows);
+        }
+
+        [Fact]
         public void CreateProjectIndexXML_WritesTheSheetsIntoProjectIndexXml()
         {
             RunProgram((form, driver) =>
