@@ -44,10 +44,8 @@ namespace Rebar
                         // Substring(0, 1) throw and ends the import at that point.
                         string firstChar = textlines[i].Substring(0, 1);
 
-                        // A "*" row closes the current unit and starts a new one. The number is
-                        // read before it is incremented, so the second unit is also named "Unit
-                        // 1". With unit_name starting at 1, the units come out as Unit 1, Unit 1,
-                        // Unit 2, and so on.
+                        // A "*" row closes the current unit and starts a new one, numbered one
+                        // past the last (Unit 1, Unit 2, and so on).
                         if (firstChar == "*")
                         {
                             // The unit is added here without the subunit that is still open. That
@@ -58,7 +56,7 @@ namespace Rebar
                             {
                                 SubUnits = new List<SubUnit>()
                             };
-                            u.Name = "Unit " + unit_name++;
+                            u.Name = "Unit " + ++unit_name;
                         }
                         else if (firstChar.ToUpper() == "U")
                         {

@@ -271,5 +271,15 @@ namespace Rebar.Tests
             Assert.Equal("99", list.Items[0].SubItems[2].Text);
             Application.OpenForms.OfType<UnsupportedBarTypeForm>().Single().Close();
         }
+
+        [Fact]
+        public void LegacyImportNumbersTheUnitAfterAStarRowOnePastTheLast()
+        {
+            string file = Path.Combine(dir, "two.INP");
+            File.WriteAllLines(file, new[] { "U    2 WALL", "Z", "*", "U    1 DECK", "Z" });
+            using (new ModalDriver().OnFileDialog(d => file))
+                Click("legacyRebarFilesToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Unit 1", "Unit 2" }, Tree.Nodes.Cast<TreeNode>().Select(n => n.Text));
+        }
     }
 }
