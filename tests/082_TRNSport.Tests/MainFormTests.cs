@@ -48,7 +48,7 @@ public class MainFormTests : IDisposable
     public void Load_shows_the_main_form_with_the_settings_beside_the_add_in()
     {
         MainForm form = Current;
-        Assert.NotNull(form);
+        Assert.True(form.Visible);
         Assert.Contains("ST. JOHNS", MainForm.Settings.CountyList);
         Assert.Equal("SUMMARY", MainForm.Settings.cell_name);
     }

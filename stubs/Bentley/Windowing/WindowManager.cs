@@ -12,10 +12,12 @@ namespace Bentley.Windowing
             return instance;
         }
 
-        /// <summary>The form as a docked (here: floating) window with this title; hidden until shown.</summary>
+        /// <summary>The form as a docked (here: floating) window with this title, shown as the host shows a docked panel.</summary>
         public WindowContent DockPanel(Form form, string title, string name, DockLocation location)
         {
-            return new WindowContent(form, title);
+            WindowContent content = new WindowContent(form, title);
+            content.Show();
+            return content;
         }
     }
 }
