@@ -42,7 +42,8 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
         /// <summary>Prints the alert (the host shows it in a box and waits for OK).</summary>
         public static void ShowAlertDialog(string message) => HostConsole.WriteLine("** " + message);
 
-        /// <summary>Host variables; DWGNAME, DWGPREFIX, CLAYER, TILEMODE, CMDNAMES and CVPORT come from the active drawing.</summary>
+        /// <summary>Host variables; DWGNAME, DWGPREFIX, DWGTITLED (1 when its file is on disk), CLAYER, TILEMODE, CMDNAMES
+        /// and CVPORT come from the active drawing.</summary>
         public static object GetSystemVariable(string name)
         {
             var doc = DocumentManager.MdiActiveDocument;
@@ -50,6 +51,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
             {
                 case "DWGNAME": return doc == null ? "" : System.IO.Path.GetFileName(doc.Name);
                 case "DWGPREFIX": return doc == null ? "" : System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(doc.Name)) + System.IO.Path.DirectorySeparatorChar;
+                case "DWGTITLED": return (short)(doc != null && System.IO.File.Exists(doc.Name) ? 1 : 0);
                 case "CLAYER": return doc == null ? "0" : ((Autodesk.AutoCAD.DatabaseServices.SymbolTableRecord)doc.Database.Clayer.Target)?.Name ?? "0";
                 case "TILEMODE": return (short)(doc == null || doc.Database.GetHeaderValue("TILEMODE") != "0" ? 1 : 0);
                 case "CMDNAMES": return doc == null ? "" : string.Join("'", doc.RunningCommands);
