@@ -21,7 +21,7 @@ namespace DrainageCellBuilder.Tests
             Directory.CreateDirectory(dir);
             Ustation.Ustation.Reset();
             Ustation.Ustation.Run("file new \"" + Path.Combine(dir, "drainage.cel") + "\"",
-                "level create \"Drainage Structure 2D\"", "level create \"Drainage Weir\"", "level create \"Cell Anchor\"",
+                "level create \"Drainage Structure 2D\"", "level create \"Drainage Structure 3D\"", "level create \"Drainage Weir\"", "level create \"Cell Anchor\"",
                 "mdl load DrainageCellBuilder");
         }
 
@@ -73,6 +73,9 @@ namespace DrainageCellBuilder.Tests
             // 3D: anchor line, elevation and bottom anchor points, and the box: outer less inner, grate, weir and orifice.
             Assert.Equal(new[] { "Line", "Line", "Line", "SmartSolid" }, model3D.Elements.Select(e => e.Type).ToArray());
             string solid = model3D.Elements[3].Values["solid"];
+            // The template slab's level, colour and line style (by level) carry to the solid made from it.
+            Assert.Equal("Drainage Structure 3D", model3D.Elements[3].Level);
+            Assert.Equal(new[] { "-1", "ByLevel" }, new[] { model3D.Elements[3].Values["color"], model3D.Elements[3].Values["style"] });
             // Everything raised by half the depth so the box stands on the origin.
             Assert.StartsWith("subtract(subtract(subtract(subtract(slab(4,6,5)@[1 0 0 0; 0 1 0 0; 0 0 1 2.5],slab(3,5,5)@", solid);
             Assert.Contains("slab(2,3,0.25)@", solid);
