@@ -255,6 +255,9 @@ namespace LinkedDataManager.Tests
             ElementData cell = Assert.Single(Elements("Cell"));
             Assert.NotEqual(oldId, cell.Id);
             Assert.Equal(cell.Id, (long)Assert.Single(Grid.Rows.Cast<DataGridViewRow>()).Cells["ID"].Value);
+            // The rebuilt text keeps its size (the old cell's scale, 1): its range is not collapsed onto the origin.
+            double[] range = Array.ConvertAll(cell.Values["range"].Split(','), v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture));
+            Assert.True(range[2] > range[0] && range[3] > range[1], cell.Values["range"]);
         }
 
         [Fact]

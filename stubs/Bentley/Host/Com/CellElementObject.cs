@@ -66,13 +66,13 @@ namespace Bentley.Host.Com
             string range = TransformedRange(Data.Model != null && Pending.ContainsKey("range") ? Pending["range"] : (Data.Values.ContainsKey("range") ? Data.Values["range"] : null), t, uor);
             if (Data.Model != null)
             {
-                Pending["scale"] = (Held("scale") * scale).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
+                Pending["scale"] = ((Pending.ContainsKey("scale") ? Held("scale") : Scale.X) * scale).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
                 Pending["angle"] = (Held("angle") + angle).ToString("R", System.Globalization.CultureInfo.InvariantCulture);
                 if (range != null)
                     Pending["range"] = range;
                 return;
             }
-            Set("scale", Data.Number("scale") * scale);
+            Set("scale", Scale.X * scale);
             Set("angle", Data.Number("angle") + angle);
             if (range != null)
                 Set("range", range);
