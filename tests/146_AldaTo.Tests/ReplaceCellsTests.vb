@@ -126,6 +126,20 @@ Public Class ReplaceCellsTests
     End Sub
 
     <Fact>
+    Public Sub ReplaceAllSelectedFiles_WorksInTheSheetModelActiveWhenTheFileWasSaved()
+        Dim file As String = Path.Combine(dir, "sheet03.dgn")
+        Ustation.Ustation.Run("file new """ & file & """", "model create Sheet", "model type Sheet", "attach library """ & library & """",
+            "active cell Old Title", "place cell", "point absolute 0.04,0.004", "reset", "file save", "file open """ & Path.Combine(dir, "sheet01.dgn") & """")
+        Using form As New AldaTo.FrmReplaceCells()
+            ModalDriver.Field(Of ListBox)(form, "_ListBox2").Items.Add(file)
+            ModalDriver.Call(form, "Button3_Click", Nothing, EventArgs.Empty)
+        End Using
+
+        Assert.Equal(Replaced, Cells(HostRuntime.ActiveDesign, "Sheet"))
+        Assert.Empty(Cells(HostRuntime.ActiveDesign, "Default"))
+    End Sub
+
+    <Fact>
     Public Sub ReplaceSingleBorder_RefusesAModelThatIsNoSheet_And36x72IsNotEnabled()
         Ustation.Ustation.Run("model active Design")
         Using driver As New ModalDriver(), form As New AldaTo.FrmReplaceCells()

@@ -23,6 +23,8 @@ namespace Bentley.Host
         public int RevisionCount { get; set; }
         public TimeSpan TotalEditingTime { get; set; }
         public long NextElementId { get; set; } = 1;
+        /// <summary>The model that was active when the file was last saved (the host reopens it), or null.</summary>
+        public string ActiveModelName { get; set; }
         /// <summary>Further file properties by name (title, company, work set, geographic coordinate system).</summary>
         public Dictionary<string, string> Properties { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 

@@ -1,6 +1,6 @@
 // Stand-in for the host's design-file storage: a plain text file of the stand-in's own format, one record a line,
 // fields "key=value" split by tabs (\t, \n and \\ escaped in values):
-//   design   author=… format=V8 revisions=3 …        (file properties)
+//   design   author=… format=V8 revisions=3 activemodel=… …   (file properties, the model active when saved)
 //   property name=Title value=…                       (further file properties)
 //   level    id=64 name=Default
 //   model    name=Default uor=10000 description=…
@@ -29,7 +29,8 @@ namespace Bentley.Host
                 "created", design.DateCreated.ToString("o", Inv), "saved", design.DateLastSaved.ToString("o", Inv),
                 "plotted", design.DateLastPlotted.ToString("o", Inv), "format", design.Format, "originalformat", design.OriginalFormat,
                 "revisions", design.RevisionCount.ToString(Inv), "editingtime", design.TotalEditingTime.ToString("c", Inv),
-                "nextid", design.NextElementId.ToString(Inv)));
+                "nextid", design.NextElementId.ToString(Inv),
+                "activemodel", HostRuntime.ActiveModel != null && HostRuntime.ActiveModel.Design == design ? HostRuntime.ActiveModel.Name : design.ActiveModelName));
             foreach (KeyValuePair<string, string> property in design.Properties)
                 text.AppendLine(Record("property", "name", property.Key, "value", property.Value));
             foreach (LevelData level in design.Levels)
@@ -81,6 +82,7 @@ namespace Bentley.Host
                         design.RevisionCount = int.Parse(f["revisions"], Inv);
                         design.TotalEditingTime = TimeSpan.ParseExact(f["editingtime"], "c", Inv);
                         design.NextElementId = long.Parse(f["nextid"], Inv);
+                        if (f.ContainsKey("activemodel")) design.ActiveModelName = f["activemodel"];
                         break;
                     case "property":
                         design.Properties[f["name"]] = f["value"];

@@ -40,7 +40,8 @@ namespace Bentley.Host
             KeyinDispatcher.Dispatch(keyin);
         }
 
-        /// <summary>Makes a design file the active one (its first model active) and keeps _DGNDIR/_DGNFILE in step.</summary>
+        /// <summary>Makes a design file the active one (the model active when it was saved, else its first model active)
+        /// and keeps _DGNDIR/_DGNFILE in step.</summary>
         public static void Activate(DesignData design)
         {
             if (ActiveDesign != null)
@@ -48,7 +49,7 @@ namespace Bentley.Host
             if (ActiveDesign != null && design != null)
                 Bentley.MstnPlatformNET.Session.Instance.RaiseMasterFileChanging(new Bentley.DgnPlatformNET.DgnFile(design));
             ActiveDesign = design;
-            ActiveModel = design != null && design.Models.Count > 0 ? design.Models[0] : null;
+            ActiveModel = design != null && design.Models.Count > 0 ? design.FindModel(design.ActiveModelName) ?? design.Models[0] : null;
             Selection.Clear();
             if (design != null && design.Path != null)
             {
