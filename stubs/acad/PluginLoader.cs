@@ -13,17 +13,28 @@ namespace Acad
 {
     internal static class PluginLoader
     {
+        /// <summary>The folders of the plug-ins loaded so far.</summary>
+        private static readonly List<string> folders = new List<string>();
+
         static PluginLoader()
         {
-            // A plug-in binds to the host library already loaded, never to a second copy beside it.
+            // A plug-in binds to the host library already loaded, never to a second copy beside it; else, as the host
+            // does, to the library of that name in a loaded plug-in's own folder, whatever version it asks for.
             AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
             {
                 var name = new AssemblyName(e.Name).Name;
-                return AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name);
+                return AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name)
+                    ?? folders.Select(f => Path.Combine(f, name + ".dll")).Where(File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
             };
         }
 
-        internal static Assembly Load(string path) => Assembly.LoadFrom(Path.GetFullPath(path));
+        internal static Assembly Load(string path)
+        {
+            var asm = Assembly.LoadFrom(Path.GetFullPath(path));
+            var folder = Path.GetDirectoryName(asm.Location);
+            if (!folders.Contains(folder)) folders.Add(folder);
+            return asm;
+        }
 
         internal static IEnumerable<Type> Types(Assembly asm)
         {

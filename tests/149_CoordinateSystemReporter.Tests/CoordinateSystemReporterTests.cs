@@ -134,5 +134,25 @@ namespace CoordinateSystemReporter.Tests
                 Assert.Null(ws.Cells["A4"].Value);
             }
         }
+
+        /// <summary>acad.exe itself, as the README starts it (with this DLL loaded too, to list the open windows): the
+        /// palette's resources name another version of a library than the one the plug-in ships beside it.</summary>
+        [Fact]
+        public void CoordinateSystemReporter_InTheHostProgram_OpensThePalette()
+        {
+            string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
+            var info = new System.Diagnostics.ProcessStartInfo("mono", "\"" + root + "/stubs/acad/bin/Debug/net48/acad.exe\" \"NETLOAD " + Plugin +
+                "\" \"NETLOAD " + typeof(CoordinateSystemReporterTests).Assembly.Location + "\" NEW") { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+            using (var p = System.Diagnostics.Process.Start(info))
+            {
+                p.StandardInput.Write("CoordinateSystemReporter\nListWindows\nQUIT\n");
+                p.StandardInput.Close();
+                Assert.Contains("Windows: Coordinate System Reporter", p.StandardOutput.ReadToEnd());
+            }
+        }
+
+        /// <summary>A command of this DLL for the run in acad.exe: prints the titles of the windows shown.</summary>
+        [Autodesk.AutoCAD.Runtime.CommandMethod("ListWindows")]
+        public static void ListWindows() => Console.WriteLine("Windows: " + string.Join(", ", Application.OpenForms.Cast<Form>().Where(f => f.Visible).Select(f => f.Text)));
     }
 }

@@ -13,10 +13,25 @@ namespace Bentley.Host
     {
         private static int descriptorCount;
 
+        /// <summary>The folders of the add-ins loaded so far.</summary>
+        private static readonly List<string> folders = new List<string>();
+
+        static AddInLoader()
+        {
+            // As the host does, an add-in's library is found in a loaded add-in's own folder, whatever version it asks for.
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
+            {
+                string name = new AssemblyName(e.Name).Name;
+                return folders.Select(f => Path.Combine(f, name + ".dll")).Where(File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
+            };
+        }
+
         public static LoadedAddIn Load(string taskIdOrPath, string[] arguments)
         {
             string path = Find(taskIdOrPath);
             Assembly assembly = path != null ? Assembly.LoadFrom(path) : FindLoaded(taskIdOrPath);
+            if (path != null && !folders.Contains(Path.GetDirectoryName(path)))
+                folders.Add(Path.GetDirectoryName(path));
             if (assembly == null)
             {
                 HostRuntime.Print("MDL load failed: " + taskIdOrPath + " not found");
