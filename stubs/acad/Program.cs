@@ -13,6 +13,15 @@ namespace Acad
         [STAThread]
         public static int Main(string[] args)
         {
+            // The host is a native program: its plug-ins find no managed entry assembly. The work runs in a domain
+            // of its own (same folder and config), where Assembly.GetEntryAssembly() is null as under the host.
+            if (AppDomain.CurrentDomain.IsDefaultAppDomain())
+            {
+                var host = AppDomain.CreateDomain("acad", null, AppDomain.CurrentDomain.SetupInformation);
+                host.SetData("args", args);
+                host.DoCallBack(() => AppDomain.CurrentDomain.SetData("exit", Main((string[])AppDomain.CurrentDomain.GetData("args"))));
+                return (int)host.GetData("exit");
+            }
             var lines = new BlockingCollection<string>();
             var reader = new Thread(() =>
             {

@@ -5,7 +5,10 @@
 // on the in-memory design file. A design file path on the command line is opened (created when it does not exist).
 // "exit" or the end of input ends it. Tests drive the same dispatch in-process through Ustation.Run.
 using System;
+using System.Collections.Concurrent;
 using System.IO;
+using System.Threading;
+using System.Windows.Forms;
 using Bentley.Host;
 
 namespace Ustation
@@ -15,6 +18,24 @@ namespace Ustation
         [STAThread]
         public static int Main(string[] args)
         {
+            // The host is a native program: its add-ins find no managed entry assembly. The work runs in a domain
+            // of its own (same folder and config), where Assembly.GetEntryAssembly() is null as under the host.
+            if (AppDomain.CurrentDomain.IsDefaultAppDomain())
+            {
+                AppDomain host = AppDomain.CreateDomain("ustation", null, AppDomain.CurrentDomain.SetupInformation);
+                host.SetData("args", args);
+                host.DoCallBack(() => AppDomain.CurrentDomain.SetData("exit", Main((string[])AppDomain.CurrentDomain.GetData("args"))));
+                return (int)host.GetData("exit");
+            }
+            // Input is read on its own thread while this one keeps the window messages flowing (add-ins' timers tick).
+            BlockingCollection<string> lines = new BlockingCollection<string>();
+            Thread reader = new Thread(() =>
+            {
+                string l;
+                while ((l = Console.In.ReadLine()) != null) lines.Add(l);
+                lines.CompleteAdding();
+            }) { IsBackground = true };
+            reader.Start();
             for (int i = 0; i < args.Length; i++)
             {
                 if (args[i] == "-c" && i + 1 < args.Length)
@@ -25,9 +46,16 @@ namespace Ustation
                 else
                     Keyin((File.Exists(args[i]) ? "file open \"" : "file new \"") + args[i] + "\"");
             }
-            string line;
-            while ((line = Console.In.ReadLine()) != null)
-                if (!Keyin(line)) break;
+            while (!lines.IsCompleted)
+            {
+                string line;
+                if (lines.TryTake(out line, 20))
+                {
+                    if (!Keyin(line)) break;
+                }
+                else
+                    Application.DoEvents();
+            }
             return 0;
         }
 

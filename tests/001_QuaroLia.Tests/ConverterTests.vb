@@ -224,4 +224,11 @@ Public Class ConverterTests
         Assert.Equal(New String() {"CL", "LT_EOP", "RT_CURB"}, before)
         Assert.Equal(New String() {"CL", "RT_CURB", "LT_EOP"}, after)
     End Sub
+
+    ''' <summary>ustation.exe itself, as the README starts it: the add-in reads the config beside its DLL, not the program's.</summary>
+    <Fact>
+    Public Sub MdlLoad_InTheHostProgram_ReadsTheConfigBesideTheAddIn()
+        Dim output = HostProgram.Run("ustation", "", "Configuration data read from", "-c", "mdl load " & AddIn)
+        Assert.Contains("Configuration data read from, " & AddIn & ".config.", output)
+    End Sub
 End Class

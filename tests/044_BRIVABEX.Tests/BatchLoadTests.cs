@@ -57,6 +57,22 @@ public class BatchLoadTests : IDisposable
         string output = Load("BATCH 12345,0");
         Assert.Contains("Quit", output);
     }
+
+    // ustation.exe itself, as the README starts it: while it waits for input it keeps the window messages flowing,
+    // so the add-in's start timer ticks (without a controlling window it quits the host).
+    [Fact]
+    public void Load_in_the_host_program_runs_the_start_timer_while_waiting_for_input()
+    {
+        string root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
+        var info = new ProcessStartInfo("mono", "\"" + root + "/stubs/ustation/bin/Debug/net48/ustation.exe\" -c \"mdl load " + AddIn + "\"")
+            { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+        using (var p = Process.Start(info))
+        {
+            System.Threading.Thread.Sleep(3000);
+            p.StandardInput.Close();
+            Assert.Contains("Quit", p.StandardOutput.ReadToEnd());
+        }
+    }
 }
 
 // The batch's end as the controlling window asks for it (RunMessage "BatchExit", deferred through the message

@@ -164,6 +164,14 @@ Public Class GalvoVikTests
         Assert.Equal({"1:7"}, ScaleNames())
     End Sub
 
+    ''' <summary>acad.exe itself, as the README starts it: the scales file is the one beside the DLL.</summary>
+    <Fact>
+    Public Sub ResetRoadwayScales_InTheHostProgram_ReadsTheScalesFileBesideTheDll()
+        File.Copy(scalesData, scalesFile, True)
+        Dim output = HostProgram.Run("acad", "ResetRoadwayScales" & vbLf & "QUIT" & vbLf, Nothing, "NEW", "NETLOAD " & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GalvoVik.dll"))
+        Assert.Contains("4 annotation scales added", output)
+    End Sub
+
     <Fact>
     Public Sub PurgeScales_RemovesAllButTheCurrentScale()
         Dim scales = Db.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES")

@@ -218,4 +218,11 @@ Public Class BlockUtilitiesTests
         Assert.Empty(lv.CheckedItems)
         Assert.Empty(lv.SelectedItems)
     End Sub
+
+    ''' <summary>acad.exe itself, as the README starts it: BlockPath comes from the config beside the DLL.</summary>
+    <Fact>
+    Public Sub BlockUtilities_InTheHostProgram_ReadsBlockPathFromTheConfigBesideTheDll()
+        Dim output = HostProgram.Run("acad", "BlockUtilities" & vbLf & "QUIT" & vbLf, Nothing, "OPEN " & Drawing, "NETLOAD " & Plugin)
+        Assert.Contains("Displaying 1 block definitions from " & Drawing, output)
+    End Sub
 End Class

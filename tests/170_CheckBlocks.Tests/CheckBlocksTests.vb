@@ -233,4 +233,29 @@ Public Class CheckBlocksTests
             Assert.True(form.IsDisposed)
         End Using
     End Sub
+
+    ''' <summary>acad.exe itself, as the README starts it, with this DLL loaded too to answer the checker's message box:
+    ''' the exception list is the one beside the checker's DLL.</summary>
+    <Fact>
+    Public Sub CheckBlocks_InTheHostProgram_ReadsTheExceptionListBesideTheDll()
+        Dim output = HostProgram.Run("acad", "AnswerCheckBlocks" & vbLf & "CheckBlocks" & vbLf & "QUIT" & vbLf, Nothing,
+                                     "OPEN " & Drawing, "NETLOAD " & Plugin, "NETLOAD " & GetType(CheckBlocksTests).Assembly.Location)
+        Assert.Contains("Exception list: TITLEBLOCK", output)
+    End Sub
 End Class
+
+''' <summary>A command of this DLL for the run in acad.exe: answers the checker's opening message box, printing the
+''' exception list the checker has read by then.</summary>
+Public Module HostCommands
+    Private driver As ModalDriver
+
+    <Autodesk.AutoCAD.Runtime.CommandMethod("AnswerCheckBlocks")>
+    Public Sub AnswerCheckBlocks()
+        driver = New ModalDriver().OnMessageBox(
+            Function(text)
+                Dim list = GetType(formMain).Assembly.GetType("CheckBlocks.modMain").GetField("lstBlockExceptions").GetValue(Nothing)
+                Console.WriteLine("Exception list: " & String.Join(",", CType(list, List(Of String))))
+                Return DialogResult.OK
+            End Function)
+    End Sub
+End Module
