@@ -57,6 +57,45 @@ public class BradelioTests : IDisposable
         return startup.App;
     }
 
+    /// <summary>Runs the program's Main as its start does; false when it had not ended after 20 s (then ended here).</summary>
+    private static bool RunMain(params string[] args)
+    {
+        bool ended = true;
+        using (var guard = new Timer { Interval = 20000, Enabled = true })
+        {
+            guard.Tick += (s, e) => { ended = false; System.Windows.Forms.Application.ExitThread(); };
+            typeof(APP.ApplicationStartupForm).GetMethod("Main", Any).Invoke(null, new object[] { args });
+        }
+        return ended;
+    }
+
+    [Fact]
+    public void Program_started_without_arguments_opens_the_editor_and_File_Exit_ends_it()
+    {
+        driver.On<APP.Bradelio.Editor.EditorForm>(editor =>
+        {
+            driver.Messages.Add(editor.Text);
+            Call(editor, "MM_FileExit_Click", null, EventArgs.Empty);
+        });
+        Assert.True(RunMain());
+        Assert.Equal(new[] { "Bradelio UI Editor" }, driver.Messages);
+    }
+
+    [Fact]
+    public void Program_refusing_a_changed_licence_file_ends()
+    {
+        Start().Editor.Dispose();
+        startup.Dispose();
+        File.WriteAllText(LicenseFile, File.ReadAllText(LicenseFile).Replace("Demonstration", "Distribution"));
+        driver.On<BRIVABEX.Dialogs.MessageDialog>(box =>
+        {
+            driver.Messages.Add(box.rtbMessage.Text.Trim());
+            box.btnOK.PerformClick();
+        });
+        Assert.True(RunMain());
+        Assert.Equal(new[] { "The Bradelio UI licence file is not valid." }, driver.Messages);
+    }
+
     [Fact]
     public void Start_without_arguments_writes_the_evaluation_licence_and_shows_the_editor()
     {

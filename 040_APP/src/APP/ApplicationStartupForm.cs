@@ -292,6 +292,8 @@ namespace APP
         internal void ExitApplication()
         {
             ReadyToExit = true;
+            // Without a host no abort timer runs: one is started to run the close sequence.
+            if (AbortTimer == null) StartAbortTimer("0");
         }
 
         #endregion
