@@ -92,6 +92,22 @@ public class CrossSectionTests : IDisposable
     }
 
     [Fact]
+    public void Program_started_without_arguments_asks_for_the_landxml_file_converts_it_and_ends()
+    {
+        string landxml = LandXml("<CrossSect sta=\"1000\"><CrossSectSurf name=\"Ground_EX\"><PntList2D>-50 9 50 9.5</PntList2D></CrossSectSurf></CrossSect>");
+        driver.OnFileDialog(d => landxml);
+        bool ended = true;
+        // The program's Main as its start runs it, ended here if it has not ended by itself after 20 s.
+        using (var guard = new Timer { Interval = 20000, Enabled = true })
+        {
+            guard.Tick += (s, e) => { ended = false; System.Windows.Forms.Application.ExitThread(); };
+            typeof(ApplicationStartupForm).GetMethod("Main", Any).Invoke(null, new object[] { new string[0] });
+        }
+        Assert.True(ended);
+        Assert.True(File.Exists(Path.ChangeExtension(landxml, ".gen")));
+    }
+
+    [Fact]
     public void Conversion_refuses_a_file_without_cross_sections_or_with_an_odd_point_list()
     {
         string landxml = LandXml("");
