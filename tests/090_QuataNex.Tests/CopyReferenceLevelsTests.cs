@@ -181,6 +181,17 @@ namespace QuataNex.Tests
         }
 
         [Fact]
+        public void Close_ClosesTheWindowOnceShown()
+        {
+            using (ModalDriver driver = new ModalDriver())
+                Open(driver);
+            // The window manager activates the shown window (Close closes the active form) before the user clicks.
+            for (int i = 0; i < 100 && Form.ActiveForm != form; i++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+            ModalDriver.Call(form, "buttonClose_Click", null, EventArgs.Empty);
+            Assert.True(form.IsDisposed);
+        }
+
+        [Fact]
         public void About_ShowsTheAboutBox()
         {
             using (ModalDriver driver = new ModalDriver().On<AboutBox>(about => about.Close()))
