@@ -535,9 +535,7 @@ namespace Rebar
                     using (TextWriter f = new StreamWriter(save.FileName))
                     {
                         writer.Serialize(f, allUnits);
-                        // The title uses Form.ActiveForm, so it is set on whichever form is active
-                        // when this runs.
-                        Form.ActiveForm.Text = FormText +  " - " + save.FileName;
+                        Text = FormText +  " - " + save.FileName;
                     }
                     changes = false;
                     // Resetting the changes flag and storing the name only after the write means a
@@ -583,7 +581,7 @@ namespace Rebar
 
                         saveFileName = updateSave.FileName.Replace(".xml", "");
                         saveToolStripMenuItem1.Enabled = true;
-                        Form.ActiveForm.Text = FormText + " " + updateSave.FileName;
+                        Text = FormText + " " + updateSave.FileName;
                     }
                 }
                 else if (save.DialogResult == DialogResult.Cancel)
@@ -611,7 +609,7 @@ namespace Rebar
                         // project is kept.
                         allUnits = (List<Unit>)reader.Deserialize(f);
                         f.Close();
-                        Form.ActiveForm.Text = FormText + " - " + load.FileName;
+                        Text = FormText + " - " + load.FileName;
                     }
 
                     foreach (Unit u in allUnits)
@@ -809,7 +807,7 @@ namespace Rebar
                             writer.Serialize(f, allUnits);
                         }
 
-                        Form.ActiveForm.Text = FormText + " - " + updateSave.FileName;
+                        Text = FormText + " - " + updateSave.FileName;
                     }
                 }
                 else if (save.DialogResult == DialogResult.Cancel)

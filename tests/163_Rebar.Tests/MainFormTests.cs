@@ -22,7 +22,6 @@ namespace Rebar.Tests
             // Mono's file dialogs open in the desktop folder and refuse any answer while it is missing.
             Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Desktop"));
             form.Show();
-            ActiveWindow.Set(form);
         }
 
         public void Dispose()
