@@ -62,7 +62,7 @@ namespace BoxCulvertBuilder.Tests
                 sheet.Cell(row, i + 2).Value = values[i];
         }
 
-        /// <summary>Types the key-in: answers the notice, names the workbook in formMain, and answers the validation form.</summary>
+        /// <summary>Types the key-in: answers the notice, names the workbook in formMain (cancelled if refused), and answers the validation form.</summary>
         private static List<string> Draw(string workbook, DialogResult notice = DialogResult.Yes, DialogResult? validation = null)
         {
             List<Form> shown = new List<Form>();
@@ -72,6 +72,9 @@ namespace BoxCulvertBuilder.Tests
                 {
                     f.textBoxFilename.Text = workbook;
                     ModalDriver.Field<Button>(f, "buttonOK").PerformClick();
+                    // A name the form refuses leaves it open: the user cancels.
+                    if (f.Visible)
+                        ModalDriver.Field<Button>(f, "buttonCancel").PerformClick();
                 })))
                 .On<formDataValidation>(f => f.BeginInvoke(new Action(() =>
                 {
@@ -137,6 +140,15 @@ namespace BoxCulvertBuilder.Tests
 
             Ustation.Ustation.Run("model create Plan");
             Draw(workbook);
+            Assert.Empty(Solids());
+        }
+
+        [Fact]
+        public void ShowDialog_WithNoSuchWorkbook_AsksForAnExistingOneAndDrawsNothing()
+        {
+            List<string> messages = Draw(Path.Combine(dir, "none.xlsx"));
+
+            Assert.Equal("Choose an existing box culvert workbook (.xlsx)", messages.Last());
             Assert.Empty(Solids());
         }
 

@@ -1,9 +1,10 @@
 using System;
+using System.IO;
 using System.Windows.Forms;
 
 namespace BoxCulvertBuilder
 {
-    /// <summary>Picks the box culvert workbook (.xlsx) the box is read from; OK accepts the file name in textBoxFilename.</summary>
+    /// <summary>Picks the box culvert workbook (.xlsx) the box is read from; OK accepts the name in textBoxFilename of an existing file only.</summary>
     public partial class formMain : Form
     {
         public formMain()
@@ -24,6 +25,11 @@ namespace BoxCulvertBuilder
 
         private void buttonOK_Click(object sender, EventArgs e)
         {
+            if (!File.Exists(textBoxFilename.Text))
+            {
+                MessageBox.Show("Choose an existing box culvert workbook (.xlsx)", "Box culvert data file", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                return;
+            }
             DialogResult = DialogResult.OK;
             Close();
         }
