@@ -230,7 +230,7 @@ namespace CreateFileGUI
 
         /// <summary>
         /// Records the button, puts a newly typed project first in the project list, makes the new file's folder for the
-        /// create buttons and raises CreateFileButtonPushed.
+        /// create buttons and raises CreateFileButtonPushed; a create button with no file named only tells the user what to choose.
         /// </summary>
         private void Push(string buttonType)
         {
@@ -239,8 +239,15 @@ namespace CreateFileGUI
                 comboBoxProject.Items.Insert(0, comboBoxProject.Text);
             outputFilename = textBoxFilename.Text;
             seedFilename = currentSeed;
-            if (buttonType != "close" && outputFilename != string.Empty)
+            if (buttonType != "close")
+            {
+                if (outputFilename == string.Empty)
+                {
+                    MessageBox.Show("Choose a project and a file type to name the new file", "Create File", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    return;
+                }
                 Directory.CreateDirectory(Path.GetDirectoryName(outputFilename));
+            }
             CreateFileButtonPushed?.Invoke(this, new CustomEventArgs(buttonType));
         }
 

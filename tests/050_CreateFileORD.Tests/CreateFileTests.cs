@@ -56,13 +56,15 @@ namespace CreateFileORD.Tests
         private (string output, ModalDriver driver, FormCreateFile form) Create(string projectText, string button, Func<string, DialogResult> answer = null)
         {
             FormCreateFile form = null;
+            Exception failed = null;
             var driver = new ModalDriver().OnMessageBox(answer ?? (t => DialogResult.OK)).On<FormCreateFile>(f => f.BeginInvoke(new Action(() =>
             {
                 form = f;
                 if (projectText != null)
                     f.comboBoxProject.Text = projectText;
                 f.comboBoxCounty.SelectedItem = "Polk";
-                ModalDriver.Field<Button>(f, button).PerformClick();
+                // What the button throws is kept: left to the dialog's loop it would wait on Mono's unhandled-exception window.
+                try { ModalDriver.Field<Button>(f, button).PerformClick(); } catch (Exception ex) { failed = ex; }
                 f.Close();
             })));
             using (driver)
@@ -70,6 +72,7 @@ namespace CreateFileORD.Tests
                 string output = Ustation.Ustation.Run("CreateFileORD Create");
                 Assert.Single(driver.Forms);
                 Assert.DoesNotContain("Key-in failed", output);
+                Assert.Null(failed);
                 return (output, driver, form);
             }
         }
@@ -126,6 +129,15 @@ namespace CreateFileORD.Tests
             Assert.Null(Property("WorkSet"));
             Assert.Equal("Roadway Plan", Property("Title"));
             Assert.NotNull(HostRuntime.ActiveDesign.FindLevel("Seeded"));
+        }
+
+        [Fact]
+        public void Create_WithNoProject_AsksForOneAndCreatesNothing()
+        {
+            var (_, driver, _) = Create(null, "buttonCreate");
+
+            Assert.Equal(new[] { "Choose a project and a file type to name the new file" }, driver.Messages);
+            Assert.Equal(Path.Combine(dir, "active.dgn"), HostRuntime.ActiveDesign.Path);
         }
 
         [Fact]
