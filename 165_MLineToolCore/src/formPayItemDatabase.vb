@@ -83,7 +83,7 @@ Public Class formPayItemDatabase
                 Next
             End If
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             MessageBox.Show("Error: " & ex.Message)
         End Try
     End Sub

@@ -225,6 +225,29 @@ Public Class MLineToolTests
     End Sub
 
     <Fact>
+    Public Sub PickPayItem_WithNoDatabase_SaysSo()
+        Dim form = Start()
+        Call New classAppSettings With {.PayItemDialogWidth = 500, .PayItemDialogHeight = 400}.SaveSettings()
+        Dim failed As Exception = Nothing
+        ' No database named and the file dialog cancelled; the empty pick window is closed once its Load is done.
+        driver.On(Of formPayItemDatabase)(Sub(p) opened.Add(p).BeginInvoke(New Action(AddressOf p.Close)))
+        driver.On(Of formSubLine)(
+            Sub(f) opened.Add(f).BeginInvoke(New Action(
+                Sub()
+                    ' What the click throws is kept: left to the loop it would wait on Mono's unhandled-exception window.
+                    Try
+                        Click(f, "buttonPayItem_Click")
+                    Catch ex As Exception
+                        failed = ex
+                    End Try
+                    f.Close()
+                End Sub)))
+        Click(form, "buttonAdd_Click")
+        Assert.Null(failed)
+        Assert.Equal({"Error: No payitem database found."}, driver.Messages)
+    End Sub
+
+    <Fact>
     Public Sub SaveNewOpen_KeepTheSubLinesInTheDefinitionFile()
         Dim form = Start()
         formMLine.MLine.SubLines.Add(New classSubLine("Edge", Nothing, "EDGE", 5))
