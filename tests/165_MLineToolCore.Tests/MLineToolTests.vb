@@ -230,7 +230,10 @@ Public Class MLineToolTests
         Call New classAppSettings With {.PayItemDialogWidth = 500, .PayItemDialogHeight = 400}.SaveSettings()
         Dim failed As Exception = Nothing
         ' No database named and the file dialog cancelled; the empty pick window is closed once its Load is done.
-        driver.On(Of formPayItemDatabase)(Sub(p) opened.Add(p).BeginInvoke(New Action(AddressOf p.Close)))
+        driver.On(Of formPayItemDatabase)(Sub(p)
+                                              opened.Add(p)
+                                              AddHandler p.Shown, Sub() p.BeginInvoke(New Action(AddressOf p.Close))
+                                          End Sub)
         driver.On(Of formSubLine)(
             Sub(f) opened.Add(f).BeginInvoke(New Action(
                 Sub()
