@@ -29,16 +29,17 @@ namespace Bentley.Host.Com
             return Symbology(SmartSolidElementObject.Combine("union", (SmartSolidElementObject)body1, (SmartSolidElementObject)body2), body1);
         }
 
-        private static SmartSolidElement Symbology(SmartSolidElement solid, _Element template)
+        /// <summary>The element with the template's level, colour, line style and weight (as it is without one).</summary>
+        internal static T Symbology<T>(T element, _Element template) where T : _Element
         {
             if (template != null)
             {
-                solid.Level = template.Level;
-                solid.Color = template.Color;
-                solid.LineStyle = template.LineStyle;
-                solid.LineWeight = template.LineWeight;
+                element.Level = template.Level;
+                element.Color = template.Color;
+                element.LineStyle = template.LineStyle;
+                element.LineWeight = template.LineWeight;
             }
-            return solid;
+            return element;
         }
     }
 }

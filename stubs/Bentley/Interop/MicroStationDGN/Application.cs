@@ -75,15 +75,7 @@ namespace Bentley.Interop.MicroStationDGN
             ElementData line = new ElementData { Type = "Line", Level = HostRuntime.ActiveLevel };
             line.Points.Add(new Bentley.GeometryNET.DPoint3d(StartPoint.X * uor, StartPoint.Y * uor, StartPoint.Z * uor));
             line.Points.Add(new Bentley.GeometryNET.DPoint3d(EndPoint.X * uor, EndPoint.Y * uor, EndPoint.Z * uor));
-            LineElement element = (LineElement)Bentley.Host.Com.ElementObject.From(line);
-            if (Template != null)
-            {
-                element.Level = Template.Level;
-                element.Color = Template.Color;
-                element.LineStyle = Template.LineStyle;
-                element.LineWeight = Template.LineWeight;
-            }
-            return element;
+            return Bentley.Host.Com.SmartSolidObject.Symbology((LineElement)Bentley.Host.Com.ElementObject.From(line), Template);
         }
 
         /// <summary>A shared cell as CreateSharedCellElement2, its arguments passed by reference as COM callers may.</summary>
