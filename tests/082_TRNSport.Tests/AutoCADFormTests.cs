@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using Acad;
+using Autodesk.AutoCAD.DatabaseServices;
 using Xunit;
 
 // The AutoCAD side: NETLOAD and the TRNSPORT command through acad.exe's dispatch, on a new drawing.
@@ -42,7 +43,9 @@ public class AutoCADFormTests
     {
         string dir = Path.Combine(Path.GetTempPath(), "trnsport-" + Guid.NewGuid().ToString("N")), estimate = Path.Combine(dir, "estimate.xml");
         Directory.CreateDirectory(dir);
-        File.WriteAllText(estimate, "<ItemsQuantityDataSet><HeaderInfo><CNTY1>St Johns</CNTY1><PCN>21234515201</PCN></HeaderInfo></ItemsQuantityDataSet>");
+        File.WriteAllText(estimate, "<ItemsQuantityDataSet><HeaderInfo><CNTY1>PUTNAM</CNTY1><PCN>43210915201</PCN><CONTID>E2X01</CONTID>" +
+            "<MANDIST>2</MANDIST><PSECTION>76010</PSECTION><REPORTTITLE>Summary of Pay Items</REPORTTITLE><SYSDATE>2026-12-15 09:30:00</SYSDATE></HeaderInfo>" +
+            Item("1", "0101  1", "MOBILIZATION", "LS", "1") + Item("2", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5") + "</ItemsQuantityDataSet>");
         var session = new AcadSession(new StringReader("NEW\nSAVEAS \"" + Path.Combine(dir, "plan.dwg") + "\"\nNETLOAD \"" + Plugin + "\"\nTRNSPORT"), new StringWriter());
         session.Run();
         TRNSport_AutoCAD.MainForm form = Application.OpenForms.OfType<TRNSport_AutoCAD.MainForm>().Single();
@@ -56,6 +59,17 @@ public class AutoCADFormTests
                 Ustation.ModalDriver.Call(form, "btnLoadSummary_Click", null, EventArgs.Empty);
                 Assert.Equal(new[] { "Finished loading Pay Items" }, driver.Messages);
             }
+            var db = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database;
+            using (var tr = db.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
+                var texts = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<MText>().Select(t => t.Contents).ToList();
+                Assert.Contains(texts, t => t.Contains("PUTNAM"));
+                foreach (string value in new[] { "0101  1", "MOBILIZATION", "LS", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5" })
+                    Assert.Contains(value, texts);
+                // The quantity and its total line.
+                Assert.Equal(2, texts.Count(t => t == "125.5"));
+            }
         }
         finally
         {
@@ -63,5 +77,13 @@ public class AutoCADFormTests
             session.Quit();
             Directory.Delete(dir, true);
         }
+    }
+
+    // A pay item of section 01: its line, then its total line.
+    private static string Item(string line, string item, string description, string unit, string quantity)
+    {
+        string key = "<CSECNUM>01</CSECNUM><SECTITLE>ROADWAY</SECTITLE><IPLINENO>" + line + "</IPLINENO>";
+        return "<ReportInfo>" + key + "<EIITEM>" + item + "</EIITEM><IDESCR>" + description + "</IDESCR><IUNITS>" + unit +
+            "</IUNITS><QTYPART>" + quantity + "</QTYPART><PCN>43210915201</PCN></ReportInfo><ReportInfo>" + key + "<QTYSUM>" + quantity + "</QTYSUM></ReportInfo>";
     }
 }

@@ -23,14 +23,21 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId TextStyleId { get => textStyleId; set { RecordChange(); textStyleId = value; } }
 
         /// <summary>The four corners of the text's box, from the top-left insertion: top left, top right, bottom
-        /// left, bottom right; the box is Width wide and one TextHeight a line ("\\P" breaks a line) tall, turned
-        /// by Rotation.</summary>
-        public Point3dCollection GetBoundingPoints()
+        /// left, bottom right; the box is Width wide and one TextHeight a line tall, turned by Rotation.</summary>
+        public Point3dCollection GetBoundingPoints() => new Point3dCollection(Corners(width));
+
+        /// <summary>The corners of the box the text itself fills (its geometric extents): as wide as its longest
+        /// line, a character as wide as TextHeight.</summary>
+        internal Point3d[] TextCorners() => Corners(System.Linq.Enumerable.Max(Lines(), l => l.Length) * textHeight);
+
+        /// <summary>The lines of the contents ("\\P" or a line feed breaks a line).</summary>
+        private string[] Lines() => contents.Split(new[] { "\\P", "\r\n", "\n" }, System.StringSplitOptions.None);
+
+        private Point3d[] Corners(double w)
         {
-            int lines = contents.Split(new[] { "\\P" }, System.StringSplitOptions.None).Length;
-            double w = width, h = textHeight * lines, c = System.Math.Cos(rotation), s = System.Math.Sin(rotation);
+            double h = textHeight * Lines().Length, c = System.Math.Cos(rotation), s = System.Math.Sin(rotation);
             Point3d At(double x, double y) => new Point3d(location.X + x * c - y * s, location.Y + x * s + y * c, location.Z);
-            return new Point3dCollection(new[] { At(0, 0), At(w, 0), At(0, -h), At(w, -h) });
+            return new[] { At(0, 0), At(w, 0), At(0, -h), At(w, -h) };
         }
 
         public override void TransformBy(Matrix3d transform) { RecordChange(); location = location.TransformBy(transform); }

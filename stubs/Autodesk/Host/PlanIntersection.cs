@@ -1,6 +1,7 @@
 // Plumbing of the Autodesk host stand-in (no host API): where two entities cross in plan (projected onto XY),
 // for Entity.IntersectWith, and the box an entity fills, for Entity.Bounds. Lines and polylines are straight
-// pieces; arcs and circles are circle pieces. Elevations of the crossings are the first entity's.
+// pieces; arcs and circles are circle pieces; text fills the box of its characters. Elevations of the crossings
+// are the first entity's.
 using System;
 using System.Collections.Generic;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -91,13 +92,20 @@ namespace AutodeskHost
         {
             // A block reference fills the box of its block's entities, moved into place.
             if (e is BlockReference br) return BlockBounds(br);
+            // Text fills the box of its lines of characters.
+            if (e is MText mt) return Box(mt.TextCorners());
+            if (e is DBText t) return Box(t.TextCorners());
             var pts = new List<Point3d>();
             foreach (var p in Pieces(e))
             {
                 if (p is Straight s) { pts.Add(s.A); pts.Add(s.B); }
                 else if (p is Round r) { pts.Add(new Point3d(r.C.X - r.R, r.C.Y - r.R, r.C.Z)); pts.Add(new Point3d(r.C.X + r.R, r.C.Y + r.R, r.C.Z)); }
             }
-            if (pts.Count == 0) return null;
+            return pts.Count == 0 ? null : Box(pts);
+        }
+
+        private static Extents3d? Box(IEnumerable<Point3d> pts)
+        {
             double minX = double.MaxValue, minY = double.MaxValue, minZ = double.MaxValue, maxX = double.MinValue, maxY = double.MinValue, maxZ = double.MinValue;
             foreach (var p in pts)
             {
@@ -115,6 +123,8 @@ namespace AutodeskHost
             Extents3d? box = null;
             foreach (ObjectId id in btr)
             {
+                // An attribute definition shows in a reference only when it is constant.
+                if (id.Target is AttributeDefinition ad && !ad.Constant) continue;
                 var piece = (Entity)((Entity)id.Target).Clone();
                 piece.TransformBy(m);
                 var b = Bounds(piece);
