@@ -34,11 +34,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>The corners of the box the text fills (its geometric extents), from its position on the
         /// baseline: a character Height × WidthFactor wide, one Height tall, turned by Rotation.</summary>
-        internal Point3d[] TextCorners()
-        {
-            double w = textString.Length * height * widthFactor, c = System.Math.Cos(rotation), s = System.Math.Sin(rotation);
-            Point3d At(double x, double y) => new Point3d(position.X + x * c - y * s, position.Y + x * s + y * c, position.Z);
-            return new[] { At(0, 0), At(w, 0), At(0, height), At(w, height) };
-        }
+        internal Point3d[] TextCorners() => AutodeskHost.PlanIntersection.TurnedBox(position, rotation, textString.Length * height * widthFactor, 0, height);
     }
 }

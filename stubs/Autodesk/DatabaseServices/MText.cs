@@ -1,4 +1,5 @@
 // Stand-in for Autodesk.AutoCAD.DatabaseServices.MText: a block of formatted text (mtext) at a location.
+using System.Linq;
 using Autodesk.AutoCAD.Geometry;
 
 namespace Autodesk.AutoCAD.DatabaseServices
@@ -28,17 +29,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         /// <summary>The corners of the box the text itself fills (its geometric extents): as wide as its longest
         /// line, a character as wide as TextHeight.</summary>
-        internal Point3d[] TextCorners() => Corners(System.Linq.Enumerable.Max(Lines(), l => l.Length) * textHeight);
+        internal Point3d[] TextCorners() => Corners(Lines().Max(l => l.Length) * textHeight);
 
         /// <summary>The lines of the contents ("\\P" or a line feed breaks a line).</summary>
         private string[] Lines() => contents.Split(new[] { "\\P", "\r\n", "\n" }, System.StringSplitOptions.None);
 
-        private Point3d[] Corners(double w)
-        {
-            double h = textHeight * Lines().Length, c = System.Math.Cos(rotation), s = System.Math.Sin(rotation);
-            Point3d At(double x, double y) => new Point3d(location.X + x * c - y * s, location.Y + x * s + y * c, location.Z);
-            return new[] { At(0, 0), At(w, 0), At(0, -h), At(w, -h) };
-        }
+        private Point3d[] Corners(double w) => AutodeskHost.PlanIntersection.TurnedBox(location, rotation, w, -textHeight * Lines().Length, 0);
 
         public override void TransformBy(Matrix3d transform) { RecordChange(); location = location.TransformBy(transform); }
     }

@@ -120,7 +120,7 @@ namespace AutodeskHost
             var btr = br.BlockTableRecord.Target as BlockTableRecord;
             if (btr == null) return null;
             var m = br.BlockTransform;
-            Extents3d? box = null;
+            var corners = new List<Point3d>();
             foreach (ObjectId id in btr)
             {
                 // An attribute definition shows in a reference only when it is constant.
@@ -129,11 +129,19 @@ namespace AutodeskHost
                 piece.TransformBy(m);
                 var b = Bounds(piece);
                 if (b == null) continue;
-                box = box == null ? b : new Extents3d(
-                    new Point3d(Math.Min(box.Value.MinPoint.X, b.Value.MinPoint.X), Math.Min(box.Value.MinPoint.Y, b.Value.MinPoint.Y), Math.Min(box.Value.MinPoint.Z, b.Value.MinPoint.Z)),
-                    new Point3d(Math.Max(box.Value.MaxPoint.X, b.Value.MaxPoint.X), Math.Max(box.Value.MaxPoint.Y, b.Value.MaxPoint.Y), Math.Max(box.Value.MaxPoint.Z, b.Value.MaxPoint.Z)));
+                corners.Add(b.Value.MinPoint);
+                corners.Add(b.Value.MaxPoint);
             }
-            return box;
+            return corners.Count == 0 ? null : Box(corners);
+        }
+
+        /// <summary>The corners of a box w wide along the rotation from origin, reaching from bottom to top across
+        /// it: top left, top right, bottom left, bottom right.</summary>
+        public static Point3d[] TurnedBox(Point3d origin, double rotation, double w, double bottom, double top)
+        {
+            double c = Math.Cos(rotation), s = Math.Sin(rotation);
+            Point3d At(double x, double y) => new Point3d(origin.X + x * c - y * s, origin.Y + x * s + y * c, origin.Z);
+            return new[] { At(0, top), At(w, top), At(0, bottom), At(w, bottom) };
         }
     }
 }
