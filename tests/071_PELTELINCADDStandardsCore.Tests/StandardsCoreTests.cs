@@ -6,6 +6,8 @@ using PELTELIN.CADD.Standards.Core;
 using PELTELIN.CADD.Standards.Core.Domain;
 using Xunit;
 
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace PELTELIN.CADD.Standards.Core.Tests
 {
     /// <summary>

@@ -6,6 +6,8 @@ using PELTELIN.CADD.Standards;
 using PELTELIN.CADD.Standards.Domain;
 using Xunit;
 
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace PELTELIN.CADD.Standards.Tests
 {
     /// <summary>
