@@ -43,9 +43,7 @@ public class AutoCADFormTests
     {
         string dir = Path.Combine(Path.GetTempPath(), "trnsport-" + Guid.NewGuid().ToString("N")), estimate = Path.Combine(dir, "estimate.xml");
         Directory.CreateDirectory(dir);
-        File.WriteAllText(estimate, "<ItemsQuantityDataSet><HeaderInfo><CNTY1>PUTNAM</CNTY1><PCN>43210915201</PCN><CONTID>E2X01</CONTID>" +
-            "<MANDIST>2</MANDIST><PSECTION>76010</PSECTION><REPORTTITLE>Summary of Pay Items</REPORTTITLE><SYSDATE>2026-12-15 09:30:00</SYSDATE></HeaderInfo>" +
-            Item("1", "0101  1", "MOBILIZATION", "LS", "1") + Item("2", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5") + "</ItemsQuantityDataSet>");
+        WriteEstimate(estimate);
         var session = new AcadSession(new StringReader("NEW\nSAVEAS \"" + Path.Combine(dir, "plan.dwg") + "\"\nNETLOAD \"" + Plugin + "\"\nTRNSPORT"), new StringWriter());
         session.Run();
         TRNSport_AutoCAD.MainForm form = Application.OpenForms.OfType<TRNSport_AutoCAD.MainForm>().Single();
@@ -64,11 +62,7 @@ public class AutoCADFormTests
             {
                 var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead);
                 var texts = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<MText>().Select(t => t.Contents).ToList();
-                Assert.Contains(texts, t => t.Contains("PUTNAM"));
-                foreach (string value in new[] { "0101  1", "MOBILIZATION", "LS", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5" })
-                    Assert.Contains(value, texts);
-                // The quantity and its total line.
-                Assert.Equal(2, texts.Count(t => t == "125.5"));
+                AssertDrawn(texts);
             }
         }
         finally
@@ -77,6 +71,24 @@ public class AutoCADFormTests
             session.Quit();
             Directory.Delete(dir, true);
         }
+    }
+
+    // An estimate of PUTNAM with two pay items, each with its total line; the MicroStation form's test loads it too.
+    internal static void WriteEstimate(string path)
+    {
+        File.WriteAllText(path, "<ItemsQuantityDataSet><HeaderInfo><CNTY1>PUTNAM</CNTY1><PCN>43210915201</PCN><CONTID>E2X01</CONTID>" +
+            "<MANDIST>2</MANDIST><PSECTION>76010</PSECTION><REPORTTITLE>Summary of Pay Items</REPORTTITLE><SYSDATE>2026-12-15 09:30:00</SYSDATE></HeaderInfo>" +
+            Item("1", "0101  1", "MOBILIZATION", "LS", "1") + Item("2", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5") + "</ItemsQuantityDataSet>");
+    }
+
+    // The estimate's county, and each pay item's number, description, unit and quantity, among the texts drawn.
+    internal static void AssertDrawn(System.Collections.Generic.List<string> texts)
+    {
+        Assert.Contains(texts, t => t.Contains("PUTNAM"));
+        foreach (string value in new[] { "0101  1", "MOBILIZATION", "LS", "0536  1 1", "GUARDRAIL ROADWAY", "LF", "125.5" })
+            Assert.Contains(value, texts);
+        // The quantity and its total line.
+        Assert.Equal(2, texts.Count(t => t == "125.5"));
     }
 
     // A pay item of section 01: its line, then its total line.

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using Bentley.Host;
 using TRNSport_Microstation;
@@ -96,5 +97,21 @@ public class MainFormTests : IDisposable
             Assert.Contains("XML file not selected.", driver.Messages);
         }
         Assert.True(Current.Enabled);
+    }
+
+    [Fact]
+    public void Load_Summary_draws_the_estimates_pay_items_into_the_design_file()
+    {
+        string file = Path.Combine(dir, "estimate.xml");
+        AutoCADFormTests.WriteEstimate(file);
+        using (new ModalDriver().OnFileDialog(d => file))
+            ModalDriver.Call(Current, "btninputbrowse_Click", null, EventArgs.Empty);
+        using (var driver = new ModalDriver())
+        {
+            ModalDriver.Call(Current, "btnLoadSummary_Click", null, EventArgs.Empty);
+            Assert.Equal(new[] { "Finished loading Pay Items" }, driver.Messages);
+        }
+        var texts = HostRuntime.ActiveModel.Elements.Where(e => e.Type == "TextNode").Select(e => TextData.Join(TextData.Lines(e))).ToList();
+        AutoCADFormTests.AssertDrawn(texts);
     }
 }
