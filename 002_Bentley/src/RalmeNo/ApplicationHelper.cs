@@ -13,8 +13,9 @@ namespace Bentley.RalmeNo
             DgnFileOwner fileOwner = DgnFile.Create (DgnDocument.CreateForLocalFile (fileName), DgnFileOpenMode.PreferablyReadWrite);
             if (fileOwner != null)
                 {
-                // The load status is discarded, so a failed load is not reported to the caller.
-                fileOwner.DgnFile.LoadDgnFile(out _);
+                // A failed load is reported to the caller as a null file owner.
+                if (fileOwner.DgnFile.LoadDgnFile(out _) != DgnFileStatus.Success)
+                    return null;
 
                 // The model is loaded as a side effect only; the returned model ref is not handed
                 // back. An empty name falls back to the file's default model.
