@@ -344,7 +344,12 @@ namespace Bentley.RalmeNo
             if (!m_headlessMode.HasValue)
                 m_headlessMode = IsAssemblyLoaded ("Bentley.Orchestrator", out _);
             if (m_headlessMode.Value)
+                {
+                ExceptionLogger.LogException (info);
+                if (cleanupDelegate != null)
+                    cleanupDelegate ();
                 return true;
+                }
 
             // Cleared before every attempt, so GetCurrentException returns an exception only when
             // the last native-handler call decided not to continue.
