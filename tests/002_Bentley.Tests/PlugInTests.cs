@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.Tests
     [AttributeUsage(AttributeTargets.Class)]
     public class StylePlugInAttribute : CivilPlugInAttribute
     {
-        // Matched by reference, as the manager compares: types are one instance each.
+        // Matched by value, as the manager compares.
         public Type Target { get; set; }
 
         public Type[] AlsoFor { get; set; }
@@ -121,6 +121,17 @@ namespace Bentley.RalmeNo.Tests
             Assert.Null(manager.LoadPlugInClass(typeof(StylePlugInAttribute), "Target", typeof(Profile)));
             // A list-valued property matches when any of its items is the value.
             Assert.IsType<ThinProfileStyle>(manager.LoadPlugInClass(typeof(StylePlugInAttribute), "AlsoFor", typeof(Corridor)));
+        }
+
+        [Fact]
+        public void AnEqualStringBuiltAtRunTimeChoosesThePlugIn()
+        {
+            PlugInManager manager = PlugInManager.Instance;
+            manager.LocatePlugInClasses(new[] { typeof(DrawTool) });
+
+            string category = new string("Draw".ToCharArray());
+
+            Assert.IsType<DrawTool>(Assert.Single(manager.LoadPlugInClasses(typeof(ToolPlugInAttribute), "Category", category)));
         }
 
         [Fact]

@@ -520,16 +520,15 @@ namespace Bentley.RalmeNo
                             aspectValue = attributeType.GetProperty(attributePropertyName).GetValue(attr, null);
                         }
 
-                        // The comparison uses reference equality on objects. A null filter with no
-                        // property name matches every plug-in, and boxed values or strings that
-                        // are not the same instance do not match.
-                        if (aspectValue == filterPropertyValue)
+                        // The comparison uses value equality on objects. A null filter with no
+                        // property name matches every plug-in.
+                        if (object.Equals(aspectValue, filterPropertyValue))
                         {
                             plugInObjects.Add(InstantiatePlugIn(plugIn));
                         }
                         else
                         {
-                            // Collection-valued properties match if any element is the filter
+                            // Collection-valued properties match if any element equals the filter
                             // object. The break instantiates the plug-in at most once per
                             // attribute.
                             System.Collections.IEnumerable aspectValueList = aspectValue as System.Collections.IEnumerable;
@@ -537,7 +536,7 @@ namespace Bentley.RalmeNo
                             {
                                 foreach (object obj in aspectValueList)
                                 {
-                                    if (obj == filterPropertyValue)
+                                    if (object.Equals(obj, filterPropertyValue))
                                     {
                                         plugInObjects.Add(InstantiatePlugIn(plugIn));
                                         break;
