@@ -93,21 +93,22 @@ namespace Bentley.RalmeNo.CadSystem
         /// <returns>return true if comparision(A,B) = true </returns>
         public bool TestValue (int value)
             {
-            // The int argument is widened to double and compared with Value as stored.
+            // The int argument is a whole percent, taken to a fraction and compared with Value as stored.
+            double fraction = value / 100.0;
             switch ( this.Comparision )
                 {
                 case ComparisionType.EQ:
-                    return value == m_value;
+                    return fraction == m_value;
                 case ComparisionType.NE:
-                    return value != m_value;
+                    return fraction != m_value;
                 case ComparisionType.GE:
-                    return value >= m_value;
+                    return fraction >= m_value;
                 case ComparisionType.LE:
-                    return value <= m_value;
+                    return fraction <= m_value;
                 case ComparisionType.GT:
-                    return value > m_value;
+                    return fraction > m_value;
                 case ComparisionType.LT:
-                    return value < m_value;
+                    return fraction < m_value;
                 default:
                     return false;
                 }
@@ -119,8 +120,8 @@ namespace Bentley.RalmeNo.CadSystem
         /// <returns></returns>
         public override string ToString ()
             {
-            // The cast truncates toward zero, so Value 0.505 prints as 50.
-            int percent = (int)(this.Value * 100);
+            // The value is rounded to the nearest whole percent.
+            int percent = (int)Math.Round (this.Value * 100);
             return s_comparisionString[(int)m_comparision] + percent.ToString ();
             }
 

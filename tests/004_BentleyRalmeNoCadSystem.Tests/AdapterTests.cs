@@ -82,5 +82,15 @@ namespace Bentley.RalmeNo.CadSystem.Tests
                 host.HostForm.Dispose();
             }
         }
+
+        [Fact]
+        public void ATransparencyFilterKeepsItsPercentAndTestsWholePercents()
+        {
+            var filter = new TransparencyFilterItem("<29");
+
+            Assert.Equal("<29", filter.ToString());
+            Assert.True(filter.TestValue(10));
+            Assert.False(filter.TestValue(50));
+        }
     }
 }
