@@ -31,7 +31,7 @@ namespace Bentley.RalmeNo.CadSystem.WinForms
 
             // Cached once. Every wrapped property, method and event below acts on this form, not
             // on the UserControl itself.
-            m_hostForm = m_host.HostForm;
+            m_hostForm = m_host != null ? m_host.HostForm : null;
             }
 
         /// <summary>
