@@ -199,7 +199,7 @@ namespace Bentley.RalmeNo.Dgn
             }
             set
             {
-                // A different pointer releases the previous descriptor, if any, before storing the
+                // A different pointer releases the previous owned descriptor, if any, before storing the
                 // new one and updating finalization. Assigning the same pointer keeps it. In every
                 // case the dirty flag is cleared and the owner is notified.
                 Bentley.DgnPlatform.MSElementDescr* dscr = this.m_dscr;
@@ -207,7 +207,7 @@ namespace Bentley.RalmeNo.Dgn
                 if (flag)
                 {
                     Bentley.DgnPlatform.MSElementDescr* ptr = dscr;
-                    bool flag2 = ptr != (Bentley.DgnPlatform.MSElementDescr*)0;
+                    bool flag2 = ptr != (Bentley.DgnPlatform.MSElementDescr*)0 && this.m_ownsDescriptor;
                     if (flag2)
                     {
                         NativeMethods.ReleaseElementDescr(ptr);
