@@ -212,6 +212,14 @@ namespace Bentley.RalmeNo.Dgn
 				}
 				point = this.Viewport.Scale;
 			}
+			else
+			{
+				if (sprite.Length == 0)
+				{
+					return;
+				}
+				sprite2 = sprite[0];
+			}
 			// Purposes other than 20 and 22 draw the sprite image. Those two draw its outline as a
 			// closed shape instead.
 			if ((int)this.DrawPurpose != 22 && (int)this.DrawPurpose != 20)
