@@ -35,6 +35,7 @@ namespace Bentley.RalmeNo.DomainModel
         private IDictionary<PluginAssembly, DomainModelLoader> m_loadedModels = new Dictionary<PluginAssembly, DomainModelLoader>();
         private IList<PluginAssembly> m_loadedPresentations = new List<PluginAssembly>();
         private IDictionary<PluginAssembly, IList<PluginAssembly>> m_modelExtensions = new Dictionary<PluginAssembly, IList<PluginAssembly>>();
+        private HashSet<PluginAssembly> m_locatingModels = new HashSet<PluginAssembly>();
         /// <summary>
         /// Binders that have been initialized. Reset calls OnUnloadInternal on each of them before
         /// clearing the list.
@@ -129,7 +130,7 @@ namespace Bentley.RalmeNo.DomainModel
                 Logger.message (SEVERITY.LOG_DEBUG, "    Extension Located '{0}'", new object[] { modelLoader.ModelName.Name });
 
                 // Initialize if not already initialized.  It is safe to load the extended models because this loader is not in the discoveredModels
-                if (!discoveredModels.ContainsKey(modelLoader.ModelName))
+                if (!discoveredModels.ContainsKey(modelLoader.ModelName) && !m_loadedModels.ContainsKey(modelLoader.ModelName))
                     InitializeModelManaged (modelLoader, discoveredModels);
 
                 // Cache dependency
@@ -173,11 +174,12 @@ namespace Bentley.RalmeNo.DomainModel
         private void LocateReferenceModels(DomainModelLoader modelLoader, IDictionary<PluginAssembly, DomainModelLoader> discoveredModels)
             {
             Logger.message (SEVERITY.LOG_DEBUG, "LocateReferenceModels '{0}'", new object[] { modelLoader.ModelName.Name });
+            m_locatingModels.Add (modelLoader.ModelName);
             foreach (PluginAssembly referenceModelName in modelLoader.GetReferencedModels())
                 {
                 Logger.message (SEVERITY.LOG_DEBUG, "    ReferenceModel located '{0}'", new object[] { referenceModelName.Name });
-                // A reference already in the batch is skipped, which stops reference cycles.
-                if (!discoveredModels.ContainsKey(referenceModelName))
+                // A reference already in the batch, or whose references are being located, is skipped, which stops reference cycles.
+                if (!discoveredModels.ContainsKey(referenceModelName) && !m_locatingModels.Contains(referenceModelName))
                     {
                     DomainModelLoader referenceModel = LoadModel (referenceModelName, discoveredModels);
 
@@ -187,6 +189,7 @@ namespace Bentley.RalmeNo.DomainModel
                             referenceModelName, modelLoader.ModelName));
                     }
                 }
+            m_locatingModels.Remove (modelLoader.ModelName);
             Logger.message(SEVERITY.LOG_DEBUG, "    Finished LocateReferenceModels '{0}'", new object[] { modelLoader.ModelName.Name });
             }
 
@@ -201,6 +204,7 @@ namespace Bentley.RalmeNo.DomainModel
             #region Managed Code
             // Initialize the model and all referenced models.
             IDictionary<PluginAssembly, DomainModelLoader> discoveredModels = new Dictionary<PluginAssembly, DomainModelLoader> ();
+            m_locatingModels.Clear ();
             // Only fills discoveredModels; nothing is committed until the loop that registers
             // binders.
             InitializeModelManaged (modelLoader, discoveredModels);
@@ -308,22 +312,13 @@ namespace Bentley.RalmeNo.DomainModel
                     }
                 }
 
-            // Checked again here because loading a reference's presentation may have reached this
-            // model through a cycle.
-            if (!m_loadedPresentations.Contains (modelLoader.ModelName))
-                {
-                Logger.message(SEVERITY.LOG_DEBUG, "Initialize Presentation For '{0}'", new object[] { modelLoader.ModelName.Name });
-                // The returned objects are not kept; creating the presentation plug-ins is the
-                // whole effect.
-                PlugInManager.Instance.LoadPlugInClasses (typeof (ModelPresentationLoaderAttribute), "ModelName", modelLoader.GetType ());
+            Logger.message(SEVERITY.LOG_DEBUG, "Initialize Presentation For '{0}'", new object[] { modelLoader.ModelName.Name });
+            // The returned objects are not kept; creating the presentation plug-ins is the
+            // whole effect.
+            PlugInManager.Instance.LoadPlugInClasses (typeof (ModelPresentationLoaderAttribute), "ModelName", modelLoader.GetType ());
 
-                // Marked before extensions load, so an extension that leads back to this model
-                // does not load its presentation twice.
-                m_loadedPresentations.Add (modelLoader.ModelName);
-
-                // Allow extensions to load after the Reference loads so that any extension can call common code
-                LoadModelExtensionsPresentation (modelLoader);
-                }
+            // Allow extensions to load after the Reference loads so that any extension can call common code
+            LoadModelExtensionsPresentation (modelLoader);
             }
         #endregion
 
@@ -423,6 +418,9 @@ namespace Bentley.RalmeNo.DomainModel
             {
             if (!m_loadedPresentations.Contains (modelLoader.ModelName))
                 {
+                // Marked before references and extensions load, so one that leads back to this
+                // model through a cycle does not load its presentation again.
+                m_loadedPresentations.Add (modelLoader.ModelName);
                 InitializeModelPresentation (modelLoader);
                 }
             }
