@@ -83,7 +83,7 @@ namespace Bentley.RalmeNo.DomainModel
                     throw new Exception("PropertiesServiceDomainLoader cannot be declared as an extension of itself!");
 
                 // Initialize if not already initialized.  It is safe to load the extended models because this loader is not in the discoveredModels
-                if (!discoveredModels.ContainsKey(modelLoader.ModelName))
+                if (!discoveredModels.ContainsKey(modelLoader.ModelName) && !m_loadedPropertiesServices.ContainsKey(modelLoader.ModelName))
                     InitializeModelManaged(modelLoader, discoveredModels);
 
                 // Cache dependency
@@ -188,7 +188,7 @@ namespace Bentley.RalmeNo.DomainModel
                 }
 
             // Load Presentation dll's for extension - Only Presentation dll's should be extensions
-            if (!m_loadedPresentations.Contains(modelLoader.ModelName))
+            if (m_loadedPresentations.Contains(modelLoader.ModelName))
                 {
                 // Allow extensions to load after the Reference loads so that any extension can call common code
                 LoadModelExtensionsPresentation(modelLoader);
@@ -262,6 +262,7 @@ namespace Bentley.RalmeNo.DomainModel
             // Skips the call for any model already listed in m_loadedPresentations.
             if (!m_loadedPresentations.Contains(modelLoader.ModelName))
                 {
+                m_loadedPresentations.Add(modelLoader.ModelName);
                 InitializeModelPresentation(modelLoader);
                 }
             }
