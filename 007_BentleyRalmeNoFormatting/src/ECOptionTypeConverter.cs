@@ -194,8 +194,8 @@ namespace Bentley.RalmeNo.Formatting
                 return null;
                 }
 
-            // Calls base.ConvertFrom, not base.ConvertTo, on the way out.
-            return base.ConvertFrom (context, culture, value);
+            // Calls base.ConvertTo on the way out.
+            return base.ConvertTo (context, culture, value, destinationType);
             }
 
         #endregion
