@@ -42,9 +42,8 @@ namespace Bentley.RalmeNo.Formatting
             }
             else if (sValue != null)
             {
-                // A struct value is written as its raw string without base64, unlike the entry
-                // branch.
-                return sValue["Value"].StringValue + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
+                // A struct value is written as UTF-16 bytes and base64, like the entry branch.
+                return Convert.ToBase64String(Encoding.Unicode.GetBytes(sValue["Value"].StringValue ?? string.Empty)) + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
             }
 
             return string.Empty;

@@ -62,5 +62,55 @@ namespace Bentley.RalmeNo.Formatting.Tests
         {
             Assert.Equal("3.5", FormattingProvidersManager.Instance[Guid.NewGuid()].FormatValue(3.5, null));
         }
+
+        sealed class GridContext : System.ComponentModel.ITypeDescriptorContext
+        {
+            public System.ComponentModel.IContainer Container { get { return null; } }
+            public object Instance { get { return null; } }
+            public System.ComponentModel.PropertyDescriptor PropertyDescriptor { get { return null; } }
+            public bool OnComponentChanging() { return false; }
+            public void OnComponentChanged() { }
+            public object GetService(Type serviceType) { return null; }
+        }
+
+        [Fact]
+        public void OptionConverterWithAContextConvertsToTheRequestedType()
+        {
+            Assert.Equal("7", new ECOptionTypeConverter<Side>().ConvertTo(new GridContext(), CultureInfo.InvariantCulture, 7, typeof(string)));
+        }
+
+        [Fact]
+        public void StringSetOnAnIntTypeIsConverted()
+        {
+            int stored = 0;
+            var type = new GenericLightweightType<int>("Count", null, (object i, object p, int a, Bentley.ECObjects.Instance.IECPropertyValue v, int value) => stored = value);
+            type.SetStringValue(null, null, -1, null, "5");
+            Assert.Equal(5, stored);
+        }
+
+        [Fact]
+        public void EntriesRoundTripThroughTheirXmlSerializers()
+        {
+            Loader.Load();
+            var structClass = new Bentley.ECObjects.Schema.ECClass("PathEntry");
+            structClass.Add(new Bentley.ECObjects.Schema.ECProperty("Value", Bentley.ECObjects.ECObjects.StringType));
+            var structValue = new Bentley.ECObjects.Instance.ECStructValue(new Bentley.ECObjects.Schema.ECProperty("Path", structClass), null, -1);
+            structValue["Value"].StringValue = @"C:\a,b\c.dgn";
+            IXmlSerializer files = XmlSerializerAttribute.GetXmlSerializer(typeof(Bentley.RalmeNo.Objects.FileSystemEntry)).Serializer;
+            Assert.Equal(@"C:\a,b\c.dgn", ((Bentley.RalmeNo.Objects.StringEntry)files.Deserialize(null, files.Serialize(structValue))).Value);
+            IXmlSerializer strings = XmlSerializerAttribute.GetXmlSerializer(typeof(Bentley.RalmeNo.Objects.StringEntry)).Serializer;
+            Assert.Equal(@"C:\a,b\c.dgn", ((Bentley.RalmeNo.Objects.StringEntry)strings.Deserialize(null, strings.Serialize(structValue))).Value);
+
+            CultureInfo current = CultureInfo.CurrentCulture;
+            var tilde = (CultureInfo)CultureInfo.InvariantCulture.Clone();
+            tilde.NumberFormat.NegativeSign = "~";
+            System.Threading.Thread.CurrentThread.CurrentCulture = tilde;
+            try
+            {
+                IXmlSerializer integers = XmlSerializerAttribute.GetXmlSerializer(typeof(Bentley.RalmeNo.Objects.IntegerEntry)).Serializer;
+                Assert.Equal(-12, ((Bentley.RalmeNo.Objects.IntegerEntry)integers.Deserialize(null, integers.Serialize(new Bentley.RalmeNo.Objects.IntegerEntry(-12, false)))).Value);
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = current; }
+        }
     }
 }
