@@ -244,7 +244,7 @@ namespace Bentley.RalmeNo.Formatting
       try
         {
         //if property is enumeration, use Enum parsing
-        if (Enum.IsDefined (typeof (T), value))
+        if (typeof (T).IsEnum && Enum.IsDefined (typeof (T), value))
           {
           val = (T) Enum.Parse (typeof (T), value);
           }
