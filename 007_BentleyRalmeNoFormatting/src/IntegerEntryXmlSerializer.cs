@@ -36,9 +36,9 @@ namespace Bentley.RalmeNo.Formatting
 
             if (entry != null)
             {
-                // ToString here uses the current culture, while reading uses the invariant
-                // culture.
-                return entry.Value.ToString() + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
+                // ToString here uses the invariant culture, the same culture that reading
+                // uses.
+                return entry.Value.ToString(CultureInfo.InvariantCulture) + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
             }
             else if (sValue != null)
             {
