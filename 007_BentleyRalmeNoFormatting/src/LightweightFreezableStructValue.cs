@@ -138,7 +138,8 @@ namespace Bentley.RalmeNo.Formatting
             {
                 return ExceptionManager.Instance.ManagedCallBack(() =>
                 {
-                    return base.XmlStringValue;
+                    var memberType = MemberType;
+                    return (memberType != null) ? memberType.GetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this) : base.XmlStringValue;
                 },
                 string.Empty);
             }
@@ -168,6 +169,8 @@ namespace Bentley.RalmeNo.Formatting
                     var memberType = MemberType;
                     if (memberType != null)
                         memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, str);
+                    else
+                        base.XmlStringValue = value;
                 });
             }
         }
