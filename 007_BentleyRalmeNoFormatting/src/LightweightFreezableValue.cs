@@ -173,7 +173,8 @@ namespace Bentley.RalmeNo.Formatting
             {
                 return ExceptionManager.Instance.ManagedCallBack(() =>
                 {
-                    return base.XmlStringValue;
+                    var memberType = MemberType;
+                    return (memberType != null) ? memberType.GetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this) : base.XmlStringValue;
                 },
                 string.Empty);
             }
@@ -195,10 +196,11 @@ namespace Bentley.RalmeNo.Formatting
                     }
 
                     var memberType = MemberType;
-                    // With no member type the XML value is dropped rather than passed to the base
-                    // class.
+                    // With no member type the XML value is passed to the base class.
                     if (memberType != null)
                         memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, str);
+                    else
+                        base.XmlStringValue = value;
                 });
             }
         }
