@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.Formatting
                 // suffix.
                 if (!sValue["Value"].TryGetStringValue(out v))
                     v = string.Empty;
-                return v + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
+                return Convert.ToBase64String(Encoding.Unicode.GetBytes(v)) + XmlSerializerAttribute.ObsoletedIsFrozenSerializationCompatibilityString;
             }
 
             return string.Empty;
