@@ -47,6 +47,8 @@ namespace Bentley.RalmeNo.Formatting
             get
                 {
                 IXmlSerializer serializer;
+                lock (s_Serializers)
+                {
                 if (s_Serializers.ContainsKey(m_xmlSerializerType))
                     {
                     serializer = s_Serializers[m_xmlSerializerType];
@@ -56,10 +58,11 @@ namespace Bentley.RalmeNo.Formatting
                     // Needs a public parameterless constructor; the cast throws if the type does
                     // not implement IXmlSerializer.
                     serializer = (IXmlSerializer)Activator.CreateInstance(m_xmlSerializerType);
-                    // The cache is a plain Dictionary with no lock. Two threads that miss at the
-                    // same moment can both reach Add, and the second throws ArgumentException.
+                    // The cache is a plain Dictionary, so the lookup and Add run under a lock on it
+                    // and only one thread at a time can miss and reach Add.
                     s_Serializers.Add(m_xmlSerializerType, serializer);
                     }
+                }
 
                 return serializer;
                 }
