@@ -257,9 +257,9 @@ namespace Bentley.RalmeNo.Geometry.Services
 
             ICollection<string> assertions;
             TServicePolicy policy = new TServicePolicy();
-            // Only null means "all assertions"; an empty array queries none, although the
-            // parameter documentation says otherwise.
-            if (policyAssertions == null)
+            // Null or an empty array means "all assertions", as the parameter documentation
+            // says.
+            if (policyAssertions == null || policyAssertions.Length == 0)
             {
                 assertions = ECPolicy.GetAllPolicyAssertionNames<TServicePolicy>();
             }
@@ -331,7 +331,7 @@ namespace Bentley.RalmeNo.Geometry.Services
             ICollection<string> filteredProviders = FilterProviderCollection(extendedParameters);
             ICollection<string> assertions;
             TServicePolicy policy = new TServicePolicy();
-            if (policyAssertions == null)
+            if (policyAssertions == null || policyAssertions.Length == 0)
             {
                 assertions = ECPolicy.GetAllPolicyAssertionNames<TServicePolicy>();
             }
@@ -419,7 +419,7 @@ namespace Bentley.RalmeNo.Geometry.Services
             ICollection<string> filteredProviders = FilterProviderCollection(extendedParameters);
             ICollection<string> assertions;
             TServicePolicy policy = new TServicePolicy();
-            if (policyAssertions == null)
+            if (policyAssertions == null || policyAssertions.Length == 0)
             {
                 assertions = ECPolicy.GetAllPolicyAssertionNames<TServicePolicy>();
             }

@@ -115,7 +115,7 @@ namespace Bentley.RalmeNo.Geometry.Services.Tests
             GeometryRepositoryConnectionService service = GeometryRepositoryConnectionServiceFactory.GetPrivateService(new List<GeometryRepositoryConnectionProvider> { new TestProvider() });
             Assert.Equal(TestProvider.PluginID, service.Open(@"c:\data\ROAD.XYZ", null).GeometryRepositoryIdentifier.PluginID);
             Assert.Null(service.Open("road.dgn", null));
-            Assert.Null(service.Open("Other", "road.xyz", null));
+            Assert.Throws<ProviderNotFoundException>(() => service.Open("Other", "road.xyz", null));
         }
 
         [Fact]
@@ -126,6 +126,13 @@ namespace Bentley.RalmeNo.Geometry.Services.Tests
             Assert.True(policy.Creatable.Value);
             Assert.False(policy.Openable.Value);
             Assert.Throws<ProviderNotFoundException>(() => service.GetProviderPolicy("Other", null, null));
+        }
+
+        [Fact]
+        public void NoAssertionsNamedQueriesThemAll()
+        {
+            GeometryRepositoryConnectionService service = GeometryRepositoryConnectionServiceFactory.GetPrivateService(new List<GeometryRepositoryConnectionProvider> { new TestProvider() });
+            Assert.False(service.GetProviderPolicy(TestProvider.PluginID, null, new string[0]).Openable.Value);
         }
 
         [Fact]
