@@ -432,11 +432,11 @@ namespace Bentley.RalmeNo.Geometry.Services
             if (location == null)
                 throw Bentley.Exceptions.ThrowingPolicy.Apply(new ArgumentNullException("location"));
 
-            // Unlike the other methods, an unregistered plugin returns null here instead of
-            // throwing, so callers must check the result.
+            // As in the other methods, an unregistered plugin throws rather than returning null.
             GeometryRepositoryConnectionProvider provider = GetProviderInstance(pluginID);
             if (provider == null)
-                return null;
+                throw Bentley.Exceptions.ThrowingPolicy.Apply(new Bentley.ECSystem.ProviderNotFoundException(
+                    pluginID));
 
             GeometryRepositoryConnection connection = null;
             try
