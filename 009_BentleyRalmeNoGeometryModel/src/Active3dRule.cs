@@ -283,9 +283,9 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                // This reads PlanElement before the profile null check, so a missing plan
-                // reference fails here rather than returning null.
-                LinearElement planGeometry = this.PlanElement.BaseIntervalExtendedGeometry;
+                // This reads PlanElement before the profile null check; a missing plan
+                // reference leaves planGeometry null, so null is returned below.
+                LinearElement planGeometry = this.PlanElement == null ? null : this.PlanElement.BaseIntervalExtendedGeometry;
 
                 //Warning: Clone call should be performed since the geometry shifted below should not be persisted back to the ModelObject
                 if (this.ActiveProfileEntity == null)
