@@ -2592,8 +2592,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 context.ObjectSpace.PersistChanges(backEtePoints);
                 var aheadEtePoints = firstProfileBetweenCurve.SetAheadElementExtendOrTrimRule();
                 context.ObjectSpace.PersistChanges(aheadEtePoints);
+                return firstProfileBetweenCurve;
                 }
-            return firstProfileBetweenCurve;
+            return this.PersistProfileCurveRule(context, curve, null, null, linearEntity2d);
             }
 
         #endregion
