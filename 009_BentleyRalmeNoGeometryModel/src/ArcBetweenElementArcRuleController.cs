@@ -244,8 +244,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // target element and its 2D space are available.
             if (transition != null && geometricSpace != null)
             {
-                // CreateIfUndefined leaves an existing holder untouched, so these coordinates seed
-                // only a holder that is still unset.
+                // CreateIfUndefined leaves an existing holder untouched, so the holders are cleared
+                // first and then rebuilt from these coordinates.
+                m_start = null;
+                m_end = null;
                 PointEntryHolder.CreateIfUndefined(ref m_start, transition.StartPoint.Coordinates, (GeometricRuleController)this);
                 PointEntryHolder.CreateIfUndefined(ref m_end, transition.EndPoint.Coordinates, (GeometricRuleController)this);
             }
