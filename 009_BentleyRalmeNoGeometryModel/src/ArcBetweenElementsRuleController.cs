@@ -155,6 +155,7 @@ namespace Bentley.RalmeNo.GeometryModel
         private void SetEntries()
         {
             m_curveTypeAtEnd = new OptionEntryHolder<OptionEntry<CurveType>>(CurrentRule.CurveTypeAtEnd);
+            m_transitionSolution = new OptionEntryHolder<OptionEntry<ArcArcTransitionSolution>>(new OptionEntry<ArcArcTransitionSolution>(CurrentRule.SolutionSelection.Value));
             
             // Only the loop fillet method maps to true; every other method shows as no loop.
             m_loop.Value = (CurrentRule.FilletType.Value == Bentley.RalmeNo.GeometryModel.FilletMethod.Loop);
@@ -287,8 +288,10 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearElement transition = TargetTransition;
             if (transition != null && twoDSpace != null)
             {
-                // CreateIfUndefined leaves existing holders as they are, so start and end take the
-                // transition's coordinates only when they were not defined yet.
+                // CreateIfUndefined leaves existing holders as they are, so the holders are cleared
+                // first and then rebuilt from the transition's coordinates.
+                m_start = null;
+                m_end = null;
                 PointEntryHolder.CreateIfUndefined(ref m_start, transition.StartPoint.Coordinates, this);
                 PointEntryHolder.CreateIfUndefined(ref m_end, transition.EndPoint.Coordinates, this);
             }
