@@ -593,6 +593,9 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 this.SetEntries();
 
+                // derive the geometry options from the loaded method before defaults fill the ratio
+                this.SetEntries1();
+
                 m_backElement = arcFromElementRule.BackElement;
                 }
             finally
@@ -1100,7 +1103,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             set
                 {
-                m_forceNewRuleOnUpdate = true;
+                m_forceNewRuleOnUpdate = value;
                 }
             }
 
@@ -1424,13 +1427,13 @@ namespace Bentley.RalmeNo.GeometryModel
             FilletTransitionGeometry geomNoDoubleSpiral = FilletTransitionGeometry.None;
 
             // The initial geometry choice is derived from the method. Any spiral method maps to
-            // Spiral. A curve method with a ratio holder maps to ArcRatio, and otherwise to
-            // CircularArc. No method maps to None.
+            // Spiral, or to DoubleSpiral when the rule has a defined ahead spiral. A curve method
+            // with a ratio holder maps to ArcRatio, and otherwise to CircularArc. No method maps to None.
             if (this.BackTransitionDefinitionMethod.Entry.Value != TransitionDefinitionMethod.None)
                 {
                 if (this.IsSpiralBasedTransition(this.BackTransitionDefinitionMethod.Entry.Value))
                     {
-                    geom = ArcTransitionCurveAllowedGeometry.Spiral;
+                    geom = (null != this.CurrentRule && this.CurrentRule.GetBackTransitionAheadSpiralDefinition().IsDefined) ? ArcTransitionCurveAllowedGeometry.DoubleSpiral : ArcTransitionCurveAllowedGeometry.Spiral;
                     geomNoDoubleSpiral = FilletTransitionGeometry.Spiral;
                     }
                 else if (null != BackRadiusRatio)
