@@ -1075,9 +1075,10 @@ namespace Bentley.RalmeNo.GeometryModel
             if (isTruncated)
             {
                 // These branches treat the option as two flags, back and ahead. Turning ahead on
-                // with Back gives Both, and turning it off from Both gives Back. Other values are
+                // with Back or Both gives Both, and turning it off from Both gives Back. Other values are
                 // set straight to Ahead or None.
-                if (m_extendOrTrimHelper.TruncateOption.Value== TransitionExtendOrTrimElementOption.Back)
+                if (m_extendOrTrimHelper.TruncateOption.Value== TransitionExtendOrTrimElementOption.Back ||
+                    m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Both)
                 {
                     m_extendOrTrimHelper.TruncateOption.Value = TransitionExtendOrTrimElementOption.Both;
                     return;
@@ -1180,9 +1181,10 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (isTruncated)
             {
-                // This mirrors SetTruncateAheadElement. Turning back on with Ahead gives Both, and
+                // This mirrors SetTruncateAheadElement. Turning back on with Ahead or Both gives Both, and
                 // turning it off from Both gives Ahead.
-                if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Ahead)
+                if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Ahead ||
+                    m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Both)
                 {
                     m_extendOrTrimHelper.TruncateOption.Value  = TransitionExtendOrTrimElementOption.Both;
                     return;

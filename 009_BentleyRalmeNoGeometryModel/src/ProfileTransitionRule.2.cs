@@ -1006,7 +1006,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			// here.
 			if (isTruncated)
 				{
-				if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Back)
+				if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Back || m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Both)
 					m_extendOrTrimHelper.TruncateOption.Value = TransitionExtendOrTrimElementOption.Both;
 				else
 					m_extendOrTrimHelper.TruncateOption.Value = TransitionExtendOrTrimElementOption.Ahead;
@@ -1052,7 +1052,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			// here.
 			if (isTruncated)
 				{
-				if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Ahead)
+				if (m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Ahead || m_extendOrTrimHelper.TruncateOption.Value == TransitionExtendOrTrimElementOption.Both)
 					m_extendOrTrimHelper.TruncateOption.Value = TransitionExtendOrTrimElementOption.Both;
 				else
 					m_extendOrTrimHelper.TruncateOption.Value = TransitionExtendOrTrimElementOption.Back;
