@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public void SetOffset(DeltaZEntry val)
         {
-            (CurrentRule as ProfileByElementRule).SetBackOffset(m_backOffset.Entry);
+            (CurrentRule as ProfileByElementRule).SetBackOffset(val);
         }
 
         /// <summary>
