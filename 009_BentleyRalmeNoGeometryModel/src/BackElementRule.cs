@@ -102,6 +102,8 @@ namespace Bentley.RalmeNo.GeometryModel
 			constrainedPointEntity2dFactory.CreateConstrainedPointEntity2d((int)TargetTag.BackConstrainedPoint, this, backElementReference, default(DPoint3d), true);
 
 			AddEntry((uint)EntryTag.BackOffset, backOffset.ShallowCopy());
+			if (truncateOption != null)
+				m_truncateOption.Value = truncateOption.Value;
 			m_extendOrTrimHelper = new ElementExtendOrTrimHelper(new Accessor(this));
 			}
 		#endregion
