@@ -119,7 +119,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // The source count read here is used later in construction to decide whether other
             // sources must be kept and merged.
-            CurrentNumberOfSources = TargetDTMEntity.GetAllDTMEntitySources(objectSpace).Count;
+            if(TargetDTMEntity != null)
+                CurrentNumberOfSources = TargetDTMEntity.GetAllDTMEntitySources(objectSpace).Count;
 
             return TargetEvaluationStatus.Accepted;
         }
