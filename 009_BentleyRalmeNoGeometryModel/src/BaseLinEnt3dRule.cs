@@ -47,7 +47,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <exception cref="CivilException">Thrown iff there is an error setting up the target element.</exception>
         public BaseLinEnt3dRule(LinearEntity3d targetLinearElement)
 		{
-			SetTargetEntity(targetLinearElement);
+			SetOwnedTargetEntity(targetLinearElement);
 		}
 
         /// <summary>
