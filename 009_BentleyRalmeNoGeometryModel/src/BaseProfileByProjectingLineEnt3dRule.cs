@@ -112,7 +112,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 }
                 // Reached with linearEntity3d null when the 2D entity is also null.
-                return linearEntity3d.BaseGeometry;
+                return linearEntity3d?.BaseGeometry;
             }
         }
     }
