@@ -730,6 +730,7 @@ namespace Bentley
 
                                 foreach (var p in points)
                                 {
+                                    isOnDTMBoundary = false;
                                     foreach (var p2 in outterBoundary)
                                     {
                                         // The test uses exact coordinate equality with no
