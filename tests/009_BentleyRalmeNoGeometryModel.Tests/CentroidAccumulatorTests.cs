@@ -28,6 +28,20 @@ namespace GeometryModel.Tests
         }
 
         [Fact]
+        public void RectangleInTheYzPlaneGivesItsAreaForView0()
+        {
+            var accumulator = new CentroidAccumulator();
+            double[] yz = { 2, 1, 6, 1, 6, 4, 2, 4, 2, 1 };
+            for (int i = 0; i + 3 < yz.Length; i += 2)
+                accumulator.AccumulateSweptArea(new DPoint3d(0, yz[i], yz[i + 1]), new DPoint3d(0, yz[i + 2], yz[i + 3]));
+
+            Assert.True(accumulator.GetProjectedCentroid(0, out DPoint3d centroid, out double projectedArea));
+            Assert.Equal(12.0, projectedArea, 9);
+            Assert.Equal(4.0, centroid.Y, 9);
+            Assert.Equal(2.5, centroid.Z, 9);
+        }
+
+        [Fact]
         public void QuarterDiskFromArcAndChordsGivesItsSectorCentroid()
         {
             double r = 3;

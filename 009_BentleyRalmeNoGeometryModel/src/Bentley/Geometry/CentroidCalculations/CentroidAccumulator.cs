@@ -100,14 +100,14 @@ namespace Bentley.Geometry.CentroidCalculations
             {
                 DVector3d centroidVector = new DVector3d(x, y, z);
                 centroid = DPoint3d.Add(m_refPoint, centroidVector);
-                // The area reported is always the Z component, whichever view was chosen.
-                projectedArea = m_areaSum.Z;
+                // The area reported is the component along the chosen view axis.
+                projectedArea = c_T_n;
                 return true;
             }
             else
             {
                 centroid = m_refPoint;
-                projectedArea = m_areaSum.Z;
+                projectedArea = c_T_n;
                 return false;
             }
         }
