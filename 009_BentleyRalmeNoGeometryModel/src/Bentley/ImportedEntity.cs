@@ -94,7 +94,10 @@ namespace Bentley
           {
             // Removal uses ImportedEntity equality, so any equal entry is removed, not only this
             // exact instance.
-            m_importListDictionary.Remove(importedEntity);
+            if (m_importList.Contains(importedEntity))
+              m_importListDictionary = null;
+            else
+              m_importListDictionary.Remove(importedEntity);
           }
         }
 
@@ -108,10 +111,10 @@ namespace Bentley
           //If the dictionary exists then we have to maintain it too
           if (null != m_importListDictionary)
           {
-            // Once the cache exists, adding an entry equal to one already cached makes
-            // Dictionary.Add throw. The item is added to the list first, so after that exception
-            // the list and the cache disagree.
-            m_importListDictionary.Add(importedEntity, importedEntity);
+            // Once the cache exists, an entry equal to one already cached is kept only in the
+            // list, as when the cache is built.
+            if (!m_importListDictionary.ContainsKey(importedEntity))
+              m_importListDictionary.Add(importedEntity, importedEntity);
           }
 
           // The returned value is the new item's index in the list.
@@ -134,7 +137,8 @@ namespace Bentley
           //If the dictionary exists then we have to maintain it too
           if (null != m_importListDictionary)
           {
-            m_importListDictionary.Add(newImportedEntity, newImportedEntity);
+            if (!m_importListDictionary.ContainsKey(newImportedEntity))
+              m_importListDictionary.Add(newImportedEntity, newImportedEntity);
           }
           return m_importList.Count - 1;
         }
