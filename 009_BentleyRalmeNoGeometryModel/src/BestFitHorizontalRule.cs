@@ -217,9 +217,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     flags |= HorizontalFlags.DoSpiral;
                 }
-                // A true ForceSymmetricalSpirals adds DoNotForceSymmetric, so the flag passed is
-                // the reverse of what the property name says.
-                if (m_forceSymmetricalSpirals.Value)
+                // A false ForceSymmetricalSpirals adds DoNotForceSymmetric.
+                if (!m_forceSymmetricalSpirals.Value)
                 {
                     flags |= HorizontalFlags.DoNotForceSymmetric;
                 }
