@@ -291,11 +291,11 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             m_bestFit = new OptionEntryHolder<OptionEntry<BestFitHorizontalOption>>(CurrentRule.BestFit);
             m_envelope = new EntryHolder<DistanceEntry>(CurrentRule.Envelope);
-            m_radiusRounding = new EntryHolder<DistanceEntry>(CurrentRule.RadiusRounding);
-            m_includeSpirals = new BoolEntryHolder(CurrentRule.IncludeSpirals);
-            m_forceSymmetricalSpirals = new BoolEntryHolder(CurrentRule.ForceSymmetricalSpirals);
-            m_spiralLengthRounding = new EntryHolder<DistanceEntry>(CurrentRule.SpiralLengthRounding);
-            m_flatteningRadius = new EntryHolder<RadiusEntry>(CurrentRule.FlatteningRadius);
+            m_radiusRounding = CurrentRule.RadiusRounding != null ? new EntryHolder<DistanceEntry>(CurrentRule.RadiusRounding) : null;
+            m_includeSpirals = CurrentRule.IncludeSpirals != null ? new BoolEntryHolder(CurrentRule.IncludeSpirals) : null;
+            m_forceSymmetricalSpirals = CurrentRule.ForceSymmetricalSpirals != null ? new BoolEntryHolder(CurrentRule.ForceSymmetricalSpirals) : null;
+            m_spiralLengthRounding = CurrentRule.SpiralLengthRounding != null ? new EntryHolder<DistanceEntry>(CurrentRule.SpiralLengthRounding) : null;
+            m_flatteningRadius = CurrentRule.FlatteningRadius != null ? new EntryHolder<RadiusEntry>(CurrentRule.FlatteningRadius) : null;
         }
 
         private void SetPassiveEntries()
