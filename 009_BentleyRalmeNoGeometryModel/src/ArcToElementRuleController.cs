@@ -491,14 +491,13 @@ namespace Bentley.RalmeNo.GeometryModel
       }
 
     /// <summary>
-    /// Any assignment, true or false, raises the flag. UpdateRule clears it after it has built a
-    /// new rule.
+    /// The flag takes the assigned value. UpdateRule clears it after it has built a new rule.
     /// </summary>
     public bool ForceNewRuleOnUpdate
       {
       set
         {
-        m_forceNewRuleOnUpdate = true;
+        m_forceNewRuleOnUpdate = value;
         }
       }
     #region SetTruncateOptionValue

@@ -133,7 +133,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// this method is called when the user wants to edit a completely new rule but use the same controller
         /// </summary>
         /// <remarks> Make sure to call updateRule() after this method </remarks>
-        public bool ForceNewRuleOnUpdate { set { m_forceNewRuleOnUpdate = true; } }
+        public bool ForceNewRuleOnUpdate { set { m_forceNewRuleOnUpdate = value; } }
 
         /// <inheritdoc/>
         public override void UpdateRule()
@@ -155,6 +155,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // through the holders may reach the new rule.
                     CurrentRule = new BestFitProfileRule(CivilModel, (LinearEntity2d)m_element, ProfileCenter, CurrentDistanceDefinition, DesirableCrestLength.Entry, DesirableSagLength.Entry, MinimumLength.Entry, UpperEnvelope.Entry, LowerEnvelope.Entry, m_factory); 
                     }
+                m_forceNewRuleOnUpdate = false;
                 }  
             }
 
@@ -262,11 +263,11 @@ namespace Bentley.RalmeNo.GeometryModel
             // This dereferences CurrentRule without a check and is only reached when a rule
             // exists; a throw here is absorbed by the caller's finally block.
             m_bestFit = new OptionEntryHolder<Bentley.RalmeNo.Objects.OptionEntry<BestFitProfileOption>>(CurrentRule.BestFit);
-            m_upperEnvelope = new EntryHolder<DeltaZEntry>(CurrentRule.UpperEnvelope);
-            m_lowerEnvelope = new EntryHolder<DeltaZEntry>(CurrentRule.LowerEnvelope);
-            m_desirableCrestLength = new EntryHolder<DistanceEntry>(CurrentRule.DesirableCrestLength);
-            m_desirableSagLength = new EntryHolder<DistanceEntry>(CurrentRule.DesirableSagLength);
-            m_minimumLength = new EntryHolder<DistanceEntry>(CurrentRule.MinimumLength);
+            m_upperEnvelope = CurrentRule.UpperEnvelope != null ? new EntryHolder<DeltaZEntry>(CurrentRule.UpperEnvelope) : null;
+            m_lowerEnvelope = CurrentRule.LowerEnvelope != null ? new EntryHolder<DeltaZEntry>(CurrentRule.LowerEnvelope) : null;
+            m_desirableCrestLength = CurrentRule.DesirableCrestLength != null ? new EntryHolder<DistanceEntry>(CurrentRule.DesirableCrestLength) : null;
+            m_desirableSagLength = CurrentRule.DesirableSagLength != null ? new EntryHolder<DistanceEntry>(CurrentRule.DesirableSagLength) : null;
+            m_minimumLength = CurrentRule.MinimumLength != null ? new EntryHolder<DistanceEntry>(CurrentRule.MinimumLength) : null;
 
             base.SetEntries();
             }

@@ -114,9 +114,8 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public bool ForceNewRuleOnUpdate
         {
-            // Any assignment, true or false, turns the flag on; only UpdateRule turns it off
-            // again.
-            set { m_forceNewRuleOnUpdate = true; }
+            // The flag takes the assigned value; UpdateRule turns it off again after use.
+            set { m_forceNewRuleOnUpdate = value; }
         }
 
 
