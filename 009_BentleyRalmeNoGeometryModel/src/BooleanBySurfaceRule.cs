@@ -277,11 +277,11 @@ namespace Bentley.RalmeNo.GeometryModel
                     this.RemoveTargetEntity((uint)TargetTag.TargetBooleanEntity, toRemove);
                 }
 
+                m_booleanEntityMaxSurfaceArea = 0.0;
                 foreach (var newEnt in newTargetEntities)
                 {
-                    // The running maximum is never reset, so it carries over from earlier calls.
-                    // Once it exceeds both the largest original and a non-zero largest cutter,
-                    // every later mesh in the list is skipped as well as this one.
+                    // The running maximum is reset for each call. A mesh whose own area exceeds
+                    // both the largest original and a non-zero largest cutter is skipped.
                     if (newEnt is MeshSurfaceEntity)
                     {
                         if (newEnt is MeshSurfaceEntity meshEnt)
@@ -290,7 +290,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             {
                                 m_booleanEntityMaxSurfaceArea = meshEnt.Surface.SlopedArea;
                             }
-                            if(m_booleanEntityMaxSurfaceArea > m_originEntityMaxSurfaceArea && m_booleanEntityMaxSurfaceArea > m_cutterEntityMaxSurfaceArea && (m_cutterEntityMaxSurfaceArea != 0))
+                            if(meshEnt?.Surface != null && meshEnt.Surface.SlopedArea > m_originEntityMaxSurfaceArea && meshEnt.Surface.SlopedArea > m_cutterEntityMaxSurfaceArea && (m_cutterEntityMaxSurfaceArea != 0))
                             {
                                 m_booleanOpException = true;
                                 continue;
