@@ -227,14 +227,16 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
         /// <summary>
-        /// Every target is cast to MeshSurfaceEntity; a target of another type makes the cast yield
-        /// null and the Name access throw.
+        /// Mesh surface and 3D linear targets are matched by name; a target of another type is
+        /// passed over.
         /// </summary>
         private Entity GetTargetEntityByName(string entityName)
             {
             foreach (Entity entity in TargetEntities)
                 {
-                if ((entity as MeshSurfaceEntity).Name == entityName)
+                MeshSurfaceEntity meshTarget = entity as MeshSurfaceEntity;
+                LinearEntity3d linTarget = entity as LinearEntity3d;
+                if ((null != meshTarget && meshTarget.Name == entityName) || (null != linTarget && linTarget.Name == entityName))
                     return entity;
                 }
             return null;
@@ -297,7 +299,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         {
                         if (surfaceEntity.Name.Equals("Outer Mesh") || surfaceEntity.Name.Equals("Inside Mesh"))
                             entity.GeometryClass = GeometryClass.Construction;
-                        else if (surfaceEntity.GeometricComponentRelationEmbedding.Type == RoadwayDesigner.Corridor.HiddenSurfaceEntityTopTag)
+                        else if (null != surfaceEntity.GeometricComponentRelationEmbedding && surfaceEntity.GeometricComponentRelationEmbedding.Type == RoadwayDesigner.Corridor.HiddenSurfaceEntityTopTag)
                             entity.GeometryClass = GeometryClass.Construction;
                         else
                             entity.GeometryClass = GeometryClass.Normal;
