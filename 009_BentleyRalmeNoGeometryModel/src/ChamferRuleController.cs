@@ -395,14 +395,15 @@ namespace Bentley.RalmeNo.GeometryModel
         #endregion EntryMethods
 
         /// <summary>
-        /// The type and method are first reset to Length and ApproachExitLengths, so a new rule is
-        /// always built with that method; for an existing rule the active transition entry then
-        /// overrides it.
+        /// The method is first reset to ApproachExitLengths, and for a new rule the type to Length,
+        /// so a new rule is always built with that method; for an existing rule the active
+        /// transition entry then overrides it.
         /// </summary>
         public override void UpdateRule()
         {
 
-            TransitionType.Entry.Value = ChamferRule.ChamferType.Length;
+            if (null == CurrentRule)
+                TransitionType.Entry.Value = ChamferRule.ChamferType.Length;
             ChamferMetod.Entry.Value = ChamferRule.ChamferMethod.ApproachExitLengths;
 
             if (null == CurrentRule)
