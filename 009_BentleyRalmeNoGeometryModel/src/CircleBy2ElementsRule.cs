@@ -71,9 +71,9 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override void CheckIntegrity(ModelIntegrityReport report)
         {
             base.CheckIntegrity(report);
-            if (ReferencedElement1 == null)
+            if (StartPoint != null && ReferencedElement1 == null)
                 report.AddLog(true, this, " : Missing ReferencedElement1.");
-            if (ReferencedElement2 == null)
+            if (EndPoint != null && ReferencedElement2 == null)
                 report.AddLog(true, this, " : Missing ReferencedElement2.");
             if (StartPoint == null)
                 report.AddLog(true, this, " : Missing StartPoint.");
