@@ -144,7 +144,7 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override void CheckIntegrity(ModelIntegrityReport report)
         {
             base.CheckIntegrity(report);
-            if (ReferencedElement == null)
+            if (ReferencePoint == null || ReferencedElement == null)
                 report.AddLog(true, this, " : Missing ReferencedElement.");
             if (ReferencePoint == null)
                 report.AddLog(true, this, " : Missing ReferencedPoint.");
