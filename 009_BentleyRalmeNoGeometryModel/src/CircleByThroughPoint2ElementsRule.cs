@@ -119,10 +119,14 @@ namespace Bentley.RalmeNo.GeometryModel
                             expectedCenter = positiveSolutionCenter;
                     }
 
-                    // Constrained points come from the found arc, not from the full circle
-                    // returned below.
-                    StartPoint.SetCoordinates(circularArc.StartPoint.Coordinates);
-                    EndPoint.SetCoordinates(circularArc.EndPoint.Coordinates);
+                    // Constrained points are the found arc's ends, moved with the center onto
+                    // the full circle returned below.
+                    double shiftX = expectedCenter.X - thruPnt.X;
+                    double shiftY = expectedCenter.Y - thruPnt.Y;
+                    DPoint3d arcStart = circularArc.StartPoint.Coordinates;
+                    DPoint3d arcEnd = circularArc.EndPoint.Coordinates;
+                    StartPoint.SetCoordinates(new DPoint3d(arcStart.X + shiftX, arcStart.Y + shiftY, arcStart.Z));
+                    EndPoint.SetCoordinates(new DPoint3d(arcEnd.X + shiftX, arcEnd.Y + shiftY, arcEnd.Z));
                     // Returns a full circle (0 to 2π) at the chosen center instead of the found
                     // arc.
                     return CircularArc.Create1(expectedCenter, radius, 0, 2 * Math.PI);
