@@ -136,7 +136,7 @@ namespace Bentley.RalmeNo.GeometryModel
             base.CheckIntegrity(report);
             if (ThruPoint == null) { report.AddLog(true, this, " : Missing ThruPoint."); }
             if (Radius == null) { report.AddLog(true, this, " : Missing Radius."); }
-            if (ReferencedElement == null) { report.AddLog(true, this, " : Missing ReferencedElement."); }
+            if (TangentPoint == null || ReferencedElement == null) { report.AddLog(true, this, " : Missing ReferencedElement."); }
             if (TangentPoint == null) { report.AddLog(true, this, " : Missing TangentPoint."); }
         }
 
@@ -172,15 +172,18 @@ namespace Bentley.RalmeNo.GeometryModel
                 (ReferencedElement).BaseGeometry, ThruPoint.PointElement.Coordinates, ArcConstructionType.ArcRadius) { ArcRadius = Radius.Value }.GetSolution(hand, false, false);
             if (element == null)
                 return null;
-            // A complex result yields its first sub-element; the tangent point is not updated on
-            // this path.
+            // A complex result yields its first sub-element; the tangent point is set from the
+            // complex start point.
             if (element is LinearComplex)
             {
                 LinearElement[] elements = (element as LinearComplex).GetSubLinearElements();
                 // An empty complex falls through, and the element as CircularArc below then gives
                 // null.
                 if (elements.Length > 0)
+                {
+                    TangentPoint.SetCoordinates(element.StartPoint.Coordinates);
                     return elements[0] as CircularArc;                      // part [0] should be the arc from the constructed spiral
+                }
             }
             // This is a hack because the TLCLToElementConstructor is not returning an updated StartPoint
             TangentPoint.SetCoordinates(element.StartPoint.Coordinates);
