@@ -297,11 +297,12 @@ namespace Bentley.RalmeNo.GeometryModel
                     // picked point, not the point's own bearing.
                     startDirection = BCMath.Direction2d(startPoint.X, startPoint.Y, endPoint.X, endPoint.Y);
                     }
-                else if (StartArcDefinitionMethod.Value == ArcDefinitionMethod.TangencyPoint)
+                else if (StartArcDefinitionMethod.Value == ArcDefinitionMethod.TangencyPoint ||
+                         StartArcDefinitionMethod.Value == ArcDefinitionMethod.PerpendicularPoint)
                     {
                     var startPoint = CircleRule.TargetCenterPoint.Coordinates;
-                    // Tangency uses the point of contact found on the referenced element, seen
-                    // from the center.
+                    // Tangency and perpendicular use the point found on the referenced element,
+                    // seen from the center.
                     var endPoint = GetPoint(StartArcDefinitionMethod.Value, StartReferencedElement.BaseGeometry);
                     startDirection = BCMath.Direction2d(startPoint.X, startPoint.Y, endPoint.X, endPoint.Y);
                     }
@@ -342,7 +343,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     var endPoint = ((PointEntry)EndDirectionEntry).PointElement.Coordinates;
                     sweepAngle = BCMath.NormalizeAngle(BCMath.Direction2d(startPoint.X, startPoint.Y, endPoint.X, endPoint.Y)) - startDirection;
                     }
-                else if (endDefinition == ArcDefinitionMethod.TangencyPoint)
+                else if (endDefinition == ArcDefinitionMethod.TangencyPoint ||
+                         endDefinition == ArcDefinitionMethod.PerpendicularPoint)
                     {
                     var startPoint = CircleRule.TargetCenterPoint.Coordinates;
                     var endPoint = GetPoint(endDefinition, EndReferencedElement.BaseGeometry);
