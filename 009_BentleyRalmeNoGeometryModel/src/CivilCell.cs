@@ -394,7 +394,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             {
                             if (geometricEntityReferencingRule.Requires3dGeometry(sourceShadowEntity))
                                 {
-                                if (intervalEntity.ActiveLinearEntity3d == null)
+                                if (intervalEntity == null || intervalEntity.ActiveLinearEntity3d == null)
                                     {
                                     return ReferenceLocateStatus.NoActive3d;
                                     }
@@ -1533,7 +1533,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         {
                         shadows.Add(insertedEntity, shadow);
                         }
-                    SetExternalReferenceName(insertedEntity, externalRefNameList[i]);
+                    if (optional)
+                        SetOptionalReferenceName(insertedEntity, externalRefNameList[i]);
+                    else
+                        SetExternalReferenceName(insertedEntity, externalRefNameList[i]);
                     }
                 }
             }
