@@ -186,13 +186,13 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public bool RemoveReferenceEntity(GeometricEntity entity)
         {
-            // Removing a 3d entity removes its parent plan entity when that is held, and returns
-            // at once; the 3d reference itself is not removed by that call.
+            // Removing a 3d entity also removes its parent plan entity when that is held; the 3d
+            // reference itself is then removed below.
             if (entity is LinearEntity3d)
             {
                 LinearEntity2dInPlan entity2d = (entity as LinearEntity3d).ParentActiveLinearEntity2dInPlan;
                 if (EntityExists(entity2d))
-                    return base.RemoveReferenced(entity2d);
+                    base.RemoveReferenced(entity2d);
             }
 
             // Returns false, and changes nothing, when the entity is not referenced.
