@@ -418,12 +418,14 @@ namespace Bentley.RalmeNo.GeometryModel
                                     m_criticalSectionClipping.Exit();
                             }
 
-                            // Only top-tagged sources give the clipped copy the top mesh class;
-                            // every other clipped mesh is shown as normal.
-                            if (geometricComponentRelationEmbedding.Type == Corridor.HiddenSurfaceEntityTopTag || geometricComponentRelationEmbedding.Type == Corridor.SurfaceEntityTopTag)
+                            // Top and bottom sources give the clipped copy their mesh class;
+                            // every other clipped mesh takes the component class.
+                            if (isTopSurfaceEntity)
                                 clippedMeshSurfaceEntity.GeometryClass = topMeshGeomClass;
+                            else if (isBottomSurfaceEntity)
+                                clippedMeshSurfaceEntity.GeometryClass = bottomMeshGeomClass;
                             else
-                                clippedMeshSurfaceEntity.GeometryClass = GeometryClass.Normal;
+                                clippedMeshSurfaceEntity.GeometryClass = surfaceGeomClass;
                         }
                     }
                     else
