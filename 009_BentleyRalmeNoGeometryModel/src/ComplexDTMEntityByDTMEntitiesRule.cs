@@ -139,7 +139,7 @@ namespace Bentley.RalmeNo.GeometryModel {
             // the outermost rule first.
             list.Add(this);
             foreach (ComplexDTMToDTMEntityRuleEntry item in ComplexEntityList) {
-                if (item.DTMEntity.GeometricRule is ComplexDTMEntityByDTMEntitiesRule) {
+                if (item != null && item.DTMEntity != null && item.DTMEntity.GeometricRule is ComplexDTMEntityByDTMEntitiesRule) {
                     (item.DTMEntity.GeometricRule as ComplexDTMEntityByDTMEntitiesRule).GetNestedComplexRules(list);
                 }
             }
