@@ -505,11 +505,11 @@ namespace Bentley.RalmeNo.GeometryModel
             bool add = true;
             // The set is left as it is when the current entries are an unchanged prefix of the new
             // pairs; in that case only the extra pairs are appended, so existing entries keep
-            // their tags. pairs is indexed by the existing entry count, so pairs must hold at
-            // least as many items as there are entries whenever every compared item matches.
+            // their tags. When pairs holds fewer items than there are entries, this counts as a
+            // mismatch.
             foreach (ComplexLinElemToLinearEntity2dRuleEntry entry in RuleReferenceList)
             {
-                if (!pairs[i].Equals(new DirectionLinearEntityPair(entry)))
+                if (i >= pairs.Count || !pairs[i].Equals(new DirectionLinearEntityPair(entry)))
                 {
                     add = false;
                     break;
@@ -931,9 +931,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             }
             
-            // GetValidGeometryTags returns null when no tags exist, so iterating the result here
-            // throws in that case.
-            List<GeometryTagBucket> tags = GetValidGeometryTags();
+            // GetValidGeometryTags returns null when no tags exist, so an empty list is used in
+            // that case.
+            List<GeometryTagBucket> tags = GetValidGeometryTags() ?? new List<GeometryTagBucket>();
             List<GeometryTagBucket> removeObjs = new List<GeometryTagBucket>();
             foreach (GeometryTagBucket bucket in tags)
             {
