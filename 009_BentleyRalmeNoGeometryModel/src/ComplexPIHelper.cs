@@ -169,7 +169,11 @@ namespace Bentley.RalmeNo.GeometryModel
             // This PI's own segment ends at the moved point.
             UpdateLineToPntRule(index);
 
-            if ((index > 1) && (index < PICount - 1))
+            // The next PI's segment starts at the moved point.
+            if (index < PICount - 1)
+                UpdateRules(index + 1);
+
+            if ((index > 0) && (index < PICount - 1))
                 {
                 // update the transition (already built or created) by using the new point (that is replacing some other point)
                 this.SetTransitionRule(objectspace, this.m_model, piHelper, index, radius, backTransitionDefinition, aheadTransitionDefinition, linearEntityFactory, constrainedPointFactory);
@@ -212,10 +216,11 @@ namespace Bentley.RalmeNo.GeometryModel
             SortedPIsList.RemoveAt(index);
 
             // have to update impacted rules
-            UpdateRules(index);
+            if (index < PICount)
+                UpdateRules(index);
 
-            if (index > 1)
-                UpdateRules(index - 2);
+            if (index > 0)
+                UpdateRules(index - 1);
 
             if (index < PICount - 1)
                 UpdateRules(index + 1);
@@ -467,9 +472,8 @@ namespace Bentley.RalmeNo.GeometryModel
             if (pi.TransitionRule == null)
                 return;
 
-            // Index 1 is also skipped here, so a fillet at PI 1 is only refreshed through
-            // SetTransitionRule.
-            if (index >= PICount - 1 || index <= 1)
+            // Index 0 has no previous PI and the last index has no next PI.
+            if (index >= PICount - 1 || index < 1)
                 return; // the first and last points can't have corner cutts
 
             DPoint3d nearPoint = pi.PointEntry.PointElement.Coordinates;
