@@ -380,9 +380,9 @@ namespace Bentley.RalmeNo.GeometryModel
             int removedIndex = entry2Merge.Index;
             int entryIndex;
             // The neighbour sits one index further on when direction2 equals zero, and one index
-            // back otherwise. A negative index is not caught by the count check that follows.
+            // back otherwise. The range check that follows skips an index outside the entries.
             entryIndex = removedIndex + (direction2 == 0 ? 1 : -1);
-            if (entryIndex < complexRule.ComplexRuleHelper.LinearEntity2dCount)
+            if (entryIndex >= 0 && entryIndex < complexRule.ComplexRuleHelper.LinearEntity2dCount)
             {
                 ComplexRuleEntry complexEntry = complexRule.ComplexRuleHelper.GetEntryAtIndex(entryIndex);
                 LinearEntity2d complexEntryLinEnt2d = complexRule.ComplexRuleHelper.GetRootSingleLinearEntity(complexEntry, true);
