@@ -1770,8 +1770,8 @@ namespace Bentley.RalmeNo.GeometryModel
                         LinearPoint projection = toCheck.ProjectPointOnPerpendicular(nextElement.StartPoint.Coordinates);
                         
                         if (!projection.IsOnExtension && 
-                            !ComparisonHelpers.DistancesNearEqual(projection.DistanceOnExtension, 0) &&
-                            !ComparisonHelpers.DistancesNearEqual(projection.DistanceOnExtension, toCheck.Length) &&
+                            !ComparisonHelpers.DistancesNearEqual(projection.DistanceAlong, 0) &&
+                            !ComparisonHelpers.DistancesNearEqual(projection.DistanceAlong, toCheck.Length) &&
                             !ComparisonHelpers.PointsNearEqual(toCheck.EndPoint.Coordinates, nextElement.StartPoint.Coordinates)
                             )
                         {
