@@ -650,13 +650,13 @@ namespace Bentley.RalmeNo.GeometryModel
                     break;
             }
 
-            // When the back side is already a double spiral, only its ahead spiral is replaced.
-            // The back spiral and intermediate length are kept. The method holder is not touched
+            // When the back side is already a double spiral, only its back spiral is replaced.
+            // The ahead spiral and intermediate length are kept. The method holder is not touched
             // in this branch.
             if (CurrentRule.GetBackTransitionDefinition().IsDoubleSpiral)
             {
-                this.CurrentRule.SetBackTransitionDefinition( new TransitionDefinition(CurrentRule.GetBackTransitionDefinition().BackTransition,
-                    CurrentRule.GetBackTransitionDefinition().IntermediateElmentLengthEntry, definition, false));
+                this.CurrentRule.SetBackTransitionDefinition( new TransitionDefinition(definition,
+                    CurrentRule.GetBackTransitionDefinition().IntermediateElmentLengthEntry, CurrentRule.GetBackTransitionDefinition().AheadTransition, false));
             }
             else
             {
@@ -1843,7 +1843,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // current back element. Otherwise the single spiral is used.
                 if (this.BackComplexTransitionGeometryType.Entry.Value == ArcTransitionCurveAllowedGeometry.DoubleSpiral && IsBackDoubleSpiralAuthorized)
                 {
-                    TransitionDefinition aheadDefinition = GetSpiralTransitionDefinition(this.BackTransitionDefinitionMethod.Entry.Value,
+                    TransitionDefinition aheadDefinition = GetSpiralTransitionDefinition(IsSpiralBasedTransition(this.BackTransitionAheadSpiralDefinitionMethod.Entry.Value) ? this.BackTransitionAheadSpiralDefinitionMethod.Entry.Value : this.BackTransitionDefinitionMethod.Entry.Value,
                         duplicateEntries ? new DistanceEntry(this.BackTransitionAheadSpiralLength.Entry.Value) : this.BackTransitionAheadSpiralLength.Entry,
                         duplicateEntries ? new DoubleEntry(this.BackTransitionAheadSpiralParameter.Entry.Value) : this.BackTransitionAheadSpiralParameter.Entry,
                         duplicateEntries ? new AngleEntry(this.BackTransitionAheadSpiralDeflection.Entry.Value) : this.BackTransitionAheadSpiralDeflection.Entry,
@@ -1894,7 +1894,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (this.AheadComplexTransitionGeometryType.Entry.Value == ArcTransitionCurveAllowedGeometry.DoubleSpiral && IsAheadDoubleSpiralAuthorized)
                 {
-                    TransitionDefinition aheadDefinition = GetSpiralTransitionDefinition(this.AheadTransitionDefinitionMethod.Entry.Value,
+                    TransitionDefinition aheadDefinition = GetSpiralTransitionDefinition(IsSpiralBasedTransition(this.AheadTransitionBackSpiralDefinitionMethod.Entry.Value) ? this.AheadTransitionBackSpiralDefinitionMethod.Entry.Value : this.AheadTransitionDefinitionMethod.Entry.Value,
                         duplicateEntries ? new DistanceEntry(this.AheadTransitionBackSpiralLength.Entry.Value) : this.AheadTransitionBackSpiralLength.Entry,
                         duplicateEntries ? new DoubleEntry(this.AheadTransitionBackSpiralParameter.Entry.Value) : this.AheadTransitionBackSpiralParameter.Entry,
                         duplicateEntries ? new AngleEntry(this.AheadTransitionBackSpiralDeflection.Entry.Value) : this.AheadTransitionBackSpiralDeflection.Entry,
