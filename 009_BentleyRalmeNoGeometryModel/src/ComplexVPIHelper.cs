@@ -495,10 +495,15 @@ public class ComplexVPIHelper
 
         // This PI's own line ends at the moved point, so it is rebuilt.
         this.UpdateLineToPntRule(index);
+        // The next PI's line starts at the moved point, so it is rebuilt too.
+        if (index < this.PICount - 1)
+            {
+            this.UpdateRules(index + 1);
+            }
 
-        // A curve is set only for interior PIs from index 2 upward, matching the range
+        // A curve is set only for interior PIs, matching the range
         // UpdateTransitionRule handles.
-        if (index > 1 && index < this.PICount - 1)
+        if (index > 0 && index < this.PICount - 1)
             {
             this.SetTransitionRule(objectspace, this.m_model, curPI, index, vcParamater, length, backTransitionDefinition, aheadTransitionDefinition, verticalCurveType, profileEntityFactory, constrainedPointFactory, collectedRules);
             }
@@ -535,7 +540,11 @@ public class ComplexVPIHelper
             this.UpdateRules(index - 1);
             }
         this.UpdateLineToPntRule(index);
-        if (index > 1 && index < this.PICount - 1)
+        if (index < this.PICount - 1)
+            {
+            this.UpdateRules(index + 1);
+            }
+        if (index > 0 && index < this.PICount - 1)
             {
             this.SetTransitionRule(objectspace, this.m_model, curPI, index, length, backTransitionDefinition, aheadTransitionDefinition, verticalCurveType, radius, profileEntityFactory, constrainedPointFactory, collectedRules);
             }
@@ -571,7 +580,11 @@ public class ComplexVPIHelper
             this.UpdateRules(index - 1);
             }
         this.UpdateLineToPntRule(index);
-        if (index > 1 && index < this.PICount - 1)
+        if (index < this.PICount - 1)
+            {
+            this.UpdateRules(index + 1);
+            }
+        if (index > 0 && index < this.PICount - 1)
             {
             this.SetTransitionRule(objectspace, this.m_model, curPI, index, length1, length2, backTransitionDefinition, aheadTransitionDefinition, profileEntityFactory, constrainedPointFactory, collectedRules);
             }
@@ -616,13 +629,16 @@ public class ComplexVPIHelper
         // After removal, the PI that followed now sits at the given index, so its line must be
         // restarted from its new predecessor.
         this.SortedPIsList.RemoveAt(index);
-        this.UpdateRules(index);
-
-        // The PI two places back is refreshed, as its curve may have used lines that have now
-        // changed.
-        if (index > 1)
+        if (index < this.PICount)
             {
-            this.UpdateRules(index - 2);
+            this.UpdateRules(index);
+            }
+
+        // The previous PI is refreshed, as its curve used the removed PI's line as its ahead
+        // element.
+        if (index > 0)
+            {
+            this.UpdateRules(index - 1);
             }
         // Here PICount is already the reduced count.
         if (index < this.PICount - 1)
@@ -1273,9 +1289,8 @@ public class ComplexVPIHelper
             return;
             }
 
-        // Only interior PIs carry curves. Here index 1 is also excluded, so the curve at the
-        // second PI is not rewired by this method.
-        if (index >= this.PICount - 1 || index <= 1)
+        // Only interior PIs carry curves, so the first and last PIs are skipped.
+        if (index >= this.PICount - 1 || index < 1)
             {
             return;
             }
