@@ -44,11 +44,23 @@ namespace Bentley.RalmeNo.GeometryModel
         private ConstrainedPointEntity2d (int tag, BaseConstrainedPointOwnerRule owner, LinearEntity2d baseElement, DPoint3d coordinates, bool useExtendedGeometry) : this (tag, owner, baseElement, coordinates)
             {
             m_useExtendedGeometry = useExtendedGeometry;
+            // The first projection ignored the extension; a failed one left a NaN previous
+            // distance, so the point is projected again onto the extended geometry.
+            if (useExtendedGeometry)
+                {
+                PreviousDistanceAlong = 0.0;
+                SetCoordinates (baseElement, coordinates, false);
+                }
             }
 
         private ConstrainedPointEntity2d (int tag, BaseConstrainedPointOwnerRule owner, LinearEntity2d baseElement, DPoint3d coordinates, bool useExtendedGeometry, DistanceAlongParameter distAlong) : this (tag, owner, baseElement, coordinates, distAlong)
             {
             m_useExtendedGeometry = useExtendedGeometry;
+            if (useExtendedGeometry)
+                {
+                PreviousDistanceAlong = 0.0;
+                SetCoordinates (baseElement, coordinates, false);
+                }
             }
 
         /// <summary>
