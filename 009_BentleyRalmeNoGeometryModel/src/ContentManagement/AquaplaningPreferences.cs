@@ -59,8 +59,8 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
         { 
             get 
             { 
-                // Returns null when the instance data is of another type.
-                return m_ecPreferences.InstanceData as AquaplaningPreferencesData; 
+                // Returns null when no preferences are loaded or the instance data is of another type.
+                return m_ecPreferences == null ? null : m_ecPreferences.InstanceData as AquaplaningPreferencesData; 
             } 
         }
   
@@ -151,9 +151,9 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
         {
             try
             {
-                // FileMode.Create truncates an existing file, so the saved instance fully replaces
-                // the previous contents.
-                FileStream fileStream = new FileStream(Path.Combine(m_sessionManager.PreferencesDirectoryPath, PREFERENCES_FILE_NAME), FileMode.Create);
+                // The instance is serialized to memory first, so the file's previous contents are
+                // fully replaced only once serialization has completed.
+                MemoryStream fileStream = new MemoryStream();
                 XmlWriter file = XmlWriter.Create(fileStream);
                 file.WriteStartDocument();
                 // Must match XML_START_ELEMENT as read in LoadPreferences. The section attribute
@@ -165,9 +165,10 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
                 file.WriteEndElement();
                 file.WriteEndDocument();
                 file.Close();
+                File.WriteAllBytes(Path.Combine(m_sessionManager.PreferencesDirectoryPath, PREFERENCES_FILE_NAME), fileStream.ToArray());
                 fileStream.Close();
             }
-            catch (System.NullReferenceException) { }
+            catch (System.NullReferenceException) { throw; }
         }
     }
 }
