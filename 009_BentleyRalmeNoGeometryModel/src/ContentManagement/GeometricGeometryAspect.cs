@@ -385,19 +385,19 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
             if (ga == null)
                 return;
 
-            // Each template syncs into this aspect's matching template, which must already be set
-            // whenever the source's is.
-            if (ga.DefaultElementTemplate != null)
+            // Each template syncs into this aspect's matching template; views with no template set
+            // here are skipped.
+            if (ga.DefaultElementTemplate != null && DefaultElementTemplate != null)
                 DefaultElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.DefaultElementTemplate, presentationSync);
-            if (ga.PlanElementTemplate != null)
+            if (ga.PlanElementTemplate != null && PlanElementTemplate != null)
                 PlanElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.PlanElementTemplate, presentationSync);
-            if (ga.ProfileElementTemplate != null)
+            if (ga.ProfileElementTemplate != null && ProfileElementTemplate != null)
                 ProfileElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.ProfileElementTemplate, presentationSync);
-            if (ga.CrossSectionElementTemplate != null)
+            if (ga.CrossSectionElementTemplate != null && CrossSectionElementTemplate != null)
                 CrossSectionElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.CrossSectionElementTemplate, presentationSync);
-            if (ga.ThreeDElementTemplate != null)
+            if (ga.ThreeDElementTemplate != null && ThreeDElementTemplate != null)
                 ThreeDElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.ThreeDElementTemplate, presentationSync);
-            if (ga.SchematicElementTemplate != null)
+            if (ga.SchematicElementTemplate != null && SchematicElementTemplate != null)
                 SchematicElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, ga.SchematicElementTemplate, presentationSync);
         }
 
