@@ -72,9 +72,9 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
                 GeometricModel geometricModel = GeometricModel.GetGeometricModelAndCreateIfDontExist(objectspace);
                 if (null != geometricModel)
                     {
-                    // 3D point names come from the linear entity name set, while 2D points use the
-                    // point name set, so the two kinds follow separate numbering.
-                    string name = geometricModel.LinearEntityNameSet.GetNextAvailableName(namePrefix);
+                    // 3D point names come from the point name set, as 2D points do, so the two
+                    // kinds share numbering.
+                    string name = geometricModel.PointEntityNameSet.GetNextAvailableName(namePrefix);
 
                     PointEntity3d newPoint = geometricModel.ThreeDSpace.CreateFeaturizedPointEntity3dFromPointEntity3d(name, point3d, featureFactory);
                     objectspace.PersistChanges(newPoint);
