@@ -64,18 +64,18 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
             }
 
             // A template that is not set on the source is skipped, which leaves the local choice
-            // as it is instead of clearing it.
+            // as it is instead of clearing it; so is one this aspect does not hold.
             if (source.PlanArcElementTemplate != null)
             {
-                PlanArcElementTemplate.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.PlanArcElementTemplate, presentationSync);
+                PlanArcElementTemplate?.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.PlanArcElementTemplate, presentationSync);
             }
             if (source.PlanSpiralElementTemplate != null)
             {
-                PlanSpiralElementTemplate.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.PlanSpiralElementTemplate, presentationSync);
+                PlanSpiralElementTemplate?.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.PlanSpiralElementTemplate, presentationSync);
             }
             if (source.ProfileIntersectionElementTemplate != null)
             {
-                ProfileIntersectionElementTemplate.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.ProfileIntersectionElementTemplate, presentationSync);
+                ProfileIntersectionElementTemplate?.SyncFrom (targetObjectSpace, targetModel, libraryObjectSpace, source.ProfileIntersectionElementTemplate, presentationSync);
             }
         }
 

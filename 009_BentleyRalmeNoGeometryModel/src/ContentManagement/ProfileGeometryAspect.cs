@@ -92,13 +92,13 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
                 return;
 
             // Each template syncs only when the source has one. The call is made on this aspect's
-            // template, so this aspect must already hold a template wherever the source does.
+            // template, so a template this aspect does not hold is skipped.
             if (sourceAspect.ProfileProjectionElementTemplate != null)
-                ProfileProjectionElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileProjectionElementTemplate, presentationSync);
+                ProfileProjectionElementTemplate?.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileProjectionElementTemplate, presentationSync);
             if (sourceAspect.ProfileIntersectionElementTemplate != null)
-                ProfileIntersectionElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileIntersectionElementTemplate, presentationSync);
+                ProfileIntersectionElementTemplate?.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileIntersectionElementTemplate, presentationSync);
             if (sourceAspect.ProfileCurveElementTemplate != null)
-                ProfileCurveElementTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileCurveElementTemplate, presentationSync);
+                ProfileCurveElementTemplate?.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ProfileCurveElementTemplate, presentationSync);
            }
         /// <summary>
         /// Returns the draw and cross-section draw for an entity
