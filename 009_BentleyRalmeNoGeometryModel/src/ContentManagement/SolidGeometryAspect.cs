@@ -266,12 +266,12 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
             if (sourceAspect == null)
                 return;
 
-            // The template is synced on this aspect's own top or bottom template, so that template
-            // must exist wherever the source has one.
+            // The template is synced on this aspect's own top or bottom template, when this aspect
+            // has one set.
             if (sourceAspect.ThreeDTopTemplate != null)
-                ThreeDTopTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ThreeDTopTemplate, presentationSync);
+                ThreeDTopTemplate?.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ThreeDTopTemplate, presentationSync);
             if (sourceAspect.ThreeDBottomTemplate != null)
-                ThreeDBottomTemplate.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ThreeDBottomTemplate, presentationSync);
+                ThreeDBottomTemplate?.SyncFrom(targetObjectSpace, targetModel, libraryObjectSpace, sourceAspect.ThreeDBottomTemplate, presentationSync);
         }
 
         /// <summary>
