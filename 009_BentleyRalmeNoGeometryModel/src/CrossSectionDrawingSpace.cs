@@ -50,15 +50,16 @@ namespace Bentley.RalmeNo.GeometryModel
             // here.
             GeometricModel geometric = linearDefinition.GeometricSpace.GeometricModel;
             // Walks up to the first parent until an active civil model is reached. Only the first
-            // parent of each model is followed. If a model has no parents, geometric stays the
-            // same and the loop does not end.
+            // parent of each model is followed. If a model has no parents, the walk ends on null.
             while (geometric != null && geometric.CivilModel.IsActive == false)
                 {
+                GeometricModel next = null;
                 foreach (GeometricModel parent in geometric.ParentModels ())
                     {
-                    geometric = parent;
+                    next = parent;
                     break;
                     }
+                geometric = next;
                 }
             // If the walk ends on null, the geometric model holder keeps no reference and
             // GeometricModel returns null.
