@@ -173,7 +173,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Recorded for ConstructTarget, which appends to earlier results when more than one
             // source feeds the target.
-            CurrentNumberOfSources = TargetDTMEntity.GetAllDTMEntitySources(objectSpace).Count;
+            if (TargetDTMEntity != null)
+                {
+                CurrentNumberOfSources = TargetDTMEntity.GetAllDTMEntitySources(objectSpace).Count;
+                }
 
             return TargetEvaluationStatus.Accepted;
             }
