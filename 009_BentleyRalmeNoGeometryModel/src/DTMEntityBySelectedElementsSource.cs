@@ -167,6 +167,7 @@ namespace Bentley.RalmeNo.GeometryModel
             entity.RemoveSource(this);
 
             DTM dtm = entity.DTM;
+            dtm.DeleteFeaturesByUserTag(UserTag);
             TriangulateDTM(dtm);
             entity.AssignDTM(dtm);
             entity.Touch();

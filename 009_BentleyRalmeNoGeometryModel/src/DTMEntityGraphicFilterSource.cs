@@ -101,12 +101,13 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 Rule.RemoveBySourceUserTag(this.UserTag, objectSpace as IObjectTracker);
                 // save the changes in the rule so that refreshes of the DTM will not cause the elements to get re-included
-                objectSpace.PersistChanges(Rule);
+                if (objectSpace != null)
+                    objectSpace.PersistChanges(Rule);
             }
 
             // for graphic filters and filter groups, we do not retain any settings such as 
-            // element numbers that were found by the filter members before, so the only way
-            // to remove the imported features is to rebuild the DTM from scratch
+            // element numbers that were found by the filter members before, so the imported
+            // features are removed by this source's user tag and the DTM retriangulated
             DTMEntity targetDTMEntity = TargetDTMEntity;
             // The source is detached before retriangulating, so the rebuilt surface comes only
             // from the sources that remain.
@@ -114,6 +115,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // rebuild the DTM from the sources
             DTM dtm = targetDTMEntity.DTM;
+            dtm.DeleteFeaturesByUserTag(this.UserTag);
             // AssignDTM is given the triangulated surface, so triangulation has to finish first.
             TriangulateDTM(dtm); // must do triangulation 
             targetDTMEntity.AssignDTM(dtm);
