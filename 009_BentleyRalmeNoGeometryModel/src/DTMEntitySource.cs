@@ -256,7 +256,7 @@ namespace Bentley.RalmeNo.GeometryModel
         #region Object Status
         /// <summary>
         /// Walks backwards so removal during the loop would not skip entries. Entries are marked
-        /// for deletion in the object space but stay in the local list. The source itself is
+        /// for deletion in the object space and removed from the local list. The source itself is
         /// persisted once, and only if something matched.
         /// </summary>
         internal void RemoveObjectStatus (uint errorTag, IObjectTracker objectSpace)
@@ -271,6 +271,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     objectSpace.MarkForDeletion (pObj);
                     objectSpace.PersistChanges (pObj);
+                    m_objectStatusList.RemoveAt (i);
 
                     anyRemoved = true;
                     }
