@@ -104,7 +104,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public bool ContainsFeature(long userTag)
         {
-            return (userTag - (long)UserTagRange < 20000000L - (long)UserTagRange);
+            return (userTag >= (long)UserTagRange && userTag < 20000000L);
         }
 
         public void StartTransaction()
