@@ -28,8 +28,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public DTMEntityVolumeRuleController()
         {
-            // With no rule to read, every entry starts from its default: Plane method, zero plane
-            // and factors, zero volumes.
+            // With no rule to read, every entry starts from its default: Plane method, zero plane,
+            // unit factors, zero volumes.
             InitializeNullEntries();
         }
 
@@ -251,10 +251,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_plane = new EntryHolder<SignedDistanceEntry>(new SignedDistanceEntry(0.0));
 
             if( m_cutFactor == null )
-                m_cutFactor = new EntryHolder<DoubleEntry>(new DoubleEntry(0.0));
+                m_cutFactor = new EntryHolder<DoubleEntry>(new DoubleEntry(1.0));
 
             if( m_fillFactor == null )
-                m_fillFactor = new EntryHolder<DoubleEntry>(new DoubleEntry(0.0));
+                m_fillFactor = new EntryHolder<DoubleEntry>(new DoubleEntry(1.0));
 
             if( m_cut == null )
                 m_cut = new EntryHolder<VolumeEntry>(new VolumeEntry(0.0));
