@@ -156,7 +156,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (null != imagePoints && null != ImageCoordinateSystem && null != targetCoordinateSystem)
             {
                 // Check to ensure that image transforms are not attempted if they are not necessary.
-                if (m_imageCoordinateSystem.IsEquivalent(targetCoordinateSystem))
+                if (!m_imageCoordinateSystem.IsEquivalent(targetCoordinateSystem))
                 {
                     // For geodetic systems the elevation is not converted, whereas the elevation is converted for a projected co-ordinate system.
                     bool bImageIsLatLong = IsLatLongGCS(m_imageCoordinateSystem);
@@ -174,7 +174,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (null != ImageCoordinateSystem && null != targetCoordinateSystem)
             {
                 // Check to ensure that image transforms are not attempted if they are not necessary.
-                if (m_imageCoordinateSystem.IsEquivalent(targetCoordinateSystem))
+                if (!m_imageCoordinateSystem.IsEquivalent(targetCoordinateSystem))
                 {
                     // For geodetic systems the elevation is not converted, whereas the elevation is converted for a projected co-ordinate system.
                     bool bImageIsLatLong = IsLatLongGCS(m_imageCoordinateSystem);
