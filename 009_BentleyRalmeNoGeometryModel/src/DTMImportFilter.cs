@@ -303,9 +303,9 @@ namespace Bentley.RalmeNo.GeometryModel
         public Boolean
         ImageCoordinateSystemDefined
             {
-            // Reads only the directly set parent, not the holder, so this returns false when the
-            // filter was resolved through ParentSourceHolder.
-            get { return ((m_parentSource != null) && (m_parentSource.GeographicCoordinateSystem != null)) ? m_parentSource.GeographicCoordinateSystem.ImageCoordinateDefined : false; }
+            // Reads the parent through ParentSource, so a parent set through ParentSourceHolder
+            // is also taken into account.
+            get { return ((ParentSource != null) && (ParentSource.GeographicCoordinateSystem != null)) ? ParentSource.GeographicCoordinateSystem.ImageCoordinateDefined : false; }
             }
 
         /// <summary>
@@ -341,12 +341,13 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
 
                     // Every filter run imports the file again, so the filter always starts from
-                    // unfiltered data. Import failures are swallowed and leave m_filteredDTM as it
-                    // was.
+                    // unfiltered data. Import failures are swallowed and leave m_filteredDTM
+                    // null.
                     m_filteredDTM = importDescription.Provider.ImportDTM(importDescription);
                     }
                 catch (Exception)
                     {
+                    m_filteredDTM = null;
                     }
 
 
@@ -375,6 +376,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 catch (Exception)
                     {
+                    m_filteredDTM = null;
                     }
 
                 // This block of code is used to solve a problem with the tin filter function on some imported data.
