@@ -199,8 +199,8 @@ namespace Bentley.RalmeNo.GeometryModel
             if (!m_ignoreTranforms)
             {
                 // Reprojection to the target GCS runs only when the image coordinate system and
-                // the target are reported as equivalent.
-                if ((null != m_coordinateSystems) && (null != m_coordinateSystems.ImageCoordinateSystem) && (null != TargetGCS) && (m_coordinateSystems.ImageCoordinateSystem.IsEquivalent(TargetGCS)))
+                // the target are not reported as equivalent.
+                if ((null != m_coordinateSystems) && (null != m_coordinateSystems.ImageCoordinateSystem) && (null != TargetGCS) && (!m_coordinateSystems.ImageCoordinateSystem.IsEquivalent(TargetGCS)))
                 {
                     m_coordinateSystems.TransformPoint(ref point, TargetGCS);
                 }
@@ -222,7 +222,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // The array is cloned before it is transformed in place, so the caller's points
                 // stay unchanged.
                 points = (DPoint3d[])points.Clone();
-                if ((null != m_coordinateSystems) && (null != m_coordinateSystems.ImageCoordinateSystem) && (null != TargetGCS) && (m_coordinateSystems.ImageCoordinateSystem.IsEquivalent(TargetGCS)))
+                if ((null != m_coordinateSystems) && (null != m_coordinateSystems.ImageCoordinateSystem) && (null != TargetGCS) && (!m_coordinateSystems.ImageCoordinateSystem.IsEquivalent(TargetGCS)))
                 {
                     m_coordinateSystems.TransformPoints(points, TargetGCS);
                 }
@@ -343,10 +343,10 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 DPoint3d start, end;
                 curve.GetStartEnd(out start, out end);
-                // A new open curve vector starts whenever a primitive's end is farther than 0.001
+                // A new open curve vector starts whenever a primitive's start is farther than 0.001
                 // from the previous primitive's end, so disconnected runs become separate
                 // elements.
-                if (prevCurve != null && !end.IsWithinTolerance(prevPoint, .001))
+                if (prevCurve != null && !start.IsWithinTolerance(prevPoint, .001))
                 {
                     list.Add(newCurveVector);
                     newCurveVector = null;
@@ -450,7 +450,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else if (string.IsNullOrEmpty(actualName))
             {
-                QuickImportPointList(points);
+                QuickImportPointList(TransformPoints(points));
                 return null;
             }
 
