@@ -199,7 +199,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // cannot collide with a name another reused surface still holds.
                 AssignDummyNamesToSurfaces (surfaceEntities);
 
-                ProcessMeshSurfaceEntities (objectSpace, geometricSpace, names, templateLayerPointsNames, surfacePolyfaces, surfaceEntities, calculatedVolumes, templateLayerDepths, templateLayerPointsOS, designSurfaceDtm);
+                ProcessMeshSurfaceEntities (objectSpace, geometricSpace, names, templateLayerPointsFeatureNames, surfacePolyfaces, surfaceEntities, calculatedVolumes, templateLayerDepths, templateLayerPointsOS, designSurfaceDtm);
                 }
             return;
             }
