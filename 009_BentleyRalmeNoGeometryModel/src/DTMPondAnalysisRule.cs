@@ -175,6 +175,10 @@ namespace Bentley.RalmeNo.GeometryModel
                     // A point inside a void or off the terrain has no surface to pond on.
                     if ((drapedPoint.Code == DTMDrapedPointCode.Void) || (drapedPoint.Code == DTMDrapedPointCode.OutsideDTM))
                     {
+                        this.PondArea.Value = 0;
+                        this.PondDepth.Value = 0;
+                        this.PondVolume.Value = 0;
+                        this.PondElevation.Value = 0;
                         return null;
                     }
 
