@@ -314,8 +314,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// Placeholder used when no trace could be produced. It only acts when the target has no
-        /// trace lines. It builds a fixed unit segment, marks it UnDefined and adds it to a newly
-        /// created component, not to the rule's existing target.
+        /// trace lines. It builds a fixed unit segment, marks it UnDefined and adds it to the
+        /// rule's existing target.
         /// </summary>
         void ConstructTempTrace(IObjectTracker objectSpace, GeometricSpace geometricSpace)
         {
@@ -323,11 +323,11 @@ namespace Bentley.RalmeNo.GeometryModel
             if (target != null && target.GetTraceLinearEntity3ds().Count <= 0)
             {
                 LineString3d lineString = new LineString3d(new DPoint3d[] { new DPoint3d(0, 0, 0), new DPoint3d(1, 1, 0) });
-                target = new DTMSlopeTraceComponent(geometricSpace);
                 string tempTraceName = StringLocalizer.Instance.GetLocalizedString("SlopeTrace");
                 tempTraceName = target.LinearEntityNameSet.GetNextAvailableName(tempTraceName, string.Empty);
                 LinearEntity3d traceLine = m_linearFactory.CreateLinearEntity3d(lineString);
                 traceLine.State = State.UnDefined;
+                target.LinearEntityNameSet.Add(tempTraceName, traceLine);
                 target.AddTraceLinearEntity3d(traceLine);
                 objectSpace.PersistChanges(target);
             }
