@@ -216,9 +216,9 @@ namespace Bentley.RalmeNo.GeometryModel
                         double angle = BCMath.Direction2d(this.ProfileLineRule.OriginPointEntity.Coordinates.X, this.ProfileLineRule.OriginPointEntity.Coordinates.Y,
                             p.Coordinates.X, p.Coordinates.Y);
                         angle = BCMath.NormalizeAngle(angle);
-                        // Both the grade's slope and the direction are normalized before
+                        // The grade's slope is turned into a direction and both are normalized before
                         // comparing, so equal bearings stated in different turns still match.
-                        if (ComparisonHelpers.DirectionNearEqual(BCMath.NormalizeAngle(this.ProfileLineRule.TargetGrade.Slope), angle))
+                        if (ComparisonHelpers.DirectionNearEqual(BCMath.NormalizeAngle(Math.Atan(this.ProfileLineRule.TargetGrade.Slope)), angle))
                         {
                             index = itr;
                             break;
@@ -523,8 +523,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 report.AddLog(false, this, " : Point entity has been added to the wrong space.");
             if (EndPointEntity2d != null && TargetGeometricEntity != null && EndPointEntity2d.GeometricSpace != TargetGeometricEntity.GeometricSpace)
                 report.AddLog(false, this, " : Point entity has been added to the wrong space.");
-            // Every end method except Point is expected to keep an end position entry.
-            if (EndSegmentDefinitionMethod.Value != SegmentDefinitionMethod.Point && EndPositionEntry == null)
+            // Every end method except Point, tangency and perpendicular is expected to keep an end position entry.
+            if (EndSegmentDefinitionMethod.Value != SegmentDefinitionMethod.Point &&
+                EndSegmentDefinitionMethod.Value != SegmentDefinitionMethod.TangencyPoint &&
+                EndSegmentDefinitionMethod.Value != SegmentDefinitionMethod.PerpendicularPoint && EndPositionEntry == null)
                 report.AddLog(true, this, " : Missing EndPositionEntry.");
         }
     }
