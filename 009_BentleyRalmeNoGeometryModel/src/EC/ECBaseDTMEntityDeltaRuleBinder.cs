@@ -45,15 +45,16 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                                         CLASS_BaseDTMEntityDeltaRule,
                                         ECDTMEntitySourceRuleBinder.Class
                                          );
-                }
 
-                // These lines run on every call, outside the null check, and the new property is
-                // never added to the class.
+                // These lines run once, when the class is first created, and add the property
+                // to the class.
                 LightweightOptionType.ValueDelegate getDeltaOptionDelegate = GetOptionDelegate;
                 LightweightOptionType.SetDelegate setDeltaOptionDelegate = SetOptionDelegate;
                 LightweightOptionType optionProperty = new LightweightOptionType(getDeltaOptionDelegate, setDeltaOptionDelegate);
 
                 LightweightProperty deltaMethodProperty = new LightweightProperty (PROP_BaseDTMEntityDeltaRule_DeltaMethod, optionProperty, PropertyIndex.DeltaMethod);
+                m_class.Add(deltaMethodProperty);
+                }
 
 		        return m_class;
             }
