@@ -204,15 +204,14 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 }
 
             /// <summary>
-            /// GeometryClass is not compared here, so a change to it alone does not count as a
-            /// difference.
+            /// GeometryClass is compared here, so a change to it alone counts as a difference.
             /// </summary>
             public override bool IsDifferent (object obj)
                 {
                 if (base.IsDifferent (obj))
                     return true;
 
-                return false;
+                return ((GeometricEntity) obj).GeometryClass != m_geometryClass;
                 }
 
             /// <summary>
@@ -266,14 +265,14 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             public CustomPropertiesProxy CustomProperties { get { return m_customProperties; } }
 
             /// <summary>
-            /// After the base assigns, GeometryClass is read from the entity back into the bag;
-            /// State is not touched.
+            /// After the base assigns, GeometryClass and State are written from the bag to the entity.
             /// </summary>
             public void AssignTo (GeometricEntity ent)
                 {
                 base.AssignTo (ent);
 
-                m_geometryClass = ent.GeometryClass;
+                ent.GeometryClass = m_geometryClass;
+                ent.State = m_state;
                 }
             }
         }
