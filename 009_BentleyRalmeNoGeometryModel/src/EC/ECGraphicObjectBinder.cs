@@ -74,9 +74,9 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 {
                 GraphicObject o = obj as GraphicObject;
 
-                // The handle is compared with Equals, so a null current handle throws; group names
+                // The handle is compared with the static Equals, so a null handle is handled; group names
                 // compare by string value.
-                return (!o.GraphicHandle.Equals(m_graphicHandle) ||
+                return (!object.Equals(o.GraphicHandle, m_graphicHandle) ||
                         o.GroupName != m_groupName ||
                         o.SelectAllElements != m_selectAllElements);
                 }
