@@ -74,13 +74,18 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
         #region Protected Methods
         /// <summary>
-        /// Scales the equivalent station by the coordinate scale factor.
+        /// Scales the equivalent station, length and PI coordinates by the coordinate scale factor.
         /// </summary>
         /// <param name="instanceData">The instance native data.</param>
         /// <param name="conversionInfo">The conversion information.</param>
         private static Objects.ConversionResult ConvertUnits(Object instanceData, ConvertUnitsInfo conversionInfo)
         {
-            ((InternalStationEquation)instanceData).EquivalentStation *= conversionInfo.CoordinateScaleFactor;
+            var equation = (InternalStationEquation)instanceData;
+            equation.EquivalentStation *= conversionInfo.CoordinateScaleFactor;
+            equation.Length *= conversionInfo.CoordinateScaleFactor;
+            equation.PIPositionX *= conversionInfo.CoordinateScaleFactor;
+            equation.PIPositionY *= conversionInfo.CoordinateScaleFactor;
+            equation.PIPositionZ *= conversionInfo.CoordinateScaleFactor;
             return Objects.ConversionResult.Changed;
         }
         #endregion
