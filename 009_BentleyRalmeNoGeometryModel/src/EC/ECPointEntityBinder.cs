@@ -116,6 +116,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 				base.RestoreObjectFrom(obj);
 
 				(obj as PointEntity).Coordinates = m_coord;
+				(obj as PointEntity).Rotation = m_rotation;
 				(obj as PointEntity).TouchCount = m_touchCount;
 				(obj as PointEntity).TouchForPersistenceOnlyCount = m_touchForPersistenceOnlyCount;
 				}
