@@ -42,6 +42,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
                     var endOptionProperty = new Bentley.ECObjects.Lightweight.LightweightProperty(
                         PROP_RuledSurfaceByProjectingLinEnt3dSlopeRule_EndDistanceMethod, optionEntryType, PropertyIndex.EndDistanceMethod);
+                    m_class.Add(endOptionProperty);
                 }
 
                 return m_class;
