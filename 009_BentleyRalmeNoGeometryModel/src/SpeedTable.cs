@@ -81,6 +81,18 @@ namespace Bentley.RalmeNo.GeometryModel
             }
         }
 
+        internal string SpeedLimitsText
+        {
+            get
+            {
+                return m_speedLimitList;
+            }
+            set
+            {
+                m_speedLimitList = value;
+            }
+        }
+
         internal IList SpeedLimitList
         {
             get

@@ -79,6 +79,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             SpeedTable speedTable = instanceData as SpeedTable;
             if ((int)propertyData == (int)PropertyIndex.XmlFragment)
                 return speedTable.XmlFragment;
+            else if ((int)propertyData == (int)PropertyIndex.SpeedLimits)
+                return speedTable.SpeedLimitsText;
             else
                 return string.Empty;
         }
@@ -87,6 +89,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             SpeedTable speedTable = instanceData as SpeedTable;
             if ((int)propertyData == (int)PropertyIndex.XmlFragment)
                 speedTable.XmlFragment = value;
+            else if ((int)propertyData == (int)PropertyIndex.SpeedLimits)
+                speedTable.SpeedLimitsText = value;
         }
         /// <summary>
         /// Each relationship returns its list only in the Forward direction, from the table to its
