@@ -3,8 +3,10 @@ using System.Linq;
 using Bentley.ECObjects.Schema;
 using Bentley.RalmeNo;
 using Bentley.RalmeNo.DomainModel;
+using Bentley.RalmeNo.GeometryModel;
 using Bentley.RalmeNo.GeometryModel.EC;
 using Bentley.RalmeNo.Model;
+using Bentley.RalmeNo.Objects;
 using Xunit;
 
 namespace GeometryModel.Tests
@@ -35,6 +37,41 @@ namespace GeometryModel.Tests
             foreach (string name in new[] { "GeometricSpace__GeometricEntity", "SpeedTable__SpeedSection", "CantEntity__CantStationPoint",
                 "SuperElevation__SuperElevationRule", "DTMSlopeTraceComponent__GeometryAspect" })
                 Assert.IsAssignableFrom<IECRelationshipClass>(schema[name]);
+        }
+
+        [Fact]
+        public void EachClassIsRegisteredOnceWithTheOptionPropertiesItsBinderBuilds()
+        {
+            PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
+            CivilModelLoader.GetInstance().Load(true);
+
+            IECSchema schema = GeometryModelLoader.GetInstance().Schemas.First();
+            Assert.Single(schema.GetClasses(), c => c.Name == "BaseCorridorRule");
+            Assert.NotNull(schema["BaseDTMEntityDeltaRule"]["DeltaMethod"]);
+            Assert.NotNull(schema["RuledSurfaceByProjectingLinEnt3dSlopeRule"]["EndDistanceMethod"]);
+        }
+
+        [Fact]
+        public void ConvertingUnitsScalesTheInternalStationEquationsStationLengthAndPIPosition()
+        {
+            PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
+            CivilModelLoader.GetInstance().Load(true);
+
+            InternalStationEquation equation = InternalStationEquation.Create();
+            equation.EquivalentStation = 1000.0;
+            equation.Length = 20.0;
+            equation.PIPositionX = 100.0;
+            equation.PIPositionY = 200.0;
+            equation.PIPositionZ = 10.0;
+
+            // Feet to metres.
+            ECInternalStationEquationBinder.Class.GetConvertUnitsDelegate()(equation, new ConvertUnitsInfo { CoordinateScaleFactor = 0.3048 });
+
+            Assert.Equal(304.8, equation.EquivalentStation, 9);
+            Assert.Equal(6.096, equation.Length, 9);
+            Assert.Equal(30.48, equation.PIPositionX, 9);
+            Assert.Equal(60.96, equation.PIPositionY, 9);
+            Assert.Equal(3.048, equation.PIPositionZ, 9);
         }
     }
 }

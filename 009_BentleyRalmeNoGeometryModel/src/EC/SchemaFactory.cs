@@ -62,9 +62,6 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             schema.AddClass((IECClass)ECClipSurfaceEntityByComplexPolygonRuleBinder.Class);
             schema.AddClass((IECClass)ECClipLinearEntityByComplexPolygonRuleBinder.Class);
             schema.AddClass((IECClass)ECClipCorridorByComplexPolygonRuleBinder.Class);
-            // ECBaseCorridorRuleBinder.Class is added a second time here; it was already added
-            // near the top of this method.
-            schema.AddClass((IECClass)ECBaseCorridorRuleBinder.Class);
             schema.AddClass((IECClass)ECTargetAliasBinder.Class);
             schema.AddClass((IECClass)ECTargetAliasNameSetBinder.Class);
             schema.AddClass((IECClass)ECMeshSurfaceByNameEntityRuleBinder.Class);
