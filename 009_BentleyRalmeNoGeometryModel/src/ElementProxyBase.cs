@@ -266,8 +266,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="geometry">Visible representation</param>
         public void SetGeometry(ElementT geometry)
         {
-            // Check if we can own them.
-            if(null != geometry) IsOwned(geometry);
+            // Check if we can own them; an element already owned elsewhere is copied instead.
+            if (null != geometry && geometry != this.Geometry && IsOwned(geometry))
+                geometry = Clone(geometry);
             // Setting the same instance again leaves the persistent flag and ownership unchanged.
             if (geometry != this.Geometry)
             {
