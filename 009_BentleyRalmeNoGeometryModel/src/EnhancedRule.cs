@@ -586,6 +586,7 @@ namespace Bentley.RalmeNo.GeometryModel
           if (result == null)
           {
             string logicalName = string.Empty;
+            bool guarded = false;
 
             if (mainDgnModelRef != null && eh.Element.DgnModelRef.GetDgnFile() != null)
             {
@@ -639,10 +640,15 @@ namespace Bentley.RalmeNo.GeometryModel
                     return null;
 
                   parsedModels.Add(modelFullName);
+                  guarded = true;
                   break;
                 }
               }
             }
+
+            // Without a "file:model" key, the model instance itself marks it as visited.
+            if (!guarded && !parsedModels.Add("#" + System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(referenceGM)))
+              continue;
 
             // recursively look at the references
             result = GetLinearEntity2dInPlanFromName(referenceGM, objectSpace, name, currentPrevLogicalRef, parsedModels);
@@ -842,7 +848,7 @@ namespace Bentley.RalmeNo.GeometryModel
               Bentley.RalmeNo.Objects.ObjectKey objectKey = objectSpace.GetObjectKey(geometricEntity);
               Bentley.RalmeNo.Objects.ObjectKey res = null;
 
-              if (!foundEntityObjectKeys.TryGetValue(objectKey, out res))
+              if (objectKey == null || !foundEntityObjectKeys.TryGetValue(objectKey, out res))
               {
                 if (objectKey != null)
                   foundEntityObjectKeys.Add(objectSpace.GetObjectKey(geometricEntity), null);
@@ -871,7 +877,7 @@ namespace Bentley.RalmeNo.GeometryModel
               Bentley.RalmeNo.Objects.ObjectKey objectKey = objectSpace.GetObjectKey(geometricEntity);
               Bentley.RalmeNo.Objects.ObjectKey res = null;
               
-              if (!foundEntityObjectKeys.TryGetValue(objectKey, out res))
+              if (objectKey == null || !foundEntityObjectKeys.TryGetValue(objectKey, out res))
               {
                 if (objectKey != null)
                   foundEntityObjectKeys.Add(objectSpace.GetObjectKey(geometricEntity), null);
