@@ -269,10 +269,12 @@ namespace Bentley.RalmeNo.GeometryModel
             // These setters assume CurrentRule is an along-element rule; the as cast yields null
             // for any other rule type, and the access below then throws.
             EqualSpacePointAlongElementRule rule = CurrentRule as EqualSpacePointAlongElementRule;
-            // The controller's entry is attached only when the rule has none yet; later edits
-            // change that shared entry instead of replacing it.
+            // The controller's entry is attached when the rule has none yet; otherwise the given
+            // entry replaces the rule's own.
             if (rule.Interval == null)
                 rule.SetInterval(m_interval.Entry);
+            else
+                rule.SetInterval(val);
         }
 
         public void SetStartDistanceValue(DistanceAlongEntry val)
@@ -280,6 +282,8 @@ namespace Bentley.RalmeNo.GeometryModel
             EqualSpacePointAlongElementRule rule = CurrentRule as EqualSpacePointAlongElementRule;
             if (rule.StartDistance == null)
                 rule.SetStartDistance(m_startDistance.Entry);
+            else
+                rule.SetStartDistance(val);
         }
 
         public void SetEndDistanceValue(DistanceAlongEntry val)
@@ -287,6 +291,8 @@ namespace Bentley.RalmeNo.GeometryModel
             EqualSpacePointAlongElementRule rule = CurrentRule as EqualSpacePointAlongElementRule;
             if (rule.EndDistance == null)
                 rule.SetEndDistance(m_endDistance.Entry);
+            else
+                rule.SetEndDistance(val);
         }
 
         public void SetOffsetValue(OffsetEntry val)
@@ -294,6 +300,8 @@ namespace Bentley.RalmeNo.GeometryModel
             EqualSpacePointAlongElementRule rule = CurrentRule as EqualSpacePointAlongElementRule;
             if (rule.Offset == null)
                 rule.SetOffset(m_offset.Entry);
+            else
+                rule.SetOffset(val);
         }
 
 
@@ -342,7 +350,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             m_rotation.Entry.Value = val;
             // Existing plan points are rotated straight away, and the rule is also given the
-            // rotation entry if it has none.
+            // rotation entry.
             if (TargetElement != null &&  TargetElement.PointCount > 0)
             {
                 foreach(PointEntity2dInPlan pt in TargetElement.PointEntities)
@@ -353,14 +361,12 @@ namespace Bentley.RalmeNo.GeometryModel
             if (CurrentRule is EqualSpacePointAlongElementRule)
             {
                 var rule = CurrentRule as EqualSpacePointAlongElementRule;
-                if (rule.Rotation == null)
-                    rule.SetRotation(m_rotation.Entry);
+                rule.SetRotation(m_rotation.Entry);
             }
             else if (CurrentRule is EqualSpacePointRule)
             {
                 var rule = CurrentRule as EqualSpacePointRule;
-                if (rule.Rotation == null)
-                    rule.SetRotation(m_rotation.Entry);
+                rule.SetRotation(m_rotation.Entry);
             }
         }
 
@@ -538,6 +544,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_spacing = new OptionEntryHolder<OptionEntry<EqualSpacePointAlongElementSpacingOption>>(
                     new OptionEntry<EqualSpacePointAlongElementSpacingOption>(ruleAlongElement.Spacing.Value));
 
+                m_placementMethod = new OptionEntryHolder<OptionEntry<PlacementMethod>>(new OptionEntry<PlacementMethod>(PlacementMethod.AlongElement));
                 m_startMethod = new OptionEntryHolder<OptionEntry<StartMethod>>(new OptionEntry<StartMethod>(ruleAlongElement.StartMethod.Value));
                 m_elevationMode = new OptionEntryHolder<OptionEntry<ElevationMode>>(new OptionEntry<ElevationMode>(ruleAlongElement.ElevationMode.Value));
                 m_rotationMode = new OptionEntryHolder<OptionEntry<RotationMode>>(new OptionEntry<RotationMode>(ruleAlongElement.RotationMode.Value));
