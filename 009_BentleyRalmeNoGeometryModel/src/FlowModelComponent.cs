@@ -229,12 +229,15 @@ namespace Bentley.RalmeNo.GeometryModel
             if (linearEntity3d == null)
                 return;
 
-            // Null when no FlowModelFromDTMAnalysisRule affects the parent; the next steps then
-            // throw because rule is dereferenced.
+            // Null when no FlowModelFromDTMAnalysisRule affects the parent; nothing is recalculated then.
             var rule = this.GetParentRule();
+            if (rule == null)
+                return;
 
-            // Returns null when no DTM is reachable, so ToArray below would throw.
+            // Returns null when no DTM is reachable; nothing is recalculated then.
             var drapedPontsForBestFitline = GetDrapedGeometryForLine(linearEntity3d);
+            if (drapedPontsForBestFitline == null)
+                return;
 
             // Passed by ref and set by the calculation; its result is not used afterwards.
             bool cappingApplied = true;
