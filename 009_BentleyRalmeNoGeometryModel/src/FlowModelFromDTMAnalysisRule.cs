@@ -166,12 +166,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (m_ridgePoints == null)
                 {
                     m_ridgePoints = GenerateRidgeLineCentrePoints(selectedDtm);
-                }
 
-                //Points added at the start of Analyis
-                foreach (var ent in UserPoints)
-                {
-                    m_ridgePoints.Add((ent as PointEntity).Coordinates);
+                    //Points added at the start of Analyis
+                    foreach (var ent in UserPoints)
+                    {
+                        m_ridgePoints.Add((ent as PointEntity).Coordinates);
+                    }
                 }
                 if ((m_flowLines == null) && (m_ridgePoints != null))
                 {
@@ -952,6 +952,7 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
             bool foundChanges = false;
+            List<DPoint3d> addedPoints = new List<DPoint3d>();
             foreach (ObjectChangeInfo changeEvent in changeEvents)
             {
                 if (changeEvent.IsOnRelationship)
@@ -965,6 +966,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 m_ridgePoints = new List<DPoint3d>();
                             var targetEntity = changeEvent.RelationshipChangeInfo.TargetCLRObject as PointEntity;
                             m_ridgePoints.Add(targetEntity.Coordinates);
+                            addedPoints.Add(targetEntity.Coordinates);
                         }
                         else
                         {
@@ -995,12 +997,13 @@ namespace Bentley.RalmeNo.GeometryModel
             if(foundChanges)
             {
                 IFeatureFactory flowlineFactory = new DefaultFeatureFactory { ObjectSettings = TargetFlowModelComponent.ObjectSettings };
+                m_flowLines = null;
                 ConstructGeometry(objectSpace, flowlineFactory, TargetFlowModelComponent,false);
             }
             else if (m_ridgePoints != null)
             {
                 IFeatureFactory flowlineFactory = new DefaultFeatureFactory { ObjectSettings = TargetFlowModelComponent.ObjectSettings };
-                m_flowLines = CalculateFlowLines(m_ridgePoints, ReferenceDTMEntity.DTM);
+                m_flowLines = CalculateFlowLines(addedPoints, ReferenceDTMEntity.DTM);
                 ConstructFlowLineEntities(objectSpace, flowlineFactory, TargetFlowModelComponent, true);
                 objectSpace.PersistChanges(TargetFlowModelComponent);
                 // Clearing the lines makes the next full construction trace them again instead of
