@@ -101,11 +101,11 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
         /// <summary>
-        /// Passes the text to the formatter's FormatValue, not to a parse call.
+        /// Passes the text to the formatter's parse call.
         /// </summary>
         public object Parse(string textValue, object flags)
             {
-            return ConverterStation.FormatValue(textValue, flags);
+            return ConverterStation.Parse(textValue, flags);
             }
 
         public string Delimiter
@@ -256,9 +256,9 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 }
 
-            // Removes the first delimiter, e.g. "12+34.5" becomes "1234.5"; a null Delimiter makes
-            // IndexOf throw.
-            if ((t = stationStr.IndexOf(Formatting.Delimiter)) >= 0)
+            // Removes the first delimiter, e.g. "12+34.5" becomes "1234.5"; skipped when Delimiter
+            // is null.
+            if (Formatting.Delimiter != null && (t = stationStr.IndexOf(Formatting.Delimiter)) >= 0)
                 {
                 stationStr = stationStr.Remove(t, Formatting.Delimiter.Length);
                 }
