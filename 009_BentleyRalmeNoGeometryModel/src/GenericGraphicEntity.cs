@@ -109,12 +109,11 @@ namespace Bentley.RalmeNo.GeometryModel
 
 
         /// <summary>
-        /// Despite the public name, the element is not cloned, so the caller's instance becomes
-        /// shared with the proxy.
+        /// The element is cloned, so later edits to the caller's instance do not reach the proxy.
         /// </summary>
         public void AssignGeometry(GenericGeometricElement graphic)
         {
-            this.AssignGeometryNoClone(graphic);
+            this.AssignGeometryNoClone(graphic.Clone());
         }
 
         internal void AssignGeometryNoClone(GenericGeometricElement graphic)
