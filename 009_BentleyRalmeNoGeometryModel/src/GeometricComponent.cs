@@ -1307,7 +1307,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // True when some ancestor in the nesting chain is a CivilCell, directly or further
                 // up.
-                return IsEmbeddedInComponent && (NestingComponent.IsEmbeddedInCivilCell || NestingComponent is CivilCell);
+                return IsEmbeddedInComponent && NestingComponent != null && (NestingComponent.IsEmbeddedInCivilCell || NestingComponent is CivilCell);
             }
         }
 
