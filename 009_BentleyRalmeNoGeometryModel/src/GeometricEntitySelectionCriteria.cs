@@ -261,7 +261,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
         /// <summary>
-        /// True only when the entity's feature definition name equals one of the alternate names
+        /// True when the entity's feature definition name equals testName or one of the alternate names
         /// returned for testName and the entity's type. A null entity, or an entity with no
         /// ObjectSettings, never matches.
         /// </summary>
@@ -269,6 +269,8 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             if (entity != null && entity.ObjectSettings != null)
                 {
+                if (entity.ObjectSettings.Name == testName)
+                    return true;
                 // See if test name is the other name used in new ContentManagement (FeatureDefinition.DisplayName).  Only needed for certain legacy named objects.
                 foreach (String subType in ContentManagementModel.ContentManagementModel.GetAlternateNames (testName, entity.GetType ()))
                     {
@@ -308,8 +310,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Objects that are not FeaturizedEntity come out null here and are always
                     // rejected while a name is set.
                     Model.FeaturizedEntity entity = testObject as Model.FeaturizedEntity;
-                    // Only the alternate names are compared, not testName itself. The match
-                    // succeeds only if the entity's name appears among the alternates
+                    // testName itself and its alternate names are compared. The match
+                    // succeeds if the entity's name equals testName or appears among the alternates
                     // GetAlternateNames returns.
                     if (!CheckAlternateNameMatch (ObjectSettingsName, entity))
                         {
