@@ -402,19 +402,20 @@ namespace Bentley.RalmeNo.GeometryModel
                 double zValueOnThis = toProject.GetZAtDistance(pointOnThis.DistanceAlong);
 
                 // The slope is interpolated linearly from StartSlope to EndSlope by the point's
-                // distance along, divided by the span between the first and last projected points.
+                // distance along from the first projected point, divided by the span between the
+                // first and last projected points.
                 // For example, start 0.02, end 0.06, a point at 50 and a span of 0 to 100 give
                 // 0.02 + 0.04 × 0.5 = 0.04.
-                var slope = StartSlope.Value + (EndSlope.Value - StartSlope.Value) * (pointOnProjected.DistanceAlong / (result.PointOnProjected[result.PointOnProjected.Count-1].DistanceAlong - result.PointOnProjected[0].DistanceAlong));
+                var slope = StartSlope.Value + (EndSlope.Value - StartSlope.Value) * ((pointOnProjected.DistanceAlong - result.PointOnProjected[0].DistanceAlong) / (result.PointOnProjected[result.PointOnProjected.Count-1].DistanceAlong - result.PointOnProjected[0].DistanceAlong));
 
                 // The height is the base height plus the slope times the horizontal offset plus
                 // the vertical offset. For example, a base of 10.0, a slope of 0.04, an offset of
                 // 5.0 and a DeltaZ of 0.5 give 10.0 + 0.2 + 0.5 = 10.7.
                 zValueOnThis =  zValueOnThis + slope * distXY + DeltaZ.Value;
                 
-                // The height is written at the loop position count, which counts reference points
-                // from zero.
-                result.PointOnProjected.SetZForPoint(count, zValueOnThis);
+                // The height is written at the index of the projected point paired with the
+                // current reference point.
+                result.PointOnProjected.SetZForPoint(result.PointOnProjectedReversed ? (result.PointOnProjected.Count - count - 1) : count, zValueOnThis);
                 count++;
             }
 
@@ -452,6 +453,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // On re-evaluation the target is rebuilt and applied as not owned, which matters only
             // when no target exists yet.
             RuledSurfaceEntity result = ConstructTarget();
+            if (result == null)
+            {
+                return;
+            }
             SetTargetEntity(result, false);
         }
 
