@@ -57,6 +57,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 convertedPosition = pointOnPlan.PointOnExtension;
                             else
                                 convertedPosition = pointOnPlan.Coordinates;
+                            convertedPosition.Z = sourceCoordinates.Y;
                         }
                         break;
                     }
