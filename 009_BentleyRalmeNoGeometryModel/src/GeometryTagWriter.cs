@@ -96,7 +96,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             // Returns only this element's Tags fragment, not the whole document, and is null until
             // a child has been added.
-            return m_tagsElement.OuterXml;
+            return m_tagsElement?.OuterXml;
             }
         }
     }
