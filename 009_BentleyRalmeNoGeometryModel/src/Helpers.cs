@@ -3339,7 +3339,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 else
                     {
-                    pointOnLine = linearPoint1.Coordinates;
+                    pointOnLine = linearPoint0.Coordinates;
                     }
 
                 if (!linearPoint1.IsOnExtension)
@@ -3367,7 +3367,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 else
                     {
-                    pointOnLine = linearPoint3.Coordinates;
+                    pointOnLine = linearPoint2.Coordinates;
                     }
 
                 if (!linearPoint3.IsOnExtension)
