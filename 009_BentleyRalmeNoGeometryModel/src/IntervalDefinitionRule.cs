@@ -917,7 +917,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         break;
                     case IntervalMarkerDefinition.ExtendOrTrimMethod.ByElementEndPoint:
                         if (EIIMD.GetExtendOrTrimDirection())
-                            markerType = RalmeNo.GeometryModel.IntervalDefinition.IntervalMarkerType.Off;
+                            markerType = RalmeNo.GeometryModel.IntervalDefinition.IntervalMarkerType.On;
                         endPoint = linEnt.BaseGeometry.EndPoint.Coordinates;
                         break;
                     case IntervalMarkerDefinition.ExtendOrTrimMethod.None:
