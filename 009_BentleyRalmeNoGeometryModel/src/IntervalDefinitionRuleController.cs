@@ -542,7 +542,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// Returns the first Off marker after this interval's On-tagged end marker. When none is
-        /// found, the fallthrough assignment leaves the last marker scanned as the result.
+        /// found, the result is null.
         /// </summary>
         private IntervalMarker NextOffInterval
             {
@@ -567,7 +567,6 @@ namespace Bentley.RalmeNo.GeometryModel
                             break;
                             }
 
-                        result = marker;
                         }
 
                     }
@@ -901,12 +900,15 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             else
                 {
-                if (needToUpdateSetEnd)
-                    SetGapEndByDistance(new SignedDistanceParameter(startDistance));
-
                 if (needToUpdateSetStart)
                     SetGapStartByDistance(new SignedDistanceParameter(endDistance));
+
+                if (needToUpdateSetEnd)
+                    SetGapEndByDistance(new SignedDistanceParameter(startDistance));
                 }  
+
+            if (!needToUpdateSetEnd)
+                CurrentRule.AffectGeometry(true);
             }
         #endregion
 
