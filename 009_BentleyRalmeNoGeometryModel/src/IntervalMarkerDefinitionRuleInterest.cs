@@ -88,10 +88,9 @@ namespace Bentley.RalmeNo.GeometryModel
             // rule there is nothing to trim.
             LinearEntity2d baseElement = (intervalDefinitionRule != null) ? intervalDefinitionRule.ElementToTrim : null;
 
-            // Writes None back into the stored option. This is not just a local fallback, so the
-            // original method is lost once this runs without a rule.
+            // Without a rule an empty definition is returned; the stored method is kept.
             if (intervalDefinitionRule == null)
-                ExtendOrTrimMethod.Value = IntervalMarkerDefinition.ExtendOrTrimMethod.None;
+                return new IntervalMarkerDefinition();
  
             IntervalMarkerDefinition intervalDefinition = null;
 
