@@ -287,10 +287,10 @@ namespace Bentley.RalmeNo.GeometryModel
             else
             {
                 // With no stored end distance, the end defaults to the full length of the
-                // referenced geometry, or 0 when there is no reference.
+                // referenced geometry, or 0 when there is no 2d reference.
                 double TargetElementLength = 0.0;
-                if (CurrentRule.LinearElementReference != null)
-                    TargetElementLength = (CurrentRule.LinearElementReference as LinearEntity2d).Geometry.Length;
+                if (CurrentRule.LinearElementReference is LinearEntity2d)
+                    TargetElementLength = ((LinearEntity2d)CurrentRule.LinearElementReference).Geometry.Length;
                 m_endDistance = new EntryHolder<DistanceAlongEntry>(new DistanceAlongEntry(TargetElementLength, 4));
             }
             
