@@ -581,6 +581,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         
                     }
                 }
+                else if (EndDistance != null)
+                {
+                    RemoveEnd();
+                }
             }
 
             if (distanceDefinition.StartDistanceMethod == DistanceDefinitionMethod.EntireElement ||
@@ -938,7 +942,7 @@ namespace Bentley.RalmeNo.GeometryModel
 					return ReverseStatus ? 0 : baseGeometryLength_;
 
 				if (EndDistanceMethod.Value == DistanceDefinitionMethod.GivenLength)
-					return reverse_ ? baseGeometryLength_ - EndLength.Value : startDis_ + applyReverse(EndLength.Value);
+					return ReverseStatus ? baseGeometryLength_ - EndLength.Value : startDis_ + applyReverse(EndLength.Value);
 
                 return (EndDistance == null) ? 0 : reference.AdjustDistanceAlongBaseToDistanceAlongExtended(EndDistance.Value);
             };
@@ -1367,12 +1371,14 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
             // Do see it the default start or end distances are set
-            if (StartDistanceMethod.Value == DistanceDefinitionMethod.EntireElement)
+            if (StartDistanceMethod.Value == DistanceDefinitionMethod.EntireElement ||
+                StartDistanceMethod.Value == DistanceDefinitionMethod.Calculated)
                 startDist = this.ReverseStatus ? baseGeometryLength : 0;
             else
                 startDist = StartDistance.Value;
 
-            if (EndDistanceMethod.Value == DistanceDefinitionMethod.EntireElement)
+            if (EndDistanceMethod.Value == DistanceDefinitionMethod.EntireElement ||
+                EndDistanceMethod.Value == DistanceDefinitionMethod.Calculated)
                 endDist = this.ReverseStatus ? 0 : baseGeometryLength;
             else if (EndDistanceMethod.Value == DistanceDefinitionMethod.GivenLength)
 			{
@@ -1458,10 +1464,10 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                         reversible.Reverse();
                     }
-                    else
+                    else if (targetElem != null)
 					{
-						// This runs even when targetElem is null, that is, when the span was out
-						// of range.
+						// This runs only when a target element was built, so an out of range
+						// span stays null.
 						var comp = new LinearComplex(new LinearElement[] { targetElem });
 						comp.Reverse();
 
