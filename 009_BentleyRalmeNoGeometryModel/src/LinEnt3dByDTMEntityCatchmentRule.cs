@@ -70,6 +70,9 @@ namespace Bentley.RalmeNo.GeometryModel
 
             DTM dtm = ReferenceDTMEntity.DTM;
             
+            if (null == ReferencePoint)
+                return null;
+
             DPoint3d point = ReferencePoint.Value;
             
             return null; 

@@ -91,6 +91,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 return null;
                 }
             DTM referenceDtm = ReferenceDTMEntity.DTM;
+            if (null == ReferencePoint)
+                return null;
             DPoint3d point = ReferencePoint.Value;
 
             LineString3d ls = null;
