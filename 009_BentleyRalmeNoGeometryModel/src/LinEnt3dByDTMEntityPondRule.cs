@@ -48,7 +48,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// This overload stores no reference point; the trace end is used instead, so
-        /// ReferencePoint stays null and CheckIntegrity logs it.
+        /// ReferencePoint stays null.
         /// </summary>
         public LinEnt3dByDTMEntityPondRule(CivilModel civilModel, DTMEntity dtmEntity, LinearEntity3d descentTraceReference, Bentley.RalmeNo.Objects.OptionEntry<ShowPond> showPond, ILinearEntity3dFactory factory) : base(civilModel)
             {
@@ -189,7 +189,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             base.CheckIntegrity(report);
 
-            if (ReferencePoint == null)
+            if (ReferencePoint == null && DescentTraceReference == null)
                 {
                 report.AddLog(true, this, " : Missing ReferencePoint.");
                 }
