@@ -278,11 +278,19 @@ namespace Bentley.RalmeNo.GeometryModel
       // near point lies to the near point; the closest wins.
       foreach (LineString3d linestring in linesTrace)
       {
+        // Without a near point the first candidate is taken as the closest.
+        if (NearPoint == null)
+        {
+          if (closestLineString == null)
+            closestLineString = linestring;
+          m_alternativeSolutions.Add(linestring);
+          continue;
+        }
+
         // Mostly, the NearPoint will be in the perpendicular of the selected course
         var lPoint = linestring.ProjectPointOnPerpendicular(NearPoint.Value, 0.5);
 
-        // NearPoint is read without a null check, so a slope-locked trace that returns candidates
-        // needs a near point.
+        // With a near point, the candidate whose projection lies closest to it is kept.
         if (lPoint.Coordinates.Distance(NearPoint.Value) < currentDistanceDifference)
         {
           currentDistanceDifference = lPoint.Coordinates.Distance(NearPoint.Value);
