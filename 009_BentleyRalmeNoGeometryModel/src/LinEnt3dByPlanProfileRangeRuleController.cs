@@ -87,9 +87,9 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (CurrentRule == null)
             {
-                // A 3D reference wins over a plan reference. The plan branch also needs a profile;
+                // A plan reference wins over a 3D reference. The plan branch also needs a profile;
                 // a null profile is passed through unchanged.
-                if (m_threedElement != null)
+                if (m_planElement == null && m_threedElement != null)
                     CurrentRule = new LinEnt3dByLinEnt3dRangeRule(CivilModel, m_threedElement, CurrentDistanceDefinition, m_factory);
                 else
                     CurrentRule = new LinEnt3dByPlanProfileRangeRule(CivilModel, m_planElement, m_profileElement, CurrentDistanceDefinition, m_factory, false);
