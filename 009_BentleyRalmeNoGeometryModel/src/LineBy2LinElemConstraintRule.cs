@@ -322,9 +322,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 report.AddLog(true, this, " : Missing LinearElement2Reference.");
             }
 
-            // The value checks read the entry first, so a missing entry fails there before the
-            // null checks below run.
-            if (double.IsNaN(OffsetToFirstValue))
+            // The value checks read the entry only when it exists; a missing entry is reported by
+            // the null checks.
+            if (OffsetToFirst != null && double.IsNaN(OffsetToFirstValue))
             {
                 report.AddLog(true, this, " : Missing OffsetToFirstValue.");
             }
@@ -333,7 +333,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 report.AddLog(true, this, " : Missing OffsetToFirst.");
             }
 
-            if (double.IsNaN(AngleToFirstValue))
+            if (AngleToFirst != null && double.IsNaN(AngleToFirstValue))
             {
                 report.AddLog(true, this, " : Missing AngleToFirstValue.");
             }
@@ -342,7 +342,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 report.AddLog(true, this, " : Missing AngleToFirst.");
             }
-            if (double.IsNaN(OffsetToSecondValue))
+            if (OffsetToSecond != null && double.IsNaN(OffsetToSecondValue))
             {
                 report.AddLog(true, this, " : Missing OffsetToSecondValue.");
             }
@@ -351,7 +351,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 report.AddLog(true, this, " : Missing OffsetToSecond.");
             }
 
-            if (double.IsNaN(AngleToSecondValue))
+            if (AngleToSecond != null && double.IsNaN(AngleToSecondValue))
             {
                 report.AddLog(true, this, " : Missing AngleToSecondValue.");
             }
