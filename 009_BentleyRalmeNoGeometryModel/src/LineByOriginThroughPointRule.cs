@@ -70,9 +70,10 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             Log.debug("Start LineByOriginThroughPointRule ConstructLine [{0}]", DebugID);
 
-            // An undefined origin leaves the rule invalid (IsValid is false), which also stops
-            // segments built on it.
-            if ((null == OriginPoint) || (Helper.IsPointUndefined(OriginPoint.PointElement.Coordinates)))
+            // An undefined origin or through point leaves the rule invalid (IsValid is false),
+            // which also stops segments built on it.
+            if ((null == OriginPoint) || (Helper.IsPointUndefined(OriginPoint.PointElement.Coordinates)) ||
+                (null == ThroughPoint) || (Helper.IsPointUndefined(ThroughPoint.PointElement.Coordinates)))
             {
                 return null;
             }
