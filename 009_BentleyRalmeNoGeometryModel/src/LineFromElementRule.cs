@@ -269,9 +269,13 @@ namespace Bentley.RalmeNo.GeometryModel
             // The back element is offset first and then extended, so a start point beyond its ends
             // still projects onto it.
             LinearElement backRef = BackElement.BaseGeometry.GetOffsetElement(BackOffset.Value);
+            if (backRef == null)
+                return null;
             backRef = Helpers.ExtendElement(backRef);            
 
             LinearPoint startPt = backRef.ProjectPointOnPerpendicular(this.StartPoint.Value);
+            if (startPt == null)
+                return null;
             
             // A straight back element has zero curvature, and that is mapped to radius 0 to avoid
             // dividing by zero. Otherwise the signed radius is 1/curvature, so a curvature of 0.01
