@@ -76,6 +76,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 InitializeNullEntries ();
                 }
             
+            SetEntries1 ();
+
             // Runs after the holders exist, because it dereferences every holder and CurrentRule
             // without null checks.
             SetPassiveEntries ();
@@ -570,17 +572,17 @@ namespace Bentley.RalmeNo.GeometryModel
 
             if (null == m_skew)
                {
-               m_skew = new EntryHolder<AngleEntry> (null != CurrentRule ? new AngleEntry (CurrentRule.Skew.Value) : new AngleEntry (0.0));
+               m_skew = new EntryHolder<AngleEntry> (null != CurrentRule && null != CurrentRule.Skew ? new AngleEntry (CurrentRule.Skew.Value) : new AngleEntry (0.0));
                }
 
             if (null == m_startOffset)
                {
-               m_startOffset = new EntryHolder<SignedDistanceEntry> (null != CurrentRule ? new SignedDistanceEntry (CurrentRule.StartOffset.Value) : new SignedDistanceEntry (0.0));
+               m_startOffset = new EntryHolder<SignedDistanceEntry> (null != CurrentRule && null != CurrentRule.StartOffset ? new SignedDistanceEntry (CurrentRule.StartOffset.Value) : new SignedDistanceEntry (0.0));
                }
 
             if (null == m_endOffset)
                {
-               m_endOffset = new EntryHolder<SignedDistanceEntry> (null != CurrentRule ? new SignedDistanceEntry (CurrentRule.EndOffset.Value) : new SignedDistanceEntry (0.0));
+               m_endOffset = new EntryHolder<SignedDistanceEntry> (null != CurrentRule && null != CurrentRule.EndOffset ? new SignedDistanceEntry (CurrentRule.EndOffset.Value) : new SignedDistanceEntry (0.0));
                }
 
             if (null == m_solution)

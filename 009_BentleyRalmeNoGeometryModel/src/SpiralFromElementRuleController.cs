@@ -68,6 +68,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 this.InitializeNullEntries();
             }
 
+            m_backSpiralTransitionDefinition = new OptionEntryHolder<OptionEntry<SpiralTransitionDefinition>>(new OptionEntry<SpiralTransitionDefinition>(this.GetSpiralTransitionGeometry(BackTransitionDefinitionMethod.Entry.Value)));
+            m_backSpiralTransitionDefinition.IsPassive = false;
             SetPassiveEntries();
         }
 
