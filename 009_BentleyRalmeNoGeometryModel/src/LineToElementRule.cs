@@ -296,6 +296,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
             //get the line
             LinearElement[] subGeometry = srcTargetComplex.GetSubLinearElements();   
+            if (subGeometry.Length == 0)
+                return null;
             if ((subGeometry[subGeometry.Length - 1] as Line) == null)
                 return null;
             else
