@@ -60,6 +60,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // zero here.
                 InitializeNullEntries ();
             }
+            SetEntries1 ();
             SetPassiveEntries ();
         }
 
@@ -288,14 +289,14 @@ namespace Bentley.RalmeNo.GeometryModel
                 // rather than left at an earlier value.
                 if (Skew.IsPassive)
                 {
-                    rule.Skew.Value = 0.0;
+                    Skew.Entry.Value = 0.0;
                 }
                 rule.SetBackTransitionDefinition (backTransitionDefinition);
             }
         }
 
         /// <summary>
-        /// This is used only by the parameterless constructor. It seeds the three option holders
+        /// Both constructors call this once the entries exist. It seeds the three option holders
         /// that describe the transition from the current definition method. An unset method maps to
         /// no transition, Length sub-options and a geometry type of None.
         /// </summary>
@@ -416,11 +417,11 @@ namespace Bentley.RalmeNo.GeometryModel
             PointEntryHolder.CreateIfUndefined (ref m_endOffsetPoint, this);
             if (m_skew == null)
             {
-                m_skew = new EntryHolder<AngleEntry> ((CurrentRule != null) ? new AngleEntry (CurrentRule.Skew.Value) : new AngleEntry (0.0));
+                m_skew = new EntryHolder<AngleEntry> ((CurrentRule != null && CurrentRule.Skew != null) ? new AngleEntry (CurrentRule.Skew.Value) : new AngleEntry (0.0));
             }
             if (m_endOffset == null)
             {
-                m_endOffset = new EntryHolder<SignedDistanceEntry> ((CurrentRule != null) ? new SignedDistanceEntry (CurrentRule.EndOffset.Value) : new SignedDistanceEntry (0.0));
+                m_endOffset = new EntryHolder<SignedDistanceEntry> ((CurrentRule != null && CurrentRule.EndOffset != null) ? new SignedDistanceEntry (CurrentRule.EndOffset.Value) : new SignedDistanceEntry (0.0));
             }
             if (m_solution == null)
             {
