@@ -154,8 +154,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary>
         /// Builds one entry per plan interval. Each interval is clipped to the extent of the
         /// profiled points on the extended plan geometry. An interval that is empty or inverted
-        /// after clipping is skipped and adds no entry, so the list can be shorter than the
-        /// interval count.
+        /// after clipping adds a null entry, so the list keeps one slot per interval.
         /// </summary>
         private List<LinearElement> BaseGeometryWithPlanIntervals ()
             {
@@ -205,10 +204,13 @@ namespace Bentley.RalmeNo.GeometryModel
                         basePointCollection.InsertPoint ( last.Coordinates, true );
                         last1 = last.Parameter;
                     }
-                    // No overlap between the interval and the profiled range, so no entry is added
-                    // for it.
+                    // No overlap between the interval and the profiled range, so a null entry keeps
+                    // its slot.
                     if ( last1 <= first1 )
+                    {
+                        intervalGeometry.Add ( null );
                         continue;
+                    }
 
                     basePointCollection.SetRangeByParam ( first1, last1 );
 
@@ -699,9 +701,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 foreach ( LinearEntity2dInPlan interval in PlanElement.Intervals )
                     {
-                    // The check uses the interval's active 3D entity, but the reported target is
-                    // the tagged one, which can be null when only the active one exists.
-                    if ( interval.ActiveLinearEntity3d != null )
+                    // Only an interval with a tagged 3D entity for this Tag is reported.
+                    if ( interval.GetTaggedLinearEntity3d(Tag) != null )
                         {
                         yield return new RuleImpactOnTarget( Bentley.EC.Persistence.ChangeSetElementState.Changed,
                                                             interval.GetTaggedLinearEntity3d(Tag));
