@@ -262,8 +262,8 @@ namespace Bentley.RalmeNo.GeometryModel
     /// <returns>Distance Along</returns>
     public virtual double ConvertXToDistanceAlong(double xCoordinate)
     {
-        // Treats X as a chord distance along the base geometry.
-        return LinearDefinition.BaseGeometry.GetDistanceAlongFromChordDistance(xCoordinate);
+        // Inverse of the default ConvertDistanceAlongToX, so X is the distance along.
+        return xCoordinate;
     }
 
     /// <summary>
