@@ -2852,8 +2852,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// A complex is rebuilt from its nested leaves, so SubComponentIndex counts leaves, as the
-        /// tag lists do. Simple elements use index 0. An index past the end is clamped to the last
-        /// tag. Empty or null tags give null.
+        /// tag lists do. Simple elements use index 0. An index past the end, or no sub-component
+        /// (-1), is clamped to the last tag. Empty or null tags give null.
         /// </summary>
         private static GeometryTag GetNearestTagFromPoint(DPoint3d point, List<GeometryTagBucket> tags, LinearElement linearElement)
         {
@@ -2862,7 +2862,6 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearComplex complex = linearElement as LinearComplex;
                 ProfileComplex proComplex = linearElement as ProfileComplex;
                 int tagIndex = -1;
-                int tagCount = 0;
 
                 if (complex != null || proComplex != null)
                 {
@@ -2886,7 +2885,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (tagIndex == -1)
                 {
-                    tagIndex = tagCount - 1;
+                    tagIndex = tags.Count - 1;
                 }
                 else if (tagIndex >= tags.Count)
                 {
