@@ -486,7 +486,7 @@ namespace Bentley.RalmeNo.GeometryModel {
             // As in SetActive3dGeometry, zero-length intervals consume no entry of listOf3d.
             foreach(LinearEntity2dInPlan item in this.Intervals) {
                 if(item.Geometry.Length > 0) {
-                    item.SetTaggedLinear3dGeometryAndCreateIfDontExist(tag, listOf3d[i], this.ActiveLinearEntity3d);
+                    item.SetTaggedLinear3dGeometryAndCreateIfDontExist(tag, i < listOf3d.Count ? listOf3d[i] : null, this.ActiveLinearEntity3d);
                     i++;
                 }
             }
