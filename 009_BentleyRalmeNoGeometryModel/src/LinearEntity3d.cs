@@ -564,9 +564,9 @@ namespace Bentley.RalmeNo.GeometryModel
 							double? shortestDistance = null;
 							foreach ( Bentley.GeometryNET.DPoint3d point in foundIntersections )
 								{
-								// Ties keep the later point because only a strictly larger stored
+								// Ties keep the later point because only a strictly smaller stored
 								// distance skips it.
-								if ( shortestDistance != null && shortestDistance > point.Distance( strokeStart ) )
+								if ( shortestDistance != null && shortestDistance < point.Distance( strokeStart ) )
 									continue;
 
 								shortestDistance = point.Distance( strokeStart );
@@ -615,7 +615,7 @@ namespace Bentley.RalmeNo.GeometryModel
 							double area;
 							if ( visitor.TryGetFacetCentroidNormalAndArea( out point, out normal, out area ) )
 								{
-								if ( shortestDistance != null && shortestDistance > centerPoint.Distance( point ) )
+								if ( shortestDistance != null && shortestDistance < centerPoint.Distance( point ) )
 									continue;
 
 								shortestDistance = centerPoint.Distance( point );
