@@ -236,10 +236,14 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                // Any list item that is not a GeometricEntity is yielded as null, not skipped.
+                // Any list item that is not a GeometricEntity is skipped.
                 foreach (object element in m_explicitList)
                 {
-                    yield return element as GeometricEntity;
+                    var geometricEntity = element as GeometricEntity;
+                    if (geometricEntity != null)
+                    {
+                        yield return geometricEntity;
+                    }
                 }
             }
         }
