@@ -263,13 +263,14 @@ namespace Bentley.RalmeNo.GeometryModel
                     polyfaceVisitor.TryGetClientZeroBasedPointIndex(i, out zeroBasedIndex, out facetBit);
                     List<DPoint3d> dpts = new List<DPoint3d>();
                     // Collects consecutive corners whose bit matches the run's first corner; the
-                    // first differing corner ends the run and starts the next one.
+                    // first differing corner closes the run's last edge and starts the next run.
                     for (nextI = i; nextI <= cornerCount; nextI++)
                     {
                         bool facetBit1;
                         polyfaceVisitor.TryGetClientZeroBasedPointIndex(nextI, out zeroBasedIndex, out facetBit1);
                         if (facetBit1 != facetBit)
                         {
+                            dpts.Add(points[nextI]);
                             break;
                         }
                         
@@ -448,14 +449,11 @@ namespace Bentley.RalmeNo.GeometryModel
                   }                           
 
                   MeshElement en = null;
-                  // In a chain, a stored clip takes priority over the last boolean result; with no
-                  // earlier boolean the entity's own geometry is used, even if a clip exists.
+                  // In a chain, the last boolean result is used; with no earlier boolean the
+                  // entity's own geometry is used, even if a clip exists.
                   if (m_currentBoolean != null)
                   {
-                      if (HasClip)
-                          en = m_currentClip.GetElement() as MeshElement;
-                      else
-                          en = m_currentBoolean.GetElement() as MeshElement;
+                      en = m_currentBoolean.GetElement() as MeshElement;
                   }
                   else
                           en = m_surfaceEntity.m_geometryProxy.GetGeometry();
