@@ -279,7 +279,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
             foreach (GeometricEntityReference geomEntityRef in GetGeometricEntityReferences(TAG_MeshSurfaceEntity))
             {
                 MeshSurfaceEntity surf = (MeshSurfaceEntity)geomEntityRef.ReferencedGeometricEntity;
-                surfaces.Add(MeshSurfEntity);
+                surfaces.Add(surf);
             }
 
             return surfaces;
@@ -295,7 +295,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
             foreach (GeometricEntityReference geomEntityRef in GetGeometricEntityReferences(tagName))
             {
                 entity = (MeshSurfaceEntity)geomEntityRef.ReferencedGeometricEntity;
-                if (entity.Name.Contains(MeshNamePrefix) || ! String.IsNullOrEmpty(entity.Name) || entity.Name == "Mesh")
+                if (entity.Name != null && (entity.Name.Contains(MeshNamePrefix) || ! String.IsNullOrEmpty(entity.Name) || entity.Name == "Mesh"))
                 {
                     return entity;
                 }
