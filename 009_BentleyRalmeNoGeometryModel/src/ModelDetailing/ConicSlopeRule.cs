@@ -1951,8 +1951,8 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
         public List<DPoint3d> GetCurvePoints(DPoint3d startPts, DPoint3d endtPts)
         {
             double angleInter = 0;
-            // Only a negative interval is replaced with 10°; zero passes through unchanged.
-            if (m_angleInterval < 0)
+            // An interval of zero or less is replaced with 10°.
+            if (m_angleInterval <= 0)
             {
                 m_angleInterval = 10.0 * Math.PI / 180.0;
             }
@@ -1979,8 +1979,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
             // Intermediate rays only: curAngle never reaches m_angle, and the end point is
             // appended after the loop. For example, a 90° sweep with a 10° step yields 10°..80°,
             // so 8 points plus start and end make 10 vertices. A step of zero would never advance,
-            // so m_angleInterval must stay positive; UpdateContrlData rejects values ≤ 0 before
-            // the mesh is built.
+            // so an m_angleInterval of zero or less is replaced with 10° above.
             for (double curAngle = angleInter; curAngle < m_angle; curAngle += angleInter)
             {
                 if (ReferenceLine1 != null)
@@ -2060,7 +2059,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
         public List<DPoint3d> GetFrustumCurvePoints(DPoint3d startPts, DPoint3d endtPts)
         {
             double angleInter;
-            if (m_angleInterval < 0)
+            if (m_angleInterval <= 0)
             {
                 m_angleInterval = 10.0 * Math.PI / 180.0;
             }
@@ -2252,7 +2251,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
                             continue;
                         sideElment.Add(referPoint);
                         sideElment.Add(referPoint2);
-                        sideElment.Add(enumerator1.Current);
+                        sideElment.Add(enumerator2.Current);
                         sideElment.Add(enumerator1.Current);
                         meshMesh.AddPolygon(sideElment); //set points
 
