@@ -294,7 +294,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
                             // Truncate the line to the corridor exterior boundary.
                             Bentley.RalmeNo.LinearGeometry.Line line = Bentley.RalmeNo.LinearGeometry.Line.Create1(point1, point2);
                             LinearIntersectionCollection intersections = ReferenceCorridor.ExteriorBoundary3d.PlanGeometry.Intersect(line);
-                            if (null == intersections || intersections.Count == 0) return null;
+                            if (null == intersections || intersections.Count < 2) return null;
 
                             // Check that the intersections are on the geometry.
                             LinearPoint totalEndodePoint = intersections.Item(0).PointOn1;
