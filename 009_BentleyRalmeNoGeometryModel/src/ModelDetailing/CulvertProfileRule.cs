@@ -77,7 +77,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
                 // Intersect the reference corridor exterior boundary with the culvert plan line.
                 LinearIntersectionCollection culvertIntersections = ReferenceCorridor.ExteriorBoundary3d.PlanGeometry.Intersect (geom);
                 // Without a boundary crossing there is no chord, so no profile is produced.
-                if (null == culvertIntersections || culvertIntersections.Count == 0) return null;
+                if (null == culvertIntersections || culvertIntersections.Count < 2) return null;
 
                 // Check that the intersections are on the geometry.
                 LinearPoint totalEndodePoint = culvertIntersections.Item (0).PointOn1;
