@@ -39,6 +39,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
 
         private static ModelLightweightClass m_class;
         private const string CLASS_CurbRule = "CurbRule";
+        private const string CLASS_CulvertRule = "CulvertRule";
 
         #region public class definition
 
@@ -50,7 +51,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
                 {
                     // Created once; the property registrations below run only on this first
                     // access.
-                    m_class = ModelLightweightClass.Create<CulvertRule>(CLASS_CurbRule, ECBaseGeometricRuleBinder.Class, new System.Func<CulvertRule>(CulvertRule.Create));
+                    m_class = ModelLightweightClass.Create<CulvertRule>(CLASS_CulvertRule, ECBaseGeometricRuleBinder.Class, new System.Func<CulvertRule>(CulvertRule.Create));
 
                     // The getter returns 0.0 when the property data is not Width, so a wrong index
                     // reads as zero and does not throw.
