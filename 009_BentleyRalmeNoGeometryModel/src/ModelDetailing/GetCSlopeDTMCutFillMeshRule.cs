@@ -129,10 +129,10 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 					AddReferenceBooleanCutterReferenceEntity(surfaceEntity);
 				}
       }
-		  // cslopeEntity must not be null here, even though the check above allows null.
-		  var csMeshEntity = cslopeEntity.MeshSurfEntity;
+		  // cslopeEntity may be null here, as the check above allows.
+		  var csMeshEntity = null != cslopeEntity ? cslopeEntity.MeshSurfEntity : null;
 			// The cutter may be null if no surface was given, in which case the cut and fill step
-			// below throws on its surface.
+			// below does nothing.
 			GetCSlopeDTMFillMeshEntity(TargetDTMSurface as MeshSurfaceEntity, csMeshEntity);
 		}
 
@@ -282,6 +282,8 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
       //Construct the target geometry element.
       PolyfaceHeader fillMesh = null;
       PolyfaceHeader cutMesh = null;
+      if (null == meshSurfaceEntity || null == cslopeEntity)
+        return;
       // CutBelowFillAbove splits the slope sheet against the terrain; only the fill part, the
       // slope above the terrain, is kept.
       PolyfaceHeader.ComputeSingleSheetCutFill(meshSurfaceEntity.Surface.Polyface, cslopeEntity.Surface.Polyface, out cutMesh, out fillMesh,
