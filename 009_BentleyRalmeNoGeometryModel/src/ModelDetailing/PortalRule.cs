@@ -53,8 +53,8 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 			// station through the portal's Rule.
 			portal.RuleHolder.ObjectReference = this;
 			AddMandatoryTargetEntity((uint)TargetTags.TargetPortalEntity, portal);
-			// A null alignment is allowed here, but CreateTransform3d reads ReferenceLine, so
-			// construction then depends on the reference being supplied later.
+			// A null alignment is allowed here; CreateTransform3d reads ReferenceLine, so the
+			// target is then not constructed.
 			if (referenceLine != null)
 			{
 				AddMandatoryReferenceEntity((uint)ReferenceTags.ReferenceAligment, referenceLine);
@@ -65,7 +65,10 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 			// The parametric cell has to be attached before ConstructTarget, which reads it
 			// through the portal to build the meshes and outlines.
 			this.TargetPortalEntity.ParametricCellHolder.ObjectReference = pcEntity;
-			ConstructTarget(objectSpace, geomSpace, featureFactory);
+			if (referenceLine != null)
+			{
+				ConstructTarget(objectSpace, geomSpace, featureFactory);
+			}
 		}
 		#endregion
 
