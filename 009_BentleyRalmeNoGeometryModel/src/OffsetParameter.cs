@@ -21,10 +21,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public double Offset {get { return Distance;} set { Distance = value;}}
         /// <summary>
-        /// The side is the sign of the distance, as 1 or -1. A zero offset gives 0/0, which is NaN,
-        /// and casting that to Side gives an undefined value.
+        /// The side is the sign of the distance, as 1 or -1. A zero offset
+        /// counts as side 1.
         /// </summary>
-        public Side  Side { get { return (Side)(Distance/(Math.Abs (Distance)));} set {Distance = AbsoluteOffset * (int)value;}}
+        public Side  Side { get { return Distance < 0 ? (Side)(-1) : (Side)1;} set {Distance = AbsoluteOffset * (int)value;}}
         /// <summary>
         /// The current side is kept when a new magnitude is set. For example, an offset of -3 set
         /// to 5 becomes -5.
