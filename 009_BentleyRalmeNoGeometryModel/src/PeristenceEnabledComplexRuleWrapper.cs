@@ -379,7 +379,7 @@ namespace Bentley.RalmeNo.GeometryModel
             bool ret = true;
             try
             { 
-                RedefineComplexEntity(thisEntity, out alternateSectionRule, false);
+                ret = RedefineComplexEntity(thisEntity, out alternateSectionRule, false);
             }
             catch
             {
