@@ -148,7 +148,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
     internal GeometryTag ReferenceTag1 { get { return m_referenceTag1; } set { m_referenceTag1 = value; } }
 
-    public LinearEntity ReferenceLinearElement2 { get { return GetReferenceEntity<LinearEntity2d>((uint)ReferenceTag.ReferencedLinearElement2); } }
+    public LinearEntity ReferenceLinearElement2 { get { return GetReferenceEntity<LinearEntity>((uint)ReferenceTag.ReferencedLinearElement2); } }
 
     internal GeometryTag ReferenceTag2 { get { return m_referenceTag2; } set { m_referenceTag2 = value; } }
 
