@@ -107,9 +107,8 @@ namespace Bentley.RalmeNo.GeometryModel
         {
         // Compute Offset
         LinearPoint ptOnLine = ReferenceLinearElement.BaseGeometry.ProjectPointOnPerpendicular(TargetPointEntity2d.Coordinates, 0.0);
-        // Only the Y difference is taken. Example: target Y 12.5 and projected Y 10 give an offset
-        // of 2.5.
-        offsetValue = TargetPointEntity2d.Coordinates.Y - ptOnLine.Coordinates.Y;
+        // The signed perpendicular offset of the projection is taken.
+        offsetValue = ptOnLine.Offset;
         } 
       else 
         {
