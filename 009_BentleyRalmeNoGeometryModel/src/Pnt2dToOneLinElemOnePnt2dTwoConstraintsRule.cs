@@ -167,6 +167,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     // A new entry is built on every read from the current position of the
                     // constrained point, so changing the returned object does not move the point.
                     // Use SetStation for that.
+                    if (this.StationPoint == null)
+                        return null;
                     return new StationEntry(this.StationPoint.DistanceAlong, ReferencedLinearElement);
                 }
                 return GetEntry((uint)EntryTags.EntryLinElem) as BaseDoubleEntry;
@@ -331,20 +333,20 @@ namespace Bentley.RalmeNo.GeometryModel
                     // The element-based cases produce nothing unless the reference element is
                     // valid. When they produce nothing, ConstructTarget returns the undefined
                     // point.
-                    if (referenceElement.State == State.Valid)
+                    if (referenceElement2d != null && referenceElement.State == State.Valid)
                         constructionElement = ConstraintElementConstructor.Offset(referenceElement2d.BaseGeometry, entry.Value);
                     break;
                 case OrdinateType.Station:
-                    if (referenceElement.State == State.Valid)
+                    if (referenceElement2d != null && referenceElement.State == State.Valid)
                         constructionElement = ConstraintElementConstructor.Station(referenceElement2d.BaseGeometry, entry.Value);
                     break;
                 case OrdinateType.dOffset:
-                    if (referenceElement.State == State.Valid)
+                    if (referenceElement2d != null && referenceElement.State == State.Valid)
                         constructionElement = ConstraintElementConstructor.DeltaOffset(referenceElement2d.BaseGeometry,
                                                     referencePoint.Coordinates, entry.Value);
                     break;
                 case OrdinateType.dStation:
-                    if (referenceElement.State == State.Valid)
+                    if (referenceElement2d != null && referenceElement.State == State.Valid)
                         constructionElement = ConstraintElementConstructor.DeltaStation(referenceElement2d.BaseGeometry,
                                                     referencePoint.Coordinates, entry.Value);
                     break;
