@@ -108,8 +108,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 // measured in plan.
                 if (referenceLine3d != null)
                     referenceLine = referenceLine3d.ParentActiveLinearEntity2dInPlan;
-                // If no 2D plan line can be found, no station point is created and the station
-                // value is dropped.
+                // If no 2D plan line can be found, the station is kept as an entry plus a
+                // reference to the line instead.
                 if (referenceLine != null)
                 {
                     // Zero offset puts the station point on the line itself; the real offset is
@@ -117,6 +117,11 @@ namespace Bentley.RalmeNo.GeometryModel
                     LinearPoint referenceLinearPoint = referenceLine.BaseGeometry.GetPointAtDistanceOffset(stationEntry.Value, 0.0);
 
                     ConstrainedPointEntity2dFactory.CreateConstrainedPointEntity2d(10, this, referenceLine, referenceLinearPoint);
+                }
+                else
+                {
+                    AddEntry((uint)EntryTags.DistanceAlongEntry, stationEntry);
+                    AddNotMandatoryReferenceEntity((uint)ReferenceTag.ReferencedLinearElement, referenceLinElem, false);
                 }
             }
             else
