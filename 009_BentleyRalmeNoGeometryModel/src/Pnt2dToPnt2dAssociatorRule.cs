@@ -34,9 +34,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="associatedPoint">The association 3D point</param>
         public Pnt2dToPnt2dAssociatorRule(PointEntity3d refPoint, PointEntity3d associatedPoint) : base(refPoint, associatedPoint)
         {
-            // These entry types differ from the ones the Direction and Distance getters cast to.
-            AddEntry((uint)EntryTag.Distance, new SlopeEntry(0.0));
-            AddEntry((uint)EntryTag.Direction, new DistanceEntry(0.0));
+            // The entry types match the casts in the Direction and Distance getters.
+            AddEntry((uint)EntryTag.Direction, new DirectionEntry(0.0));
+            AddEntry((uint)EntryTag.Distance, new DistanceEntry(0.0));
             CalculateDirectionDistance();
         }
 
