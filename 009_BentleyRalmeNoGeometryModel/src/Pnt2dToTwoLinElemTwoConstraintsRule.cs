@@ -531,7 +531,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // An entity that is not Valid gives null, and ConstructTarget then returns the
             // undefined point.
-            if (entity.State == State.Valid)
+            if (linearElement != null && entity.State == State.Valid)
             {
                 if (entry.Value == OrdinateType.Station)
                 {
