@@ -142,15 +142,15 @@ namespace Bentley.RalmeNo.GeometryModel
 			if (referenceElement.ParentActiveLinearEntity2dInPlan != null && referenceElement.ParentActiveLinearEntity2dInPlan.ActiveProfileBaseGeometry != null)
 			{
 				Bentley.RalmeNo.LinearGeometry.LinearPoint pt = referenceElement.ParentActiveLinearEntity2dInPlan.BaseGeometry.ProjectPointOnPerpendicular(TargetPoint.Coordinates);
-				return referenceElement.ParentActiveLinearEntity2dInPlan.ActiveProfileBaseGeometry.GetYAtX(pt.DistanceAlong);
+				return referenceElement.ParentActiveLinearEntity2dInPlan.ActiveProfileBaseGeometry.GetYAtX(pt.DistanceAlong) + OffsetHeight.Value;
 			}
 			else if (referenceElement.ParentActiveLinearEntity2dInPlan != null && referenceElement.ParentActiveLinearEntity2dInPlan.ActiveLinearPointCollection != null)
 			{
 				Bentley.RalmeNo.LinearGeometry.LinearPoint pt = referenceElement.PlanGeometry.ProjectPointOnPerpendicular(TargetPoint.Coordinates);
-				return referenceElement.ParentActiveLinearEntity2dInPlan.ActiveLinearPointCollection.GetZAtDistance(pt.DistanceAlong);
+				return referenceElement.ParentActiveLinearEntity2dInPlan.ActiveLinearPointCollection.GetZAtDistance(pt.DistanceAlong) + OffsetHeight.Value;
 			}
-			// With neither a profile nor a point collection the result is 0, and the offset height
-			// entry is never applied in either branch.
+			// With neither a profile nor a point collection the result is 0; the offset height
+			// entry is applied in both branches above.
 			return 0;
 
 		}
