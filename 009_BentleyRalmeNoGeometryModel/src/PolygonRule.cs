@@ -880,7 +880,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                     // Result can already be null here after an arc gap; a zero-length outline is
                     // also turned into null.
-                    if (result.Length == 0)
+                    if (result != null && result.Length == 0)
                     {
                         result = null;
                     }
