@@ -841,9 +841,8 @@ LinearEntity3d aheadElementReference, LinearEntity2dInPlan referenceElement, Bas
             if ((AheadReferenceLinearEntity2dInPlan == null) || (AheadReferenceProfileEntityGeometry == null) ||
                 (BackReferenceLinearEntity2dInPlan == null) || (BackReferenceProfileEntityGeometry == null))
                 return null;
-            // Anything that is not a complex is returned as null, including a single piece left
-            // after unnesting.
-            return BuildTransition() as ProfileComplex;
+            // A single piece left after unnesting is returned as that piece.
+            return BuildTransition();
         }
 
         #endregion
