@@ -284,7 +284,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (StartDistance != null && EndDistance != null &&
                     ReferenceGeometry != null &&
                     Math.Abs(EndDistance.Value - StartDistance.Value - ReferenceGeometry.Length) > 0.001 || 
-                    Math.Abs(DeltaZ.Value) > 0.0001)
+                    (DeltaZ != null && Math.Abs(DeltaZ.Value) > 0.0001))
                     return null;
 
                 // An explicit surface comes before the default DTM of the 3D space, the same order
@@ -699,7 +699,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         // removed because it cannot form a segment. After two or more good points
                         // nothing is removed, and the next good point joins across the gap.
                         if (nProjectedPts == 1)
+                        {
                             projectedPts.RemoveAt(0);
+                            nProjectedPts = 0;
+                        }
                     }
                     else if (dpt.Code == DTMDrapedPointCode.OutOfCoverage)
                     {
@@ -707,7 +710,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         feeb.IsClearable = true;
 
                         if (nProjectedPts == 1)
+                        {
                             projectedPts.RemoveAt(0);
+                            nProjectedPts = 0;
+                        }
                     }
                     else
                     {
