@@ -496,10 +496,10 @@ namespace Bentley.RalmeNo.GeometryModel
             /// </returns>
             public bool IsParabolaNotBuiltAt(int index)
             {
-                // A vertex counts as errored only when a parabola was produced and then rejected
-                // for overrunning its tangents. A failed constructor call sets Error with a null
-                // Parabola, and this check reports that case as not errored.
-                return this.Buffer.VertexResult[index].Parabola != null && this.Buffer.VertexResult[index].Error;
+                // A vertex counts as errored when a parabola was produced and then rejected for
+                // overrunning its tangents, or when a failed constructor call set Error with a
+                // null Parabola.
+                return this.Buffer.VertexResult[index].Error;
             }
 
             #endregion // Public
