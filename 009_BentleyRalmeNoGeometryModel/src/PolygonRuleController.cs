@@ -148,11 +148,17 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// Unlike SetPoint, this writes the coordinate to the point element itself and saves it
-        /// through the object space.
+        /// through the object space. A vertex with no point entry gets its stored coordinates set,
+        /// as SetPoint does.
         /// </summary>
         public void UpdatePoint(int index, DPoint3d coord)
             {
             PointEntry pe = CurrentRule.GetPointEntry(index);
+            if (pe == null)
+                {
+                SetPoint(index, coord);
+                return;
+                }
             pe.PointElement.Coordinates = coord;
             ObjectSpace.PersistChanges(pe.PointElement);
             }

@@ -186,6 +186,13 @@ namespace Bentley.RalmeNo.GeometryModel
             SetVCParameter(index, VCParameter.Entry.Value);
 
             PointEntry entry = CurrentRule.GetPointEntry(index);
+            // A vertex defined from plain coordinates has no point entry, so its stored
+            // coordinates are set directly.
+            if (entry == null)
+            {
+                SetPoint(index, coord);
+                return;
+            }
 
             entry.PointElement.Coordinates = coord;
             // The point element is changed in place and then persisted through the object tracker.
