@@ -116,8 +116,8 @@ namespace Bentley.RalmeNo.GeometryModel
     public class ProfileByPnt3dSlopeRuleController : GeometricRuleController<ProfileByPnt3dSlopeRule>
     {
         /// <summary>
-        /// Only UpdateRule reads this flag. The shown code never clears it, so while it is true
-        /// every UpdateRule call builds a new rule.
+        /// Only UpdateRule reads this flag. UpdateRule clears it after building a new rule, so
+        /// only the next UpdateRule call builds a new rule.
         /// </summary>
         private bool m_forceNewRuleOnUpdate;
         private PointEntity3d m_refPoint;
@@ -352,7 +352,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // An existing rule is reused unless the force flag is set. In that case a new rule is
             // built from the current holders and references, replacing the old rule object.
             if (CurrentRule == null || m_forceNewRuleOnUpdate)
+            {
                 CurrentRule = new ProfileByPnt3dSlopeRule(CivilModel, m_refPoint, m_refElement, m_pointSelection.Entry, m_pointProjection.Entry, m_profileAdjustment.Entry, Slope.Entry, DeltaZ.Entry, m_factory);
+                m_forceNewRuleOnUpdate = false;
+            }
         }
 
         /// <summary>
