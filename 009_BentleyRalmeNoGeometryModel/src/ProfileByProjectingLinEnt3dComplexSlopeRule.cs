@@ -503,7 +503,12 @@ namespace Bentley.RalmeNo.GeometryModel
             // and upper bounds below.
             if (x1 > xn) { nonDecreasing = true; }
             
-            if (this.ToProjectReferenceLinearEntity3dDirect != null) { line = this.ToProjectReferenceLinearEntity3dBaseGeometry.GetLinearPointCollectionFromLineString(Helpers.DefaultPointToPointTolerance);}
+            if (this.ToProjectReferenceLinearEntity3dDirect != null)
+            {
+                line = this.ToProjectReferenceLinearEntity3dBaseGeometry.GetLinearPointCollectionFromLineString(Helpers.DefaultPointToPointTolerance);
+                subLinearElement2dInPlan = this.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan.BaseGeometry;
+                refProfileElement = this.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan.ActiveProfileGeometry;
+            }
 
             if (this.ToProjectSubsidiaryLinearEntity3d != null)
             {
@@ -951,7 +956,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
 
             // Equal end slopes matching the chord slope: straight line.
-            if ((Math.Abs(gn - g1) < e) && (Math.Abs((delta / t0) - (gn - g1)) < e))
+            if ((Math.Abs(gn - g1) < e) && (Math.Abs((delta / t0) - g1) < e))
             {
                 a = 0;
                 b = 0;
