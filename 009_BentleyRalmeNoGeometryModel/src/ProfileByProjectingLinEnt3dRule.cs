@@ -400,7 +400,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (profile == null)
                 profile = ConstructTargetBySegments();
             // Add the delta Z, if any
-            if (DeltaZ != null && DeltaZ.Value != 0)
+            if (profile != null && DeltaZ != null && DeltaZ.Value != 0)
             {
                 profile = profile.GetOffsetProfile(DeltaZ.Value);
             }            
