@@ -417,16 +417,16 @@ namespace Bentley.RalmeNo.GeometryModel
             double deltaz = yOffset;
             if (DeltaZ != null)
             {
-                // DeltaZ counts only when xOffset is exactly zero, because the next step rebuilds
-                // the value from yOffset.
+                // DeltaZ is added here and kept when the next step applies the slope
+                // translation.
                 deltaz = deltaz + DeltaZ.Value;
             }
 
             // for the y profile the profile is basically translated by the xOffset based on the slope
             if (xOffset != 0.0)
             {
-                // For example, slope -0.02 with xOffset 10 and yOffset 100 gives 99.8.
-                deltaz = yOffset + (Slope.Value * xOffset);
+                // For example, slope -0.02 with xOffset 10, yOffset 100 and no DeltaZ gives 99.8.
+                deltaz = deltaz + (Slope.Value * xOffset);
             }
 
             //create a straight line profile
