@@ -71,7 +71,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// This method is called when the user wants to edit a completely new rule but use the same controller.
         /// </summary>
         /// <remarks>Make sure to call <see cref="UpdateRule"/> after calling this method.</remarks>
-        public bool ForceNewRuleOnUpdate { set { m_forceNewRuleOnUpdate = true; } }
+        public bool ForceNewRuleOnUpdate { set { m_forceNewRuleOnUpdate = value; } }
 
         #endregion
 
@@ -111,9 +111,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// make up this class.</remarks>
         private void SetEntries()
             {
-            // The constructor reaches this while m_slope is still null, so the slope holder is
-            // first created by InitializeNullEntries rather than here.
-            if (m_slope != null)
+            // The slope holder is built from a copy of the rule's slope when a rule exists;
+            // otherwise InitializeNullEntries creates it.
+            if (CurrentRule != null)
                 m_slope = new EntryHolder<SlopeEntry>((SlopeEntry)CurrentRule.Slope.ShallowCopy());
 
             base.SetEntries();
@@ -146,8 +146,8 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             try
                 {
-                // Because NullEntries clears m_slope, SetEntries skips the slope, which is then
-                // rebuilt from the rule's value by InitializeNullEntries.
+                // NullEntries clears m_slope, and SetEntries rebuilds it from a copy of the rule's
+                // slope; InitializeNullEntries covers any holder still left null.
                 NullEntries();
                 SetEntries();
                 }
@@ -169,9 +169,9 @@ namespace Bentley.RalmeNo.GeometryModel
         public void SetSlope(SlopeEntry val)
             {
             m_slope.Entry = val;
-            // The value is also written straight into the rule, so this needs a non-null
-            // CurrentRule.
-            CurrentRule.Slope.Value = val.Value;
+            // The value is also written straight into the rule when a rule exists.
+            if (CurrentRule != null)
+                CurrentRule.Slope.Value = val.Value;
             }
         #endregion
 
@@ -214,6 +214,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 else
                     CurrentRule = new ProfileByProjectingLinEnt3dSimpleSlopeRule(CivilModel, m_element2d, (LinearEntity2d)m_element, Slope.Entry.DeepCopy() as SlopeEntry,
                         Deltaz.Entry.DeepCopy() as DeltaZEntry, ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry, null, m_factory);
+                m_forceNewRuleOnUpdate = false;
                 }
             }
         #endregion
