@@ -290,6 +290,7 @@ namespace Bentley.RalmeNo.GeometryModel
         base(civilModel, referenceLinearEntity2d, pointSelectionOnTarget, profileAdjustment, deltaz, distanceDefinition)
         {
             this.AddMandatoryReferenceEntity((uint)ReferenceTag.ReferenceLinearEntity3d, referenceLinearEntity3d);
+            this.AddMandatoryReferenceEntity((uint)ReferenceTag.ReferenceLinearEntity2d, referenceLinearEntity2dInPlan);
             this.AddMandatoryReferenceEntity((uint)ReferenceTag.ForSlopeLinearEntity2d, forSlopeLinearEntity2dInPlan);
             m_slopeDefinitionMethod = slopeDefinitionMethod;
             m_varSlopeDefinitionEntityHolder.ObjectReference = varSlope;
@@ -846,7 +847,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 return ConstructTargetCentroidMethod();
             }
-            if (m_varSlopeDefinitionEntityHolder != null)
+            if (VariableSlopeDefinitionEntity != null || Slope == null || StartSlope != null)
             {
                 return ConstructTargetVariableSlopeMethod();
             }
@@ -876,8 +877,6 @@ namespace Bentley.RalmeNo.GeometryModel
             int index = 0;
             while (pntOnProjecteden.MoveNext())
             {
-                pntOnProjecteden.MoveNext();
-
                 LinearPoint otherPoint = pntOnProjecteden.Current as LinearPoint;
 
                 index = pointOnThisIdx;
@@ -1035,6 +1034,17 @@ namespace Bentley.RalmeNo.GeometryModel
             DistanceAlongSlopeEntity distAlongEntity = variableSlopeDefinitionEntity.GetDistanceAlongSlopeEntity(index);
             SlopeEntry stSlope = distAlongEntity.ReferenceStartSlopeEntry;
             DeltaZEntry stVerticalOffset = distAlongEntity.ReferenceStartOffsetEntry;
+            // The start and end values come from the range containing the point.
+            if (stSlope != null)
+            {
+                startSlopeValue = stSlope.Value;
+                endSlopeValue = distAlongEntity.ReferenceEndSlopeEntry.Value;
+            }
+            else if (stVerticalOffset != null)
+            {
+                startSlopeValue = stVerticalOffset.Value;
+                endSlopeValue = distAlongEntity.ReferenceEndOffsetEntry.Value;
+            }
             OptionEntry<ComplexSlopeStyle> slopeStyle = distAlongEntity.SlopeStyle;
             VelocityEntry desSpeed = distAlongEntity.ReferenceDesignSpeedEntry;
             DistanceEntry arcLength1 = distAlongEntity.ReferenceArcLength1Entry;
@@ -2043,7 +2053,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // distances are used.
             double startDis = GetStartDistance(startDefintionMethod, define, newStartDis);
             double endDis = GetEndDistance(enddefinitionMethod, define, newEndDis);
-            double rangeDist = Math.Abs(((endDistanceAlong != null) ? GetEndDistance(enddefinitionMethod, define, endDistanceAlong.Value) : endDis) - ((startDistanceAlong != null) ? GetStartDistance(startDefintionMethod, define, startDistanceAlong.Value) : endDis));
+            double rangeDist = Math.Abs(((endDistanceAlong != null) ? GetEndDistance(enddefinitionMethod, define, endDistanceAlong.Value) : endDis) - ((startDistanceAlong != null) ? GetStartDistance(startDefintionMethod, define, startDistanceAlong.Value) : startDis));
             double onThisRangeLength = Math.Abs(onThisPointCollection[onThisPointCollection.Count - 1].DistanceAlong - onThisPointCollection[0].DistanceAlong);
             double startSlopeValue = 0, endSlopeValue = 0, cub1 = 0, cub2 = 0, cub3 = 0, cub4 = 0;
             // Method1 takes its slope values from each range of the variable slope entity, so the
@@ -2405,7 +2415,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             // When both end slopes are equal and match the average grade, the curve is the
             // straight line y = g1·x + d and the cubic terms stay zero.
-            if (Math.Abs(gS) < tol && Math.Abs(yS / xS - gS) < tol)     // constant slopes, all other coefs zero
+            if (Math.Abs(gS) < tol && Math.Abs(yS / xS - g1) < tol)     // constant slopes, all other coefs zero
             {
                 a = 0;
                 b = 0;
