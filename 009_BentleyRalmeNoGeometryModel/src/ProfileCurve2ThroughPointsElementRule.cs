@@ -66,7 +66,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Returns null when the constrained point's base element is not a ProfileEntity;
             // CheckIntegrity reports that case.
-            get { return ReferencePoint.BaseElement as ProfileEntity; }
+            get { return ReferencePoint?.BaseElement as ProfileEntity; }
         }
         /// <summary>
         /// Defines the constrained point on the reference element.
