@@ -188,11 +188,8 @@ namespace Bentley.RalmeNo.DomainModel
                 }
 
             // Load Presentation dll's for extension - Only Presentation dll's should be extensions
-            if (m_loadedPresentations.Contains(modelLoader.ModelName))
-                {
-                // Allow extensions to load after the Reference loads so that any extension can call common code
-                LoadModelExtensionsPresentation(modelLoader);
-                }
+            // Allow extensions to load after the Reference loads so that any extension can call common code
+            LoadModelExtensionsPresentation(modelLoader);
             }
         #endregion
 

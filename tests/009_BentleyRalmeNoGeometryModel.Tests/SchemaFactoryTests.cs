@@ -15,12 +15,15 @@ namespace GeometryModel.Tests
     // the terrain filter model, builds its schemas after the civil, filter group and terrain filter models.
     public class SchemaFactoryTests
     {
-        [Fact]
-        public void LoadingTheCivilModelBuildsTheGeometrySchemasWithEachGroupAndItsRelationships()
+        public SchemaFactoryTests()
         {
             PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
             CivilModelLoader.GetInstance().Load(true);
+        }
 
+        [Fact]
+        public void LoadingTheCivilModelBuildsTheGeometrySchemasWithEachGroupAndItsRelationships()
+        {
             string[] loaded = DomainModelLoader.AllLoadedSchemas.Select(s => s.Name).ToArray();
             string[] geometry = GeometryModelLoader.GetInstance().Schemas.Select(s => s.Name).ToArray();
             Assert.Equal(new[] { "LW_Geometry", "LW_Geometry_ContentManagement", "LW_ModelDetailing", "LW_MX" }, geometry);
@@ -31,8 +34,11 @@ namespace GeometryModel.Tests
             // One class of each group AddDomainClasses adds by name, each registered once.
             foreach (string name in new[] { "GeometricModel", "SpeedTable", "SpeedTableRule", "SuperElevationSectionNamedEntity",
                 "SuperTransitionEntity", "CantEntity", "CantRule", "SightVisibilitySectionNamedEntity", "KeyStationListEntity",
-                "KeyStationListRule", "DTMSlopeTraceComponent", "DTMPondAnalysisComponent", "DTMEntityBySelectedElementsSource" })
+                "KeyStationListRule", "DTMSlopeTraceComponent", "DTMPondAnalysisComponent", "DTMEntityBySelectedElementsSource", "BaseCorridorRule" })
                 Assert.Single(names, name);
+            // Option properties the binders build and add to their classes.
+            Assert.NotNull(schema["BaseDTMEntityDeltaRule"]["DeltaMethod"]);
+            Assert.NotNull(schema["RuledSurfaceByProjectingLinEnt3dSlopeRule"]["EndDistanceMethod"]);
             // The base and the rule relationships, added after the classes.
             foreach (string name in new[] { "GeometricSpace__GeometricEntity", "SpeedTable__SpeedSection", "CantEntity__CantStationPoint",
                 "SuperElevation__SuperElevationRule", "DTMSlopeTraceComponent__GeometryAspect" })
@@ -40,23 +46,8 @@ namespace GeometryModel.Tests
         }
 
         [Fact]
-        public void EachClassIsRegisteredOnceWithTheOptionPropertiesItsBinderBuilds()
-        {
-            PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
-            CivilModelLoader.GetInstance().Load(true);
-
-            IECSchema schema = GeometryModelLoader.GetInstance().Schemas.First();
-            Assert.Single(schema.GetClasses(), c => c.Name == "BaseCorridorRule");
-            Assert.NotNull(schema["BaseDTMEntityDeltaRule"]["DeltaMethod"]);
-            Assert.NotNull(schema["RuledSurfaceByProjectingLinEnt3dSlopeRule"]["EndDistanceMethod"]);
-        }
-
-        [Fact]
         public void ConvertingUnitsScalesTheInternalStationEquationsStationLengthAndPIPosition()
         {
-            PlugInManager.Instance.LocatePlugInClassesInAssemblies(AppDomain.CurrentDomain.BaseDirectory, "Bentley.RalmeNo.*.dll");
-            CivilModelLoader.GetInstance().Load(true);
-
             InternalStationEquation equation = InternalStationEquation.Create();
             equation.EquivalentStation = 1000.0;
             equation.Length = 20.0;
