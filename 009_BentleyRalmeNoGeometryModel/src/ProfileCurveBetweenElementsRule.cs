@@ -528,9 +528,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 profileArc = ProfileCircularArcConstructor.CreateTangentCircularArcTwoElementsByRadius(baseElement1, baseElement2, r);
             }
 
-            // profileArc stays null when no length, radius or K-value entry is present, so this
-            // line dereferences null in that case.
-            if (profileArc.Length >= 1)
+            // profileArc stays null when no length, radius or K-value entry is present, so no
+            // solution is selected in that case.
+            if (profileArc != null && profileArc.Length >= 1)
                 // Select the solution intended by the user.
                 retVal = SelectCircularArc(profileArc, vpi, hasAlternativeSolution, finalType);
             return retVal;
