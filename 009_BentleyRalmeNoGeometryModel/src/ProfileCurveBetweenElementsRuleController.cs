@@ -145,11 +145,11 @@ namespace Bentley.RalmeNo.GeometryModel
                             }
                             else
                             {
-                                // The parabola path reads only the VC parameter and ignores the
-                                // radius. The positive value feeds slots 1 and 3, and the negated
+                                // The parabola path reads the VC parameter, or the radius when no
+                                // VC parameter is set. The positive value feeds slots 1 and 3, and the negated
                                 // value below feeds slots 0 and 2, so both bulge directions are
                                 // offered.
-                                var arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, CurrentRule.VCParameter.Value);
+                                var arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, CurrentRule.VCParameter == null ? CurrentRule.Radius.Value : CurrentRule.VCParameter.Value);
                                 var ret = arr;
                                 if (ret.Length != 0)
                                 {
@@ -163,7 +163,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // Negating the parameter produces the curves that bend the
                                 // opposite way. The first and second results go to the even slots,
                                 // interleaved with the odd slots filled above.
-                                arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, -1 * CurrentRule.VCParameter.Value);
+                                arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, -1 * (CurrentRule.VCParameter == null ? CurrentRule.Radius.Value : CurrentRule.VCParameter.Value));
                                 ret = arr;
                                 if (ret.Length != 0)
                                 {
@@ -660,7 +660,7 @@ namespace Bentley.RalmeNo.GeometryModel
             else if (!Radius.IsPassive)
             {
                 // length and thrupoint are mutually exclusive with radius
-                if (CurrentRule.Radius != null || CurrentRule.ThruPoint != null)
+                if (CurrentRule.Length != null || CurrentRule.VCParameter != null || CurrentRule.ThruPoint != null)
                     radiusEnterable = true;
             }
             else if (!ThruPoint.IsPassive)
@@ -782,13 +782,12 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (m_aheadOffset == null)
             {
-                // This dereferences the rule's AheadOffset without a null check, so a rule that
-                // has no ahead offset throws here.
-                m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0));
+                // A rule that has no ahead offset gets zero here.
+                m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.AheadOffset != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0));
             }
             if (m_backOffset == null)
             {
-                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
+                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.BackOffset != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
             }
             if (m_length == null)
             {
@@ -858,14 +857,14 @@ namespace Bentley.RalmeNo.GeometryModel
             {   
                 if (m_aheadOffset.IsPassive)
                 {
-                    m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0));
+                    m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.AheadOffset != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0));
                 }
             }
             if (m_backOffset != null)
             {
                 if (m_backOffset.IsPassive)
                 {
-                    m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
+                    m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.BackOffset != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
                 }
             }
             if (m_length != null)
