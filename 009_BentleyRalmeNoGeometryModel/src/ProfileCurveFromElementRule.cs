@@ -666,7 +666,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
 
 
-                // Indexing the first result assumes the retry produced one.
+                // When neither sign yields a tangent parabola, no curve can be built.
+                if (refParaArray.Length == 0)
+                {
+                    this.ConstrainedPoint.SetError();
+                    return null;
+                }
                 var resultEndPt = refParaArray[0].EndPoint.Coordinates;
                 if (tempSign)
                     resultEndPt = refParaArray[0].StartPoint.Coordinates;
