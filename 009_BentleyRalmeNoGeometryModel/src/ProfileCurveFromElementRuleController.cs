@@ -313,15 +313,15 @@ namespace Bentley.RalmeNo.GeometryModel
                 CurrentRule.SetRadius (Radius.Entry);
                 }
 
-            // A passive length is removed only when the rule has no end grade, so the rule never
+            // A passive length is removed only when the rule has an end grade, so the rule never
             // ends up with neither of the two.
-            if (Length.IsPassive && null != CurrentRule.Length && null == CurrentRule.EndGrade)
+            if (Length.IsPassive && null != CurrentRule.Length && null != CurrentRule.EndGrade)
                 {
                 persistChanges = true;
                 CurrentRule.SetLength (null);
                 }
 
-            if (EndGrade.IsPassive && null != CurrentRule.EndGrade && null == CurrentRule.Length)
+            if (EndGrade.IsPassive && null != CurrentRule.EndGrade && null != CurrentRule.Length)
                 {
                 persistChanges = true;
                 CurrentRule.SetEndGrade (null);
@@ -358,7 +358,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // When a length is set, the end point shows the actual end of the target profile's
                 // extended geometry.
                 if (null != CurrentRule.TargetProfileEntity)
-                    m_endPoint.Value = CurrentRule.TargetProfileEntity.BaseProfileIntervalExtendedGeometry.EndPoint.Coordinates;
+                    EndPoint.Value = CurrentRule.TargetProfileEntity.BaseProfileIntervalExtendedGeometry.EndPoint.Coordinates;
                 }
 
             if (null != CurrentRule.EndGrade)
@@ -397,7 +397,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_isReversed       = new BoolEntryHolder ((CurrentRule != null) ? CurrentRule.isReverse : new BoolEntry (false));
 
             if (null == m_backOffset)
-                m_backOffset       = new EntryHolder<DeltaZEntry> ((CurrentRule != null) ? new DeltaZEntry (CurrentRule.BackOffset.Value) : new DeltaZEntry (0.0));
+                m_backOffset       = new EntryHolder<DeltaZEntry> ((CurrentRule != null && null != CurrentRule.BackOffset) ? new DeltaZEntry (CurrentRule.BackOffset.Value) : new DeltaZEntry (0.0));
 
             if (null == m_length)
                 m_length           = new EntryHolder<DistanceEntry> ((CurrentRule != null) ? new DistanceEntry (CurrentRule.GetLength ()) : new DistanceEntry (0.0));
