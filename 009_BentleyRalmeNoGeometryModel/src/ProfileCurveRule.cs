@@ -499,9 +499,9 @@ namespace Bentley.RalmeNo.GeometryModel
                             }
                         case ProfileCurveArcDefinitionMethod.DeltaX:
                             {
-                            // Here the end DeltaX value is halved before use, unlike the parabola
-                            // branch, e.g. 80 gives endX 40.
-                            double endX = (EndEntry as SignedDistanceEntry).Value / 2;
+                            // Here the end DeltaX value is used as given, like the parabola
+                            // branch, e.g. 80 gives endX 80.
+                            double endX = (EndEntry as SignedDistanceEntry).Value;
                             return ProfileCircularArcConstructor.CreateCircularArcByParameters(originPt, radius, startX, endX);
                             }
                         case ProfileCurveArcDefinitionMethod.TangencyPoint:
