@@ -1147,14 +1147,17 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 ProfileElement pc = pce.BaseGeometry as ProfileElement;
 
-                // A negative signed projected length means the curve runs backward along X. The
-                // start and end entries then take the curve's end and start coordinates, matching
-                // UpdatePassiveEntries.
-                PointEntryHolder.CreateIfUndefined(ref m_startPoint, ((m_signedProjectedLength.Entry.Value < 0) ? pc.EndPoint.Coordinates : pc.StartPoint.Coordinates), this);
-                PointEntryHolder.CreateIfUndefined(ref m_endPoint, ((m_signedProjectedLength.Entry.Value < 0) ? pc.StartPoint.Coordinates : pc.EndPoint.Coordinates), this);
+                if (pc != null)
+                    {
+                    // A negative signed projected length means the curve runs backward along X. The
+                    // start and end entries then take the curve's end and start coordinates, matching
+                    // UpdatePassiveEntries.
+                    PointEntryHolder.CreateIfUndefined(ref m_startPoint, ((m_signedProjectedLength.Entry.Value < 0) ? pc.EndPoint.Coordinates : pc.StartPoint.Coordinates), this);
+                    PointEntryHolder.CreateIfUndefined(ref m_endPoint, ((m_signedProjectedLength.Entry.Value < 0) ? pc.StartPoint.Coordinates : pc.EndPoint.Coordinates), this);
 
-                // The default thru point is the midpoint along the curve's length.
-                PointEntryHolder.CreateIfUndefined(ref m_thruPoint, pc.GetPointAtDistanceOffset(pc.Length / 2.0, 0).Coordinates, this);
+                    // The default thru point is the midpoint along the curve's length.
+                    PointEntryHolder.CreateIfUndefined(ref m_thruPoint, pc.GetPointAtDistanceOffset(pc.Length / 2.0, 0).Coordinates, this);
+                    }
 
                 DPoint3d vipPoint = DPoint3d.Zero;
                 if (pc != null)
@@ -1463,13 +1466,15 @@ namespace Bentley.RalmeNo.GeometryModel
                         {
                         m_solutionSelect.Entry.Value = ProfileCurve2ThroughPointsRule.SolutionSelection.Crest;
                         }
-                    // A radius-element rule is rebuilt with the start end as the tangent reference
-                    // (flag true), whichever end it referenced before.
+                    // A radius-element rule is rebuilt with the tangent end as the reference, as
+                    // in UpdateRule.
                     if(this.CurrentRule.CurveBaseRule is ProfileCircularArcRadiusElementRule)
                     {
-                        ProfileCircularArcRadiusElementRule twoPointsRule = new ProfileCircularArcRadiusElementRule(this.CurrentRule.CurveBaseRule.CivilModel, StartPointConstraint.ReferenceElement as ProfileEntity,
+                        bool startTangent = StartPointConstraintMethod == ConstructionConstraintMethod.Tangent;
+                        ProfileCircularArcRadiusElementRule twoPointsRule = new ProfileCircularArcRadiusElementRule(this.CurrentRule.CurveBaseRule.CivilModel,
+                                                                                    (startTangent ? StartPointConstraint.ReferenceElement : EndPointConstraint.ReferenceElement) as ProfileEntity,
                                                                                     m_radius.Entry, ThruPoint.Entry, m_curveGeometry.Entry,
-                                                                                    true,
+                                                                                    startTangent,
                                                                                     pointFactory,
                                                                                     m_constrainedPointFactory);
                         CurrentRule.SetProfileCurveBaseRule(twoPointsRule);
