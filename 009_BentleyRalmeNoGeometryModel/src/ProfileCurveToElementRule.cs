@@ -355,9 +355,8 @@ namespace Bentley.RalmeNo.GeometryModel {
 
                 //solution two or four
                 DPoint3d virtualEnd = new DPoint3d(endPoint.X + length, extendedEl.GetYAtX(endPoint.X + length));
-                // This branch passes the unextended base element, while the left branch passes the
-                // extended one.
-                ProfileCircularArc[] arcs = ProfileCircularArcConstructor.CreateTangentCircularArc(baseElement, virtualEnd, endPoint);
+                // This branch passes the extended element, as the left branch does.
+                ProfileCircularArc[] arcs = ProfileCircularArcConstructor.CreateTangentCircularArc(extendedEl, virtualEnd, endPoint);
                 if (arcs == null || arcs.Length == 0)
                     return null;
                 else
