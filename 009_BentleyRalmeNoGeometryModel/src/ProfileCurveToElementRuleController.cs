@@ -354,7 +354,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // With a rule present, defaults come from its computed values, so switched entries
             // start at the current geometry; without one they start at zero.
             if (m_backOffset == null)
-                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
+                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.BackOffset != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
             if (m_endGrade == null)
                 m_endGrade = new EntryHolder<SlopeEntry>(CurrentRule != null ? new SlopeEntry(CurrentRule.GetEndGrade()) : new SlopeEntry(0));
             if (m_vcParameter == null)
