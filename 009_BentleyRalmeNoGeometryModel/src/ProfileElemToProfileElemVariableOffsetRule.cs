@@ -727,6 +727,11 @@ namespace Bentley.RalmeNo.GeometryModel
                         shiftY = (endOffset - offset + (ratio * StartOffset.Value))/ratio;
                     }
                 }
+                else if (OffsetMethod.Value == OffsetDefinitionMethod.UnsignedSingleOffset)
+                {
+                    dirtyOffset = dirtyOffset * factor;
+                    shiftY = dirtyOffset;
+                }
                 else
                 {
                     dirtyOffset = StartOffset.Value;
