@@ -1377,7 +1377,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 // In variable offset mode the ratio is the covered length over the change in
                 // offset. For example, distances 0 to 100 with offsets 1.0 to 3.0 give 100 / 2.0 =
                 // 50.
-                ratio = (this.EndDistance.Entry.Value - this.StartDistance.Entry.Value) / (this.EndOffset.Entry.Value - this.StartOffset.Entry.Value);
+                double offsetChange = this.EndOffset.Entry.Value - this.StartOffset.Entry.Value;
+                if (offsetChange != 0.0)
+                {
+                    ratio = (this.EndDistance.Entry.Value - this.StartDistance.Entry.Value) / offsetChange;
+                }
 
             }
             Bentley.RalmeNo.Objects.Ratio newRatio = new Bentley.RalmeNo.Objects.Ratio(ratio);
