@@ -175,7 +175,7 @@ namespace Bentley.RalmeNo.GeometryModel
  	            string name = base.QualifiedName;
                 if (string.IsNullOrEmpty(name) || (!string.IsNullOrEmpty(this.Name) && (this.Name.CompareTo(name) == 0)))
                 {
-                    if ((HorizontalReference != null) && !string.IsNullOrEmpty(name))
+                    if ((HorizontalReference != null) && !string.IsNullOrEmpty(this.Name))
                     {
                         name = HorizontalReference.QualifiedName + "." + this.Name;
                     }
