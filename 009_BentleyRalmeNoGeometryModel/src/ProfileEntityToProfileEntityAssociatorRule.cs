@@ -262,12 +262,12 @@ namespace Bentley.RalmeNo.GeometryModel
             // reference profile's end points.
             StartStation.Value = associationProfile.Geometry.ProjectPointOnPerpendicular(referenceProfile.Geometry.StartPoint.Coordinates).DistanceAlong;
             EndStation.Value = associationProfile.Geometry.ProjectPointOnPerpendicular(referenceProfile.Geometry.EndPoint.Coordinates).DistanceAlong;
-            // Pairs the reference's highest Z with the association's lowest Z. Example: reference
-            // 10 to 20 and association 5 to 8 give |20 - 5| = 15.
-            MinVerticalOffset.Value = System.Math.Abs(referenceProfile.ProfileGeometry.Range.High.Z - associationProfile.ProfileGeometry.Range.Low.Z);
-            // Pairs the reference's lowest Z with the association's highest Z; with the same
-            // numbers, |10 - 8| = 2, so Min can exceed Max.
-            MaxVerticalOffset.Value = System.Math.Abs(referenceProfile.ProfileGeometry.Range.Low.Z  - associationProfile.ProfileGeometry.Range.High.Z);
+            // Pairs the reference's lowest Z with the association's highest Z. Example: reference
+            // 10 to 20 and association 5 to 8 give |10 - 8| = 2.
+            MinVerticalOffset.Value = System.Math.Abs(referenceProfile.ProfileGeometry.Range.Low.Z  - associationProfile.ProfileGeometry.Range.High.Z);
+            // Pairs the reference's highest Z with the association's lowest Z; with the same
+            // numbers, |20 - 5| = 15.
+            MaxVerticalOffset.Value = System.Math.Abs(referenceProfile.ProfileGeometry.Range.High.Z - associationProfile.ProfileGeometry.Range.Low.Z);
             MinDistanceRefPoint.Value = referencePoint;
             MinDistanceAssPoint.Value = associationPoint;
             MaxDistanceRefPoint.Value = referencePointMaxOfst;
