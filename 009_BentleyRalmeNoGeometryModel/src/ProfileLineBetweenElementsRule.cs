@@ -122,15 +122,16 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
                 else if (circularArcsTangentLines.Length >= 2)
                 {
-                    // A solution index above the number of found solutions causes an out-of-range
-                    // exception.
+                    // A solution index above the number of found solutions leaves no line, so the
+                    // constrained points are marked in error.
                     if (m_solutionLinePosition.Value != LinePosition.None)
                     {
                         profileLine = this.GetSelectedSolutionLine();
                     }
                     else
                     {
-                        profileLine = circularArcsTangentLines[((int)m_solutionSelection.Value) - 1];
+                        if ((int)m_solutionSelection.Value <= circularArcsTangentLines.Length)
+                            profileLine = circularArcsTangentLines[((int)m_solutionSelection.Value) - 1];
                     }
                 }
             }
@@ -218,6 +219,10 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 ProfileLine pline = new ProfileLine(arc1.CenterPoint, arc2.CenterPoint);
                 var solutions = CircularArcsTangentLines(arc1, arc2);
+                if ((int)m_solutionSelection.Value > solutions.Length)
+                {
+                    return LinePosition.None;
+                }
                 var selectedSolution = solutions[(int)m_solutionSelection.Value - 1];
 
                 return GetSolutionLinePosition(selectedSolution, pline);
