@@ -252,13 +252,13 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <inheritdoc/>
         internal void InitializeNullEntries()
         {
-            // Defaults read the current rule's offsets when a rule exists, otherwise zero; the
+            // Defaults read the current rule's offsets when a rule has them, otherwise zero; the
             // transition solution defaults to Two and truncation to None.
             if (m_aheadOffset == null)
-                m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0.0));
+                m_aheadOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.AheadOffset != null ? new DeltaZEntry(CurrentRule.AheadOffset.Value) : new DeltaZEntry(0.0));
 
             if (m_backOffset == null)
-                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0.0));
+                m_backOffset = new EntryHolder<DeltaZEntry>(CurrentRule != null && CurrentRule.BackOffset != null ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0.0));
 
             if (m_truncateOption == null)
                 m_truncateOption = new OptionEntryHolder<OptionEntry<TransitionExtendOrTrimElementOption>>(new OptionEntry<TransitionExtendOrTrimElementOption>(TransitionExtendOrTrimElementOption.None));
