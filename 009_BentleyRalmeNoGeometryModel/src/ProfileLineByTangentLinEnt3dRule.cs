@@ -212,6 +212,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         LinearGeometry.LinearElement IGeometryTagProvider.GetGeometryFromTag(GeometryTag tag)
         {
+            if (Tags.Line.Equals(tag) && GetLine() != null) { return TargetProfileEntity.BaseGeometry; }
+
             return GeometryTag.GetGeometryFromTag(tag, GetValidGeometryTags(), TargetProfileEntity.BaseGeometry as LinearGeometry.LinearComplex);
         }
 
