@@ -388,6 +388,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
                     if (backProfile == null)
                         backProfile = extendenBack;
+                    else
+                        extendenBack = Helpers.ExtendElement(backProfile) as ProfileElement;
                 }
             }
 
