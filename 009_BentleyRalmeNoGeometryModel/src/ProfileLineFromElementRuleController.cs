@@ -264,7 +264,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (m_backOffset == null)
             {
-                m_backOffset = new EntryHolder<DeltaZEntry>((CurrentRule != null) ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
+                m_backOffset = new EntryHolder<DeltaZEntry>((CurrentRule != null && CurrentRule.BackOffset != null) ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0));
             }
 
             if (m_length == null)
