@@ -649,8 +649,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                                                                            EndPoint.Entry.PointElement.GeometricRule as Pnt2dToLinElemFromPnt2dAndAngleRule;
                 if (endConstrainRuleBeforeEdit != null)
                 {
-                    // A non-sliding end constraint removes the old rule. That same rule is still
-                    // added to addedRules.
+                    // A non-sliding end constraint removes the old rule; a sliding one keeps it.
                     if (m_endPointConstraint.IsASlidingPointConstraint == false)
                     {
                         removedRule.Add(endConstrainRuleBeforeEdit);
@@ -658,8 +657,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                     {
                         endConstrainRuleBeforeEdit.UserPoint = EndPoint.Entry.PointElement.Coordinates;
+                        addedRules.Add(endConstrainRuleBeforeEdit);
                     }
-                    addedRules.Add(endConstrainRuleBeforeEdit);
                 }
             }
             else if (m_endPointConstraint.IsASlidingPointConstraint) // sliding, new

@@ -198,7 +198,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (CurrentRule.Tag == ComplexPIHelper.TAG_PIBasedLineRule)
             {
                 double slope = m_slope.Entry.Value;
-                double length = m_signedDistance.Entry.Value;
+                double length = Math.Abs(val.Value);
                 // When the end lies left of the start, the line is built with grade and length
                 // negated, so it runs backward from the start point.
                 if (EndPoint.Entry.PointElement.Coordinates.X < StartPoint.Entry.PointElement.Coordinates.X)
@@ -231,7 +231,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (CurrentRule.Tag == ComplexPIHelper.TAG_PIBasedLineRule)
             {
                 double slope = m_slope.Entry.Value;
-                double length = m_signedDistance.Entry.Value;
+                double length = Math.Abs(m_signedDistance.Entry.Value);
                 if (EndPoint.Entry.PointElement.Coordinates.X < StartPoint.Entry.PointElement.Coordinates.X)
                 {
                     slope = -slope;
@@ -439,15 +439,15 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 if (newRule != null)
                 {
-                    // The end point rule is still added to the constraint list after it is queued
-                    // for removal.
+                    // The end point rule is queued for removal when the end no longer slides;
+                    // otherwise it is kept as a constraint.
                     if (!m_endPointConstraint.IsASlidingPointConstraint)
                         removedRule.Add(newRule);
                     else
                     {
                         newRule.UserPoint = EndPoint.Entry.PointElement.Coordinates;
+                        constraints.Add(newRule);
                     }
-                    constraints.Add(newRule);
                 }
             }
             else if (m_endPointConstraint.IsASlidingPointConstraint)
