@@ -379,8 +379,13 @@ namespace Bentley.RalmeNo.GeometryModel
                 // Stretches the line through the thru point by 1,000,000 so it reaches the back
                 // element wherever it lies along the profile.
                 thruLine = thruLine.ExtendOrTrimEnd (1000000.0) as ProfileLine;
-                // Takes the first intersection without checking the count.
-                solution = baseElement.Intersect (thruLine).Item(0).PointOn1.Coordinates;
+                // Only the first intersection is used; if the lines are parallel no element is built.
+                LinearIntersectionCollection thruInfos = baseElement.Intersect (thruLine);
+
+                if (thruInfos.Count == 0)
+                    return null;
+
+                solution = thruInfos.Item(0).PointOn1.Coordinates;
                 }
 
             // The stored selection is set to Ahead after every solve from a line, and later calls
