@@ -269,19 +269,17 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             else if (!DeltaSlope.IsPassive)
                 {
-                // Delta slope is written only when the rule already uses a through point or a
-                // length.
-                if (CurrentRule.ThruPoint != null || CurrentRule.Length != null)
+                // Delta slope is written only when the rule already uses a through point, a
+                // length or a delta slope.
+                if (CurrentRule.ThruPoint != null || CurrentRule.Length != null || CurrentRule.DeltaSlope != null)
                     bThru = true;
                 bSetEndPoint = true;
                 }
             else
                 {
-                // Only set new values if already active 
-                if (CurrentRule.ThruPoint == null)
-                    bSetThruPoint = true;
-                if (CurrentRule.EndPoint == null)
-                    bSetEndPoint = true;
+                // Through point and end point define the line, so both are written.
+                bSetThruPoint = true;
+                bSetEndPoint = true;
                 }
             
             // An end point alone does not pass this test, so the end point is written only along
@@ -347,7 +345,7 @@ namespace Bentley.RalmeNo.GeometryModel
         private void InitializeNullEntries()
             {
             if (m_backOffset == null)
-                m_backOffset = new EntryHolder<DeltaZEntry>((CurrentRule != null) ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0.0));
+                m_backOffset = new EntryHolder<DeltaZEntry>((CurrentRule != null && CurrentRule.BackOffset != null) ? new DeltaZEntry(CurrentRule.BackOffset.Value) : new DeltaZEntry(0.0));
 
             if (m_deltaX == null)
                 m_deltaX = new EntryHolder<SignedDistanceEntry>((CurrentRule != null) ? new SignedDistanceEntry(CurrentRule.GetLength()) : new SignedDistanceEntry(0.0));
