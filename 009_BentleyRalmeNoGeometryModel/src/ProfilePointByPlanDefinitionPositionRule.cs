@@ -394,17 +394,17 @@ namespace Bentley.RalmeNo.GeometryModel
         }
 
         /// <summary>
-        /// Adds up the lengths of the complex's direct children before SegmentIndex. For children
+        /// Adds up the lengths of the element's flattened segments before SegmentIndex. For segments
         /// 10, 5, 7 and SegmentIndex 2, this gives 15.
         /// </summary>
         private double GetLengthBeforeSegmentIndex(LinearElement referenceEntity)
         {
             double lengthToSegment = 0.0;
-            var complex = referenceEntity as LinearComplex;
-            if (complex != null && SegmentIndex > 0)
+            var segments = GetElementSegments(referenceEntity);
+            if (segments.Length > 1 && SegmentIndex > 0)
             {
                 var i = 0;
-                foreach (var subElement in complex.GetSubLinearElements())
+                foreach (var subElement in segments)
                 {
                     lengthToSegment += subElement.Length;
 
