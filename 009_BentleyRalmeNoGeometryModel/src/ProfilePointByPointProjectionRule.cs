@@ -174,8 +174,8 @@ namespace Bentley.RalmeNo.GeometryModel
             if (intersectProj == null)
                 return targetPoint;
 
-            // Elevation stays 0 when neither a profiled 3d geometry nor an active 2d profile
-            // exists, so the point is placed at Y = 0, not undefined.
+            // Elevation stays 0 when the 2d element has no active profile, so the point is placed
+            // at Y = 0, not undefined.
             double dZ = 0;
             // The null-conditional chain makes this null for the 2d case, which then falls through
             // to the 2d active profile.
@@ -184,11 +184,15 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 dZ = profiledElement.GetZAtDistance(intersectProj.DistanceAlong);
             }
+            else if (ReferenceIntersectElement2d == null)
+            {
+                return targetPoint;
+            }
             else if (ReferenceIntersectElement2d.ActiveProfileGeometry != null)
             {
                 // Reaching here means the 3d element gave no profile, so the 2d element is
-                // dereferenced; a 3d element with no profiled geometry and no 2d element would
-                // fail here.
+                // dereferenced; a 3d element with no profiled geometry and no 2d element
+                // leaves the point undefined above.
                 dZ = ReferenceIntersectElement2d.ActiveProfileGeometry.GetYAtX(intersectProj.DistanceAlong);
             }
 
