@@ -232,7 +232,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 dZ = profiledElement.GetZAtDistance(targetIntersection.PointOn2.ChordDistance);
             }
-            else if (ReferenceIntersectElement2d.ActiveProfileBaseGeometry != null)
+            else if (ReferenceIntersectElement2d?.ActiveProfileBaseGeometry != null)
             {
                 if (m_useActiveProfile)
                 {
