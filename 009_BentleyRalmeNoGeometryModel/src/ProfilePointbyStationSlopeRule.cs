@@ -152,10 +152,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // The intersection of the two constraits returns the coordinate of the point.
             Bentley.GeometryNET.DPoint3d profileCoordonate = Helper.UndefinedPoint;
 
-            // A slope of zero keeps this 90 degree angle (pi/2) rather than Atan(0), which would
-            // be 0. Any other slope uses its arctangent: a slope of 0.5 gives Atan(0.5), about
+            // A slope of zero keeps this zero angle, the same as Atan(0), a horizontal line.
+            // Any other slope uses its arctangent: a slope of 0.5 gives Atan(0.5), about
             // 0.4636 radians.
-            double azimuth = 90.0 * Math.PI / 180;
+            double azimuth = 0.0;
 
             double slope = this.Slope.Value;
             if (slope != 0)
