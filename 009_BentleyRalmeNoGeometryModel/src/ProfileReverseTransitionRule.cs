@@ -373,8 +373,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// This works like BackOffsetElement, but the lookup X is the transition end. It is taken
-        /// from EndPoint if set, else start X plus Length, else the start X itself, e.g. start 100
-        /// with length 40 gives 140.
+        /// from EndPoint if set, else start X plus or minus Length by direction, else the start X
+        /// itself, e.g. start 100 with length 40 toward the end point gives 140.
         /// </summary>
         public linear.ProfileElement AheadOffsetElement
         {
@@ -397,7 +397,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     if (null != EndPoint)
                         xEnd = EndPoint.Value.X;
                     else if (null != Length)
-                        xEnd = StartPoint.Value.X + Length.Value;
+                        xEnd = m_direction.Value == ReverseTransitionDirection.TowardsStartElementBeginPoint ? StartPoint.Value.X - Length.Value : StartPoint.Value.X + Length.Value;
                     if (elms.Length == 1 && elms[0] is linear.ProfileLineString)
                     {
                         linearScope = elms[0] as linear.ProfileLineString;
@@ -496,9 +496,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 endPt = new DPoint3d(this.EndPoint.Value.X, aheadExtendedEl.GetYAtX(EndPoint.Value.X));
             }
 
+            double radiusRatio = 1;
             if (m_reverseTransitionType.Value == ReverseTransitionType.AsymmetricalReverseCurve)
             {
-                double radiusRatio = this.VCParameterRatio.Value.DecimalRatio;
+                radiusRatio = this.VCParameterRatio.Value.DecimalRatio;
             }
             double backSlope = backExtendedEl.GetSlopeAtX(startPt.X);
             double aheadSlope = aheadExtendedEl.GetSlopeAtX(endPt.X);
@@ -514,7 +515,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             // Two tangent parabolas are built between the points on the back and ahead elements,
             // at half the point tolerance.
-            linear.ProfileParabola[] sag = linear.ProfileParabolaConstructor.CreateParabolicReverseTransition(backExtendedEl, startPt, aheadExtendedEl, endPt, 1, linear.ComparisonHelpers.POINT_TOLERANCE * 0.5);
+            linear.ProfileParabola[] sag = linear.ProfileParabolaConstructor.CreateParabolicReverseTransition(backExtendedEl, startPt, aheadExtendedEl, endPt, radiusRatio, linear.ComparisonHelpers.POINT_TOLERANCE * 0.5);
             if (sag != null)
             {
                 elementArray.Add(sag[0]);
@@ -607,7 +608,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 endPt = new DPoint3d(this.EndPoint.Value.X, (ahead as linear.ProfileElement).GetYAtX(EndPoint.Value.X));
                 tangentParam.Type = TangentParameterType.LinearDistance;
-                sag.EndPoint = EndPoint.Value;
+                sag.EndPoint = endPt;
             }
             // Asymmetrical curves use the stored ratio between the two radii. Symmetrical ones use
             // 1, giving equal radii.
@@ -743,9 +744,11 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // When the tangent is fixed by length, the solver's distance parameter is corrected by
             // the shortfall on each pass until the obtained projected length is within 1e-5, e.g.
-            // requested 50 and obtained 48 adds 2. All other modes exit after one pass.
+            // requested 50 and obtained 48 adds 2. It stops after 50 passes and gives no result if
+            // still outside that. All other modes exit after one pass.
             double excess = 1.0;
-            while (System.Math.Abs(excess) > 0.00001)
+            int iCnt = 0;
+            while (System.Math.Abs(excess) > 0.00001 && iCnt < 50)
             {
                 linear.LinearElement reverVC = arcTangentArc.GetSolution(true, false);
                 if (reverVC == null)
@@ -784,6 +787,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     excess = 0.0;
                 }
+                iCnt++;
+            }
+            if (System.Math.Abs(excess) > 0.00001)
+            {
+                return null;
             }
             if (backArc != null)
             {
@@ -909,9 +917,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 return;
             }
 
-            // When the two slopes match within 0.001 and the chord slope is within 0.001 of their
-            // difference, a straight line with slope g1 through the start is returned.
-            if (Math.Abs(dg) < EPSILON && Math.Abs(dy / dx - dg) < EPSILON)
+            // When the two slopes match within 0.001 and the chord slope is within 0.001 of the
+            // start slope, a straight line with slope g1 through the start is returned.
+            if (Math.Abs(dg) < EPSILON && Math.Abs(dy / dx - g1) < EPSILON)
             {
                 a = 0;
                 b = 0;
@@ -1374,6 +1382,10 @@ namespace Bentley.RalmeNo.GeometryModel
                     slopeB = LinearTransitionSlope.Value;
                     var lines = linear.ProfileLineConstructor.CreateTangentLineWithDirection(backSag[0], endPt, slopeB);
                     tangentLinetangent = lines;
+                    if (tangentLinetangent.Length == 0)
+                    {
+                        return elements;
+                    }
 
                     startPtTemp = tangentLinetangent[0].StartPoint.Coordinates;
                     // The profile element is the ahead geometry. its extended if a line.
@@ -1549,10 +1561,6 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // actually it is unlikely the ahead element is extended is going have effect in the intersection
                 // processing ...
-                if (aheadExteded is linear.ProfileLineString)
-                {
-                    aheadExteded = new linear.ProfileLine(pointStart, context.BackOffsetExtendAP.GetSlopeAtX(pointStart.X), 1.0e6);
-                }
                 if (aheadExteded is linear.ProfileLineString)
                 {
                     aheadExteded = new linear.ProfileLine(pointEnd, aheadExteded.GetSlopeAtX(pointEnd.X), 1.0e6);
@@ -1930,13 +1938,22 @@ namespace Bentley.RalmeNo.GeometryModel
                         }
                         var tl = linear.ProfileLineConstructor.CreateTangentLineWithDirection(sag1[0], endPt, LinearTransitionSlope.Value);
                         tangentLine = tl;
+                        if (tangentLine == null || tangentLine.Length == 0)
+                        {
+                            return elems;
+                        }
 
                         if (asPl != null)
                         {
                             // The search starts where the slope line meets the ahead line string.
                             // Each pass rebuilds the ahead parabola against the local grade at the
                             // trial end and moves the end to the parabola's end X.
-                            var tempEnd = asPl.Intersect(tangentLine[0]).Item(0).PointOn1.Coordinates;
+                            var slopeIntersections = asPl.Intersect(tangentLine[0]);
+                            if (slopeIntersections.Count == 0)
+                            {
+                                return elems;
+                            }
+                            var tempEnd = slopeIntersections.Item(0).PointOn1.Coordinates;
                             var excess = 1.0e6;
                             double excessChanged = 1.0e6;
                             int iCnt = 0;
@@ -2228,7 +2245,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     base.Initialize();
 
                     // Swap values in back adn ahead ...
-                    Interlocked.Exchange(ref m_backOffsetExtendAP, m_aheadOffsetExtendAP);
+                    m_aheadOffsetExtendAP = Interlocked.Exchange(ref m_backOffsetExtendAP, m_aheadOffsetExtendAP);
 
                     // The start and end points are swapped, so construction begins at the ahead
                     // end.
