@@ -546,9 +546,9 @@ namespace Bentley.RalmeNo.GeometryModel
             if (isTruncated)
             {
                 LinearEntity2d backRefElement = BackElement;
-                // Here an element also counts as trimmable when its offset is non-zero, which
-                // differs from the controller's test requiring a zero offset.
-                bool isElementValid = Helpers.IsElementTrimmable(objectSpace, backRefElement) || this.BackOffset.Value != 0;
+                // Here an element counts as trimmable only with a zero offset, matching the
+                // controller's test.
+                bool isElementValid = Helpers.IsElementTrimmable(objectSpace, backRefElement) && this.BackOffset.Value == 0;
                 // A request that cannot be met falls back to None, and that value is what the
                 // method returns.
                 if (!isElementValid)
