@@ -127,9 +127,8 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         protected override void UpdateEntries()
         {
-            // This passes no distance, so every update resets the holder to a fresh zero distance;
-            // a value given through SetDistance stays only in the rule's Distance.
-            InitializeNullEntries();
+            // The holder is reloaded from the rule's distance, so an update keeps the rule's value.
+            InitializeNullEntries(CurrentRule.Distance);
             SetPassiveEntries();
         }
 
