@@ -1224,10 +1224,14 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
 
                 Line line = Line.Create1 (p1, p2);
                 // The cross-section line runs 100 units to each side of the alignment point, so a
-                // rail further than that from the alignment yields no intersection. Element [0] of
-                // each intersection result is read directly, with no check that a hit exists.
-                alongRailLp = line.Intersect (alongRail) [0].PointOn2;
-                acrossRailLp = line.Intersect (acrossRail) [0].PointOn2;
+                // rail further than that from the alignment yields no intersection. Points where
+                // either rail is not hit are skipped.
+                var alongHits = line.Intersect (alongRail);
+                var acrossHits = line.Intersect (acrossRail);
+                if (alongHits.Count == 0 || acrossHits.Count == 0)
+                    continue;
+                alongRailLp = alongHits [0].PointOn2;
+                acrossRailLp = acrossHits [0].PointOn2;
 
                 // A station is only recorded when both rails are hit within their real extent;
                 // points beyond either rail's ends are skipped, so the two output lists always
