@@ -212,6 +212,10 @@ namespace Bentley.RalmeNo.GeometryModel.Rail.EC
             switch ((PropertyIndex)propertyData)
             {
                 // Double values
+                case PropertyIndex.Station:
+                    ret = ((CantStationPoint)instanceData).Station;
+                    break;
+
                 case PropertyIndex.Cant:
                     // __PUBLISH_SECTION_START__
 
