@@ -538,7 +538,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 LinearGeometry.LinearPoint lp = AheadElement.BaseGeometry.GetPointAtDistanceOffset(distAlongStart, 0);
 
-                LinearGeometry.LinearPoint newEndPos = AheadOffsetElementExt.ProjectPointOnPerpendicular(lp.Coordinates);
+                LinearGeometry.LinearPoint newEndPos = AheadOffsetElementExt.ProjectPointOnPerpendicular(lp.PointOnExtension);
 
                 constructor.EndPoint = newEndPos.Coordinates;
                 endPoint = newEndPos.Coordinates;
@@ -920,7 +920,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 ReplaceEntry((UInt32)EntryTag.EndPointOrLengthOrAngleOrTangentLength, LinearTransitionAngle, length.ShallowCopy());
             }
-            else if (entry as DistanceEntry != null)
+            else if (entry as DistanceEntry != null && entry as SignedDistanceEntry == null)
             {
                 ReplaceEntry((UInt32)EntryTag.EndPointOrLengthOrAngleOrTangentLength, Length, length.ShallowCopy());
             }
@@ -1001,7 +1001,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         /// <summary>
         /// Setting an angle discards any end point, length or tangent length held in the shared
-        /// slot. A DistanceEntry is tested before a SignedDistanceEntry.
+        /// slot. A plain DistanceEntry is told apart from a SignedDistanceEntry.
         /// </summary>
         public void SetLinearTransitionAngle(AngleEntry angle)
         {
@@ -1014,7 +1014,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 ReplaceEntry((UInt32)EntryTag.EndPointOrLengthOrAngleOrTangentLength, EndPoint, angle.ShallowCopy());
             }
-            else if (entry as DistanceEntry != null)
+            else if (entry as DistanceEntry != null && entry as SignedDistanceEntry == null)
             {
                 ReplaceEntry((UInt32)EntryTag.EndPointOrLengthOrAngleOrTangentLength, Length, angle.ShallowCopy());
             }
