@@ -2176,9 +2176,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 m_isEvaluating = false;
                 return;
             }
-            // A missing true base alignment is reported but does not stop evaluation.
-            // BaseHorizontal then serves as the fallback.
-            if (TrueBaseHorizontal == null)
+            // A proxy horizontal whose true base alignment is missing is reported but does not
+            // stop evaluation. BaseHorizontal then serves as the fallback.
+            if (IsHorizontalAccessedByProxy && TrueBaseHorizontal == BaseHorizontal2d)
             {
                 string message = null;
                 string helpMessage = null;
