@@ -517,8 +517,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     }
 
                     // add End Condition Exceptions operator
-                    if (bMerge || ((ecException.StartStation >= splitStation) && (ecException.Mode.Value != EndConditionExceptionsMode.TransitionLeft &&
-                        ecException.Mode.Value != EndConditionExceptionsMode.TransitionRight)))
+                    if (bMerge || (ecException.Mode.Value != EndConditionExceptionsMode.TransitionLeft &&
+                        ecException.Mode.Value != EndConditionExceptionsMode.TransitionRight))
                     {
                         DistanceAlongEntry startStationOperator = new DistanceAlongEntry(startStation);
                         DistanceAlongEntry stopStationOperator = new DistanceAlongEntry(stopStation);
