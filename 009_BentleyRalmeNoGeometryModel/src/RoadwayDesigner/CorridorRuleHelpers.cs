@@ -500,7 +500,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                             string name = pointNode.Attributes["name"].Value;
                             bool isOnSubGradeLayer = System.Convert.ToBoolean(pointNode.Attributes["includeInSubgrade"].Value);
                             string subGradeName = pointNode.Attributes["subgradeName"].Value;
-                            double offset = System.Convert.ToDouble(pointNode.Attributes["x"].Value);
+                            double offset = System.Convert.ToDouble(pointNode.Attributes["x"].Value, System.Globalization.CultureInfo.InvariantCulture);
                             // A point counts only when it is flagged for the subgrade and has a
                             // non-empty subgrade name.
                             if (isOnSubGradeLayer && !string.IsNullOrEmpty(subGradeName))
