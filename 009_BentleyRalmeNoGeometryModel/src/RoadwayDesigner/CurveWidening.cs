@@ -313,9 +313,15 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
             // Instead of checking specific conditions (e.g. rule was modified, referenced object was modified),
             // simplicity can be achieved by recomputing, no matter what circumstances brought us to the Evaluate phase.
-            (this.TargetBaseCorridorElement as CurveWidening).GeneratePointControls(objectSpace);
+            CurveWidening curveWidening = this.TargetBaseCorridorElement as CurveWidening;
+            if (curveWidening.Enabled || curveWidening.ChangedToDisabled)
+            {
+                curveWidening.GeneratePointControls(objectSpace);
+            }
+            curveWidening.ChangedToDisabled = false;
 
-            // Point controls are regenerated unconditionally before the base evaluation runs.
+            // Point controls are regenerated only while the widening is enabled, or once when it has just been
+            // disabled so that they are disabled with it, before the base evaluation runs.
             return base.Evaluate(objectSpace, changeEvents, info);
 
         }
