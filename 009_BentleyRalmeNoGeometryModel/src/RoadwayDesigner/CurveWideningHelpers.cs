@@ -445,14 +445,14 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     /// 
                     /// Add the first Point Control                    
                     /// 
-                    if (index == 0)
+                    if (prevCrvInfo == null)
                     {
                         /// Update 'Spiral Overlaps Curve Set'
                         /// 
                         prevCrvInfo = crvInfo.Copy();
                         prevWidth = dWidth;
 
-                        if (curveInfoArray.Count == 1)
+                        if (index == curveInfoArray.Count - 1)
                         {
                             /// Spiral - Curve - Spiral by itself
                             /// 
@@ -503,6 +503,10 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                             prevWidth = dWidth;
                         }
                     }
+                }
+                else if (index == curveInfoArray.Count - 1 && prevCrvInfo != null)
+                {
+                    AddControls(curveWidening, objectSpace, prevWidth, prevCrvInfo, pointControlRules);
                 }
             }
         }
