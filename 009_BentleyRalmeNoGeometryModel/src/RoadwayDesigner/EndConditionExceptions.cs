@@ -302,20 +302,18 @@ if (null != PartialHorizontal &&
             BaseCorridorRule.SetStationEle(nodeList[0] as XmlElement, BaseHorizontal, StopStation);
             }
 
-        // Writing the XML changes m_mode itself to the combined backbone-only mode, so after this
-        // call Mode no longer holds the override-only form that the constructor sets up.
+        // The written type attribute uses the combined backbone-only mode, while Mode keeps the
+        // override-only form that the constructor sets up.
         if (m_bBackboneOnly)
             {
             switch (m_mode.Value)
                 {
                 case EndConditionExceptionsMode.OverrideLeft:
-                    m_mode.Value = EndConditionExceptionsMode.BackboneOnlyLeftSide;
-                    exceptionElement.SetAttribute ("type", m_mode.Value.ToString());
+                    exceptionElement.SetAttribute ("type", EndConditionExceptionsMode.BackboneOnlyLeftSide.ToString());
                     break;
 
                 case EndConditionExceptionsMode.OverrideRight:
-                    m_mode.Value = EndConditionExceptionsMode.BackboneOnlyRightSide;
-                    exceptionElement.SetAttribute ("type", m_mode.Value.ToString());
+                    exceptionElement.SetAttribute ("type", EndConditionExceptionsMode.BackboneOnlyRightSide.ToString());
                     break;
 
                 default:
