@@ -416,6 +416,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                             PlanElement = planElement;
                             ProfileElement = profileElement;
                             break;
+                        case PointControlType.HVControlAlignment3d:
+                            PlanElement = planElement;
+                            break;
                         case PointControlType.HVControlStyle:
                             FeatureDefinition = FeatureDef;
                             break;
@@ -1186,7 +1189,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         }
 
                         // Written for the Style type even when no feature definition is set.
-                        xmlEleHVControl.SetAttribute("styleRange", FeatureDefinitionRange.ToString());
+                        xmlEleHVControl.SetAttribute("styleRange", FeatureDefinitionRange.ToString(CultureInfo.InvariantCulture));
                         
                         break;
                     }
