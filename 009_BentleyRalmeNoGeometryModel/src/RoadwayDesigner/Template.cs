@@ -326,10 +326,10 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                             {
                                 TemplatePoint temptlatePoint = new TemplatePoint();
                                 temptlatePoint.Name = pointElement.GetAttribute("name");
-                                // These parse with the current culture. A missing or unparseable x
+                                // These parse with the invariant culture. A missing or unparseable x
                                 // or y leaves 0.
-                                double.TryParse(pointElement.GetAttribute("x"), out temptlatePoint.Offset);
-                                double.TryParse(pointElement.GetAttribute("y"), out temptlatePoint.Elevation);
+                                double.TryParse(pointElement.GetAttribute("x"), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out temptlatePoint.Offset);
+                                double.TryParse(pointElement.GetAttribute("y"), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out temptlatePoint.Elevation);
                                 pointVerts.Add(temptlatePoint);
                             }
                         }
@@ -417,7 +417,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 					XmlElement pointElement = pointNode as XmlElement;
 					if (pointElement.GetAttribute("name") == pointName)
 					{
-						// Unlike GetPointVertices, this parses with the invariant culture and
+						// Like GetPointVertices, this parses with the invariant culture and
 						// allows a thousands separator, so "1,234.5" gives 1234.5. A later point
 						// with the same name overwrites an earlier one.
 						Double.TryParse(pointElement.GetAttribute("x"), NumberStyles.Number, CultureInfo.InvariantCulture, out offset);
