@@ -72,8 +72,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         }
 
         /// <summary>
-        /// Always returns false whether or not settings exist, so origin points qualify only
-        /// through HasChildren.
+        /// Returns true only when object settings exist for the point's style, so origin points
+        /// qualify through HasChildren or through their settings.
         /// </summary>
         public bool IsTemplatePointFeatureToCreateGeometry(TemplatePoint point)
         {
@@ -82,7 +82,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             {
                 return false;
             }
-            return false;
+            return true;
          }
 
         public ObjectSettings GetTemplatePointObjectSettings(string featureName)
@@ -242,8 +242,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         }
 
         /// <summary>
-        /// Unconstrained points that have at least one horizontal child; a new list is built on
-        /// every access.
+        /// Unconstrained points that have at least one horizontal child or whose style has object
+        /// settings; a new list is built on every access.
         /// </summary>
         public List<TemplatePoint> GetOriginPoints
         {
