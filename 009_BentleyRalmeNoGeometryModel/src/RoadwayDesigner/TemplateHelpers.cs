@@ -6,6 +6,7 @@ using Bentley.RalmeNo.TerrainModel;
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using Bentley.GeometryNET;
 using System.Xml;
@@ -276,8 +277,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 meterConversion = LinearGeometry.BCConversion.USfootToMeter(1);
             }
 
-            // Writing uses double.ToString in the current culture. The separator is refreshed here
-            // so that a later ConvertToDouble reads back with the same separator.
+            // Numbers are written with the invariant culture, so "." is the separator in any
+            // culture. The separator is refreshed here for a later ConvertToDouble.
             SetDelimitor();
 
             XmlNode templateNode;
@@ -322,12 +323,12 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
             // DY
             att = xmlDoc.CreateAttribute("translationDY");
-            att.Value = template.TranslationDY.ToString();
+            att.Value = template.TranslationDY.ToString(CultureInfo.InvariantCulture);
             templateNode.Attributes.Append(att);
 
             // DX
             att = xmlDoc.CreateAttribute("translationDX");
-            att.Value = template.TranslationDX.ToString();
+            att.Value = template.TranslationDX.ToString(CultureInfo.InvariantCulture);
             templateNode.Attributes.Append(att);
 
             // OID
@@ -370,13 +371,13 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 // Y
                 att = xmlDoc.CreateAttribute("y");
                 
-                att.Value = (pt.Y / meterConversion).ToString();
+                att.Value = (pt.Y / meterConversion).ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // X
                 att = xmlDoc.CreateAttribute("x");
                 
-                att.Value = (pt.X / meterConversion).ToString();
+                att.Value = (pt.X / meterConversion).ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // IncludeInSubgrade
@@ -422,7 +423,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                 // Horizontal Style Selection Range
                 att = xmlDoc.CreateAttribute("styleConstraintRange");
-                att.Value = (pt.StyleConstraintRange / meterConversion).ToString();
+                att.Value = (pt.StyleConstraintRange / meterConversion).ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // TopPoint Flag
@@ -447,17 +448,17 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                 // TransitionY
                 att=xmlDoc.CreateAttribute("transitionY");
-				att.Value = pt.TransitionY.ToString();
+				att.Value = pt.TransitionY.ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // TransitionX
                 att=xmlDoc.CreateAttribute("transitionX");
-				att.Value = pt.TransitionX.ToString();
+				att.Value = pt.TransitionX.ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // SuperelevationNonLinear
                 att=xmlDoc.CreateAttribute("superNonLinearLength");
-				att.Value = pt.SuperNonLinearLength.ToString();
+				att.Value = pt.SuperNonLinearLength.ToString(CultureInfo.InvariantCulture);
                 ptNode.Attributes.Append(att);
 
                 // IsPartOfBackbone
@@ -511,13 +512,13 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     conNode1.Attributes.Append(att);
 
                     att = xmlDoc.CreateAttribute("value");
-                    if (tempCon1.IsSlope)
+                    if (!tempCon1.IsSlope)
                     {
-                        att.Value = (tempCon1.Value / meterConversion).ToString();
+                        att.Value = (tempCon1.Value / meterConversion).ToString(CultureInfo.InvariantCulture);
                     }
                     else
                     {
-                        att.Value = tempCon1.Value.ToString();
+                        att.Value = tempCon1.Value.ToString(CultureInfo.InvariantCulture);
                     }
                     conNode1.Attributes.Append(att);
 
@@ -550,13 +551,13 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     conNode2.Attributes.Append(att);
 
                     att = xmlDoc.CreateAttribute("value");
-                    if (tempCon2.IsSlope)
+                    if (!tempCon2.IsSlope)
                     {
-                        att.Value = (tempCon2.Value / meterConversion).ToString();
+                        att.Value = (tempCon2.Value / meterConversion).ToString(CultureInfo.InvariantCulture);
                     }
                     else
                     {
-                        att.Value = tempCon2.Value.ToString();
+                        att.Value = tempCon2.Value.ToString(CultureInfo.InvariantCulture);
                     }
                     conNode2.Attributes.Append(att);
 
@@ -630,6 +631,12 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     att = xmlDoc.CreateAttribute("type");
                     att.Value = templateComponent.Type.ToString();
                     componentNode.Attributes.Append(att);
+                    if (templateComponent.Type == "Circular")
+                    {
+                        att = xmlDoc.CreateAttribute("radius");
+                        att.Value = templateComponent.Radius.ToString(CultureInfo.InvariantCulture);
+                        componentNode.Attributes.Append(att);
+                    }
                 }
 
                 // DisplayExpression
@@ -680,7 +687,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                     // FilletLength
                     att = xmlDoc.CreateAttribute("filletTangentLength");
-                    att.Value = vertex.FilletLength.ToString();
+                    att.Value = vertex.FilletLength.ToString(CultureInfo.InvariantCulture);
                     vertexNode.Attributes.Append(att);
 
                     if (vertex.HasArcPoint())
@@ -717,12 +724,12 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                     //horzOffset
                     att = xmlDoc.CreateAttribute("horzOffset");
-                    att.Value = templateComponent.EndConditionTarget.HorizontalOffset.ToString();
+                    att.Value = templateComponent.EndConditionTarget.HorizontalOffset.ToString(CultureInfo.InvariantCulture);
                     ecNode.Attributes.Append(att);
 
                     //vertOffset
                     att = xmlDoc.CreateAttribute("vertOffset");
-                    att.Value = templateComponent.EndConditionTarget.VerticalOffset.ToString();
+                    att.Value = templateComponent.EndConditionTarget.VerticalOffset.ToString(CultureInfo.InvariantCulture);
                     ecNode.Attributes.Append(att);
 
                     //maxBenchingSteps
@@ -732,12 +739,12 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                     //benchDatum
                     att = xmlDoc.CreateAttribute("benchDatum");
-                    att.Value = templateComponent.EndConditionTarget.BenchDatum.ToString();
+                    att.Value = templateComponent.EndConditionTarget.BenchDatum.ToString(CultureInfo.InvariantCulture);
                     ecNode.Attributes.Append(att);
 
                     //benchStep
                     att = xmlDoc.CreateAttribute("benchStep");
-                    att.Value = templateComponent.EndConditionTarget.BenchStep.ToString();
+                    att.Value = templateComponent.EndConditionTarget.BenchStep.ToString(CultureInfo.InvariantCulture);
                     ecNode.Attributes.Append(att);
 
                     //datumPointName
@@ -747,7 +754,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                     //slopeRoundingLength
                     att = xmlDoc.CreateAttribute("slopeRoundingLength");
-                    att.Value = templateComponent.EndConditionTarget.SlopeRoundingLength.ToString();
+                    att.Value = templateComponent.EndConditionTarget.SlopeRoundingLength.ToString(CultureInfo.InvariantCulture);
                     ecNode.Attributes.Append(att);
 
                     //priority
@@ -778,8 +785,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         /// <summary>
         /// This returns null for a null node or a template with no name. Otherwise it rebuilds the
         /// definition, multiplying lengths by the foot-to-meter factor when bIsImperial is set.
-        /// Missing required attributes (point name, featureName, style, includeInSubgrade, x, y;
-        /// component name, material, type, isClosed) throw NullReferenceException.
+        /// Missing required attributes (point name, featureName, includeInSubgrade, x, y;
+        /// component name, type, isClosed) throw NullReferenceException.
         /// </summary>
         public static TemplateDefinition GetTemplateDefinitionFromXML(XmlNode templateNode, bool bIsImperial)
         {
@@ -930,7 +937,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 }
 
                 TemplatePoint pt = new TemplatePoint(ptNode.Attributes["name"].Value, ptNode.Attributes["featureName"].Value,
-                    ptNode.Attributes["style"].Value, Convert.ToBoolean(ptNode.Attributes["includeInSubgrade"].Value),
+                    ptNode.Attributes["style"]?.Value ?? string.Empty, Convert.ToBoolean(ptNode.Attributes["includeInSubgrade"].Value),
                     ConvertToDouble(ptNode.Attributes["x"].Value) * meterConversion, ConvertToDouble(ptNode.Attributes["y"].Value) * meterConversion,
                     superelevationFlag, styleName, styleMode, styleRange, con1, con2);
 
@@ -1029,7 +1036,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 // The constructor already receives "type". It is applied again below so that
                 // Circular components can also pick up their radius.
                 TemplateComponentDefinition comp = new TemplateComponentDefinition(compNode.Attributes["name"].Value,
-                    compNode.Attributes["material"].Value,compNode.Attributes["type"].Value,
+                    compNode.Attributes["material"]?.Value ?? string.Empty,compNode.Attributes["type"].Value,
                     compNode.Attributes["isClosed"].Value.ToLower() == "true", displaySt, parentName);
 
                 if (compNode.Attributes["description"] != null)
@@ -1419,7 +1426,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                                     template.SetNextFeature(t.Name, t.FeatureName);
                                     if (parent.Geometry.Equals(intervalBaseline))
                                     {
-                                        rule = new LinElemToLinElemVariableOffsetRule(civilModel, parent.Geometry, offset, dist, template);
+                                        rule = new LinElemToLinElemVariableOffsetRule(civilModel, parent.Geometry, offset, new DistanceDefinition(dist.StartDistanceMethod, dist.StartDistance.DeepCopy() as DistanceAlongEntry, dist.EndDistanceMethod, dist.EndDistance.DeepCopy() as DistanceAlongEntry), template);
                                     }
                                     else
                                     {
@@ -1562,6 +1569,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         /// </summary>
         public static bool GetPointCoordinates(string fragment, string pointName, ref double x, ref double y)
         {
+            SetDelimitor();
             if (!string.IsNullOrEmpty(fragment))
             {
                 XmlDocument doc = new XmlDocument();
