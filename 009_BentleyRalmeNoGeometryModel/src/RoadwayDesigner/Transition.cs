@@ -1,4 +1,5 @@
 using System.Globalization;
+using System.Linq;
 using System.Xml;
 using Bentley.RalmeNo.Geometry.ParametricCell;
 using Bentley.RalmeNo.GeometryModel.EC;
@@ -125,8 +126,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 {
                     XmlDocument xmlDoc = new XmlDocument();
                     xmlDoc.LoadXml(XMLFragment.Value);
-                    // Counts TransitionLine elements at any depth, including ones emptied by
-                    // Rebuild, since RemoveAll strips content but leaves the element in place.
+                    // Counts TransitionLine elements at any depth. Lines dropped by Rebuild are
+                    // detached from the document and are not counted.
                     return xmlDoc.GetElementsByTagName("TransitionLine").Count;
                 }
                 return 0;
@@ -211,7 +212,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                     // point "2" becomes "1".
                     int newLineIndex = 0;
                     int oldLineIndex = 0;
-                    foreach (XmlNode nodeLine in xmlDoc.GetElementsByTagName("TransitionLine"))
+                    foreach (XmlNode nodeLine in xmlDoc.GetElementsByTagName("TransitionLine").Cast<XmlNode>().ToList())
                     {
                         XmlElement lineEle = nodeLine as XmlElement;
                         if (lineEle != null)
@@ -225,7 +226,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 }
             }
 
-            // Writes the whole document back, including line elements emptied by
+            // Writes the whole document back, without the line elements detached by
             // RebuildLineElement.
             this.XMLFragment.SetValue(xmlDoc.OuterXml);
         }
@@ -300,9 +301,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             if (remove)
             {
                 newXMlFragValue = RemovePoint(newXMlFragValue, oldLineIndex.ToString());
-                // RemoveAll clears attributes and children, but the empty element stays in the
-                // document, so the enclosing foreach over the live node list is not disturbed.
-                ele.RemoveAll();
+                // The element is detached from the document. The enclosing foreach iterates a
+                // copied list of the line nodes, so it is not disturbed.
+                ele.ParentNode.RemoveChild(ele);
             }
 
             if (newXMlFragValue != oldXMlFragValue)
