@@ -284,10 +284,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public bool SetStartDistance(DistanceAlongEntry entry)
         {
-            if (this.m_refElement == null)
+            if (this.m_refElement == null && this.CurrentRule != null)
             {
-                // Falls back to the rule's reference element, so without a set element a
-                // CurrentRule must exist.
+                // Falls back to the rule's reference element when a CurrentRule exists.
                 this.m_refElement = this.CurrentRule.ReferenceLinearEntity;
             }
             if (this.m_refElement == null)
@@ -333,7 +332,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public bool SetEndDistance(DistanceAlongEntry entry)
         {
-            if (this.m_refElement == null)
+            if (this.m_refElement == null && this.CurrentRule != null)
             {
                 this.m_refElement = this.CurrentRule.ReferenceLinearEntity;
             }
