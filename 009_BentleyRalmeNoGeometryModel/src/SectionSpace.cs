@@ -893,7 +893,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else 
                     {
                         double d = element.Range.Low.X - m_areaStart;
-                        origin.X = m_shift + d * m_lengthRatio;
+                        origin.X = m_shift + d * (m_lengthRatio - 1);
                     }
                     // Only a translation is applied, so the element keeps its own length even when
                     // its area is stretched. Only its placement changes.
@@ -912,7 +912,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                     {
                         double panel = element.Range.Low.X - m_areaStart;
-                        d = m_shift + panel * m_lengthRatio;
+                        d = m_shift + panel * (m_lengthRatio - 1);
                     }
                     element = element.GetShiftedProfileAlongX(d);
 
@@ -1015,7 +1015,8 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 if (objectChanged.CLRObject == LinearDefinition
                     && objectChanged.PreviousStateSnapshot != null
-                    && objectChanged.PreviousStateSnapshot is ECLinearEntity2dBinder.SnapShot)
+                    && objectChanged.PreviousStateSnapshot is ECLinearEntity2dBinder.SnapShot
+                    && objectTracker != null)
                 {
                     ShiftAndAdjustProfile(objectTracker, ((ECLinearEntity2dBinder.SnapShot)objectChanged.PreviousStateSnapshot).Geometry, this.LinearDefinition.Geometry);
                 }
