@@ -2004,6 +2004,11 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
               sightDistanceType,
               direction,
               equationVariables);
+            if (requiredSightDistanceChosen < ComparisonHelpers.DISTANCE_TOLERANCE)
+            {
+              // something went wrong with the calculation so ignore the result and go again.
+              continue;
+            }
           }
 
           if (!moveTargetBackToAchieveVis)
