@@ -437,9 +437,11 @@ namespace Bentley.RalmeNo.GeometryModel
             //Compute tag number as the max value +1 from the tag list
             if (!find)
             {
-                // An empty list would index -1 and throw, so at least one tagged element must
-                // already exist.
-                tag = tagNumberList[tagNumberList.Count - 1] + 1;
+                // An empty list has no tag yet, so the first tag above the target base is used.
+                if (tagNumberList.Count == 0)
+                    tag = (int)ReferenceTags.TargetFillet + 1;
+                else
+                    tag = tagNumberList[tagNumberList.Count - 1] + 1;
             }
 
             return tag;
@@ -497,7 +499,9 @@ namespace Bentley.RalmeNo.GeometryModel
                         AddMandatoryReferenceEntity((uint)trgTag, trgElement);
                         srcElement = sourceElements[i] as LinearEntity2dInPlan;
                         //Compute source element tag and add it to source fillet
-                        AddNotMandatoryReferenceEntity((uint)trgTag, srcElement, false);
+                        AddNotMandatoryReferenceEntity((uint)(trgTag - (int)ReferenceTags.TargetFillet), srcElement, false);
+                        sourceFilletElemList.Add(trgElement);
+                        targetFilletElemList.Add(srcElement);
                     }
                 }
             }
