@@ -101,9 +101,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     SymbologyProxy targetSymbology;
                     if (!objectTracker.TryGetExtendedData(target, out targetSymbology))
                     {
-                        // Nothing is resolved yet; the provider reads the source's ElementHolder
-                        // on first request.
-                        objectTracker.SetExtendedData(target, new ElementSymbologyProvider(objectTracker, source));
+                        // The target shares the source's symbology instance.
+                        objectTracker.SetExtendedData(target, new ElementSymbologyProvider(sourceSymbology));
                     }
                 }
                 else
