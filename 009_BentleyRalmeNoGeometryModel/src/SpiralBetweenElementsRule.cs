@@ -417,13 +417,13 @@ namespace Bentley.RalmeNo.GeometryModel
                             if (tempSelection == (int)SolutionSelection.Three ||
                                 tempSelection == (int)SolutionSelection.Four)
                             {
-                                // Only the stored option is reset here; tempSelection keeps Three
-                                // or Four for this call, so the new value applies from the next
-                                // construction.
+                                // The stored option is reset and this call uses the new value as
+                                // well.
                                 this.m_solutionSelection.Value = SolutionSelection.Two;
+                                tempSelection = (int)m_solutionSelection.Value;
                             }
-                            // This test uses the original request, so a request of Two is passed
-                            // on as Four, while a request of Three or Four is passed on unchanged.
+                            // A request of Two, including one folded from Three or Four, is passed
+                            // on as Four.
                             if (tempSelection == (int)SolutionSelection.Two)
                             {
                                 tempSelection = (int)SolutionSelection.Four;
@@ -441,8 +441,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                     {
                         // Unlike the S-curve branch, the C-curve branch always folds Three and
-                        // Four into Two, both in the stored option and for this call, and then
-                        // passes Two on to the solver as Four.
+                        // Four into Two, not only for overlapping arcs, and then passes Two on to
+                        // the solver as Four.
                         int tempSelection = (int)m_solutionSelection.Value;
                         if (tempSelection == (int)SolutionSelection.Three ||
                                 tempSelection == (int)SolutionSelection.Four)
