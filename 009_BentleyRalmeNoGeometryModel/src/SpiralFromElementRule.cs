@@ -205,7 +205,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // A leading Line is skipped, and the following element is returned as the transition.
             if (subElements[0] is Line)
-                return subElements[1];
+                return subElements.Length > 1 ? subElements[1] : null;
             return subElements[0];
         }
 
