@@ -53,6 +53,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         public CurveAdjustmentOption(XmlElement xmlElement)
         {
             m_xmlElement = xmlElement;
+            if (m_xmlElement.LocalName == "CurveCurveAdjustmentOption")
+            {
+                m_curveType = CurveAdjustmentOptionType.CurveCurve;
+            }
             // GetAttribute returns an empty string for a missing attribute, so the length check
             // keeps the default gap.
             string gapValue = m_xmlElement.GetAttribute("minimumTransitionGap");
