@@ -246,10 +246,11 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
             if (m_parent != null)
                 {
-                // Unlike the standard evaluation, runtime variables are not added to the parser
+                // As in the standard evaluation, runtime variables are added to the parser
                 // here.
                 m_Parser.ResetVariables();
                 m_Parser.AddConstants(m_parent.GlobalVariables);
+                m_Parser.AddVariables(m_parent.RuntimeVariables);
                 m_Parser.AddVariables(m_varList);
 
                 List<TransitionDataHolder> customTransitionList = new List<TransitionDataHolder>();
@@ -424,11 +425,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                             }
 
                         // The collected transitions are appended after each key station. The list
-                        // is not cleared, so earlier items are appended again on later passes.
+                        // is then cleared, so each item is appended only once.
                         foreach (TransitionDataHolder item in customTransitionList)
                             {
                             standardTransitionList.Add(item);
                             }
+                        customTransitionList.Clear();
                         }
                     }
                 }
