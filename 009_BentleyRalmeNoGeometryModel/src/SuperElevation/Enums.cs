@@ -6,14 +6,18 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
     public class Enums
     {
         /// <summary>
-        /// Only the types listed count as numbers; Double, Int64 and the other integer types come
+        /// Only the types listed count as numbers; any other type comes
         /// back as UnknownType.
         /// </summary>
         public static eEvalType GetEvalType(Type systemType)
         {
             if (systemType == Type.GetType("System.Single") ||
+                systemType == Type.GetType("System.Double") ||
                 systemType == Type.GetType("System.Decimal") ||
+                systemType == Type.GetType("System.Int16") ||
                 systemType == Type.GetType("System.Int32") ||
+                systemType == Type.GetType("System.Int64") ||
+                systemType == Type.GetType("System.UInt32") ||
                 systemType == Type.GetType("System.UInt16") ||
                 systemType == Type.GetType("System.UInt64"))
             {
