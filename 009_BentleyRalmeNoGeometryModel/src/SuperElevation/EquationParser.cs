@@ -12,6 +12,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         private VariableTable m_varTable;
         private Parser m_Parser;
         private List<String> m_logBuffer = new List<string>();
+        private List<string> m_expanding = new List<string>();
         public Bentley.RalmeNo.GeometryModel.SuperElevation.SuperElevationHelpers.LogFileWriter m_logWriter;
         
         //
@@ -266,8 +267,21 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                                 
                                 // Variables nested in this variable's equation are expanded
                                 // recursively before parsing; a variable that refers back to
-                                // itself recurses with no limit.
-                                newEquation= ReplaceVariables(newEquation);
+                                // itself throws.
+                                string expandName = tok.m_value.ToString();
+                                if (m_expanding.Contains(expandName))
+                                {
+                                    throw new Exception("Variable " + expandName + " refers back to itself.");
+                                }
+                                m_expanding.Add(expandName);
+                                try
+                                {
+                                    newEquation= ReplaceVariables(newEquation);
+                                }
+                                finally
+                                {
+                                    m_expanding.Remove(expandName);
+                                }
                                 opcode     = parser.Parse(newEquation);
                                
                                 name = tok2.Value;
