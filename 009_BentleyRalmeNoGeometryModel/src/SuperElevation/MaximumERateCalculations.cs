@@ -380,9 +380,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         AddRate(entry.Radius, entry.ERate);
                     }
                 }
-                // The sort is by the eRate string (see RateEntry.CompareTo), which is ordinal text
-                // order, not by radius.
-                m_rateEntries.Sort();
+                // The sort is by descending radius, the order ComputeRate expects.
+                m_rateEntries.Sort((a, b) => b.Radius.CompareTo(a.Radius));
             }
         }
         public bool Contains(string eRate)
