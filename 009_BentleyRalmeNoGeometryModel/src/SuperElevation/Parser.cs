@@ -268,10 +268,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                             else
                             {
                                 Next();
-                                // The right side is parsed at priority none, so it absorbs the
-                                // whole rest of the expression, including any lower-priority
-                                // operators.
-                                codeRight = ParseExpr(null, Enums.ePriority.none);
+                                // The right side is parsed at and priority, so lower-priority
+                                // operators are left to the caller.
+                                codeRight = ParseExpr(codeLeft, Enums.ePriority.and);
                                 codeLeft = new OpCodeBinary(m_Tokenizer, codeLeft, oper, codeRight);
                                 goto endswitch2;
                             }
@@ -476,6 +475,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     {
                         break; // use dimension name
                     }
+                    if (exponentCue + 2 >= str.Length || !char.IsDigit(str[exponentCue + 2]))
+                    {
+                        break;
+                    }
                     char operationChar = str[exponentCue + 1];
                     char cur = str[exponentCue + 2];
                     // count runs 3 past the E while scanning digits. count - 3 is the length of
@@ -503,10 +506,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     {
                         // string.Replace changes every identical occurrence at once, and the next
                         // search restarts from the beginning of the rewritten string.
-                        str = str.Replace(str.Substring(exponentCue, count - 1), " * 0." + toInsert + "1");
+                        str = str.Replace(str.Substring(exponentCue, count - 1), " * " + (number == 0 ? "1" : "0." + toInsert + "1"));
                     } else if (operationChar == '+')
                     {
-                        str = str.Replace(str.Substring(exponentCue, count - 1), " * 10" + toInsert);
+                        str = str.Replace(str.Substring(exponentCue, count - 1), " * " + (number == 0 ? "1" : "10" + toInsert));
                     } else
                     {
                         // An exponent without an explicit sign, such as "1E3", stops the
