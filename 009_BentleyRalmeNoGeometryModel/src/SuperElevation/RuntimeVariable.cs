@@ -243,6 +243,13 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             name.Value = m_name;
             newElement.Attributes.Append(name);
 
+            if (!String.IsNullOrEmpty(m_displayName))
+                {
+                XmlAttribute displayName = doc.CreateAttribute("displayName");
+                displayName.Value = m_displayName;
+                newElement.Attributes.Append(displayName);
+                }
+
             XmlAttribute type = doc.CreateAttribute("type");
             switch(m_type)
                 {
