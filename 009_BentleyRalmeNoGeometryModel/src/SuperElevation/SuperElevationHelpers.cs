@@ -915,10 +915,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 							string transitionName = rule.TargetSuperElevationTransition.Name;
 							
 							if ( !string.IsNullOrEmpty ( transitionName ) && !list.Contains ( transitionName ) )
+							{
 								list.Add ( transitionName ); 
 								
-							// recursively find other targets.
-							GetPossibleCircularConstraints ( type, rule.TargetSuperElevationTransition, ref list );
+								// recursively find other targets.
+								GetPossibleCircularConstraints ( type, rule.TargetSuperElevationTransition, ref list );
+							}
 						}
 				    }
 				}
@@ -1597,9 +1599,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 			{
 				rule.TargetSuperElevationSection.BeginCompute ( true );
 				
-				// Old transitions are removed before the file is checked. A missing file therefore
-				// leaves the section with no transitions, still inside a Begin/EndCompute pair.
-				rule.RemoveTransitions();
+				// Old transitions are removed only when the rule file exists, inside the
+				// Begin/EndCompute pair.
+				if ( File.Exists ( rule.RuleFile ) )
+					rule.RemoveTransitions();
 				
 				if ( File.Exists ( rule.RuleFile ) )
 				{
