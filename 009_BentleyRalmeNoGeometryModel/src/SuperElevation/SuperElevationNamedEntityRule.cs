@@ -328,9 +328,11 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     {
                         if (t.RDPointType == RDSuperPointType.FullSuper)
                         {
-                            // A positive full super takes the absolute value of the max slope. A
-                            // zero or negative one takes the max slope exactly as stored.
-                            slopeEntry.Value = (t.CrossSlope > 0.0) ? Math.Abs(referenceMaxCrossSlopeEntry.Value) : referenceMaxCrossSlopeEntry.Value;
+                            // A positive full super takes the absolute value of the max slope, a
+                            // negative one takes its negated absolute value, and a zero one takes
+                            // the max slope exactly as stored.
+                            slopeEntry.Value = (t.CrossSlope > 0.0) ? Math.Abs(referenceMaxCrossSlopeEntry.Value)
+                                : (t.CrossSlope < 0.0) ? -Math.Abs(referenceMaxCrossSlopeEntry.Value) : referenceMaxCrossSlopeEntry.Value;
                         }
                         else if(t.RDPointType == RDSuperPointType.NormalCrown)
                         {
