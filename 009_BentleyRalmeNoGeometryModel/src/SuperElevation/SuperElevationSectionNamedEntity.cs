@@ -360,8 +360,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         offset = -sp2.X;
                         width = sp2.X - sp1.X;
                         // Width cannot be zero here for distinct X values, but two points with
-                        // equal X give a zero width, and the slope division then yields infinity
-                        // or NaN.
+                        // equal X give a zero width; such a pair is skipped below.
                         slope = (sp1.Y - sp2.Y) / width;
                     }
                     else if (sp1.X > 0.0f || ComparisonHelpers.DistancesNearEqual(sp1.X, 0.0f))
@@ -378,6 +377,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     {
                         // A pair that straddles the centerline belongs to neither side and is not
                         // turned into a lane.
+                        continue;
+                    }
+
+                    // A pair with no width, such as a vertical face, is not turned into a lane.
+                    if (ComparisonHelpers.DistancesNearEqual(width, 0.0f))
+                    {
                         continue;
                     }
 
