@@ -155,6 +155,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 m_varList.Add(var);
             }
+
+            //Initialize our parser
+            m_eqParser = new EquationParser();
         }
 
         public string Name
@@ -215,7 +218,10 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             }
             catch (Exception e)
             {
-                m_parent.LogWriter.AddErrorElement("Transition Equation Evaluate", e.Message);
+                if (m_parent != null)
+                {
+                    m_parent.LogWriter.AddErrorElement("Transition Equation Evaluate", e.Message);
+                }
                 return 0;
             }
         }
