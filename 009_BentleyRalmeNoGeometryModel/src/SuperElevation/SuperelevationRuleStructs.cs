@@ -499,9 +499,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         this.m_dBeginRunoff = dReverseCrown;
 
                         // Extends the transition into the arc by the crown-to-rate share of the
-                        // part not on the tangent. If dCross is 0 while the crown is not, this
-                        // divides by zero.
-                        this.m_dBeginSuperAdj = dReverseCrown * Math.Abs(normalCrown / dCross) * (1.0 - dPerLanes);
+                        // part not on the tangent. If dCross is 0, the adjust is 0.
+                        this.m_dBeginSuperAdj = dCross == 0.0 ? 0.0 : dReverseCrown * Math.Abs(normalCrown / dCross) * (1.0 - dPerLanes);
                     }
                     else
                     {
@@ -578,7 +577,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                             this.m_generalInfo.m_dStopCirStns[this.m_generalInfo.m_nArcs - 1] + dReverseCrown * dPerLanes;
                         this.m_dEndRunoff = dReverseCrown;
 
-                        this.m_dEndSuperAdj = dReverseCrown * Math.Abs(normalCrown / dCross) * (1.0 - dPerLanes);
+                        this.m_dEndSuperAdj = dCross == 0.0 ? 0.0 : dReverseCrown * Math.Abs(normalCrown / dCross) * (1.0 - dPerLanes);
                     }
                     else
                     {
