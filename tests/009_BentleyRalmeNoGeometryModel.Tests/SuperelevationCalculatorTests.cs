@@ -110,5 +110,67 @@ namespace GeometryModel.Tests
             Assert.Equal(30.0, lengths.GetLength(0.01, true), 9);
             Assert.Equal(50.0, lengths.GetLength(0.08, true), 9);
         }
+
+        [Fact]
+        public void ExactMatchTableFindsALaterEntry()
+        {
+            var table = new Table("speed", "exactMatch", "", new System.Collections.Generic.List<TableEntry> { new TableEntry("50", 1.0), new TableEntry("60", 2.0), new TableEntry("70", 3.0) });
+
+            Assert.Equal(2.0, table.Value("60"), 9);
+        }
+
+        [Fact]
+        public void UnitsSetByNameConvertLengths()
+        {
+            var calculator = new SuperelevationCalculator(m_file);
+            calculator.SetUnits("foot", "", "");
+
+            Assert.Equal(0.3048, calculator.Units.ConvertToMetric(1.0), 9);
+        }
+
+        [Fact]
+        public void SavedRuntimeVariableKeepsItsDisplayName()
+        {
+            var variable = new RuntimeVariable("e", "Max rate", VariableType.DoubleVariable, "0.06", "", OverrideInternalOptionVariableType.None);
+
+            Assert.Equal("Max rate", new RuntimeVariable(variable.CreateXmlElement(new System.Xml.XmlDocument())).DisplayName);
+        }
+
+        [Fact]
+        public void TokenizerStepsPastAnUnknownCharacter()
+        {
+            var tokenizer = new Tokenizer("a&b");
+            tokenizer.NextToken(false);
+            tokenizer.NextToken(false);
+
+            Assert.Equal("b", tokenizer.NextToken(false).Value);
+        }
+
+        [Fact]
+        public void AndBindsTighterThanOr()
+        {
+            Assert.Equal("True", new EquationParser().Parse("false and false or true", null));
+        }
+
+        [Fact]
+        public void MergedRateTableIsReadFromTheLargestRadiusDown()
+        {
+            var table = new DesignSpeedRateTable("60");
+            table.AddRate(1000, "0.02");
+            var other = new DesignSpeedRateTable("60");
+            other.AddRate(1500, "NC");
+            table.Merge(other);
+
+            Assert.Equal(-999.0, table.ComputeRate(2000, true), 9);
+        }
+
+        [Fact]
+        public void CurveToCurveOptionIsWrittenBackAsCurveToCurve()
+        {
+            var doc = new System.Xml.XmlDocument();
+            doc.LoadXml("<CurveCurveAdjustmentOption adjustmentType=\"None\" />");
+
+            Assert.Equal("CurveCurveAdjustmentOption", new CurveAdjustmentOption(doc.DocumentElement).CreateXmlElement(doc).LocalName);
+        }
     }
 }

@@ -260,7 +260,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                                 }
                             else if (isnumeric == false || InterpolationType == "exactMatch")
                                 {
-                                return -1.0;
+                                if (i == m_tableEntries.Count - 1)
+                                    return -1.0;
                                 }
                             else if (Double.TryParse(m_tableEntries[i].InputValue, NumberStyles.Number, CultureInfo.InvariantCulture, out inputvalue1) && 
                                         Double.TryParse(m_tableEntries[i + 1].InputValue, NumberStyles.Number, CultureInfo.InvariantCulture, out inputvalue2)
