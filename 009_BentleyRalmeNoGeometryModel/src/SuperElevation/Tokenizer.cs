@@ -621,12 +621,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 }
 
             // When no identifier character was consumed, the current character is put into the
-            // value as a one-character variable token. Because NextChar is not called here, the
-            // retry loop in NextToken has not advanced. The next call to NextToken sees the same
-            // character again.
+            // value as a one-character variable token. NextChar is called here so the next call
+            // to NextToken starts after that character.
             if (s1 == "")
                 {
                 m_value += m_CurrentChar;
+                NextChar();
                 m_Type = Enums.eTokenType.value_variable;
                 return;
                 }
@@ -659,7 +659,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 }
 
             // Allow for the use of comma decimal separators
-            if (m_CurrentChar == ',' && System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator == ",")
+            if (m_CurrentChar == ',' && System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator == ","
+                && m_Pos < m_Len && Char.IsDigit(m_String[m_Pos]))
                 {
                 char tempChar = m_CurrentChar;
                 NextChar();
