@@ -73,6 +73,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
         public Units(string length, string crossSlopeRV, string stationRV)
         {
             m_lengthUnit = ConvertStringToUnitType(length);
+            m_UnitConverter = new SuperElevationHelpers.UnitConverter(m_lengthUnit);
 
             // Get the CrossSlope rounding value
             if (!string.IsNullOrEmpty(crossSlopeRV))
