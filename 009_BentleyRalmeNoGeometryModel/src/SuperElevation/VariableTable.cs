@@ -230,8 +230,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             // Once computed, the value is cached so later calls skip the lookup.
             if (row[COL_EQ].ToString() == "" && Convert.ToBoolean(row["Evaluated"]) == false)
                 {
-                Variable var = (Variable)row["Variable Object"];
-                if (var.HasTable())
+                Variable var = row["Variable Object"] as Variable;
+                if (var != null && var.HasTable())
                     {
                     // The lookup input is resolved through GetValue, so a chain of table-driven
                     // variables is evaluated on demand. The result is written with the invariant
