@@ -390,7 +390,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         internal SuperElevationSpace(LinearEntity2dInPlan linearDefinition, bool wantDtm)
         {
-            this.m_hasNoModel = false;
+            this.m_hasNoModel = !wantDtm;
             this.m_superElevationLaneEntityNameSet.ObjectReference = new SuperElevationLaneEntityNameSet();
             this.m_linearElement.ObjectReference = linearDefinition;
             // The current reverse status is captured at construction. Because EvaluateOnNew is
