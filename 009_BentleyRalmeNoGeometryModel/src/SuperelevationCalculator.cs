@@ -45,17 +45,16 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                if (m_backExtenOrTrimfInfoHolder.ObjectReference == null)
+                if (BackIntervalMarkerDefinitionHolder.ObjectReference == null)
                     return null;
-                return m_backExtenOrTrimfInfoHolder.ObjectReference as IntervalMarkerDefinitionRuleInterest;
+                return BackIntervalMarkerDefinitionHolder.ObjectReference as IntervalMarkerDefinitionRuleInterest;
             }
         }
 
         public void SetTruncateOption(OptionEntry<ElementExtendOrTrimElementOption> truncateOption)
         {
-            // This writes a private field that nothing else here reads. TruncateOption uses the
-            // accessor instead.
-            m_truncateOption.Value = truncateOption.Value;
+            // The value is written through the accessor, which TruncateOption also uses.
+            TruncateOption.Value = truncateOption.Value;
         }
 
         public IntervalDefinitionRule SetBackElementExtendOrTrimRule(CivilModel civilModel, bool isTrimmed,
@@ -87,10 +86,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
         internal IObjectHolder BackIntervalMarkerDefinitionHolder
         {
-            get { return m_backExtenOrTrimfInfoHolder; }
+            get { return m_transitionInstanceAccessor.BackExtenOrTrimfInfoHolder; }
             set
             {
-                m_backExtenOrTrimfInfoHolder = value;
+                m_transitionInstanceAccessor.BackExtenOrTrimfInfoHolder = value;
             }
         }
 
