@@ -708,7 +708,7 @@ namespace Bentley.RalmeNo.GeometryModel
             /// </summary>
             private PointGroup CreateFeaturizedPointGroup (string name, IEnumerable<PointEntity3d> pointEntities, IFeatureFactory factory)
                 {
-                var element = CreatePointGroup (pointEntities);
+                var element = PointGroup.Create (pointEntities);
 
                 AddEntity (name, element, factory);
 
