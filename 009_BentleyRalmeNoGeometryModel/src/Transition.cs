@@ -604,13 +604,13 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get
                 {
-                TransitionLink transitionLink = new TransitionLink(GetTransitionLinkType(), false);
+                TransitionLink transitionLink = new TransitionLink(AheadTransition.GetTransitionLinkType(), false);
                 if (transitionLink.Type != TransitionLinkType.None)
                     {
-                    // The value comes from the ahead entry, but the link type and the SpiralRL
-                    // square root still follow DefinitionMethod.
+                    // The value, the link type and the SpiralRL square root all follow the ahead
+                    // entry and ahead method.
                     double transitionLinkValue = Math.Abs(GetAheadEntryValue());
-                    if (DefinitionMethod == TransitionDefinitionMethod.SpiralRL)
+                    if (AheadSpiralDefinitionMethod == TransitionDefinitionMethod.SpiralRL)
                         {
                         transitionLinkValue = Math.Sqrt(transitionLinkValue);
                         }
@@ -945,8 +945,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     double curveLength = (m_backEntry as DistanceEntry).Value;
                     return curveLength;
                 case TransitionDefinitionMethod.CurveDeltaR:
-                    double curveDeltaR = (m_backEntry as DistanceEntry).Value;
-                    return curveDeltaR * RadiusEntry.Value;
+                    return GetCurveLength(0.0);
                 default:
                     return 0;
                 }
@@ -1002,8 +1001,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // radius here divides by zero.
                     return curveLength / RadiusEntry.Value;
                 case TransitionDefinitionMethod.CurveDeltaR:
-                    double curveDeltaR = (m_backEntry as DistanceEntry).Value;
-                    return curveDeltaR;
+                    return GetCurveDeflection(0.0);
                 default:
                     return 0;
                 }
@@ -1047,11 +1045,9 @@ namespace Bentley.RalmeNo.GeometryModel
             switch (m_backMethod)
                 {
                 case TransitionDefinitionMethod.CurveDeflection:
-                    double curveDeflection = (m_backEntry as AngleEntry).Value;
-                    return curveDeflection;
+                    return GetCurveDeltaR(0.0);
                 case TransitionDefinitionMethod.CurveLength:
-                    double curveLength = (m_backEntry as DistanceEntry).Value;
-                    return curveLength / RadiusEntry.Value;
+                    return GetCurveDeltaR(0.0);
                 case TransitionDefinitionMethod.CurveDeltaR:
                     double curveDeltaR = (m_backEntry as DistanceEntry).Value;
                     return curveDeltaR;
