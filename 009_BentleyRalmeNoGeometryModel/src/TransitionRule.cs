@@ -371,8 +371,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
             AheadTransitionType.Value = TransitionDefinitionType.DoubleSpiral;
             m_aheadTransitionBackSpiralDefinitionMethod.Value = transitionDefinition.BackSpiralDefinitionMethod;
-            // For a double spiral, the ahead method is first set from the definition's ahead
-            // spiral method here. It is then overwritten by DefinitionMethod at the end of the
+            // For a double spiral, the ahead method is set from the definition's ahead
+            // spiral method here. It is kept by the final assignment at the end of the
             // method.
             m_aheadTransitionDefinitionMethod.Value = transitionDefinition.AheadSpiralDefinitionMethod;
             }
@@ -424,8 +424,9 @@ namespace Bentley.RalmeNo.GeometryModel
                RemoveEntry((int) EntryTag.AheadTransitionEntry, AheadTransitionEntry);
             } 
          
-         // This final assignment always wins over the value set in the double-spiral branch.
-         m_aheadTransitionDefinitionMethod.Value = transitionDefinition.DefinitionMethod;
+         // This final assignment applies only to a simple transition; a double spiral keeps the value set above.
+         if (!transitionDefinition.IsDoubleSpiral)
+            m_aheadTransitionDefinitionMethod.Value = transitionDefinition.DefinitionMethod;
          }
 
       /// <summary>
