@@ -785,7 +785,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     m_backTransitionDeflection = new EntryHolder<AngleEntry>(new AngleEntry(backTransitionLink.GetSpiralDeflection(startCurvature, commonRadius)));
 
                 if (m_backTransitionDeltaR != null && m_backTransitionDeltaR.IsPassive)
-                    m_backTransitionDeltaR = new EntryHolder<DistanceEntry>(new DistanceEntry(backTransitionLink.GetSpiralDeltaR(0.0, commonRadius)));
+                    m_backTransitionDeltaR = new EntryHolder<DistanceEntry>(new DistanceEntry(backTransitionLink.GetSpiralDeltaR(startCurvature, commonRadius)));
             }
             #endregion
 
