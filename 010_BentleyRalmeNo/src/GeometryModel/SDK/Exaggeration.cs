@@ -42,6 +42,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             // The handler is attached after the initial text is set, so filling the box does not
             // write back to the view.
             m_exaggerationBox.SelectedValueChanged += OnExaggerationChanged;
+            m_exaggerationBox.KeyDown += new KeyEventHandler(OnExaggerationBoxKeyDown);
 
 			this.SuspendLayout();
 			Controls.Add(m_exaggerationBox);
@@ -53,9 +54,16 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 			this.ResumeLayout();
 		}
 
+        private void OnExaggerationBoxKeyDown(Object sender, KeyEventArgs e)
+        {
+            double typed;
+            if (e.KeyCode == Keys.Enter && Double.TryParse(m_exaggerationBox.Text, out typed))
+                OnExaggerationChanged(sender, e);
+        }
+
         /// <summary>
-        /// Writes the chosen exaggeration to the bound view and redraws it. The handler fires only
-        /// on selection changes, not on typed text alone.
+        /// Writes the chosen exaggeration to the bound view and redraws it. The handler fires on
+        /// selection changes, and on typed text when Enter is pressed.
         /// </summary>
         unsafe void OnExaggerationChanged(Object sender, EventArgs args)
         {
