@@ -239,7 +239,7 @@ namespace Bentley.RalmeNo.SDK
     /// <summary>
     /// Enumerable over annotation definitions. This type only ever sets m_generator to null, so
     /// every GetEnumerator call wraps the same AnnotationDefinitionEnumerator, and each new
-    /// enumeration continues from wherever the previous one left off.
+    /// enumeration resets it and starts again from the first item.
     /// </summary>
     class AnnotationDefinitionCollection : System.Collections.Generic.IEnumerable
         <Bentley.RalmeNo.GeometryModel.SDK.AnnotationDefinition>
@@ -267,7 +267,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new AnnotationDefinitionEnumerator2(m_col);
+                var enumerator = new AnnotationDefinitionEnumerator2(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 
@@ -492,7 +494,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new RoleSetOverridesEnumerator(m_col);
+                var enumerator = new RoleSetOverridesEnumerator(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 
@@ -748,7 +752,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new AnnotationEnumerator(m_col);
+                var enumerator = new AnnotationEnumerator(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 
@@ -836,7 +842,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new GeometryPresentationEnumerator2(m_col);
+                var enumerator = new GeometryPresentationEnumerator2(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 
@@ -935,7 +943,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new CantStationPointEnumerator(m_col);
+                var enumerator = new CantStationPointEnumerator(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 
@@ -1181,7 +1191,9 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                return new FeaturizedModelEntityEnumerator(m_col);
+                var enumerator = new FeaturizedModelEntityEnumerator(m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
 

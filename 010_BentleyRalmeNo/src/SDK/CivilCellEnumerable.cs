@@ -31,7 +31,9 @@ namespace Bentley.RalmeNo.SDK
                 // not share a cursor.
                 return new  CivilCellEnumerator (m_generator());
             }
-            return new  CivilCellEnumerator (m_col);
+            var enumerator = new  CivilCellEnumerator (m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
     #region IEnumerable<CivilCell> Members

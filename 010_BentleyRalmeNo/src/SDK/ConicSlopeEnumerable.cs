@@ -38,7 +38,9 @@ namespace Bentley.RalmeNo.SDK
             }
             // Shares m_col across enumerators, so one enumerator's progress is visible to the
             // others.
-            return new ConicSlopeEnumerator(m_col);
+            var enumerator = new ConicSlopeEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<GM.ConicSlope> IEnumerable<GM.ConicSlope>.GetEnumerator()

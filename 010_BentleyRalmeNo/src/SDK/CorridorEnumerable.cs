@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
                 // enumerations stay independent.
                 return new  CorridorEnumerator (m_generator());
             }
-            return new  CorridorEnumerator (m_col);
+            var enumerator = new  CorridorEnumerator (m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
     #region IEnumerable<Corridor> Members

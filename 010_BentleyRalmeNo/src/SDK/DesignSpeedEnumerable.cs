@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.DesignSpeedEnumerator(m_generator());
             }
-            return new SDK.DesignSpeedEnumerator(m_col);
+            var enumerator = new SDK.DesignSpeedEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.DesignSpeed> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.DesignSpeed>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

@@ -38,7 +38,9 @@ namespace Bentley.RalmeNo.SDK
             }
             // Every enumerator here wraps the same m_col, so their MoveNext calls advance one
             // shared cursor.
-            return new FlowModelComponentEnumerator(m_col);
+            var enumerator = new FlowModelComponentEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<GM.FlowModelComponent> IEnumerable<GM.FlowModelComponent>.GetEnumerator()

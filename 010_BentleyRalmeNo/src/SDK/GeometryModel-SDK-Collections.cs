@@ -37,9 +37,11 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared collection is not reset here, so a second enumeration continues from
-                // wherever the first one stopped.
-                return new TemplateDropEnumerator(this.m_col);
+                // The shared collection is reset here, so a second enumeration starts again from
+                // the first item.
+                var enumerator = new TemplateDropEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         /// <summary>
@@ -92,8 +94,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new KeyStationEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new KeyStationEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<KeyStation> IEnumerable<KeyStation>.GetEnumerator()
@@ -142,8 +146,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new PointControlEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new PointControlEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<PointControl> IEnumerable<PointControl>.GetEnumerator()
@@ -191,8 +197,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new SecondaryAlignmentEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new SecondaryAlignmentEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<SecondaryAlignment> IEnumerable<SecondaryAlignment>.GetEnumerator()
@@ -240,8 +248,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new TransitionEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new TransitionEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<Transition> IEnumerable<Transition>.GetEnumerator()
@@ -289,8 +299,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new ParametricConstraintEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new ParametricConstraintEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<ParametricConstraint> IEnumerable<ParametricConstraint>.GetEnumerator()
@@ -339,8 +351,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new CurveWideningEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new CurveWideningEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<CurveWidening> IEnumerable<CurveWidening>.GetEnumerator()
@@ -388,8 +402,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new EndConditionExceptionEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new EndConditionExceptionEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<EndConditionException> IEnumerable<EndConditionException>.GetEnumerator()
@@ -437,8 +453,10 @@ namespace Bentley.RalmeNo.SDK
             }
             else
             {
-                // The shared cursor is not reset before it is handed out.
-                return new CorridorSurfaceEnumerator(this.m_col);
+                // The shared cursor is reset before it is handed out.
+                var enumerator = new CorridorSurfaceEnumerator(this.m_col);
+                enumerator.Reset();
+                return enumerator;
             }
         }
         IEnumerator<CorridorSurface> IEnumerable<CorridorSurface>.GetEnumerator()

@@ -34,7 +34,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.ImportedEntityEnumerator(m_generator());
             }
-            return new SDK.ImportedEntityEnumerator(m_col);
+            var enumerator = new SDK.ImportedEntityEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.ImportedEntity> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.ImportedEntity>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

@@ -34,7 +34,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.KeyStationListEnumerator(m_generator());
             }
-            return new SDK.KeyStationListEnumerator(m_col);
+            var enumerator = new SDK.KeyStationListEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.KeyStationList> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.KeyStationList>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

@@ -34,7 +34,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.KeyStationPointEnumerator(m_generator());
             }
-            return new SDK.KeyStationPointEnumerator(m_col);
+            var enumerator = new SDK.KeyStationPointEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.KeyStationPoint> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.KeyStationPoint>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

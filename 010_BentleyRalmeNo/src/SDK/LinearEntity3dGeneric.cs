@@ -97,7 +97,9 @@ namespace Bentley.RalmeNo.SDK
                 // independent.
                 return new  LinearEntity3dEnumerator (m_generator());
             }
-            return new  LinearEntity3dEnumerator (m_col);
+            var enumerator = new  LinearEntity3dEnumerator (m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
     #region IEnumerable<LinearEntity3d> Members

@@ -40,7 +40,9 @@ namespace Bentley.RalmeNo.SDK
             }
             // All enumerators created here share m_col, so moving or resetting one also moves the
             // others.
-            return new PointEntity2dEnumerator(m_col);
+            var enumerator = new PointEntity2dEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<GM.PointEntity2d> IEnumerable<GM.PointEntity2d>.GetEnumerator()

@@ -35,7 +35,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.PointEntity3dEnumerator(m_generator());
             }
-            return new SDK.PointEntity3dEnumerator(m_col);
+            var enumerator = new SDK.PointEntity3dEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.PointEntity3d> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.PointEntity3d>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

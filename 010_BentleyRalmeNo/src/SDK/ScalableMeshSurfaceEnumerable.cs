@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
                 // enumerations do not interfere.
                 return new  ScalableMeshSurfaceEnumerator (m_generator());
             }
-            return new  ScalableMeshSurfaceEnumerator (m_col);
+            System.Collections.Generic.IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.ScalableMeshSurface> enumerator = new  ScalableMeshSurfaceEnumerator (m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
     #region IEnumerable<ScalableMeshSurface> Members

@@ -35,7 +35,9 @@ namespace Bentley.RalmeNo.SDK
             // is used.
             if (null != m_generator)
                 return new SightVisibilitySectionEnumerator(m_generator());
-            return new SightVisibilitySectionEnumerator(m_col);
+            var enumerator = new SightVisibilitySectionEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SightVisibilitySection> IEnumerable<global::Bentley.RalmeNo.GeometryModel.SDK.SightVisibilitySection>.GetEnumerator()

@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.SpeedLimitEnumerator(m_generator());
             }
-            return new SDK.SpeedLimitEnumerator(m_col);
+            var enumerator = new SDK.SpeedLimitEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.SpeedLimit> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.SpeedLimit>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
             if (null != m_generator)             {
                 return new SDK.SpeedSectionEnumerator(m_generator());
             }
-            return new SDK.SpeedSectionEnumerator(m_col);
+            var enumerator = new SDK.SpeedSectionEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
             }
         IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.SpeedSection> IEnumerable<Bentley.RalmeNo.GeometryModel.SDK.SpeedSection>.GetEnumerator() { return  GetEnumeratorExp (); }
         public virtual System.Collections.IEnumerator GetEnumerator() { return  GetEnumeratorExp (); }

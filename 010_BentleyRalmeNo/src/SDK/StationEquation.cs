@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
      if (null != m_generator)
        return new global::Bentley.RalmeNo.SDK.StationEquationEnumerator (m_generator());
 
-     return new global::Bentley.RalmeNo.SDK.StationEquationEnumerator (m_col);
+     var enumerator = new global::Bentley.RalmeNo.SDK.StationEquationEnumerator (m_col);
+     enumerator.Reset();
+     return enumerator;
      }
    ///<summary>Create an enumerator to enumerate the geometry in this collection.</summary>
    System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.StationEquation> System.Collections.Generic.IEnumerable<global::Bentley.RalmeNo.GeometryModel.SDK.StationEquation>.GetEnumerator ()

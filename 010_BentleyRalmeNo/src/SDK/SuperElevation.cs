@@ -32,7 +32,9 @@ namespace Bentley.RalmeNo.SDK
      if (null != m_generator)
        return new global::Bentley.RalmeNo.SDK.SuperElevationEnumerator (m_generator());
 
-     return new global::Bentley.RalmeNo.SDK.SuperElevationEnumerator (m_col);
+     var enumerator = new global::Bentley.RalmeNo.SDK.SuperElevationEnumerator (m_col);
+     enumerator.Reset();
+     return enumerator;
      }
    ///<summary>Create an enumerator to enumerate the geometry in this collection.</summary>
    System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevation> System.Collections.Generic.IEnumerable<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevation>.GetEnumerator ()
@@ -71,7 +73,9 @@ namespace Bentley.RalmeNo.SDK
      if (null != m_generator)
        return new global::Bentley.RalmeNo.SDK.SuperElevationTransitionEnumerator (m_generator());
 
-     return new global::Bentley.RalmeNo.SDK.SuperElevationTransitionEnumerator (m_col);
+     var enumerator = new global::Bentley.RalmeNo.SDK.SuperElevationTransitionEnumerator (m_col);
+     enumerator.Reset();
+     return enumerator;
      }
    ///<summary>Create an enumerator to enumerate the geometry in this collection.</summary>
    System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevationTransition> System.Collections.Generic.IEnumerable<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevationTransition>.GetEnumerator ()

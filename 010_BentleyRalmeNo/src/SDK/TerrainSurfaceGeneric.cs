@@ -103,7 +103,9 @@ namespace Bentley.RalmeNo.SDK
                 // run at once without sharing a cursor.
                 return new  TerrainSurfaceEnumerator (m_generator());
             }
-            return new  TerrainSurfaceEnumerator (m_col);
+            var enumerator = new  TerrainSurfaceEnumerator (m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
     #region IEnumerable<TerrainSurface> Members

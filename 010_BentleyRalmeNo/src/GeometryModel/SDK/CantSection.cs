@@ -298,7 +298,9 @@ namespace Bentley.RalmeNo.SDK
             // cursor is reused and must be reset between passes.
             if (null != m_generator)
                 return new ProfileEnumerator(m_generator());
-            return new ProfileEnumerator(m_col);
+            var enumerator = new ProfileEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<Profile> IEnumerable<Profile>.GetEnumerator()
@@ -338,7 +340,9 @@ namespace Bentley.RalmeNo.SDK
         {
             if (null != m_generator)
                 return new LinearAssociatedSpaceEnumerator(m_generator());
-            return new LinearAssociatedSpaceEnumerator(m_col);
+            var enumerator = new LinearAssociatedSpaceEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<LinearAssociatedSpace> IEnumerable<LinearAssociatedSpace>.GetEnumerator()
@@ -379,7 +383,9 @@ namespace Bentley.RalmeNo.SDK
             // m_col is null here, so the generator branch is always taken for this constructor.
             if (null != m_generator)
                 return new CantEnumerator(m_generator());
-            return new CantEnumerator(m_col);
+            var enumerator = new CantEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<Cant> IEnumerable<Cant>.GetEnumerator()
@@ -419,7 +425,9 @@ namespace Bentley.RalmeNo.SDK
         {
             if (null != m_generator)
                 return new SuperElevationSectionEnumerator(m_generator());
-            return new SuperElevationSectionEnumerator(m_col);
+            var enumerator = new SuperElevationSectionEnumerator(m_col);
+            enumerator.Reset();
+            return enumerator;
         }
 
         IEnumerator<SuperElevationSection> IEnumerable<SuperElevationSection>.GetEnumerator()
