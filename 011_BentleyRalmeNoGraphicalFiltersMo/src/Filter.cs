@@ -526,13 +526,14 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel
             //do checks and return the result.
             Char[] valueChars = valueString.ToCharArray();
             Char[] wildCardChars = newWildCardString.ToCharArray();
+            int offset = 0; // value index minus pattern index
             for (int i = 0; i < wildCardChars.Length; ++i)
             {
-                // The value is shorter than the pattern at this point, so it cannot match; the
-                // same test also rejects an empty value against any non-empty pattern.
-                if (i > valueString.Length-1)
+                // The value is shorter than the pattern at this point, so it cannot match unless
+                // only a trailing '*' remains, which matches zero characters.
+                if (i + offset > valueString.Length-1)
                 {
-                    return (false);
+                    return (wildCardChars[i] == '*' && i == wildCardChars.Length-1);
                 }
                 // After the collapse above, a '?' simply skips a single character of the value.
                 if ((wildCardChars[i] == '?') || (wildCardChars[i] == '*'))
@@ -551,14 +552,15 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel
                             // Only the literal text up to the next wildcard is searched for, at
                             // its first occurrence from i on; the pattern and value indexes are
                             // then kept in step from there. Example: value "abcXdef", pattern
-                            // "ab*def": "def" is found at index 4 and i jumps to 6.
+                            // "ab*def": "def" is found at index 4 and the value position jumps to 6.
                             String remainder  = newWildCardString.Substring(remainderIdx).Replace('?', '*');
                             String[] subRemainders = remainder.Split(new Char[] {'*'});
-                            if (!valueString.Substring(i).Contains(subRemainders[0]))
+                            if (!valueString.Substring(i + offset).Contains(subRemainders[0]))
                                 return (false);
 
-                            int nextIdx = valueString.IndexOf(subRemainders[0], i) + subRemainders[0].Length-1;
-                            i = nextIdx;
+                            int nextIdx = valueString.IndexOf(subRemainders[0], i + offset) + subRemainders[0].Length-1;
+                            offset = nextIdx - (i + subRemainders[0].Length);
+                            i = nextIdx - offset;
                         }
                         // Once the pattern is used up, the method returns true even if value
                         // characters remain unchecked.
@@ -567,7 +569,7 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel
                         continue;
                     }
                 }
-                else if (wildCardChars[i] != valueChars[i])
+                else if (wildCardChars[i] != valueChars[i + offset])
                 {
                     return (false); // Doesn't match, return false.
                 }

@@ -43,5 +43,13 @@ namespace GraphicalFiltersModel.Tests
             Assert.Equal(new uint[] { 7, 3 }, target.ColorFilter);
             Assert.Equal(new[] { "Linear\\Road" }, target.TemplateFilter);
         }
+
+        [Fact]
+        public void WildcardStarsMatchAnyRunIncludingNone()
+        {
+            Assert.True(Filter.Match("axxbyc", "a*b*c"));
+            Assert.True(Filter.Match("abc", "abc*"));
+            Assert.False(Filter.Match("axxbyd", "a*b*c"));
+        }
     }
 }
