@@ -39,7 +39,7 @@ namespace Bentley.RalmeNo.Graphics
 
         static public DMatrix3d Bottom
             {
-            get { return new DMatrix3d ( -1, 0, 0, 0, -1, 0, 0, 0, -1 ); }
+            get { return new DMatrix3d ( 1, 0, 0, 0, -1, 0, 0, 0, -1 ); }
             }
 
         /// <summary>

@@ -75,6 +75,14 @@ namespace Bentley.RalmeNo.Graphics.Tests
         }
 
         [Fact]
+        public void BottomViewIsARotationNotAMirror()
+        {
+            DMatrix3d m = Rotations.Bottom;
+            double det = m.XX * (m.YY * m.ZZ - m.YZ * m.ZY) - m.XY * (m.YX * m.ZZ - m.YZ * m.ZX) + m.XZ * (m.YX * m.ZY - m.YY * m.ZX);
+            Assert.Equal(1.0, det);
+        }
+
+        [Fact]
         public void PlanTextKeepsItsAngleAnd3dTextHasNone()
         {
             var text = new TextString("A", new DPoint3d(1, 2, 0), new DPoint3d(1, 1, 1));
