@@ -116,7 +116,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// </summary>
         public LinearIntersection GetNearest (DPoint3d pt)
             {
-            // Builds a wrapper even when the collection is empty, because the index is then 0.
+            // Returns null when the collection is empty.
+            if (Count == 0)
+                return null;
             int i = GetIndexOfNearest (pt);
             return Item (i);
             }
