@@ -792,6 +792,7 @@ namespace Bentley.RalmeNo.LinearGeometry.LandXML
                                                 else
                                                     conv.Z =
                                                         Convert.ToDouble(splarr[2], CultureInfo.InvariantCulture);
+                                                ConvertMasterToDPoint3d(ref conv);
                                                 pnts[j++] = conv;
                                             }
                                             count++;
