@@ -106,6 +106,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             {
                 // otherCollection must be non-null, because its native pointer is read directly.
                 NativeLinearGeometry.Merge(m_linearPointsP, otherCollection.m_linearPointsP);
+                GC.KeepAlive(otherCollection);
                 GC.KeepAlive(this);
             }
 
@@ -126,6 +127,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 // otherCollection must be non-null, because its native pointer is read directly.
                 // isMergeCollections is passed straight to native.
                 NativeLinearGeometry.GetZFromPointCollection(m_linearPointsP, otherCollection.m_linearPointsP, isMergeCollections);
+                GC.KeepAlive(otherCollection);
                 GC.KeepAlive(this);
             }
 
