@@ -124,7 +124,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 // Once a segment is used up, enumeration moves to item 0 of the next non-null
                 // segment. A segment with Count 0 is passed over the same way.
                 if (this.linearSegmentsResults.SegmentPointsOnThisArray != null)
-                    if (iSegment < this.linearSegmentsResults.SegmentPointsOnThisArray.Length
+                    while (iSegment < this.linearSegmentsResults.SegmentPointsOnThisArray.Length
                         && location >= this.linearSegmentsResults.SegmentPointsOnThisArray[iSegment].Count)
                     {
                         location = 0;
