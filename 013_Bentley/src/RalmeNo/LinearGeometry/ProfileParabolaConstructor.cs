@@ -175,8 +175,8 @@ namespace Bentley.RalmeNo.LinearGeometry
                     }
 
                     // With two candidates, result is set to 1 only when candidate 1's end is
-                    // nearer in X. The value is never reset, so later iterations cannot switch
-                    // back from 1 to 0.
+                    // nearer in X. The value is reset to 0 at each iteration.
+                    result = 0;
                     if (count == 2)
                     {
                         // CreateTangentParabolaTwoElementsByRadius may return 2 results;
