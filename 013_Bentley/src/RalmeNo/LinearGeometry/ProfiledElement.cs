@@ -105,7 +105,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             if (curveStroke > 0.0)
                 lpc = StrokeByChord (curveStroke, lpc);
             if (profileStroke > 0.0)
-                StrokeByProfileChord (profileStroke);
+                StrokeByProfileChord (profileStroke, lpc);
             // The stroked points are written back as the element's Z-line before they are
             // returned.
             SetPointsZ (lpc, Base.__TOL__);
