@@ -287,9 +287,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         public DPoint3d GetLocalCoordinatesAtParameter(double t)
             {
             DPoint3d globalClothoidStart = this.GetPointAtParameterOffset(t, 0.0).Coordinates;
-            // The result is the intrinsic point minus the point at t, so it points from the
-            // sampled point back toward the clothoid origin.
-            return (DPoint3d)DPoint3d.Subtract(IntrinsicPoint, globalClothoidStart);
+            // The result is the point at t minus the intrinsic point, so it points from the
+            // clothoid origin toward the sampled point.
+            return (DPoint3d)DPoint3d.Subtract(globalClothoidStart, IntrinsicPoint);
             }
         #endregion
         /// <summary>
