@@ -146,10 +146,9 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             }
             set
             {
-                // Needs the first link to be a ComplexTransitionLink. Otherwise the cast gives
-                // null and the assignment throws NullReferenceException.
-                var complexTransitionLink = m_firstTransitionLink as ComplexTransitionLink;
-                complexTransitionLink.BackTransitionLink = value;
+                // The value is ignored when the first link is not a ComplexTransitionLink.
+                if (m_firstTransitionLink is ComplexTransitionLink complexTransitionLink)
+                    complexTransitionLink.BackTransitionLink = value;
             }
         }
         /// <summary>
@@ -167,10 +166,10 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             }
             set
             {
-                // Same requirement as the back setter: this throws if the first link is not
+                // Same as the back setter: the value is ignored if the first link is not
                 // complex.
-                var complexTransitionLink = m_firstTransitionLink as ComplexTransitionLink;
-                complexTransitionLink.AheadTransitionLink = value;
+                if (m_firstTransitionLink is ComplexTransitionLink complexTransitionLink)
+                    complexTransitionLink.AheadTransitionLink = value;
             }
         }
         /// <summary>
