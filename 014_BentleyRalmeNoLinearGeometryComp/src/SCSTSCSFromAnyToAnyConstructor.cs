@@ -51,6 +51,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// Bit flags: StartPoint sets 1 and EndPoint sets 2, so setting both gives 3.
         /// </summary>
         private byte pointSet = 0;// 0 - no point set, 1 - start point set, 2 - end point set, 3 - both points set
+        private bool elementsSwapped = false;
         /// <summary>
         /// Bit flags OR'ed by the setters: ArcRadius1 sets 1, ArcRadius2 sets 2 and RadiusRatio
         /// sets 4. Mixing the ratio with a radius produces values that no construction accepts.
@@ -92,7 +93,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             this.entranceSpiral2.Type = SpiralParameterType.None;
             this.exitSpiral1.Type = SpiralParameterType.None;
             this.exitSpiral2.Type = SpiralParameterType.None;
-            this.connectingTangentParameter.Type = TangentParameterType.Unspecified;
+            this.connectingTangentParameter.Type = TangentParameterType.None;
         }
         /// <summary>
         /// Could be used to construct a SCS-TS-CSC-S solution from any type of linear elements using clothoids.
@@ -206,9 +207,13 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             // handles it.
             if(pointSet == 2)
             {
-                LinearElement temp = element1;
-                element1 = element2;
-                element2 = temp;
+                if (!elementsSwapped)
+                {
+                    LinearElement temp = element1;
+                    element1 = element2;
+                    element2 = temp;
+                    elementsSwapped = true;
+                }
                 this.startPoint = this.endPoint;
                 bool te = adjustElement1;
                 adjustElement1 = adjustElement2;
@@ -665,12 +670,12 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                 if (connectingTangentParameter.Type == TangentParameterType.Direction)
                 {
                     bool isStartDirectionSet = false;
+                    double tangentDirection = this.connectingTangentParameter.ParameterValue;
                     if (this.pointSet == 2)
                     {
                         // The elements were swapped for an end-point-only input, so the tangent
-                        // direction is reversed to keep the same travel sense. This updates the
-                        // stored parameter itself.
-                        this.connectingTangentParameter.ParameterValue = this.connectingTangentParameter.ParameterValue + BCConversion.dc_pi;
+                        // direction is reversed to keep the same travel sense.
+                        tangentDirection = tangentDirection + BCConversion.dc_pi;
                     }
                     direction = BCMath.Direction2d(x.Coordinates.X, x.Coordinates.Y, nearPoint.X,
                             nearPoint.Y);
@@ -709,9 +714,9 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                     // the given tangent direction; isStartDirectionSet picks which of the two
                     // perpendiculars.
                     if (isStartDirectionSet)
-                        startDirection = BCMath.NormalizeAngle(this.connectingTangentParameter.ParameterValue - BCConversion.dc_piover2);
+                        startDirection = BCMath.NormalizeAngle(tangentDirection - BCConversion.dc_piover2);
                     else
-                        startDirection = BCMath.NormalizeAngle(this.connectingTangentParameter.ParameterValue + BCConversion.dc_piover2);
+                        startDirection = BCMath.NormalizeAngle(tangentDirection + BCConversion.dc_piover2);
                     double sweepAngle;
                     // Counter-clockwise sweep in (0, 2π]. The clockwise case subtracts 2π.
                     // Example: start 0, end π/2 gives +π/2 counter-clockwise and −3π/2 clockwise.
@@ -730,7 +735,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                     BCMath.LocateByDistanceDirection2d(out ax, out ay,
                                 firstArc.EndPoint.Coordinates.X, firstArc.EndPoint.Coordinates.Y, arcRadius2, direction);
                     DPoint3d pointTemp1 = new DPoint3d(ax, ay);
-                    Line secondArcLine = Line.Create4(pointTemp1, this.connectingTangentParameter.ParameterValue);
+                    Line secondArcLine = Line.Create4(pointTemp1, tangentDirection);
                     LinearIntersectionCollection intersectionsCollection = offsetElement.Intersect(secondArcLine);
                     int count = 0;
                     if (intersectionsCollection.Count != 0)
@@ -745,7 +750,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                         {
                             // Keeps an intersection only if it lies exactly R2 from element2
                             // within that element's own extent, not just on its extension.
-                            LinearPoint pt = GetProjectPoint(intersections[i], element2, this.arcRadius2, 0);
+                            LinearPoint pt = GetProjectPoint(intersections[i], element2, this.arcRadius2 + exitSpiral2RadialShift, 0);
                             if (pt == null)
                             {
                                 continue;
@@ -1289,7 +1294,8 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                 d = arc.StartDirection - BCConversion.dc_piover2;
             }
             // Compared after normalizing both angles, within TOLERANCE radians.
-            if (Math.Abs(BCMath.NormalizeAngle(d) - BCMath.NormalizeAngle(lp.TangentDirection)) < tolerance)
+            if (Math.Abs(BCMath.NormalizeAngle(d) - BCMath.NormalizeAngle(lp.TangentDirection)) < tolerance ||
+                Math.Abs(BCMath.NormalizeAngle(d) - BCMath.NormalizeAngle(lp.TangentDirection)) > BCConversion.dc_2pi - tolerance)
                 return true;
             return false;
         }
