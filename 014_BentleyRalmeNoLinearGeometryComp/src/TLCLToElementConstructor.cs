@@ -61,6 +61,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
                 // delete frees the handle.
                 Module1.ReleaseComplexOrBasicConstructionWrapper(ptr);
                 Module1.delete(ptr, 8uL);
+                m_ptr = null;
             }
             // Keeps this object reachable until the native calls return, so finalization cannot
             // overlap them.
