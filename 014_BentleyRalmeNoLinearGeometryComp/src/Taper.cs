@@ -57,7 +57,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
         /// <summary>
         /// Taper Destructor
         /// </summary>
-        private unsafe void FinalizeTaper() { BcTaper.DestroyTaper(NativeElement); GC.KeepAlive(this); }
+        private unsafe void FinalizeTaper() { if (m_nativePtr != IntPtr.Zero) { BcTaper.DestroyTaper((BcTaper*)m_nativePtr.ToPointer()); m_nativePtr = IntPtr.Zero; } GC.KeepAlive(this); }
 
         /// <summary>
         /// Back offset relative to the base element
