@@ -644,8 +644,8 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
                     // The callback is set only while SyncFrom is running, so plain CopyFrom skips
                     // the presentation sync. If AddGeometryAspectFromLibrary returned null, the
-                    // calls on aspect here would throw.
-                    if (this.m_presentationSync != null)
+                    // presentation sync is skipped for that reference.
+                    if (this.m_presentationSync != null && aspect != null)
                     {
                         aspect.SyncFrom(targetObjectSpace, targetModel,
                                         libraryObjectSpace, aspectReference.ReferencedObject, this.m_presentationSync);
