@@ -1302,7 +1302,7 @@ namespace Bentley.RalmeNo.ContentManagementModel {
       private bool IsRoleReferenced(Role role, Category category) {
          if (category == null) {
             // initial check asked on complete content
-            foreach (Category cat in CategoryAnnotationGroupNameSet!) {
+            foreach (Category cat in CategoryRoleNameSet!) {
                if (IsRoleReferenced(role, cat))
                   return true;
             }
