@@ -468,9 +468,8 @@ namespace Bentley.RalmeNo.ContentManagementModel
         /// <returns></returns>
         public bool DoesObjectSettingsProvidersAllowNoFeatureDefinition(Type domainClass)
         {           
-            // With no nested providers registered, every domain class is allowed, and the
-            // AllowNoFeatureDefinition flags are never read.
-            if (m_searchListOfNestedAppObjectSettingsProviderProviders.Count == 0)
+            // With no providers registered at all, every domain class is allowed.
+            if (m_appObjectSettingsProviderProviders.Count == 0 && m_searchListOfNestedAppObjectSettingsProviderProviders.Count == 0)
                 return true;
 
             foreach (ApplicationObjectSettingsProvider appObjectSettingsProvider in m_appObjectSettingsProviderProviders.Values)
