@@ -106,12 +106,12 @@ namespace Bentley.RalmeNo.ContentManagementModel
         }
 
         /// <summary>
-        /// Only the geometry aspect is stored here; the featurizedEntity argument is ignored, so
-        /// FeaturizedEntity stays null until its holder is bound elsewhere.
+        /// Stores both the geometry aspect and the featurized entity in their holders.
         /// </summary>
         internal GeometryAspectRule(GeometryAspect geometryAspect, FeaturizedEntity featurizedEntity)
         {
             m_geometryAspectHolder.ObjectReference = geometryAspect;
+            m_featurizedEntityHolder.ObjectReference = featurizedEntity;
         }
 
         #region IModelRule Implementation
@@ -265,6 +265,9 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
         private IEnumerable<RuleImpactOnTarget> GetImpactOnTargets()
         {
+            if (this.FeaturizedEntity == null)
+                yield break;
+
             //-------------------------
             // Rule has impact on current FeaturizedEntity modification
             yield return new RuleImpactOnTarget(B.EC.Persistence.ChangeSetElementState.Modified, this.FeaturizedEntity, true, false);
