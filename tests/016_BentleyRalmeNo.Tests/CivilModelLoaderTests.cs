@@ -1,4 +1,5 @@
 using System.Linq;
+using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
@@ -30,6 +31,17 @@ namespace BentleyRalmeNo.Tests
             Assert.Contains("Category___ObjectSettings", contentClasses);
             Assert.Contains("AnnotationGroupReference__RoleSetOverrides", contentClasses);
             Assert.NotNull(((ModelLightweightSchema)baseSchema).HeavyweightSchemaForExplicitClasses.Schema);
+        }
+
+        [Fact]
+        public void ClonedInstanceKeepsTheValues()
+        {
+            var itemType = new ECClass("KerbItem");
+            itemType.Add(new ECProperty("Material", Bentley.ECObjects.ECObjects.StringType));
+            IECInstance original = itemType.CreateInstance();
+            original["Material"].StringValue = "Granite";
+
+            Assert.Equal("Granite", CustomPropertiesProxy.CloneInstance(original)["Material"].StringValue);
         }
     }
 }

@@ -304,8 +304,8 @@ namespace Bentley.RalmeNo.Model
 
                 IECPropertyValue targetVal = target[propVal.AccessString];
 
-                // Only target slots reported as non-null are written.
-                if (!targetVal.IsNull)
+                // Only target slots that exist are written.
+                if (targetVal != null)
                 {
                     CopyPropertyValue(targetVal, propVal);
                 }
