@@ -87,9 +87,8 @@ namespace Bentley.RalmeNo.Model
         {
             if (m_instance != null)
             {
-                // Throws if the stored boolean is null; returns false only when no instance is
-                // held.
-                return m_instance.GetBoolean(accessString).Value;
+                // Returns false when the stored boolean is null.
+                return m_instance.GetBoolean(accessString) ?? false;
             }
             return false;
         }
@@ -103,8 +102,8 @@ namespace Bentley.RalmeNo.Model
         /// <param name="values"> Old values are discarded</param>
         protected void SetStringArray(string accessString, List<string> values)
         {
-            // A null or empty list leaves the existing array untouched instead of clearing it.
-            if (m_instance != null && values != null && values.Count > 0)
+            // A null list leaves the existing array untouched; an empty list clears it.
+            if (m_instance != null && values != null)
             {
                 IECArrayValue arr = m_instance.GetOrCreateArray(accessString);
 
