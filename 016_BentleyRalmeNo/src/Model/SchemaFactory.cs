@@ -197,6 +197,7 @@ namespace Bentley.RalmeNo.Model
             ECHelpers.SetRelationshipConstraintReverseDefaultDeepCopyProcessing (Rule__Entity_MandatoryTarget.Source);
             ECHelpers.SetRelationshipTargetHasProperties (Rule__Entity_MandatoryTarget);
             ECHelpers.SetRelationshipConstraintIsMandatory (Rule__Entity_MandatoryTarget.Source);
+            ECHelpers.SetRelationshipConstraintNoPersistChangePropagation (Rule__Entity_MandatoryTarget.Target);
             ECHelpers.SetRelationshipConstraintIsDependencyTarget (Rule__Entity_MandatoryTarget.Target);
             ECHelpers.SetRelationshipConstraintIsDependency (Rule__Entity_MandatoryTarget.Target);
             ECHelpers.SetRelationshipConstraintCanBeUnresolved (Rule__Entity_MandatoryTarget.Target);
