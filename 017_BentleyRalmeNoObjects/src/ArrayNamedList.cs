@@ -241,9 +241,10 @@ namespace Bentley.RalmeNo.Objects
 			// order.
 			if (m_list.TryGetValue (oldName, out o))
 				{
-				m_list.Remove (oldName);
-				// A newName already used by another entry, ignoring case, throws here after
-				// oldName has been removed, and the object is then lost.
+				if (StringComparer.CurrentCultureIgnoreCase.Equals (oldName, newName) || !m_list.ContainsKey (newName))
+					m_list.Remove (oldName);
+				// A newName already used by another entry, ignoring case, throws here while
+				// oldName is still in the list, so the object is kept.
 				m_list.Add (newName, o);
 				}
 			}

@@ -64,4 +64,40 @@ namespace Bentley.RalmeNo.Objects.Tests
             Assert.True(criteria.Valid(typeof(string)));
         }
     }
+
+    public class NamedListTests
+    {
+        [Fact]
+        public void RenameToATakenNameKeepsTheObject()
+        {
+            var list = new ArrayNamedList();
+            list.Add("pipe", "Pipe1");
+            list.Add("wall", "Wall1");
+            Assert.ThrowsAny<ArgumentException>(() => list.Rename("Pipe1", "WALL1"));
+            Assert.Equal("pipe", list["Pipe1"]);
+        }
+    }
+
+    public class QualifiedReferenceListTests
+    {
+        private sealed class Holder : IModelRelationshipInfoHolder
+        {
+            public Holder() { Info = new ModelRelationshipInfoInstance(this); }
+            public ModelRelationshipInfoInstance Info { get; private set; }
+            public void SetModelRelationshipInfo(ModelRelationshipInfoInstance info) { Info = info; }
+        }
+
+        [Fact]
+        public void InsertedReferenceGetsItsOwnSlot()
+        {
+            var inner = new ArrayListWithProperties();
+            var list = new QualifiedReferenceList(() => inner);
+            var b = new QualifiedReference("b", new Holder());
+            list.Add(new QualifiedReference("a", new Holder()));
+            list.Add(b);
+            list.Insert(0, new QualifiedReference("c", new Holder()));
+            Assert.Equal(3, list.Count);
+            Assert.Equal(2, list.IndexOf(b));
+        }
+    }
 }
