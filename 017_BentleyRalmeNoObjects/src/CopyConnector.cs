@@ -471,7 +471,7 @@ namespace Bentley.RalmeNo.Objects
 
                             // Adds only copies that are not already present, so repeated
                             // connection does not duplicate entries.
-                            if (m_copies.TryGetValue(obj, out copy) && !copyingChildList.Contains(copy))
+                            if (obj != null && m_copies.TryGetValue(obj, out copy) && !copyingChildList.Contains(copy))
                             {
                                 copyingChildList.Add(copy);
                             }
@@ -726,9 +726,9 @@ namespace Bentley.RalmeNo.Objects
                 {
                     bool differentCopy = false;
                     object copy = GetCopy(referencingObjectHolder.ObjectHolder.ObjectReference);
-                    if ((copy != null) && (objectHolder.ObjectReference == copy))
+                    if (copy != null)
                     {
-                        // We have a copy and it is already referenced in the holder
+                        // We have a copy of the referenced object
                         
                         differentCopy = true;
                     }
