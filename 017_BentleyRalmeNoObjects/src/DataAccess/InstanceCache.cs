@@ -55,7 +55,10 @@ namespace Bentley.RalmeNo.Objects.DataAccess
 
             foreach (RelationshipCache rel in m_relationsNoReadOnly.Values)
                 if (ECHelpers.IsDependentOnReferenceAttachment(rel.Relation.RelationshipClass.Target))
+                    {
                     rel.Parent.ResetCache(rel.Relation);
+                    rel.ResetCache();
+                    }
             }
 
 
@@ -80,7 +83,7 @@ namespace Bentley.RalmeNo.Objects.DataAccess
                     if (ObjectSpace.InstanceIdMatchesPrefix(kvp.Key, instanceIdPrefix))
                         toRemove.Add(kvp.Key);
                 foreach (string key in toRemove)
-                    m_rel.Remove(key);
+                    Delete(key);
                 }
 
             private bool IsSame(Dictionary<string, ObjectBucketInternal> rel)
