@@ -10,7 +10,7 @@ namespace Bentley.RalmeNo.Objects.DataAccess
     public class UnknownClassAccessor
     {
         [KeyName("BCO.UnknownClass")]
-        private class InnerAccessor : NamedValueAccessor<UnknownClassAccessor, IECClass> { }
+        private class InnerAccessor : NamedValueAccessor<UnknownClassAccessor.InnerAccessor, IECClass> { }
         /// <summary>
         /// Returns null when no class was recorded.
         /// </summary>
