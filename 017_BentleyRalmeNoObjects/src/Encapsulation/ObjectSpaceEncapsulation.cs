@@ -237,7 +237,7 @@ namespace Bentley.RalmeNo.Objects.Encapsulation
 
         public bool IsDisposed
         {
-            get { return RealObjectSpace.IsDisposed; }
+            get { return m_disposed || RealObjectSpace.IsDisposed; }
         }
 
         public void StartBulkMode()
@@ -495,7 +495,7 @@ namespace Bentley.RalmeNo.Objects.Encapsulation
         /// <summary>
         /// Runs at most once. An explicit dispose unhooks the engine events, disposes the engine
         /// space and drops the reference. After that, every member that dereferences
-        /// RealObjectSpace throws, including IsDisposed. The finalizer path skips the engine, which
+        /// RealObjectSpace throws, while IsDisposed reports true. The finalizer path skips the engine, which
         /// may already be finalized.
         /// </summary>
         private void Dispose(bool disposing)
