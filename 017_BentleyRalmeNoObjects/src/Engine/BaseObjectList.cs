@@ -836,7 +836,7 @@ namespace Bentley.RalmeNo.Objects.Engine
 			ObjectKeyInternal ecKey = ObjectKeyInternal.GetKey(value, ObjectSpace, true);
 			ObjectBucket bucketToRemove = GetBucketByKey(ecKey);
 			m_listHolder.AddInRemoved(bucketToRemove); //! has to be called  before Remove(key);
-			RemoveByKey(ecKey);
+			m_listHolder.Remove(ecKey);
 
 			// for ObjectList instance we also handle the miniSize cache here    
 			OnRemoveBucketInternal(bucketToRemove);
@@ -1824,9 +1824,9 @@ namespace Bentley.RalmeNo.Objects.Engine
 						else if (mValue == (m_list.Count - 1))
 						{
 							if (comp < 0) // if smaller than last insert before 
-							{ index = m_list.Count - 2; }
+							{ index = (this.CompareBucketOrderId(researchedOrdered, mValue - 1) < 0) ? (mValue - 1) : mValue; }
 							else
-							{ index = mValue; }
+							{ index = mValue + 1; }
 						}
 						found = true;
 					}
