@@ -1154,9 +1154,20 @@ internal 	partial class Instance
                 }
                 else
                 {
-                    // Assumes the relationship is bound on this instance; the indexer returns null
-                    // for an unbound relationship.
-                    foreach (ObjectBucket bucket in m_relations[rel].GetBuckets())
+                    // A relationship not bound on this instance is loaded from persistence
+                    // instead of the in-memory list.
+                    BaseObjectList boundList;
+                    if (!m_relations.TryGetValue(rel, out boundList) || boundList == null)
+                    {
+                        foreach (ObjectBucketInternal bck in LoadRelationships(rel, false))
+                        {
+                            ObjectBucket bucket = new ObjectBucket(bck, this);
+                            if (!bucket.IsUnresolved)
+                                gatherer.OnRelatedObject(rel, new ObjectAccessor(this.ObjectSpace, bucket.ObjectKey));
+                        }
+                        continue;
+                    }
+                    foreach (ObjectBucket bucket in boundList.GetBuckets())
                     {
                         if (!bucket.IsUnresolved)
                             gatherer.OnRelatedObject(rel, new ObjectAccessor(this.ObjectSpace, bucket.ObjectKey));
@@ -3467,7 +3478,7 @@ internal 	partial class Instance
                                 ObjectHolderWithProperties holder = new ObjectHolderWithProperties();
                                 if (arrListWithProperties.Count == 1)
                                 {
-                                    holder.ObjectReference = arrNamedList[0];
+                                    holder.ObjectReference = arrListWithProperties[0];
                                     holder.ModelRelationshipInfo = modelRelationshipInfo;
                                 }
                                 lightClass.SetObjectHolderWithProperties(m_object, list, holder);
