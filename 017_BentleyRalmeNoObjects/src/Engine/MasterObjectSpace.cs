@@ -437,6 +437,7 @@ namespace Bentley.RalmeNo.Objects.Engine
             ECHelpers.CallListener(this, changeList);
             // Reset last, so the next transaction starts a fresh aggregation.
             m_eventAggregation = null;
+            m_keyMap = null;
         }
 
         internal void OnEndOfDependencyWave()
