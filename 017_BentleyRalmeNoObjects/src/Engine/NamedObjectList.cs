@@ -126,7 +126,9 @@ namespace Bentley.RalmeNo.Objects.Engine
 
         protected override void OnRemoveBucket(ObjectBucket bucket)
         {
-            if (bucket.NameOfOtherEnd != null && m_namedObjectList.ContainsKey(bucket.NameOfOtherEnd))
+            ObjectBucket namedBucket;
+            if (bucket.NameOfOtherEnd != null && m_namedObjectList.TryGetValue(bucket.NameOfOtherEnd, out namedBucket)
+                && namedBucket != null && namedBucket.ObjectKey.Equals(bucket.ObjectKey))
             {
                 m_namedObjectList.Remove(bucket.NameOfOtherEnd);
             }
