@@ -93,9 +93,9 @@ namespace Bentley.RalmeNo.Objects.Engine
                 }
 
                 bck.m_nameOfOtherEnd = m_namedRelation;
-                // The setter assigns this bucket as owner of the info, so the same captured info
-                // is re-owned by every bucket rebuilt from this snapshot.
-                bck.ModelRelationshipInfo = m_modelRelationshipInfo;
+                // The setter assigns this bucket as owner of the info, so each rebuilt bucket
+                // gets its own copy of the captured info.
+                bck.ModelRelationshipInfo = m_modelRelationshipInfo != null ? m_modelRelationshipInfo.Copy() : null;
                 return bck;
             }
             #endregion  
