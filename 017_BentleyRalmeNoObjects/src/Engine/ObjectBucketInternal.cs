@@ -82,8 +82,8 @@ namespace Bentley.RalmeNo.Objects.Engine
         {
             m_assocString = relationDescriptor.AssociatedStringOfOtherEnd;
             // The descriptor's OrderId replaces the stored one only when it is non-null and
-            // differs.
-            if (relationDescriptor.OrderId != null && m_orderId.OrderId != relationDescriptor.OrderId.OrderId)
+            // differs, and only for ordered caches.
+            if (m_cache.IsOrdered && relationDescriptor.OrderId != null && (m_orderId == null || m_orderId.OrderId != relationDescriptor.OrderId.OrderId))
             {
                 m_orderId = relationDescriptor.OrderId;
             }
@@ -97,8 +97,8 @@ namespace Bentley.RalmeNo.Objects.Engine
         public bool IsOrderIdDifferentFromDescriptor(RelationDescriptor relationDescriptor)
         {
             // A null descriptor OrderId never counts as a difference, so a descriptor without
-            // ordering leaves the bucket as it is.
-            if (relationDescriptor.OrderId != null && m_orderId.OrderId != relationDescriptor.OrderId.OrderId)
+            // ordering, or an unordered cache, leaves the bucket as it is.
+            if (m_cache.IsOrdered && relationDescriptor.OrderId != null && (m_orderId == null || m_orderId.OrderId != relationDescriptor.OrderId.OrderId))
             {
                 return true;
             }
