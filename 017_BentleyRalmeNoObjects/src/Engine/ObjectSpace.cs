@@ -4012,13 +4012,13 @@ namespace Bentley.RalmeNo.Objects.Engine
             m_inMemoryWaveCount++;
             // The wave counter counts nested waves: rules run inside a wave can persist more
             // changes, which re-enter ProcessChangeSet and come back here before the outer wave
-            // returns. Past 200000 nested waves the cache is discarded and the counter reset,
-            // instead of recursing further. This early return sits before the try, so the finally
-            // below does not decrement the counter on this path.
+            // returns. Past 200000 nested waves the cache is discarded and this wave's count is
+            // undone, instead of recursing further. This early return sits before the try, so the
+            // finally below does not decrement the counter on this path.
             if (m_inMemoryWaveCount > MaxMemoryWaveCount)
             {
                 ClearInstances(true);
-                m_inMemoryWaveCount = 0;
+                m_inMemoryWaveCount--;
                 return;
             }
 
@@ -4029,7 +4029,6 @@ namespace Bentley.RalmeNo.Objects.Engine
             catch (Exception) when (SuppressExceptions)
             {
                 ClearInstances(true);
-                m_inMemoryWaveCount = 0;
             }
             finally
             {
@@ -4318,9 +4317,16 @@ namespace Bentley.RalmeNo.Objects.Engine
             // The flag is set during post-processing for the same reason: the cache is updated
             // from the buckets directly.
             m_inPostProcessSynchronization = true;
-            InstanceChangeEventArguments result = PostProcessCommitChangeSet(cs);
-            m_inPostProcessSynchronization = false;
-            cs.ECChangeSet.Dispose();
+            InstanceChangeEventArguments result;
+            try
+            {
+                result = PostProcessCommitChangeSet(cs);
+            }
+            finally
+            {
+                m_inPostProcessSynchronization = false;
+                cs.ECChangeSet.Dispose();
+            }
             return result;
         }
 
