@@ -200,13 +200,22 @@ namespace Bentley.RalmeNo.Objects.Engine
         private static void ResetArrayFromSnapShot(IECArrayValue arrayValue, List<ValueAccessorValuePairContainer> properties, ref int indexInProperties)
         {
 
-            ValueAccessorValuePairContainer containerInProperties = properties[0];
+            ValueAccessorValuePairContainer containerInProperties = properties[indexInProperties];
             if (containerInProperties == null)
             {
                 ThrowingPolicy.Apply(new Exception("Container is not found."));
             }
 
             ValueAccessorValuePair pairInProperties = containerInProperties.Find(arrayValue.AccessString);
+            for (int i = indexInProperties - 1; i >= 0 && pairInProperties == null; i--)
+            {
+                pairInProperties = properties[i].Find(arrayValue.AccessString);
+            }
+            if (pairInProperties == null)
+            {
+                arrayValue.SetToNull();
+                return;
+            }
             // Array entries store the element count as a boxed Int32, so the cast holds only for
             // entries made by CreateSnapShot.
             if (arrayValue.Count == (Int32)pairInProperties.NativeValue)
@@ -284,7 +293,7 @@ namespace Bentley.RalmeNo.Objects.Engine
 
             foreach (IECPropertyValue ecPropertyValue in valueContainer)
             {
-                if (!ecPropertyValue.IsNull)
+                if (!ecPropertyValue.IsNull || containerInProperties.Find(ecPropertyValue.AccessString) != null)
                 {
                     if (ecPropertyValue.IsPrimitive)
                     {
@@ -354,7 +363,7 @@ namespace Bentley.RalmeNo.Objects.Engine
                     Byte* pbAsend = pstr;
                     Byte* pbB = pstr2;
 
-                    while (lenA >= 10)
+                    while (lenA >= 12)
                     {
                         if (*((int*)pbAsend) != *((int*)pbB) || *((int*)(pbAsend + 2)) != *((int*)(pbB + 2))
                             || *((int*)(pbAsend + 4)) != *((int*)(pbB + 4)) || *((int*)(pbAsend + 6)) != *((int*)(pbB + 6))
@@ -368,12 +377,12 @@ namespace Bentley.RalmeNo.Objects.Engine
 
                     while (lenA > 0)
                     {
-                        if (*((int*)pbAsend) != *((int*)pbB))
+                        if (*pbAsend != *pbB)
                             break;
 
-                        pbAsend += 2;
-                        pbB += 2;
-                        lenA -= 2;
+                        pbAsend += 1;
+                        pbB += 1;
+                        lenA -= 1;
                     }
 
                     return (lenA <= 0);
