@@ -99,6 +99,7 @@ namespace Bentley.RalmeNo.Objects
                     // Listeners are looked up by the exact runtime type of the object. A listener
                     // registered for a base type is not called for a derived object.
                     ExternalChangeListenerManager.Instance.CallListeners(o.GetType(), changeArgs);
+                    externalChangesDeleted.Add(o);
                 }
             }
 
