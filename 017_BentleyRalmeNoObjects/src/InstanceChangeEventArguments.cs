@@ -110,7 +110,7 @@ namespace Bentley.RalmeNo.Objects
 		internal void GetInstanceChangeList(HashSet<ObjectChangeInfo> onlyCreatedAndModified, HashSet<ObjectChangeInfo> chgs, HashSet<String> createdObjects, HashSet<String> deletedObjects,
 															ObjectSpace objectSpace, Int32 transactionNumber)
 			{
-			foreach (InstanceChange instanceChange in this.InstanceChanges)
+			foreach (InstanceChange instanceChange in this.InstanceChanges ?? Enumerable.Empty<InstanceChange>())
 				{
 				if (instanceChange.InstanceChangeType == ChangeSetElementState.New)
 					{
@@ -157,7 +157,7 @@ namespace Bentley.RalmeNo.Objects
 		internal void GetRelationshipChangeList(HashSet<ObjectChangeInfo> chgs, HashSet<String> createdObjects, HashSet<String> deletedObjects,
 															ObjectSpace objectSpace, Int32 transactionNumber, bool wantModifiedRelationships = false)
 			{
-			foreach (RelationshipChange relationshipChange in this.RelationshipChanges)
+			foreach (RelationshipChange relationshipChange in this.RelationshipChanges ?? Enumerable.Empty<RelationshipChange>())
 				{
 				// Modified relationships are skipped unless asked for; new and removed ones are
 				// always considered.
