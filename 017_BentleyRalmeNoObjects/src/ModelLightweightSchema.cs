@@ -352,7 +352,7 @@ namespace Bentley.RalmeNo.Objects
                 if (null != lwClass)
                     {
                     if (null == lwClass.HeavyweightClass)
-                        (source.Schema as ModelLightweightSchema).AddHeavyweightClassFromModelLightweight(lwClass);
+                        (lwClass.Schema as ModelLightweightSchema).AddHeavyweightClassFromModelLightweight(lwClass);
                     IECProperty hwProperty = new ECProperty(property.Name, lwClass.HeavyweightClass);
                     target.Add(hwProperty);
                     continue;
@@ -476,9 +476,12 @@ namespace Bentley.RalmeNo.Objects
 
             // Entries are unregistered so that the rebuild below can add the same names again;
             // Dictionary.Add throws on a duplicate key.
-            HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchema.Schema);
-            HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchemaForEquivalentClasses.Schema);
-            HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchemaForImplicitClasses.Schema);
+            if (null != m_heavyWeightSchema)
+                HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchema.Schema);
+            if (null != m_heavyWeightSchemaForEquivalentClasses)
+                HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchemaForEquivalentClasses.Schema);
+            if (null != m_heavyWeightSchemaForImplicitClasses)
+                HeavyweightToLightweightDictionary.Instance.Remove(m_heavyWeightSchemaForImplicitClasses.Schema);
 
             // The implicit-class schema is not cleared here. MakeHeavyweightSchemas only checks
             // the explicit schema, and the rebuild overwrites the implicit field.
@@ -500,6 +503,7 @@ namespace Bentley.RalmeNo.Objects
             {
             // Constraints are refreshed only for schemas built in memory. Schemas loaded from file
             // are returned unchanged.
+            MakeHeavyweightSchemas();
             if (HeavyweightSchemaInfo.SchemaInfoType.Schema == m_heavyWeightSchema.Type)
                 {
                 foreach (IECClass ecClass in GetClasses())
