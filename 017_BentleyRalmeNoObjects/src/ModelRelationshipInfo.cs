@@ -229,6 +229,7 @@ namespace Bentley.RalmeNo.Objects
 
                 Dictionary<string,string> nameMap = null;
                 Schema.GetClassOld (m_ecClass).ExtendedData.TryGetValueAs<Dictionary<string,string>> (ModelRelationshipInfo.NameMapKey, out nameMap);
+                m_infoClass = Schema.GetClassOld (m_ecClass) as BaseModelRelationshipInfoECClass;
 
                 for (int i = 0; i < items.Length; i += 2)
                     {
