@@ -52,14 +52,15 @@ namespace Bentley.RalmeNo.Objects
             )
             {
             // The copy constructor copies each extended entry into this object's own store, so
-            // later additions on the copy do not reach the source. The resolved flag is not copied
-            // and stays false.
+            // later additions on the copy do not reach the source. The resolved flag is copied
+            // from the source.
             foreach (KeyValuePair<string, object> keyValue in changeInfo.ExtendedData)
                 {
                 this.ExtendedDataValueSetter.Add(keyValue.Key, keyValue.Value);
                 }
 
             m_action = changeInfo.Action;
+            m_isResolved = changeInfo.IsResolved;
             }
 
         protected ChangeInfo
