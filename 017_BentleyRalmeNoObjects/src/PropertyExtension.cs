@@ -121,6 +121,12 @@ namespace Bentley.RalmeNo.Objects
                         continue;
                     }
 
+                    if (child.IsNull)
+                    {
+                        child2.SetToNull();
+                        continue;
+                    }
+
                     CopyNativeValue(child, child2);
                 }
                 return;
