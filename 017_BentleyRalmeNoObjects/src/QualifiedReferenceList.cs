@@ -83,8 +83,9 @@ namespace Bentley.RalmeNo.Objects
             // then look for the specific index for the object in the info
             ModelRelationshipInfo info = InnerList.GetModelRelationshipAt (index);
 
-            if (info != null)
-                return m_infosHolder.GetStartIndex (index) + info.IndexOf (o.Holder);
+            int holderIndex = info != null ? info.IndexOf (o.Holder) : -1;
+            if (holderIndex != -1)
+                return m_infosHolder.GetStartIndex (index) + holderIndex;
 
             return -1;
         }
@@ -211,10 +212,10 @@ namespace Bentley.RalmeNo.Objects
             if (info == null)
                 return;
 
-            // The new info joins the bucket at the index, and the object is then inserted at that
-            // index with the same bucket instance, so two slots share one info.
-            info.Add (interest.Holder.Info);
-            InnerList.InsertAndSetProperties (index, interest.ReferencedObject, info);
+            // The object is inserted at that index with a new bucket that holds only this info.
+            var newInfo = new ModelRelationshipInfo (false);
+            newInfo.Add (interest.Holder.Info);
+            InnerList.InsertAndSetProperties (index, interest.ReferencedObject, newInfo);
         }
 
         /// <summary>
