@@ -30,7 +30,7 @@ namespace Bentley.RalmeNo.Objects
             }
             this.MissingReference = missingReference;
             this.TargetClass = targetClass;
-            this.IsInconsistent = false;
+            this.IsInconsistent = !string.IsNullOrEmpty(missingReference);
         }
 
         // customer who uses object-synchronizer SDK is expected to use this 
