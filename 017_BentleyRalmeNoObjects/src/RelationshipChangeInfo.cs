@@ -175,9 +175,9 @@ namespace Bentley.RalmeNo.Objects
             if ( !( obj is RelationshipChangeInfo ) )
                 return false;
             RelationshipChangeInfo other = (RelationshipChangeInfo) obj;
-            // Equality ignores m_targetIsDeleted, m_isStructural and the target class, and a null
-            // target key throws here.
-            return m_targetKey.Equals(other.m_targetKey) &&
+            // Equality ignores m_targetIsDeleted, m_isStructural and the target class, and two null
+            // target keys count as equal.
+            return object.Equals(m_targetKey, other.m_targetKey) &&
                 m_action == other.m_action &&
                 m_relation.RelationshipClass == other.m_relation.RelationshipClass &&
                 m_relation.RelatedDirection == other.m_relation.RelatedDirection;
@@ -195,8 +195,8 @@ namespace Bentley.RalmeNo.Objects
                 }
 
             // The keys are compared as text, so the order follows the key string rather than any
-            // numeric value.
-            int result = m_targetKey.ToString().CompareTo(other.m_targetKey.ToString());
+            // numeric value; a null key sorts first.
+            int result = string.Compare(m_targetKey?.ToString(), other.m_targetKey?.ToString());
             if ( result != 0 )
                 return result;
 
@@ -215,7 +215,7 @@ namespace Bentley.RalmeNo.Objects
         public override int GetHashCode ()
             {
             // Uses the same four fields as Equals so that equal instances always hash the same.
-            return m_targetKey.GetHashCode() ^ 
+            return (m_targetKey != null ? m_targetKey.GetHashCode() : 0) ^ 
                 m_action.GetHashCode() ^
                 m_relation.RelationshipClass.GetHashCode() ^ 
                 m_relation.RelatedDirection.GetHashCode();
