@@ -41,7 +41,7 @@ namespace Bentley.RalmeNo.Objects {
         /// <summary>
         /// True only while an enumerator over this dictionary or its Keys or Values is positioned
         /// on an item. Add, Remove and the indexer setter throw InvalidOperationException while it
-        /// is set. It stays set until that enumerator's next MoveNext or Reset.
+        /// is set. It stays set until that enumerator's next MoveNext, Reset or Dispose.
         /// </summary>
         private Boolean readOnly;
         /// <summary>
@@ -172,6 +172,8 @@ namespace Bentley.RalmeNo.Objects {
             if (!dic.ContainsKey(key)) {
                 // add item
                 dic.Add(key, value);
+            } else {
+                throw new ArgumentException();
             }
         }
 
@@ -438,7 +440,7 @@ namespace Bentley.RalmeNo.Objects {
             /// <summary>
             /// Performs application-defined tasks associated with freeing, releasing, or resetting unmanaged resources.
             /// </summary>
-            public void Dispose() { }
+            public void Dispose() { this.dictionary.readOnly = false; }
 
             /// <summary>
             /// Non-generic consumers get a DictionaryEntry rather than a boxed KeyValuePair.
@@ -637,7 +639,7 @@ namespace Bentley.RalmeNo.Objects {
             if (index >= array.Length) {
                 return;
             }
-            Int32 maxNumber = Math.Min(array.Length, Count);
+            Int32 maxNumber = index + Math.Min(array.Length - index, Count);
             Int32 arrayIndex = index;
             // foreach binds to the public generic GetEnumerator, so the array receives boxed
             // KeyValuePair values, not DictionaryEntry.
@@ -724,8 +726,8 @@ namespace Bentley.RalmeNo.Objects {
         private Int32 GetDictionaryIndex(TKey key) {
             // The remainder lies strictly between minus and plus the array length, so Math.Abs
             // never receives Int32.MinValue. For example, hash -7 with 4 buckets gives -3, then 3.
-            // A null key of reference type throws NullReferenceException here.
-            return Math.Abs(key.GetHashCode() % this.dictionaries.Length);
+            // Without a comparer, a null key of reference type throws NullReferenceException here.
+            return Math.Abs((this.comparer != null ? this.comparer.GetHashCode(key) : key.GetHashCode()) % this.dictionaries.Length);
         }
 
         /// <summary>
@@ -815,7 +817,7 @@ namespace Bentley.RalmeNo.Objects {
                 if (index >= array.Length) {
                     return;
                 }
-                Int32 maxNumber = Math.Min(array.Length, Count);
+                Int32 maxNumber = index + Math.Min(array.Length - index, Count);
                 Int32 arrayIndex = index;
                 foreach (Object item in this) {
                     if (arrayIndex == maxNumber) {
@@ -870,7 +872,7 @@ namespace Bentley.RalmeNo.Objects {
                 if (index >= array.Length) {
                     return;
                 }
-                Int32 maxNumber = Math.Min(array.Length, Count);
+                Int32 maxNumber = index + Math.Min(array.Length - index, Count);
                 Int32 arrayIndex = index;
                 foreach (T item in this) {
                     if (arrayIndex == maxNumber) {
@@ -900,7 +902,7 @@ namespace Bentley.RalmeNo.Objects {
             /// <summary>
             /// Performs application-defined tasks associated with freeing, releasing, or resetting unmanaged resources.
             /// </summary>
-            public void Dispose() { }
+            public void Dispose() { Reset(); }
 
             /// <summary>
             /// Gets the current element in the collection.

@@ -83,6 +83,25 @@ namespace Bentley.RalmeNo.Objects.Tests
             pairs.CopyTo(copy, 0);
             Assert.Equal(Enumerable.Range(0, 2000).Where(i => i != 7).OrderBy(i => i), copy.Select(p => p.Value).OrderBy(i => i));
         }
+
+        [Fact]
+        public void DictionaryUsesItsComparerAndStaysWritableAfterPartialReads()
+        {
+            var dictionary = new ChunkyDictionary<string, int>(5000, StringComparer.OrdinalIgnoreCase);
+            for (int i = 0; i < 10; i++)
+                dictionary.Add("k" + i, i);
+            Assert.All(Enumerable.Range(0, 10), i => Assert.True(dictionary.ContainsKey("K" + i)));
+            Assert.Throws<ArgumentException>(() => dictionary.Add("k3", 0));
+            dictionary.First();
+            dictionary.Add("k10", 10);
+            ICollection<string> keys = dictionary.Keys;
+            Assert.True(keys.Contains("k3"));
+            Assert.True(keys.Contains("k4"));
+            Assert.True(dictionary.Remove("k10"));
+            var copy = new string[12];
+            keys.CopyTo(copy, 2);
+            Assert.Equal(Enumerable.Range(0, 10).Select(i => "k" + i), copy.Skip(2).OrderBy(k => k, StringComparer.Ordinal));
+        }
     }
 
     public class EntryTests
