@@ -17,6 +17,7 @@ namespace Bentley.RalmeNo.Objects
             set
                 {
                 this.m_first = value;
+                this.m_hashCode = int.MinValue;
                 }
             }
 
@@ -30,6 +31,7 @@ namespace Bentley.RalmeNo.Objects
             set
                 {
                 this.m_second = value;
+                this.m_hashCode = int.MinValue;
                 }
             }
 
@@ -49,25 +51,25 @@ namespace Bentley.RalmeNo.Objects
                 return false;
 
             GenericPair<TFirst, TSecond> pair = (GenericPair<TFirst, TSecond>) obj;
-            if (!pair.First.Equals(this.First))
+            if (!object.Equals(pair.First, this.First))
                 return false;
-            if (!pair.Second.Equals(this.Second))
+            if (!object.Equals(pair.Second, this.Second))
                 return false;
 
             return true;
             }
 
         /// <summary>
-        /// int.MinValue marks the hash as not yet computed. Once set, it is returned unchanged on
-        /// later calls.
+        /// int.MinValue marks the hash as not yet computed. Once set, it is returned on later
+        /// calls until First or Second is changed.
         /// </summary>
         private int m_hashCode = int.MinValue;
         public override int GetHashCode()
             {
             if (m_hashCode == int.MinValue)
                 {
-                int hashCode1 = this.First.GetHashCode();
-                int hashCode2 = this.Second.GetHashCode();
+                int hashCode1 = this.First == null ? 0 : this.First.GetHashCode();
+                int hashCode2 = this.Second == null ? 0 : this.Second.GetHashCode();
 
                 // The shifts sign-extend bits 0-7 and bits 16-23 and add them; the other bits are
                 // ignored. For example, 0x00120034 gives 0x34 + 0x12 = 52 + 18 = 70.
