@@ -156,7 +156,11 @@ namespace Bentley.RalmeNo.Objects
                 // With a dictionary, lookup goes through it. Without one, it is a linear scan that
                 // yields default(TItem) for a missing key.
                 if (m_innerDictionary != null)
-                    return m_innerDictionary[key];
+                    {
+                    TItem found;
+                    m_innerDictionary.TryGetValue(key, out found);
+                    return found;
+                    }
 
                 foreach (TItem item in this)
                     {
