@@ -82,10 +82,9 @@ namespace Bentley.RalmeNo.Objects
             }
             else if (handle.RatioType == RatioType.Decimal)
             {
-                // Decimal form is "<type name>,<value>". The value uses the current culture, so a
-                // culture whose decimal separator is a comma adds an extra comma field, and
-                // RatioFromString then reads only the whole-number part.
-                return System.Enum.GetName(typeof(RatioType), handle.RatioType) + "," + handle.DecimalRatio.ToString();
+                // Decimal form is "<type name>,<value>". The value uses the invariant culture, so
+                // its decimal separator never adds an extra comma field.
+                return System.Enum.GetName(typeof(RatioType), handle.RatioType) + "," + handle.DecimalRatio.ToString(System.Globalization.CultureInfo.InvariantCulture);
             }
             else
             {
@@ -109,9 +108,9 @@ namespace Bentley.RalmeNo.Objects
                 {
                     double result = 0;
                     // A decimal part that does not parse falls through to Ratio.Empty rather than
-                    // throwing. Parsing uses the current culture, the same culture ToString used
+                    // throwing. Parsing uses the invariant culture, the same culture ToString uses
                     // when writing the text.
-                    if (Double.TryParse(subStrings[1], out result))
+                    if (Double.TryParse(subStrings[1], System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, out result))
                     {
                         return new Ratio(result);
                     }
