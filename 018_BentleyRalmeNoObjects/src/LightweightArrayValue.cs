@@ -109,8 +109,12 @@ namespace Bentley.RalmeNo.Objects
             if (IsFixedSize)
                 throw new ArrayFixedSize(Property.Name);
             // The new member takes index Count, so it is appended at the end.
-            IECStructValue structValue = memberType.CreateArrayMember(this, Count) as IECStructValue;
-            m_entriesArray.Add(structValue);
+            int index = Count;
+            IECStructValue structValue = memberType.CreateArrayMember(this, index) as IECStructValue;
+            // Wrappers are kept only for a prefix of the entries, so one is stored only when it
+            // lands at its own index.
+            if (m_entriesArray.Count == index)
+                m_entriesArray.Add(structValue);
             // The owning instance is told of the new count, when there is one.
             if (Instance != null)
                 Instance.OnECArrayCountChanged(this);
