@@ -70,7 +70,7 @@ namespace Bentley.RalmeNo.Objects
         {
             if (!s_registered)
             {
-                Bentley.ECObjects.ECObjects.AddInstalledType("Bentley.Geometry.DTransform3d", this);
+                Bentley.ECObjects.ECObjects.AddInstalledType("Bentley.GeometryNET.DTransform3d", this);
                 s_registered = true;
             }
             m_valueDelegate = getDelegate;
