@@ -196,7 +196,7 @@ namespace Bentley.RalmeNo.Objects
             {
             get
                 {
-                return this.Value;
+                return Convert.ToInt32 (this.Value);
                 }
 
             set
