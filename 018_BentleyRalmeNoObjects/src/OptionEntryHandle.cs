@@ -86,7 +86,7 @@ namespace Bentley.RalmeNo.Objects
 
         public override int GetHashCode ()
         {
- 	         return base.GetHashCode();
+ 	         return m_value.GetHashCode();
         }
 
         object IDeepCopyable.GetDeepCopy()
