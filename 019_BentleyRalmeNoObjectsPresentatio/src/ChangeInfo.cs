@@ -43,6 +43,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     var cachedNodes = NavigatorNodePool.Instance.GetNavObjects(rootNode.TreeProviderName, objectSpace, info.ObjectKey);
                     foreach (var node in cachedNodes)
                     {
+                        collectedChildren.Clear();
                         ParseCachedChildren(rootNode, node.ECInstance.InstanceId, objectSpace, collectedChildren);
                     }
                 }
