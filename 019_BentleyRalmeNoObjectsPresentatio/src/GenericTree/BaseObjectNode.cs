@@ -184,7 +184,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
             System.Drawing.Color color = System.Drawing.Color.Black;
             // Later checks win: a report status replaces the obsolete-class colour, and Warning is
             // checked last.
-            if (Parent.ParentControl.ShowObjectChecking)
+            if (Parent.ParentControl != null && Parent.ParentControl.ShowObjectChecking)
             {
                 color = System.Drawing.Color.Green;// default if all ok
                 if (this.ECClass != null && ECHelpers.IsClassObsolete(this.ECClass))

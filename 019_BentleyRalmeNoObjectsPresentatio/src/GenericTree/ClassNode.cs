@@ -67,7 +67,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
         public override Color GetForegroundColor()
         {
             System.Drawing.Color color = System.Drawing.Color.Black;
-            if (Parent.ParentControl.ShowObjectChecking)
+            if (Parent.ParentControl != null && Parent.ParentControl.ShowObjectChecking)
             {
 
                 var type = ObjectSpace.GetCLRType(m_ecClass);

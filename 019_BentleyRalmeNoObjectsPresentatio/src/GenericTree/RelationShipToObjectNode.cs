@@ -55,7 +55,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
         /// </summary>
         public override Color GetForegroundColor()
         {
-            if (Parent.ParentControl.ShowObjectChecking && m_descr.IsInconsistent)
+            if (Parent.ParentControl != null && Parent.ParentControl.ShowObjectChecking && m_descr.IsInconsistent)
                 return Color.DarkRed;
 
             return base.GetForegroundColor ();
