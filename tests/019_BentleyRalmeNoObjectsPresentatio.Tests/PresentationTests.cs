@@ -188,6 +188,28 @@ namespace Bentley.RalmeNo.Objects.Presentation.Tests
                 Assert.Equal(System.Drawing.Color.Black, classNode.ForeColor);
             }
         }
+
+        [Fact]
+        public void KeywordWithoutValueAtTheEndOfTheOptionsIsIgnored()
+        {
+            HostServices.Register();
+            var alignmentClass = ModelLightweightClass.Create<Alignment>("Alignment", () => new Alignment());
+            var schema = new ECSchema("CivilModel", 1, 0, "cm");
+            schema.AddClass(alignmentClass);
+            var objectSpace = new Mock<IObjectSpace>();
+            objectSpace.Setup(o => o.Schemas).Returns(new IECSchema[] { schema });
+            objectSpace.Setup(o => o.GetECClass(typeof(Alignment))).Returns(alignmentClass);
+
+            using (var form = new Form())
+            {
+                var browser = new NavigatorControl(objectSpace.Object, "ByClass Alignment id");
+                form.Controls.Add(browser);
+                form.Show();
+
+                TreeNode root = Tree(browser).Nodes.Cast<TreeNode>().Single();
+                Assert.Equal("Alignment", root.Nodes.Cast<TreeNode>().Single().Text);
+            }
+        }
     }
 
     public class ManipulatorContextTests

@@ -87,15 +87,14 @@ namespace Bentley.RalmeNo.Objects.Presentation.GenericTree
                     for (int i = 0; i < options.Length; i++)
                     {
                         // The value that follows the keyword is consumed by i++. A trailing "id"
-                        // with no value makes options[i] run past the end of the array and throw
-                        // IndexOutOfRangeException.
-                        if (options[i].Equals("ById", StringComparison.CurrentCultureIgnoreCase) || options[i].Equals("id", StringComparison.CurrentCultureIgnoreCase))
+                        // with no value is ignored.
+                        if ((options[i].Equals("ById", StringComparison.CurrentCultureIgnoreCase) || options[i].Equals("id", StringComparison.CurrentCultureIgnoreCase)) && i + 1 < options.Length)
                         {
                             i++;
                             if (ids == null) ids = new List<string>();
                             ids.Add(options[i]);
                         }
-                        else if (options[i].Equals("ByClass", StringComparison.CurrentCultureIgnoreCase) || options[i].Equals("c", StringComparison.CurrentCultureIgnoreCase))
+                        else if ((options[i].Equals("ByClass", StringComparison.CurrentCultureIgnoreCase) || options[i].Equals("c", StringComparison.CurrentCultureIgnoreCase)) && i + 1 < options.Length)
                         {
                             if (classes == null) classes = new List<string>();
                             i++;
