@@ -96,7 +96,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.MSCommands
             try
             {
                 ObjectSpace.StartDynamicTransaction();
-                ok = d();
+                ok = d() && null != ObjectSpace;
                 if (ok)
                 {
                     // A delegate that returns true is still treated as failed when the transaction
@@ -113,7 +113,7 @@ namespace Bentley.RalmeNo.Objects.Presentation.MSCommands
             {
                 if (!ok)
                 {
-                    ObjectSpace.EndDynamicTransaction();
+                    ObjectSpace?.EndDynamicTransaction();
                 }
                 else
                 {
