@@ -580,16 +580,23 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     }
                 }
 
-                if (objectSpace.IsMasterObjectSpace)
+                int index = m_objectSpaces[treeProviderName].Count;
+                do
                 {
-                    // The key is a prefix plus the count of spaces already registered for this
-                    // provider. For example, a non-master space added after two others gets "I2".
-                    key = string.Format("M{0}", m_objectSpaces[treeProviderName].Count);
+                    if (objectSpace.IsMasterObjectSpace)
+                    {
+                        // The key is a prefix plus the count of spaces already registered for this
+                        // provider, or the next free number if that key is taken. For example, a
+                        // non-master space added after two others gets "I2".
+                        key = string.Format("M{0}", index);
+                    }
+                    else
+                    {
+                        key = string.Format("I{0}", index);
+                    }
+                    index++;
                 }
-                else
-                {
-                    key = string.Format("I{0}", m_objectSpaces[treeProviderName].Count);
-                }
+                while (m_objectSpaces[treeProviderName].ContainsKey(key));
                 m_objectSpaces[treeProviderName].Add(key, objectSpace);
                 objectSpace.ObjectChanged += new ObjectChangeEventHandler(objectSpace_ObjectChanged);
 
