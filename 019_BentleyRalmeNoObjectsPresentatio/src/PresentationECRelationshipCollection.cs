@@ -141,9 +141,8 @@ namespace Bentley.RalmeNo.Objects.Presentation
             }
 
          // With no select clause, or one with no related-instance criteria, everything is loaded.
-         // The grid flag is not set back to true here, so once a criteria pass has cleared it, it
-         // stays cleared.
-         m_loadAnyToNavObjectForward = m_loadNavObjectToPresentationForward = m_loadSelectionToNavObjectForward = m_loadAnyToNavObjectBackward = m_loadNavObjectToItemTypesForward = true;
+         // The grid flag is set back to true here as well.
+         m_loadAnyToNavObjectForward = m_loadNavObjectToPresentationForward = m_loadSelectionToNavObjectForward = m_loadAnyToNavObjectBackward = m_loadecGridRelationships = m_loadNavObjectToItemTypesForward = true;
 
          if (null != m_owner && null != m_owner.SelectClause && m_owner.SelectClause.SelectedRelatedInstances.Count > 0)
             {
@@ -198,6 +197,8 @@ namespace Bentley.RalmeNo.Objects.Presentation
                   Logger.Log ("NavObjectToItemTypes Forward");
                   m_loadNavObjectToItemTypesForward = true;
                   }
+               if (relSelCriteria.RelatedClassSpecifier.RelationshipClass.Name.StartsWith ("ECGRID_REL__"))
+                  m_loadecGridRelationships = true;
                }
             }
          else
