@@ -201,7 +201,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 {
                     foreach (Bentley.EC.AbstractUI.AUIDisplayItem item in si.SelectionControl.SelectedDisplayItems)
                     {
-                        if (item.IECInstance.ClassDefinition.Is(NavObject.GetNavObjectClass()))
+                        if (null != item.IECInstance && item.IECInstance.ClassDefinition.Is(NavObject.GetNavObjectClass()))
                         {
                             LightweightInstance li = item.IECInstance as LightweightInstance;
                             if (null != li)
@@ -349,7 +349,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     {
                         foreach (Bentley.EC.AbstractUI.AUIDisplayItem item in si.SelectionControl.SelectedDisplayItems)
                         {
-                            if (item.IECInstance.ClassDefinition.Is(NavObject.GetNavObjectClass()))
+                            if (null != item.IECInstance && item.IECInstance.ClassDefinition.Is(NavObject.GetNavObjectClass()))
                             {
                                 LightweightInstance li = item.IECInstance as LightweightInstance;
                                 if (null != li)
