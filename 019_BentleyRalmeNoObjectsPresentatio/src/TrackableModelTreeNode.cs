@@ -224,7 +224,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 return;
             }
             
-            if (objSpace == null || ObjectSpace.Equals(objSpace) == false)
+            if (objSpace == null || ObjectSpace == null || ObjectSpace.Equals(objSpace) == false)
             {
                 return;
             }
