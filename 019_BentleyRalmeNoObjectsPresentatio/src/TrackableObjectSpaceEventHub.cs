@@ -56,11 +56,11 @@ namespace Bentley.RalmeNo.Objects.Presentation
 				for (int j = 0; j < m_newNodes.Count; j++)
 				{
 					var childNodeCahce = m_newNodes[j];
-					if (childNodeCahce.navNode.UniqueTypeName != nav.UniqueTypeName)
+					if (childNodeCahce.navNode.UniqueTypeName != nav.UniqueTypeName || !(childNodeCahce.civilObject is NavObject))
 					{
 						continue;
 					}
-					// Assumes every queued entry under a matching parent holds a NavObject.
+					// Only queued entries under a matching parent that hold a NavObject reach here.
 					string name = (childNodeCahce.civilObject as NavObject).UniqueTypeName + (string.IsNullOrEmpty((childNodeCahce.civilObject as NavObject).Name) ? "" : (childNodeCahce.civilObject as NavObject).Name);
 					string newName = (newNodeChild as NavObject).UniqueTypeName + (string.IsNullOrEmpty((newNodeChild as NavObject).Name) ? "" : (newNodeChild as NavObject).Name);
 
