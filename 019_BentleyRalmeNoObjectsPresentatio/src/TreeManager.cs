@@ -164,19 +164,24 @@ namespace Bentley.RalmeNo.Objects.Presentation
                         {
                             if ((null != eventArgs.ObjectChangeInfo.ObjectType) && !root.NavObject.RequiresReloadOnAdd)
                             {
-                                if (root.NavObject.RequiresReloadOnAddOf(eventArgs.ObjectChangeInfo.ObjectType))
+                                if (!root.NavObject.RequiresReloadOnAddOf(eventArgs.ObjectChangeInfo.ObjectType))
                                 {
                                     continue;
                                 }
                             }
+                            root.NavObject.ScheduleNavigatorTreeReload();
                         }
                         else if ((ChangeSetElementState.Deleted == eventArgs.ObjectChangeInfo.Action) ||
                                 (ChangeSetElementState.Updated == eventArgs.ObjectChangeInfo.Action))
                         {
                             if ((null != eventArgs.ObjectChangeInfo.ObjectType) && !root.NavObject.RequiresReloadOnChange)
                             {
-                                root.NavObject.RequiresReloadOnChangeOf(eventArgs.ObjectChangeInfo.ObjectType); 
+                                if (!root.NavObject.RequiresReloadOnChangeOf(eventArgs.ObjectChangeInfo.ObjectType))
+                                {
+                                    continue;
+                                }
                             }
+                            root.NavObject.ScheduleNavigatorTreeReload();
                         }
                     }
                 }
