@@ -151,10 +151,10 @@ namespace Bentley.RalmeNo.SDK
         /// </summary>
         public Boolean IsEmpty()
         {
-            // Equals is not overridden here, so this uses Object.Equals, which compares
-            // references; a new Empty is made on every call, so this returns false even for an
-            // instance with all-empty values.
-            return Equals(Empty);
+            // Equals is not overridden here, so the values are compared one by one against those
+            // used by Empty.
+            return m_major == 0 && m_minor == 0 && m_revision == 0 && m_subRevision == 0
+                && m_storage == SchemaStorage.External && m_schemaInfo.Equals(CifSchemaInfo.Empty);
         }
 
         #endregion
