@@ -245,8 +245,18 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             if (null == attributeType)
                 throw new ArgumentNullException("attributeType");
 
-            // Load failures from LoadFile escape, because only GetTypes is inside the try block.
-            System.Reflection.Assembly assembly = System.Reflection.Assembly.LoadFile(assemblyName);
+            // Load failures from LoadFile escape only when throwOnNotFound is set.
+            System.Reflection.Assembly assembly = null;
+            try
+                {
+                assembly = System.Reflection.Assembly.LoadFile(assemblyName);
+                }
+            catch (Exception)
+                {
+                if (throwOnNotFound)
+                    throw;
+                return null;
+                }
             
             if (null == assembly)
                 return null;
@@ -286,12 +296,12 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             
             // do not use CodeBase since path may include file:// at front and will result in 
             // possibly crashing the Path.GetDirectory(...) call in other methods
-            string path = System.Reflection.Assembly.GetExecutingAssembly().Location;
+            string path = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
 
             if (path == null)
                 return null;
 
-            // Splitting on ';' allows a list of directories; a single assembly path gives one
+            // Splitting on ';' allows a list of directories; a single directory gives one
             // entry.
             string[] directories = path.Split(";".ToCharArray());
             List<Type> list = new List<Type>();
@@ -306,8 +316,8 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
                     string[] files = Directory.GetFiles(directory, fileMask);
                     for (int j = 0; j < files.Length; j++)
                         {
-                        // Passes only the bare file name without extension, not the full path.
-                        Type[] types = LoadTypesFromAssembly(Path.GetFileNameWithoutExtension(files[j]), attributeType, false);
+                        // Passes the full path of the file.
+                        Type[] types = LoadTypesFromAssembly(files[j], attributeType, false);
                         if (types != null)
                             for (int v = 0; v < types.Length; v++)
                                 list.Add(types[v]);
