@@ -171,8 +171,9 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
 
         public override Bentley.TerrainModelNET.DTM ImportDTM(DTMImportExportDescription description)
         {
-            // No null check here, so this relies on the file having passed IsFileSupported.
             InroadsImporter importer = InroadsImporter.Create(description.Filename);
+            if (importer == null)
+                return null;
             // Registered only when a callback exists, so the importer calls AddFeature only when
             // there is somewhere to send features.
             if (this.FeatureCallback != null)
@@ -456,6 +457,8 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
         public override DTM ImportDTM(DTMImportExportDescription description)
         {
             LidarImporter importer = LidarImporter.Create(description.Filename);
+            if (importer == null)
+                return null;
             // Unknown category names are skipped, so the list can end up shorter than
             // UseCategories.
             List<LidarImporter.Classification> classificationsToLoad = new List<LidarImporter.Classification>(description.UseCategories.Count);

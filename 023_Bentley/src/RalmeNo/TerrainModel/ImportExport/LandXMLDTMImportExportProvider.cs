@@ -185,6 +185,8 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
         public override DTM ImportDTM(DTMImportExportDescription description)
         {
             var importer = LandXMLImporter.Create(description.Filename);
+            if (importer == null)
+                return null;
 
             // The importer is pointed at this provider only when someone listens for features.
             // AddFeature then forwards each feature with its point count.

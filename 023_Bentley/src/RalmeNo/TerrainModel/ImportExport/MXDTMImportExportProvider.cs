@@ -199,6 +199,8 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             // A new importer is made for each import, and the result does not depend on the
             // Initialize cache.
             MXFilImporter importer = MXFilImporter.Create(description.Filename);
+            if (importer == null)
+                return null;
             // The importer calls back into this provider only when the host has registered a
             // FeatureCallback.
             if (FeatureCallback != null)

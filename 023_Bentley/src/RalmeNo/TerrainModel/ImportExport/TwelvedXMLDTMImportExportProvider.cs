@@ -239,6 +239,8 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
         public override DTM ImportDTM(DTMImportExportDescription description)
             {
             TwelvedXMLImporter importer = TwelvedXMLImporter.Create(description.Filename);
+            if (importer == null)
+                return null;
 
             if (FeatureCallback != null)
                 importer.Callback = this;
