@@ -374,9 +374,11 @@ namespace Bentley.RalmeNo.UI.Controls
 
             CheckSizeOfGroupPannels();
 
-            // This indexes the first list directly, so an empty list set throws here and
-            // m_reloading stays true.
-            AddChangeListeners( m_listSet[0]);
+            // Only the first list is hooked; an empty list set has no list to hook.
+            if (null != m_listSet && m_listSet.Count > 0)
+            {
+                AddChangeListeners( m_listSet[0]);
+            }
             m_reloading = false;
         }
 
@@ -1301,7 +1303,7 @@ namespace Bentley.RalmeNo.UI.Controls
                         control.Paste();
                         break;
                     case StandardMenuAction.Delete:
-                        control.Clear();
+                        control.SelectedText = string.Empty;
                         break;
                     case StandardMenuAction.SelectAll:
                         control.SelectAll();
