@@ -29,6 +29,7 @@ namespace Bentley.RalmeNo.UI.Controls
                 if (m_propertyDescriptor.SupportsChangeEvents)
                     m_propertyDescriptor.RemoveValueChanged(this, PropertyValueChanged);
                 m_propertyDescriptor = null;
+                m_propValue = null;
             }
             m_propertyDescriptor = propertyDescriptor;
             this.Name = m_propertyDescriptor.Category + "::" + m_propertyDescriptor.Name + "::CheckBox";
@@ -180,8 +181,8 @@ namespace Bentley.RalmeNo.UI.Controls
                     if (oldState != newState)
                     {
                         // Makes PropertyValueChanged ignore the notification from this write. The
-                        // field is static, so all instances ignore notifications while any one
-                        // writes. The finally clears it even if a handler or the write throws.
+                        // field is per instance, so other controls still receive the notification.
+                        // The finally clears it even if a handler or the write throws.
                         m_updatingValue = true;
                         OnBeforeChange(oldState, newState);
                         SetPropertyValueBoolValue(Checked);
@@ -223,7 +224,7 @@ namespace Bentley.RalmeNo.UI.Controls
 
         System.ComponentModel.PropertyDescriptor m_propertyDescriptor;
         Bentley.ECObjects.Instance.IECPropertyValue m_propValue;
-        static bool m_updatingValue = false;
+        bool m_updatingValue = false;
     }
 
 }
