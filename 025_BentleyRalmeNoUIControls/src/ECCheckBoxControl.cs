@@ -18,10 +18,10 @@ namespace Bentley.RalmeNo.UI.Controls
         public event EventHandler<ValueChangeEventArgs> BeforeChange;
         public event EventHandler<ValueChangeEventArgs> AfterChange;
         /// <summary>
-        /// This is static, so an edit in one checkbox also silences the change handler of every
-        /// other instance until it finishes.
+        /// This is per instance, so an edit in one checkbox silences only its own change handler
+        /// until it finishes.
         /// </summary>
-        private static bool m_updatingValue = false;
+        private bool m_updatingValue = false;
 
         public ECCheckBoxControl()
             {
@@ -41,9 +41,9 @@ namespace Bentley.RalmeNo.UI.Controls
             this.Name = m_ecPropertyValue.Property.Name + "::CheckBox";
             this.CheckAlign = ContentAlignment.MiddleCenter;
             this.Text = "";
-            // For read-only properties the initial checked state is not loaded and stays at its
-            // current value.
-            if (m_ecPropertyValue != null && !m_ecPropertyValue.IsReadOnly)
+            // The initial checked state is loaded for all properties; read-only ones are not
+            // written back by OnCheckedChanged.
+            if (m_ecPropertyValue != null)
                 {
                 this.Checked = this.GetPropertyValueBoolValue();
                 }

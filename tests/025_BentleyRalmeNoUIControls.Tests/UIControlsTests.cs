@@ -179,6 +179,28 @@ namespace Bentley.RalmeNo.UI.Controls.Tests
         }
 
         [Fact]
+        public void ECCheckBoxControl_BoxesShowTheValueAndFollowAToggleOfAnother()
+        {
+            bool locked = false;
+            IECInstance gate = null;
+            LightweightClass gateClass = new LightweightClass("Gate");
+            gateClass.Add(new LightweightProperty("Locked", new LightweightBooleanType((d, p, i, v) => locked,
+                (d, p, i, v, value) => { locked = value; gate.OnECPropertyValueChanged(v); }), null));
+            gateClass.Add(new LightweightProperty("Inspected", new LightweightBooleanType((d, p, i, v) => true, (d, p, i, v, value) => { }), null) { IsReadOnly = true });
+            gate = gateClass.CreateInstance(new object());
+
+            using (ECCheckBoxControl inspected = new ECCheckBoxControl(gate["Inspected"]))
+            using (ECCheckBoxControl first = new ECCheckBoxControl(gate["Locked"]))
+            using (ECCheckBoxControl second = new ECCheckBoxControl(gate["Locked"]))
+            {
+                Assert.True(inspected.Checked);
+                first.Checked = true;
+                Assert.True(locked);
+                Assert.True(second.Checked);
+            }
+        }
+
+        [Fact]
         public void ECGridPropertyEditor_AddedItemBecomesARowThatIsSelected()
         {
             IECInstance culvert = Culvert();
