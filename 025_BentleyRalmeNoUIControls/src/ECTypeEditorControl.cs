@@ -301,9 +301,9 @@ namespace Bentley.RalmeNo.UI.Controls
         //needed for our own ECValueEditors.
         public override string GetValueAsText(object value)
         {
-            // Only a null value goes through ConvertToString, and only when a converter exists
+            // Only a non-null value goes through ConvertToString, and only when a converter exists
             // that can produce a string. All other values use the base formatting.
-            if (value == null)
+            if (value != null)
             {
                 Type stringType = typeof(string);
 
@@ -387,13 +387,13 @@ namespace Bentley.RalmeNo.UI.Controls
         {
             double width = 0;
             if (null != converter && converter.GetStandardValuesSupported())
-                foreach (string value in converter.GetStandardValues())
+                foreach (object value in converter.GetStandardValues())
                 {
-                    SizeF sz = g.MeasureString(value, font);
+                    SizeF sz = g.MeasureString(converter.ConvertToString(value), font);
                     width = Math.Max(width, sz.Width);
                 }
-            // Each standard value is cast to string by the foreach, so non-string values throw
-            // InvalidCastException. Example: widest value 83.2 px with a 17 px scrollbar gives
+            // Each standard value is converted to a string by the converter before measuring.
+            // Example: widest value 83.2 px with a 17 px scrollbar gives
             // ceil 84 + 17 = 101, then at least defaultWidth.
             return Math.Max(Convert.ToInt32(Math.Ceiling(width)) + SystemInformation.VerticalScrollBarWidth, defaultWidth);
         }
