@@ -312,7 +312,7 @@ namespace Bentley.RalmeNo.UI.Controls
                     }
                 m_index = value;
                 
-                // Columns here are label 0, editor 1, lock 2, tool 3, which differs from the
+                // Columns here are label 0, editor 1, lock 2, tool 3, matching the
                 // column numbers InitializeComponent passes to Controls.Add.
                 m_parentPanel.SetCellPosition(m_label, new TableLayoutPanelCellPosition(0, m_index));
                 m_parentPanel.SetCellPosition(m_typeEditor, new TableLayoutPanelCellPosition(1, m_index));
@@ -470,9 +470,9 @@ namespace Bentley.RalmeNo.UI.Controls
             this.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
 
 			this.m_parentPanel.Controls.Add(this.m_tool, 3, m_index);
-			this.m_parentPanel.Controls.Add(this.m_typeEditor ,2, m_index);
-			this.m_parentPanel.Controls.Add(this.m_label, 1, m_index);
-			this.m_parentPanel.Controls.Add(this.m_lock, 0, m_index);
+			this.m_parentPanel.Controls.Add(this.m_typeEditor ,1, m_index);
+			this.m_parentPanel.Controls.Add(this.m_label, 0, m_index);
+			this.m_parentPanel.Controls.Add(this.m_lock, 2, m_index);
 
 			this.m_parentPanel.ColumnStyles[1].Width = this.m_typeEditor.Width;
             }
