@@ -268,7 +268,7 @@ namespace Bentley.RalmeNo.UI.Controls
         /// </summary>
         private void m_propertyPane_PropertySelectedChanged(object sender, PropertySelectedChangedEventArgs args)
             {
-            m_ecInstance = args.PropertyValue.Instance;
+            SetWatchedInstance(args.PropertyValue.Instance);
 
             if (m_propertySelectedChanged != null)
                 {
@@ -278,7 +278,18 @@ namespace Bentley.RalmeNo.UI.Controls
 
         private void m_ecInstance_ECPropertyValueChanged (object sender, ECPropertyValueChangedEventArgs args)
             {
-            m_ecInstance = args.PropertyValue.Instance;
+            SetWatchedInstance(args.PropertyValue.Instance);
+            }
+
+        private void SetWatchedInstance(IECInstance instance)
+            {
+            if (instance == m_ecInstance)
+                return;
+            if (m_ecInstance != null)
+                m_ecInstance.ECPropertyValueChanged -= new ECPropertyValueChangedHandler(m_ecInstance_ECPropertyValueChanged);
+            m_ecInstance = instance;
+            if (m_ecInstance != null)
+                m_ecInstance.ECPropertyValueChanged += new ECPropertyValueChangedHandler(m_ecInstance_ECPropertyValueChanged);
             }
 
         protected override void OnResize(EventArgs e)
