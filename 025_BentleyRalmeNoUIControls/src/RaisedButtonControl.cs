@@ -716,6 +716,8 @@ namespace Bentley.RalmeNo.UI.Controls
                     else
                         e.Graphics.DrawImage (bmp, new Rectangle (bitmapX + fontOffset, bitmapY + fontOffset, bmp.Width, bmp.Height), 0,0, bmp.Width, bmp.Height, 
                                             GraphicsUnit.Pixel, DisabledImageAttribs);
+
+                    bmp.Dispose ();
                     }
 
                 if (m_text.Length > 0)
