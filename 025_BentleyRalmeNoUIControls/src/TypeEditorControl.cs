@@ -420,9 +420,9 @@ namespace Bentley.RalmeNo.UI.Controls
             int index = next ? (values.Length - 1) : 0;
             for (int i = 0; i < values.Length; i++)
                 {
-                // The match compares each standard value with the displayed text. This only finds
-                // values whose Equals accepts a string, such as string values.
-                if (values[i].Equals(this.Text))
+                // The match compares the display text of each standard value with the displayed
+                // text.
+                if (GetValueAsText(values[i]) == this.Text)
                     {
                     if (next)
                         index = (i == values.Length - 1) ? 0 : i + 1;
@@ -518,15 +518,15 @@ namespace Bentley.RalmeNo.UI.Controls
                 // A value whose type matches the generic type, or a provider handle whose
                 // ProviderType matches, is stored straight into the first property value. It is
                 // skipped when it equals the current NativeValue. Every other value goes to the
-                // wrapped descriptor. The value must not be null when genTypeProvider is non-null.
+                // wrapped descriptor. A null value always goes to the wrapped descriptor.
                 var genTypeProvider = m_propValue.Type as Bentley.RalmeNo.Objects.IGenericTypeProvider;
                 var providerHandle = value as Bentley.RalmeNo.Formatting.IValueProviderHandle;
                 if (null != genTypeProvider)
                     {
-                    if (genTypeProvider.GenericType == value.GetType() ||
+                    if ((null != value && genTypeProvider.GenericType == value.GetType()) ||
                         (null != providerHandle && genTypeProvider.GenericType == providerHandle.ProviderType))
                         {
-                        if (!m_propValue.NativeValue.Equals(value))
+                        if (!object.Equals(m_propValue.NativeValue, value))
                             m_propValue.NativeValue = value;
                         return;
                         }
