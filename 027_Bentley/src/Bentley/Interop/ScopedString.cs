@@ -52,9 +52,11 @@ namespace Bentley.Interop {
             {                
                 if (0 != nativeAnsiString) 
                     Marshal.FreeHGlobal (new IntPtr (nativeAnsiString));
+                nativeAnsiString = 0;
 
                 if (null != nativeUCS2String) 
                     Marshal.FreeHGlobal ((IntPtr)nativeUCS2String);
+                nativeUCS2String = null;
             }
         }
 

@@ -67,11 +67,13 @@ namespace Bentley.Interop
             if (0 != nativeString)
             {
                 Marshal.FreeHGlobal((IntPtr)nativeString);
+                this.nativeAnsiString = 0;
             }
             char* nativeUCSString = this.nativeUCS2String;
             if (null != nativeUCSString)
             {
                 Marshal.FreeHGlobal((IntPtr)nativeUCSString);
+                this.nativeUCS2String = null;
             }
         }
         #endregion
