@@ -149,7 +149,8 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // VC parameter is set. The positive value feeds slots 1 and 3, and the negated
                                 // value below feeds slots 0 and 2, so both bulge directions are
                                 // offered.
-                                var arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, CurrentRule.VCParameter == null ? CurrentRule.Radius.Value : CurrentRule.VCParameter.Value);
+                                double parabolaParameter = CurrentRule.VCParameter == null ? CurrentRule.Radius.Value : CurrentRule.VCParameter.Value;
+                                var arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, parabolaParameter);
                                 var ret = arr;
                                 if (ret.Length != 0)
                                 {
@@ -163,7 +164,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // Negating the parameter produces the curves that bend the
                                 // opposite way. The first and second results go to the even slots,
                                 // interleaved with the odd slots filled above.
-                                arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, -1 * (CurrentRule.VCParameter == null ? CurrentRule.Radius.Value : CurrentRule.VCParameter.Value));
+                                arr = ProfileParabolaConstructor.CreateTangentParabolaTwoElementsByRadius(backProfileElement, aheadProfileElement, -1 * parabolaParameter);
                                 ret = arr;
                                 if (ret.Length != 0)
                                 {

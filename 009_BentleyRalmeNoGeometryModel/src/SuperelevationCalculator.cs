@@ -140,10 +140,8 @@ namespace Bentley.RalmeNo.GeometryModel
 
         #region members
 
-        private IObjectHolder m_backExtenOrTrimfInfoHolder;
         private BackInstanceAccessor m_transitionInstanceAccessor;
         private ExtendType m_backExtendType;
-        private OptionEntry<ElementExtendOrTrimElementOption> m_truncateOption = new OptionEntry<ElementExtendOrTrimElementOption>(ElementExtendOrTrimElementOption.None);
         #endregion
     }
 

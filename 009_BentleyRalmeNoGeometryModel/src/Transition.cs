@@ -1045,7 +1045,6 @@ namespace Bentley.RalmeNo.GeometryModel
             switch (m_backMethod)
                 {
                 case TransitionDefinitionMethod.CurveDeflection:
-                    return GetCurveDeltaR(0.0);
                 case TransitionDefinitionMethod.CurveLength:
                     return GetCurveDeltaR(0.0);
                 case TransitionDefinitionMethod.CurveDeltaR:
