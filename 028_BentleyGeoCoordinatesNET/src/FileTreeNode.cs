@@ -120,8 +120,8 @@ namespace Bentley.GeoCoordinatesNET
                 try
                 {
                     // Any failure from here on, including creating the instance or opening the
-                    // file, is swallowed, so a failed save leaves the old file or a partial one
-                    // without telling the caller.
+                    // file, is passed on to the caller; a failed save may leave the old file or a
+                    // partial one.
                     IECInstance instance = organizationClass.CreateInstance();
 
                     // Get the root struct of the ECInstance, and add the organization to the instance
@@ -140,6 +140,7 @@ namespace Bentley.GeoCoordinatesNET
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
             }
         }
