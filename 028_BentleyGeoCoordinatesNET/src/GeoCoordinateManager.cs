@@ -32,6 +32,9 @@ namespace Bentley.GeoCoordinatesNET
             using (ScopedString managedString = new ScopedString(GeoCoordinateLocalization.GetLocalizedString(new string(inKey))))
                 Module1.wcsncpy(outString, managedString.Uni(), (ulong)outSize);
 
+            if (outSize > 0)
+                outString[outSize - 1] = '\0';
+
             return outString;
         }
     }
