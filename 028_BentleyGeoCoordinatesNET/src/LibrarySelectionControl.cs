@@ -1060,9 +1060,9 @@ namespace Bentley.GeoCoordinatesNET
                         targetNode = targetNode.Parent as SelectionPanelTreeNode;
                     }
 
-                    // A group can't be moved to a child of itself, so if we're dragging a group and are over a member of that group, go back to its parent.
+                    // A group dropped on a sibling group is reordered in their parent, before that sibling; over a member, the member's group stays the target.
 
-                    if (null != groupNode && groupNode.Parent == lastTargetNode.Parent)
+                    if (null != groupNode && lastTargetNode == targetNode && groupNode.Parent == lastTargetNode.Parent)
                     {
                         targetNode = targetNode.Parent as SelectionPanelTreeNode;
                     }
