@@ -119,13 +119,18 @@ public class SearchSelectionControl : Panel
             }   //  constructor
 
         /// <summary>
-        /// Disposes the searcher first, then every result's BaseGCS through ClearResults;
+        /// Disposes the searcher first (or, while a search runs, cancels it and leaves the searcher
+        /// to SearchCompleted), then every result's BaseGCS through ClearResults;
         /// m_listView is nulled last so a repeat call skips the loop.
         /// </summary>
         void ReleaseResources ()
             {
             LibrarySearcher                     librarySearcher = m_librarySearcher;
-            if (null != librarySearcher)
+            if (m_backgroundWorker.IsBusy)
+                {
+                m_backgroundWorker.CancelAsync ();
+                }
+            else if (null != librarySearcher)
                 {
                 librarySearcher.Dispose ();
                 m_librarySearcher = null;
@@ -500,9 +505,9 @@ public class SearchSelectionControl : Panel
 
             //  --------  ListView below the above controls  --------
             m_listView = new ListView ();
-            // Dock Fill overrides the Location, Size and Anchor set below; the list fills the
-            // space left by the other controls.
-            m_listView.Dock = DockStyle.Fill;
+            // The list is not docked; the Location, Size and Anchor set below place it between the
+            // option buttons and the bottom buttons.
+            m_listView.Dock = DockStyle.None;
             m_listView.View = View.Details;
             m_listView.Location = new Point (10, LISTVIEW_Y);
             m_listView.Size = new Size (600, 500);
@@ -709,9 +714,20 @@ public class SearchSelectionControl : Panel
 
         internal void SearchCompleted(object sender, RunWorkerCompletedEventArgs args)
             {
-            // A cancelled or empty result leaves the previous rows as they are. Results that the
-            // filter rejects below are not disposed or kept.
-            if (!args.Cancelled && null != args.Result)
+            // After the panel has released its resources, only the searcher is released here.
+            if (null == m_listView)
+                {
+                if (null != m_librarySearcher)
+                    {
+                    m_librarySearcher.Dispose ();
+                    m_librarySearcher = null;
+                    }
+                return;
+                }
+
+            // A cancelled, failed or empty result leaves the previous rows as they are. Results
+            // that the filter rejects below are not disposed or kept.
+            if (!args.Cancelled && null == args.Error && null != args.Result)
                 {
                 List<BaseGCS>           foundGCSes = (List<BaseGCS>)args.Result;
 
