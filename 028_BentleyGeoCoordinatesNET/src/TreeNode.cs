@@ -185,8 +185,8 @@ namespace Bentley.GeoCoordinatesNET
             // This is used by currnet MstnCells and build time generated "Bad node", may want to skip the internationalization for those 
             if (m_internationalizable && (null != originalName))
                 {
-                // When a localized string is found, m_name ends up holding it, and
-                // CreateGroupStruct writes m_name back as the group's Name.
+                // When a localized string is found, it is used for display only; m_name keeps
+                // the original name, which CreateGroupStruct writes back as the group's Name.
                 string loName = GeoCoordinateLocalization.GetLocalizedStringNoSubst (originalName);
                 if (null != loName)
                     structName = loName;
@@ -207,7 +207,7 @@ namespace Bentley.GeoCoordinatesNET
             // Members and Groups arrays can be read later on expansion, traversal and subgroup
             // extraction.
             this.m_structValue = structValue;
-            this.m_name = structName;
+            this.m_name = originalName;
             this.m_description = description;
             this.Text = newText;
             }
@@ -392,9 +392,9 @@ namespace Bentley.GeoCoordinatesNET
                     }
                 }
 
-            // This branch runs after the organization branch, so when the library can be modified,
-            // the system made by CreateNewGCS is the one added.
-            if (CanModifyFileNodeLibrary)
+            // This branch runs only when the organization branch made no system; then, when the
+            // library can be modified, the system made by CreateNewGCS is the one added.
+            if (null == gcs && CanModifyFileNodeLibrary)
                 {
                 Populate();
                 gcs = fileNode.CreateNewGCS(aMemberNodeInfo.m_gcsKeyName);

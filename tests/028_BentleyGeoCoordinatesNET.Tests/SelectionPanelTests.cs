@@ -104,6 +104,73 @@ namespace Bentley.GeoCoordinatesNET.Tests
         }
 
         [Fact]
+        public void ClosingThePickerDuringASearchEndsTheSearchQuietly()
+        {
+            ModalDriver.Field<TextBox>(search, "m_searchTextField").Text = "florida";
+            ModalDriver.Call(search, "SearchButtonClicked", null, EventArgs.Empty);
+            BackgroundWorker worker = ModalDriver.Field<BackgroundWorker>(search, "m_backgroundWorker");
+            host.Dispose();
+            DateTime end = DateTime.Now.AddSeconds(10);
+            while (worker.IsBusy && DateTime.Now < end)
+                Application.DoEvents();
+            Assert.False(worker.IsBusy);
+        }
+
+        // A favorites file read into a second panel; its library control.
+        private LibrarySelectionControl Organized(string file, string xml)
+        {
+            File.WriteAllText(file, xml);
+            GCSSelectionPanel organized = new GCSSelectionPanel(null, file, host, null, true, true, false, forms, null);
+            organized.Dock = DockStyle.Fill;
+            host.Controls.Add(organized);
+            organized.BringToFront();
+            Application.DoEvents();
+            return ModalDriver.Field<LibrarySelectionControl>(organized, "m_librarySelectionControl");
+        }
+
+        [Fact]
+        public void SavingTheFavoritesKeepsTheGroupNamesAndReportsAFailedWrite()
+        {
+            // "NewGroup" is also a key of the string table, which shows it as "New Group".
+            string file = Path.Combine(folder, "organized.xml");
+            LibrarySelectionControl library = Organized(file,
+                "<Organization><Root><Name>Favorites</Name><Groups><Item><Name>NewGroup</Name></Item></Groups></Root></Organization>");
+            Assert.Equal("New Group", ModalDriver.Field<TreeView>(library, "m_treeView").Nodes[0].Nodes[0].Text);
+
+            ModalDriver.Call(library, "AddGCSToFavorites", new BaseGCS("FL83-WF"));
+            library.WriteOrganizationFiles();
+            Assert.Contains("<Name>NewGroup</Name>", File.ReadAllText(file));
+
+            // The file's place is taken by a folder, so the next save cannot be written.
+            File.Delete(file);
+            Directory.CreateDirectory(file);
+            Assert.ThrowsAny<Exception>(() => library.WriteOrganizationFiles());
+        }
+
+        [Fact]
+        public void AGroupDroppedOnAMemberBesideItStaysInItsGroup()
+        {
+            LibrarySelectionControl library = Organized(Path.Combine(folder, "florida.xml"),
+                "<Organization><Root><Name>Favorites</Name><Groups><Item><Name>Florida</Name>" +
+                "<Members><Item><KeyName>FL83-WF</KeyName></Item></Members>" +
+                "<Groups><Item><Name>East</Name></Item><Item><Name>West</Name></Item></Groups></Item></Groups></Root></Organization>");
+            TreeView tree = ModalDriver.Field<TreeView>(library, "m_treeView");
+            TreeNode florida = tree.Nodes[0].Nodes[0];
+            florida.Expand();
+            Application.DoEvents();
+            TreeNode east = florida.Nodes[0];
+            TreeNode member = florida.Nodes.Cast<TreeNode>().Last();
+            Assert.StartsWith("FL83-WF", member.Text);
+
+            System.Drawing.Point at = tree.PointToScreen(new System.Drawing.Point(member.Bounds.X + 2, member.Bounds.Y + member.Bounds.Height / 2));
+            DragEventArgs drop = new DragEventArgs(new DataObject(east), 0, at.X, at.Y, DragDropEffects.Move | DragDropEffects.Copy, DragDropEffects.Move);
+            ModalDriver.Call(library, "DragDrop", tree, drop);
+
+            Assert.Same(florida, east.Parent);
+            Assert.Equal(new[] { "West", "East" }, florida.Nodes.Cast<TreeNode>().Take(2).Select(n => n.Text));
+        }
+
+        [Fact]
         public void PropertiesShowThePickedSystem()
         {
             Search("florida north", true);
