@@ -92,9 +92,9 @@ namespace Bentley.InRoads.Sdk.Cogo
             {
                 do
                 {
-                    // The status of each delete is ignored; if the engine refuses a delete, the
-                    // same first element comes back and the loop does not end.
-                    CsMcdSSSDK.scadSDK_cogoDeleteElement(element,AlignmentPointer);
+                    // The status of each delete is checked; if the engine refuses a delete, the
+                    // error is raised rather than fetching the same first element again.
+                    Error.CheckStandard(CsMcdSSSDK.scadSDK_cogoDeleteElement(element,AlignmentPointer));
                     element=CsMcdSSSDK.scadSDK_cogoElementFirst(this.AlignmentPointer);
                 }
                 while(element!=null);
