@@ -55,8 +55,8 @@ namespace Bentley.InRoads.Sdk.Cogo
 
         public void Transform(double rotationAngle, double xTranslation, double yTranslation, double zTranslation, double xScale, double zScale)
         {
-            // The return code is ignored, so a failed transform raises no exception here.
-            Module1.scadSDK_cogoTransformHorizontalAlignment(UnmanagedProjectPointer, UnmanagedPointer, rotationAngle, xTranslation, yTranslation, zTranslation, xScale, zScale);
+            // Errors from the native transform throw through CheckStandard.
+            Error.CheckStandard(Module1.scadSDK_cogoTransformHorizontalAlignment(UnmanagedProjectPointer, UnmanagedPointer, rotationAngle, xTranslation, yTranslation, zTranslation, xScale, zScale));
         }
 
         // Fixes a stationing discontinuity in the alignment.
