@@ -112,8 +112,8 @@ namespace Bentley.InRoads.Sdk.Cogo
       {
          unsafe
          {
-            // The engine's status is ignored here, so a failed transform does not throw.
-            InRoadsSDKPort.scadSDK_cogoTransformTurnout(UnmanagedPointer, rotationAngle, xTranslation, yTranslation, zTranslation, xScale, zScale);
+            // The engine's status is checked, so a failed transform throws.
+            Error.CheckStandard(InRoadsSDKPort.scadSDK_cogoTransformTurnout(UnmanagedPointer, rotationAngle, xTranslation, yTranslation, zTranslation, xScale, zScale));
          }
       }
 
@@ -169,8 +169,10 @@ namespace Bentley.InRoads.Sdk.Cogo
       {
          unsafe
          {
-            // Only the engine is updated; the cached list keeps the turnout until it is rebuilt.
+            // The engine is updated first, then the turnout is dropped from a new cached list, so
+            // a loop walking the old list goes on.
             Error.CheckStandard(InRoadsSDKPort.scadSDK_cogoRemoveTurnoutAlignment(ProjectPointer, turnout.UnmanagedPointer));
+            Alignments = Alignments.FindAll(delegate(Turnouts t) { return t != turnout; });
          }
       }
 
@@ -198,7 +200,8 @@ namespace Bentley.InRoads.Sdk.Cogo
       /// <returns>Returns an IEnumerator over this collection</returns>
       public virtual IEnumerator GetEnumerator()
       {
-         // Walks the list captured at construction, which may differ from the live Count.
+         // Walks the list captured at construction less the turnouts deleted through this
+         // collection; turnouts added since are not in it.
          return (IEnumerator)Alignments.GetEnumerator();
       }
 
