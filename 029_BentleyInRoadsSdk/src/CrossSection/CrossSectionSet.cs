@@ -3,7 +3,7 @@ using System.Collections;
 namespace Bentley.InRoads.Sdk.CrossSection
 {
     /// <summary>
-    /// Acts as its own enumerator, so nested loops over the same set share one cursor.
+    /// Acts as its own enumerator; each enumeration walks a copy of the set with its own cursor.
     /// </summary>
     public partial class CrossSectionSet : System.Collections.IEnumerable, System.Collections.IEnumerator
     {
@@ -12,7 +12,9 @@ namespace Bentley.InRoads.Sdk.CrossSection
         #region IEnumerable Members
         public virtual System.Collections.IEnumerator GetEnumerator()
         {
-            return this;
+            CrossSectionSet enumerator = (CrossSectionSet)MemberwiseClone();
+            enumerator.Reset();
+            return enumerator;
         }
         #endregion
 
