@@ -13,6 +13,7 @@ namespace Bentley.InRoads.Sdk.CrossSection
         #region IEnumerable Members
         public virtual System.Collections.IEnumerator GetEnumerator()
         {
+            Reset();
             return this;
         }
         #endregion
