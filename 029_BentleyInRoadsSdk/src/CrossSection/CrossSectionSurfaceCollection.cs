@@ -13,10 +13,11 @@ namespace Bentley.InRoads.Sdk.CrossSection
         
         /// <summary>
         /// Returns itself, so only one walk can be in progress at a time and a second GetEnumerator
-        /// shares the same position.
+        /// restarts the shared position.
         /// </summary>
         public virtual IEnumerator GetEnumerator()
         {
+            Reset();
             return this;
         }
         [return: MarshalAs(UnmanagedType.U1)]
