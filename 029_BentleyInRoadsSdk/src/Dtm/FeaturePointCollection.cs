@@ -13,9 +13,9 @@ namespace Bentley.InRoads.Sdk.Dtm
         int Index;
         unsafe private void* UnmanagedPointer;
 
-        public virtual IEnumerator GetEnumerator()
+        public virtual unsafe IEnumerator GetEnumerator()
         {
-            return this;
+            return new FeaturePointCollection(UnmanagedPointer);
         }
         public virtual unsafe object Current
         {
@@ -27,9 +27,8 @@ namespace Bentley.InRoads.Sdk.Dtm
         }
         public virtual void Reset()
         {
-            // Reset sets the index to 0, not -1, so the first MoveNext skips to index 1 and point
-            // 0 is never returned by a foreach.
-            Index=0;
+            // Reset sets the index to -1, so the first MoveNext moves to point 0.
+            Index=-1;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public virtual unsafe bool MoveNext()
@@ -38,7 +37,7 @@ namespace Bentley.InRoads.Sdk.Dtm
             // shorten it at once.
             int count=CsMcdSSSDK.scadSDK_ftrGetPointCount(UnmanagedPointer);
             int nowIndex=Index;
-            // Stepping stops at count minus one; with 3 points the index goes 0, 1, 2.
+            // Stepping stops at count minus one; with 3 points the index goes -1, 0, 1, 2.
             if(nowIndex<count-1)
             {
                 Index=nowIndex+1;
