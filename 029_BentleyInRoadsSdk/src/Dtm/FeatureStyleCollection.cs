@@ -68,8 +68,8 @@ namespace Bentley.InRoads.Sdk.Dtm
         }
         public unsafe void Clear()
         {
-            // Uses the cached count, so styles added since the last Reset are not removed.
-            Error.CheckStandard(CsMcdSSSDK.scadSDK_ftrRemoveStyles(UnmanagedPointer,0,Count));
+            // Reads the current count, so styles added since the last Reset are removed too.
+            Error.CheckStandard(CsMcdSSSDK.scadSDK_ftrRemoveStyles(UnmanagedPointer,0,CsMcdSSSDK.scadSDK_ftrGetStyleCount(UnmanagedPointer)));
             // The count is read again since the removal may leave styles behind.
             Count=CsMcdSSSDK.scadSDK_ftrGetStyleCount(UnmanagedPointer);
         }
