@@ -211,8 +211,8 @@ namespace Bentley.InRoads.Sdk.Dtm
                     item->y = clipBoundary[i].Y;
                     item->z = clipBoundary[i].Z;
                 }
-                // The return code is not checked, so a failed copy raises no exception here.
-                Module1.scadSDK_dtmCopyPortionOfSurface(
+                // The return code is checked after the buffer is freed.
+                int status = Module1.scadSDK_dtmCopyPortionOfSurface(
                                     clipBoundary.Count,
                                     points,
                                     SurfacePointer,
@@ -223,6 +223,7 @@ namespace Bentley.InRoads.Sdk.Dtm
                 {
                     Module1.delete(points);
                 }
+                Error.CheckStandard(status);
             }
         }
 
