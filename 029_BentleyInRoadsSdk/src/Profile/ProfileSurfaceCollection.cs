@@ -23,9 +23,11 @@ namespace Bentley.InRoads.Sdk.Profile
       /// <returns>The collection enumerator</returns>
       public virtual IEnumerator GetEnumerator()
       {
-         // The collection acts as its own enumerator, so two enumerations at once share one
-         // position; a new loop starts where the last one stopped unless Reset is called.
-         return this;
+         // Each call returns a separate copy positioned before the first surface, so loops
+         // do not share a position.
+         ProfileSurfaceCollection enumerator = (ProfileSurfaceCollection)MemberwiseClone();
+         enumerator.Reset();
+         return enumerator;
       }
 
       /// <summary>
@@ -102,9 +104,11 @@ namespace Bentley.InRoads.Sdk.Profile
       /// <returns>The collection enumerator</returns>
       public virtual IEnumerator GetEnumerator()
       {
-         // Same shared-state enumerator as the surface collection; nested or repeated loops over
-         // one instance interfere with each other.
-         return this;
+         // Same as the surface collection; each call returns a separate copy positioned before
+         // the first profile.
+         ProfileSet enumerator = (ProfileSet)MemberwiseClone();
+         enumerator.Reset();
+         return enumerator;
       }
 
       /// <summary>
