@@ -22,6 +22,7 @@ namespace Bentley.InRoads.Sdk.Profile
       public virtual System.Collections.IEnumerator GetEnumerator()
       {
          // Returns itself, so only one enumeration of a surface can run at a time.
+         Reset();
          return this;
       }
 
