@@ -68,8 +68,8 @@ namespace Bentley.Services.Core.Geometry
         /// <param name="line2D">line to be tested for intersection.</param>
         public PolylinePoint(Polyline polyline, Line2D line2D)
         {
-            // Keyed by intersection point. Dictionary.Add throws if two segments report an equal
-            // point, for example where the line passes exactly through a shared vertex.
+            // Keyed by intersection point. If two segments report an equal point, for example
+            // where the line passes exactly through a shared vertex, the earlier segment is kept.
             var segments = polyline.GetSegments();
 
             var lineDictionary = new Dictionary<Point2D, PolylineSegment>();
@@ -82,7 +82,7 @@ namespace Bentley.Services.Core.Geometry
                 // calculates if the line has intersections.
                 var intersectionPoint = new Point2D(line2D, segment2D);
 
-                if (intersectionPoint.IsValid)
+                if (intersectionPoint.IsValid && !lineDictionary.ContainsKey(intersectionPoint))
                 {
                     lineDictionary.Add(intersectionPoint, segment);
                 }
