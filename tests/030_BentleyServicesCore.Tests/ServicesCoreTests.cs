@@ -93,6 +93,18 @@ namespace ServicesCore.Tests
             Assert.Equal(100750.0, point.Y, 6);
             Assert.Equal(123.4, point.Z, 6);
         }
+
+        [Fact]
+        public void NtfTileKeepsOnlyTheChosenFeatures()
+        {
+            // Spot heights (0027) and index contours (0075) are kept; another point (0028) and ordinary contours
+            // (0074), after a kept feature of either kind, are not.
+            var tile = new NtfTile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "SX98.ntf"));
+            Assert.Equal(new[] { 400250.0, 400350.0 }, tile.PointData.Select(p => p.X));
+            var line = Assert.Single(tile.LineData);
+            Assert.Equal(new[] { 400100.0, 400300.0 }, line.Select(p => p.X));
+            Assert.All(line, p => Assert.Equal(100.0, p.Z, 6));
+        }
     }
 
     public class WorkingSystem : LinearReferencingSystem

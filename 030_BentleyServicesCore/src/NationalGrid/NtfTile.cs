@@ -101,7 +101,8 @@ namespace Bentley.Services.Core.NationalGrid
         /// <summary>
         /// Parses the tile's records in order, and the state set by one record carries into the
         /// ones after it. A "23" or "15" record sets a flag and a height, and the "21", "14" and
-        /// "22" records that follow use them. The flags are never cleared once they are set.
+        /// "22" records that follow use them. Each "23" or "15" record starts a new feature and
+        /// clears both flags first.
         /// </summary>
         private void ReadCoordinateData(StreamReader reader)
         {
@@ -192,6 +193,8 @@ namespace Bentley.Services.Core.NationalGrid
                         x += _ntfTileSizeX;
                         break;
                     case "23": // contour label type
+                        contourLabelRecord = false;
+                        pointRecord = false;
                         switch (this.NtfTileType)
                         {
                             case NtfTileType.LandformProfileContour:
@@ -292,6 +295,8 @@ namespace Bentley.Services.Core.NationalGrid
                         }
                         break;
                     case "15": // single point
+                        pointRecord = false;
+                        contourLabelRecord = false;
                         switch (this.NtfTileType)
                         {
                             case NtfTileType.LandformProfileContour:
