@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.Data.OleDb;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using Bentley.Services.Core.Geometry;
@@ -43,37 +44,47 @@ namespace Bentley.Services.Core.ShapeFile
             }
 
             // The OLE DB dBase provider addresses a table by file name inside a directory. The dbf
-            // is briefly renamed to a fixed name, so the query text does not depend on the file's
-            // own name, and is moved back after the fill.
+            // is briefly renamed to a short name not already in use, so the query text does not
+            // depend on the file's own name, and is moved back after the fill.
             var dbfPath = Path.GetDirectoryName(fileName);
             var thisFileName = Path.GetFileNameWithoutExtension(fileName);
             // When fileName has no directory part, no attributes are loaded. The table then has no
             // rows, so no geometry is read either.
             if (dbfPath != null)
             {
-                var newTablenameDbf = Path.Combine(dbfPath, "tabname.dbf");
-                if (File.Exists(newTablenameDbf))
+                var tableName = "tabname";
+                var newTablenameDbf = Path.Combine(dbfPath, tableName + ".dbf");
+                while (File.Exists(newTablenameDbf))
                 {
-                    File.Delete(newTablenameDbf);
+                    tableName = "t" + Guid.NewGuid().ToString("N").Substring(0, 7);
+                    newTablenameDbf = Path.Combine(dbfPath, tableName + ".dbf");
                 }
-                File.Move(dbfInputFileName, newTablenameDbf);
 
-                // Only the ACE OLE DB provider is looked for. Without it, the load fails while the
-                // dbf still has its temporary name.
+                // Only the ACE OLE DB provider is looked for. Without it, the load fails before the
+                // dbf is renamed.
                 _providerName = GetProviderName();
                 if (_providerName == "")
                 {
                     throw new Exception("Provider not found");
                 }
+                File.Move(dbfInputFileName, newTablenameDbf);
 
                 var connectionString = $"Provider={_providerName};Data Source={dbfPath};Extended Properties=dBase IV";
-                var cn = new OleDbConnection(connectionString);
-                cn.Open();
-                OleDbCommand cmd = new OleDbCommand("select * from tabname", cn);
-                OleDbDataAdapter da = new OleDbDataAdapter(cmd);
-                da.Fill(this);
-                cn.Close();
-                File.Move(newTablenameDbf, dbfInputFileName);
+                try
+                {
+                    using (var cn = new OleDbConnection(connectionString))
+                    {
+                        cn.Open();
+                        OleDbCommand cmd = new OleDbCommand($"select * from {tableName}", cn);
+                        OleDbDataAdapter da = new OleDbDataAdapter(cmd);
+                        da.Fill(this);
+                        cn.Close();
+                    }
+                }
+                finally
+                {
+                    File.Move(newTablenameDbf, dbfInputFileName);
+                }
             }
 
             using (FileStream shpInputFileStream = File.Open(shpInputFileName, FileMode.Open, FileAccess.Read, FileShare.Read))
@@ -210,9 +221,11 @@ namespace Bentley.Services.Core.ShapeFile
             {
                 for (int i = 0; i < row.ItemArray.Length; i++)
                 {
-                    // Values are written as text through ToString, so the result depends on the
-                    // current culture. DBNull becomes an empty string.
-                    record1[i] = row.ItemArray[i].ToString();
+                    // Values are written as text through ToString; numeric columns use the
+                    // invariant culture. DBNull becomes an empty string.
+                    record1[i] = MapColumnType(Columns[i]) == "number" && row.ItemArray[i] is IFormattable f
+                        ? f.ToString(null, CultureInfo.InvariantCulture)
+                        : row.ItemArray[i].ToString();
                 }
                 file1.Write(record1, true);
             }
@@ -323,9 +336,9 @@ namespace Bentley.Services.Core.ShapeFile
 
                     //if there's a conflict, start appending incrementing integers to the end. 
                     int i = 1;
-                    // A shortened name is only checked against the names seen before it. A later
-                    // short name that matches it is not changed.
-                    while (usedColumns.Contains(newName))
+                    // A shortened name is checked against the names seen before it and against
+                    // every current column name.
+                    while (usedColumns.Contains(newName) || this.Columns.Contains(newName))
                     {
                         i++;
                         var suffix = i.ToString();

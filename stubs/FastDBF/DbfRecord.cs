@@ -1,4 +1,5 @@
-// Stand-in for SocialExplorer.IO.FastDBF.DbfRecord: one record's field values, formatted to the fields' widths.
+// Stand-in for SocialExplorer.IO.FastDBF.DbfRecord: one record's field values, formatted to the fields' widths. Numbers
+// are dBase text, whatever the culture: digits with a point before the decimals.
 using System;
 using System.Globalization;
 using System.Text;
@@ -44,7 +45,7 @@ namespace SocialExplorer.IO.FastDBF
                 return value.Length > column.Length ? value.Substring(0, column.Length) : value.PadRight(column.Length);
             if (value.Trim().Length == 0)
                 return new string(' ', column.Length);
-            double number = double.Parse(value, NumberStyles.Float, CultureInfo.CurrentCulture);
+            double number = double.Parse(value, NumberStyles.Float, CultureInfo.InvariantCulture);
             int decimals = DecimalsOf(value.Trim());
             if (decimals > column.DecimalCount && !AllowDecimalTruncate)
                 throw new ArgumentException("The value " + value + " has more decimals than its field holds.");
@@ -56,7 +57,7 @@ namespace SocialExplorer.IO.FastDBF
 
         private static int DecimalsOf(string value)
         {
-            string separator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
+            string separator = CultureInfo.InvariantCulture.NumberFormat.NumberDecimalSeparator;
             int at = value.IndexOf(separator, StringComparison.Ordinal);
             if (at < 0)
                 return 0;

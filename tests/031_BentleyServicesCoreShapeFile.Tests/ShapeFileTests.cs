@@ -1,6 +1,8 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Text;
+using System.Threading;
 using Bentley.Services.Core.Geometry;
 using Bentley.Services.Core.ShapeFile;
 using Xunit;
@@ -68,6 +70,50 @@ namespace ShapeFile.Tests
             string second = Encoding.ASCII.GetString(dbf, headerLength + recordLength, recordLength);
             Assert.Equal(" " + "MH2".PadRight(64) + "12.2500000".PadLeft(15), second);
             Assert.Equal(0x1A, dbf[dbf.Length - 1]);
+        }
+
+        [Fact]
+        public void SaveUnderACommaCultureWithAClashingShortName_WritesPointNumbersAndUniqueFields()
+        {
+            var table = new ShapeFileDataTable(ShapeFileType.Point3D);
+            table.Columns.Add("DepthBelowGround", typeof(double));
+            table.Columns.Add("DepthBelow", typeof(string));
+            var row = (ShapeFileDataRow)table.NewRow();
+            row["DepthBelowGround"] = 1.5;
+            row["DepthBelow"] = "x";
+            row.Geometry.Add(new Point3D(1, 2, 3));
+            table.Rows.Add(row);
+
+            string path = Path.Combine(m_folder, "pipes.shp");
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                table.Save(path);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+
+            byte[] dbf = File.ReadAllBytes(Path.ChangeExtension(path, "dbf"));
+            Assert.Equal("DepthBelo2", Encoding.ASCII.GetString(dbf, 32, 10));
+            Assert.Equal("DepthBelow", Encoding.ASCII.GetString(dbf, 64, 10));
+            Assert.Equal(" " + "1.5000000".PadLeft(15) + "x".PadRight(64), Encoding.ASCII.GetString(dbf, 32 + 2 * 32 + 1, 1 + 15 + 64));
+        }
+
+        [Fact]
+        public void ReadingThatFails_LeavesTheDbfFilesAsTheyWere()
+        {
+            string path = Path.Combine(m_folder, "roads.shp");
+            File.WriteAllBytes(path, new byte[100]);
+            File.WriteAllBytes(Path.ChangeExtension(path, "shx"), new byte[100]);
+            File.WriteAllText(Path.ChangeExtension(path, "dbf"), "roads");
+            File.WriteAllText(Path.Combine(m_folder, "tabname.dbf"), "other");
+
+            Assert.ThrowsAny<Exception>(() => new ShapeFileDataTable(path));
+            Assert.Equal("roads", File.ReadAllText(Path.ChangeExtension(path, "dbf")));
+            Assert.Equal("other", File.ReadAllText(Path.Combine(m_folder, "tabname.dbf")));
         }
 
         [Fact]
