@@ -78,7 +78,8 @@ namespace Bentley.Services.Core.ShapeFile
 
         /// <summary>
         /// Reads the header and shape body at the current stream position, leaving the reader at
-        /// the end of the record. RecordLength is taken as stored, not recomputed.
+        /// the end of the record. RecordLength is taken as stored, except for polygons of more than
+        /// one point, where it is recomputed for the single-part layout that Write produces.
         /// </summary>
         public ShapeFileShapeRecord(BinaryReader shpReader)
         {
@@ -155,15 +156,20 @@ namespace Bentley.Services.Core.ShapeFile
             shpReader.ReadPaddingBytes(16);
             foreach (var point in _geometry)
                 point.Z = shpReader.ReadDouble(BitOrder.LittleEndian);
-            // Skips the measure range and per-point measures; measures are not kept.
-            shpReader.ReadPaddingBytes(16);
-            foreach (var point in _geometry)
-                shpReader.ReadPaddingBytes(8);
+            // Skips the measure range and per-point measures when the record holds them; measures
+            // are not kept.
+            if (RecordLength * 2 > 60 + 4 * numParts + 24 * numPoints)
+            {
+                shpReader.ReadPaddingBytes(16);
+                foreach (var point in _geometry)
+                    shpReader.ReadPaddingBytes(8);
+            }
             // An empty or single-point polygon is left as is, since there is nothing to close.
             if (_geometry.Count <= 1)
                 return;
             if (_geometry[_geometry.Count - 1].DistanceTo(_geometry[0]) > .000001)
                 _geometry.Add(new Point3D(_geometry[0]));
+            RecordLength = 40 + 16 * _geometry.Count;
         }
 
         private void Read3DPolyline(BinaryReader shpReader)
@@ -184,9 +190,12 @@ namespace Bentley.Services.Core.ShapeFile
             shpReader.ReadPaddingBytes(16);
             foreach (var point in _geometry)
                 point.Z = shpReader.ReadDouble(BitOrder.LittleEndian);
-            shpReader.ReadPaddingBytes(16);
-            foreach (var point in _geometry)
-                shpReader.ReadPaddingBytes(8);
+            if (RecordLength * 2 > 60 + 4 * numParts + 24 * numPoints)
+            {
+                shpReader.ReadPaddingBytes(16);
+                foreach (var point in _geometry)
+                    shpReader.ReadPaddingBytes(8);
+            }
         }
 
         private void Read3DPoint(BinaryReader shpReader)
@@ -220,6 +229,7 @@ namespace Bentley.Services.Core.ShapeFile
                 return;
             if (_geometry[_geometry.Count - 1].DistanceTo(_geometry[0]) > .000001)
                 _geometry.Add(new Point3D(_geometry[0]));
+            RecordLength = 24 + 8 * _geometry.Count;
         }
 
         private void Read2DPolyline(BinaryReader shpReader)
