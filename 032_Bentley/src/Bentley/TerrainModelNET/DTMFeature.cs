@@ -60,8 +60,7 @@ namespace Bentley.TerrainModelNET
         public virtual int ElementsCount => 1;
 
         /// <summary>
-        /// With disposing true, only the managed path runs; unmanaged_cleanup is reached here only
-        /// when disposing is false.
+        /// With disposing true, only the managed path runs, and it also releases the native feature.
         /// </summary>
         [HandleProcessCorruptedStateExceptions]
         protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
@@ -82,6 +81,7 @@ namespace Bentley.TerrainModelNET
 
         private void managed_cleanup()
         {
+            unmanaged_cleanup();
         }
     }
     public class DTMTinEditor: IDisposable
