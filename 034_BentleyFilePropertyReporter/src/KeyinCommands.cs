@@ -303,24 +303,24 @@ namespace BentleyFilePropertyReporter
                         //write the report
                         foreach (BentleyFileProperties bfp in reportData)
                         {
-                            // Values are joined without quoting, so a comma inside any value
-                            // shifts the later columns of that row.
-                            streamWriter.WriteLine(bfp.FileName + "," +
-                                bfp.Author + "," +
-                                bfp.FileSize + "," +
-                                bfp.RevisionNumber + "," +
-                                bfp.RevisionCount + "," +
-                                bfp.Editor + "," +
-                                bfp.LastSavedBy + "," +
-                                bfp.DateSaved + "," +
-                                bfp.DateCreated + "," +
-                                bfp.DatePlotted + "," +
-                                bfp.Format + "," +
-                                bfp.OriginalFormat + "," +
-                                bfp.TotalEditingTime + "," +
-                                bfp.Levels + "," +
-                                bfp.LevelsUsed + "," +
-                                bfp.Models);
+                            // Values containing commas, quotes or line breaks are quoted so they
+                            // stay in their own column.
+                            streamWriter.WriteLine(CsvField(bfp.FileName) + "," +
+                                CsvField(bfp.Author) + "," +
+                                CsvField(bfp.FileSize) + "," +
+                                CsvField(bfp.RevisionNumber) + "," +
+                                CsvField(bfp.RevisionCount) + "," +
+                                CsvField(bfp.Editor) + "," +
+                                CsvField(bfp.LastSavedBy) + "," +
+                                CsvField(bfp.DateSaved) + "," +
+                                CsvField(bfp.DateCreated) + "," +
+                                CsvField(bfp.DatePlotted) + "," +
+                                CsvField(bfp.Format) + "," +
+                                CsvField(bfp.OriginalFormat) + "," +
+                                CsvField(bfp.TotalEditingTime) + "," +
+                                CsvField(bfp.Levels) + "," +
+                                CsvField(bfp.LevelsUsed) + "," +
+                                CsvField(bfp.Models));
                         }
 
                         //close the writer
@@ -342,5 +342,12 @@ namespace BentleyFilePropertyReporter
             }
         }
         #endregion
+
+        private static string CsvField(string value)
+        {
+            if (value == null) return string.Empty;
+            if (value.IndexOfAny(new char[] { ',', '"', '\r', '\n' }) < 0) return value;
+            return "\"" + value.Replace("\"", "\"\"") + "\"";
+        }
     } //end class KeyinCommands
 } //end namespace

@@ -77,6 +77,18 @@ namespace BentleyFilePropertyReporter.Tests
         }
 
         [Fact]
+        public void ShowDialog_QuotesAValueWithACommaSoTheLaterColumnsStay()
+        {
+            Ustation.Ustation.Run("file property Author \"Smith, Bob\"", "file save");
+
+            Report(designs);
+
+            string[] lines = File.ReadAllLines(csv);
+            Assert.StartsWith(Path.Combine(designs, "a.dgn") + ",\"Smith, Bob\"," + new FileInfo(Path.Combine(designs, "a.dgn")).Length + ",", lines[1]);
+            Assert.EndsWith(",1,0,1", lines[1]);
+        }
+
+        [Fact]
         public void ShowDialog_SkipsFilesThatCannotBeOpened()
         {
             File.WriteAllText(Path.Combine(designs, "c.dgn"), "not a design file");
