@@ -119,6 +119,29 @@ namespace BoxCulvertBuilder.Tests
         }
 
         [Fact]
+        public void ShowDialog_WithAThickerBottomSlabAndASlope_SetsTheOpeningOnTheBottomSlabAndEachCutoffWallAtItsEnd()
+        {
+            string workbook = Workbook(1);
+            using (XLWorkbook book = new XLWorkbook(workbook))
+            {
+                book.Worksheet("BoxCulvert").Cell(2, 7).Value = 12;
+                book.Worksheet("BoxCulvert").Cell(2, 13).Value = 2;
+                book.Save();
+            }
+
+            Draw(workbook);
+
+            // The opening sits (12 in - 8 in) / 2 above the centre of the body, which is then turned by the 2% slope.
+            string[] solids = Solids();
+            string[] opening = Regex.Match(solids[0], @"slab\(6,[^@]*@\[([^\]]*)\]").Groups[1].Value.Split(';')[2].Trim().Split(' ');
+            Assert.Equal(4.0 / 12 / 2 * Math.Cos(Math.Atan(0.02)), double.Parse(opening[3], System.Globalization.CultureInfo.InvariantCulture), 5);
+            // The left (+Y) end of the 100 ft barrel is 2 ft higher than the right (-Y) end, and so is its cutoff wall.
+            var elements = HostRuntime.ActiveModel.Elements;
+            double uor = HostRuntime.ActiveModel.UorPerMaster;
+            Assert.Equal(2.0, (elements[3].Points.Max(p => p.Z) - elements[4].Points.Max(p => p.Z)) / uor, 5);
+        }
+
+        [Fact]
         public void ShowDialog_WithAMissingPart_AsksAndDrawsOnlyWhenAccepted()
         {
             string workbook = Workbook(1, "RHCData");

@@ -193,7 +193,7 @@ namespace BoxCulvertBuilder
                     Point3d voidTranslocationDistance;
                     voidTranslocationDistance.X = adjustBarrelInternalVoid;
                     voidTranslocationDistance.Y = 0;
-                    voidTranslocationDistance.Z = 0;
+                    voidTranslocationDistance.Z = (boxCulvertData.barrelData.BarrelThicknessBottom - boxCulvertData.barrelData.BarrelThicknessTop) / 2.0;
                     barrelVoid.Transform(Utilities.ComApp.Transform3dFromPoint3d(ref voidTranslocationDistance));
 
 
@@ -228,11 +228,13 @@ namespace BoxCulvertBuilder
 
             // left skew
             double voidWidth = totalBarrelWidth * 4.0;
-            // Each cutter is a square four times the box width and twice the opening height. It is
+            // Each cutter is a square four times the box width and twice the opening height, plus
+            // the slope's rise over its reach, so it covers the tilted ends. It is
             // placed just beyond one end of the centreline length, then turned about the
             // centreline end point by that end's skew. Its inner face becomes the skewed end
             // plane.
-            SmartSolidElement leftSkewVoidSolid = Utilities.ComApp.SmartSolid.CreateSlab(null, voidWidth, voidWidth, boxCulvertData.barrelData.BarrelHeight * 2.0);
+            double skewVoidHeight = boxCulvertData.barrelData.BarrelHeight * 2.0 + (boxCulvertData.barrelData.LengthCLCulvert + voidWidth * 4.0) * Math.Abs(Math.Tan(ConvertSlopeToRadians(boxCulvertData.barrelData.Slope)));
+            SmartSolidElement leftSkewVoidSolid = Utilities.ComApp.SmartSolid.CreateSlab(null, voidWidth, voidWidth, skewVoidHeight);
             translocationDistance.X = 0.0;
             translocationDistance.Y = boxCulvertData.barrelData.LengthCLCulvert / 2.0 + voidWidth / 2.0;
             translocationDistance.Z = 0.0;
@@ -248,7 +250,7 @@ namespace BoxCulvertBuilder
 
             // right skew
 
-            SmartSolidElement rightSkewVoidSolid = Utilities.ComApp.SmartSolid.CreateSlab(null, voidWidth, voidWidth, boxCulvertData.barrelData.BarrelHeight * 2);
+            SmartSolidElement rightSkewVoidSolid = Utilities.ComApp.SmartSolid.CreateSlab(null, voidWidth, voidWidth, skewVoidHeight);
             translocationDistance.X = 0.0;
             // The right end is the -Y end, so this cutter mirrors the left one about X.
             translocationDistance.Y = -(boxCulvertData.barrelData.LengthCLCulvert / 2.0 + voidWidth / 2.0);
@@ -415,7 +417,6 @@ namespace BoxCulvertBuilder
                 Utilities.ComApp.ActiveModelReference.RemoveElement(rightHeadWallTempSolid2);
 
 
-                Utilities.ComApp.ActiveModelReference.RemoveElement(rightHeadWallTempSolid1);
                 rightHeadWallSolid = Utilities.ComApp.SmartSolid.SolidSubtract(rightHeadWallSolid, boxCulvertBoundarySolid);
 
                 Utilities.ComApp.ActiveModelReference.AddElement(rightHeadWallSolid);
@@ -570,7 +571,7 @@ namespace BoxCulvertBuilder
                 translocationDistance.Y = 0.0;
                 double heightAdjust = -totalBarrelHeight / 2.0 - boxCulvertData.RightHeadCutoffWallData.CutoffHeight / 2.0 + boxCulvertData.barrelData.BarrelThicknessBottom;
                 double radiansSlope = ConvertSlopeToRadians(boxCulvertData.barrelData.Slope);
-                heightAdjust += boxCulvertData.barrelData.LengthCLCulvert / 2.0 * Math.Tan(radiansSlope);
+                heightAdjust -= boxCulvertData.barrelData.LengthCLCulvert / 2.0 * Math.Tan(radiansSlope);
                 translocationDistance.Z = heightAdjust;
                 translation = Utilities.ComApp.Transform3dFromPoint3d(ref translocationDistance);
                 cutoffWallParentSolid.Transform(translation);
