@@ -141,7 +141,8 @@ namespace C3DPoleDataManager
                         if (formBulkLightPole.changeArmRise) lightPoleDataObject.armRise = formBulkLightPole.armRise;
                     }
                     // Refresh repaints the grid from the edited objects. lightPoleDataChanged is
-                    // not set here.
+                    // set here, since the edits bypass CellValueChanged.
+                    lightPoleDataChanged = true;
                     Refresh();
                     this.buttonProcessLightPoles.Enabled = true;
                 }
@@ -205,8 +206,9 @@ namespace C3DPoleDataManager
                         lightPoleDataObject.poleNumber = poleNumberPrefix + currentNumber.ToString();
                     }
                     // The objects were changed directly, not through grid cells, so
-                    // CellValueChanged does not fire and lightPoleDataChanged stays as it was.
+                    // CellValueChanged does not fire and lightPoleDataChanged is set here.
                     // Refresh repaints so the grid shows the new values.
+                    lightPoleDataChanged = true;
                     Refresh();
                     this.buttonProcessLightPoles.Enabled = true;
                 }
@@ -259,8 +261,9 @@ namespace C3DPoleDataManager
 
                         loadCenterDataObject.loadCenterNumber = loadCenterNumberPrefix + currentNumber.ToString();
                     }
-                    // As with the light poles, loadCenterDataChanged is not set here; only the
+                    // As with the light poles, loadCenterDataChanged is set here and the
                     // save button is enabled.
+                    loadCenterDataChanged = true;
                     Refresh();
                     this.buttonProcessLoadCenters.Enabled = true;
                 }

@@ -60,9 +60,8 @@ namespace C3DPoleDataManager
 
         private void dataGridViewLightPoleData_CellValueChanged(object sender, DataGridViewCellEventArgs e)
         {
-            // Only cell edits typed in the grid set these flags, and only the flags drive the
-            // prompt on close. Bulk updates and renumbering enable the save button without setting
-            // them.
+            // Cell edits typed in the grid set these flags, and only the flags drive the prompt
+            // on close. Bulk updates and renumbering set them by hand.
             lightPoleDataChanged = true;
             buttonProcessLightPoles.Enabled = true;
         }
@@ -148,7 +147,8 @@ namespace C3DPoleDataManager
                     }
                     // Values were written to the bound objects, not through cells, so
                     // CellValueChanged does not fire. Refresh repaints the rows from the objects,
-                    // and the save button is enabled by hand.
+                    // and the changed flag and the save button are set by hand.
+                    lightPoleDataChanged = true;
                     this.Refresh();
                     buttonProcessLightPoles.Enabled = true;
                 }
@@ -220,6 +220,7 @@ namespace C3DPoleDataManager
                         // No separator is inserted, so prefix "P" and number 3 give "P3".
                         lightPole.poleNumber = prefix + poleNumber.ToString();
                     }
+                    lightPoleDataChanged = true;
                     this.Refresh();
                     buttonProcessLightPoles.Enabled = true;
                 }
@@ -277,6 +278,7 @@ namespace C3DPoleDataManager
 
                         loadCenter.loadCenterNumber = prefix + loadcenterNumber.ToString();
                     }
+                    loadCenterDataChanged = true;
                     this.Refresh();
                     buttonProcessLoadCenters.Enabled = true;
                 }

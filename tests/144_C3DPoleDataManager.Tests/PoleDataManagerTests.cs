@@ -240,6 +240,25 @@ namespace C3DPoleDataManager.Tests
             Assert.Contains("P99", Model("Light Pole Data", "PoleNumber"));
         }
 
+        [Theory]
+        [InlineData("renumberLightPolesToolStripMenuItem_Click")]
+        [InlineData("renumberLoadCentersToolStripMenuItem_Click")]
+        public void ClosingAfterRenumbering_AsksAndYesSavesTheNewNumbers(string menu)
+        {
+            var form = Start();
+            foreach (DataGridViewRow r in form.dataGridViewLightPoleData.Rows) r.Selected = true;
+            foreach (DataGridViewRow r in form.dataGridViewLoadCenter.Rows) r.Selected = true;
+            using (new ModalDriver().On<FormPoleRenumber>(f => { Keep(f).textBoxStartNumber.Text = "40"; f.AcceptButton.PerformClick(); }))
+                ModalDriver.Call(form, menu, null, EventArgs.Empty);
+            using (var driver = new ModalDriver().OnMessageBox(t => DialogResult.Yes))
+            {
+                form.Close();
+                Assert.StartsWith("You have unsaved light pole", Assert.Single(driver.Messages));
+            }
+            form.Dispose();
+            Assert.Contains("40", Model("Light Pole Data", "PoleNumber").Concat(Model("Load Center Data", "Number")));
+        }
+
         [Fact]
         public void AttachPSET_LooksTheDefinitionUpWithAndWithoutIt()
         {
