@@ -57,16 +57,21 @@ namespace CADDtoGISLevels
                             // The folder and short name are joined here with no separator, whereas
                             // Dialog inserts a backslash.
                             String fileName = info.fileName + info.shortFilename;
+                            try
+                            {
                             if (lastFileName != fileName)
                             {
-                                if(dgnFile != null)
+                                if(dgnDocument != null)
                                     dgnDocument.Dispose();
                                 if(dgnFileOwner != null)
                                     dgnFileOwner.Dispose();
+                                dgnFile = null;
+                                dgnDocument = null;
+                                dgnFileOwner = null;
 
-                                // When the file does not exist, dgnFile keeps the previous file.
-                                // On the first sheet it stays null, so FindModelIdByName below
-                                // throws and the outer catch ends the whole run.
+                                // When the file does not exist, dgnFile stays null, so
+                                // FindModelIdByName below throws and the sheet is recorded
+                                // as an error.
                                 if (System.IO.File.Exists(fileName))
                                 {
                                     dgnDocument = DgnDocument.CreateForLocalFile(fileName);
@@ -104,6 +109,15 @@ namespace CADDtoGISLevels
                                 }
                                 break;
                             }
+                            }
+                            catch (Exception ex)
+                            {
+                                ErrorMessage error = new ErrorMessage();
+                                error.message = ex.Message;
+                                error.fileName = fileName;
+                                error.modelName = info.modelName;
+                                errorsFound.Add(error);
+                            }
                         }
                         if (dgnFile != null)
                             dgnDocument.Dispose();
@@ -115,7 +129,7 @@ namespace CADDtoGISLevels
                         int debug = 0;
 
                     }
-                    String msg = "Processing Complete:  " + sheetsToProcess.Count.ToString() + " sheets processed";
+                    String msg = "Processing Complete:  " + (ctr - 1).ToString() + " sheets processed";
                     Bentley.MstnPlatformNET.MessageCenter.Instance.ShowMessage(Bentley.MstnPlatformNET.MessageType.Info, msg, msg, Bentley.MstnPlatformNET.MessageAlert.None);
 
                 } else
@@ -165,6 +179,7 @@ namespace CADDtoGISLevels
 
                     // This file is overwritten on each run. Each entry is followed by an extra
                     // blank line, because WriteLine appends its own line break after "\r\n".
+                    Directory.CreateDirectory(Path.GetFullPath("c:\\temp"));
                     using (StreamWriter outputFile = new StreamWriter("c:\\temp\\filelist.txt"))
                     {
                         foreach (GISSheetInfo.GISSheetInfo info in sheetsToProcess)

@@ -139,6 +139,41 @@ namespace CADDtoGISLevels.Tests
         }
 
         [Fact]
+        public void Dialog_WithoutTheTempFolder_StillWritesEachSheetsCsv()
+        {
+            Directory.Delete(Path.Combine(dir, "c:"), true);
+            using (ModalDriver driver = PickSheets(Project, new List<string>()))
+                Keyin("CADDtoGISLevels Dialog", driver);
+            Assert.Equal(new[] { "CURB,/roads.dgn,S2" }, File.ReadAllLines(Path.Combine(MetaInfo, "roads.dgn_S2.csv")));
+        }
+
+        [Fact]
+        public void DialogNET_SheetOfAFileGoneAfterThePick_IsListedAsAnErrorAndNotCounted()
+        {
+            List<string> failed = new List<string>();
+            string output;
+            using (ModalDriver driver = new ModalDriver())
+            {
+                driver.On<FormMain>(form =>
+                {
+                    ModalDriver.Field<TextBox>(form, "textBoxProjectPath").Text = Project;
+                    ModalDriver.Call(form, "buttonLoad_Click", null, EventArgs.Empty);
+                    File.Delete(Path.Combine(Project, "roads.dgn"));
+                    ModalDriver.Call(form, "buttonOK_Click", null, EventArgs.Empty);
+                });
+                driver.On<FormErrors>(form =>
+                {
+                    failed.AddRange(form.dataGridViewErrors.Rows.Cast<DataGridViewRow>().Select(r => (string)r.Cells[1].Value));
+                    form.Close();
+                });
+                output = Keyin("CADDtoGISLevels DialogNET", driver);
+            }
+
+            Assert.Contains("Processing Complete:  2 sheets processed", output);
+            Assert.Equal(new[] { "S2" }, failed);
+        }
+
+        [Fact]
         public void Dialog_Cancelled_ProcessesNothing()
         {
             List<string> listed = new List<string>();
