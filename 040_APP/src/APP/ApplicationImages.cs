@@ -56,6 +56,7 @@ namespace APP
                 if (!Directory.Exists(ui_root_path))
                 {
                     images_folder.Images.Clear();
+                    this.ImagesFolderPath = "";
                     return;
                 }
 
