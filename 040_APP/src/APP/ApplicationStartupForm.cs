@@ -157,11 +157,11 @@ namespace APP
             //  a value of "z"              
             long app_window_hwnd = -1;
             // A value that is not a number, such as the "z" passed by single-window environments,
-            // makes this return before any timer is created, so the paired window is never
-            // watched.
+            // leaves the handle at zero, so the timer only waits for ExitApplication and no
+            // paired window is watched.
             if (!Int64.TryParse(appwindow_hwnd_str, out app_window_hwnd))
             {
-                return;
+                app_window_hwnd = 0;
             }
             AbortCheckHwnd = new System.IntPtr(app_window_hwnd);
 
@@ -175,7 +175,7 @@ namespace APP
         private void AbortTimer_Tick(object sender, System.EventArgs e)
         {
             //Check the paired window to see if CAD is running
-            if (!ReadyToExit)
+            if (!ReadyToExit && AbortCheckHwnd != IntPtrZero)
             {
                 // GetWindowLong returns zero when the handle no longer names a window, so a zero
                 // instance handle is taken to mean the paired CAD window has closed. Once
