@@ -437,12 +437,14 @@ namespace APP.Bradelio.Browser
                 {
                     if (App.Licensing.ValidateHtmlDocument(webBrowser1.DocumentText))
                     {
-                        // The first nine characters are dropped: the eight-character prefix and
-                        // the character after it. For example "bradelio:/zoom%20in" runs "zoom in".
+                        // The scheme and its colon are dropped, then one leading slash if present.
+                        // For example "bradelio:/zoom%20in" runs "zoom in".
                         // Only "%20" is unescaped. Other escapes reach the command as written.
                         if (url.Length > 9)
                         {
                             string url1 = url.Substring(9);
+                            if (url1.StartsWith("/"))
+                                url1 = url1.Substring(1);
                             url1 = url1.Replace("%20", " ");
 
                             App.SendAppKeyin(url1);
