@@ -103,6 +103,7 @@ namespace APP.Bradelio.Buttons
 			this.panelEx2.Style.GradientAngle = 90;
 			this.panelEx2.TabIndex = 4;
 			this.panelEx2.MouseMove += new System.Windows.Forms.MouseEventHandler(this.panelEx2_MouseMove);
+			this.panelEx2.MouseUp += new System.Windows.Forms.MouseEventHandler(this.Margin_MouseUp);
 			this.panelEx2.MouseDown += new System.Windows.Forms.MouseEventHandler(this.panelEx2_MouseDown);
 			// 
 			// panel1
@@ -115,6 +116,7 @@ namespace APP.Bradelio.Buttons
 			this.panel1.Size = new System.Drawing.Size(38, 38);
 			this.panel1.TabIndex = 4;
 			this.panel1.MouseMove += new System.Windows.Forms.MouseEventHandler(this.panel1_MouseMove);
+			this.panel1.MouseUp += new System.Windows.Forms.MouseEventHandler(this.Margin_MouseUp);
 			this.panel1.MouseDown += new System.Windows.Forms.MouseEventHandler(this.panel1_MouseDown);
 			// 
 			// ButtonForm
@@ -129,6 +131,7 @@ namespace APP.Bradelio.Buttons
 			this.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
 			this.Text = "BRADELIO";
 			this.MouseDown += new System.Windows.Forms.MouseEventHandler(this.ButtonForm_MouseDown);
+			this.MouseUp += new System.Windows.Forms.MouseEventHandler(this.Margin_MouseUp);
 			this.Load += new System.EventHandler(this.ButtonForm_Load);
 			this.Closed += new System.EventHandler(this.ButtonForm_Closed);
 			this.Activated += new System.EventHandler(this.ButtonForm_Activated);
@@ -160,7 +163,8 @@ namespace APP.Bradelio.Buttons
 			// The image name is resolved against the XML file's folder. Path.Combine returns the
 			// name unchanged if it is already absolute.
 			this.Button_ImageFilepath = System.IO.Path.Combine(fi.DirectoryName, image_name);
-			this.panelEx1.Style.BackgroundImage = Image.FromFile(this.Button_ImageFilepath);
+			if (File.Exists(this.Button_ImageFilepath))
+				this.panelEx1.Style.BackgroundImage = Image.FromFile(this.Button_ImageFilepath);
 		}
 		internal bool LoadButton(string filepath)
 		{
@@ -334,6 +338,12 @@ namespace APP.Bradelio.Buttons
 		private void panelEx1_MouseUp(object sender, System.Windows.Forms.MouseEventArgs e)
 		{
 			this.MouseUpHandler(sender, e);
+		}
+
+		private void Margin_MouseUp(object sender, System.Windows.Forms.MouseEventArgs e)
+		{
+			if (e.Button == MouseButtons.Left)
+				this.LeftButtonDown = false;
 		}
 
 		private void ButtonForm_Closed(object sender, System.EventArgs e)
