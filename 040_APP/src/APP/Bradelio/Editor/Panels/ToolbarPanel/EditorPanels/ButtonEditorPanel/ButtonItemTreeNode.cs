@@ -206,7 +206,7 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.ButtonEditorPanel
                 // The parent's index is read before Remove, so the node lands directly after its
                 // old parent among the grandparent's children: a submenu at index 2 puts this node
                 // at index 3 after the insert.
-                int new_index = mtparn.Index;
+                int new_index = mtparn.Index + 1;
 
                 tview.SelectedNode = this;
                 Collapse();
