@@ -656,7 +656,14 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel
 
         private void DocumentTabs_TabItemClose(object sender, TabStripActionEventArgs e)
         {
-            this.CloseCurrentDocument();
+            try
+            {
+                this.CloseCurrentDocument();
+            }
+            catch (Exception)
+            {
+                e.Cancel = true;
+            }
         }
 
         internal void CreateNewMenuItem(string location)
