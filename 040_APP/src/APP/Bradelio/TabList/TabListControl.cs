@@ -252,10 +252,12 @@ namespace APP.Bradelio.TabList
 		}
 
 		/// <summary>
-		/// Requires a selected item, since SelectedItems[0] throws when nothing is selected.
+		/// Does nothing when no item is selected.
 		/// </summary>
 		private void LaunchCommand()
 		{
+			if (this.listView1.SelectedItems.Count == 0)
+				return;
             App.TabList.IssuedCommand = true;
 			string s = this.listView1.SelectedItems[0].Tag.ToString();
 
