@@ -1592,7 +1592,7 @@ namespace APP.Bradelio.Toolbars
 				FormDragging		= false;
 				FormDragged			= false;
 				MouseDownPoint      = new Point(Cursor.Position.X, Cursor.Position.Y);
-				SavedFormLocation   = App.GetRelativeLocation(this);
+				SavedFormLocation   = Location;
 			}
 			else if (MouseButtons != MouseButtons.Left)
 			{
@@ -2072,6 +2072,7 @@ namespace APP.Bradelio.Toolbars
 				}
 				else
 				{
+					if (!(subItem.Tag is MenuItemStruct)) continue;
 					MenuItemStruct subMenuItemStruct = (MenuItemStruct) subItem.Tag;
 					subItem.AlternateShortCutText = subMenuItemStruct.Shortcut;
 				}
