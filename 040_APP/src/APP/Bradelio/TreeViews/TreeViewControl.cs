@@ -362,6 +362,12 @@ namespace APP.Bradelio.TreeViews
                     return;
                 }
 
+                Point pt = treeView1.PointToClient(Control.MousePosition);
+                if (treeView1.GetNodeAt(pt) != tnode)
+                {
+                    return;
+                }
+
                 if (tnode.miType == "MenuItem")
                 {
                     string cmd = "";
