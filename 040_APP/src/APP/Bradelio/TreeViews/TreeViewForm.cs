@@ -289,8 +289,9 @@ namespace APP.Bradelio.TreeViews
                 tab.Tooltip = TView.TreeViewTooltip;
                 tab.Tag = TView;
                 this.TreeViewTabs.Tabs.Add(tab);
+                return true;
             }
-            return true;
+            return false;
         }
 
         private bool AppendTreeViewButton(string button_filepath, bool begin_group)
