@@ -67,19 +67,25 @@ namespace APP.WorkspaceEditor.Methods
 					}
 				}
 
+				string name = rvalue;
 				if (inner)
 				{
 					rvalue = ExpandSimpleConfigExpression(rvalue, true);
 				}
 
 				// The result is expanded again while a "$(" is followed somewhere by ")"; a
-				// variable whose value refers back to itself keeps recursing.
+				// value that contains its own reference, or a result whose first reference the
+				// expression already held, is returned as it is.
 				int begin_index = rvalue.IndexOf("$(");
 				int end_index = rvalue.IndexOf(")");
 
 				if ((begin_index >= 0) && (end_index > begin_index))
 				{
-					return Expand(rvalue);
+					string self_ref = inner ? "$(" + name + ")" : rvalue.Substring(begin_index, end_index - begin_index + 1);
+					if ((inner ? rvalue : expression).IndexOf(self_ref) < 0)
+					{
+						return Expand(rvalue);
+					}
 				}
 			}
 			catch
@@ -323,7 +329,7 @@ namespace APP.WorkspaceEditor.Methods
 		{
 			string rvalue = "";
 
-			// Only '(' and ')' are counted in the scan below, whatever ch_open and ch_close are.
+			// The scan below counts ch_open and ch_close.
 			string cfg_open = "$" + ch_open.ToString();
 
 			int left_pos = config_expression.IndexOf(cfg_open);
@@ -351,12 +357,12 @@ namespace APP.WorkspaceEditor.Methods
 
 				for (right_pos = left_pos; right_pos < config_expression.Length; right_pos++)
 				{
-					if (config_expression[right_pos] == '(')
+					if (config_expression[right_pos] == ch_open)
 					{
 						count++;
 					}
 
-					if (config_expression[right_pos] == ')')
+					if (config_expression[right_pos] == ch_close)
 					{
 						count--;
 						if (count == 0)
@@ -407,9 +413,10 @@ namespace APP.WorkspaceEditor.Methods
 							{
 								if (expand_config_variables)
 								{
+									string name = expression;
 									expression = Workspace.GetConfigValue(expression);
 
-									while(expression.IndexOf("$(") >= 0)
+									while((expression.IndexOf("$(") >= 0) && (expression.IndexOf("$(" + name + ")") < 0))
 									{
 										expression = ExpandConfigurationExpression(expression);
 									}
