@@ -176,6 +176,30 @@ public class BradelioTests : IDisposable
     }
 
     [Fact]
+    public void Closing_a_changed_menu_tab_and_choosing_Cancel_keeps_it_open()
+    {
+        APP.Application app = Start();
+        Call(app.Editor, "MM1_FileToobarEditor_Click", null, EventArgs.Empty);
+        Call(app.Editor, "MM_FileNewMenu_Click", null, EventArgs.Empty);
+        TreeView tree = Field<TreeView>(All(app.Editor.ToolbarPanel).OfType<MenuEditorPanel>().Single(), "treeView1");
+        tree.SelectedNode = tree.Nodes[0];
+        Call(app.Editor, "MM3_AppendNewCommandChild_Click", null, EventArgs.Empty);
+
+        MethodInfo close = app.Editor.ToolbarPanel.GetType().GetMethod("DocumentTabs_TabItemClose", Any);
+        object args = Activator.CreateInstance(close.GetParameters()[1].ParameterType);
+        // Mono's box gives its No button the Cancel result as well, so Cancel is clicked by its text.
+        driver.Dispose();
+        using (var cancel = new Timer { Interval = 30, Enabled = true })
+        {
+            cancel.Tick += (s, e) => System.Windows.Forms.Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm")
+                .SelectMany(f => f.Controls.OfType<Button>()).FirstOrDefault(b => b.Text == "Cancel")?.PerformClick();
+            close.Invoke(app.Editor.ToolbarPanel, new object[] { null, args });
+        }
+        Assert.True((bool)args.GetType().GetProperty("Cancel").GetValue(args));
+        Assert.Single(All(app.Editor.ToolbarPanel).OfType<MenuEditorPanel>());
+    }
+
+    [Fact]
     public void Tab_list_editor_saves_a_new_list_and_opens_it_again()
     {
         APP.Application app = Start();
@@ -248,5 +272,34 @@ public class BradelioTests : IDisposable
         Assert.Equal("", messages.RunMessage("NoSuchCommand:x"));
         messages.RunMessage("ExitApplication");
         Assert.True(app.ExitingApplication);
+    }
+
+    [Fact]
+    public void Host_commands_show_a_value_that_refers_to_itself_without_expanding_it_forever()
+    {
+        APP.Application app = Start();
+        app.IsAutocad = true;
+        app.Settings.LoadAutocadWorkspaceDocument();
+        var messages = (APP.ApplicationMessages)System.Runtime.Serialization.FormatterServices
+            .GetUninitializedObject(typeof(APP.ApplicationMessages));
+        messages.App = app;
+        messages.RunMessage("CMD_BRADELIO_UI_CONFIG_SET:BRADELIO_UI_PATH=$(BRADELIO_UI_PATH);c:/x");
+        messages.RunMessage("CMD_BRADELIO_UI_CONFIG_SET:BRADELIO_UI_FILE=$(BRADELIO_UI_PATH)/f");
+        // The reference to itself is left as it is.
+        Assert.EndsWith("[Expanded]:\n$(BRADELIO_UI_PATH);c:/x/f", messages.RunMessage("CMD_BRADELIO_UI_CONFIG_SHOW:BRADELIO_UI_FILE"));
+    }
+
+    [Fact]
+    public void An_AutoCAD_configuration_reads_a_relative_include_from_its_own_folder_after_an_include_elsewhere()
+    {
+        Directory.CreateDirectory(Path.GetDirectoryName(SettingsFile));
+        File.WriteAllText(Path.Combine(folder, "a.cfg"), "BRADELIO_UI_A = a\n");
+        File.WriteAllText(Path.Combine(Root, "Settings", "b.cfg"), "BRADELIO_UI_B = b\n");
+        File.WriteAllText(Path.Combine(Root, "Settings", "bradelio.ui.cfg"), "%include " + Path.Combine(folder, "a.cfg") + "\n%include b.cfg\n");
+
+        APP.Application app = Start();
+        app.IsAutocad = true;
+        app.Settings.LoadAutocadWorkspaceDocument();
+        Assert.Equal(new[] { "a", "b" }, new[] { app.GetConfigValue("BRADELIO_UI_A"), app.GetConfigValue("BRADELIO_UI_B") });
     }
 }

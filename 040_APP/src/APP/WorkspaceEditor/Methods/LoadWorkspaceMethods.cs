@@ -61,6 +61,9 @@ namespace APP.WorkspaceEditor.Methods
 		/// </summary>
 		private void ProcessConfigurationFile(XmlNode parent_include_node, string filepath)
 		{
+			string previous_file_path = CurrentFilePath;
+			string previous_folder_path = CurrentFolderPath;
+
 			try
 			{
 				CurrentFilePath = filepath;
@@ -102,6 +105,11 @@ namespace APP.WorkspaceEditor.Methods
 			}
 			catch
 			{
+			}
+			finally
+			{
+				CurrentFilePath = previous_file_path;
+				CurrentFolderPath = previous_folder_path;
 			}
 		}
 
@@ -499,7 +507,7 @@ namespace APP.WorkspaceEditor.Methods
 
 							    		FileSystemHelper.GetPathInfo(exp, out folder_path, out file_pattern);
 
-							    		if (folder_path.Length > 0 && file_pattern.Length > 0)
+							    		if (folder_path.Length > 0 && file_pattern.Length > 0 && Directory.Exists(folder_path))
 							    		{
 											string[] matching_files = Directory.GetFiles(folder_path, file_pattern);
 
