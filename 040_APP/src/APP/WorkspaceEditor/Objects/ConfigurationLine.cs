@@ -250,10 +250,10 @@ namespace APP.WorkspaceEditor.Objects
                 return;
             }
 
-            // UNDEF lines are given the Unlock type here, not Undef.
+            // UNDEF lines are given the Undef type here.
             if ((textline.Length > 6) && (textline.Substring(0, 6).Trim().ToUpper() == "UNDEF"))
             {
-                this.LineType = ConfigurationLineTypes.Unlock;
+                this.LineType = ConfigurationLineTypes.Undef;
                 this.PreprocessorValue = textline.Substring(6).Trim();
                 return;
             }
