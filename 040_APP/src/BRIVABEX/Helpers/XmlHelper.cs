@@ -167,19 +167,19 @@ namespace BRIVABEX.Helpers
 		#endregion
 
 		/// <summary>
-		/// Builds the ComboBox XML by joining strings, so the values are not escaped. It throws if
+		/// Builds the ComboBox XML by joining strings, escaping each value first. It throws if
 		/// parentNode has no "selected" attribute, or if a child is missing nodeName or attrName.
 		/// </summary>
 		internal static string GetComboBoxXml(XmlNode parentNode, string attrName, string nodeName)
 		{
 			string xml_shell = "";
-			xml_shell = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+			xml_shell = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 
 			foreach(XmlNode node in parentNode)
 			{
 				xml_shell = xml_shell + "<Item displaytext=\"";
-				xml_shell = xml_shell + node[nodeName].InnerText + "\" value=\"";
-				xml_shell = xml_shell + node.Attributes[attrName].InnerText + "\"/>";
+				xml_shell = xml_shell + System.Security.SecurityElement.Escape(node[nodeName].InnerText) + "\" value=\"";
+				xml_shell = xml_shell + System.Security.SecurityElement.Escape(node.Attributes[attrName].InnerText) + "\"/>";
 			}
 			
 			xml_shell += "</ComboBox>";
