@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using Bentley.Host;
 using Ustation;
@@ -97,6 +98,17 @@ namespace CellSplatter.Tests
         {
             Start("buttonFence_Click", 5);
             Ustation.Ustation.Run("point absolute 55,0");
+
+            Assert.Empty(Cells());
+            Assert.Null(HostRuntime.ActiveTool);
+        }
+
+        [Fact]
+        public void SplatterInElement_OnAShapeWithNoInterior_PlacesNothingAndEnds()
+        {
+            Ustation.Ustation.Run("place shape 20,0 25,0 28,0");
+            Start("buttonFence_Click", 5);
+            Assert.True(Task.Run(() => Ustation.Ustation.Run("point absolute 25,0")).Wait(30000), "placement never ends");
 
             Assert.Empty(Cells());
             Assert.Null(HostRuntime.ActiveTool);

@@ -45,6 +45,9 @@ namespace CellSplatter
                 if (point.Y >= maxY) maxY = point.Y;
             }
 
+            // An outline whose points all lie on one line has no interior, so nothing can be placed.
+            if (!HasInterior(poloygonPoints)) return;
+
             // create a random number generator
             var rand = new Random((int)DateTime.Now.Ticks);
 
@@ -63,8 +66,8 @@ namespace CellSplatter
                 thePoint.Y = pointY;
 
                 // The counter advances only after a cell has been added. A candidate that falls
-                // outside, lands on the edge or throws is simply redrawn, so Quanity counts placed
-                // cells. A Quanity of zero or less places nothing.
+                // outside or lands on the edge is simply redrawn, so Quanity counts placed
+                // cells; an exception ends placement. A Quanity of zero or less places nothing.
                 try
                 {
                     // Only a strict In result places a cell. A point classified as On the boundary
@@ -104,8 +107,9 @@ namespace CellSplatter
                 }
                 catch (Exception ex)
                 {
-                    // The message is discarded and placement continues with the next candidate.
+                    // The message is discarded and placement stops.
                     var x = ex.Message;
+                    break;
                 }
 
             }
@@ -164,6 +168,17 @@ namespace CellSplatter
             }
 
             return listOfPolygonPoints;
+        }
+
+        private static bool HasInterior(List<DPoint3d> points)
+        {
+            for (var k = 2; k < points.Count; k++)
+            {
+                var cross = (points[k - 1].X - points[0].X) * (points[k].Y - points[0].Y) -
+                            (points[k - 1].Y - points[0].Y) * (points[k].X - points[0].X);
+                if (cross != 0) return true;
+            }
+            return false;
         }
 
         private static double GetRandomDouble(Random random, double minimum, double maximum)
