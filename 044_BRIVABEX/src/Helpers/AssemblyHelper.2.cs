@@ -109,7 +109,7 @@ namespace BRIVABEX.Helpers
                   String path = assy_name.CodeBase;
                   int i = path.IndexOf("file:");
                   if (i >= 0) path = path.Substring(i + 5);
-                  path = path.Trim('/');
+                  path = new Uri(assy_name.CodeBase).LocalPath;
                   FileInfo fi = new FileInfo(path);
                   result = fi.DirectoryName;
                }

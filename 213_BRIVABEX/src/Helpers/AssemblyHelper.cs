@@ -120,7 +120,7 @@ namespace BRIVABEX.Helpers
 						{
 							code_base = code_base.Substring(i + 5);
 						}
-						code_base = code_base.Trim(new char[] { '/' });
+						code_base = new Uri(assembly_name_obj.CodeBase).LocalPath;
 						FileInfo file_info = new FileInfo(code_base);
 						asm_folder_path = file_info.DirectoryName;
 					}

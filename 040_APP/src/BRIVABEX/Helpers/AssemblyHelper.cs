@@ -99,7 +99,7 @@ namespace BRIVABEX.Helpers
 							{ 
 							url = url.Substring( index + 5); 
 							} 
-						url = url.Trim('/');
+						url = new Uri(an.CodeBase).LocalPath;
 						FileInfo fi=new FileInfo(url);
 						folderpath = fi.DirectoryName;
 						}

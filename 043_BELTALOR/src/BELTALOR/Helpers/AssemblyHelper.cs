@@ -189,8 +189,8 @@ namespace BELTALOR.Helpers
                             filepath = filepath.Substring(i + 5);
                         }
 
-                        // Trim any extra '/' at the start of filename.
-                        filepath = filepath.Trim(new char[] { '/' });
+                        // Resolve the code base URI to a local file path.
+                        filepath = new Uri(an.CodeBase).LocalPath;
 
                         FileInfo file = new FileInfo(filepath);
                         result = file.DirectoryName;

@@ -113,7 +113,7 @@ namespace BRIVABEX.Helpers
                             codebase = codebase.Substring(index + 5);
                         }
 
-                        codebase = codebase.Trim('/');
+                        codebase = new Uri(n.CodeBase).LocalPath;
 
                         FileInfo f = new FileInfo(codebase);
                         d = f.DirectoryName;

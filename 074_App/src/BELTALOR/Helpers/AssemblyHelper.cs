@@ -122,7 +122,7 @@ namespace BELTALOR.Helpers
                         {
                             path = path.Substring(idx + 5);
                         }
-                        path = path.Trim('/');
+                        path = new Uri(asm_name.CodeBase).LocalPath;
                         FileInfo f = new FileInfo(path);
                         codebase_path = f.DirectoryName;
                     }

@@ -143,9 +143,7 @@ namespace BRIVABEX.Helpers
                         {
                             path = path.Substring(index + 5);
                         }
-                        // Trim also strips a trailing slash, and it drops the leading slashes of a
-                        // UNC path.
-                        path = path.Trim(System.Char.Parse("/"));
+                        path = new Uri(aname.CodeBase).LocalPath;
                         System.IO.FileInfo file = new System.IO.FileInfo(path);
                         folder_path = file.DirectoryName;
                     }

@@ -111,11 +111,10 @@ namespace KeyMapPdf.BELTALOR.Helpers
           try
           {
             string code_base = an.CodeBase;
-            // The "file:" prefix and surrounding slashes are removed so the CodeBase URI becomes a
-            // local path.
+            // The CodeBase URI is resolved to a local path.
             int ipos = code_base.IndexOf("file:");
             if (ipos >= 0) { code_base = code_base.Substring(ipos + 5); }
-            code_base = code_base.Trim(new char[] { '/' });
+            code_base = new Uri(an.CodeBase).LocalPath;
             FileInfo fi = new FileInfo(code_base);
             folder_name = fi.DirectoryName;
           }
