@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 
 namespace BELTALOR.Helpers
@@ -41,8 +42,7 @@ namespace BELTALOR.Helpers
         /// <returns>True if compare succeeds, false otherwise.</returns>
         internal static bool CompareFilename(string filename, string compareTo)
         {
-            // Two nulls match; a null filename with a non-null pattern falls through and throws at
-            // LastIndexOf.
+            // Two nulls match; one null alone does not.
             if (filename == null)
             {
                 if (compareTo == null)
@@ -51,7 +51,7 @@ namespace BELTALOR.Helpers
                 }
             }
             
-            if( compareTo == null)
+            if( compareTo == null || filename == null)
             {
                 return false;
             }
@@ -370,10 +370,10 @@ namespace BELTALOR.Helpers
                     if (IsNumeric(s))
                         if (!s.Contains(".") && !s.Contains(","))
                             return Convert.ToInt16(s);
-                        else if (s.Contains("."))
+                        else if (!s.Contains(","))
+                            return (int)Convert.ToDouble(s, CultureInfo.InvariantCulture);
+                        else
                             return (int)Convert.ToDouble(s);
-                        else if (s.Contains(","))
-                            return (int)Convert.ToDouble(s.Replace(",", "."));
 
                 }
             }
@@ -390,15 +390,21 @@ namespace BELTALOR.Helpers
         /// <returns></returns>
         public static int GetValidInt32(string s)
         {
-            if (s != string.Empty || s != null)
+            try
             {
-                if (IsNumeric(s))
-                    if (!s.Contains(".") && !s.Contains(","))
-                        return Convert.ToInt32(s);
-                    else if (s.Contains("."))
-                        return (Int32)Convert.ToDouble(s);
-                    else if (s.Contains(","))
-                        return (Int32)Convert.ToDouble(s.Replace(",", "."));
+                if (s != string.Empty || s != null)
+                {
+                    if (IsNumeric(s))
+                        if (!s.Contains(".") && !s.Contains(","))
+                            return Convert.ToInt32(s);
+                        else if (!s.Contains(","))
+                            return (Int32)Convert.ToDouble(s, CultureInfo.InvariantCulture);
+                        else
+                            return (Int32)Convert.ToDouble(s);
+                }
+            }
+            catch (Exception)
+            {
             }
 
             return 0;

@@ -36,13 +36,11 @@ namespace BELTALOR.Helpers
         /// </summary>
         internal static Boolean CompareFilename(String filename, String compareTo)
         {
-            // A null filename with a non-null compareTo is not caught here and throws at
-            // LastIndexOf.
             if (filename == null && compareTo == null)
             {
                 return true;
             }
-            else if (compareTo == null)
+            else if (compareTo == null || filename == null)
             {
                 return false;
             }
@@ -294,10 +292,10 @@ namespace BELTALOR.Helpers
                         // 0.
                         if (!s.Contains(".") && !s.Contains(","))
                             return Convert.ToInt16(s);
-                        else if (s.Contains("."))
+                        else if (!s.Contains(","))
+                            return (int)Convert.ToDouble(s, System.Globalization.CultureInfo.InvariantCulture);
+                        else
                             return (int)Convert.ToDouble(s);
-                        else if (s.Contains(","))
-                            return (int)Convert.ToDouble(s.Replace(",", "."));
                     }
                 }
             }
@@ -318,10 +316,10 @@ namespace BELTALOR.Helpers
                 {
                     if (!s.Contains(".") && !s.Contains(","))
                         return Convert.ToInt32(s);
-                    else if (s.Contains("."))
+                    else if (!s.Contains(","))
+                        return (Int32)Convert.ToDouble(s, System.Globalization.CultureInfo.InvariantCulture);
+                    else
                         return (Int32)Convert.ToDouble(s);
-                    else if (s.Contains(","))
-                        return (Int32)Convert.ToDouble(s.Replace(",", "."));
                 }
             }
             return 0;
