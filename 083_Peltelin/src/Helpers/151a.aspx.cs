@@ -74,11 +74,11 @@ namespace Peltelin.Helpers {
         }
         internal static string GetComboBoxXml(System.Xml.XmlNode parentNode, string attrName, string nodeName) {
             string outputXml = "";
-            outputXml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            outputXml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
             foreach (System.Xml.XmlNode itemNode in parentNode) {
                 outputXml += "<Item displaytext=\"";
-                outputXml = outputXml + itemNode[nodeName].InnerText + "\" value=\"";
-                outputXml = outputXml + itemNode.Attributes[attrName].InnerText + "\"/>";
+                outputXml = outputXml + System.Security.SecurityElement.Escape(itemNode[nodeName].InnerText) + "\" value=\"";
+                outputXml = outputXml + System.Security.SecurityElement.Escape(itemNode.Attributes[attrName].InnerText) + "\"/>";
             }
             outputXml += "</ComboBox>";
 

@@ -273,16 +273,16 @@ namespace BELTALOR.Helpers
             string cbxml = "";
 
             // The parent must carry a "selected" attribute; otherwise this throws.
-            cbxml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            cbxml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 
             // Every child is expected to have a nodeName element and an attrName attribute; one
             // missing throws.
             foreach (XmlNode node in parentNode)
             {
-                // Values are inserted unescaped, so a quote or < in the data corrupts the result.
+                // Values are escaped, so a quote or < in the data keeps the result well formed.
                 cbxml += "<Item displaytext=\"";
-                cbxml += node[nodeName].InnerText + "\" value=\"";
-                cbxml += node.Attributes[attrName].InnerText + "\"/>";
+                cbxml += System.Security.SecurityElement.Escape(node[nodeName].InnerText) + "\" value=\"";
+                cbxml += System.Security.SecurityElement.Escape(node.Attributes[attrName].InnerText) + "\"/>";
             }
 
             cbxml += "</ComboBox>";

@@ -180,20 +180,19 @@ namespace BELTALOR.Helpers
 
         /// <summary>
         /// Every child of parentNode must have a nodeName child element and an attrName attribute,
-        /// and parentNode must have a "selected" attribute, or this throws. Values are inserted
-        /// without escaping.
+        /// and parentNode must have a "selected" attribute, or this throws. Values are escaped.
         /// </summary>
         internal static string GetComboBoxXml(XmlNode parentNode, string attrName, string nodeName)
         {
             string xml = "";
 
-            xml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            xml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 
             foreach (XmlNode n in parentNode)
             {
                 xml += "<Item displaytext=\"";
-                xml += n[nodeName].InnerText + "\" value=\"";
-                xml += n.Attributes[attrName].InnerText + "\"/>";
+                xml += System.Security.SecurityElement.Escape(n[nodeName].InnerText) + "\" value=\"";
+                xml += System.Security.SecurityElement.Escape(n.Attributes[attrName].InnerText) + "\"/>";
             }
 
             xml += "</ComboBox>";

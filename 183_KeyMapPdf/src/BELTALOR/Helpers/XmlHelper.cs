@@ -185,16 +185,15 @@ namespace BELTALOR.Helpers
         internal static String GetComboBoxXml(XmlNode parentNode, string attrName,string nodeName)
         {
             string cb = "";
-            cb = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            cb = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 
             //loop each option node in the parent node 
             foreach (XmlNode node in parentNode)
             {
-                // Values are inserted without escaping; callers must pass text with no quotes or
-                // markup.
+                // Values are escaped, so quotes or markup in the data keep the result well formed.
                 cb += "<Item displaytext=\"";
-                cb += node[nodeName].InnerText + "\" value=\"";
-                cb += node.Attributes[attrName].InnerText + "\"/>";
+                cb += System.Security.SecurityElement.Escape(node[nodeName].InnerText) + "\" value=\"";
+                cb += System.Security.SecurityElement.Escape(node.Attributes[attrName].InnerText) + "\"/>";
             }
 
             cb += "</ComboBox>";

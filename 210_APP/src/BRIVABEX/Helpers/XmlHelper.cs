@@ -168,14 +168,14 @@ namespace BRIVABEX.Helpers
 
 			// The parent must have a "selected" attribute. Every child must have the nodeName
 			// element and the attrName attribute, or a NullReferenceException is thrown. Values
-			// are inserted without escaping.
-			cmbXml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+			// are escaped.
+			cmbXml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 
 			foreach (XmlNode node in parentNode)
 			{
 				cmbXml = cmbXml + "<Item displaytext=\"";
-				cmbXml = cmbXml + node[nodeName].InnerText + "\" value=\"";
-				cmbXml = cmbXml + node.Attributes[attrName].InnerText + "\"/>";
+				cmbXml = cmbXml + System.Security.SecurityElement.Escape(node[nodeName].InnerText) + "\" value=\"";
+				cmbXml = cmbXml + System.Security.SecurityElement.Escape(node.Attributes[attrName].InnerText) + "\"/>";
 			}
 
 			cmbXml = cmbXml + "</ComboBox>";

@@ -87,16 +87,15 @@ namespace BRIVABEX.Helpers {
         
         public static string GetComboBoxXml(XmlNode parentNode, string attrName, string nodeName) {
             string xml = "";
-            // Throws if parentNode has no "selected" attribute. The selected value and the item
-            // texts are concatenated without escaping, so a quote or ampersand in them yields
-            // malformed xml.
-            xml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            // Throws if parentNode has no "selected" attribute. The selected value, the item
+            // texts and the values are escaped.
+            xml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
             // Every child node is treated as an item, so a text or comment child throws when its
             // element or attribute is read.
             foreach (XmlNode childNode in parentNode) {
                 xml += "<Item displaytext=\"";
-                xml += childNode[nodeName].InnerText + "\" value=\"";
-                xml += childNode.Attributes[attrName].InnerText + "\"/>";
+                xml += System.Security.SecurityElement.Escape(childNode[nodeName].InnerText) + "\" value=\"";
+                xml += System.Security.SecurityElement.Escape(childNode.Attributes[attrName].InnerText) + "\"/>";
             }
             xml += "</ComboBox>";
             return xml;
