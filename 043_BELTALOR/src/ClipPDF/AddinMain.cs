@@ -81,8 +81,11 @@ namespace ClipPDF
         protected void AddInMain_UnloadedEvent(AddIn sender, AddIn.UnloadedEventArgs eventArgs)
         {
 
-            // Unloading the add-in ends the whole host process, not only this add-in.
-            System.Environment.Exit(0);
+            // Unloading the add-in closes its dialog; the host process keeps running.
+            if (mainDlg != null && !mainDlg.IsDisposed)
+            {
+                mainDlg.Close();
+            }
         }
     }
 }
