@@ -29,7 +29,6 @@ namespace ClipPDF.Tests
         private readonly string sheets;
         private readonly string countyFile;
         private readonly string seed;
-        private readonly string previousDirectory = Environment.CurrentDirectory;
         private readonly int port;
         private static string AddIn => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ClipPDF.dll");
 
@@ -59,20 +58,15 @@ namespace ClipPDF.Tests
                 "attach library \"" + library + "\"",
                 "define MX_KEYMAP_SEEDFILE \"" + seed + "\"",
                 "define PELTELIN_KEYMAP_TXT \"" + keymaps + "\"");
-            // The downloaded PDF is saved under its bare name in the working folder: the key-map folder here.
-            Environment.CurrentDirectory = keymaps;
         }
 
         public void Dispose()
         {
-            Environment.CurrentDirectory = previousDirectory;
             foreach (MainForm form in Application.OpenForms.OfType<MainForm>().ToList())
             {
                 form.Close();
                 form.Dispose();
             }
-            // Unloading ClipPDF ends the host process (Environment.Exit), so it is taken off the host's list first.
-            HostRuntime.AddIns.RemoveAll(a => a.TaskId == "ClipPDF");
             Ustation.Ustation.Reset();
             ResetSettings();
             Directory.Delete(dir, true);
@@ -368,7 +362,7 @@ namespace ClipPDF.Tests
         }
 
         [Fact]
-        public void Unload_EndsTheHost()
+        public void Unload_KeepsTheHostRunning()
         {
             var start = new System.Diagnostics.ProcessStartInfo("mono",
                 "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ustation.exe") + "\"")
@@ -387,7 +381,7 @@ namespace ClipPDF.Tests
                 Assert.True(host.WaitForExit(60000));
 
                 Assert.Contains("ClipPDF Run returned 0", output);
-                Assert.DoesNotContain("AFTER_UNLOAD", output);
+                Assert.Contains("AFTER_UNLOAD", output);
                 Assert.Equal(0, host.ExitCode);
             }
         }

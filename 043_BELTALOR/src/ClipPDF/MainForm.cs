@@ -391,8 +391,8 @@ namespace ClipPDF
         /// <summary>
         /// Returns true only when the download completes. Errors are written to the console and
         /// give false. The URL is the county file's web location joined directly to its PDF file
-        /// name, and the file is saved under that bare name, relative to the process working
-        /// directory.
+        /// name, and the file is saved under that name in KeymapTextDir, where AttachRaster reads
+        /// it.
         /// </summary>
         private bool DownloadFileFromWeb()
         {
@@ -410,12 +410,12 @@ namespace ClipPDF
                     // requests in MicroStation also use it.
                     System.Net.GlobalProxySelection.Select = proxy;
                     WebClient client = new WebClient() { Proxy = proxy };
-                    client.DownloadFile(sURL + sFileName, sFileName);
+                    client.DownloadFile(sURL + sFileName, ApplicationFolders.KeymapTextDir + sFileName);
                 }
                 else
                 {
                     WebClient client = new WebClient();
-                    client.DownloadFile(sURL + sFileName, sFileName);
+                    client.DownloadFile(sURL + sFileName, ApplicationFolders.KeymapTextDir + sFileName);
                 }
 
                 return true;
