@@ -26,6 +26,9 @@ namespace BRIVABEX.App.Methods
             // The document is cleared before parsing so that a missing settings file leaves no
             // earlier settings behind.
             this.App.SettingsDocument.Clear();
+            ParameterFOLDER = "";
+            ParameterBATCH = "";
+            ParameterUSTN = "";
             LoadParameters(parameter_string);
             LoadSettingsDocument();
         }
