@@ -192,18 +192,18 @@ namespace BRIVABEX.Helpers
 
     
 		/// <summary>
-		/// Values are concatenated without escaping; every child of parentNode must have the
+		/// Values are escaped for use in attributes; every child of parentNode must have the
 		/// nodeName child and the attrName attribute, or this throws.
 		/// </summary>
 		internal static string GetComboBoxXml(XmlNode parentNode, string attrName, string nodeName)
 		{
 			string xml = "";
-			xml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+			xml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 			foreach (XmlNode node in parentNode)
 			{
 				xml += "<Item displaytext=\"";
-				xml += node[nodeName].InnerText + "\" value=\"";
-				xml += node.Attributes[attrName].InnerText + "\"/>";
+				xml += System.Security.SecurityElement.Escape(node[nodeName].InnerText) + "\" value=\"";
+				xml += System.Security.SecurityElement.Escape(node.Attributes[attrName].InnerText) + "\"/>";
 			}
 			xml += "</ComboBox>";
 			return xml;
