@@ -170,10 +170,10 @@ namespace CONNECTGeotechTools
         {
             BoreHoleData[] boreHoleDataArray = boreHoles.boreHoleDataList.ToArray();
 
-            // Sheets are the boring count divided by borings per sheet, rounded half away from
-            // zero; for example 5 borings at 2 per sheet gives 2.5, which becomes 3 sheets.
+            // Sheets are the boring count divided by borings per sheet, rounded up; for example
+            // 5 borings at 2 per sheet gives 2.5, which becomes 3 sheets.
             double preNumberOfSheets = boreHoles.boreHoleDataList.Count / (double)coreBoringSettings.numberOfBoringsPerSheet;
-            double numberOfSheets = Math.Round(preNumberOfSheets, MidpointRounding.AwayFromZero);
+            double numberOfSheets = Math.Ceiling(preNumberOfSheets);
 
             // Forces at least one sheet, so a file with fewer borings than one sheet holds still
             // gets drawn.
@@ -611,7 +611,7 @@ namespace CONNECTGeotechTools
 
             foreach (BlowCountData blowCountData in boreHoleData.blowCountDataList)
             {
-                scalePoint = DrawBlowCountTickMarks(tickPoint, coreBoringSettings, blowCountData, space, scalePoint, boreHoleElements);
+                scalePoint = DrawBlowCountTickMarks(currentBoreHoleOrigin, coreBoringSettings, blowCountData, space, scalePoint, boreHoleElements);
             }
 
             PlaceWaterLevelCells(boreHoleData, currentBoreHoleOrigin, coreBoringSettings, space, boreHoleElements);
@@ -1003,8 +1003,8 @@ namespace CONNECTGeotechTools
         }
 
         /// <summary>
-        /// Writes the footer below the column's bottom point: "GNE" only when the groundwater text
-        /// is blank, the termination elevation, and the casing length.
+        /// Writes the footer below the column's bottom point: "GNE" only when the groundwater depth
+        /// is NaN, the termination elevation, and the casing length.
         /// </summary>
         private static void DrawBoringFooterText(BoreHoleData boreHoleData, DPoint3d origin, CoreBoringSettings coreBoringSettings, string terminationDepth, double unitsPerMaster, List<Element> boreHoleElements)
         {
@@ -1016,7 +1016,7 @@ namespace CONNECTGeotechTools
 
             TextBlock textBlock = new TextBlock(dgnTextStyle, Session.Instance.GetActiveDgnModel());
 
-            if (string.IsNullOrWhiteSpace(boreHoleData.headerFooterData.GroundWaterDepth.ToString()))
+            if (double.IsNaN(boreHoleData.headerFooterData.GroundWaterDepth))
             {
                 textBlock.AppendLineBreak();
                 textBlock.AppendLineBreak();
