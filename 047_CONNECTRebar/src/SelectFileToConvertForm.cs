@@ -128,7 +128,7 @@ namespace CONNECTRebar
                 // The style is changed and model settings are saved before any text is placed.
                 // Each box routine repeats this, so the style state does not carry over from the
                 // previous routine.
-                textStyle.SetProperty(TextStyleProperty.IsUnderlined, 1u);
+                textStyle.SetProperty(TextStyleProperty.Justification, 1u);
                 Session.Instance.GetActiveDgnModel().SaveModelSettings();
 
                 var fileToGet = txtbox_InputFile.Text;
@@ -253,7 +253,7 @@ namespace CONNECTRebar
             double xPointToStart = origin.X;
             double yPointToStart = origin.Y;
             // Cell Region 1
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             // The columns through TYP/BAR and STY/A/G span both half-rows at full height 0.0252.
             BuildBox(xPointToStart, yPointToStart, 0.0299, 0.0252, levelName, textStyle, textLevelName, incomingFromJugs.One);
@@ -360,7 +360,7 @@ namespace CONNECTRebar
             double yPointToStart = origin.Y;
             // BuildSubUnitBox does not set this property itself, so the value set here stays in
             // effect for the subunit text. Every other box routine resets it to 7u.
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 1u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 1u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             BuildSubUnitBox(xPointToStart, yPointToStart, 0.7249, 0.0126, levelName, textStyle, textLevelName,
                 unitName);
@@ -388,7 +388,7 @@ namespace CONNECTRebar
         {
             double xPointToStart = origin.X;
             double yPointToStart = origin.Y;
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             BuildBox(xPointToStart, yPointToStart, 0.7249, 0.0126, levelName, textStyle, textLevelName, unitName);
         }
@@ -397,7 +397,7 @@ namespace CONNECTRebar
         {
             double xPointToStart = origin.X;
             double yPointToStart = origin.Y;
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             // These column widths must stay in step with the second header row in DrawTableHeader,
             // or the bar cells will not line up under their labels.
@@ -441,7 +441,7 @@ namespace CONNECTRebar
         private static void BuildThreePartBox(double startingPointX, double startingPointY,
             double endingPointChangeX, double endingPointChangeY, string levelName, DgnTextStyle textStyle, string textLevelName, string textFeet, string textInches, string textFractions)
         {
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             DrawLine(startingPointX, startingPointY, startingPointX + endingPointChangeX, startingPointY, levelName);
             DrawLine(startingPointX + endingPointChangeX, startingPointY, startingPointX + endingPointChangeX,
@@ -521,7 +521,7 @@ namespace CONNECTRebar
         private void BuildSetsBox(double startingPointX, double startingPointY,
             double endingPointChangeX, double endingPointChangeY, string levelName, DgnTextStyle textStyle, string textLevelName, string noBars, string noSets)
         {
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
 
             DrawLine(startingPointX, startingPointY, startingPointX + endingPointChangeX, startingPointY, levelName);
@@ -586,7 +586,7 @@ namespace CONNECTRebar
         private void BuildVaryBox(double startingPointX, double startingPointY,
             double endingPointChangeX, double endingPointChangeY, string levelName, DgnTextStyle textStyle, string textLevelName, string incomingFeet, string incomingInches)
         {
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             DrawLine(startingPointX, startingPointY, startingPointX + endingPointChangeX, startingPointY, levelName);
             DrawLine(startingPointX + endingPointChangeX, startingPointY, startingPointX + endingPointChangeX,
@@ -654,7 +654,7 @@ namespace CONNECTRebar
             double xPointToStart = sheetOrigin.X;
             double yPointToStart = sheetOrigin.Y;
 
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
 
             // These widths sum to 0.7249, the width of unit and subunit rows. For example, 0.0579
@@ -783,7 +783,7 @@ namespace CONNECTRebar
         private static void BuildBox(double startingPointX, double startingPointY,
             double endingPointChangeX, double endingPointChangeY, string levelName, DgnTextStyle textStyle, string textLevelName, string text)
         {
-            textStyle.SetProperty(TextStyleProperty.IsUnderlined, 7u);
+            textStyle.SetProperty(TextStyleProperty.Justification, 7u);
             Session.Instance.GetActiveDgnModel().SaveModelSettings();
             DrawLine(startingPointX, startingPointY, startingPointX + endingPointChangeX, startingPointY, levelName);
             DrawLine(startingPointX + endingPointChangeX, startingPointY, startingPointX + endingPointChangeX,
