@@ -139,8 +139,8 @@ namespace CreateFileC3D.Tests
             using (var tr = doc.Database.TransactionManager.StartTransaction())
                 Assert.True(((LayerTable)tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead)).Has("Roadway"));
             Assert.DoesNotContain("Command: mdl l plotscale", host.Output.ToString());
-            // The sequence number is moved on twice, once after the copy and once after the actions.
-            Assert.Equal(3, ((NumericUpDown)C(form, "numericUpDownSequence")).Value);
+            // The sequence number is moved on once for the created file.
+            Assert.Equal(2, ((NumericUpDown)C(form, "numericUpDownSequence")).Value);
         }
 
         [Fact]

@@ -212,9 +212,9 @@ namespace CreateFileC3D
                             break;
                         case "dataGridViewFileType":
                             DataGridView dgv = (DataGridView)c;
-                            // With no current row this throws, and the outer catch ends the
-                            // handler before anything is created.
-                            Properties.Settings.Default.activeFileType = (string)dgv.CurrentRow.Cells[0].Value;
+                            // With no current row the saved file type is kept.
+                            if (dgv.CurrentRow != null)
+                                Properties.Settings.Default.activeFileType = (string)dgv.CurrentRow.Cells[0].Value;
                             break;
                         case "comboBoxCounty":
                             ComboBox cbc = (ComboBox)c;
@@ -264,7 +264,6 @@ namespace CreateFileC3D
                         bool bCopied = CopyFile(fcf.seedFilename, fcf.outputFilename);
                         if (bCopied)
                         {
-                            fcf.IncrementSequenceNumber();
                             // Opens the new copy for editing.
                             Document doc = Application.DocumentManager.Open(fcf.outputFilename, false);
                             // Taken from whichever drawing is active after Open. The settings and
