@@ -208,10 +208,13 @@ namespace CreateFileORD
                         break;
                     case "dataGridViewFileType":
                         DataGridView dg1 = (DataGridView)ctrl;
-                        // Assumes a row is current in the file type grid, with the file type in
-                        // column 0 and the sheet description in column 1.
-                        Properties.Settings.Default.activeFileType = (string)dg1.CurrentRow.Cells[0].Value;
-                        sheetdesc = (string)dg1.CurrentRow.Cells[1].Value;
+                        // The file type is in column 0 and the sheet description in column 1.
+                        // With no current row the saved file type is kept.
+                        if (dg1.CurrentRow != null)
+                        {
+                            Properties.Settings.Default.activeFileType = (string)dg1.CurrentRow.Cells[0].Value;
+                            sheetdesc = (string)dg1.CurrentRow.Cells[1].Value;
+                        }
                         break;
                     case "comboBoxCounty":
                         ComboBox cbo3 = (ComboBox)ctrl;
@@ -373,7 +376,7 @@ namespace CreateFileORD
             }
             else if (localFormCreateFile.buttonTypePushed == "close")
             {
-                if (AddIn.IsAddInLoaded("uStnQCInspector")) ComApp.CadInputQueue.SendCommand("qcinspector qcstart", false);
+                if (AddIn.IsAddInLoaded("qcinspector")) ComApp.CadInputQueue.SendCommand("qcinspector qcstart", false);
             }
         }
 
@@ -421,9 +424,10 @@ namespace CreateFileORD
                         DgnFile outFile = outOwnr.DgnFile;
 
                         WorkSetStatus wsStatus = wsInfo.Write(outFile);
-                        // The full save flag is set before Release so the workset info written
-                        // into the output is persisted.
+                        // The full save flag is set and the changes are saved before Release so
+                        // the workset info written into the output is persisted.
                         outFile.SetFullSaveFlag();
+                        outFile.ProcessChanges(DgnSaveReason.ApplInitiated);
                         outFile.Release();
                     }
                     srcFile.Release();
