@@ -106,9 +106,10 @@ namespace CreateFileV8i
                         break;
                     case "dataGridViewFileType":
                         DataGridView dataGridViewFT = (DataGridView)c;
-                        // CurrentRow must be non-null here. The cast requires cell 0 to hold a
-                        // string or null.
-                        CreateFileV8i.Properties.Settings.Default.activeFileType = (string)dataGridViewFT.CurrentRow.Cells[0].Value;
+                        // With no current row the saved file type is kept. The cast requires cell 0
+                        // to hold a string or null.
+                        if (dataGridViewFT.CurrentRow != null)
+                            CreateFileV8i.Properties.Settings.Default.activeFileType = (string)dataGridViewFT.CurrentRow.Cells[0].Value;
                         break;
                     case "comboBoxCounty":
                         ComboBox comboBoxC = (ComboBox)c;
@@ -172,6 +173,8 @@ namespace CreateFileV8i
 
                         //increment sequence number for newly opened file
                         fcaCD.IncrementSequenceNumber();
+
+                        openFileDesignFile.Close();
                     }
                 }
             }

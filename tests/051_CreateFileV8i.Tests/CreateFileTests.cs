@@ -163,6 +163,16 @@ namespace CreateFileV8i.Tests
         }
 
         [Fact]
+        public void Close_WithNoFileTypeRow_StillRestartsTheInspector()
+        {
+            var (_, form) = Open();
+            ((DataGridView)C(form, "dataGridViewFileType")).CurrentCell = null;
+            string output = Push(form, "buttonClose", project);
+
+            Assert.Contains("> qcinspector qcstart", output);
+        }
+
+        [Fact]
         public void AnExistingFile_IsKeptWhenTheUserCancels_AndTheOpenFileIsNeverReplaced()
         {
             Directory.CreateDirectory(Path.GetDirectoryName(Output));
