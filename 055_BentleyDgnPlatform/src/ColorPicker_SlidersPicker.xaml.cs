@@ -188,9 +188,10 @@ namespace Bentley.DgnPlatform
 
             // Each pixel of horizontal drag moves the channel by one, measured from the previous
             // move. Clamping before the byte cast keeps the value in 0 to 255. The cast drops the
-            // fraction, so R 100 dragged 3.5 pixels right gives 103.5 and is stored as 103.
+            // fraction, so R 100 dragged 3.5 pixels right gives 103.5 and is stored as 103; the
+            // half pixel is carried into the next move.
             double newR = MathUtilities.Clamp (SelectedColorRep.Rgb.R + (pos.X - m_dragValueLastMousePos.Value.X), 0, 255);
-            m_dragValueLastMousePos = pos;
+            m_dragValueLastMousePos = new Point (pos.X - (newR - (byte)newR), pos.Y);
             SelectedColorRep = ColorRep.FromRgb (Color.FromRgb ((byte)newR, SelectedColorRep.Rgb.G, SelectedColorRep.Rgb.B));
             }
 
@@ -296,7 +297,7 @@ namespace Bentley.DgnPlatform
                 }
 
             double newG = MathUtilities.Clamp (SelectedColorRep.Rgb.G + (pos.X - m_dragValueLastMousePos.Value.X), 0, 255);
-            m_dragValueLastMousePos = pos;
+            m_dragValueLastMousePos = new Point (pos.X - (newG - (byte)newG), pos.Y);
             SelectedColorRep = ColorRep.FromRgb (Color.FromRgb (SelectedColorRep.Rgb.R, (byte)newG, SelectedColorRep.Rgb.B));
             }
 
@@ -396,7 +397,7 @@ namespace Bentley.DgnPlatform
                 }
 
             double newB = MathUtilities.Clamp (SelectedColorRep.Rgb.B + (pos.X - m_dragValueLastMousePos.Value.X), 0, 255);
-            m_dragValueLastMousePos = pos;
+            m_dragValueLastMousePos = new Point (pos.X - (newB - (byte)newB), pos.Y);
             SelectedColorRep = ColorRep.FromRgb (Color.FromRgb (SelectedColorRep.Rgb.R, SelectedColorRep.Rgb.G, (byte)newB));
             }
 
