@@ -24,6 +24,9 @@ namespace Bentley.DgnPlatform
         [DllImport ("DgnView2.dll", CharSet=CharSet.Unicode, EntryPoint="dgnView_createIconFromDgnViewRsc")]
         private static extern IntPtr CreateIconFromDgnViewRsc (string iconName, int width, int height);
 
+        [DllImport ("user32.dll", SetLastError=true)]
+        private static extern bool DestroyIcon (IntPtr hIcon);
+
         public int IconDim {
             get { return m_iconDim; }
             set { m_iconDim = value; }
@@ -41,7 +44,15 @@ namespace Bentley.DgnPlatform
             IntPtr iconPtr = CreateIconFromDgnViewRsc (parameter as string, IconDim, IconDim);
             // The source rectangle must fit within the icon; an IconDim of zero or larger than the
             // created icon makes this call fail.
-            return Imaging.CreateBitmapSourceFromHIcon (iconPtr, new Int32Rect (0, 0, IconDim, IconDim), BitmapSizeOptions.FromEmptyOptions ());
+            try
+                {
+                return Imaging.CreateBitmapSourceFromHIcon (iconPtr, new Int32Rect (0, 0, IconDim, IconDim), BitmapSizeOptions.FromEmptyOptions ());
+                }
+            finally
+                {
+                if (iconPtr != IntPtr.Zero)
+                    DestroyIcon (iconPtr);
+                }
             }
 
         public object ConvertBack (object value, Type targetType, object parameter, CultureInfo culture)
