@@ -179,7 +179,7 @@ namespace Bentley.DgnPlatform.ProgressUI
 			}
 			if (i > 0)
 			{
-				return ("..." + text.Substring(3));
+				return ("..." + (text.Length >= 3 ? text.Substring(3) : ""));
 			}
 			else
 				return fullName;
