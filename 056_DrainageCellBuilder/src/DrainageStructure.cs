@@ -1079,8 +1079,8 @@ namespace DrainageCellBuilder {
                     roundOrificeSolid.Transform(move);
                     outList.Add(roundOrificeSolid);
                 } else {
-                    SmartSolidElement sqOrifice = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp.SmartSolid.CreateSlab(templateSolid, od.diameter,
-                                drainageStructure.LeftThickness, od.diameter);
+                    SmartSolidElement sqOrifice = Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp.SmartSolid.CreateSlab(templateSolid, drainageStructure.LeftThickness,
+                                od.diameter, od.diameter);
 
                     // move such that weir is taller and moves into the wall from inside
                     Point3d leftOrificeMove = new Point3d();
@@ -1133,8 +1133,8 @@ namespace DrainageCellBuilder {
                     outList.Add(roundOrificeSolid);
                 } else {
                     SmartSolidElement sqOrifice =
-                        Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp.SmartSolid.CreateSlab(templateSolid, od.diameter,
-                            drainageStructure.RightThickness, od.diameter);
+                        Bentley.MstnPlatformNET.InteropServices.Utilities.ComApp.SmartSolid.CreateSlab(templateSolid, drainageStructure.RightThickness,
+                            od.diameter, od.diameter);
 
                     // move such that orifice is taller and moves into the wall from inside
                     Point3d rightOrificeMove = new Point3d();
@@ -1240,7 +1240,7 @@ namespace DrainageCellBuilder {
             structoffset.X = 0;
 
             // in Back of rectangular structure
-            structoffset.Y = drainageStructure.StructureLength / 2 + drainageStructure.BackSkimmerLength / 2 - drainageStructure.FrontSkimmerOverlap;
+            structoffset.Y = drainageStructure.StructureLength / 2 + drainageStructure.BackSkimmerLength / 2 - drainageStructure.BackSkimmerOverlap;
             // Puts the skimmer's top at StructureDepth.
             structoffset.Z = drainageStructure.StructureDepth - drainageStructure.BackSkimmerDepth / 2;
 
@@ -1286,7 +1286,7 @@ namespace DrainageCellBuilder {
             structoffset = new Point3d();
 
             // x value is based on weirleft from the border of rectangular structure
-            structoffset.X = -drainageStructure.StructureWidth / 2 - drainageStructure.LeftSkimmerLength / 2 + drainageStructure.FrontSkimmerOverlap;
+            structoffset.X = -drainageStructure.StructureWidth / 2 - drainageStructure.LeftSkimmerLength / 2 + drainageStructure.LeftSkimmerOverlap;
 
             // move to middle of rectangular structure
             structoffset.Y = 0;
@@ -1334,7 +1334,7 @@ namespace DrainageCellBuilder {
             structoffset = new Point3d();
 
             // x value is based on weirleft from the border of rectangular structure          
-            structoffset.X = drainageStructure.StructureWidth / 2 + drainageStructure.RightSkimmerLength / 2 - drainageStructure.FrontSkimmerOverlap;
+            structoffset.X = drainageStructure.StructureWidth / 2 + drainageStructure.RightSkimmerLength / 2 - drainageStructure.RightSkimmerOverlap;
 
             // move to middle of rectangular structure
             structoffset.Y = 0;

@@ -89,6 +89,24 @@ namespace DrainageCellBuilder.Tests
         }
 
         [Fact]
+        public void CreateCells_SideWallParts_CutThroughTheWallAndUseTheirOwnOverlap()
+        {
+            Create(more: f =>
+            {
+                ModalDriver.Field<CheckBox>(f, "checkLeftOrifice").Checked = true; ModalDriver.Field<TextBox>(f, "textLeftOrifices").Text = "square 1 2 0";
+                ModalDriver.Field<CheckBox>(f, "checkLeftSkimmer").Checked = true; ModalDriver.Field<NumericUpDown>(f, "numericLeftSkimmerLength").Value = 2;
+                ModalDriver.Field<NumericUpDown>(f, "numericLeftSkimmerDepth").Value = 1; ModalDriver.Field<NumericUpDown>(f, "numericLeftSkimmerThickness").Value = 0.25M;
+                ModalDriver.Field<NumericUpDown>(f, "numericLeftSkimmerOverlap").Value = 0.5M;
+            });
+
+            string[] solids = Model("DR_INLET_3D").Elements.Where(e => e.Type == "SmartSolid").Select(e => e.Values["solid"]).ToArray();
+            // The square orifice is the 0.5 wall thick along X and 1 wide along the wall.
+            Assert.Contains(solids, s => s.Contains("slab(0.5,1,1)@[1 0 0 -1.75;"));
+            // The 2 long skimmer overlaps the 4 wide box by its own 0.5: centred at -2 - 1 + 0.5.
+            Assert.Contains(solids, s => s.StartsWith("subtract(slab(2,6.5,1)@[1 0 0 -2.5;"));
+        }
+
+        [Fact]
         public void CreateCells_RefusesAModelNameThatExists_AndStillMakesTheOtherHalf()
         {
             Ustation.Ustation.Run("model create DR_INLET_3D");
