@@ -15,7 +15,7 @@ namespace GalviVio.Data_Loaders
 {
     internal class QuantityTakeoffObjectDataLoader
     {
-        private static bool debug = true;
+        private static bool debug = false;
 
         /// <summary>
         /// Records the signed station and offset range of the object's points against the baseline;
@@ -79,6 +79,8 @@ namespace GalviVio.Data_Loaders
                     }
                     catch (Exception) { }
                 }
+
+                if (firstSet) { return; }
 
                 quantityTakeoffObjectData.StartStation = tempMinStation;
                 quantityTakeoffObjectData.EndStation = tempMaxStation;
@@ -144,6 +146,8 @@ namespace GalviVio.Data_Loaders
                     }
                     catch (Exception) { }
                 }
+
+                if (firstSet) { return; }
 
                 quantityTakeoffObjectData.StartStation = tempMinStation;
                 quantityTakeoffObjectData.EndStation = tempMaxStation;
