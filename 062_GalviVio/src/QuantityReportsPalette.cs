@@ -805,6 +805,9 @@ namespace GalviVio
                 // and method compare equal.
                 _currentEditor.PointMonitor += new PointMonitorEventHandler(StationSelectionInputMonitor);
 
+                try
+                {
+
                 // Prompt user to select starting station point.
                 PromptPointOptions _pointOptions = new PromptPointOptions("\nSelect Starting Station: \n");
                 PromptPointResult _pointResult = _currentEditor.GetPoint(_pointOptions);
@@ -856,10 +859,16 @@ namespace GalviVio
 
                 }
 
+                }
+                finally
+                {
+
                 _currentEditor.PointMonitor -= new PointMonitorEventHandler(StationSelectionInputMonitor);
 
                 // Restore Osnap.
                 Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("OSMODE", _osmodeStatus);
+
+                }
 
             }
             catch (System.Exception ex)
@@ -896,6 +905,9 @@ namespace GalviVio
                 Autodesk.AutoCAD.Internal.Utils.SetFocusToDwgView();
 
                 _currentEditor.PointMonitor += new PointMonitorEventHandler(StationSelectionInputMonitor);
+
+                try
+                {
 
                 // Prompt user to select ending station point.
                 PromptPointOptions _pointOptions = new PromptPointOptions("\nSelect Ending Station: \n");
@@ -948,10 +960,16 @@ namespace GalviVio
 
                 }
 
+                }
+                finally
+                {
+
                 _currentEditor.PointMonitor -= new PointMonitorEventHandler(StationSelectionInputMonitor);
 
                 // Restore Osnap.
                 Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("OSMODE", _osmodeStatus);
+
+                }
 
             }
             catch (System.Exception ex)
