@@ -90,6 +90,11 @@ namespace BRIVABEX.Dialogs.WorkingDialog
 		/// </summary>
 		protected override void Dispose( bool disposing )
 		{
+			if( disposing && WaitingTimer != null )
+			{
+				WaitingTimer.Stop();
+				WaitingTimer.Dispose();
+			}
 			if( disposing && components != null )
 			{
 				components.Dispose();
@@ -152,6 +157,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
 				// AutoReset raises Elapsed every 50 ms until the dialog goes away.
 				WaitingTimer					= new System.Timers.Timer(50);
 				WaitingTimer.AutoReset			= true;
+				WaitingTimer.SynchronizingObject	= this;
 				WaitingTimer.Elapsed			+= new System.Timers.ElapsedEventHandler(WaitingTimer_Elapsed);
 				WaitingTimer.Start();
 			}
