@@ -38,7 +38,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
         internal void Close()
         {
             DialogThread.Priority = System.Threading.ThreadPriority.Highest;
-            DoCloseEvent();
+            Dialog.Invoke(DoCloseEvent);
             // Waits at most one second. A background thread does not keep the process alive.
             DialogThread.Join(1000);
         }
