@@ -188,12 +188,12 @@ namespace BRIVABEX.Helpers
         {
             string xml = "";
 
-            xml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+            xml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
             foreach (XmlNode templateNode in parentNode)
             {
                 xml += "<Item displaytext=\"";
-                xml += templateNode[nodeName].InnerText + "\" value=\"";
-                xml += templateNode.Attributes[attrName].InnerText + "\"/>";
+                xml += System.Security.SecurityElement.Escape(templateNode[nodeName].InnerText) + "\" value=\"";
+                xml += System.Security.SecurityElement.Escape(templateNode.Attributes[attrName].InnerText) + "\"/>";
             }
             xml += "</ComboBox>";
 
