@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Runtime.InteropServices;
 using Autodesk.AutoCAD.ApplicationServices.Core;
@@ -502,7 +503,7 @@ namespace PELTELIN.Autodesk.Civil3D.QTOLibrary
                 {
                     pt = olTrimmingBoundary.GetPoint2dAt(i);
                 }
-                coords.Add(string.Format("{0},{1}", pt.X, pt.Y));
+                coords.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", pt.X, pt.Y));
             }
 
             for (var i = 0; i < olArea.NumberOfVertices; i++)
@@ -515,12 +516,12 @@ namespace PELTELIN.Autodesk.Civil3D.QTOLibrary
                 {
                     pt = olTrimmingBoundary.GetPoint2dAt(i);
                 }
-                coords.Add(string.Format("{0},{1}", pt.X, pt.Y));
+                coords.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", pt.X, pt.Y));
             }
 
             //Close the Boundary
             pt = olArea.GetPoint2dAt(0);
-            coords.Add(string.Format("{0},{1}", pt.X, pt.Y));
+            coords.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", pt.X, pt.Y));
 
             // The first "" ends the fence and the second ends TRIM.
             coords.Add("");
@@ -537,7 +538,7 @@ namespace PELTELIN.Autodesk.Civil3D.QTOLibrary
             for (var i = 0; i < plyOriginal.NumberOfVertices; i++)
             {
                 pt = plyOriginal.GetPoint2dAt(i);
-                coords.Add(string.Format("{0},{1}", pt.X, pt.Y));
+                coords.Add(string.Format(CultureInfo.InvariantCulture, "{0},{1}", pt.X, pt.Y));
             }
 
             // These empty answers end the crossing polygon, the selection and the command.

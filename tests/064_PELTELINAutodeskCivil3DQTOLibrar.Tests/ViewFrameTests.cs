@@ -172,5 +172,37 @@ namespace QTOLibrary.Tests
                 tr.Commit();
             }
         }
+
+        [Fact]
+        public void ClipSheets_UnderACommaDecimalCulture_KeepsThePayItemsOnTheSheet()
+        {
+            Open(false, Tagged(10, 20, 0.5, "CL"), Tagged(1500, 1600, 0.5, "CL"));
+            var boundary = new Polyline { Closed = true };
+            var corners = new[] { new Point2d(0.5, -99.5), new Point2d(999.5, -99.5), new Point2d(999.5, 99.5), new Point2d(0.5, 99.5) };
+            for (int i = 0; i < corners.Length; i++) boundary.AddVertexAt(i, corners[i], 0, 0, 0);
+            var frame = new ViewFrameData { sheetNumber = "C-101", alignment = new Alignment { Name = "CL" }, clippingPolyLine = boundary };
+
+            var doc = AcadApp.DocumentManager.MdiActiveDocument;
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                using (doc.LockDocument())
+                using (var tr = doc.TransactionManager.StartTransaction())
+                {
+                    new ViewFrameGroupInfo().ClipSheets(new List<ViewFrameData> { frame }, tr);
+                    tr.Commit();
+                }
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+
+            // The copy on the sheet stays its pay item; the one off the sheet is erased.
+            using (var tr = doc.TransactionManager.StartTransaction())
+            {
+                var item = (Line)tr.GetObject(Assert.Single(frame.payitemObjectIds.Cast<ObjectId>()), OpenMode.ForRead);
+                Assert.Equal(10, item.StartPoint.X);
+                tr.Commit();
+            }
+        }
     }
 }
