@@ -103,6 +103,8 @@ namespace ACSMCOMPONENTS24Lib {
 		
 		AcSmAcDbLayoutReference GetDefDwtLayout();
 		
+		void SetDefDwtLayout([In][MarshalAs(UnmanagedType.Interface)] AcSmAcDbLayoutReference pLayoutRef);
+		
 		void SetPromptForDwt([In] bool askForDwt);
 		
 		IAcSmEnumComponent GetSheetEnumerator();
