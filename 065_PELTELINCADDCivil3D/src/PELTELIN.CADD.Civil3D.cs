@@ -199,8 +199,8 @@ namespace PELTELIN.CADD.Civil3D
         }
 
         /// <summary>
-        /// Creates one subset and sets its new-sheet location to the path passed in. Callers here
-        /// pass the sheet set file path. The caller must already hold the database lock.
+        /// Creates one subset and sets its new-sheet location to the folder of the path passed in.
+        /// Callers here pass the sheet set file path. The caller must already hold the database lock.
         /// </summary>
         private void AddSubSetToSheetSet_CM(
             AcSmSheetSet sheetSet,
@@ -208,7 +208,7 @@ namespace PELTELIN.CADD.Civil3D
         {
             AcSmSubset subSet = (AcSmSubset)sheetSet.CreateSubset(subSetName, subSetDesc);
             IAcSmFileReference newSheetLocation = subSet.GetNewSheetLocation();
-            newSheetLocation.SetFileName(sheetSetFilePath);
+            newSheetLocation.SetFileName(Path.GetDirectoryName(sheetSetFilePath));
             subSet.SetNewSheetLocation(newSheetLocation);
 
             // Sheets added to this subset use the default template without asking.
@@ -311,8 +311,9 @@ namespace PELTELIN.CADD.Civil3D
             sheet.SetNumber(sheetNum);
 
             // The kept sheet is the one AddNewSheet returns; the title and number set just above
-            // apply to the instance it replaces.
+            // apply to the instance it replaces, so the number is set again on the kept sheet.
             sheet = sheetSet.AddNewSheet(sheetTitle, sheetDesc);
+            sheet.SetNumber(sheetNum);
             // The new sheet is positioned relative to the first component the sheet enumerator
             // yields.
             sheetSet.InsertComponent(sheet, sheetSet.GetSheetEnumerator().Next());
@@ -342,12 +343,21 @@ namespace PELTELIN.CADD.Civil3D
                 AcSmSubset subSet = (AcSmSubset)sheetSet.CreateSubset(subsetName, subsetDesc);
                 IAcSmFileReference newSheetLocation = subSet.GetNewSheetLocation();
                 // As in AddSubSetToSheetSet_CM, the subset's new-sheet location is the sheet set
-                // file path.
-                newSheetLocation.SetFileName(sheetSetFilePath);
+                // file's directory.
+                newSheetLocation.SetFileName(Path.GetDirectoryName(sheetSetFilePath));
                 subSet.SetNewSheetLocation(newSheetLocation);
 
                 AutoCADDatabaseUtilities.UnlockDatabase(sheetSetDatabase);
                 sheetSetManager.Close(sheetSetDatabase);
+            }
+            catch (COMException)
+            {
+                if (sheetSetDatabase != null)
+                {
+                    AutoCADDatabaseUtilities.UnlockDatabase(sheetSetDatabase);
+                    sheetSetManager.Close(sheetSetDatabase);
+                }
+                throw;
             }
             catch (Autodesk.AutoCAD.Runtime.Exception)
             {
@@ -367,8 +377,9 @@ namespace PELTELIN.CADD.Civil3D
             sheet.SetNumber(sheetNum);
 
             // The kept sheet is the one AddNewSheet returns; the earlier title and number do not
-            // carry over to it.
+            // carry over to it, so the number is set again on it.
             sheet = subSet.AddNewSheet(sheetTitle, sheetDesc);
+            sheet.SetNumber(sheetNum);
             subSet.InsertComponent(sheet, subSet.GetSheetEnumerator().Next());
 
             return sheet;
