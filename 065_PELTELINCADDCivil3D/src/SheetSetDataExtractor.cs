@@ -29,9 +29,8 @@ namespace PELTELIN.CADD.Civil3D
     public class SheetSetDataExtractor : ServicedComponent, ISheetSetDataExtractor
     {
         /// <summary>
-        /// This instance is reused across calls. The list is cleared on each call, but
-        /// highestRevisionNumber is not, so the maximum from an earlier call carries into later
-        /// results.
+        /// This instance is reused across calls. The list and highestRevisionNumber are reset on
+        /// each call, so results from an earlier call do not carry into later results.
         /// </summary>
         private ECSO_ProjectData projectData = new ECSO_ProjectData();
         /// <summary>
@@ -45,6 +44,7 @@ namespace PELTELIN.CADD.Civil3D
         public ECSO_ProjectData ExtractProjectDataFromAutoCAD(string projectRoot)
         {
             projectData.SheetSetDataList.Clear();
+            highestRevisionNumber = 0;
 
             // Each file in this list is opened and read in turn, and every set that has sheets is
             // kept, not only the first match.
@@ -299,10 +299,10 @@ namespace PELTELIN.CADD.Civil3D
             sheetData.SheetTypeName = sheet.GetTypeName();
             sheetData.DstFilePath = filePath;
             sheetData.DstCreateDate = File.GetCreationTime(filePath);
-            sheetData.DstModifiedDate = File.GetLastAccessTime(filePath);
+            sheetData.DstModifiedDate = File.GetLastWriteTime(filePath);
             sheetData.DwgFilePath = sheet.GetLayout().GetFileName();
             sheetData.DwgCreateDate = File.GetCreationTime(sheetData.DwgFilePath);
-            sheetData.DwgModifiedDate = File.GetLastAccessTime(sheetData.DwgFilePath);
+            sheetData.DwgModifiedDate = File.GetLastWriteTime(sheetData.DwgFilePath);
             // The sheet's do-not-plot setting is stored inverted as AllowPlotting.
             sheetData.AllowPlotting = (!sheet.GetDoNotPlot());
             // The Original fields keep the values as read. ComponentName itself may be replaced by
@@ -382,7 +382,7 @@ namespace PELTELIN.CADD.Civil3D
             // The plot file may not exist. File.GetCreationTime then returns a fixed default time
             // instead of throwing.
             sheetData.PlotFileCreateDate = File.GetCreationTime(sheetData.PlotFilePath);
-            sheetData.PlotFileModifiedDate = File.GetLastAccessTime(sheetData.PlotFilePath);
+            sheetData.PlotFileModifiedDate = File.GetLastWriteTime(sheetData.PlotFilePath);
             // The sheet order is taken from the sheet number text.
             sheetData.SheetOrder = sheet.GetNumber();
 

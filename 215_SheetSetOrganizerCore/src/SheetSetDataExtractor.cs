@@ -326,7 +326,7 @@ namespace SheetSetOrganizerCore
             currentSheetData.DstFilePath = filePath;
             // special extraction for file information since we have the full path already
             currentSheetData.DstCreateDate = System.IO.File.GetCreationTime( filePath );
-            currentSheetData.DstModifiedDate = System.IO.File.GetLastAccessTime( filePath );
+            currentSheetData.DstModifiedDate = System.IO.File.GetLastWriteTime( filePath );
             // Full drawing path from the sheet's layout. The split below depends on its form.
             currentSheetData.DwgFilePath = sheet.GetLayout().GetFileName();
 

@@ -64,7 +64,8 @@ namespace PELTELIN.CADD.Civil3D.Tests
                 Assert.Equal(10, subsets.Count);
                 Assert.Equal("Roadway Plans", subsets[0].GetName());
                 Assert.Equal("Right of Way Maps", subsets[9].GetName());
-                Assert.Equal(@"C:\e\Projects\222333444455\PELTELIN MASTER SHEET SET TEMPLATE.DST", subsets[0].GetNewSheetLocation().GetFileName());
+                // The subset's new sheets go into the sheet set's folder (Mono writes its separators as "/").
+                Assert.Equal(@"C:\e\Projects\222333444455", subsets[0].GetNewSheetLocation().GetFileName().Replace('/', '\\'));
                 Assert.False(subsets[0].GetPromptForDwt());
                 Assert.Equal(AcSmLockStatusOf(db), ACSMCOMPONENTS25Lib.AcSmLockStatus.AcSmLockStatus_UnLocked);
             }
@@ -111,6 +112,25 @@ namespace PELTELIN.CADD.Civil3D.Tests
             Assert.Equal("LEON", sheet.County1);
             Assert.Equal("1", sheet.ComponentRefId);
             Assert.Equal(@"C:\proj\roadway\ENG_DATA\01_1_PLANRD1", sheet.PlotFilePath);
+        }
+
+        [Fact]
+        public void ExtractProjectData_AgainOnTheSameExtractor_StartsTheHighestRevisionAfresh()
+        {
+            string project = MakeProject();
+            string dst = Path.Combine(project, "roadway", "roadway.dst");
+            var db = AcSmHost.SheetSetStore.Open(dst, true);
+            db.Lock();
+            db.SheetSet.Children[0].Children[0].SetProperty("Revision1", new AcSmHost.SmProperty { Flags = 2, Value = "3" });
+            db.Unlock(true);
+            AcSmHost.SheetSetStore.Close(db);
+            string other = Path.Combine(work.Dir, "other");
+            Directory.CreateDirectory(Path.Combine(other, "roadway"));
+            WorkFolder.MakeSheetSet(Path.Combine(other, "roadway", "roadway.dst"));
+
+            var extractor = Component<ISheetSetDataExtractor>("Extractor");
+            Assert.Equal(3, extractor.ExtractProjectDataFromAutoCAD(project).HighestRevisionNumber);
+            Assert.Equal(0, extractor.ExtractProjectDataFromAutoCAD(other).HighestRevisionNumber);
         }
 
         [Fact]
