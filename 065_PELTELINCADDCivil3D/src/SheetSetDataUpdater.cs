@@ -141,10 +141,10 @@ namespace PELTELIN.CADD.Civil3D
 						propertyEnumerator.Next(out name, out value);
 					}
 
-					// This runs after the Data folder was set above, so the new sheet location
-					// ends up pointing at the sheet set file itself.
+					// This runs after the Data folder was set above and keeps the new sheet
+					// location pointing at the Data folder.
 					ACSMCOMPONENTS24Lib.IAcSmFileReference sheetSetFileReference = acSysheetset.GetNewSheetLocation();
-					sheetSetFileReference.SetFileName(sheetSetFileName);
+					sheetSetFileReference.SetFileName(data);
 					acSysheetset.SetNewSheetLocation(sheetSetFileReference);						 
 					// Turning the prompt off makes new sheets use the default template without
 					// asking which one to use.
@@ -280,7 +280,7 @@ namespace PELTELIN.CADD.Civil3D
 						}
 
 						ACSMCOMPONENTS24Lib.IAcSmFileReference sheetSetFileReference = acSysheetset.GetNewSheetLocation();
-						sheetSetFileReference.SetFileName(sheetSetFileName);
+						sheetSetFileReference.SetFileName(data);
 						acSysheetset.SetNewSheetLocation(sheetSetFileReference);						 
 						acSysheetset.SetPromptForDwt(false);
 
@@ -394,6 +394,11 @@ namespace PELTELIN.CADD.Civil3D
 			// Find the AutoCAD sheet
 			ACSMCOMPONENTS24Lib.AcSmSheet sheet = FindAutoCADSheet(sourceSubSet, sheetData.OriginalSheetName);
 
+			// Find the destination Subset before anything is changed.
+			ACSMCOMPONENTS24Lib.AcSmSubset destinationSubSet = FindAutoCADSubset(sheetSet, sheetData.ComponentName);
+
+			documentEditorManager.WriteToDocumentEditorWindow("Inserting Sheet \"" + sheet.GetName() + "\" into Subset \"" + destinationSubSet.GetName() + "\".", false);
+
 			// Remove the sheet from its current Subset.
 			documentEditorManager.WriteToDocumentEditorWindow("Removing Sheet \"" + sheet.GetName() + "\" from Subset \"" + sourceSubSet.GetName() + "\".", false);
 			documentEditorManager.WriteToDocumentEditorWindow(" ", false);
@@ -403,9 +408,6 @@ namespace PELTELIN.CADD.Civil3D
 			sourceSubSet.RemoveSheet(sheet);
 	  
 			// Insert the sheet in its new Subset.
-			ACSMCOMPONENTS24Lib.AcSmSubset destinationSubSet = FindAutoCADSubset(sheetSet, sheetData.ComponentName);
-
-			documentEditorManager.WriteToDocumentEditorWindow("Inserting Sheet \"" + sheet.GetName() + "\" into Subset \"" + destinationSubSet.GetName() + "\".", false);
 			documentEditorManager.WriteToDocumentEditorWindow(" ", false);
 
 			// The sheet is inserted relative to the destination's first component. For an empty

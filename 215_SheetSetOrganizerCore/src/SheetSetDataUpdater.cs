@@ -127,9 +127,9 @@ namespace SheetSetOrganizerCore
                         pEntrySSProp.Next(out fieldName, out acSmSSPropValue);
                     }
 
-                    //Reset back to the sheetSetFileName
+                    //Keep the new sheet location at the data folder
                     IAcSmFileReference acsmTmpFileReference = oSheetSet.GetNewSheetLocation();
-                    acsmTmpFileReference.SetFileName(sheetSetFileName);
+                    acsmTmpFileReference.SetFileName(newSheetDataLocation);
                     oSheetSet.SetNewSheetLocation(acsmTmpFileReference);
                     // Turns off the template prompt so new sheets are created without asking for a
                     // drawing template.
@@ -257,9 +257,9 @@ namespace SheetSetOrganizerCore
                             pEntrySSProp.Next(out fieldName, out acSmSSPropValue);
                         }
 
-                        //Reset back to the sheetSetFileName
+                        //Keep the new sheet location at the data folder
                         IAcSmFileReference acsmTmpFileReference = oSheetSet.GetNewSheetLocation();
-                        acsmTmpFileReference.SetFileName(sheetSetFileName);
+                        acsmTmpFileReference.SetFileName(newSheetDataLocation);
                         oSheetSet.SetNewSheetLocation(acsmTmpFileReference);
                         oSheetSet.SetPromptForDwt(false);
 
@@ -363,13 +363,15 @@ namespace SheetSetOrganizerCore
             // call then throws.
             AcSmSubset originalSubset = FindAutoCADSubset(sheetSet, sheetData.OriginalComponentName);
             AcSmSheet sheet = FindAutoCADSheet(originalSubset, sheetData.OriginalSheetName);
+            // The new subset and its first sheet are found before anything is changed, so a
+            // missing subset throws while the sheet is still in its old one.
+            AcSmSubset newSubset = FindAutoCADSubset(sheetSet, sheetData.ComponentName);
+            IAcSmComponent firstSheet = newSubset.GetSheetEnumerator().Next();
             // The sheet is removed from its old subset before being inserted into the new one, so
             // it is never listed in two subsets at once.
             originalSubset.RemoveSheet(sheet);
-            AcSmSubset newSubset = FindAutoCADSubset(sheetSet, sheetData.ComponentName);
-            // Inserts the sheet relative to the first sheet of the target subset, as returned by a
-            // fresh enumerator.
-            newSubset.InsertComponent(sheet, newSubset.GetSheetEnumerator().Next());
+            // Inserts the sheet relative to the first sheet of the target subset.
+            newSubset.InsertComponent(sheet, firstSheet);
             // Records the new subset as the original so a second save does not try to move the
             // same sheet again.
             sheetData.OriginalComponentName = sheetData.ComponentName;
