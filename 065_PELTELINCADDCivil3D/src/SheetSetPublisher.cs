@@ -59,8 +59,8 @@ namespace PELTELIN.CADD.Civil3D
 		/// <summary>
 		/// Opens one drawing, plots each paper space layout that has a matching entry in
 		/// PlotSheetDataList, then closes the drawing without saving. Returns one error entry per
-		/// layout that failed validation or plotting; layouts with no matching entry are skipped
-		/// silently and are not reported.
+		/// layout that failed validation or plotting, or a single entry when the drawing cannot be
+		/// opened; layouts with no matching entry are skipped silently and are not reported.
 		/// </summary>
 		private List<ECSO_PlotSheetErrorData> PlotLayouts(string sheetSetFilePath, ECSO_PlotDrawingFileData plotDrawingFileData, bool userPrompt)
 		{
@@ -92,7 +92,21 @@ namespace PELTELIN.CADD.Civil3D
 			}
 
 			// Open the drawing file
-			Application.DocumentManager.Open(drawingFilePath, true);
+			try
+			{
+				Application.DocumentManager.Open(drawingFilePath, true);
+			}
+			catch (System.Exception ex)
+			{
+				ECSO_PlotSheetErrorData openErrorData = new ECSO_PlotSheetErrorData();
+				openErrorData.PlotDeviceName = plotDeviceName;
+				openErrorData.MediaName = mediaName;
+				openErrorData.DrawingFilePath = drawingFilePath;
+				openErrorData.ErrorMessage = ex.Message;
+				openErrorData.MessageString = "Unable to Open Drawing: " + drawingFilePath;
+				plotSheetErrorDataList.Add(openErrorData);
+				return plotSheetErrorDataList;
+			}
 
 			// Relies on Open having made the new drawing the active document; the editor, database
 			// and lock below all belong to it.

@@ -23,9 +23,9 @@ namespace SheetSetOrganizerCore
 
         /// <summary>
         /// Plots every drawing of every sheet set in list order and joins their sheet errors into
-        /// one result. Empty lists give an empty error list. An exception from opening or closing a
-        /// drawing is not caught here and stops the remaining drawings. userPrompt pauses after
-        /// each drawing.
+        /// one result. Empty lists give an empty error list. A drawing that cannot be opened gives
+        /// one error entry; an exception from closing a drawing is not caught here and stops the
+        /// remaining drawings. userPrompt pauses after each drawing.
         /// </summary>
         public static ECSO_PlotErrorData PlotFiles(ECSO_PlotData plotFileData, bool userPrompt)
         {
@@ -72,7 +72,22 @@ namespace SheetSetOrganizerCore
 
             // The second argument opens the drawing read-only. Open makes it the active document,
             // which the next lines rely on.
-            Autodesk.AutoCAD.ApplicationServices.Document acDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(drawingFilePath,true); // open dwg
+            Autodesk.AutoCAD.ApplicationServices.Document acDoc;
+            try
+            {
+                acDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Open(drawingFilePath,true); // open dwg
+            }
+            catch (Exception ex)
+            {
+                ECSO_PlotSheetErrorData openErrorData = new ECSO_PlotSheetErrorData();
+                openErrorData.PlotDeviceName = pcString;
+                openErrorData.MediaName = pmString;
+                openErrorData.DrawingFilePath = drawingFilePath;
+                openErrorData.ErrorMessage = ex.Message;
+                openErrorData.MessageString = "Unable to Open Drawing: " + drawingFilePath;
+                plotSheetErrorDataList.Add(openErrorData);
+                return plotSheetErrorDataList;
+            }
 
             // This is the drawing just opened, the same document as acDoc.
             Document document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;

@@ -90,6 +90,22 @@ namespace PELTELIN.CADD.Civil3D.Tests
         }
 
         [Fact]
+        public void PlotFiles_ReportsADrawingItCannotOpen_AndPlotsTheNextOne()
+        {
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Plotters", "FDOTPDF.pc3"), Path.Combine(plotters, "FDOTPDF.pc3"));
+            Directory.CreateDirectory(Path.Combine(work.Dir, "out"));
+            string missing = Path.Combine(work.Dir, "missing.dwg");
+            ECSO_PlotData data = PlotData(missing, "1 ROADWAY PLANS");
+            data.PlotSheetSetFileDataList[0].PlotDrawingFileDataList.AddRange(PlotData(Drawing("plans.dwg", "2 ROADWAY PLANS"), "2 ROADWAY PLANS").PlotSheetSetFileDataList[0].PlotDrawingFileDataList);
+
+            ECSO_PlotErrorData errors = Publisher().PlotFiles(data, false);
+
+            var error = Assert.Single(errors.PlotSheetErrorDataList);
+            Assert.Equal("Unable to Open Drawing: " + missing, error.MessageString);
+            Assert.True(File.Exists(Path.Combine(work.Dir, "out", "2_ROADWAY_PLANS.pdf")));
+        }
+
+        [Fact]
         public void PlotFiles_ReportsLayoutsItCannotSetUp()
         {
             string dwg = Drawing("plans.dwg", "1 ROADWAY PLANS");
