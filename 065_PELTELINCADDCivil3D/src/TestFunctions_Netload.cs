@@ -61,8 +61,8 @@ namespace PELTELIN.CADD.Civil3D
 					acSmSheetSet.SetDesc(projectPropertiesFileData.ProjectDescription);
 
 
-					// The new-sheet location first points at the Data folder under the parent
-					// folder, and is then replaced with the file path set after the loop.
+					// The new-sheet location points at the Data folder under the parent
+					// folder, and is set to the same folder again after the loop.
 					String newDrawingLocation = acSmDatabasePath + @"\Data";
 					ACSMCOMPONENTS24Lib.IAcSmFileReference newSheetLocationFileReference1 = (ACSMCOMPONENTS24Lib.IAcSmFileReference)acSmDatabase.GetSheetSet().GetNewSheetLocation();
 					newSheetLocationFileReference1.SetFileName(newDrawingLocation);
@@ -137,10 +137,9 @@ namespace PELTELIN.CADD.Civil3D
 						}
 						customSheetPropertyEnumerator.Next(out customSheetPropertyName, out namedProperty);
 					}
-					// Replaces the Data folder location set earlier with the sheet set file path
-					// itself; only this later value remains.
+					// Sets the new-sheet location to the Data folder set earlier.
 					ACSMCOMPONENTS24Lib.IAcSmFileReference newSheetLocationFileReference = (ACSMCOMPONENTS24Lib.IAcSmFileReference)acSmSheetSet.GetNewSheetLocation();
-					newSheetLocationFileReference.SetFileName(sheetSetFilePath);
+					newSheetLocationFileReference.SetFileName(newDrawingLocation);
 					acSmSheetSet.SetNewSheetLocation(newSheetLocationFileReference);
 
 					acSmSheetSet.SetPromptForDwt(false);
