@@ -7,7 +7,7 @@ namespace PELTELIN.CADD.Civil3D.Connector
     /// <summary>
     /// Interface IMessageFilter
     /// </summary>
-    [ComImport(), Guid("A625A5CB-7FDA-4D70-9DC6-D2B407EEE35A"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    [ComImport(), Guid("00000016-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IMessageFilter
     {
         /// <summary>
