@@ -195,9 +195,9 @@ namespace PELTELIN.CADD.Civil3D.Core
                                 ppd.SheetProgressPos = 0;
                                 // Plot the first sheet/layout
                                 PlotPageInfo ppi = new PlotPageInfo();
-                                // The true argument marks the page as the last one, although more
-                                // pages may follow in this loop.
-                                pe.BeginPage(ppi, pinfo, true, null);
+                                // The page is marked as the last one only on the final pass of
+                                // this loop.
+                                pe.BeginPage(ppi, pinfo, sheetNumber == layoutsToPlot.Count, null);
                                 pe.BeginGenerateGraphics(null);
                                 // Graphics generation cannot be tracked step by step here, so the
                                 // bar jumps to halfway between begin and end.
@@ -238,7 +238,7 @@ namespace PELTELIN.CADD.Civil3D.Core
         /// Opens a fixed drawing and plots each of its layouts that is listed in the sheet data to
         /// its own file, collecting any failures in an error list.
         /// </summary>
-        [CommandMethod("plotLayouts", CommandFlags.NoBlockEditor)]
+        [CommandMethod("plotLayouts", CommandFlags.NoBlockEditor | CommandFlags.Session)]
         public static void PlotLayouts()
         {
             // The listed layout names must match the drawing's layout names exactly, because the
@@ -533,7 +533,7 @@ namespace PELTELIN.CADD.Civil3D.Core
         /// TILEMODE, CVPORT and the current layout before and after each switch; nothing is
         /// plotted.
         /// </summary>
-        [CommandMethod("cycleLayouts", CommandFlags.NoBlockEditor)]
+        [CommandMethod("cycleLayouts", CommandFlags.NoBlockEditor | CommandFlags.Session)]
         public static void CycleLayouts()
         {
             String DrawingFilePath = @"C:\e\My Projects\222333444455\roadway\PLANRD1.dwg";

@@ -3,7 +3,7 @@
 // drawing and, one line a page, each layout with its media: a plain text file, or for a PDF device a PDF with
 // one page a layout carrying those lines as text (so PDF tools can read and merge it). The steps must come in
 // the host's order (BeginPlot, BeginDocument, BeginPage, graphics, EndPage, EndDocument, EndPlot); a page needs
-// validated plot info.
+// validated plot info, and no page of a document may follow the one begun as its last.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -19,6 +19,7 @@ namespace Autodesk.AutoCAD.PlottingServices
         private string fileName;
         private string documentName;
         private string device;
+        private bool lastPageBegun;
         private readonly List<string> pages = new List<string>();
 
         internal PlotEngine() { }
@@ -40,12 +41,15 @@ namespace Autodesk.AutoCAD.PlottingServices
             device = plotInfo.ValidatedSettings.PlotConfigurationName;
             this.fileName = plotToFile ? fileName : null;
             pages.Clear();
+            lastPageBegun = false;
             step = Step.Document;
         }
 
         public void BeginPage(PlotPageInfo pageInfo, PlotInfo plotInfo, bool lastPage, object parameters)
         {
             Expect(Step.Document, "BeginPage");
+            if (lastPageBegun) throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput, "eInvalidInput: BeginPage after the last page");
+            lastPageBegun = lastPage;
             if (!plotInfo.IsValidated) throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput, "eInvalidInput: plot info not validated");
             var layout = (Layout)plotInfo.Layout.Target;
             pages.Add("PAGE " + layout.LayoutName + " | " + plotInfo.ValidatedSettings.CanonicalMediaName);
