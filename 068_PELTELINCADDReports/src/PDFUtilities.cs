@@ -686,9 +686,9 @@ namespace PELTELIN.CADD.Reports
                 srcDoc.CopyPagesTo(1, srcDoc.GetNumberOfPages(), pdfDoc);
 
                 PdfOutline bookmark = root.AddOutline("Signature Page");
-                // The destination is a plain page number. It stays correct only because pages are
-                // appended in the same order the counter advances.
-                bookmark.AddDestination(PdfExplicitRemoteGoToDestination.CreateFit(pageCount));
+                // The destination is the page at the counter. It stays correct only because pages
+                // are appended in the same order the counter advances.
+                bookmark.AddDestination(PdfExplicitDestination.CreateFit(pdfDoc.GetPage(pageCount)));
 
                 pageCount += srcDoc.GetNumberOfPages();
                 srcDoc.Close();
@@ -709,7 +709,7 @@ namespace PELTELIN.CADD.Reports
                 string pdfFilenamedWithoutExtension = inputFilePath.Substring(inputFilePath.LastIndexOf("\\") + 1).Replace(".pdf", "");
 
                 PdfOutline title = root.AddOutline(pdfFilenamedWithoutExtension);
-                title.AddDestination(PdfExplicitRemoteGoToDestination.CreateFit(pageCount));
+                title.AddDestination(PdfExplicitDestination.CreateFit(pdfDoc.GetPage(pageCount)));
 
                 // The counter must advance by this file's page count before the next bookmark is
                 // made.

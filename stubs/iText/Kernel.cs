@@ -82,6 +82,14 @@ namespace iText.Kernel.Pdf
 
         internal string OutputPath => writer?.FilePath;
 
+        /// <summary>The page with the given 1-based number.</summary>
+        public PdfPage GetPage(int pageNum)
+        {
+            if (pageNum < 1 || pageNum > GetNumberOfPages())
+                throw new ArgumentOutOfRangeException(nameof(pageNum));
+            return new PdfPage(pageNum);
+        }
+
         public int GetNumberOfPages()
         {
             if (reader != null)
@@ -176,7 +184,8 @@ namespace iText.Kernel.Pdf
                     map["Title"] = child.Title;
                     if (child.Destination != null)
                     {
-                        map["Action"] = "GoTo";
+                        // A remote destination names a page of another file, which no bookmark here gives.
+                        map["Action"] = child.Destination.Remote ? "GoToR" : "GoTo";
                         map["Page"] = child.Destination.PageNumber + " Fit";
                     }
                     bookmarks.Add(map);
@@ -189,6 +198,17 @@ namespace iText.Kernel.Pdf
         }
     }
 
+    /// <summary>A page of a document.</summary>
+    public class PdfPage
+    {
+        internal PdfPage(int pageNumber)
+        {
+            PageNumber = pageNumber;
+        }
+
+        internal int PageNumber { get; }
+    }
+
     /// <summary>A bookmark; the root holds the top-level bookmarks.</summary>
     public class PdfOutline
     {
@@ -199,7 +219,7 @@ namespace iText.Kernel.Pdf
 
         internal string Title { get; }
         internal List<PdfOutline> Children { get; } = new List<PdfOutline>();
-        internal Navigation.PdfExplicitRemoteGoToDestination Destination { get; private set; }
+        internal Navigation.PdfDestination Destination { get; private set; }
 
         public PdfOutline AddOutline(string title)
         {
@@ -208,7 +228,7 @@ namespace iText.Kernel.Pdf
             return outline;
         }
 
-        public void AddDestination(Navigation.PdfExplicitRemoteGoToDestination destination)
+        public void AddDestination(Navigation.PdfDestination destination)
         {
             Destination = destination;
         }
@@ -217,17 +237,37 @@ namespace iText.Kernel.Pdf
 
 namespace iText.Kernel.Pdf.Navigation
 {
-    /// <summary>A destination given by page number, showing the whole page.</summary>
-    public class PdfExplicitRemoteGoToDestination
+    /// <summary>A destination showing a whole page.</summary>
+    public abstract class PdfDestination
     {
-        private PdfExplicitRemoteGoToDestination(int pageNumber)
+        internal PdfDestination(int pageNumber, bool remote)
         {
             PageNumber = pageNumber;
+            Remote = remote;
         }
 
         internal int PageNumber { get; }
+        internal bool Remote { get; }
+    }
+
+    /// <summary>A destination in another document, given by page number.</summary>
+    public class PdfExplicitRemoteGoToDestination : PdfDestination
+    {
+        private PdfExplicitRemoteGoToDestination(int pageNumber) : base(pageNumber, true)
+        {
+        }
 
         public static PdfExplicitRemoteGoToDestination CreateFit(int pageNum) => new PdfExplicitRemoteGoToDestination(pageNum);
+    }
+
+    /// <summary>A destination in this document, given by its page.</summary>
+    public class PdfExplicitDestination : PdfDestination
+    {
+        private PdfExplicitDestination(int pageNumber) : base(pageNumber, false)
+        {
+        }
+
+        public static PdfExplicitDestination CreateFit(PdfPage page) => new PdfExplicitDestination(page.PageNumber);
     }
 }
 
