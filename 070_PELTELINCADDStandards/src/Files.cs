@@ -49,8 +49,8 @@ namespace PELTELIN.CADD.Standards
 
         /// <summary>
         /// Matches the name to a mask, then reports true only when an entry with that exact mask
-        /// has a CriticalFile element whose text is exactly "true"; "1" or "True" count as false
-        /// here. The catalogue file is loaded twice, once inside GetFileMask and once below.
+        /// has a CriticalFile element that reads as true the way GetFiles reads it ("true" or "1").
+        /// The catalogue file is loaded twice, once inside GetFileMask and once below.
         /// </summary>
         public static bool IsCriticalFile(string fileName)
         {
@@ -76,7 +76,7 @@ namespace PELTELIN.CADD.Standards
                                  .Where(s => s.s.xAttribute != null && 
                                              s.xElement2 != null && 
                                              s.s.xAttribute.Value == fileMask && 
-                                             s.xElement2.Value == "true")
+                                             System.Xml.XmlConvert.ToBoolean(s.xElement2.Value))
                                  .Select(s => s.s.xElement1)
                                  .FirstOrDefault();
 
@@ -172,10 +172,12 @@ namespace PELTELIN.CADD.Standards
                 // CorrectFolder stays as it was.
                 string filePath = Path.GetDirectoryName( fileName );
 
-                // Unlike IsFileInCorrectDirectory, this check is case-sensitive and does not try
+                // As in IsFileInCorrectDirectory, this check is case-insensitive and also accepts
                 // the short alias from GetAlternateDisciplineFolder, so a folder such as "arch"
-                // does not count here for "Architectural".
-                if ( discipline != null && filePath != null && filePath.Contains( discipline ) )
+                // counts here for "Architectural".
+                if ( discipline != null && filePath != null &&
+                     ( filePath.ToLower().Contains( discipline.ToLower() ) ||
+                       filePath.ToLower().Contains( GetAlternateDisciplineFolder( discipline.ToLower() ) ) ) )
                 {
                     // The file is in the accurate folder.
                     pair.Value.CorrectFolder = true;
@@ -195,7 +197,7 @@ namespace PELTELIN.CADD.Standards
                                                    .Where(s => s.s.xAttribute != null && 
                                                                s.xElement2 != null && 
                                                                s.s.xAttribute.Value == fileMask && 
-                                                               s.xElement2.Value == "true")
+                                                               System.Xml.XmlConvert.ToBoolean(s.xElement2.Value))
                                                    .Select(s => s.s.xElement1)
                                                    .FirstOrDefault();
 
