@@ -65,7 +65,7 @@ public class Files
 								.Elements("File")
 								.Select(xElement1 => new { xElement1, xAttribute = xElement1.Attribute("FileMask") })
 								.Select(s => new { s, xElement2 = s.xElement1.Element("CriticalFile") })
-								.Where(s => s.s.xAttribute != null && s.xElement2 != null && s.s.xAttribute.Value == fileMask && s.xElement2.Value == "true")
+								.Where(s => s.s.xAttribute != null && s.xElement2 != null && s.s.xAttribute.Value == fileMask && XmlConvert.ToBoolean(s.xElement2.Value))
 								.Select(s => s.s.xElement1)
 								.FirstOrDefault();
 
@@ -132,10 +132,9 @@ public class Files
 
 				// Check to see if the file is in the correct folder
 				var folderName = Path.GetDirectoryName(filePath);
-				// The folder test here is case-sensitive and ignores the alternate discipline
-				// folder names, so a file can pass IsFileInCorrectDirectory yet leave
-				// CorrectFolder false here.
-				if (discipline != null && folderName != null && folderName.Contains(discipline))
+				// As in IsFileInCorrectDirectory, the folder test ignores case and also accepts the
+				// alternate discipline folder name.
+				if (discipline != null && folderName != null && (folderName.ToLower().Contains(discipline.ToLower()) || folderName.ToLower().Contains(GetAlternateDisciplineFolder(discipline.ToLower()))))
 				{
 					file.Value.CorrectFolder = true;
 				}
@@ -145,7 +144,7 @@ public class Files
 										 .Elements("File")
 										 .Select(xElement1 => new { xElement1, xAttribute = xElement1.Attribute("FileMask") })
 										 .Select(s => new { s, xElement2 = s.xElement1.Element("CriticalFile") })
-										 .Where(s => s.s.xAttribute != null && s.xElement2 != null && s.s.xAttribute.Value == fileMask && s.xElement2.Value == "true")
+										 .Where(s => s.s.xAttribute != null && s.xElement2 != null && s.s.xAttribute.Value == fileMask && XmlConvert.ToBoolean(s.xElement2.Value))
 										 .Select(s => s.s.xElement1)
 										 .FirstOrDefault();
 

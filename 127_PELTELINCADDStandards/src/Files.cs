@@ -50,7 +50,7 @@ namespace PELTELIN.CADD.Standards {
             var Results = xDocument.Elements("Files").Elements("File")
                 .Select(xElement1 => new { xElement1, attribute = xElement1.Attribute("FileMask") })
                 .Select(a => new { a, xElement2 = a.xElement1.Element("CriticalFile") })
-                .Where(a => a.a.attribute != null && a.xElement2 != null && a.a.attribute.Value == fileMask && a.xElement2.Value == "true").Select(a => a.a.xElement1).FirstOrDefault();
+                .Where(a => a.a.attribute != null && a.xElement2 != null && a.a.attribute.Value == fileMask && XmlConvert.ToBoolean(a.xElement2.Value)).Select(a => a.a.xElement1).FirstOrDefault();
             // A name that matches no mask is reported as not critical.
             bool isCritical = Results != null;
             return isCritical;
@@ -94,16 +94,15 @@ namespace PELTELIN.CADD.Standards {
                 .Where(a => a.a.attribute != null && a.element != null && a.a.attribute.Value == fileMask);
                 var disciplineName = dnQuery.Select(a => a.element.Value).FirstOrDefault();
                 var directory = Path.GetDirectoryName(filePath);
-                // Here only the full discipline name counts, matched case-sensitively as a
-                // substring of the directory.
-                if (disciplineName != null && directory != null && directory.Contains(disciplineName)) {
+                // As in IsFileInCorrectDirectory, case is ignored and the short folder name counts too.
+                if (disciplineName != null && directory != null && (directory.ToLower().Contains(disciplineName.ToLower()) || directory.ToLower().Contains(GetAlternateDisciplineFolder(disciplineName.ToLower())))) {
                     file.Value.CorrectFolder = true;
                 }
 
                 var x = lookupXml.Elements("Files").Elements("File")
                     .Select(xElement1 => new { xElement1, attribute = xElement1.Attribute("FileMask") })
                     .Select(a => new { a, element = a.xElement1.Element("CriticalFile") })
-                    .Where(a => a.a.attribute != null && a.element != null && a.a.attribute.Value == fileMask && a.element.Value == "true")
+                    .Where(a => a.a.attribute != null && a.element != null && a.a.attribute.Value == fileMask && XmlConvert.ToBoolean(a.element.Value))
                     .Select(a => a.a.xElement1).FirstOrDefault();
                 file.Value.CriticalFile = x != null;
             }
