@@ -178,9 +178,8 @@ namespace PELTELIN.CADD.Standards.Core
         }
         
         /// <summary>
-        /// This overload reads the given path instead of the configured standards file. It has no
-        /// inactive filter: every level of the matching Rule is returned whatever includeInactive
-        /// says.
+        /// This overload reads the given path instead of the configured standards file. As in the
+        /// other overload, inactive levels are left out when includeInactive is false.
         /// </summary>
         public static List<LevelData> GetLevelsByFileName(string fileName, string standardsXmlFilePath, bool includeInactive = true)
         {
@@ -198,6 +197,8 @@ namespace PELTELIN.CADD.Standards.Core
             if (xElements != null)
                 foreach (var xElement in xElements)
                 {
+                    if (!includeInactive && XmlConvert.ToBoolean(xElement.Element("Inactive").Value))
+                        continue;
                     var levelData = new LevelData
                     {
                         LevelName = xElement.Attribute("LevelName").Value,

@@ -192,10 +192,10 @@ namespace PELTELIN.CADD.Standards
 
             if (rules != null)
             {
-                // This overload has an includeInactive parameter but never reads it, so inactive
-                // levels are always returned.
                 foreach (var rule in rules)
                 {
+                    if (!includeInactive && XmlConvert.ToBoolean(rule.Element("Inactive").Value))
+                        continue;
                     LevelData level = new LevelData
                     {
                         LevelName = rule.Attribute("LevelName").Value,

@@ -65,6 +65,7 @@ namespace PELTELIN.CADD.Standards.Core.Tests
 
         public string[] LevelNames(bool includeInactive) => Levels.GetLevelNames(includeInactive).ToArray();
         public string[] LevelsByFile(string name, bool includeInactive) => Levels.GetLevelsByFileName(name, includeInactive).Select(l => l.LevelName).ToArray();
+        public string[] LevelsByFileFromStandards(string name, bool includeInactive) => Levels.GetLevelsByFileName(name, Utilities.GetStandardsXmlFilePath(), includeInactive).Select(l => l.LevelName).ToArray();
         public string[] MsLevels() => Levels.GetMsLevels().Select(l => l.LevelName + ":" + l.LevelNumber).ToArray();
         public string[] ConnectLevelsByFile(string name) => Levels.GetConnectLevelsByFileName(name).Select(l => l.LevelName).ToArray();
         public bool IsMsLevelValid(string file, string level) => Levels.IsMsLevelValid(file, level);
@@ -135,6 +136,19 @@ namespace PELTELIN.CADD.Standards.Core.Tests
             var result = p.ValidateFiles(new[] { "/p/Roadway/PLANRD01.dgn", "/p/drainage/DSGNRD1.dgn", "/p/x/readme.txt" });
             Assert.Equal(new[] { "True/True/True", "True/False/False", "False/False/False" }, result);
         }
+
+        [Fact]
+        public void CriticalFileWrittenAsOne_AndALowerCaseFolder_CountAsGetFilesAndIsFileInCorrectDirectoryTakeThem()
+        {
+            using (var s = new InstalledStandards())
+            {
+                foreach (string lookup in new[] { Path.Combine(s.Root, "standardsdata", "CADDStandardsLookup.xml"), s.Root + "\\standardsdata\\CADDStandardsLookup.xml" })
+                    File.WriteAllText(lookup, File.ReadAllText(lookup).Replace("<CriticalFile>true</CriticalFile>", "<CriticalFile>1</CriticalFile>"));
+
+                Assert.True(s.Probe.IsCriticalFile("PLANRD01.dgn"));
+                Assert.Equal(new[] { "True/True/True" }, s.Probe.ValidateFiles(new[] { "/p/roadway/PLANRD01.dgn" }));
+            }
+        }
     }
 
     public class LevelsAndLayersTests : IClassFixture<InstalledStandards>
@@ -149,6 +163,7 @@ namespace PELTELIN.CADD.Standards.Core.Tests
             Assert.Equal(new[] { "RoadCL", "RoadEOP", "DrainPipe" }, p.LevelNames(false));
             Assert.Equal(new[] { "RoadCL", "RoadEOP" }, p.LevelsByFile("PLANRD01.dgn", false));
             Assert.Equal(new[] { "DrainPipe" }, p.LevelsByFile("PLANDR01.dgn", true));
+            Assert.Equal(new[] { "RoadCL", "RoadEOP" }, p.LevelsByFileFromStandards("PLANRD01.dgn", false));
             Assert.Contains("RoadCL:1", p.MsLevels());
             Assert.DoesNotContain(p.MsLevels(), l => l.StartsWith(":"));
             Assert.Contains("OldText", p.ConnectLevelsByFile("PLANRD01.dgn"));
