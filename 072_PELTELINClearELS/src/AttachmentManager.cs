@@ -359,16 +359,17 @@ namespace PELTELIN.ClearELS
 
                 NewAtt.IsHidden = IsHidden;
 
-                // The rotation is applied to all open views.
+                // The rotation is applied once, using the first open view.
                 for (int ViewIndex = 1; ViewIndex <= 8; ViewIndex++)
                 {
-                    // Rotates about the new master origin by the saved XY angle in every open
+                    // Rotates about the new master origin by the saved XY angle in the first open
                     // view; the angle is applied on top of the rotation the new attachment already
                     // has.
                     if (oMSApp.ActiveDesignFile.Views[ViewIndex].IsOpen)
                     {
                         oMSApp.Point3dZero();
                         NewAtt.Rotate(NewAtt.MasterOrigin, 0.0, 0.0, XYAngle, oMSApp.ActiveDesignFile.Views[ViewIndex]);
+                        break;
                     }                    
                 }
                 
