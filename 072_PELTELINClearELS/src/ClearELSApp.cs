@@ -67,6 +67,7 @@ namespace PELTELIN.ClearELS
         protected void ClearELSApp_UnloadingEvent(AddIn sender, UnloadingEventArgs eventArgs)
         {
             // Passes unloading on to the base AddIn handling.
+            this.UnloadingEvent -= new UnloadingEventHandler(ClearELSApp_UnloadingEvent);
             OnUnloading(eventArgs);
         }
 
