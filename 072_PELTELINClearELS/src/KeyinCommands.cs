@@ -165,7 +165,9 @@ namespace PELTELIN.ClearELS
             {               
                 foreach (ModelReference modref in oMSApp.ActiveDesignFile.Models)
                 {
-                    foreach (Attachment yeti in modref.Attachments)
+                    List<Attachment> attachmentList = new List<Attachment>();
+                    foreach (Attachment att in modref.Attachments) { attachmentList.Add(att); }
+                    foreach (Attachment yeti in attachmentList)
                     {
                         if (File.Exists(yeti.AttachName))
                         {
