@@ -64,7 +64,6 @@ namespace App.Commands
                 // the accept click may be anywhere.
                 DrawFloodedShape(m_p1, View, MsdDrawingMode.msdDrawingModeNormal);
 
-                RunCommand();
                 EndCommand();
             }
         }
