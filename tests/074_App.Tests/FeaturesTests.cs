@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using Bentley.Host;
 using Ustation;
@@ -194,12 +195,15 @@ namespace Features.Tests
             Choose("Water");
             Click("btnLinearCommand");
 
-            Ustation.Ustation.Run("point absolute 0,0", "point absolute 10,0", "point absolute 10,5", "reset");
+            string output = Ustation.Ustation.Run("point absolute 0,0", "point absolute 10,0", "point absolute 10,5", "reset");
 
             ElementData line = Assert.Single(HostRuntime.ActiveModel.Elements);
             Assert.Equal("WATER_ex", line.Level);
             Assert.Equal(new[] { "0,0", "10,0", "10,5" }, Corners(line));
             Assert.Equal("-1", line.Values["color"]);
+            // Every transient shown while the line was drawn is taken off again.
+            Assert.Equal(2, Regex.Matches(output, "Transient shown").Count);
+            Assert.Equal(2, Regex.Matches(output, "Transient cleared").Count);
         }
 
         [Fact]

@@ -65,7 +65,12 @@ namespace App.Commands
             // Once two vertices exist, the last dynamically drawn line is kept as a transient so
             // the accepted segments stay visible between picks.
             if (m_vertices.Count() >= 2)
+            {
+                if (m_tec != null)
+                    m_tec.Reset();
+
                 m_tec = CreateTransient(line, MsdDrawingMode.msdDrawingModeNormal);
+            }
 
             // Dynamics start only after the first vertex, because a rubber-band segment needs an
             // anchor point.
