@@ -198,6 +198,7 @@ namespace APP
 				string reference_item_id = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(adhocs_node, "item_id");
 				string path = "//Item[@ref_id='" + reference_item_id + "']";
 				XmlNode reference_item_node = App.GlobalDocument.SelectSingleNode(path);
+				if (reference_item_node == null) return "";
 				// Values are written to a clone, so the item in GlobalDocument is not changed.
 				XmlNode item_node = reference_item_node.Clone();
 				string category_title = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(reference_item_node.ParentNode.ParentNode, "name");
