@@ -32,7 +32,7 @@ namespace BRIVABEX
                     // The grid's data source must be a DataView whose table has a boolean
                     // FileExists column. Any failure falls back to the default paint.
                     DataView dv = (DataView)DataGridTableStyle.DataGrid.DataSource;
-                    bool isSheetValid = (bool)dv.Table.Rows[rowNum]["FileExists"];
+                    bool isSheetValid = (bool)dv[rowNum]["FileExists"];
                     Brush currentForeBrush = null;
                     Brush currentBackBrush = null;
 

@@ -17,7 +17,7 @@ namespace APP.Landscape.Controls.DataGrid
                 Font fnt = null;
 
                 v = (DataView)DataGridTableStyle.DataGrid.DataSource;
-                fileExists = (bool)v.Table.Rows[rowNum]["FileExists"];
+                fileExists = (bool)v[rowNum]["FileExists"];
 
                 if (DataGridTableStyle.DataGrid.IsSelected(rowNum))
                 {
