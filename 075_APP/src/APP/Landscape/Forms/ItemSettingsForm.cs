@@ -335,7 +335,7 @@ namespace APP.Landscape.Forms
 			{
 				// When the global file has no such item, ItemNode is null and ParentNode throws.
 				// Both nodes are then left null, and the cell preview finds no setting.
-				ItemNode = App.GlobalDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + item_id + "']");
+				ItemNode = App.GlobalDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + BRIVABEX.Helpers.XmlHelper.GetAttributeValue(dgn_item_node, "ref_id") + "']");
 				CategoryNode = ItemNode.ParentNode.ParentNode;
 			}
 			catch
@@ -430,6 +430,7 @@ namespace APP.Landscape.Forms
 
 			cboSettingsName.Items.Clear();
 			XmlNode settings_group_node = SelectSettingsGroupNode (category_name, settings_group);
+			if (settings_group_node != null)
 			foreach (XmlNode setting_node in settings_group_node.ChildNodes)
 			{
 				cboSettingsName.Items.Add(BRIVABEX.Helpers.XmlHelper.GetAttributeValue(setting_node, "name"));
@@ -463,9 +464,9 @@ namespace APP.Landscape.Forms
 
 			try
 			{
-				string xpath = "/LandscapeGlobalDocument/Categories/Category[@name='" +
-					category_name + "']/SettingsGroups/SettingsGroup[@name='" +
-					settings_group_name + "']";
+				string xpath = "/LandscapeGlobalDocument/Categories/Category[@name=" +
+					XPathLiteral(category_name) + "]/SettingsGroups/SettingsGroup[@name=" +
+					XPathLiteral(settings_group_name) + "]";
 
 				settings_group = App.GlobalDocument.SelectSingleNode(xpath);
 			}
