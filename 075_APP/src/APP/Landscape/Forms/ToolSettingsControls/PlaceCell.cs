@@ -743,7 +743,12 @@ namespace APP.Landscape.Forms.ToolSettingsControls
         {
             // The name must match an embedded resource in loadedAssembly exactly. A missing name
             // gives a null stream, which Image.FromStream does not accept.
+            System.Drawing.Image oldImage = this.pictureBox1.Image;
             this.pictureBox1.Image = System.Drawing.Image.FromStream(this.loadedAssembly.GetManifestResourceStream(image_name));
+            if (oldImage != null)
+            {
+                oldImage.Dispose();
+            }
             this.pictureBox1.Invalidate();
             this.pictureBox1.Refresh();
         }
