@@ -1299,9 +1299,9 @@ namespace APP.Landscape.Forms.ToolbarChildForms
             int r = 0;
             System.Data.DataView vu = (System.Data.DataView)dg.DataSource;
             string ref_id;
-            foreach (System.Data.DataRow dr in vu.Table.Rows)
+            foreach (System.Data.DataRowView dr in vu)
             {
-                if (dr.RowState == System.Data.DataRowState.Deleted) { continue; } //-- skip deleted rows
+                if (dr.Row.RowState == System.Data.DataRowState.Deleted) { continue; } //-- skip deleted rows
                 ref_id = (string)dr[0];
                 if (ref_id == item_id)
                 {
@@ -1619,7 +1619,7 @@ namespace APP.Landscape.Forms.ToolbarChildForms
         {
             if (dg == null) { return; }
 
-            if (((System.Data.DataView)dg.DataSource).Count <= 0) { return; }
+            if (dg.DataSource == null || ((System.Data.DataView)dg.DataSource).Count <= 0) { return; }
 
             System.Windows.Forms.DataGridCell cell = dg.CurrentCell;
             if (cell.RowNumber >= 0)
@@ -1695,7 +1695,9 @@ namespace APP.Landscape.Forms.ToolbarChildForms
             XmlNodeList CatNodeList = null;
             try { CatNodeList = pDoc.SelectNodes("/LandscapeReportDocument/Categories/Category"); }
             catch { }
-            foreach (XmlNode CatNode in CatNodeList)
+            ArrayList CatNodes = new ArrayList();
+            foreach (XmlNode CatNode in CatNodeList) { CatNodes.Add(CatNode); }
+            foreach (XmlNode CatNode in CatNodes)
             {
                 string category_name = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(CatNode, "name");
                 string xpath = "/LandscapeGlobalDocument/Categories/Category[@name='" + category_name + "']/Fields";
