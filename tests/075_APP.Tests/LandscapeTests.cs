@@ -114,6 +114,8 @@ public class LandscapeTests : IDisposable
     {
         Start();
         var messages = app.Messaging;
+        // An element whose item is in no catalogue matches nothing.
+        Assert.Equal("", messages.RunMessage("MatchExistingItem:<Adhocs item_id=\"999\" />"));
         string adhocs = "<Adhocs item_id=\"201\"><Adhoc name=\"PeltelinLandscape_Placement\" value=\"Hedge Row\" />"
             + "<Adhoc name=\"PeltelinLandscape_InstalledSize\" value=\"7 Gal\" /></Adhocs>";
         Assert.Equal("SUCCESS", messages.RunMessage("MatchExistingItem:" + adhocs));
@@ -131,6 +133,34 @@ public class LandscapeTests : IDisposable
         Assert.Equal("3", settings.SelectSingleNode("/ToolSettings/Symbology/@weight").Value);
         Assert.Equal("201", settings.SelectSingleNode("//Adhoc[@name='PeltelinLandscape_Item_ID']/@value").Value);
         Assert.Equal("7 Gal", settings.SelectSingleNode("//Adhoc[@name='PeltelinLandscape_InstalledSize']/@value").Value);
+    }
+
+    [Fact]
+    public void Project_manager_selects_the_item_in_a_sorted_grid()
+    {
+        Start();
+        app.MainForm.ShowProjectManager();
+        var manager = app.MainForm.ProjectManager;
+        var grid = (DataGrid)manager.GetType().GetField("dgGlobalItems", Any).GetValue(manager);
+        var view = (System.Data.DataView)grid.DataSource;
+        view.Sort = "ref_id DESC";
+
+        // Dgn Add selects the Global row of the drawing's item before copying it.
+        Call(manager, "SelectDataGridRow", grid, "101");
+        Assert.Equal(new[] { "101" }, Enumerable.Range(0, view.Count).Where(grid.IsSelected).Select(r => view[r]["ref_id"].ToString()));
+    }
+
+    [Fact]
+    public void Item_view_lists_the_settings_of_a_group_named_with_an_apostrophe()
+    {
+        Start();
+        foreach (XmlAttribute name in app.GlobalDocument.SelectNodes("//SettingsGroup[@name='Canopy']/@name|//Item/@settings_group[.='Canopy']"))
+            name.Value = "Owner's Canopy";
+        var view = app.MainForm.ModalItemSettings;
+        view.BuildGlobalItemView("101");
+        var settings = (ComboBox)view.GetType().GetField("cboSettingsName", Any).GetValue(view);
+        Assert.Equal(new[] { "Large Tree", "Palm" }, settings.Items.Cast<string>());
+        Assert.Equal("Large Tree", settings.Text);
     }
 
     [Fact]
@@ -201,6 +231,23 @@ public class LandscapeTests : IDisposable
         Assert.Equal("40", Text(16, 9));
         Assert.Null(Text(16, 11));
         Assert.Equal("Sheet1!S15", sheet.GetRow(14).GetCell(20).CellFormula);
+    }
+
+    [Fact]
+    public void Quantity_tabulation_of_an_item_without_its_quantity_says_so()
+    {
+        Start();
+        string temp = Path.Combine(project, "temp") + "/";
+        Directory.CreateDirectory(temp);
+        app.HostTempFolderPath = temp;
+        File.WriteAllText(temp + "QuantityTabulation.xml", "<SheetLandscapeItems><DgnMetadata>"
+            + Sheet("L-1", 1, Item("101", "LO", "Live Oak", "65 Gal", "3").Replace("<Field name=\"Sum Qty\" value=\"3\" />", ""))
+            + "</DgnMetadata></SheetLandscapeItems>");
+
+        var methods = app.QuantityTabulationMethods;
+        methods.GetType().GetField("NewExcelFile", Any).SetValue(methods, false);
+        Call(methods, "ProcessingFinished");
+        Assert.Single(driver.Messages);
     }
 
     private static string Sheet(string display, int number, params string[] items)

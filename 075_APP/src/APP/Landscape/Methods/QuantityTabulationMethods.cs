@@ -329,8 +329,7 @@ namespace APP.Landscape.Methods
       // Check if document is waiting
       string xml_path = App.HostTempFolderPath + "QuantityTabulation.xml";
       // The tabulation XML is produced by the batch session. If the file is missing no spreadsheet
-      // is made, and any error in loading or building is dropped by the empty catch with no
-      // message.
+      // is made, and any error in loading or building is shown in a message box.
       if (File.Exists(xml_path))
       {
         try
@@ -349,7 +348,10 @@ namespace APP.Landscape.Methods
             MakeExcelFile(App.QuantityTabulationDocument);
           }
         }
-        catch { }
+        catch (Exception ex)
+        {
+          MessageBox.Show(ex.Message);
+        }
       }
     }
 
