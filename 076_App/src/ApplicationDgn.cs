@@ -441,9 +441,6 @@ namespace App
       }
 
       PlotScale = outValue;
-      // This assignment overwrites the value read above, so outside annotation-scale mode
-      // PlotScale always ends up as 0.0833.
-      PlotScale = 0.0833;
     }
 
 
