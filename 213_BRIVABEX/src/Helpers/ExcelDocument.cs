@@ -261,7 +261,7 @@ namespace BRIVABEX.Helpers
         public string GetCellValue(int row, int col, int sheetIndex)
         {
             Microsoft.Office.Interop.Excel.Range range = GetRange(row, col, sheetIndex);
-            string cellValue = range.Value2.ToString();
+            string cellValue = Convert.ToString((object)range.Value2);
             return cellValue;
         }
 
@@ -289,7 +289,7 @@ namespace BRIVABEX.Helpers
             string colEndLetter = GetColumnName(colEnd).ToUpper(); // Convert one based column index => letter
             string cellEnd = colEndLetter + rowEnd.ToString();
 
-            return Worksheets[sheetIndex].get_Range(cellStart, cellEnd);
+            return Worksheets[sheetIndex - 1].get_Range(cellStart, cellEnd);
         }
 
         /// <summary>

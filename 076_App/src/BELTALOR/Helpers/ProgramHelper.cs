@@ -126,7 +126,7 @@ namespace BELTALOR.Helpers
                         {
                             filepath = filepath.Substring(pos + 5);
                         }
-                        filepath = filepath.Trim("/".ToCharArray());
+                        filepath = new Uri(an.CodeBase).LocalPath;
                         System.IO.FileInfo fi = new System.IO.FileInfo(filepath);
                         folderpath = fi.DirectoryName;
                     }
@@ -427,8 +427,9 @@ namespace BELTALOR.Helpers
         public string GetCellValue(int row, int col, int sheetIndex)
         {
             Excel.Range wRange = GetRange(row, col, sheetIndex);
-            // Value2 is null for an empty cell, so ToString throws here.
-            string returnValue = wRange.Value2.ToString();
+            // Value2 is null for an empty cell, which is returned as an empty string.
+            object cellValue = wRange.Value2;
+            string returnValue = cellValue == null ? "" : cellValue.ToString();
             return returnValue;
         }
 
@@ -443,13 +444,13 @@ namespace BELTALOR.Helpers
         }
 
         /// <summary>
-        /// Unlike the single-cell overload, sheetIndex is used directly as a list index here.
+        /// As in the single-cell overload, sheetIndex is 1-based.
         /// </summary>
         private Excel.Range GetRange(int rowStart, int colStart, int rowEnd, int colEnd, int sheetIndex)
         {
             string alphaColStart = GetColumnName(colStart) + rowStart;
             string alphaColEnd = GetColumnName(colEnd) + rowEnd;
-            return Worksheets[sheetIndex].Range[alphaColStart, alphaColEnd];
+            return Worksheets[sheetIndex - 1].Range[alphaColStart, alphaColEnd];
         }
 
 
