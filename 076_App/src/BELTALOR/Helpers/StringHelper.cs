@@ -110,6 +110,7 @@ namespace BELTALOR.Helpers
             }
             catch (Exception ex)
             {
+                throw;
             }
         }
 
