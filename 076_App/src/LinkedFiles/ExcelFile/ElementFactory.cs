@@ -142,6 +142,7 @@ namespace App.LinkedFiles.ExcelFile
             List<Point3d> sheetOrigins = new List<Point3d>();
             CellElement sheetCell = null;
             string p2, s2;
+            string originalWorksheet = linkedFile.WorksheetName;
             double x = 0;
             double scale = 1;
             if (linkedFile.PlotScale)
@@ -158,7 +159,7 @@ namespace App.LinkedFiles.ExcelFile
                 }
                 linkedFile.WorksheetName = worksheet;
                 // Cleared so the nested CreateTableElements call treats the sheet as a plain
-                // table. The flag stays false on linkedFile after this method returns.
+                // table. The flag and the worksheet name are restored after the loop.
                 linkedFile.QtyReport = false;
                 List<CellElement> elements = CreateTableElements(linkedFile, x, 0);
                 if (elements.Count != 1)
@@ -179,6 +180,13 @@ namespace App.LinkedFiles.ExcelFile
                 }
 
                 x += GetDouble(linkedFile.QtyReportArrayX);
+            }
+
+            linkedFile.WorksheetName = originalWorksheet;
+            linkedFile.QtyReport = true;
+            if (reportElements.Count > 0)
+            {
+                Application.Dgn.SetPrimaryElementXData(reportElements[0], linkedFile);
             }
 
             foreach (var sheetOrigin in sheetOrigins)
