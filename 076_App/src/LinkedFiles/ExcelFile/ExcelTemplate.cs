@@ -154,7 +154,7 @@ namespace App.LinkedFiles.ExcelFile
 
         /// <summary>
         /// Writes the table's headings into row 1 of layoutSheet and "xx" into row 2, which becomes
-        /// the template data row. A heading cell that is empty makes Value2 null and throws.
+        /// the template data row. A heading cell that is empty gives an empty heading.
         /// </summary>
         internal static void CreateExcelLayoutSheet(string csvFilePath, Microsoft.Office.Interop.Excel._Worksheet layoutSheet)
         {
@@ -174,7 +174,7 @@ namespace App.LinkedFiles.ExcelFile
                 for (int c = 1; c <= columnCount; c++)
                 {
                     string cellA1 = GetColumnName(c) + "1";
-                    string text = excelWorksheet.Range[cellA1, cellA1].Value2.ToString();
+                    string text = Convert.ToString((object)excelWorksheet.Range[cellA1, cellA1].Value2);
                     layoutSheet.Cells[1, c] = text;
                     layoutSheet.Cells[2, c] = "xx";
                 }
