@@ -46,7 +46,7 @@ namespace App.LinkedFiles.ExcelFile
                         continue;
                     }
 
-                    if (compareResult == 1)
+                    if (compareResult > 0)
                     {
                         // The inner key is already larger, so keep this index for the next outer
                         // item.
