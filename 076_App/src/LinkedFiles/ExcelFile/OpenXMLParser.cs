@@ -56,8 +56,8 @@ namespace App.LinkedFiles.ExcelFile
                     // Sheet names are compared without regard to case.
                     if (WSName == ws.Name.ToUpper())
                     {
-                        // GetPartById below uses this id, so the lookup depends on the workbook's
-                        // relationship ids following Excel's sheet order.
+                        // GetPartById below uses the relationship id of the sheet with this name,
+                        // looked up in the workbook part.
                         worksheetId = "rId" + i;
                         break;
                     }
@@ -89,6 +89,7 @@ namespace App.LinkedFiles.ExcelFile
                     // get spreadsheet parts
                     WorkbookPart workbookPart = spreadsheetDocument.WorkbookPart;// get workbook
                     Workbook wb                   = workbookPart.Workbook;     // get workbook properties
+                    worksheetId = wb.Descendants<Sheet>().First(s => s.Name.Value == ws.Name).Id.Value;
                     WorksheetPart worksheetPart   = (WorksheetPart)workbookPart.GetPartById(worksheetId); // get worksheet part which is rId#
                     List<SheetDimension> dimensions = worksheetPart.Worksheet.Descendants<SheetDimension>().ToList();
 
@@ -606,24 +607,24 @@ namespace App.LinkedFiles.ExcelFile
         }
 
         /// <summary>
-        /// Takes the second cell of the dimension ref, so "A1:F20" gives 20 rows. The grid always
-        /// starts at row 1 and column A, and a ref with only one cell has no second match.
+        /// Takes the last cell of the dimension ref, so "A1:F20" gives 20 rows. The grid always
+        /// starts at row 1 and column A, and a ref with only one cell uses that cell.
         /// </summary>
         private static int RowDimensions(SheetDimension row)
         {
             string theRef = row.GetAttribute("ref", "").Value;
-            string theRef2 = BBRegEx.Matches(theRef, @"[0-9]+")[1];
+            string theRef2 = BBRegEx.Matches(theRef, @"[0-9]+").Last();
             return Convert.ToInt32(theRef2);
         }
 
         /// <summary>
-        /// Takes the letters of the second cell, so "A1:F20" gives 6 columns.
+        /// Takes the letters of the last cell, so "A1:F20" gives 6 columns.
         /// </summary>
         private static int ColDimensions(SheetDimension col)
         {
             col.GetAttribute("ref", "");
             string theRef = col.GetAttribute("ref", "").Value;
-            string theRef2 = BBRegEx.Matches(theRef, @"[A-Z]+")[1];
+            string theRef2 = BBRegEx.Matches(theRef, @"[A-Z]+").Last();
             return ConvertBase(theRef2);
         }
         /// <summary>
@@ -743,7 +744,7 @@ namespace App.LinkedFiles.ExcelFile
                 ExcelX.Range rng = WS.UsedRange;
 
                 // Csv files are different!
-                ExcelX.Range c = (ExcelX.Range)rng[1, i];
+                ExcelX.Range c = (ExcelX.Range)WS.Cells[1, i];
 
                 // character width in the column
                 double width = (double)c.Width;
