@@ -97,6 +97,32 @@ public class SignalsTests : IDisposable
         finally { Close(app, startup); }
     }
 
+    [Fact]
+    public void Place_new_puts_the_text_box_value_into_the_tag()
+    {
+        var app = Start(out var startup);
+        try
+        {
+            // A pay item whose tag also names its text box.
+            ((System.Xml.XmlElement)app.Settings.Doc.SelectSingleNode("//PayItem[@tag='SH-SECTIONS-ARROWS']")).SetAttribute("tag", "SH-SECTIONS-ARROWS-COUNT");
+            Field<ComboBox>(app.MainForm, "cboCategories").SelectedIndex = 0;
+            Call(app.MainForm, "btnPlaceNew_Click", null, EventArgs.Empty);
+            PlaceNew place = Assert.IsType<PlaceNew>(app.ChildForm);
+            Call(place, "PlaceNew_Activated", null, EventArgs.Empty);
+            Field<ComboBox>(place, "cboPayItems").SelectedIndex = 0;
+            ArrayList controls = Field<ArrayList>(place, "PayItemControls");
+            ((ComboBox)((PayItemControlStruct)controls[0]).ControlObject).SelectedIndex = 1;
+            ((ComboBox)((PayItemControlStruct)controls[1]).ControlObject).SelectedIndex = 0;
+
+            TextBox count = (TextBox)((PayItemControlStruct)controls[2]).ControlObject;
+            count.Text = "2";
+            Call(place, "txtControl_Leave", count, EventArgs.Empty);
+
+            Assert.Equal("SH-5-L-2", Field<string>(place, "PayItemTagString"));
+        }
+        finally { Close(app, startup); }
+    }
+
     private static ApplicationMessages Messages(APP.Application app)
     {
         // The window-message link (user32) can't be made here: the dispatcher is built without it.

@@ -801,7 +801,7 @@ namespace APP.Signals.Forms
 							btnPlaceCell.Enabled = true;
 						}
 
-						if (((ComboBox)ControlStruct.ControlObject).SelectedIndex == -1)
+						if ((ControlStruct.ControlObject is ComboBox) && (((ComboBox)ControlStruct.ControlObject).SelectedIndex == -1))
 						{
 							AllControlsValid = false;
 						}
