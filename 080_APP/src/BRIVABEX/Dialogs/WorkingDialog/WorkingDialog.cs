@@ -105,6 +105,11 @@ namespace BRIVABEX.Dialogs.WorkingDialog
 		{
 			if( disposing )
 			{
+				if (WaitingTimer != null)
+				{
+					WaitingTimer.Stop();
+					WaitingTimer.Dispose();
+				}
 				if (components != null) 
 				{
 					components.Dispose();
@@ -170,6 +175,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
 				WaitingTimer = new System.Timers.Timer(50);
 				// AutoReset keeps the timer firing every 50 ms until it is stopped.
 				WaitingTimer.AutoReset = true;
+				WaitingTimer.SynchronizingObject = this;
 				WaitingTimer.Elapsed += new ElapsedEventHandler(WaitingTimer_Elapsed);
 				WaitingTimer.Start();
 			}
