@@ -36,7 +36,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
         {
             DialogThread.Priority = ThreadPriority.Highest;
 
-            DoCloseEvent();
+            Dialog.Invoke(DoCloseEvent);
 
             // Waits at most one second for the dialog thread to end, then returns regardless.
             DialogThread.Join(1000);

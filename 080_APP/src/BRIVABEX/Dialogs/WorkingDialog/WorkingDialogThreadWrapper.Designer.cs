@@ -30,7 +30,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
         internal void Close()
         {
             this.DialogThread.Priority = ThreadPriority.Highest;
-            this.DoCloseEvent();
+            Dialog.Invoke(new MethodInvoker(delegate { this.DoCloseEvent(); }));
             this.DialogThread.Join(1000);
         }
 

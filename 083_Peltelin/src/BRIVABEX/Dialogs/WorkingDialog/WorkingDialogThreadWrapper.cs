@@ -38,7 +38,7 @@ namespace BRIVABEX.Dialogs.WorkingDialog
         internal void Close()
         {
             DialogThread.Priority = System.Threading.ThreadPriority.Highest;
-            DoCloseEvent();
+            Dialog.Invoke(DoCloseEvent);
             // Waits at most one second for the dialog thread to end, then returns anyway.
             DialogThread.Join(1000);
         }
