@@ -171,13 +171,13 @@ namespace SignsCommon
 
             Autodesk.AutoCAD.DatabaseServices.Database tempDB = new Autodesk.AutoCAD.DatabaseServices.Database(false, false);
 
-            // The side database is looked up as a document so that it can be locked while the file
-            // is read into it.
-            Autodesk.AutoCAD.ApplicationServices.Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.GetDocument(tempDB);
+            // The active document, when there is one, is locked while the file is read into the
+            // side database.
+            Autodesk.AutoCAD.ApplicationServices.Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
 
             //we need to lock the document for this edit
             //this is because we are streaming to the database which is a protected operation threading-wise
-            using (Autodesk.AutoCAD.ApplicationServices.DocumentLock dlock = doc.LockDocument())
+            using (Autodesk.AutoCAD.ApplicationServices.DocumentLock dlock = doc != null ? doc.LockDocument() : null)
             {
                 TransactionManager transMgr = tempDB.TransactionManager;
 
