@@ -90,7 +90,7 @@ namespace APP.PeltelinSigns
 
                     // copyIds holds every appended object. Groups are expanded into panel groups,
                     // posts and labels are kept only when they carry the matching Xrecord, and
-                    // every LINE is taken as a connector.
+                    // a LINE is taken as a connector only when it carries a Connector Xrecord.
                     foreach (ObjectId id in copyIds)
                     {
                         if (id.ObjectClass.DxfName == "GROUP")
@@ -106,7 +106,10 @@ namespace APP.PeltelinSigns
                         }
                         else if (id.ObjectClass.DxfName == "LINE")
                         {
-                            connectorIds.Add(id);
+                            if (PeltelinSigns.ContainsXrecord(id, "Connector"))
+                            {
+                                connectorIds.Add(id);
+                            }
                         }
                         else if (id.ObjectClass.DxfName == "AECC_GENERAL_NOTE_LABEL")
                         {

@@ -65,7 +65,8 @@ namespace BelneVel
 				Dictionary<string, List<string>> asmNames = new Dictionary<string, List<string>>();
 				Dictionary<string, List<ObjectId>> grpIds = new Dictionary<string, List<ObjectId>>();
 				// Copied objects are sorted by DXF type. Inserts count only if they carry a Post
-				// record, and note labels only if they carry a Sign record.
+				// record, lines only if they carry a Connector record, and note labels only if they
+				// carry a Sign record.
 				foreach (ObjectId id in copyIds)
 				{
 					if (id.ObjectClass.DxfName == "GROUP")
@@ -80,6 +81,8 @@ namespace BelneVel
 					}
 					else if (id.ObjectClass.DxfName == "LINE")
 					{
+						if (!PeltelinSigns.ContainsXrecord(id, "Connector"))
+							continue;
 						connectorIds.Add(id);
 					}
 					else if (id.ObjectClass.DxfName == "AECC_GENERAL_NOTE_LABEL")
