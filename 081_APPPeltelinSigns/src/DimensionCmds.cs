@@ -150,9 +150,9 @@ namespace APP.PeltelinSigns
                         AttributeReference attRef2 = new AttributeReference();
                         attRef2.SetAttributeFromBlock(attrDef, blockRef.BlockTransform);
                         attRef2.TextString = fieldText.Trim();
-                        attRef2.Justify = AttachmentPoint.MiddleCenter;
+                        attRef2.Justify = AttachmentPoint.BaseLeft;
                         attRef2.Position = attrDef.Position.TransformBy(blockRef.BlockTransform);
-                        // Centring is by a computed left edge, not by the MiddleCenter justify: X
+                        // Centring is by a computed left edge under a BaseLeft justify: X
                         // is the panel insertion point minus half the measured text width. For
                         // example, a panel at X = 100 and text 40 wide gives X = 80. Only X moves;
                         // Y and Z come from the definition's transformed position.
