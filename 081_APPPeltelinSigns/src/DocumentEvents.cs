@@ -126,6 +126,10 @@ namespace APP.PeltelinSigns
                     }
                     docs.Remove(e.Document.Name);
                 }
+                if (e.Document.Name == this.lastDoc)
+                {
+                    lastDoc = "";
+                }
             }
             catch (Exception ex_DocToBeDestroyed)
             {
