@@ -1171,10 +1171,12 @@ namespace APP.PeltelinSigns.Forms
                     {
                         // fill mounting from xml
                         APP3.PeltelinSignsXmlPosts peltelinSigns = new APP3.PeltelinSignsXmlPosts();
-                        // Unlike the other default lookups, this one matches the state exactly and
-                        // is case-sensitive. If no default entry matches, FirstOrDefault yields
-                        // null and reading .mounting throws, which the catch logs.
-                        string mounting = peltelinSigns.GetPostDefaults.FirstOrDefault(x => x.state == PeltelinSigns.CurAssembly.Panels[0].State).mounting;
+                        // Like the other default lookups, this one matches when the default's
+                        // state contains the panel state, ignoring case. If no default entry
+                        // matches, FirstOrDefault yields null and reading .mounting throws, which
+                        // the catch logs.
+                        string mounting = peltelinSigns.GetPostDefaults.FirstOrDefault(x => x.state.ToLower()
+                            .Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
                         if (!cbMounting.Items.Contains(mounting))
                         {
                             cbMounting.Items.Add(mounting);
@@ -1394,8 +1396,7 @@ namespace APP.PeltelinSigns.Forms
                         postDefItem.State.Equals(cbPostStateText, StringComparison.InvariantCultureIgnoreCase) &&
                         postDefItem.SignType.Equals(cbSignTypeText, StringComparison.InvariantCultureIgnoreCase) &&
                         postDefItem.Option.Equals(cbOptionText, StringComparison.InvariantCultureIgnoreCase) &&
-                        postDefItem.AreaMax >= PeltelinSigns.CurAssembly.Area &&
-                        postDefItem.AreaMin < PeltelinSigns.CurAssembly.Area)
+                        InRange(PeltelinSigns.CurAssembly.Area, postDefItem.AreaMin, postDefItem.AreaMax, postDefItem.AreaMinType, postDefItem.AreaMaxType))
                     {
                         postDef = postDefItem;
                         break;
@@ -1655,7 +1656,7 @@ namespace APP.PeltelinSigns.Forms
 
                 string blockName = PeltelinSigns.GetPostBlockNameFromAssembly(PeltelinSigns.CurAssembly.Name);
 
-                if (blockName.Trim() != string.Empty)
+                if (PeltelinSigns.Mode == "View" && blockName.Trim() != string.Empty)
                 {
                     PeltelinSigns.CurAssembly.Post.BlockName = blockName;
                 }

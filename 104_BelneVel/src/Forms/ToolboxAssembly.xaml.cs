@@ -1027,10 +1027,9 @@ namespace BelneVel.Forms
                     {
                         var result = new PeltelinSignsXmlPosts();
                         var lstPostDefaults = result.GetPostDefaults;
-                        // This lookup compares state exactly. The sibling default lookups use a
-                        // lower-case substring match, so a difference in casing gives no default
-                        // here.
-                        var defaultMount = lstPostDefaults.FirstOrDefault(x => x.state == PeltelinSigns.CurAssembly.Panels[0].State).mounting;
+                        // Like the sibling default lookups, this one is a lower-case substring
+                        // match on the state.
+                        var defaultMount = lstPostDefaults.FirstOrDefault(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
                         if (!cbMounting.Items.Contains(defaultMount)) cbMounting.Items.Add(defaultMount);
                         cbMounting.SelectedItem = defaultMount;
                     }
@@ -1218,14 +1217,14 @@ namespace BelneVel.Forms
                     var curArea = PeltelinSigns.CurAssembly.Area;
 
                     // Options must match exactly, ignoring case. A code such as 1M35 must not
-                    // match a shorter option such as 1. The area window excludes the minimum and
-                    // includes the maximum.
+                    // match a shorter option such as 1. The area window follows the definition's
+                    // bound types, as in the filter.
                     if (thisPost.Installation.Equals(inst, StringComparison.InvariantCultureIgnoreCase)   &&
                         thisPost.Mounting.Equals(mount, StringComparison.InvariantCultureIgnoreCase)       &&
                         thisPost.State.Equals(staate, StringComparison.InvariantCultureIgnoreCase)         &&
                         thisPost.SignType.Equals(signtype, StringComparison.InvariantCultureIgnoreCase)    &&
                         thisPost.Option.Equals(opt, StringComparison.InvariantCultureIgnoreCase)           &&
-                        thisPost.AreaMax >= PeltelinSigns.CurAssembly.Area && thisPost.AreaMin < PeltelinSigns.CurAssembly.Area)
+                        InRange(PeltelinSigns.CurAssembly.Area, thisPost.AreaMin, thisPost.AreaMax, thisPost.AreaMinType, thisPost.AreaMaxType))
                     {
                         post = thisPost;
                         break;
@@ -1462,7 +1461,8 @@ namespace BelneVel.Forms
         }
 
         /// <summary>
-        /// A block name stored in the drawing for this assembly overrides the one held in memory.
+        /// In View mode a block name stored in the drawing for this assembly overrides the one held
+        /// in memory.
         /// </summary>
         private void RefreshPreviewPost()
         {
@@ -1472,7 +1472,7 @@ namespace BelneVel.Forms
                 if (PeltelinSigns.CurAssembly == null) return;
                 if (string.IsNullOrEmpty(PeltelinSigns.CurAssembly.Name)) return;
                 var blockName = PeltelinSigns.GetPostBlockNameFromAssembly(PeltelinSigns.CurAssembly.Name);
-                if (blockName.Trim() != string.Empty)
+                if (PeltelinSigns.Mode == "View" && blockName.Trim() != string.Empty)
                     PeltelinSigns.CurAssembly.Post.BlockName = blockName;
                 imgPost.Source = PeltelinSigns.BuildPreview(PeltelinSigns.CurAssembly.Post, imageWidth, imageWidth);
             }
