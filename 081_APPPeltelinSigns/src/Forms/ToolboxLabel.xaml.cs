@@ -78,11 +78,18 @@ namespace APP.PeltelinSigns.Forms
 
         private void btnPostCount_Click(object sender, RoutedEventArgs e)
         {
-            // Clears any pending placement guide before a new command is posted.
-            PlacementGuide.ClearCommand();
+            try
+            {
+                // Clears any pending placement guide before a new command is posted.
+                PlacementGuide.ClearCommand();
 
-            // The trailing newline submits the command at the AutoCAD command line.
-            Active.AcadDocument.PostCommand("FDOTPOSTLABELCOUNT\n");
+                // The trailing newline submits the command at the AutoCAD command line.
+                Active.AcadDocument.PostCommand("FDOTPOSTLABELCOUNT\n");
+            }
+            catch (Exception exp)
+            {
+                Common.LogUtility.Log("ToolboxLabel - btnPostCount_Click: " + exp.Message);
+            }
         }
 
         private void btnPost_Click(object sender, RoutedEventArgs e)

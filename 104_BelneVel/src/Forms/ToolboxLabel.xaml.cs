@@ -75,10 +75,17 @@ namespace BelneVel.Forms
 
         private void btnPostCount_Click(object sender, RoutedEventArgs e)
         {
-            PlacementGuide.ClearCommand();
-            // The command is posted to the command line and runs after this handler returns; the
-            // trailing newline submits it.
-            Active.AcadDocument.PostCommand("FDOTPOSTLABELCOUNT\n");
+            try
+            {
+                PlacementGuide.ClearCommand();
+                // The command is posted to the command line and runs after this handler returns;
+                // the trailing newline submits it.
+                Active.AcadDocument.PostCommand("FDOTPOSTLABELCOUNT\n");
+            }
+            catch (System.Exception ex)
+            {
+                Common.LogUtility.Log("ToolboxLabel - btnPostCount_Click: " + ex.Message);
+            }
         }
 
         /// <summary>
