@@ -270,7 +270,7 @@ namespace APP.PeltelinSigns.Forms
                     try
                     {
                         //Get the Document LOCK
-                        using (DocumentLock loc = doc.LockDocument())
+                        using (DocumentLock loc = doc != null ? doc.LockDocument() : null)
                         {
                             // Read-and-share mode with allowCPConversion true lets the file stay
                             // open in other sessions while it is checked.
@@ -337,7 +337,7 @@ namespace APP.PeltelinSigns.Forms
                                     try
                                     {
                                         //Get the Document LOCK
-                                        using (DocumentLock loc = doc.LockDocument())
+                                        using (DocumentLock loc = doc != null ? doc.LockDocument() : null)
                                         {
                                             db.ReadDwgFile(libraryPath, FileOpenMode.OpenForReadAndReadShare, true, null);
                                             dbs.Add(db);
@@ -442,7 +442,7 @@ namespace APP.PeltelinSigns.Forms
                     try
                     {
                         //Get the Document LOCK
-                        using (DocumentLock loc = doc.LockDocument())
+                        using (DocumentLock loc = doc != null ? doc.LockDocument() : null)
                         {
                             pdb.ReadDwgFile(Dralelin.Properties.Settings.Default.userPostBlockLib, FileOpenMode.OpenForReadAndReadShare, true, null);
                             dbs.Add(pdb);
