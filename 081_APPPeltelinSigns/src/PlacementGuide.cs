@@ -69,17 +69,16 @@ namespace APP.PeltelinSigns
         {
             try
             {
-                // i follows the position in Panels, including blank panels that are skipped, so
-                // blockIds[i] only lines up with the panel when no panel before it was blank or
-                // failed to insert.
+                // i counts only panels with a block name, so blockIds[i] lines up with the panel
+                // unless a panel before it failed to insert.
                 int i = -1;
                 foreach (SignsCommon.SignPanel panel in PeltelinSigns.CurAssembly.Panels)
                 {
-                    i++;
                     if (string.IsNullOrWhiteSpace(panel.BlockName))
                     {
                         continue; // Some panels are intentionally left blank
                     }
+                    i++;
                     panel.AssemblyName = PeltelinSigns.CurAssembly.Name;
 
                     // For combined assemblies each panel also carries the post data, so the post
@@ -287,11 +286,11 @@ namespace APP.PeltelinSigns
                 }
 
                 PostXDataResultBuffer.Add(new TypedValue(1001, "AeccUiQTOPayItemFormulaParameters"));
-                PostXDataResultBuffer.Add(new TypedValue(1070, "1"));
+                PostXDataResultBuffer.Add(new TypedValue(1070, (short)1));
                 PostXDataResultBuffer.Add(new TypedValue(1000, post.PayName));
 
                 PostXDataResultBuffer.Add(new TypedValue(1001, "AeccUiQTOEntityPayItemData"));
-                PostXDataResultBuffer.Add(new TypedValue(1070, "2"));
+                PostXDataResultBuffer.Add(new TypedValue(1070, (short)2));
                 PostXDataResultBuffer.Add(new TypedValue(1000, post.PayName));
 
                 using (Transaction trans = Active.Database.TransactionManager.StartOpenCloseTransaction())
@@ -478,7 +477,7 @@ namespace APP.PeltelinSigns
                 // share, so the file can stay open elsewhere.
                 using (acSourceDatabase = new Database(false, false))
                 {
-                    using (Application.DocumentManager.GetDocument(acSourceDatabase).LockDocument())
+                    using (Active.Document.LockDocument())
                     {
                         acSourceDatabase.ReadDwgFile(blockLibrary, FileOpenMode.OpenForReadAndReadShare, true, null);
 
@@ -1281,8 +1280,6 @@ namespace APP.PeltelinSigns
                             }
                             return;
                         }
-                        PlacementGuide.RemoveAssemblyPanels(PeltelinSigns.CurAssembly.Name);
-
                         // In Relative mode a second pick sets the rotation around the group's
                         // center.
                         if (Settings.Default.userRotation == "Relative")
@@ -1300,6 +1297,7 @@ namespace APP.PeltelinSigns
                             }
                         }
 
+                        PlacementGuide.RemoveAssemblyPanels(PeltelinSigns.CurAssembly.Name);
                         PlacementGuide.AddPanelData(blockIds);
                         PlacementGuide.GroupObjects(blockIds, PeltelinSigns.CurAssembly.Name);
 

@@ -75,15 +75,14 @@ namespace BelneVel
         {
             try
             {
-                // count starts at -1 and goes up before the blank-name skip, so it is the panel's
-                // index in Panels. That matches blockIds only when no panel was skipped for a
-                // blank block name during creation.
+                // count goes up only after the blank-name skip, as creation skips blank panels, so
+                // it matches blockIds unless a panel before it failed to insert.
                 int count = -1;
                 foreach (SignPanel panel in PeltelinSigns.CurAssembly.Panels)
                 {
-                    count++;
                     if (string.IsNullOrWhiteSpace(panel.BlockName))
                         continue;
+                    count++;
 
                     //Set the sign assembly name to all signs
                     panel.AssemblyName = PeltelinSigns.CurAssembly.Name;
@@ -512,8 +511,7 @@ namespace BelneVel
                 // inspected without opening it.
                 using (sourceDwg = new Database(false, false))
                 {
-                    Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.GetDocument(sourceDwg);
-                    using (DocumentLock acLckDoc = doc.LockDocument())
+                    using (DocumentLock acLckDoc = Active.Document.LockDocument())
                     {
                         sourceDwg.ReadDwgFile(libraryFile, FileOpenMode.OpenForReadAndReadShare, true, null);
 

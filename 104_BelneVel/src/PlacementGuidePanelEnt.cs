@@ -144,8 +144,8 @@ namespace BelneVel
                         // the offset text that is written last, and the offset local is never
                         // filled.
                         GetStationOffset(ref station, ref station, alignmentId, startPoint);
-                        // AddPanelData matches blockIds to Panels by position, so it depends on
-                        // blockIds having one entry for each panel.
+                        // AddPanelData matches blockIds to the Panels with a block name by
+                        // position, so it depends on each of them having been inserted.
                         AddPanelData(blockIds, alignmentId, station, station);
 
                         // Connector from to Post or Panel
@@ -251,9 +251,6 @@ namespace BelneVel
                             return;
                         }
 
-                        // remove any existing signs
-                        RemoveAssemblyPanels(PeltelinSigns.CurAssembly.Name);
-
                         // Rotate Sign
                         if (Settings.Default.userRotation == "Relative")
                         {
@@ -271,6 +268,9 @@ namespace BelneVel
                                 return;
                             }
                         }
+
+                        // remove any existing signs
+                        RemoveAssemblyPanels(PeltelinSigns.CurAssembly.Name);
 
                         // Called without an alignment, so the panel xrecords get an empty station
                         // and offset and a null alignment.

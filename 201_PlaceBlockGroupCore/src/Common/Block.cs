@@ -168,13 +168,12 @@ namespace Common
 
                 //Add AeccUiQTOPayItemFormulaParameters
                 rb.Add(new TypedValue(1001, "AeccUiQTOPayItemFormulaParameters"));
-                // Code 1070 holds a 16-bit integer, while a string is passed here.
-                rb.Add(new TypedValue(1070, "1"));
+                rb.Add(new TypedValue(1070, (short)1));
                 rb.Add(new TypedValue(1000, payitem.attributes.Id));
 
                 //Add AeccUiQTOEntityPayItemData
                 rb.Add(new TypedValue(1001, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue(1070, "2"));
+                rb.Add(new TypedValue(1070, (short)2));
                 rb.Add(new TypedValue(1000, payitem.attributes.Id));
             }
             catch
