@@ -157,7 +157,7 @@ namespace APP.PeltelinSigns
 
                             // 3D polylines are flattened to elevation 0, for example the vertex
                             // (10,5,7) becomes (10,5,0).
-                            if (obj is Polyline3d)
+                            if (selectedCurve is Polyline3d)
                             {
                                 Polyline3d p3d = selectedCurve as Polyline3d;
                                 if (p3d != null) { selectedCurve = CreatePolylineFromPolyline3d(p3d); }
@@ -195,6 +195,7 @@ namespace APP.PeltelinSigns
                         }
                     }
                     catch { }
+                    finally { HostApplicationServices.WorkingDatabase = db; }
                 }
                 else //if obj is not part of an xref'd file
                 {
@@ -236,9 +237,11 @@ namespace APP.PeltelinSigns
 
             using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
             {
-                foreach (PolylineVertex3d pv3 in poly3d)
+                int last = poly3d.Closed ? (int)poly3d.EndParam - 1 : (int)poly3d.EndParam;
+                for (int i = (int)poly3d.StartParam; i <= last; i++)
                 {
-                    p3dCol.Add(new Point3d(pv3.Position.X, pv3.Position.Y, 0.0));
+                    Point3d pv3 = poly3d.GetPointAtParameter(i);
+                    p3dCol.Add(new Point3d(pv3.X, pv3.Y, 0.0));
                 }
 
                 // Builds a simple, open, zero-width 2D polyline from the flattened points.

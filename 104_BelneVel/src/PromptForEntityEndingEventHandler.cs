@@ -193,7 +193,7 @@ namespace BelneVel
 
                                 // A 3D polyline is flattened to a 2D polyline at elevation zero
                                 // before it is added to the drawing.
-                                if (dbo is Polyline3d)
+                                if (curve is Polyline3d)
                                 {
                                     Polyline3d poly3d = (Polyline3d)curve;
                                     if (poly3d is not null)
@@ -207,8 +207,8 @@ namespace BelneVel
                             tr2.Commit();
                         }
 
-                        // Restored only on the normal path; if an exception occurs above, the
-                        // empty catch leaves the xref database as the working database.
+                        // Restored here on the normal path, and by the finally below when an
+                        // exception occurs above.
                         HostApplicationServices.WorkingDatabase = db;
 
                         if (curve is not null)
@@ -245,6 +245,7 @@ namespace BelneVel
                     }
                     catch
                     { }
+                    finally { HostApplicationServices.WorkingDatabase = db; }
 
 
                 }
@@ -296,9 +297,11 @@ namespace BelneVel
 
             using (Transaction tr1 = Active.Database.TransactionManager.StartTransaction())
             {
-                foreach (PolylineVertex3d vertex in poly3d)
+                int last = poly3d.Closed ? (int)poly3d.EndParam - 1 : (int)poly3d.EndParam;
+                for (int i = (int)poly3d.StartParam; i <= last; i++)
                 {
-                    pts.Add(new Point3d(vertex.Position.X, vertex.Position.Y, 0));
+                    Point3d vertex = poly3d.GetPointAtParameter(i);
+                    pts.Add(new Point3d(vertex.X, vertex.Y, 0));
                 }
 
                 // The new polyline is returned without being added to any database; the caller
