@@ -418,13 +418,13 @@ namespace BelneVel
                     Properties.Settings.Default.userLabelPanelSize = panel.Element("Size").Value.ToLower() == "true";
                     Properties.Settings.Default.userLabelPanelState = panel.Element("State").Value.ToLower() == "true";
                     Properties.Settings.Default.userLabelPanelLayer = panel.Element("Layer").Value;
-                    Properties.Settings.Default.userLabelPanelSpacing = double.Parse(panel.Element("Spacing").Value);
+                    Properties.Settings.Default.userLabelPanelSpacing = double.Parse(panel.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
                     XElement post2 = label.Element("Post");
                     Properties.Settings.Default.userLabelPostPayItem = post2.Element("PayItem").Value.ToLower() == "true";
                     Properties.Settings.Default.userLabelPostStation = post2.Element("Station").Value.ToLower() == "true";
                     Properties.Settings.Default.userLabelPostState = post2.Element("State").Value.ToLower() == "true";
                     Properties.Settings.Default.userLabelPostLayer = post2.Element("Layer").Value;
-                    Properties.Settings.Default.userLabelPostSpacing = double.Parse(post2.Element("Spacing").Value);
+                    Properties.Settings.Default.userLabelPostSpacing = double.Parse(post2.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
                 }
 
                 return builder;

@@ -493,14 +493,14 @@ namespace SignsAdminCommon
                     sdp.userLabelPanelSize = (xPanelTxt.Element("Size").Value.ToLower() == "true") ? true : false;
                     sdp.userLabelPanelState = (xPanelTxt.Element("State").Value.ToLower() == "true") ? true : false;
                     sdp.userLabelPanelLayer = xPanelTxt.Element("Layer").Value;
-                    sdp.userLabelPanelSpacing = Convert.ToDouble(xPanelTxt.Element("Spacing").Value);
+                    sdp.userLabelPanelSpacing = Convert.ToDouble(xPanelTxt.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
 
                     XElement xPostTxt = xLabelRoot.Element("Post");
                     sdp.userLabelPostPayItem = (xPostTxt.Element("PayItem").Value.ToLower() == "true") ? true : false;
                     sdp.userLabelPostStation = (xPostTxt.Element("Station").Value.ToLower() == "true") ? true : false;
                     sdp.userLabelPostState = (xPostTxt.Element("State").Value.ToLower() == "true") ? true : false;
                     sdp.userLabelPostLayer = xPostTxt.Element("Layer").Value;
-                    sdp.userLabelPostSpacing = Convert.ToDouble(xPostTxt.Element("Spacing").Value);
+                    sdp.userLabelPostSpacing = Convert.ToDouble(xPostTxt.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
                 }
 
                 return n;

@@ -345,14 +345,14 @@ namespace SignsCommon
                     Settings.Default.userLabelPanelSize = panelE.Element("Size").Value.ToLower() == "true";
                     Settings.Default.userLabelPanelState = panelE.Element("State").Value.ToLower() == "true";
                     Settings.Default.userLabelPanelLayer = panelE.Element("Layer").Value;
-                    Settings.Default.userLabelPanelSpacing = Double.Parse(panelE.Element("Spacing").Value);
+                    Settings.Default.userLabelPanelSpacing = Double.Parse(panelE.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
 
                     XElement postE2 = labelE.Element("Post");
                     Settings.Default.userLabelPostPayItem = postE2.Element("PayItem").Value.ToLower() == "true";
                     Settings.Default.userLabelPostStation = postE2.Element("Station").Value.ToLower() == "true";
                     Settings.Default.userLabelPostState = postE2.Element("State").Value.ToLower() == "true";
                     Settings.Default.userLabelPostLayer = postE2.Element("Layer").Value;
-                    Settings.Default.userLabelPostSpacing = Double.Parse(postE2.Element("Spacing").Value);
+                    Settings.Default.userLabelPostSpacing = Double.Parse(postE2.Element("Spacing").Value, System.Globalization.CultureInfo.InvariantCulture);
                 }
 
                 return assembly;
