@@ -62,6 +62,8 @@ namespace APP.PeltelinSigns
                 string xdata = GetXData(id);
                 if (string.IsNullOrWhiteSpace(xdata))
                 {
+                    UpgradeBlockAlignment(id);
+                    UpgradeBlockConnector(id);
                     return;
                 }
 
@@ -85,10 +87,13 @@ namespace APP.PeltelinSigns
                     {
                         Upgrade2017PanelXData(id, xdata_parsed);
                     }
-                    // Clearing happens only after the new xrecord is written. Because each
-                    // converter catches its own errors, the extended data is cleared even when the
-                    // conversion failed.
-                    ClearXData(id);
+                    // Clearing happens only after the new xrecord is written. Each converter
+                    // catches its own errors, so the extended data is cleared only when a "Panel"
+                    // xrecord is present afterwards.
+                    if (PeltelinSigns.ContainsXrecord(id, "Panel"))
+                    {
+                        ClearXData(id);
+                    }
                 }
                 else if (xdata_parsed.Length > 11 && xdata_parsed[11].ToLower() == "post")
                 {

@@ -56,7 +56,12 @@ namespace BelneVel
 			try
 			{
 				string xdata = GetXData(id);
-				if (string.IsNullOrWhiteSpace(xdata)) return;
+				if (string.IsNullOrWhiteSpace(xdata))
+				{
+					UpgradeBlockAlignment(id);
+					UpgradeBlockConnector(id);
+					return;
+				}
 				// The stored fields are joined by ";;". For example, "55;;C;;..." splits so that
 				// index 0 is "55".
 				string[] xdata_parsed = xdata.Split([";;"], StringSplitOptions.None);
@@ -75,9 +80,10 @@ namespace BelneVel
 						Upgrade2017PanelXData(id, xdata_parsed);
 
 					// The old string is cleared only after the Xrecord has been written. Because
-					// the converters swallow their own errors, a failed conversion still leads to
-					// clearing.
-					ClearXData(id);
+					// the converters swallow their own errors, it is cleared only when a Panel
+					// Xrecord is there afterwards.
+					if (PeltelinSigns.ContainsXrecord(id, "Panel"))
+						ClearXData(id);
 				}
 				else if (xdata_parsed.Length > 11 && xdata_parsed[11].ToLower() == "post")
 				{
