@@ -594,6 +594,7 @@ namespace APP.PeltelinSigns
                 if (basePt.IsEqualTo(Point3d.Origin))
                 {
                     if (!string.IsNullOrWhiteSpace(sError)) { PeltelinSigns.DisplayMessage(sError, false); }
+                    RemoveLabels(new List<ObjectId> { noteId });
                     return false;
                 }
 
@@ -698,10 +699,6 @@ namespace APP.PeltelinSigns
                 /// add xrecord data with sign/xref id
                 AddLabelXrecord(noteId, signId, isXref, xrefId);
 
-                // Older labels are erased before the new label is placed. If the user then cancels
-                // placement, the method returns false, and only the uncommitted outer transaction
-                // stands between that and losing the old labels.
-                RemoveLabels(labelIds);
                 Point3d basePt = new Point3d();
                 LabelPlaceJig labelPlaceJig = new LabelPlaceJig(noteId);
                 
@@ -709,8 +706,13 @@ namespace APP.PeltelinSigns
                 if (basePt.IsEqualTo(Point3d.Origin))
                 {
                     if (!string.IsNullOrWhiteSpace(sError)) { PeltelinSigns.DisplayMessage(sError, false); }
+                    RemoveLabels(new List<ObjectId> { noteId });
                     return false;
                 }
+
+                // Older labels are erased only after the new label is placed. If the user cancels
+                // placement, the new label is erased instead and the old labels are kept.
+                RemoveLabels(labelIds);
 
                 /// add label to group
                 if (!string.IsNullOrWhiteSpace(groupName) && !isXref && Dralelin.Properties.Settings.Default.userGroupPanels)

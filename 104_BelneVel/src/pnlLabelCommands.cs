@@ -1002,6 +1002,7 @@ namespace BelneVel
                 if (insertPoint.IsEqualTo(Point3d.Origin))
                 {
                     if (!string.IsNullOrWhiteSpace(msg)) PeltelinSigns.DisplayMessage(msg, false);
+                    RemoveLabels(new List<ObjectId> { newLabelId });
                     return false;
                 }
 
@@ -1069,9 +1070,6 @@ namespace BelneVel
                 // The new label stores a soft pointer to its sign (and to the xref when there is
                 // one). Soft pointers do not keep the sign alive and do not block purging.
                 AddLabelXrecord(newLabelId, signId, isXref, xrefId);
-                // Existing labels are erased before the user places the new one. The erase runs in
-                // its own open-close transaction, which is separate from the caller's transaction.
-                RemoveLabels(labelIds);
 
                 Point3d insertPoint = new Point3d();
                 LabelPlaceJig placeId = new LabelPlaceJig(newLabelId);
@@ -1079,8 +1077,13 @@ namespace BelneVel
                 if (insertPoint.IsEqualTo(Point3d.Origin))
                 {
                     if (!string.IsNullOrWhiteSpace(msg)) PeltelinSigns.DisplayMessage(msg, false);
+                    RemoveLabels(new List<ObjectId> { newLabelId });
                     return false;
                 }
+
+                // Existing labels are erased only once the new one is placed. The erase runs in
+                // its own open-close transaction, which is separate from the caller's transaction.
+                RemoveLabels(labelIds);
 
                 if (!string.IsNullOrWhiteSpace(groupName) && !isXref && Properties.Settings.Default.userGroupPanels) AddLabelToGroup(groupName, newLabelId);
                 Active.Editor.Regen();

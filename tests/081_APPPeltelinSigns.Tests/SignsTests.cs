@@ -257,9 +257,10 @@ namespace PeltelinSigns.Tests
         /// The label commands pick their sign through a jig that shows WPF windows beside the cursor, which Mono can't
         /// load: the label job behind them (style, note label, text, sign link, placement) is called as they call it.
         /// </summary>
-        private static bool DrawLabel(List<string> nameOrPayItems, string sizeOrStation, string state, bool isPanel, string assembly, ObjectId signId) =>
+        private static bool DrawLabel(List<string> nameOrPayItems, string sizeOrStation, string state, bool isPanel, string assembly, ObjectId signId,
+                                      List<ObjectId> oldLabels = null) =>
             (bool)typeof(pnlLabelCommands).GetMethod("DrawC3DLabel", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)
-                .Invoke(null, new object[] { nameOrPayItems, sizeOrStation, state, isPanel, false, assembly, ObjectId.Null, signId, new List<ObjectId>() });
+                .Invoke(null, new object[] { nameOrPayItems, sizeOrStation, state, isPanel, false, assembly, ObjectId.Null, signId, oldLabels ?? new List<ObjectId>() });
 
         private static Autodesk.Civil.DatabaseServices.NoteLabel Label()
         {
@@ -298,6 +299,45 @@ namespace PeltelinSigns.Tests
             Assert.Contains("Label added to group.", grouped);
             Assert.Contains("Label already in group.", Run("FDOTGROUPLABEL", Handle(label)));
             Assert.Contains("Label removed from group.", Run("FDOTUNGROUPLABEL", Handle(label)));
+        }
+
+        /// <summary>Labelling a labelled post again and cancelling the placement keeps the old label and leaves no new one.</summary>
+        [Fact]
+        public void PostLabel_CancellingThePlacementKeepsTheOldLabel()
+        {
+            Assembly("SA-11", false);
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            var post = Blocks().Single();
+            Settings.Default.userLabelPostPayItem = true;
+            Settings.Default.userLabelPostLayer = "0";
+            input.Enqueue(Handle(post) + " 60,40");
+            Assert.True(DrawLabel(new List<string> { "0700-1-11" }, "", "", false, "SA-11", post.ObjectId));
+            var label = Label();
+
+            Assert.False(DrawLabel(new List<string> { "0700-1-11" }, "", "", false, "SA-11", post.ObjectId, APP.PeltelinSigns.PeltelinSigns.GetLabels(post.ObjectId)));
+            Assert.Equal(label.ObjectId, Label().ObjectId);
+        }
+
+        /// <summary>Copying a plain line (no connector record) with COPY keeps the copy.</summary>
+        [Fact]
+        public void Copy_KeepsACopiedPlainLine()
+        {
+            session.Execute("netload " + typeof(HostCopy).Assembly.Location);
+            ObjectId lineId;
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForWrite);
+                var line = new Line(new Point3d(0, 0, 0), new Point3d(50, 0, 0));
+                lineId = ms.AppendEntity(line);
+                tr.AddNewlyCreatedDBObject(line, true);
+                tr.Commit();
+            }
+            Run("COPY", lineId.Handle.ToString());
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForRead);
+                Assert.Equal(2, ms.Cast<ObjectId>().Where(id => !id.IsErased).Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Line>().Count());
+            }
         }
 
         [Fact]
@@ -398,6 +438,24 @@ namespace PeltelinSigns.Tests
             Assert.Equal("R1-1", panel.PanelName);
             Assert.Equal("Stop", panel.PanelDescription);
             Assert.Equal("30", panel.PanelSize);
+        }
+    }
+
+    /// <summary>The host's COPY, which the stand-in's command line lacks: a copy of the entity of the typed handle, in place.</summary>
+    public static class HostCopy
+    {
+        [Autodesk.AutoCAD.Runtime.CommandMethod("COPY")]
+        public static void Copy()
+        {
+            var picked = Active.Editor.GetEntity("Select objects: ");
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForWrite);
+                var copy = (Entity)((Entity)tr.GetObject(picked.ObjectId, OpenMode.ForRead)).Clone();
+                ms.AppendEntity(copy);
+                tr.AddNewlyCreatedDBObject(copy, true);
+                tr.Commit();
+            }
         }
     }
 }
