@@ -523,7 +523,7 @@ namespace TRNSport
             {
                 // Several nodes of one group can share a column. A part quantity goes above an
                 // existing N value, and a non-part quantity goes below an existing value.
-                if (current_col.value.EndsWith("N"))
+                if (current_col.value.EndsWith("N") && qtypart.Trim() != "")
                     current_col.value = qtypart + "\n" + current_col.value;
 				else if (qtynonpart.Trim() != "")
 					current_col.value = current_col.value = current_col.value + "\n" + qtynonpart;
@@ -1306,15 +1306,15 @@ namespace TRNSport
             // have been removed into a table
             while (UnFixedCellsExist(table))
             {
-                // The loop ends only when every unfixed cell has moved. Each row's leading fixed
-                // cells plus its next unfixed cell must therefore fit table_width for a pass to
-                // move anything.
+                // The loop ends only when every unfixed cell has moved. Each row moves at least its
+                // next unfixed cell per pass when its leading fixed cells fit table_width.
                 _Table page = new _Table(new Table(), page_count, 0);
                 // We will run through rows, mutating them, until the width
                 // of the table is larger than the required width.
                 for (int row = 1; row <= table.RowCount; row++)
                 {
                     double total_width = 0;
+                    bool moved = false;
                     for (int col = 1; col <= table.ColumnCount; col++)
                     {
                         Cell cell = table.GetCell(col, row);
@@ -1322,10 +1322,12 @@ namespace TRNSport
                             continue;
 
                         double cell_width = cell.Width;
+                        bool movable = !cell.fixed_cell && !table.CellInFixedColumn(cell, row, col);
                         // The row stops at the first cell that does not fit, even if a narrower
-                        // cell further right would. Each page therefore holds a contiguous run of
+                        // cell further right would, unless it is the row's first movable cell on
+                        // this page. Each page therefore holds a contiguous run of
                         // columns, and the rest of the row goes to the next page.
-                        if (cell_width + total_width > table_width)
+                        if (cell_width + total_width > table_width && (moved || !movable))
                         {
                             break;
                         }
@@ -1333,9 +1335,11 @@ namespace TRNSport
                         page.Value.SetCell(cell, row, col);
                         // Fixed cells and cells of fixed columns stay in the source, so they are
                         // copied onto every width page. All other cells move to this page only.
-                        if (!cell.fixed_cell)
-                            if (!table.CellInFixedColumn(cell, row, col))
-                                table.RemoveCell(col, row);
+                        if (movable)
+                        {
+                            table.RemoveCell(col, row);
+                            moved = true;
+                        }
                     }
                 }
 
@@ -1364,6 +1368,7 @@ namespace TRNSport
                 for (int col = 1; col <= table.ColumnCount; col++)
                 {
                     double total_height = 0;
+                    bool moved = false;
                     for (int row = 1; row <= table.RowCount; row++)
                     {
                         Cell cell = table.GetCell(col, row);
@@ -1394,7 +1399,8 @@ namespace TRNSport
                             continue;
 
                         double cell_height = cell.Height;
-                        if (cell_height + total_height > table_height)
+                        bool movable = !cell.fixed_cell && !cell.header_cell;
+                        if (cell_height + total_height > table_height && (moved || !movable))
                         {
                             break;
                         }
@@ -1402,9 +1408,11 @@ namespace TRNSport
                         // Pages keep the source row and column indices, so later pages have gaps
                         // where earlier pages took rows. Readers skip null positions.
                         page.Value.SetCell(cell, row, col);
-                        if (!cell.fixed_cell)
-                            if (!cell.header_cell)
-                                table.RemoveCell(col, row);
+                        if (movable)
+                        {
+                            table.RemoveCell(col, row);
+                            moved = true;
+                        }
                     }
                 }
                 page_count++;
