@@ -114,4 +114,21 @@ public class MainFormTests : IDisposable
         var texts = HostRuntime.ActiveModel.Elements.Where(e => e.Type == "TextNode").Select(e => TextData.Join(TextData.Lines(e))).ToList();
         AutoCADFormTests.AssertDrawn(texts);
     }
+
+    [Fact]
+    public void Load_Summary_keeps_each_non_participating_quantity_of_a_pay_item_line()
+    {
+        string file = Path.Combine(dir, "estimate.xml");
+        string node = "<ReportInfo><CSECNUM>01</CSECNUM><SECTITLE>ROADWAY</SECTITLE><IPLINENO>1</IPLINENO><EIITEM>0101  1</EIITEM>" +
+            "<IDESCR>MOBILIZATION</IDESCR><IUNITS>LS</IUNITS><QTYNONPART>{0}</QTYNONPART><PCN>43210915201</PCN></ReportInfo>";
+        File.WriteAllText(file, "<ItemsQuantityDataSet><HeaderInfo><CNTY1>PUTNAM</CNTY1><PCN>43210915201</PCN><CONTID>E2X01</CONTID>" +
+            "<MANDIST>2</MANDIST><PSECTION>76010</PSECTION><REPORTTITLE>Summary of Pay Items</REPORTTITLE><SYSDATE>2026-12-15 09:30:00</SYSDATE></HeaderInfo>" +
+            string.Format(node, "4") + string.Format(node, "6") + "</ItemsQuantityDataSet>");
+        using (new ModalDriver().OnFileDialog(d => file))
+            ModalDriver.Call(Current, "btninputbrowse_Click", null, EventArgs.Empty);
+        using (new ModalDriver())
+            ModalDriver.Call(Current, "btnLoadSummary_Click", null, EventArgs.Empty);
+        var texts = HostRuntime.ActiveModel.Elements.Where(e => e.Type == "TextNode").Select(e => TextData.Join(TextData.Lines(e))).ToList();
+        Assert.Contains("4 N\n6 N", texts);
+    }
 }

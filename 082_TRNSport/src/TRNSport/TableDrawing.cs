@@ -147,7 +147,7 @@ namespace TRNSport
                                 DrawSheet(x_dist_drawn, y_draw + sheet_y);
                                 SheetSettings.SetNewSheetNumber();
 
-                                x_dist_drawn += internal_table.Value.GetWidth() + spacing;
+                                x_dist_drawn += t2.Value.GetWidth() + spacing;
                             }
                         }
                         else
