@@ -90,7 +90,7 @@ namespace TRNSport_AutoCAD
                             string colorName = arr_rgb[0];
                             string colorBook = arr_rgb[1];
                             // The first part is the colour name and the second the colour book.
-                            ret_color = Color.FromNames(colorBook, colorName);
+                            ret_color = Color.FromNames(colorName, colorBook);
                         }
                         else
                         {
@@ -166,6 +166,7 @@ namespace TRNSport_AutoCAD
             using (Transaction acTrans = acCurDb.TransactionManager.StartTransaction())
             {
                 DBObject db = acTrans.GetObject(object_id, OpenMode.ForRead);
+                acTrans.Commit();
                 return db;
             }
         }
@@ -200,10 +201,14 @@ namespace TRNSport_AutoCAD
             line_color = CADProperties.GetColor(settings.line_color);
             if(line_color == null)
                 line_color_found = false;
-            text_style = CADProperties.GetTextStyle(settings.text_style, out text_style_found, acCurDb);
-            text_layer = CADProperties.GetLayer(settings.text_layer, out text_layer_found, acCurDb);
-            line_layer = CADProperties.GetLayer(settings.line_layer, out line_layer_found, acCurDb);
-            line_type = CADProperties.GetLineType(settings.line_type, out line_type_found, acCurDb);
+            using (Transaction acTrans = acCurDb.TransactionManager.StartTransaction())
+            {
+                text_style = CADProperties.GetTextStyle(settings.text_style, out text_style_found, acCurDb);
+                text_layer = CADProperties.GetLayer(settings.text_layer, out text_layer_found, acCurDb);
+                line_layer = CADProperties.GetLayer(settings.line_layer, out line_layer_found, acCurDb);
+                line_type = CADProperties.GetLineType(settings.line_type, out line_type_found, acCurDb);
+                acTrans.Commit();
+            }
             line_weight = CADProperties.GetLineWeight(settings.line_weight);
         }
 
@@ -285,7 +290,8 @@ namespace TRNSport_AutoCAD
                 
                 // Index 0 of GetViewports is the paper space viewport of the layout itself, so
                 // index 1 is the first floating viewport. The template must contain at least one.
-                Viewport viewport = acTrans.GetObject(l.GetViewports()[1], OpenMode.ForWrite) as Viewport;
+                Layout layout = (Layout)acTrans.GetObject(l.ObjectId, OpenMode.ForRead);
+                Viewport viewport = acTrans.GetObject(layout.GetViewports()[1], OpenMode.ForWrite) as Viewport;
                 viewport.On = true;
                 viewport.ViewTarget = new Point3d(0, 0, 0);
                 // The table is anchored at its top-left corner and grows down and right, so the
@@ -394,7 +400,10 @@ namespace TRNSport_AutoCAD
                 w.db.UnlockDb(acCurDb, true);
                 
             }
-            catch {}                                
+            catch
+            {
+                try { w.db.UnlockDb(acCurDb, false); } catch { }
+            }
             ed.Regen();   
 
           
