@@ -65,9 +65,12 @@ namespace Peltelin
       {
         Doc.Load(DocPath);
         XmlNode root = Doc.SelectSingleNode("/XS_Config");
-        // A wrong root element nulls Doc but still falls through and sets DocLoaded to true.
+        // A wrong root element nulls Doc and leaves DocLoaded false.
         if (root == null)
+        {
           Doc = null;
+          return;
+        }
       }
       catch
       {
@@ -114,7 +117,7 @@ namespace Peltelin
               // 19 is the length of "HKEY_LOCAL_MACHINE\", so key becomes the path below the hive.
               key = key.Substring(19);
               RegistryKey rk = Registry.LocalMachine.OpenSubKey(key);
-              // A missing key or value throws or yields null, which the empty catch swallows.
+              // A missing key or value throws or yields null, which the catch swallows, clearing fPath.
               fPath = (string)rk.GetValue(subkey);
               fPath = fPath.Replace("/", @"\");
               subfolder = subfolder.Replace("/", @"\");
@@ -122,7 +125,7 @@ namespace Peltelin
               // Example: value "C:/Data" with subfolder "\xs" gives "C:\Data\xs".
               fPath += subfolder.TrimStart('\\');
             }
-            catch { }
+            catch { fPath = ""; }
             if (fPath.Length > 0) break;
           }
           else if (key.StartsWith(@"HKEY_CURRENT_USER\"))
@@ -133,7 +136,7 @@ namespace Peltelin
               // not appended here.
               key = key.Substring(18);
               RegistryKey rk = Registry.CurrentUser.OpenSubKey(key);
-              fPath = (string)rk.GetValue(subkey);
+              fPath = (string)rk.GetValue(subkey) ?? "";
             }
             catch { }
             if (fPath.Length > 0) break;
