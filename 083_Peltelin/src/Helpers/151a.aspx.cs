@@ -237,7 +237,7 @@ namespace Peltelin.Helpers {
             double result = default_value;
             try {
                 string attr_value = GetAttributeValue(parentNode, xpath, attribute_name);
-                result = System.Double.Parse(attr_value);
+                result = System.Double.Parse(attr_value, System.Globalization.CultureInfo.InvariantCulture);
             }
             catch { }
 
