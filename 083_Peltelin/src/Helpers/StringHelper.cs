@@ -17,7 +17,7 @@ namespace Peltelin.Helpers
         {
             if (filename == null && compareTo == null)
                 return true;
-            else if (compareTo == null)
+            else if (compareTo == null || filename == null)
                 return false;
 
             string filenameOnly = "", filenameExtension = "";

@@ -41,7 +41,7 @@ namespace BRIVABEX.Helpers
             {
                 return true;
             }
-            if (compareTo == null)
+            if (compareTo == null || filename == null)
             {
                 return false;
             }

@@ -41,9 +41,7 @@ namespace BELTALOR.Helpers
                     return true;
                 }
             }
-            // A null filename with a non-null pattern is not caught here and fails at LastIndexOf
-            // below.
-            if (compareTo == null)
+            if (compareTo == null || filename == null)
             {
                 return false;
             }

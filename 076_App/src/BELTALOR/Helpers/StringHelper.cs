@@ -125,7 +125,7 @@ namespace BELTALOR.Helpers
             {
                 return true;
             }
-            if (compareTo == null)
+            if (compareTo == null || filename == null)
             {
                 return false;
             }
