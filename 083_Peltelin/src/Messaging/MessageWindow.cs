@@ -151,7 +151,6 @@ namespace Peltelin.Messaging
             // cbData is the string length plus one while the string already ends in a null, so two
             // terminators are counted; the receiver trims trailing nulls.
             mystr.cbData = message_text.Length + 1;
-            mystr.lpData = Marshal.AllocHGlobal(message_text.Length);
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);
@@ -176,11 +175,11 @@ namespace Peltelin.Messaging
             mystr.dwData = this.Handle;
             message_text = message_text + '\0';
             mystr.cbData = message_text.Length + 1;
-            mystr.lpData = Marshal.AllocHGlobal(message_text.Length);
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);
             SendMessage(ExternalWindowHandle, WM_COPYDATA, this.Handle, ptrCopyData);
+            WaitingForResponse = false;
             Marshal.FreeHGlobal(mystr.lpData);
             Marshal.FreeHGlobal(ptrCopyData);
             return ResponseData;
@@ -200,7 +199,6 @@ namespace Peltelin.Messaging
             mystr.dwData = this.Handle;
             message_text = message_text + '\0';
             mystr.cbData = message_text.Length + 1;
-            mystr.lpData = Marshal.AllocHGlobal(message_text.Length);
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);

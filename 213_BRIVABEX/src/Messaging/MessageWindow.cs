@@ -208,6 +208,7 @@ namespace BRIVABEX.Messaging
             Marshal.StructureToPtr(cdata, cptr, true);
 
             SendMessage((IntPtr)this.ExternalWindowHandle, WM_COPYDATA, this.Handle, cptr);
+            WaitingForResponse = false;
 
             Marshal.FreeHGlobal(cdata.lpData);
             Marshal.FreeHGlobal(cptr);

@@ -161,6 +161,7 @@ namespace BRIVABEX.Messaging
 			IntPtr myptr = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
 			Marshal.StructureToPtr(mystr,myptr,true);
 			SendMessage( ExternalWindowHandle,WM_COPYDATA ,this.Handle,myptr);
+			WaitingForResponse = false;
 
 			Marshal.FreeHGlobal(mystr.lpData);
 			Marshal.FreeHGlobal(myptr);

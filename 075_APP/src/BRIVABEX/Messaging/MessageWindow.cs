@@ -213,6 +213,7 @@ namespace BRIVABEX.Messaging
             Marshal.StructureToPtr(cds, myStructure, true);
 
             SendMessage(ExternalWindowHandle, WM_COPYDATA, this.Handle, myStructure);
+            WaitingForResponse=false;
             Marshal.FreeHGlobal( cds.lpData ); 
             Marshal.FreeHGlobal( myStructure ); 
             

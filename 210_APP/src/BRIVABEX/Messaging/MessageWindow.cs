@@ -199,6 +199,7 @@ namespace BRIVABEX.Messaging
 
             //send the message
             SendMessage(ExternalWindowHandle, WM_COPYDATA, this.Handle, ptrCopyData);
+            WaitingForResponse = false;
 
             //  free the COPYDATASTRUCT memory
             Marshal.FreeHGlobal(cds.lpData);
