@@ -1466,8 +1466,8 @@ namespace Peltelin.XS.Dialogs
 
 				if (messageResult == DialogResult.Yes) 
 				{
-					// Save the changes to the existing file.
-					App.XsDataSet.WriteXml(CurrentFilename);
+					// Save the changes, asking for a file name if the file doesn't exist.
+					mnuFileSave_Click(sender, e);
 				}
 			}
 			
@@ -1514,8 +1514,8 @@ namespace Peltelin.XS.Dialogs
 
 				if (messageResult == DialogResult.Yes) 
 				{
-					//Save the changes to the existing file.
-						App.XsDataSet.WriteXml(CurrentFilename);
+					//Save the changes, asking for a file name if the file doesn't exist.
+						mnuFileSave_Click(sender, e);
 				}
 			}
 			
@@ -1580,8 +1580,8 @@ namespace Peltelin.XS.Dialogs
 				if (messageResult == DialogResult.Cancel) return;
 				if (messageResult == DialogResult.Yes) 
 				{
-					// Save the changes to the existing file.
-					App.XsDataSet.WriteXml(CurrentFilename);
+					// Save the changes, asking for a file name if the file doesn't exist.
+					mnuFileSave_Click(sender, e);
 				}
 			}
 
@@ -1694,14 +1694,15 @@ namespace Peltelin.XS.Dialogs
 				strQuestion += "Select 'Yes' to overwrite the file's data with the current data.\n";
 				strQuestion += "Select 'No' to append the current data to the end of the file.";
 			
-				if (App.ShowQuestionBox(strQuestion, DrainageTitleRoot, MessageBoxButtons.YesNoCancel) == "Yes")
+				string strAnswer = App.ShowQuestionBox(strQuestion, DrainageTitleRoot, MessageBoxButtons.YesNoCancel);
+				if (strAnswer != "Yes" && strAnswer != "No") return;
+				if (strAnswer == "Yes")
 				{
 					overwrite = false;
 				}
 			}
 
 			DrainageMethods.GenerateDrainageEarthworkRecordSystemPlotFile(overwrite, DLBFilename);
-			SaveChangesFlag = false;
 		}
 
 
