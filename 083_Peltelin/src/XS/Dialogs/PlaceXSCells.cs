@@ -1300,6 +1300,7 @@ namespace Peltelin.XS.Dialogs
 			catch
 			{
 				txtFont.Text = "0";
+				txtFont_Leave(sender, e);
 			}
 		}
 
@@ -1313,6 +1314,7 @@ namespace Peltelin.XS.Dialogs
 			catch
 			{
 				txtHeight.Text = "1.0";
+				txtHeight_Leave(sender, e);
 			}
 		}
 
