@@ -35,11 +35,11 @@ namespace Peltelin.XS.Methods.Embankment
             }
             
             DataView tableTS = new DataView(App.XsDataSet.Tables["EmbankmentTypicalSectionData"]);
+            StreamWriter s = null;
         
             try
             {
                 FileInfo f = new FileInfo(filename);
-                StreamWriter s;
 
                 // When append_data is true but the file does not yet exist, a new file is created
                 // instead.
@@ -276,14 +276,19 @@ namespace Peltelin.XS.Methods.Embankment
                         s.WriteLine(lack2);
                     }
                 }
-                // Flush and Close run only on success. An exception raised inside the loop skips
-                // them and is reported only as a generic warning.
+                // Flush and Close run here on success. An exception raised inside the loop skips
+                // them, is reported only as a generic warning, and the writer is closed in finally.
                 s.Flush();
                 s.Close();
             }
             catch
             {
                 App.ShowWarningBox("Error Generating Output File: " + filename + ".");
+            }
+            finally
+            {
+                if (s != null)
+                    s.Close();
             }
         }
         
