@@ -22,15 +22,16 @@ public class CrossSectionTests : IDisposable
     private readonly Ustation.ModalDriver driver = new Ustation.ModalDriver();
     private ApplicationStartupForm startup;
     private Peltelin.Application app;
+    private string boxAnswer = "OK";
 
     public CrossSectionTests()
     {
         Directory.CreateDirectory(folder);
-        // Application.ShowMessageBox's box: its text is kept and it is answered OK.
+        // Application.ShowMessageBox's box: its text is kept and it is answered OK (or the test's boxAnswer).
         driver.On<Peltelin.Dialogs.MessageBoxEx.MessageBoxEx>(box =>
         {
             driver.Messages.Add(box.Text);
-            box.Close("OK");
+            box.Close(boxAnswer);
         });
     }
 
@@ -158,6 +159,89 @@ public class CrossSectionTests : IDisposable
     }
 
     [Fact]
+    public void Drainage_saving_a_never_saved_file_asks_for_its_name_and_export_keeps_the_overwrite_or_cancel_choice()
+    {
+        Start(null);
+        Call(app.MainForm, "mnuReportsERSDrainage_Click", null, EventArgs.Empty);
+        Drainage drainage = app.Drainage;
+        string data = Path.Combine(folder, "runs.xml");
+        driver.OnMessageBox(text => DialogResult.Yes).OnFileDialog(d => data);
+        drainage.SaveChangesFlag = true;
+        Call(drainage, "mnuFileClose_Click", null, EventArgs.Empty);
+        Assert.True(File.Exists(data));
+
+        DataRow run = app.XsDataSet.Tables["PipeRuns"].NewRow();
+        run["RunLabel"] = "Run 1"; run["FIN"] = "123456-1-52-01"; run["S1Label"] = "S-1"; run["S2Label"] = "S-2";
+        run["PipeType"] = "Round Concrete Pipe"; run["PipeSize"] = 18.0; run["PipeLength"] = 100.0;
+        app.XsDataSet.Tables["PipeRuns"].Rows.Add(run);
+        drainage.SaveChangesFlag = true;
+        drainage.DLBFilename = Path.Combine(folder, "plot.dle");
+        File.WriteAllText(drainage.DLBFilename, "old\n");
+        // The question box: Cancel exports nothing, Yes overwrites, No appends.
+        boxAnswer = "Cancel";
+        Call(drainage, "mnuFileExportToDLB_Click", null, EventArgs.Empty);
+        Assert.Equal("old\n", File.ReadAllText(drainage.DLBFilename));
+        boxAnswer = "Yes";
+        Call(drainage, "mnuFileExportToDLB_Click", null, EventArgs.Empty);
+        string[] written = File.ReadAllLines(drainage.DLBFilename);
+        Assert.StartsWith("D 123456", Assert.Single(written));
+        boxAnswer = "No";
+        Call(drainage, "mnuFileExportToDLB_Click", null, EventArgs.Empty);
+        Assert.Equal(new[] { written[0], written[0] }, File.ReadAllLines(drainage.DLBFilename));
+        // The export wrote the plot file, not the data file: its changes are still unsaved.
+        Assert.True(drainage.SaveChangesFlag);
+    }
+
+    [Fact]
+    public void Temp_folder_is_empty_for_a_config_of_another_root_or_a_registry_key_without_the_value()
+    {
+        Start(null);
+        using (Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\PeltelinXsTest")) { }
+        using (Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"Software\PeltelinXsTest")) { }
+        try
+        {
+            var config = new ApplicationConfig(app);
+            config.DocPath = Path.Combine(folder, "Peltelin.XS_Config.xml");
+            foreach (string xml in new[] {
+                "<Other><TempFolderPath><FullPath>D:/tmp</FullPath></TempFolderPath></Other>",
+                "<XS_Config><TempFolderPath><Registry key=\"HKEY_LOCAL_MACHINE\\SOFTWARE\\PeltelinXsTest\" subkey=\"Missing\" subfolder=\"xs\"/></TempFolderPath></XS_Config>",
+                "<XS_Config><TempFolderPath><Registry key=\"HKEY_CURRENT_USER\\Software\\PeltelinXsTest\" subkey=\"Missing\"/></TempFolderPath></XS_Config>" })
+            {
+                File.WriteAllText(config.DocPath, xml);
+                config.LoadDocument();
+                Assert.Equal("", config.GetTempFolderPath());
+            }
+        }
+        finally
+        {
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\PeltelinXsTest", false);
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(@"Software\PeltelinXsTest", false);
+        }
+    }
+
+    [Fact]
+    public void Unpaved_shoulder_search_passes_over_a_one_point_line_to_the_shoulder_beyond_it()
+    {
+        Start(null);
+        app.XsDataSet = new DataSet("XSData");
+        var tables = new Peltelin.XS.Methods.XsDataSetMethods(app);
+        tables.BuildSurfaceLinesTable();
+        tables.BuildLinePointsTable();
+        DataTable lines = app.XsDataSet.Tables["SurfaceLines"], points = app.XsDataSet.Tables["LinePoints"];
+        // A one-point line at the search point (sorted first by Max_x), and the shoulder that starts there.
+        DataRow dot = lines.Rows.Add(null, 1, "ShldrUnpaved_PX", "", 0.0, 10.0, 0.0, 0.0, 10.0, 0.0, 0.0);
+        points.Rows.Add(null, dot["ID"], 1, 0.0, 0.0, 10.0, 0.0, 0.0);
+        DataRow shoulder = lines.Rows.Add(null, 1, "ShldrUnpaved_PX", "", 10.0, 10.0, -1.0, 0.0, 20.0, 0.0, 0.0);
+        points.Rows.Add(null, shoulder["ID"], 1, 0.0, 0.0, 10.0, 0.0, 0.0);
+        points.Rows.Add(null, shoulder["ID"], 2, 0.0, 0.0, 20.0, -1.0, 0.0);
+
+        object[] args = { "", -1, "1", 10.0, 0.0, 0.0, 1 };
+        Call(new Peltelin.XS.Methods.XSCellMethods(app), "FindEndOfUnpavedShoulder", args);
+        Assert.Equal(shoulder["ID"].ToString(), args[0]);
+        Assert.Equal(1, args[1]);
+    }
+
+    [Fact]
     public void Earthwork_report_writes_its_typical_sections_into_the_plot_file()
     {
         Start(null);
@@ -195,6 +279,29 @@ public class CrossSectionTests : IDisposable
 
         Assert.Equal("", Messages().RunMessage("EmbankmentCMD:CloseApplication"));
         Assert.Null(app.Embankment);
+    }
+
+    [Fact]
+    public void Earthwork_plot_file_failed_on_a_blank_thickness_is_written_once_the_cell_is_filled()
+    {
+        Start(null);
+        Call(app.MainForm, "mnuReportsERSEarthwork_Click", null, EventArgs.Empty);
+        Embankment embankment = app.Embankment;
+        DataTable sections = app.XsDataSet.Tables["EmbankmentTypicalSectionData"];
+        DataRow row = sections.NewRow();
+        row["FinNo"] = "123456-1-52-01"; row["Location"] = "SR 60"; row["Alignment"] = "CL"; row["LimitType"] = "ROAD";
+        row["BeginStation"] = 1000.0; row["BeginRegion"] = 1; row["EndStation"] = 1500.0; row["EndRegion"] = 1;
+        foreach (string pad in new[] { "Pad1", "Pad2", "Pad3", "Pad4" }) { row[pad + "Name"] = ""; row[pad] = 0.0; }
+        row["Base"] = 1.0; row["Subgrade"] = 1.0; row["Undercut"] = 2.0;
+        sections.Rows.Add(row);
+        embankment.PlotFilename = Path.Combine(folder, "ers.txt");
+
+        embankment.GeneratePlotFile(false);
+        Assert.Equal("Error Generating Output File: " + embankment.PlotFilename + ".", driver.Messages.Single());
+        row["Surface"] = 0.5;
+        embankment.GeneratePlotFile(false);
+        Assert.Single(driver.Messages);
+        Assert.StartsWith("E 123456", File.ReadAllLines(embankment.PlotFilename).Single());
     }
 
     [Fact]

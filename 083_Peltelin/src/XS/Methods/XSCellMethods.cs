@@ -1259,7 +1259,7 @@ namespace Peltelin.XS.Methods
                                 if (end_point_index < 0)
                                 {
                                     end_point_index = ref_row;
-                                    int ref_seq = Convert.ToInt32(lp[0]["PointSeq"].ToString());
+                                    int ref_seq = Convert.ToInt32(lp[ref_row]["PointSeq"].ToString());
                                     lp.Sort = "PointSeq";
                                     for (int ind = 0; ind < lp.Count; ind++)
                                     {
@@ -1340,6 +1340,15 @@ namespace Peltelin.XS.Methods
                         double next_x = Convert.ToDouble(lp[main_pt]["x"].ToString());
                         double next_y = Convert.ToDouble(lp[main_pt]["y"].ToString());
                         double next_z = Convert.ToDouble(lp[main_pt]["z"].ToString());
+
+                        // A line of one point, or whose two ends lie within the gap tolerance, would
+                        // join itself again from its far end without end, so it is skipped.
+                        double nx_diff = next_x - lp_x;
+                        double ny_diff = next_y - lp_y;
+                        if (Math.Sqrt(nx_diff * nx_diff + ny_diff * ny_diff) <= App.LineGapTolerance)
+                        {
+                            continue;
+                        }
 
                         // The recursion tries to extend the chain first. Only when no further line
                         // joins does this line's far end become the result.
@@ -2028,7 +2037,7 @@ namespace Peltelin.XS.Methods
 
                 if (x_val >= end_x_val)
                 {
-                    if (y_val > xs_y)
+                    if (end_y_val > xs_y)
                     {
                         xs_x = end_x_val;
                         xs_y = end_y_val;
