@@ -248,7 +248,7 @@ namespace DordaDor
                     // Found unless a cell shares their name.
                     foreach (ObjectId btrId in blockTable)
                     {
-                        BlockTableRecord btr = t.GetObject(btrId, OpenMode.ForWrite) as BlockTableRecord;
+                        BlockTableRecord btr = t.GetObject(btrId, OpenMode.ForRead) as BlockTableRecord;
                         if (btr != null)
                         {
                             using (btr)
