@@ -54,6 +54,7 @@ namespace DalvoLor
                 // Passes the last vertex itself, so writing the line adds no extra vertex.
                 var p = complexline.get_Vertex(complexline.VerticesCount - 1);
                 DrawConduitLines(ref p, MsdDrawingMode.Normal);
+                complexline = null;
                 Program.microstation.CommandState.StartPrimitive(this, false);
             }
 
