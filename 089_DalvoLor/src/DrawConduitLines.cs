@@ -169,7 +169,8 @@ namespace DalvoLor
                 ElementPropertiesSetter elemPropSetter = new ElementPropertiesSetter();
                 elemPropSetter.SetColor(COLOR_BYLEVEL);
                 elemPropSetter.SetWeight(WEIGHT_BYLEVEL);
-                elemPropSetter.SetLinestyle(lvlDefnLstyle.Style, lvlDefnLstyle.GetStyleParams());
+                if (lvlDefnLstyle != null)
+                    elemPropSetter.SetLinestyle(lvlDefnLstyle.Style, lvlDefnLstyle.GetStyleParams());
 
                 elemPropSetter.SetLevel(lvlid);
                 elemPropSetter.Apply(lineelm);

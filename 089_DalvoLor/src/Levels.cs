@@ -31,6 +31,8 @@ namespace DalvoLor
         {
             FileLevelCache lvlChache = Program.ActiveDgnFile.GetLevelCache();
             LevelHandle lvlHandle = lvlChache.GetLevelByName(levelName, true);
+            if (lvlHandle == null || !lvlHandle.IsValid)
+                return default(LevelDefinitionLineStyle);
             return lvlHandle.GetByLevelLineStyle();
         }
 

@@ -66,6 +66,19 @@ namespace DalvoLor.Tests
             Assert.IsType<DrawConduitLines>(HostRuntime.ActiveTool);
         }
 
+        /// <summary>A pay item whose level the file lacks: the line string is still written, with the pay item on it.</summary>
+        [Fact]
+        public void DrawConduit_OnALevelTheFileLacksStillWritesTheLine()
+        {
+            Program.conduit = Conduit("NO SUCH LEVEL");
+            DrawConduitLines.InstallNewInstance();
+            Ustation.Ustation.Run("point absolute 0,0", "point absolute 10,0", "reset");
+
+            ElementData line = HostRuntime.ActiveModel.Elements.Single();
+            Assert.Equal(2, line.Points.Count);
+            Assert.Equal("630211", line.Values["ConduitIT.PayItemNumber"]);
+        }
+
         [Fact]
         public void DrawConduit_ResetBeforeAnyPointWritesNothing()
         {
