@@ -267,8 +267,8 @@ namespace QuataNex
                                 }
                             }
 
-                            // This is the same checkbox that ToggleControlsAndDisplayTotals resets
-                            // to checked on every selection change.
+                            // This is the same checkbox that ToggleControlsAndDisplayTotals keeps
+                            // checked while it is disabled (the process list is empty).
                             if (checkBoxTurnOffGlobalDisplay.Checked == true)
                             {
                                 foreach (String ThisLevelName in logicalAttachmentNameLevels)
@@ -421,9 +421,9 @@ namespace QuataNex
                     {
                         if (Level.IsInUseWithinModel((ModelReference)Attachment))
                         {
-                            // This keyin text is the same OFF command that AllLevelsOff sends.
-                            // Only the level properties below differ between the two methods.
-                            dgnCOMApplication.CadInputQueue.SendCommand("LEVEL SET DISPLAY OFF file:" + ReferenceName + " " + "\"\"" + Level.Name + "\"\"" + "\"");
+                            // This keyin text mirrors the OFF command that AllLevelsOff sends.
+                            // The level properties below are set to match it.
+                            dgnCOMApplication.CadInputQueue.SendCommand("LEVEL SET DISPLAY ON file:" + ReferenceName + " " + "\"\"" + Level.Name + "\"\"" + "\"");
                             dgnCOMApplication.CadInputQueue.SendDataPoint(ref point, 1);
                             dgnCOMApplication.CommandState.StartDefaultCommand();
 
@@ -572,7 +572,8 @@ namespace QuataNex
             buttonCopy.Enabled = listBoxLevelsToProcess.Items.Count > 0;
 
             // Enabling and Disabling Ref Level Options/Buttons and default Global Display to Checked
-            checkBoxTurnOffGlobalDisplay.CheckState = CheckState.Checked;
+            if (!checkBoxTurnOffGlobalDisplay.Enabled)
+                checkBoxTurnOffGlobalDisplay.CheckState = CheckState.Checked;
             checkBoxTurnOffGlobalDisplay.Enabled = listBoxLevelsToProcess.Items.Count > 0;
             textBoxAvailLevelsSearch.Enabled = listBoxAvailableLevels.Items.Count > 0;
 

@@ -116,6 +116,25 @@ namespace QuataNex.Tests
         }
 
         [Fact]
+        public void Copy_WithGlobalDisplayUnchecked_LeavesTheReferenceLevelShownThoughAListSelectionChanged()
+        {
+            using (ModalDriver driver = new ModalDriver().OnMessageBox(text => text.StartsWith("Are you sure") ? DialogResult.Yes : DialogResult.OK))
+            {
+                Open(driver);
+                Pick("listBoxAvailableLevels", "ref1 \"\"Walls\"\"");
+                ModalDriver.Call(form, "buttonAddToProcess_Click", null, EventArgs.Empty);
+                Field<CheckBox>("checkBoxTurnOffGlobalDisplay").Checked = false;
+                Pick("listBoxAvailableLevels", "ref1 \"\"Doors\"\"");
+                Assert.False(Field<CheckBox>("checkBoxTurnOffGlobalDisplay").Checked);
+
+                ModalDriver.Call(form, "buttonCopy_Click", null, EventArgs.Empty);
+            }
+            ModelData active = HostRuntime.ActiveModel;
+            Assert.Equal(2, active.Elements.Count);
+            Assert.True(LevelDefinition.Of(AttachmentData.Of(active).Single().Design.FindLevel("Walls")).Displayed);
+        }
+
+        [Fact]
         public void Copy_Declined_CopiesNothing()
         {
             using (ModalDriver driver = new ModalDriver().OnMessageBox(text => DialogResult.No))
