@@ -36,16 +36,15 @@ namespace GalveRex
             // 11, that is Substring(12, 2) = "P1". With no backslash, folderIndex is -1 and the
             // whole string is the name.
             string worksetName = unparsed.Substring(folderIndex + 1, unparsed.Length - folderIndex - 1);
-            // Replace removes every occurrence of the workset name, not just the trailing one. If
-            // the name also appears inside a parent folder name, the folder is altered as well.
+            // Takes everything up to and including the last backslash, so parent folder names
+            // are left intact.
             // The result keeps its trailing backslash, so the name can be appended directly.
-            string worksetFolder = unparsed.Replace(worksetName, string.Empty);
+            string worksetFolder = unparsed.Substring(0, folderIndex + 1);
 
             ProjectPropertiesXmlData projectPropertiesXmlData = new ProjectPropertiesXmlData();
             string metaInfoFolder = unparsed + "\\_meta_info";    
-            // Throws DirectoryNotFoundException if the _meta_info folder is missing, because
-            // nothing checks for the folder first.
-            var files = Directory.GetFiles(metaInfoFolder, "projectproperties*.xml");    
+            // A missing _meta_info folder is treated as holding no matching files.
+            var files = Directory.Exists(metaInfoFolder) ? Directory.GetFiles(metaInfoFolder, "projectproperties*.xml") : new string[0];
             // Exactly one matching file is required. Zero or several files each get their own
             // error message below.
             if (files.Count()==1)
@@ -155,12 +154,12 @@ namespace GalveRex
                         dgnWorkSetInfo.Name = worksetName;
                         dgnWorkSetInfo.Description = projectPropertiesXmlData.ProjectDescription;
                         // Write stores the info in the open file. SetFullSaveFlag marks the file
-                        // for a full save, and the message tells the user that a shutdown is
-                        // needed to persist it.
+                        // for a full save, and ProcessChanges saves it before it is released.
                         wsStatus = dgnWorkSetInfo.Write(dgnFile);
                         dgnFile.SetFullSaveFlag();
+                        dgnFile.ProcessChanges(DgnSaveReason.UserInitiated);
                         dgnFile.Release();
-                        MessageBox.Show("Application must be shutdown to save Workset properties");
+                        MessageBox.Show("Workset properties saved");
                         }
                         }
                     }
@@ -191,7 +190,7 @@ namespace GalveRex
 
             int folderIndex = unparsed.LastIndexOf('\\');
             string worksetName = unparsed.Substring(folderIndex + 1, unparsed.Length - folderIndex - 1);
-            string worksetFolder = unparsed.Replace(worksetName, string.Empty);
+            string worksetFolder = unparsed.Substring(0, folderIndex + 1);
 
             string workSpaceName = Bentley.DgnPlatformNET.ConfigurationManager.GetVariable("_USTN_WORKSPACENAME");
             IList<DgnWorkSpace> dgnWorkSpaces = WorkSpaceManager.FetchWorkSpaces();
@@ -220,9 +219,14 @@ namespace GalveRex
                 DgnWorkSet targetWorkSet = null;
 
                 WorkSetClonerOptions options = new WorkSetClonerOptions(currentWorkSpace, "C:\\Worksets\\PELTELIN\\Clone1", "C:\\Worksets\\PELTELIN\\0_WORKSET_TEMPLATE");
-                // The target folder is passed as all three workset paths. The returned status is
-                // not checked before the template cfg is copied.
+                // The target folder is passed as all three workset paths. The template cfg is
+                // copied only when creation succeeds.
                 CreateWorkItemStatus status = WorkSpaceManager.CreateWorkSet(ref targetWorkSet, currentWorkSpace, worksetName, projectPropertiesXmlData.ProjectDescription, unparsed, unparsed, unparsed,null);
+                if (status != CreateWorkItemStatus.Success)
+                {
+                    MessageBox.Show("Workset could not be created: " + status, "Workset creation failed", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    return;
+                }
                 // The template path is derived from this DLL's location.
                 // "...\\organization-civil\\peltelin\\mdlapps\\galverex.dll" maps to
                 // "...\\workspaces\\peltelin\\worksets\\0_WORKSET_TEMPLATE.cfg". This must match
@@ -285,9 +289,10 @@ namespace GalveRex
         public static void ShowSheetIndexInfo(string unparsed)
         {
             List<string> schemaNames = GetSchemasNamesForModel();
-            // A null schema makes GetClasses throw a NullReferenceException, because it is not
-            // checked here, unlike in GetSearchClasses.
+            // A null schema ends the method early, as in GetSearchClasses.
             IECSchema iecShema = GetItemTypeSchema("SheetIndexCustomPropertiesSchema.01.00");
+            if (iecShema == null)
+                return;
             List<IDgnECInstance> iDgnECInstance = GetItemTypeInstances("SheetIndexCustomPropertiesSchema.01.00", true);
             List<IECClass> iECClass = new List<IECClass>();
 

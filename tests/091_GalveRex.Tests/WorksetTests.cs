@@ -84,7 +84,7 @@ namespace GalveRex.Tests
 
             List<string> messages = Keyin("GalveRex PopulatePELTELINWorksetProperties " + P1Keyed, out output);
 
-            Assert.Equal(new[] { "Application must be shutdown to save Workset properties" }, messages);
+            Assert.Equal(new[] { "Workset properties saved" }, messages);
             IDictionary<string, string> p = DesignFileFormat.Load(Path.Combine(WorkSets, "P1.dgnws")).Properties;
             Assert.Equal("Lake,Polk", p["WorkSet.Property.CountyNames"]);
             Assert.Equal("11,16", p["WorkSet.Property.CountyNumbers"]);
@@ -108,6 +108,34 @@ namespace GalveRex.Tests
             Directory.CreateDirectory(Path.Combine(P1, "_meta_info"));
             Assert.Equal(new[] { "No ProjectProperties.xml files found in the the _meta_info folder\r\nWorkset properties cannot be set" },
                 Keyin("GalveRex PopulatePELTELINWorksetProperties " + P1Keyed, out output));
+
+            // No _meta_info folder at all: the same message.
+            Directory.Delete(Path.Combine(P1, "_meta_info"), true);
+            Assert.Equal(new[] { "No ProjectProperties.xml files found in the the _meta_info folder\r\nWorkset properties cannot be set" },
+                Keyin("GalveRex PopulatePELTELINWorksetProperties " + P1Keyed, out output));
+            Assert.DoesNotContain("Key-in failed", output);
+        }
+
+        [Fact]
+        public void CreatePELTELINWorkset_OfAnExistingWorkset_SaysSoAndKeepsItsCfg()
+        {
+            string output;
+            Keyin("GalveRex CreatePELTELINWorkset " + P1Keyed, out output);
+            File.WriteAllText(Path.Combine(WorkSets, "P1.cfg"), "# edited\n");
+
+            Assert.Equal(new[] { "Workset could not be created: AlreadyExists" }, Keyin("GalveRex CreatePELTELINWorkset " + P1Keyed, out output));
+            Assert.Equal("# edited\n", File.ReadAllText(Path.Combine(WorkSets, "P1.cfg")));
+        }
+
+        [Fact]
+        public void CreatePELTELINWorkset_NamedLikePartOfItsParentFolder_WritesTheCfgBesideIt()
+        {
+            // "Sets" is also part of the parent folder's name, WorkSets.
+            Directory.Move(P1, Path.Combine(WorkSets, "Sets"));
+            string output;
+            Assert.Empty(Keyin("GalveRex CreatePELTELINWorkset " + Path.Combine(WorkSets, "Sets").Replace('/', '\\'), out output));
+            Assert.DoesNotContain("Key-in failed", output);
+            Assert.Equal("# work set template\n", File.ReadAllText(Path.Combine(WorkSets, "Sets.cfg")));
         }
 
         [Fact]
@@ -126,11 +154,11 @@ namespace GalveRex.Tests
         }
 
         [Fact]
-        public void ShowSheetIndexInfo_ReadsTheSchema_FailsWithoutIt()
+        public void ShowSheetIndexInfo_ReadsTheSchema_EndsQuietlyWithoutIt()
         {
             string output;
             Keyin("GalveRex ShowSheetIndexInfo", out output);
-            Assert.Contains("Key-in failed: NullReferenceException", output);
+            Assert.DoesNotContain("Key-in failed", output);
 
             Ustation.Ustation.Run("ecschema create SheetIndexCustomPropertiesSchema.01.00 SheetIndexProperties");
             Keyin("GalveRex ShowSheetIndexInfo", out output);
