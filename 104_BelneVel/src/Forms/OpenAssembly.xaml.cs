@@ -73,7 +73,9 @@ namespace BelneVel.Forms
         {
             // The file name is rebuilt from the path box and the combo text plus ".xml", so it
             // only matches when the file name equals the text the combo shows.
-            LoadIntoMainForm(System.IO.Path.Combine(tbPath.Text, cbAssembly.Text + ".xml"));
+            LoadIntoMainForm(string.IsNullOrEmpty(cbAssembly.Text)
+                ? string.Empty
+                : System.IO.Path.Combine(tbPath.Text, cbAssembly.Text + ".xml"));
         }
 
         private void cbAssembly_SelectionChanged(object sender, SelectionChangedEventArgs e)
@@ -185,7 +187,14 @@ namespace BelneVel.Forms
 
         private void TbPath_LostFocus(object sender, RoutedEventArgs e)
         {
-            LoadAssemblyCombo(tbPath.Text);
+            try
+            {
+                LoadAssemblyCombo(tbPath.Text);
+            }
+            catch (Exception ex)
+            {
+                Common.LogUtility.Log("OpenAssembly - TbPath_LostFocus: " + ex.Message);
+            }
         }
 
         private void PWSelect_Click(object sender, RoutedEventArgs e)

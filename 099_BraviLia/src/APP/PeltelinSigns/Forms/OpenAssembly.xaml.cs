@@ -93,7 +93,9 @@ namespace APP.PeltelinSigns.Forms
         {
             // The file is rebuilt from the folder text and the combo's displayed text, so that
             // text must equal the file name without ".xml".
-            path = Path.Combine(tbPath.Text, cbAssembly.Text + ".xml");
+            path = string.IsNullOrEmpty(cbAssembly.Text)
+                ? string.Empty
+                : Path.Combine(tbPath.Text, cbAssembly.Text + ".xml");
             Close();
         }
 
@@ -242,7 +244,14 @@ namespace APP.PeltelinSigns.Forms
         private void TbPath_LostFocus(object sender, RoutedEventArgs e)
         {
             // A typed folder that is empty or missing shows an error and leaves the list empty.
-            LoadAssemblyCombo(tbPath.Text);
+            try
+            {
+                LoadAssemblyCombo(tbPath.Text);
+            }
+            catch (Exception ex)
+            {
+                LogUtility.Log("OpenAssembly - TbPath_LostFocus: " + ex.Message);
+            }
         }
     }
 }
