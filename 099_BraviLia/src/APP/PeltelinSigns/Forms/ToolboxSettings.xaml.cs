@@ -715,7 +715,9 @@ namespace APP.PeltelinSigns.Forms
 
             // Any item whose text contains "Right" moves the main tabs to the right. Everything
             // else puts them on top.
-            if (cboAlignment.Text.Contains("Right"))
+            object selectedAlignment = cboAlignment.SelectedItem;
+            string alignmentText = selectedAlignment is ComboBoxItem ? Convert.ToString(((ComboBoxItem)selectedAlignment).Content) : Convert.ToString(selectedAlignment);
+            if (alignmentText.Contains("Right"))
                 m_frm.tabMain.Alignment = System.Windows.Forms.TabAlignment.Right;
             else
                 m_frm.tabMain.Alignment = System.Windows.Forms.TabAlignment.Top;
