@@ -260,15 +260,15 @@ namespace BraviLia.CM.Helpers
 		{
 			string comboBoxXml = string.Empty;
 			// The parent must carry a "selected" attribute. Every child node must have a nodeName
-			// element and an attrName attribute, otherwise this throws. Values are inserted as
-			// they are, giving for example <ComboBox selected="2"><Item displaytext="Stop"
+			// element and an attrName attribute, otherwise this throws. Values are escaped for
+			// attributes, giving for example <ComboBox selected="2"><Item displaytext="Stop"
 			// value="1"/></ComboBox>.
-			comboBoxXml = "<ComboBox selected=\"" + parentNode.Attributes["selected"].Value + "\">";
+			comboBoxXml = "<ComboBox selected=\"" + System.Security.SecurityElement.Escape(parentNode.Attributes["selected"].Value) + "\">";
 			foreach (XmlNode child in parentNode)
 			{
 				comboBoxXml += "<Item displaytext=\"";
-				comboBoxXml += child[nodeName].InnerText + "\" value=\"";
-				comboBoxXml += child.Attributes[attrName].InnerText + "\"/>";
+				comboBoxXml += System.Security.SecurityElement.Escape(child[nodeName].InnerText) + "\" value=\"";
+				comboBoxXml += System.Security.SecurityElement.Escape(child.Attributes[attrName].InnerText) + "\"/>";
 			}
 
 			comboBoxXml += "</ComboBox>";
