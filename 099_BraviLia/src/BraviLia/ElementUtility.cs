@@ -484,7 +484,7 @@ namespace BraviLia
                     continue;
                 }
 
-                var log = dgnModel.IsDgnAttachment ? dgnModel.AsDgnAttachment().LogicalName : string.Empty;
+                var log = attach.IsDgnAttachment ? attach.AsDgnAttachment().LogicalName : string.Empty;
                 if (logical != log)
                 {
                     continue;
@@ -493,8 +493,12 @@ namespace BraviLia
                 var id = System.Convert.ToInt64(element);
                 var elementId = new ElementId(ref id);
                 // The found element is moved by the attachment's offset so that its coordinates
-                // are in the active model's space. foundElement is used with no null check.
+                // are in the active model's space. A missing element gives null.
                 var foundElement = dgnModel.FindElementById(elementId);
+                if (foundElement == null)
+                {
+                    return null;
+                }
                 var transform = GetDgnTransformInfo(dgnModel);
                 foundElement.ApplyTransform(transform);
                 return foundElement;
@@ -879,6 +883,10 @@ namespace BraviLia
         /// </summary>
         static Element FindAssemblyElementFromItemType(LabelItemType labelItemType, List<ConnectorItemType> connectorItemTypes)
         {
+            if (string.IsNullOrEmpty(labelItemType.Id))
+            {
+                return null;
+            }
             var element = FindElementById(System.Convert.ToInt64(labelItemType.Id));
             if (SignsItemTypeLibrary.IsAssemblyElement(element))
             {

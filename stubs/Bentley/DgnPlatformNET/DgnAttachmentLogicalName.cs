@@ -1,5 +1,5 @@
-// Stand-in for the host's DgnModel.IsDgnAttachment and DgnAttachment.LogicalName (099_BraviLia keys an attached
-// element by its attachment's logical name): a model reached through an attachment, and the logical name the active
+// Stand-in for the host's DgnModelRef.IsDgnAttachment and DgnAttachment.LogicalName (099_BraviLia keys an attached
+// element by its attachment's logical name): whether a model reference is an attachment, and the logical name the active
 // model attached that file's model under (empty when none of its attachments is it).
 using System;
 using System.Linq;
@@ -9,9 +9,9 @@ namespace Bentley.DgnPlatformNET
 {
     public static class DgnAttachmentLogicalName
     {
-        extension(DgnModel model)
+        extension(DgnModelRef modelRef)
         {
-            public bool IsDgnAttachment { get { return model.AsDgnAttachment() != null; } }
+            public bool IsDgnAttachment { get { return modelRef.AsDgnAttachment() != null; } }
         }
 
         extension(DgnAttachment attachment)
