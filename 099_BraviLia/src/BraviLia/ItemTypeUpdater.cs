@@ -454,6 +454,7 @@ namespace BraviLia
             }
 
 
+            UpdatePostPropertyNames();
             AppendNewAttributesToPanelItemType();
             AppendNewAttributesToPostItemType();
             AppendNewAttributesToConnectorItemType();
