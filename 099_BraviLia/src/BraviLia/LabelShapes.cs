@@ -107,7 +107,7 @@ namespace BraviLia
                 else if (LabelPosition == TextPosition.Center)
                 {
                     lowpoint.X -= 0.5 * (element.Range.High.X - element.Range.Low.X);
-                    lowpoint.X += 0.5 * textlengthxwidth;
+                    lowpoint.X -= 0.5 * textlengthxwidth;
                 }
 
                 lowpoint.Y -=  0.125 * textheight;
