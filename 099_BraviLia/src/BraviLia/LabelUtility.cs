@@ -215,7 +215,7 @@ namespace BraviLia
         {
             List<Element> elements = new List<Element>();
 
-            DgnTextStyle textStyle = GetDgnTextStyle(Cadmanage.Properties.Settings.Default.userLabelTextStyle);
+            DgnTextStyle textStyle = GetDgnTextStyle(Cadmanage.Properties.Settings.Default.userLabelTextStyle) ?? new DgnTextStyle("", Session.Instance.GetActiveDgnFile());
 
             double textHeight;
             textStyle.GetProperty(TextStyleProperty.Height, out textHeight);
@@ -255,10 +255,10 @@ namespace BraviLia
                 textStrings.Add(panelItemType.State);
             }
             TextBlock tBlock;
-            if (Cadmanage.Properties.Settings.Default.userAddLabelShapes)
+            if (Cadmanage.Properties.Settings.Default.userAddLabelShapes && textStrings.Count > 0)
             {
                 // Only the first line sets the oval's size. If no panel text setting is on,
-                // textStrings is empty and indexing it throws.
+                // textStrings is empty and no oval is drawn.
                 DRange3d range = GetMaximumTextRange(new List<string>() { textStrings[0] });
                 elements.Add(CreateOval(range));
             }
@@ -284,7 +284,7 @@ namespace BraviLia
         public static CellHeaderElement CreateLabelPost(PostItemType postItemType)
         {
             List<Element> elements = new List<Element>();
-            DgnTextStyle textStyle = GetDgnTextStyle(Cadmanage.Properties.Settings.Default.userLabelTextStyle);
+            DgnTextStyle textStyle = GetDgnTextStyle(Cadmanage.Properties.Settings.Default.userLabelTextStyle) ?? new DgnTextStyle("", Session.Instance.GetActiveDgnFile());
 
             double textHeight;
             textStyle.GetProperty(TextStyleProperty.Height, out textHeight);
