@@ -383,11 +383,10 @@ namespace APP.PeltelinSigns.Forms
                 cbInstallation.Items.Clear();
                 using (this.Dispatcher.DisableProcessing())
                 {
-                    // The Installation list is filled from every definition rather than from the
-                    // filtered postDefFilter, and duplicates are not removed.
-                    foreach (APP3.PostDef def in xmlPostDefs)
+                    // The Installation list is filled from postDefFilter, each name once.
+                    foreach (string item in postDefFilter.Select(a => a.Installation).Distinct())
                     {
-                        cbInstallation.Items.Add(def.Installation);
+                        cbInstallation.Items.Add(item);
                     }
 
                     // Set default Installation dropdown based on the first panel state

@@ -884,10 +884,9 @@ namespace BraviLia
 						// must exist for this lookup.
 						if (!this.IsAssemblyConfirmed || this.cbMounting.Items.Count == 0)
 						{
-							// Unlike the other handlers this matches state exactly and
-							// case-sensitively, so a panel state stored in different case finds no
-							// default here.
-							string str2 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state == PeltelinSigns.CurAssembly.Panels[0].State)).mounting;
+							// Like the other handlers this matches state case-insensitively by
+							// containment.
+							string str2 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).mounting;
 							if (!this.cbMounting.Items.Contains((object)str2))
 								this.cbMounting.Items.Add((object)str2);
 							this.cbMounting.SelectedItem = (object)str2;
@@ -1185,10 +1184,9 @@ namespace BraviLia
 				this.cbInstallation.Items.Clear();
 				using (this.Dispatcher.DisableProcessing())
 				{
-					// This loop fills from the unfiltered xmlPostDefs, not postDefFilter, and adds
-					// duplicate installation names when several definitions share one.
-					foreach (PostDef xmlPostDef in this.xmlPostDefs)
-						this.cbInstallation.Items.Add((object)xmlPostDef.Installation);
+					// This loop fills from postDefFilter, adding each installation name once.
+					foreach (string installationName in this.postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+						this.cbInstallation.Items.Add((object)installationName);
 					// Picks the first post default whose state contains the first panel's state,
 					// case-insensitively. FirstOrDefault returns null when none match, and reading
 					// installation then throws into the catch below.

@@ -403,8 +403,8 @@ namespace BelneVel.Forms
                 cbInstallation.Items.Clear();
                 using (Dispatcher.DisableProcessing())
                 {
-                    foreach (var posts in xmlPostDefs)
-                        cbInstallation.Items.Add(posts.Installation);
+                    foreach (var installation in postDefFilter.Select(a => a.Installation).Distinct().ToList())
+                        cbInstallation.Items.Add(installation);
 
                     var result = new PeltelinSignsXmlPosts();
                     var lstPostDefaults = result.GetPostDefaults;
