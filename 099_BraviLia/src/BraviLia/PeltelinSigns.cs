@@ -812,7 +812,7 @@ namespace BraviLia
             }
         }
         /// <summary>
-        /// Exact name equality. FindAssemblyCellFromAssemblyName and the highlight and zoom
+        /// Exact name equality, as in FindAssemblyCellFromAssemblyName. The highlight and zoom
         /// searches match by substring instead.
         /// </summary>
         internal static bool AssemblyExistsInDrawing(string assemblyName)
@@ -1271,7 +1271,7 @@ namespace BraviLia
             foreach (Element element in modelElements)
             {
                 var post = new PostItemType(element);
-                if (post.IsValid && post.AssemblyName.Contains(name))
+                if (post.IsValid && post.AssemblyName == name)
                 {
                     list.Add(element);
                 }
@@ -1301,7 +1301,7 @@ namespace BraviLia
 
         /// <summary>
         /// Two lookup paths. With the cache active, the first post whose AssemblyName equals the
-        /// name exactly wins. Without it, the first post whose AssemblyName contains the name wins.
+        /// name exactly wins. Without it, the first post whose AssemblyName equals the name wins.
         /// </summary>
         internal static Element FindPostFromAssemblyName(string name)
         {
@@ -1323,7 +1323,7 @@ namespace BraviLia
                             if (p.IsValid)
                             {
                                 FoundPostsCache.Value.Add(p);
-                                if (p.AssemblyName.Contains(name))
+                                if (p.AssemblyName == name)
                                 {
                                     FoundPostsCache.Value.Add(p);
                                     element = e;
@@ -1343,7 +1343,7 @@ namespace BraviLia
                     foreach (Element e in modelElements)
                     {
                         var p = new PostItemType(e);
-                        if (p.IsValid && p.AssemblyName.Contains(name))
+                        if (p.IsValid && p.AssemblyName == name)
                         {
                             element = e;
                             break;
@@ -1354,7 +1354,7 @@ namespace BraviLia
             }
         }
         /// <summary>
-        /// First cell whose assembly name contains the given text.
+        /// First cell whose assembly name equals the given text.
         /// </summary>
         internal static Element FindAssemblyCellFromAssemblyName(string assemblyName)
         {
@@ -1365,7 +1365,7 @@ namespace BraviLia
                 foreach (Element e in modelElements)
                 {
                     var a = new AssemblyItemType(e);
-                    if (a.IsValid && a.Name.Contains(assemblyName))
+                    if (a.IsValid && a.Name == assemblyName)
                     {
                         element = e;
                         break;
