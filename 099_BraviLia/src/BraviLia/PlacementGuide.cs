@@ -553,9 +553,8 @@ namespace BraviLia
 		}
 		public static DPoint3d ToUor(this DPoint3d p)
 		{
-			// Uses the model captured when the class was first loaded, while FromUor reads the
-			// active model on each call.
-			var dm = m_activeModel;
+			// Reads the active model on each call, as FromUor does.
+			var dm = Session.Instance.GetActiveDgnModel();
 			var mi = dm.GetModelInfo();
 			var upm = mi.UorPerMaster;
 			var go = mi.GlobalOrigin;
