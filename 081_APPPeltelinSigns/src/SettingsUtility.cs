@@ -38,8 +38,8 @@ namespace APP.PeltelinSigns
             return true;
         }
         /// <summary>
-        /// Any failure or cancel leaves settingsXE null. Both Load methods call settingsXE.Element
-        /// without a null check, so callers must make sure loading succeeded before using them.
+        /// Any failure or cancel leaves settingsXE null, and then neither Load method changes a
+        /// setting.
         /// </summary>
         public SettingsUtility(bool showMessageBox)
         {
@@ -115,6 +115,7 @@ namespace APP.PeltelinSigns
         /// </summary>
         public void LoadFolderSettings()
         {
+            if (settingsXE == null) return;
             if (settingsXE.Element("userCustomGuide") != null)
             {
                 Dralelin.Properties.Settings.Default.userCustomGuide = settingsXE.Element("userCustomGuide").Value;

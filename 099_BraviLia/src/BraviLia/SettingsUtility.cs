@@ -75,7 +75,7 @@ namespace BraviLia
         /// <summary>
         /// Every early return leaves settingsXE null, whether from no file path, the user
         /// cancelling, or the document failing to load; LoadDefaultToolboxSettings checks for this,
-        /// LoadFolderSettings does not.
+        /// and so does LoadFolderSettings.
         /// </summary>
         public SettingsUtility(bool showMessageBox)
         {
@@ -108,6 +108,7 @@ namespace BraviLia
         /// </summary>
         public void LoadFolderSettings()
         {
+            if (settingsXE == null) return;
             if (settingsXE.Element("userCustomGuide") != null) Settings.Default.userCustomGuide = settingsXE.Element("userCustomGuide").Value;
             if (settingsXE.Element("userBrowse") != null) Settings.Default.userBrowse = settingsXE.Element("userBrowse").Value;
             if (settingsXE.Element("userPanelBlockFolder") != null) Settings.Default.userPanelBlockFolder = settingsXE.Element("userPanelBlockFolder").Value;
