@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Collections.ObjectModel;
+using System.Globalization;
 using System.Xml.Linq;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
@@ -57,8 +58,7 @@ namespace BelneVel
 
         /// <summary>
         /// A file that cannot be read is logged and leaves the collection empty. A preset with a
-        /// missing element or a bad spacing value ends the loop: presets read before it stay, and
-        /// the rest are dropped.
+        /// missing element or a bad spacing value is logged and skipped; the others still load.
         /// </summary>
         public LabelSettings()
         {
@@ -78,6 +78,8 @@ namespace BelneVel
 
                 foreach (XElement el in root.Elements()) // labelsetting
                 {
+                    try
+                    {
                     SignLabelSetting setting = new SignLabelSetting();
 
                     setting.Name = el.Element("Name").Value;
@@ -95,9 +97,9 @@ namespace BelneVel
                     setting.PanelSize = (panel.Element("Size").Value.ToLower() == "true") ? true : false;
                     setting.PanelState = (panel.Element("State").Value.ToLower() == "true") ? true : false;
                     setting.PanelLayer = panel.Element("Layer").Value;
-                    // Empty or non-numeric text throws here, which ends loading as described for
-                    // the constructor.
-                    setting.PanelSpacing = Double.Parse(panel.Element("Spacing").Value);
+                    // The invariant format SaveSetting writes. Empty or non-numeric text throws here,
+                    // which skips the preset as described for the constructor.
+                    setting.PanelSpacing = Double.Parse(panel.Element("Spacing").Value, CultureInfo.InvariantCulture);
 
                     XElement post = el.Element("Post");
                     setting.PostPayItem = (post.Element("PayItem").Value.ToLower() == "true") ? true : false;
@@ -105,9 +107,14 @@ namespace BelneVel
                     setting.PostState = (post.Element("State").Value.ToLower() == "true") ? true : false;
                     setting.PostLayer = post.Element("Layer").Value;
                     setting.PostCountLayer = post.Element("CountLayer").Value;
-                    setting.PostSpacing = Double.Parse(post.Element("Spacing").Value);                    
+                    setting.PostSpacing = Double.Parse(post.Element("Spacing").Value, CultureInfo.InvariantCulture);
                 
                     signLabelSettings.Add(setting);
+                    }
+                    catch (Exception ex)
+                    {
+                        Common.LogUtility.Log("LabelSettings - LabelSettings: " + ex.Message);
+                    }
                 }
             }
             catch (Exception ex)

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
+using System.Globalization;
 using System.Linq;
 using System.Xml.Linq;
 using SignsCommon;
@@ -82,9 +83,11 @@ namespace BraviLia
                 // Each child of the root is read as one preset, whatever its element name.
                 foreach (XElement settingXML in root.Elements())
                 {
+                    try
+                    {
                     SignLabelSetting setting = new SignLabelSetting();
-                    // Every element read below is required. A missing one throws, and the outer
-                    // catch stops reading, keeping only the presets added before it.
+                    // Every element read below is required. A missing one throws, and that
+                    // preset is skipped while reading goes on with the next one.
                     setting.Name = settingXML.Element("Name").Value;
 
                     XElement general = settingXML.Element("General");
@@ -100,20 +103,25 @@ namespace BraviLia
                     setting.PanelSize = panel.Element("Size").Value.ToLower() == "true" ? true : false;
                     setting.PanelState = panel.Element("State").Value.ToLower() == "true" ? true : false;
                     setting.PanelLayer = panel.Element("Layer").Value;
-                    // double.Parse follows the current culture. A value that does not parse ends
-                    // reading the same way a missing element does.
-                    setting.PanelSpacing = double.Parse(panel.Element("Spacing").Value);
+                    // double.Parse reads the invariant format that SaveSetting writes. A value that
+                    // does not parse is handled the same way a missing element is.
+                    setting.PanelSpacing = double.Parse(panel.Element("Spacing").Value, CultureInfo.InvariantCulture);
 
                     XElement post = settingXML.Element("Post");
                     setting.PostPayItem = post.Element("PayItem").Value.ToLower() == "true" ? true : false;
                     setting.PostStation = post.Element("Station").Value.ToLower() == "true" ? true : false;
                     setting.PostState = post.Element("State").Value.ToLower() == "true" ? true : false;
                     setting.PostLayer = post.Element("Layer").Value;
-                    setting.PostSpacing = double.Parse(post.Element("Spacing").Value);
+                    setting.PostSpacing = double.Parse(post.Element("Spacing").Value, CultureInfo.InvariantCulture);
 
                     // Presets with duplicate names are all kept here. SaveSetting replaces only
                     // the first match.
                     signLabelSettings.Add(setting);
+                    }
+                    catch (Exception ex)
+                    {
+                        Common.LogUtility.LogError(@"LabelSettings - LabelSettings: " + ex.Message);
+                    }
                 }
             }
             catch (Exception e)
