@@ -2,6 +2,9 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
+using Bentley.DgnPlatformNET.DgnEC;
+using Bentley.DgnPlatformNET.Elements;
+using Bentley.ECObjects.Instance;
 using Bentley.Host;
 using BraviLia;
 using SignsCommon;
@@ -114,6 +117,125 @@ namespace BraviLia.Tests
             var connector = new ConnectorItemType(ElementUtility.FindElementById(line));
             Assert.Equal(cells[0].ToString(), connector.SourceItemId);
             Assert.Equal(cells[1].ToString(), connector.TargetItemId);
+        }
+
+        private long[] PlaceCells(params string[] points)
+        {
+            Ustation.Ustation.Run("attach library \"" + Path.Combine(dir, "posts.cel") + "\"", "active cell P-1", "place cell");
+            Ustation.Ustation.Run(points.Select(p => "point absolute " + p).Concat(new[] { "reset" }).ToArray());
+            return HostRuntime.ActiveModel.Elements.Where(e => e.Type == "Cell").Select(e => e.Id).ToArray();
+        }
+
+        /// <summary>Assemblies A-10 and A-1 (a name that starts the other's): renaming A-1 renames only its own cell,
+        /// and deleting A-1's post before it is placed again leaves A-10's post.</summary>
+        [Fact]
+        public void RenameAndPostDelete_OfAnAssemblyWhoseNameStartsAnother_LeaveTheOtherAlone()
+        {
+            long[] cells = PlaceCells("0,0", "20,0", "40,0", "60,0");
+            var a10 = new AssemblyItemType(ElementUtility.FindElementById(cells[0]));
+            a10.Attach("");
+            a10.Name = "A-10";
+            var a1 = new AssemblyItemType(ElementUtility.FindElementById(cells[1]));
+            a1.Attach("");
+            a1.Name = "A-1";
+            new PostItemType(ElementUtility.FindElementById(cells[2])).Attach("", "A-10", "");
+            new PostItemType(ElementUtility.FindElementById(cells[3])).Attach("", "A-1", "");
+
+            var assembly = new SignAssembly { Name = "A-1" };
+            PeltelinSigns.RenameAssembly(ref assembly, "B-1");
+            PeltelinSigns.DeletePostByAssemblyname("A-1");
+
+            Assert.Equal("A-10", new AssemblyItemType(ElementUtility.FindElementById(cells[0])).Name);
+            Assert.Equal("B-1", new AssemblyItemType(ElementUtility.FindElementById(cells[1])).Name);
+            Assert.Equal("A-10", new PostItemType(ElementUtility.FindElementById(cells[2])).AssemblyName);
+            Assert.Null(ElementUtility.FindElementById(cells[3]));
+        }
+
+        /// <summary>What the main panel runs when it opens, on a file whose sign library is older (a post type with
+        /// the old PayName and PayItem fields, no assembly type): the library gets the assembly type, and the upgrade
+        /// keeps the posts' pay values under the new names.</summary>
+        [Fact]
+        public void OpeningOnAnOlderSignLibrary_AddsTheAssemblyTypeAndKeepsThePostPayValues()
+        {
+            long[] cells = PlaceCells("0,0", "20,0");
+            var library = ItemTypeLibrary.Create("SignITL", SignsApp.GetActiveDgnFile());
+            var postType = library.AddItemType("SignPostIT");
+            foreach (string name in new[] { "PayName", "PayItem", "AssemblyName" })
+                postType.AddProperty(name).Type = CustomProperty.TypeKind.String;
+            library.Write();
+            var post = ElementUtility.FindElementById(cells[1]);
+            var item = new CustomItemHost(post, false).ApplyCustomItem(postType);
+            item.SetAsString("PayName", "0700 20 11");
+            item.SetAsString("PayItem", "SINGLE POST");
+            item.ScheduleChanges(post);
+            post.ReplaceInModel(post);
+
+            SignsItemTypeLibrary.Create();
+            new ItemTypeUpdater().UpdatePanelAndPostAttributes();
+
+            var assembly = new AssemblyItemType(ElementUtility.FindElementById(cells[0]));
+            assembly.Attach("");
+            Assert.True(assembly.IsValid);
+            var upgraded = new PostItemType(ElementUtility.FindElementById(cells[1]));
+            Assert.Equal("0700 20 11", upgraded.PayItemNumber);
+            Assert.Equal("SINGLE POST", upgraded.PayItemDescription);
+        }
+
+        /// <summary>A post label and a panel label with the configured text style missing from the file (the default
+        /// "Standard" is not in a new file): both are still made, with the plain style. A panel label with every
+        /// text line off but shapes on is made too.</summary>
+        [Fact]
+        public void Labels_WithTheTextStyleMissing_AreMadeWithThePlainStyle()
+        {
+            long[] cells = PlaceCells("0,0", "20,0");
+            var post = new PostItemType(ElementUtility.FindElementById(cells[0]));
+            post.Attach("", "A-1", "");
+            var panel = new PanelItemType(ElementUtility.FindElementById(cells[1]));
+            panel.Attach("A-1");
+            var settings = Cadmanage.Properties.Settings.Default;
+            try
+            {
+                Assert.NotNull(LabelUtility.CreateLabelPost(post));
+                Assert.NotNull(LabelUtility.CreateLabelPanel(panel));
+                settings.userLabelPanelName = false;
+                settings.userAddLabelShapes = true;
+                Assert.NotNull(LabelUtility.CreateLabelPanel(panel));
+            }
+            finally
+            {
+                settings.userLabelPanelName = true;
+                settings.userAddLabelShapes = false;
+            }
+        }
+
+        /// <summary>The label presets (SettingsLabel.xml beside the add-in), read on a machine whose culture writes a
+        /// decimal comma: a preset missing an element is skipped and the next one still loads, with its spacing read
+        /// as written (0.5, not 5).</summary>
+        [Fact]
+        public void LabelPresets_SkipABrokenOneAndReadSpacingInvariantly()
+        {
+            string file = Path.Combine(Path.GetDirectoryName(AddIn), "SettingsLabel.xml");
+            string kept = File.ReadAllText(file);
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                string preset = "<labelsetting><Name>B</Name><General><Shapes>true</Shapes><Group>false</Group><Drag>None</Drag><Style>Standard</Style></General>"
+                    + "<Panel><Name>true</Name><Size>false</Size><State>false</State><Layer>0</Layer><Spacing>0.5</Spacing></Panel>"
+                    + "<Post><PayItem>true</PayItem><Station>true</Station><State>false</State><Layer>0</Layer><Spacing>1.5</Spacing></Post></labelsetting>";
+                File.WriteAllText(file, "<labelsettings><labelsetting><Name>A</Name></labelsetting>" + preset + "</labelsettings>");
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+
+                var presets = new LabelSettings().SignLabelSettings;
+
+                Assert.Equal("B", presets.Single().Name);
+                Assert.Equal(0.5, presets.Single().PanelSpacing);
+                Assert.Equal(1.5, presets.Single().PostSpacing);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+                File.WriteAllText(file, kept);
+            }
         }
     }
 }

@@ -55,6 +55,16 @@ namespace BraviLia
                                 CreatePostProperties(library, itemType);
                         }
 
+                        //Assembly
+                        itemType = library.GetItemTypeByName("SignAssemblyIT");
+                        if (itemType == null)
+                        {
+                            itemType = library.AddItemType("SignAssemblyIT");
+                            library.Write();
+                            if (itemType != null)
+                                CreateAssemblyProperties(library, itemType);
+                        }
+
                         //Panel
                         itemType = library.GetItemTypeByName("SignPanelIT");
                         if (itemType == null)
