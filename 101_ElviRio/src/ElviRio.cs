@@ -197,10 +197,10 @@ namespace ElviRio
             }
             if(!string.IsNullOrWhiteSpace(buttonData.HelpSource))
             {
-                // Values starting with "http:", in any letter case, are used as given. Anything
-                // else is a file under the Help folder, e.g. guide.chm becomes the assembly folder
-                // plus Help\guide.chm.
-                if (buttonData.HelpSource.StartsWith("http:", true, CultureInfo.CurrentCulture))
+                // Values starting with "http:" or "https:", in any letter case, are used as given.
+                // Anything else is a file under the Help folder, e.g. guide.chm becomes the assembly
+                // folder plus Help\guide.chm.
+                if (buttonData.HelpSource.StartsWith("http:", true, CultureInfo.CurrentCulture) || buttonData.HelpSource.StartsWith("https:", true, CultureInfo.CurrentCulture))
                 {
                     ribbonButton.HelpSource = new Uri(buttonData.HelpSource, UriKind.RelativeOrAbsolute);
                 }
@@ -262,7 +262,7 @@ namespace ElviRio
             }
             if (!string.IsNullOrWhiteSpace(toolTipData.HelpSource))
             {
-                if (toolTipData.HelpSource.StartsWith("http:", true, CultureInfo.CurrentCulture))
+                if (toolTipData.HelpSource.StartsWith("http:", true, CultureInfo.CurrentCulture) || toolTipData.HelpSource.StartsWith("https:", true, CultureInfo.CurrentCulture))
                 {
                     ribbonToolTip.HelpSource = new Uri(toolTipData.HelpSource, UriKind.RelativeOrAbsolute);
                 }
@@ -311,6 +311,11 @@ namespace ElviRio
         public void Initialize()
         {
             //create PELTELIN Civil 3D ribbon panels
+            if (RibbonServices.RibbonPaletteSet == null)
+            {
+                RibbonServices.RibbonPaletteSetCreated += (s, e) => CreatePELTELINRibbon();
+                return;
+            }
             CreatePELTELINRibbon();
         }
         /// <summary>
