@@ -22,7 +22,8 @@ using Data_Classes = TalleRio.Data_Classes;
 namespace TalleRio {
     /// <summary>
     /// Loaded as the add-in's extension application through the assembly attribute above.
-    /// Initialize builds the tab when the assembly loads, and the two commands add or drop it by
+    /// Initialize builds the tab when the assembly loads, or once the ribbon palette set has been
+    /// created, and the two commands add or drop it by
     /// hand.
     /// </summary>
     public class ElviRio: IExtensionApplication {
@@ -231,6 +232,15 @@ namespace TalleRio {
         }
 
         public void Initialize() {
+            if (RibbonServices.RibbonPaletteSet == null) {
+                RibbonServices.RibbonPaletteSetCreated += this.OnRibbonPaletteSetCreated;
+            } else {
+                this.CreatePELTELINRibbon();
+            }
+        }
+
+        private void OnRibbonPaletteSetCreated(object? sender, EventArgs e) {
+            RibbonServices.RibbonPaletteSetCreated -= this.OnRibbonPaletteSetCreated;
             this.CreatePELTELINRibbon();
         }
 

@@ -5,5 +5,8 @@ namespace Autodesk.AutoCAD.Ribbon
     public static class RibbonServices
     {
         public static RibbonPaletteSet RibbonPaletteSet { get; } = new RibbonPaletteSet();
+
+        /// <summary>Raised when the host creates its ribbon palette set; the stand-in host creates it before any add-in loads.</summary>
+        public static event System.EventHandler RibbonPaletteSetCreated;
     }
 }
