@@ -378,6 +378,7 @@ namespace APP.PeltelinSigns
                     }
 
                     Extents3d panelExtents = new Extents3d();
+                    bool hasExtents = false;
                     Extents3d scale = new Extents3d();
                     List<Autodesk.AutoCAD.DatabaseServices.Line> panelLines = new List<Autodesk.AutoCAD.DatabaseServices.Line>();
 
@@ -386,12 +387,16 @@ namespace APP.PeltelinSigns
                         if (panelEntities[i].Bounds == (Extents3d?)null)
                             continue;
 
-                        panelExtents.AddExtents(panelEntities[i].GeometricExtents);
+                        // A new Extents3d is a zero box at the origin, so the first panel's box
+                        // replaces it rather than being added to it.
+                        if (hasExtents) panelExtents.AddExtents(panelEntities[i].GeometricExtents);
+                        else panelExtents = panelEntities[i].GeometricExtents;
+                        hasExtents = true;
                         
                         // scale grows with the running union, so each pass appends four edges of
                         // the box seen so far. Only the last four edges span all panels, and the
                         // earlier, smaller boxes sit inside them.
-                        scale.AddExtents(panelExtents);
+                        scale = panelExtents;
                         Point3d point1 = new Point3d(scale.MinPoint.X, scale.MinPoint.Y, 0);
                         Point3d point2 = new Point3d(scale.MaxPoint.X, scale.MinPoint.Y, 0);
                         Point3d point3 = new Point3d(scale.MinPoint.X, scale.MaxPoint.Y, 0);
@@ -403,16 +408,14 @@ namespace APP.PeltelinSigns
                         panelLines.Add(new Autodesk.AutoCAD.DatabaseServices.Line(point2, point4));
                     }
 
-                    // An Extents3d that never received a point keeps Min greater than Max. This
-                    // means no panel had bounds, so no line can be built.
-                    if (panelExtents.MaxPoint.X < panelExtents.MinPoint.X)
+                    // No panel had bounds, so no line can be built.
+                    if (!hasExtents)
                     {
                         trans.Commit();
                         return null;
                     }
 
-                    Extents3d postExtents = new Extents3d();
-                    postExtents.AddExtents(postEntity.GeometricExtents);
+                    Extents3d postExtents = postEntity.GeometricExtents;
 
                     if (!postXrefId.IsNull &&
                         postXrefId.IsValid &&
@@ -1053,7 +1056,7 @@ namespace APP.PeltelinSigns
                                 if (blockReference.Bounds == (Extents3d?)null)
                                     continue;
 
-                                extents.AddExtents(blockReference.GeometricExtents);
+                                extents = blockReference.GeometricExtents;
                                 // Nested extents are mapped through the outer xref insert so they
                                 // compare directly with picked points in this drawing.
                                 extents.TransformBy(xrefReference.CompoundObjectTransform);

@@ -247,6 +247,7 @@ namespace BelneVel
           //'***************************************
           //'calc panel cluster max and min extents
           var ext = new Extents3d();
+          bool hasExt = false;
           var panelExtents = new Extents3d();
           var panelEdgesPanel = new List<Line>();
           var panelEdgesPost = new List<Line>();
@@ -256,8 +257,10 @@ namespace BelneVel
             if (!panelEnts[i].Bounds.HasValue) continue;
             // ext keeps growing, so the edges added on the last pass outline the whole cluster.
             // Edges from earlier passes are smaller boxes nested inside it.
-            ext.AddExtents(panelEnts[i].GeometricExtents);
-            panelExtents.AddExtents(ext);
+            if (hasExt) ext.AddExtents(panelEnts[i].GeometricExtents);
+            else ext = panelEnts[i].GeometricExtents;
+            hasExt = true;
+            panelExtents = ext;
             // The edges are flattened to Z 0 so the intersections work in plan.
             Point3d pt1 = new Point3d(panelExtents.MinPoint.X, panelExtents.MinPoint.Y, 0.0);
             Point3d pt2 = new Point3d(panelExtents.MaxPoint.X, panelExtents.MinPoint.Y, 0.0);
@@ -268,15 +271,15 @@ namespace BelneVel
             panelEdgesPanel.Add(new Line(pt3, pt4));
             panelEdgesPanel.Add(new Line(pt2, pt4));
           }
-          // Inverted extents mean no usable panel box was built, so no connector is drawn.
-          if (panelExtents.MaxPoint.X < panelExtents.MinPoint.X)
+          // No panel with bounds, or inverted extents, means no usable panel box was built, so no connector is drawn.
+          if (!hasExt || panelExtents.MaxPoint.X < panelExtents.MinPoint.X)
           {
             tr.Commit();
             return null;
           }
           //'***************************************
           //'calc post max and min extents
-          Extents3d postExtents = new Extents3d();
+          Extents3d postExtents = postEnt.GeometricExtents;
           postExtents.AddExtents(postEnt.GeometricExtents);
           //'***************************************
           //'if post is in Xref then transform edges
@@ -877,7 +880,7 @@ namespace BelneVel
                 var br2 = (BlockReference)tr.GetObject(brId, OpenMode.ForRead);
                 var ext = new Extents3d();
                 if (!br2.Bounds.HasValue) continue;
-                ext.AddExtents(br2.GeometricExtents);
+                ext = br2.GeometricExtents;
                 // The nested block's extents are in the xref's space and are moved into this
                 // drawing by the outer reference's transform.
                 ext.TransformBy(br.CompoundObjectTransform);
