@@ -131,7 +131,7 @@ namespace BelneVel
                         AttributeReference ar = new AttributeReference();
                         ar.SetAttributeFromBlock(attDef, blk.BlockTransform);
                         ar.TextString = attText.Trim();
-                        ar.Justify = AttachmentPoint.MiddleCenter;
+                        ar.Justify = AttachmentPoint.BaseLeft;
                         ar.Position = attDef.Position.TransformBy(blk.BlockTransform);
                         // Only X is overridden: half the measured width is taken from the block's
                         // insertion X. For example, with insertion X of 100 and a text width of
