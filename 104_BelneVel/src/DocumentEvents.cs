@@ -94,6 +94,9 @@ namespace BelneVel
 
           docs.Remove(e.Document.Name);
         }
+
+        if (e.Document.Name == lastDoc)
+          lastDoc = string.Empty;
       }
       catch (Exception ex)
       {
