@@ -234,6 +234,9 @@ namespace PeltelinSigns.Tests
                 connector = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Line>().Single();
             }
             Assert.True(APP.PeltelinSigns.PeltelinSigns.ContainsXrecord(connector.ObjectId, "Connector"));
+            // Away from the origin, the connector runs from the panel's bottom edge to the post's top edge.
+            Assert.Equal(panel.GeometricExtents.MinPoint.Y, connector.StartPoint.Y, 6);
+            Assert.Equal(post.GeometricExtents.MaxPoint.Y, connector.EndPoint.Y, 6);
             string shown = Run("FDOTCONNECTORXDATA", Handle(connector));
             Assert.Contains(Handle(post), shown);
 
@@ -386,6 +389,25 @@ namespace PeltelinSigns.Tests
                 var connector = ms.Cast<ObjectId>().Select(id => tr.GetObject(id, OpenMode.ForRead)).OfType<Line>().Single();
                 Assert.True(APP.PeltelinSigns.PeltelinSigns.ContainsXrecord(connector.ObjectId, "Connector"));
             }
+        }
+
+        [Fact]
+        public void ContextMenu_WithALabelOfARemovedPost_StillOffersTheActionsForTheSelectedPanel()
+        {
+            Assembly("SA-12", true);
+            Run("FDOTDRAWPANELFREE", "40,100");
+            Run("FDOTDRAWPOSTFREE", "40,20");
+            var panel = Blocks().Single(b => b.Name == "R1-1");
+            var post = Blocks().Single(b => b.Name == "POST-SINGLE");
+            input.Enqueue(Handle(post) + " 60,40");
+            Assert.True(DrawLabel(new List<string> { "0700-1-11" }, "", "", false, "SA-12", post.ObjectId));
+            APP.PeltelinSigns.PeltelinSigns.RemoveEnt(post.ObjectId);
+            Active.Editor.SetImpliedSelection(new[] { Label().ObjectId, panel.ObjectId });
+
+            var menu = Autodesk.AutoCAD.ApplicationServices.Application.ObjectContextMenus
+                .Last(m => m.rxClass.Equals(Autodesk.AutoCAD.Runtime.RXObject.GetClass(typeof(BlockReference)))).menu;
+            menu.OnPopup();
+            Assert.Equal("PELTELIN Signs", menu.MenuItems.Single().Text);
         }
 
         /// <summary>WindowCleanUp's list and its Remove buttons call CleanUp (the window is WPF): called as they call it.</summary>

@@ -133,10 +133,11 @@ namespace APP.PeltelinSigns.Forms
 
                                             // The first value of the label's Sign xrecord is the
                                             // panel's handle, stored as hex text. For example
-                                            // "1A3" parses to 419. Passing false to GetObjectId
-                                            // looks up an existing id and does not create one.
+                                            // "1A3" parses to 419. A handle no longer in the drawing
+                                            // gives a null id, so that label is skipped.
                                             Handle panelHandle = new Handle(System.Convert.ToInt64(((typedValues1[0].Value).ToString()), 16));
-                                            ObjectId panelObjectId = Active.Database.GetObjectId(false, panelHandle, 0);
+                                            ObjectId panelObjectId = ObjectId.Null;
+                                            Active.Database.TryGetObjectId(panelHandle, out panelObjectId);
 
                                             if (!panelObjectId.IsNull && panelObjectId.IsValid && !panelObjectId.IsErased && !panelObjectId.IsEffectivelyErased)
                                             {

@@ -140,7 +140,8 @@ namespace BelneVel.Forms
                                     // not hex throws, and the outer catch then leaves the menu
                                     // empty.
                                     Handle anHandle = new Handle(Convert.ToInt64((xRecValues[0].Value).ToString(), 16));
-                                    ObjectId panelId = Active.Database.GetObjectId(false, anHandle, 0);
+                                    ObjectId panelId = ObjectId.Null;
+                                    Active.Database.TryGetObjectId(anHandle, out panelId);
                                     if (panelId == ObjectId.Null || !panelId.IsValid || panelId.IsErased || panelId.IsEffectivelyErased)
                                     {
                                         continue;

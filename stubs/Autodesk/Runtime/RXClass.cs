@@ -27,7 +27,7 @@ namespace Autodesk.AutoCAD.Runtime
             { "DBText", "TEXT" }, { "BlockReference", "INSERT" }, { "Polyline", "LWPOLYLINE" }, { "Polyline2d", "POLYLINE" },
             { "Polyline3d", "POLYLINE" }, { "DBPoint", "POINT" }, { "MText", "MTEXT" }, { "Xrecord", "XRECORD" },
             { "DBDictionary", "DICTIONARY" }, { "LayerTableRecord", "LAYER" }, { "BlockTableRecord", "BLOCK_RECORD" }, { "Alignment", "AECC_ALIGNMENT" },
-            { "Structure", "AECC_STRUCTURE" }, { "Pipe", "AECC_PIPE" },
+            { "Structure", "AECC_STRUCTURE" }, { "Pipe", "AECC_PIPE" }, { "NoteLabel", "AECC_GENERAL_NOTE_LABEL" },
         };
 
         public static RXClass GetClass(Type type) => new RXClass(type);
