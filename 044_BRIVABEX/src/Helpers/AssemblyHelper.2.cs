@@ -106,10 +106,7 @@ namespace BRIVABEX.Helpers
             {
                try
                {
-                  String path = assy_name.CodeBase;
-                  int i = path.IndexOf("file:");
-                  if (i >= 0) path = path.Substring(i + 5);
-                  path = new Uri(assy_name.CodeBase).LocalPath;
+                  String path = new Uri(assy_name.CodeBase).LocalPath;
                   FileInfo fi = new FileInfo(path);
                   result = fi.DirectoryName;
                }

@@ -114,13 +114,7 @@ namespace BRIVABEX.Helpers
 				{
 					try
 					{
-						string code_base = assembly_name_obj.CodeBase;// returns the dll file path name
-						int i = code_base.IndexOf("file:");
-						if (i >= 0)
-						{
-							code_base = code_base.Substring(i + 5);
-						}
-						code_base = new Uri(assembly_name_obj.CodeBase).LocalPath;
+						string code_base = new Uri(assembly_name_obj.CodeBase).LocalPath;// returns the dll file path name
 						FileInfo file_info = new FileInfo(code_base);
 						asm_folder_path = file_info.DirectoryName;
 					}

@@ -93,13 +93,7 @@ namespace BRIVABEX.Helpers
 					{
 					try
 						{
-						string url = an.CodeBase;
-						int index = url.IndexOf("file:");
-						if ( index >=0) 
-							{ 
-							url = url.Substring( index + 5); 
-							} 
-						url = new Uri(an.CodeBase).LocalPath;
+						string url = new Uri(an.CodeBase).LocalPath;
 						FileInfo fi=new FileInfo(url);
 						folderpath = fi.DirectoryName;
 						}

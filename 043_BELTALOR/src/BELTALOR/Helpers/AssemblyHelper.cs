@@ -180,17 +180,8 @@ namespace BELTALOR.Helpers
                 {
                     try
                     {
-                        string filepath = an.CodeBase;
-
-                        // Handle file:///
-                        int i;
-                        if ((i = filepath.IndexOf("file:")) >= 0)
-                        {
-                            filepath = filepath.Substring(i + 5);
-                        }
-
                         // Resolve the code base URI to a local file path.
-                        filepath = new Uri(an.CodeBase).LocalPath;
+                        string filepath = new Uri(an.CodeBase).LocalPath;
 
                         FileInfo file = new FileInfo(filepath);
                         result = file.DirectoryName;

@@ -105,15 +105,7 @@ namespace BRIVABEX.Helpers
                 {
                     try
                     {
-                        string codebase = n.CodeBase;
-
-                        int index = codebase.IndexOf("file:");
-                        if (index >= 0)
-                        {
-                            codebase = codebase.Substring(index + 5);
-                        }
-
-                        codebase = new Uri(n.CodeBase).LocalPath;
+                        string codebase = new Uri(n.CodeBase).LocalPath;
 
                         FileInfo f = new FileInfo(codebase);
                         d = f.DirectoryName;

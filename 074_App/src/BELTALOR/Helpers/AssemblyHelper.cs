@@ -116,13 +116,7 @@ namespace BELTALOR.Helpers
                 {
                     try
                     {
-                        string path = asm_name.CodeBase;
-                        int idx = path.IndexOf("file:");
-                        if(idx >= 0)
-                        {
-                            path = path.Substring(idx + 5);
-                        }
-                        path = new Uri(asm_name.CodeBase).LocalPath;
+                        string path = new Uri(asm_name.CodeBase).LocalPath;
                         FileInfo f = new FileInfo(path);
                         codebase_path = f.DirectoryName;
                     }

@@ -120,13 +120,7 @@ namespace BELTALOR.Helpers
                 {
                     try
                     {
-                        string filepath = an.CodeBase;
-                        int pos = filepath.IndexOf("file:");
-                        if (pos >= 0)
-                        {
-                            filepath = filepath.Substring(pos + 5);
-                        }
-                        filepath = new Uri(an.CodeBase).LocalPath;
+                        string filepath = new Uri(an.CodeBase).LocalPath;
                         System.IO.FileInfo fi = new System.IO.FileInfo(filepath);
                         folderpath = fi.DirectoryName;
                     }

@@ -137,13 +137,7 @@ namespace BRIVABEX.Helpers
                 {
                     try
                     {
-                        String path = aname.CodeBase;
-                        Int32 index = path.IndexOf("file:");
-                        if (index >= 0)
-                        {
-                            path = path.Substring(index + 5);
-                        }
-                        path = new Uri(aname.CodeBase).LocalPath;
+                        String path = new Uri(aname.CodeBase).LocalPath;
                         System.IO.FileInfo file = new System.IO.FileInfo(path);
                         folder_path = file.DirectoryName;
                     }

@@ -110,11 +110,8 @@ namespace KeyMapPdf.BELTALOR.Helpers
         {
           try
           {
-            string code_base = an.CodeBase;
             // The CodeBase URI is resolved to a local path.
-            int ipos = code_base.IndexOf("file:");
-            if (ipos >= 0) { code_base = code_base.Substring(ipos + 5); }
-            code_base = new Uri(an.CodeBase).LocalPath;
+            string code_base = new Uri(an.CodeBase).LocalPath;
             FileInfo fi = new FileInfo(code_base);
             folder_name = fi.DirectoryName;
           }
