@@ -113,8 +113,11 @@ namespace APP.PeltelinSigns
                     // that group is not its assembly's group.
                     if (InGroup(per.ObjectId)) { PeltelinSigns.DisplayMessage("Label already in group.", false); return true; }
 
-                    // AddToGroup runs its own transaction and logs its own failures, so the
-                    // success message below appears even when the append did not happen.
+                    // AddToGroup runs its own transaction and logs its own failures, so a label
+                    // whose assembly has no group is rejected here and nothing is added.
+                    DBDictionary groupDict = (DBDictionary)Tx.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead);
+                    if (!groupDict.Contains(assemblyName)) { PeltelinSigns.DisplayMessage("Assembly group not found.", false); return true; }
+
                     AddToGroup(per.ObjectId, assemblyName);
 
 

@@ -99,7 +99,13 @@ namespace BelneVel
                     }
 
                     // A group named after the assembly must already exist. If it does not,
-                    // AddToGroup only logs the error and the success message is still shown.
+                    // the pick is rejected and nothing is added.
+                    DBDictionary groupDict = (DBDictionary)tr.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead);
+                    if (!groupDict.Contains(assemblyName))
+                    {
+                        PeltelinSigns.DisplayMessage("Assembly group not found.", false);
+                        return true;
+                    }
                     AddToGroup(result.ObjectId, assemblyName);
                     PeltelinSigns.DisplayMessage("Label added to group.", true);
 
