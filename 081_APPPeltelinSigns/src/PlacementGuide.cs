@@ -1872,6 +1872,7 @@ namespace APP.PeltelinSigns
                         if (!cmdNames.Contains("AECCSTATIONOFFSET"))
                         {
                             MoveBlocks(blockIds, centerPoint, BasePt);
+                            centerPoint = BasePt;
                         }
 
                         double newAngle = 0.0;

@@ -434,6 +434,7 @@ namespace BelneVel
                         if (!command.Contains("AECCSTATIONOFFSET"))
                         {
                             MoveBlocks(blockIds, center, BasePt);
+                            center = BasePt;
                         }
 
                         double rotation = 0;
