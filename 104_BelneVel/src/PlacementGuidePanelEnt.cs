@@ -140,13 +140,12 @@ namespace BelneVel
                         // been picked, so cancelling leaves the old placement in place.
                         string station = string.Empty;
                         string offset = string.Empty;
-                        // Both ref arguments are the station variable, so station ends up holding
-                        // the offset text that is written last, and the offset local is never
-                        // filled.
-                        GetStationOffset(ref station, ref station, alignmentId, startPoint);
+                        // The station and offset text are filled in from the picked point on the
+                        // alignment.
+                        GetStationOffset(ref station, ref offset, alignmentId, startPoint);
                         // AddPanelData matches blockIds to the Panels with a block name by
                         // position, so it depends on each of them having been inserted.
-                        AddPanelData(blockIds, alignmentId, station, station);
+                        AddPanelData(blockIds, alignmentId, station, offset);
 
                         // Connector from to Post or Panel
                         if (Settings.Default.userConnectOnPlace)
