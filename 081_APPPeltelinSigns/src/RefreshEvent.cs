@@ -243,7 +243,7 @@ namespace APP.PeltelinSigns
         /// </summary>
         private static bool ValidRefreshEvent()
         {
-            if (eventName == "COPY" || eventName == "ERASE" || eventName == "MOVE")
+            if (eventName == "COPY" || eventName == "ERASE" || eventName == "MOVE" || eventName == "U" || eventName == "UNDO" || eventName == "FDOTUPDATEALIGNMENT")
                 return true;
 
             return false;

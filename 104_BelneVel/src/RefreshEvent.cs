@@ -246,12 +246,11 @@ namespace BelneVel
         }
 
         /// <summary>
-        /// Only COPY, ERASE and MOVE reach the refresh steps. Any check for another command name
-        /// further down is reached only when it is one of these three.
+        /// Only COPY, ERASE, MOVE, U, UNDO and FDOTUPDATEALIGNMENT reach the refresh steps.
         /// </summary>
         static bool ValidRefreshEvent()
         {
-            return eventName == "COPY" || eventName == "ERASE" || eventName == "MOVE";
+            return eventName == "COPY" || eventName == "ERASE" || eventName == "MOVE" || eventName == "U" || eventName == "UNDO" || eventName == "FDOTUPDATEALIGNMENT";
         }
 
         internal void CommandEnded(object sender, CommandEventArgs e)

@@ -256,6 +256,26 @@ namespace PeltelinSigns.Tests
             Assert.Equal("6+00.00", APP.PeltelinSigns.PeltelinSigns.GetStation(post.ObjectId));
         }
 
+        /// <summary>Moving a labelled post with FDOTUPDATEALIGNMENT updates the station its label shows.</summary>
+        [Fact]
+        public void UpdateAlignment_TheMovedPostsLabelShowsTheNewStation()
+        {
+            var alignId = AddAlignment("Main St", new Point2d(0, 0), new Point2d(1000, 0));
+            Assembly("SA-13", false);
+            Run("FDOTDRAWPOSTENT", alignId.Handle.ToString(), "250,20");
+            var post = Blocks().Single();
+            Settings.Default.userLabelPostPayItem = false;
+            Settings.Default.userLabelPostStation = true;
+            Settings.Default.userLabelPostState = false;
+            Settings.Default.userLabelPostLayer = "0";
+            input.Enqueue(Handle(post) + " 260,40");
+            Assert.True(DrawLabel(new List<string>(), "STA. 2+50.00", "", false, "SA-13", post.ObjectId));
+
+            Run("FDOTUPDATEALIGNMENT", Handle(post), "", "600,-10");
+            var label = Label();
+            Assert.Contains("STA. 6+00.00", label.GetTextComponentIds().Cast<ObjectId>().Select(label.GetTextComponentOverride));
+        }
+
         /// <summary>
         /// The label commands pick their sign through a jig that shows WPF windows beside the cursor, which Mono can't
         /// load: the label job behind them (style, note label, text, sign link, placement) is called as they call it.
