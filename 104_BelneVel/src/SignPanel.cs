@@ -104,7 +104,7 @@ namespace SignsCommon
         }
 
         /// <summary>
-        /// Field-by-field copy. PI, bottom, the pay item strings, rotation, units and panelNameDesc
+        /// Field-by-field copy. PI, the pay item strings, rotation, units and panelNameDesc
         /// are not copied and stay at their defaults. A new field must be added here to be copied.
         /// </summary>
         internal SignPanel Copy()
@@ -123,6 +123,7 @@ namespace SignsCommon
                 copy.column = column;
                 copy.width = width;
                 copy.height = height;
+                copy.bottom = bottom;
                 copy.application = application;
                 copy.panelClass = panelClass;
                 copy.panelName = panelName;
