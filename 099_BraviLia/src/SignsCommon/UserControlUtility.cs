@@ -11,7 +11,7 @@ namespace SignsCommon
     {
         private static ResourceDictionary Theme() => new ResourceDictionary
         {
-            Source = new Uri(string.Format("pack://application:,,/BraviLia;component/Forms/{0}",
+            Source = new Uri(string.Format("pack://application:,,,/BraviLia;component/Forms/{0}",
                 Common.ThemeUtility.IsWindowsInDarkMode() ? "ThemeDark.xaml" : "ThemeLight.xaml"), UriKind.Absolute),
         };
 
