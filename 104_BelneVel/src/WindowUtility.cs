@@ -33,7 +33,7 @@ namespace SignsCommon
 				// Add theme resource to resource dictionary
 				window.Resources.MergedDictionaries.Add(new ResourceDictionary()
 				{
-					Source = new Uri(string.Format("pack://application:,,/{0};component/Forms/{1}",
+					Source = new Uri(string.Format("pack://application:,,,/{0};component/Forms/{1}",
 					ASSEMBLY_NAME, THEME_NAME),
 					UriKind.Absolute),
 				});
