@@ -179,7 +179,8 @@ namespace BelneVel
                 {
                     // Each matching entity's box is merged into this one through the Add helpers
                     // below.
-                    Extents3d ext = new Extents3d();
+                    Extents3d ext = new Extents3d(new Point3d(double.MaxValue, double.MaxValue, double.MaxValue),
+                                                  new Point3d(double.MinValue, double.MinValue, double.MinValue));
                     BlockTable bt = (BlockTable)tr.GetObject(Active.Database.BlockTableId, OpenMode.ForRead, false);
                     BlockTableRecord btr = (BlockTableRecord)tr.GetObject(bt[BlockTableRecord.ModelSpace], OpenMode.ForRead, false);
                     foreach (ObjectId id in btr)
@@ -274,9 +275,7 @@ namespace BelneVel
                         tr.Commit();
                         return;
                     }
-                    Extents3d bExt = new Extents3d();
-                    bExt.AddExtents(blkRef.GeometricExtents);
-                    ext.AddExtents(bExt);
+                    ext.AddExtents(blkRef.GeometricExtents);
                     tr.Commit();
                 }
             }
