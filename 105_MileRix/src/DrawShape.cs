@@ -1369,8 +1369,8 @@ namespace MileRix
 
             //drawing segment for line2
             endLinePoints.Clear();
+            endLinePoints.Add(SteelData.pointsToDraw[1]);
             endLinePoints.Add(SteelData.pointsToDraw[2]);
-            endLinePoints.Add(SteelData.pointsToDraw[3]);
             LineStringElement lineElement2 = new LineStringElement(activeModelRef, null, endLinePoints.ToArray());
             cseElm.AddComponentElement(lineElement2); //added to te complex shape,
 
