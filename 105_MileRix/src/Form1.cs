@@ -290,7 +290,10 @@ namespace MileRix
                             {
                                 SteelData.secondSelectionCollection.Add(subName[2]);
                             }
-                            SteelData.selectionCollection.Add(shape);
+                            if (!SteelData.selectionCollection.Contains(shape))
+                            {
+                                SteelData.selectionCollection.Add(shape);
+                            }
                             nextBoxNecessary = false;
                         }
                     }
@@ -333,7 +336,10 @@ namespace MileRix
                             {
                                 SteelData.thirdSelectionCollection.Add(subName[3]);
                             }
-                            SteelData.selectionCollection.Add(shape);
+                            if (!SteelData.selectionCollection.Contains(shape))
+                            {
+                                SteelData.selectionCollection.Add(shape);
+                            }
                             nextBoxNecessary = false;
                         }
                     }
@@ -354,7 +360,7 @@ namespace MileRix
             foreach (SteelShape shape in shapeHolder)
             {
                 string[] subName = shape.Name.Split(delimiterChars, StringSplitOptions.None);
-                if (subName[3] == SteelData.combinedSelection.fourthBox && subName[2] == SteelData.combinedSelection.thirdBox && subName[1] == SteelData.combinedSelection.secondBox)
+                if (subName[3] == SteelData.combinedSelection.fourthBox && subName[2] == SteelData.combinedSelection.thirdBox && subName[1] == SteelData.combinedSelection.secondBox && !SteelData.selectionCollection.Contains(shape))
                 {
                     SteelData.selectionCollection.Add(shape);
                 }
