@@ -255,6 +255,7 @@ namespace MileRix
                     foreach (string word in words)
                     {
                         SteelShape ShapeData = new SteelShape();
+                        tempshape = new SteelShape();
                         // A token containing ';' starts a comment, so the words after it on the
                         // line are ignored.
                         if (word.Contains(';'))
@@ -269,9 +270,9 @@ namespace MileRix
                         // first match.
                         if (word.Contains('W'))
                         {
-                            // Only this branch builds a new object. The other branches write into
-                            // the one static tempshape, so the lists hold references to that same
-                            // instance.
+                            // This branch fills ShapeData. The other branches write into the static
+                            // tempshape, which is replaced for each token, so each list entry is a
+                            // separate instance.
                             if (word.Contains("WT"))
                             {
                                 ShapeData.ShapeType = "WT-Sections";

@@ -131,6 +131,21 @@ namespace MileRix.Tests
             }
         }
 
+        /// <summary>A space-delimited table with two W rows: each row stays its own shape.</summary>
+        [Fact]
+        public void LoadAISCTable_FromADelimitedFile_KeepsEachRow()
+        {
+            string table = Path.Combine(dir, "shapes.txt");
+            File.WriteAllLines(table, new[] { "W33X118 1 32.9 0.55 11.5 0.74 1.54", "W36X135 1 35.6 0.6 12.0 0.79 1.54" });
+            using (ModalDriver driver = new ModalDriver().OnFileDialog(d => table))
+                ModalDriver.Call(Form1(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
+            Choose("type_Combobox", "W");
+
+            var sizes = ModalDriver.Field<ComboBox>(Form1(), "name_Combobox").Items.Cast<object>().Select(i => i.ToString()).ToList();
+            Assert.Contains("33", sizes);
+            Assert.Contains("36", sizes);
+        }
+
         [Fact]
         public void ClosingTheForm_EndsTheToolAndClearsTheLists()
         {
