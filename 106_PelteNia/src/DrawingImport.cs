@@ -163,6 +163,7 @@ namespace PelteNia
                 // it a second time.
                 acadDoc.Close(false, Type.Missing);
                 acadDoc = null;
+                acadApp.Quit();
                 if (backgroundWorker.CancellationPending == true)
                 {
                     e.Cancel = true;
@@ -266,12 +267,14 @@ namespace PelteNia
         /// </summary>
         private void ImportFilesRunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            // Closes the document if the worker exited early through cancellation or an error
-            // before it closed it itself.
+            // Closes the document and quits the CAD instance if the worker exited early through
+            // cancellation or an error before it closed it itself.
             if (acadDoc != null)
             {
+                AcadApplication acadApp = acadDoc.Application;
                 acadDoc.Close(false, Type.Missing);
                 acadDoc = null;
+                acadApp.Quit();
             }
 
             App.mainWindow.gridProgress.Visibility = Visibility.Collapsed;
