@@ -255,7 +255,7 @@ namespace PelteNia
 
 					workbook.Save();
 				}
-			} catch { }
+			} catch { throw; }
 		}
 
 		// Fill the gaps in the rows with empty cells
