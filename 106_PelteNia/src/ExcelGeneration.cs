@@ -156,8 +156,10 @@ namespace PelteNia
 					// letter plus this counter, e.g. "A2".
 					uint rowCount = 2U;
 					foreach (StructureItem si in App.structureItems) {
-						row = new Row() { RowIndex = (UInt32Value)rowCount };
-						sd.Append(row);
+						if (rowCount != 2U) {
+							row = new Row() { RowIndex = (UInt32Value)rowCount };
+							sd.Append(row);
+						}
 
 						InsertCellString("A" + rowCount, si.name, row, 4, sst);
 						InsertCellString("B" + rowCount, si.station, row, 4, sst);
@@ -202,8 +204,10 @@ namespace PelteNia
 					row.CustomHeight = true;
 					rowCount = 2U;
 					foreach (PipeItem pi in App.pipeItems) {
-						row = new Row() { RowIndex = (UInt32Value)rowCount };
-						sd.Append(row);
+						if (rowCount != 2U) {
+							row = new Row() { RowIndex = (UInt32Value)rowCount };
+							sd.Append(row);
+						}
 
 						InsertCellString("A" + rowCount, pi.name, row, 4, sst);
 						InsertCellString("B" + rowCount, (pi.isRound) ? "Round" : "Other", row, 4, sst);
