@@ -19,8 +19,8 @@ namespace PelteNia
     {
         /// <summary>
         /// Entry point called from the scripting language with two arguments, the drawing path and
-        /// the output XML path. It always returns an empty result buffer, so the caller learns
-        /// nothing about success or failure.
+        /// the output XML path. It returns T when the export completes and an empty result buffer
+        /// otherwise.
         /// </summary>
         [LispFunction("PELTELINDrainage")]
         public static ResultBuffer GetDrainage(ResultBuffer args)
@@ -88,6 +88,8 @@ namespace PelteNia
                 // The export runs after the database is disposed, so the items must hold only
                 // plain copied values and no database objects.
                 ExportXML.ExportDrainage(structureItems, pipeItems, TargetFileName);
+
+                rb_ret.Add(new TypedValue((int)LispDataType.T_atom));
             }
             catch
             {

@@ -72,7 +72,7 @@ namespace PelteNia.Tests
             string output = Run(Drawing(new TypedValue(1000, "LB"), new TypedValue(1000, "4.5"), new TypedValue(1000, "SY"),
                 new TypedValue(1000, "2"), new TypedValue(1000, "CY"), new TypedValue(1000, "1.25")), xml);
 
-            Assert.Contains("()", output);
+            Assert.Contains("(T)", output);
             var root = XDocument.Load(xml).Root;
             var s = root.Element("Structures").Elements("Structure").ToList();
             Assert.Equal(new[] { "S-1", "S-2" }, s.Select(e => (string)e.Attribute("Name")));
