@@ -7,9 +7,9 @@ namespace BelvaFen
 {
     partial class SwapPartsForm
     {
-        private static readonly DocumentCollection docCol = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager;
-        private static readonly Document doc = docCol.MdiActiveDocument;
-        private static readonly TransactionManager tm = doc.Database.TransactionManager;
+        private static DocumentCollection docCol => Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager;
+        private static Document doc => docCol.MdiActiveDocument;
+        private static TransactionManager tm => doc.Database.TransactionManager;
 
         /// <summary> 
         /// Clean up any resources being used.
