@@ -17,7 +17,8 @@ namespace PayItemEditor
             var worksetRoot = string.Empty;
             if (ConfigurationManager.IsVariableDefined("_USTN_WORKSETROOT"))
             {
-                worksetRoot = ConfigurationManager.GetVariable("_USTN_WORKSETROOT");
+                var root = ConfigurationManager.GetVariable("_USTN_WORKSETROOT");
+                worksetRoot = "\"" + root + (root.EndsWith("\\") ? "\\" : string.Empty) + "\"";
             }
 
             // The editor runs as its own process, and this method does not wait for it to exit.

@@ -19,6 +19,7 @@ namespace SummaryReportsManager
             if (ConfigurationManager.IsVariableDefined("_USTN_WORKSETROOT"))
             {
                 wsRoot = ConfigurationManager.GetVariable("_USTN_WORKSETROOT");
+                wsRoot = "\"" + wsRoot + (wsRoot.EndsWith("\\") ? "\\" : string.Empty) + "\"";
             }
 
             // Starts the tool as a separate process and keeps no handle to it, so the command

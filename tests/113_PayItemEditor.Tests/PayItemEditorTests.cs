@@ -112,6 +112,38 @@ namespace PayItemEditor.Tests
             }
         }
 
+        [Fact]
+        public void LaunchKeyin_PassesAWorksetRootWithSpacesAsOneArgument()
+        {
+            string apps = Path.Combine(Organization, "PELTELIN", "APPS", "PayItemEditor");
+            Directory.CreateDirectory(apps);
+            File.Copy(Program, Path.Combine(apps, "PayItemEditor.exe"));
+            foreach (string file in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+                File.Copy(file, Path.Combine(apps, Path.GetFileName(file)), true);
+            Directory.CreateDirectory(Path.Combine(Organization, "PELTELIN", "Asset Manager"));
+            PayItemFiles.WriteCatalog(Path.Combine(Organization, "PELTELIN", "Asset Manager", "AECMERGE.xml"));
+            string root = dir + "My Work Sets/";
+
+            Ustation.Ustation.Run("mdl load \"" + Program + "\"", "define _USTN_WORKSETROOT \"" + root + "\"", "PayItemEditor Launch");
+
+            int pid = 0;
+            for (int i = 0; i < 100 && pid == 0; i++)
+            {
+                Thread.Sleep(100);
+                pid = Running("PayItemEditor.exe").FirstOrDefault();
+            }
+            Assert.NotEqual(0, pid);
+            try
+            {
+                string[] commandLine = File.ReadAllText("/proc/" + pid + "/cmdline").Split('\0');
+                Assert.Equal(root, commandLine.SkipWhile(a => !a.EndsWith("PayItemEditor.exe")).ElementAt(1));
+            }
+            finally
+            {
+                Process.GetProcessById(pid).Kill();
+            }
+        }
+
         /// <summary>Processes of this test's organisation folder running that program.</summary>
         private static int[] Running(string exe)
         {
