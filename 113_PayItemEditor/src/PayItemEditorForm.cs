@@ -342,9 +342,9 @@ namespace PayItemEditor
         private void UpdateExistingPayItem(PayItemDisplayData payItemDisplayData)
         {
             var payItemDisplayDataList = (List<PayItemDisplayData>)payItemDisplayDataBindingSource.DataSource;
-            // Relies on the row chosen for Edit still being selected. The old object is removed by
-            // reference, and the new one is added in its place.
-            var selectedPayItemDisplayData = (PayItemDisplayData)dataGridViewPayItems.SelectedRows[0].DataBoundItem;
+            // The old object is found by its PayItemId, which is locked while editing, and the new
+            // one is added in its place.
+            var selectedPayItemDisplayData = payItemDisplayDataList.FirstOrDefault(x => x.PayItemId == payItemDisplayData.PayItemId);
 
             payItemDisplayDataList.Remove(selectedPayItemDisplayData);
             payItemDisplayDataList.Add(payItemDisplayData);
@@ -404,6 +404,7 @@ namespace PayItemEditor
                     // editing.
                     this.Text = $"Pay Item Editor (v{System.Reflection.Assembly.GetExecutingAssembly().GetName().Version?.ToString()}) - {this.openFileDialog1.FileName}";
                     this.labelNumPayItems.Text = payItemDisplayDataList.Count.ToString();
+                    unsavedChanges = false;
                 }
                 catch (Exception error)
                 {
@@ -466,8 +467,8 @@ namespace PayItemEditor
         #region ComboBox Changes
         private void openToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            // unsavedChanges is cleared whether or not the user saved. The opened file then
-            // replaces the list, so the old edits are dropped without a second prompt.
+            // unsavedChanges is cleared once a file is opened, whether or not the user saved. The
+            // opened file then replaces the list, so the old edits are dropped without a second prompt.
             if (unsavedChanges)
             {
                 DialogResult dialogResult = MessageBox.Show("You have unsaved changes. Do you to save them now?", "Pay Item Editor", MessageBoxButtons.YesNo, MessageBoxIcon.Warning);
@@ -475,8 +476,6 @@ namespace PayItemEditor
                 {
                     SavePayItemFile();
                 }
-
-                unsavedChanges = false;
             }
 
             OpenPayItemFile();
@@ -544,7 +543,16 @@ namespace PayItemEditor
                 return;
             }
 
-            var aecMergeXml = XDocument.Load(PayItemEditorForm.AecMergeFilePath);
+            XDocument aecMergeXml;
+            try
+            {
+                aecMergeXml = XDocument.Load(PayItemEditorForm.AecMergeFilePath);
+            }
+            catch (Exception error)
+            {
+                MessageBox.Show($"Unable to load Pay Items from {PayItemEditorForm.AecMergeFilePath}\n\nError Message: {error.Message}", "Pay Item Editor", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                return;
+            }
             // Query for attribute values
             var existingPayItemQuery = from item in aecMergeXml.Descendants("PayItem").Where(item => item.Element("PayItemID").Element("ID").Value == payItemDisplayData.PayItemId)
                                        select new PayItemDisplayData
@@ -561,6 +569,7 @@ namespace PayItemEditor
                                        };
 
             var existingPayItems = existingPayItemQuery.ToList();
+            existingPayItems.AddRange(((List<PayItemDisplayData>)payItemDisplayDataBindingSource.DataSource).Where(x => x.PayItemId == payItemDisplayData.PayItemId));
 
             if (existingPayItems.Count > 0)
             {
@@ -661,9 +670,11 @@ namespace PayItemEditor
                     }
                 }
                 // When this changes the selected unit, SelectedIndexChanged reloads all three
-                // compute method lists. The description must therefore be set after the unit, or
-                // the reload would overwrite it.
+                // compute method lists. The compute methods and description must therefore be set
+                // after the unit, or the reload would overwrite them.
                 this.comboBoxUnitOfMeasure.SelectedItem = payItemDisplayData.UnitOfMeasure;
+                this.comboBoxComputeMethod.SelectedItem = payItemDisplayData.ComputeMethod;
+                this.comboBoxComputeMethod3D.SelectedItem = payItemDisplayData.ComputeMethod3D;
                 this.comboBoxComputeMethodDescription.SelectedItem = payItemDisplayData.ComputeMethodDescription;
 
                 // The id is the key that UpdateExistingPayItem replaces by, so it is locked while

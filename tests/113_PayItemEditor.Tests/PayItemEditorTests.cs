@@ -312,6 +312,22 @@ namespace PayItemEditor.Tests
         }
 
         [Fact]
+        public void EditThenAccept_ReplacesTheEditedPayItemWhenAnotherRowWasClicked()
+        {
+            PayItemEditorForm form = Open();
+            DataGridView grid = F<DataGridView>(form, "dataGridViewPayItems");
+            grid.Rows[1].Selected = true;
+            ModalDriver.Call(form, "editToolStripMenuItem_Click", null, EventArgs.Empty);
+            grid.CurrentCell = grid.Rows[0].Cells[0];
+
+            F<TextBox>(form, "textBoxPayItemDescription").Text = "PROJECT BENCH, CONCRETE";
+            Click(form, "buttonAccept_Click");
+
+            Assert.Equal(new[] { "PROJECT SHELTER", "PROJECT BENCH, CONCRETE" },
+                grid.Rows.Cast<DataGridViewRow>().Select(r => (string)r.Cells[1].Value));
+        }
+
+        [Fact]
         public void Delete_RemovesTheSelectedPayItemOnlyWhenConfirmed()
         {
             PayItemEditorForm form = Open();
