@@ -85,7 +85,7 @@ namespace GeotechDataManager
                 MessageBox.Show("Depth Must be a Positive Numeric Value or \r\nDelete Row by Right Clicking a Blue Cell and selecting \"Delete\".", 
                     "Fluid Loss Validation", MessageBoxButtons.OK, MessageBoxIcon.Error);
 
-                ((TextBox)dataGridViewFluidLosses.EditingControl).SelectAll();
+                (dataGridViewFluidLosses.EditingControl as TextBox)?.SelectAll();
             }
             else if(depth < 0)
             {
@@ -93,7 +93,7 @@ namespace GeotechDataManager
                 MessageBox.Show("Depth Must be a Positive Numeric Value or \r\nDelete Row by Right Clicking a Blue Cell and selecting \"Delete\".", 
                     "Fluid Loss Validation", MessageBoxButtons.OK, MessageBoxIcon.Error);
 
-                ((TextBox)dataGridViewFluidLosses.EditingControl).SelectAll();
+                (dataGridViewFluidLosses.EditingControl as TextBox)?.SelectAll();
             }
         }
 
