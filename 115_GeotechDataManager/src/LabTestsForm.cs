@@ -60,7 +60,9 @@ namespace GeotechDataManager
         {
             // The grid lists are separate from labTests, so clearing first keeps AddRange from
             // doubling entries.
+            List<LabTest> otherTests = labTests.Where(item => item.SampleType != "Sample" && item.SampleType != "Core" && item.SampleType != "Undisturbed").ToList();
             labTests.Clear();
+            labTests.AddRange(otherTests);
 
             // Rows added in a grid get no SampleType from its hidden column, so each grid's type
             // is stamped here before merging.

@@ -294,5 +294,22 @@ namespace GeotechDataManager.Tests
             Assert.Equal(new[] { "S-1", "U-1", "C-1", "S-2" }, tests.Select(t => t.SampleNumber));
             Assert.Equal(new[] { "Sample", "Undisturbed", "Core", "Sample" }, tests.Select(t => t.SampleType));
         }
+
+        [Fact]
+        public void LabTestsForm_SaveKeepsTestsOfAnotherSampleType()
+        {
+            var tests = new List<LabTest>
+            {
+                new LabTest { SampleType = "Sample", SampleNumber = "S-1", StartDepth = "2" },
+                new LabTest { SampleType = "sample", SampleNumber = "S-2", StartDepth = "4" },
+            };
+            using (new ModalDriver())
+            using (var form = new LabTestsForm(tests))
+            {
+                form.Show();
+                ModalDriver.Call(form, "buttonSave_Click", null, EventArgs.Empty);
+            }
+            Assert.Equal(new[] { "S-1", "S-2" }, tests.Select(t => t.SampleNumber));
+        }
     }
 }
