@@ -758,7 +758,7 @@ namespace C3DPoleDataManager
             DataGridViewRow row = dataGridViewLightPoleData.Rows[e.RowIndex];
             // Column 0 is the hidden ObjectID column bound to strDBObjectId. Cells[0] follows the
             // column's Index, not its DisplayIndex, so users reordering columns does not move it.
-            string strObjId = row.Cells[0].Value.ToString();
+            string strObjId = row.Cells[0].Value?.ToString();
             if (!String.IsNullOrEmpty(strObjId))
             {
                 try
@@ -887,7 +887,7 @@ namespace C3DPoleDataManager
         {
             if (e.RowIndex < 0) return;
             DataGridViewRow row = dataGridViewLoadCenter.Rows[e.RowIndex];
-            string strObjId = row.Cells[0].Value.ToString();
+            string strObjId = row.Cells[0].Value?.ToString();
             if (!string.IsNullOrEmpty(strObjId))
             {
                 try

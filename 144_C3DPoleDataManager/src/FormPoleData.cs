@@ -850,11 +850,12 @@ namespace C3DPoleDataManager
 
         private void dataGridViewLightPoleData_CellMouseDoubleClick(object sender, DataGridViewCellMouseEventArgs e)
         {
+            if (e.RowIndex < 0) return;
             DataGridViewRow row = this.dataGridViewLightPoleData.Rows[e.RowIndex];
             // Cells[0] is looked up by column index, not display index. AllowUserToOrderColumns
             // only changes display order, so a user dragging columns does not move the hidden
             // ObjectID column. It must stay first in the Columns collection.
-            string objectID = row.Cells[0].Value.ToString();
+            string objectID = row.Cells[0].Value?.ToString();
 
             if (!string.IsNullOrEmpty(objectID))
             {
@@ -1012,8 +1013,9 @@ namespace C3DPoleDataManager
         /// </summary>
         private void dataGridViewLoadCenter_CellMouseDoubleClick(object sender, DataGridViewCellMouseEventArgs e)
         {
+            if (e.RowIndex < 0) return;
             DataGridViewRow row = this.dataGridViewLoadCenter.Rows[e.RowIndex];
-            string objectID = row.Cells[0].Value.ToString();
+            string objectID = row.Cells[0].Value?.ToString();
 
             if (!string.IsNullOrEmpty(objectID))
             {
