@@ -193,9 +193,13 @@ namespace PELTELIN.CADD.GeotechnicalData
             boreHoleData.headerFooterData.Datum = workSheet.Cell(8, "D").Value.ToString();
             boreHoleData.headerFooterData.Northing = workSheet.Cell(9, "D").Value.ToString();
             boreHoleData.headerFooterData.Easting = workSheet.Cell(10, "D").Value.ToString();
-            // Elevation is read with GetDouble rather than TryParse, so a header value that is not
-            // numeric is not defaulted like the depths below; IsValidSpreadSheet reports it first.
-            boreHoleData.headerFooterData.Elevation = workSheet.Cell(11, "D").GetDouble();
+            // A blank or non-numeric elevation leaves the field at its default of 0;
+            // IsValidSpreadSheet reports a non-numeric value.
+            double elevation;
+            if (workSheet.Cell(11, "D").Value != null && double.TryParse(workSheet.Cell(11, "D").Value.ToString(), out elevation))
+            {
+                boreHoleData.headerFooterData.Elevation = elevation;
+            }
             boreHoleData.headerFooterData.Date = workSheet.Cell(12, "D").Value.ToString();
             boreHoleData.headerFooterData.Driller = workSheet.Cell(13, "D").Value.ToString();
             boreHoleData.headerFooterData.Hammer = workSheet.Cell(14, "D").Value.ToString();

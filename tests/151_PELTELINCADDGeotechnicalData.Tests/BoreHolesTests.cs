@@ -78,6 +78,21 @@ namespace GeotechnicalData.Tests
         }
 
         [Fact]
+        public void GetBoreHoleData_ReadsASheetWithABlankElevation()
+        {
+            string file = MakeWorkbook(wb =>
+            {
+                var ws = wb.AddWorksheet("B-1");
+                FillSheet(ws, "yes", "B-1");
+                ws.Cell(11, "D").Clear();
+            });
+
+            BoreHoles holes = BoreHoles.GetBoreHoleData(file);
+
+            Assert.Equal(0, Assert.Single(holes.boreHoleDataList).headerFooterData.Elevation);
+        }
+
+        [Fact]
         public void IsValidSpreadSheet_PassesAWellFormedLog()
         {
             string file = MakeWorkbook(wb => FillSheet(wb.AddWorksheet("B-1"), "yes", "B-1"));
