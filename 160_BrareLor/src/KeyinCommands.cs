@@ -94,7 +94,9 @@ namespace BrareLor {
                 // only.
                 CreateDrainageOutfallReport(outfallObjects);
             }
-            catch (System.Exception) { }
+            catch (System.Exception ex) {
+                MessageBox.Show(ex.Message);
+            }
         }
 
         private static void CreateDrainageOutfallReport(List<DrainageOutfallObject> outfallObjects) {
@@ -152,6 +154,11 @@ namespace BrareLor {
                     }
                     try {
                         wb.SaveAs(sfd.FileName);
+                    }
+                    catch (System.Exception) {
+                        throw new System.Exception("Error saving file");
+                    }
+                    try {
                         // The saved file is opened with whatever program Windows associates with
                         // its extension.
                         if (System.IO.File.Exists(sfd.FileName)) {
@@ -160,12 +167,12 @@ namespace BrareLor {
                             process.Start();
                         }
                     }
-                    catch (System.Exception) {
-                        throw new System.Exception("Error saving file");
-                    }
+                    catch (System.Exception) { }
                 }
             }
-            catch (System.Exception) { }
+            catch (System.Exception ex) {
+                MessageBox.Show(ex.Message);
+            }
         }
 
         private static LineElement CreateLineElement(DgnModel dgnModel) {

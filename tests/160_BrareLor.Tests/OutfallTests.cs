@@ -99,6 +99,18 @@ namespace BrareLor.Tests
             }
         }
 
+        /// <summary>A report that cannot be saved tells the user so.</summary>
+        [Fact]
+        public void ReportThatCannotBeSavedShowsTheError()
+        {
+            File.WriteAllText(Path.Combine(dir, "notafolder"), "");
+            using (ModalDriver driver = new ModalDriver().OnFileDialog(d => Path.Combine(dir, "notafolder", "report.xlsx")))
+            {
+                Ustation.Ustation.Run("BrareLor Report");
+                Assert.Equal(new[] { "Error saving file" }, driver.Messages);
+            }
+        }
+
         /// <summary>With no alignment chosen the placement stops with its error box after the cell is placed, before the
         /// item type is attached; Report then writes the headers only.</summary>
         [Fact]
