@@ -19,7 +19,7 @@ namespace BrareLor
         {
             DgnModel model = Session.Instance.GetActiveDgnModel();
             double uom = model.GetModelInfo().UorPerMaster;
-            DrainageOutfallObject drainagePoint = CreateDrainagePoint(new DPoint3d(cellElement.Origin.X * uom, cellElement.Origin.Y * uom, cellElement.Origin.Z));
+            DrainageOutfallObject drainagePoint = CreateDrainagePoint(new DPoint3d(cellElement.Origin.X * uom, cellElement.Origin.Y * uom, cellElement.Origin.Z * uom));
             var (latitude, longitude, gcs) = ConvertPointToLatLong(cellElement);
             drainagePoint.Latitude = latitude.ToString(CultureInfo.InvariantCulture);
             drainagePoint.Longitude = longitude.ToString(CultureInfo.InvariantCulture);

@@ -87,7 +87,7 @@ namespace BrareLor
         {
             DrainageOutfallObject drainagePoint = new DrainageOutfallObject();
 
-            // X and Y are divided by UorPerMaster and Z is left unchanged. With 1000 UORs per
+            // X, Y and Z are divided by UorPerMaster. With 1000 UORs per
             // master unit, X = 250000 becomes 250.
             drainagePoint.Point = AdjustPointWithUOM(point);
             // Each control must exist; otherwise the [0] index throws. An alignment must also be
@@ -144,7 +144,7 @@ namespace BrareLor
             double uom = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
             adjustedPt.X = point.X / uom;
             adjustedPt.Y = point.Y / uom;
-            adjustedPt.Z = point.Z;
+            adjustedPt.Z = point.Z / uom;
             return adjustedPt;
         }
 
@@ -168,7 +168,7 @@ namespace BrareLor
                     // be resolved.
                     app.AttachCellLibrary(appData.CellLibrary, Bentley.Interop.MicroStationDGN.MsdConversionMode.Never);
                     double uom = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
-                    Bentley.Interop.MicroStationDGN.Point3d origin = new Bentley.Interop.MicroStationDGN.Point3d() { X = point.X / uom, Y = point.Y / uom, Z = point.Z };
+                    Bentley.Interop.MicroStationDGN.Point3d origin = new Bentley.Interop.MicroStationDGN.Point3d() { X = point.X / uom, Y = point.Y / uom, Z = point.Z / uom };
                     Bentley.Interop.MicroStationDGN.Point3d scale = new Bentley.Interop.MicroStationDGN.Point3d() { X = cellScale, Y = cellScale, Z = cellScale };
 
                     Bentley.Interop.MicroStationDGN.CellElement cellElement = app.CreateCellElement2(appData.CellName, ref origin, ref scale, true, app.Matrix3dIdentity());

@@ -99,6 +99,18 @@ namespace BrareLor.Tests
             }
         }
 
+        /// <summary>In a 3D model the outfall cell is placed at the data point's elevation.</summary>
+        [Fact]
+        public void DialogPlacesTheOutfallCellAtThePointsElevation()
+        {
+            using (new ModalDriver())
+                Ustation.Ustation.Run("model 3d", "BrareLor Dialog", "point absolute 100,200,5", "reset");
+
+            var model = Session.Instance.GetActiveDgnModel();
+            ((DisplayableElement)model.GetElements().Single()).GetSnapOrigin(out var origin);
+            Assert.Equal(5 * model.GetModelInfo().UorPerMaster, origin.Z, 6);
+        }
+
         /// <summary>A report that cannot be saved tells the user so.</summary>
         [Fact]
         public void ReportThatCannotBeSavedShowsTheError()
