@@ -56,7 +56,7 @@ namespace ObjectDeCloaker
                                         BlockTableRecord ms = (BlockTableRecord)tsNested.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(docCurrent.Database), OpenMode.ForWrite);
                                         foreach (var id in ms.Cast<ObjectId>())
                                         {
-                                            var dbobj = (Entity)tsNested.GetObject(id, OpenMode.ForWrite);
+                                            var dbobj = (Entity)tsNested.GetObject(id, OpenMode.ForWrite, false, true);
                                             // Only hidden entities are touched. Visible ones keep
                                             // their layer, colour and weight.
                                             if (dbobj.Visible == false)

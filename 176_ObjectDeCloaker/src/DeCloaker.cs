@@ -63,7 +63,7 @@ namespace ObjectDeCloaker
 
                                         foreach (ObjectId objId in space.Cast<ObjectId>())
                                         {
-                                            Entity ent = tr.GetObject(objId, OpenMode.ForWrite) as Entity;
+                                            Entity ent = tr.GetObject(objId, OpenMode.ForWrite, false, true) as Entity;
                                             // Only entities whose Visible is false are changed and
                                             // counted. Entities that are already visible keep
                                             // their layer, colour and weight.
