@@ -18,7 +18,7 @@ namespace ObjectDeCloaker
         /// Set only by the colour dialog. DeCloak reads it only when the colour box is ticked.
         /// </summary>
         public Autodesk.AutoCAD.Colors.Color color;
-        public LineWeight lineWeight;
+        public LineWeight lineWeight = LineWeight.ByLayer;
         /// <summary>
         /// Fills the layer list from the active document, so a drawing must be open when the form
         /// is built.

@@ -121,6 +121,18 @@ namespace ObjectDeCloaker.Tests
         }
 
         [Fact]
+        public void DeCloak_WeightTickedButNeverChosen_KeepsByLayer()
+        {
+            using (var driver = new ModalDriver().On<MainForm>(f =>
+            {
+                F<CheckBox>(f, "checkBoxWeight").Checked = true;
+                F<Button>(f, "buttonProcess").PerformClick();
+            }))
+                Run(driver, "NETLOAD " + Plugin, "OPEN " + drawing, "DeCloak", "SAVE");
+            Assert.All(Entities(drawing), x => Assert.Equal(LineWeight.ByLayer, x.LineWeight));
+        }
+
+        [Fact]
         public void DeCloak_Cancelled_ChangesNothingAndReportsNothing()
         {
             using (var driver = new ModalDriver().On<MainForm>(f =>
