@@ -294,6 +294,7 @@ namespace Rebar
                     catch (Exception ex)
                     {
                         MessageBox.Show(ex.Message);
+                        return;
                     }
                 }
                 Process.Start(saveFileDialog1.FileName);

@@ -472,12 +472,13 @@ namespace Rebar
                     catch(Exception ex)
                     {
                         MessageBox.Show(ex.Message);
+                        return;
                     }
 
                 }
 
-                // The file is opened after the workbook is disposed, and this also runs when
-                // SaveAs failed and its error was shown.
+                // The file is opened after the workbook is disposed, and only when SaveAs
+                // succeeded.
                 Process.Start(report.FileName);
             }
         }
