@@ -328,7 +328,7 @@ namespace Rebar
                             DGVCards.Rows[rowIndex].Cells["N"].Style.BackColor = Color.White;
                             // H, J and K are in positions 8 to 10 and are cleared, while N in
                             // position 11 is kept.
-                            RemoveDataFromReadOnlyCell(true, true, false, false, false, false, false, false, true, true, false, true, rowIndex);
+                            RemoveDataFromReadOnlyCell(true, true, false, false, false, false, false, true, true, true, false, true, rowIndex);
                             break;
                         // Shape 17 opens A and B only. G stays locked even though A is open.
                         case "17":
@@ -495,7 +495,7 @@ namespace Rebar
                             DGVCards.Rows[rowIndex].Cells["N"].ReadOnly = false;
                             DGVCards.Rows[rowIndex].Cells["N"].Style.BackColor = Color.White;
                             // B through F and N are kept, and H, J, K and O are cleared.
-                            RemoveDataFromReadOnlyCell(true, true, false, false, false, false, false, false, true, true, false, true,rowIndex);
+                            RemoveDataFromReadOnlyCell(true, true, false, false, false, false, false, true, true, true, false, true,rowIndex);
                             break;
                         // Shape 41 opens the widest set: every dimension except A, G and O.
                         case "41":
