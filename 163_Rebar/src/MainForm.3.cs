@@ -1036,8 +1036,8 @@ namespace Rebar
                     break;
                 case "4":
                     // Each end bend adds the allowance from CalcBendLength for its style and bar
-                    // size. A style or size pair that is not listed adds -1.
-                    calcBendLength = (2 * BLengthToUse) + (2 * CLengthToUse) + Convert.ToDouble(CalcBendLength(A,BarSize)) + Convert.ToDouble(CalcBendLength(G, BarSize));
+                    // size. A style or size pair that is not listed adds nothing.
+                    calcBendLength = (2 * BLengthToUse) + (2 * CLengthToUse) + Math.Max(0.0, Convert.ToDouble(CalcBendLength(A,BarSize))) + Math.Max(0.0, Convert.ToDouble(CalcBendLength(G, BarSize)));
                 break;
                 case "5":
                     calcBendLength = (2 * BLengthToUse) + CLengthToUse + DLength + ELength;
@@ -1054,7 +1054,7 @@ namespace Rebar
                 case "9":
                     // hypot(D, C) is the sloped leg whose horizontal and vertical sides are D and
                     // C. For example, 3 and 4 give 5.
-                    calcBendLength = B + C + ELength + CalcBendLength(A,BarSize) + CalcBendLength(G,BarSize) + hypot(DLength, C);
+                    calcBendLength = B + C + ELength + Math.Max(0.0, CalcBendLength(A,BarSize)) + Math.Max(0.0, CalcBendLength(G,BarSize)) + hypot(DLength, C);
                 break;
                 case "10":
                     calcBendLength = BLengthToUse + CLengthToUse;
@@ -1081,10 +1081,10 @@ namespace Rebar
                     calcBendLength = ELength + FLength + ((NLength)-1) * DLength + ((NLength) - 2) * C + ((2 * NLength) - 2) * hypot(B, B);
                 break;
                 case "17":
-                    calcBendLength = BLengthToUse + CalcBendLength(A, BarSize);
+                    calcBendLength = BLengthToUse + Math.Max(0.0, CalcBendLength(A, BarSize));
                 break;
                 case "18":
-                    calcBendLength = BLengthToUse + CalcBendLength(A,BarSize) + CalcBendLength(G,BarSize);
+                    calcBendLength = BLengthToUse + Math.Max(0.0, CalcBendLength(A,BarSize)) + Math.Max(0.0, CalcBendLength(G,BarSize));
                 break;
                 case "19":
                     calcBendLength = (JLength + FLength + HLength + hypot(B,DLength) + hypot(C,ELength));
@@ -1131,7 +1131,7 @@ namespace Rebar
                     calcBendLength = B + C + DLength;
                 break;
                 case "33":
-                    calcBendLength = B + CalcBendLength(A,BarSize);
+                    calcBendLength = B + Math.Max(0.0, CalcBendLength(A,BarSize));
                 break;
                 case "34":
                     calcBendLength = B;

@@ -162,6 +162,20 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void BarLengthAddsNothingForAnEndWithoutABend()
+        {
+            CreateStructure("Wall");
+            AddUnit("Wall", "Stem", 1);
+            SelectUnit("Wall", "Stem[1]");
+            int row = Grid.Rows.Add("5", "C1", "4", "4", "0", "0", "0", "2", "", "3");
+            ModalDriver.Call(form, "UpdateCellsThatAreReadOnly", row);
+            ModalDriver.Call(form, "SaveCardsForSubUnit", Tree.SelectedNode);
+
+            Unit unit = ModalDriver.Field<System.Collections.Generic.List<Unit>>(form, "allUnits").Single(u => u.Name == "Wall");
+            Assert.Equal("10", unit.SubUnits.Single().Cards.Single().TotalLength);
+        }
+
+        [Fact]
         public void CompatibleReportWritesTheScheduleSheet()
         {
             CreateStructure("Culvert");
