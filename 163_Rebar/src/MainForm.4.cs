@@ -441,10 +441,10 @@ namespace Rebar
                 decimal decInches = (decLengthinfeet - decFeet) * 12;
                 decInches = Math.Round(decInches, 2);
                 decimal firstHalf = decInches - Math.Truncate(decInches);
-                // A remainder above .75 rounds the inches up. Example: 5.99 ft gives 11.88 in,
+                // A remainder of .875 or more rounds the inches up. Example: 5.99 ft gives 11.88 in,
                 // which becomes 12, then rolls over to 6 ft 0 in. The fraction .88*4 rounds to
                 // 4/4, which matches no case and so gives "".
-                if (Convert.ToDouble(firstHalf) > .75)
+                if (Convert.ToDouble(firstHalf) >= .875)
                 {
                     j = j + 1;
                 }

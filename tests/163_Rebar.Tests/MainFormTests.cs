@@ -176,6 +176,14 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void FeetAndInchesKeepTheInchOfAThreeQuarterRemainder()
+        {
+            // 5.98333 ft is 5 ft 11.8 in: shown as 5 ft 11 3/4 in.
+            Assert.Equal(new[] { "5", "11", "3/4" }, new[] { "feet", "inches", "fractions" }
+                .Select(t => (string)ModalDriver.Call(form, "GetFeetInchesOrFractionsBasedOnType", "5.98333", false, t)));
+        }
+
+        [Fact]
         public void CompatibleReportWritesTheScheduleSheet()
         {
             CreateStructure("Culvert");
