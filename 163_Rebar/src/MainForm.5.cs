@@ -210,7 +210,8 @@ namespace Rebar
                         // for this card. It carries the maximum dimension for varying bars. This
                         // test needs at least one token on the next line, and the last line is
                         // never checked.
-                        if (i + 1 != fileLocation.Length && Convert.ToInt32(fileLocation[i + 1].Split(' ').Where(x => !string.IsNullOrEmpty(x)).ToArray()[0]) == -1)
+                        bool continued = i + 1 != fileLocation.Length && Convert.ToInt32(fileLocation[i + 1].Split(' ').Where(x => !string.IsNullOrEmpty(x)).ToArray()[0]) == -1;
+                        if (continued && (card.BarType == "1" || card.BarType == "2"))
                         {
                             string[] dataTwo = fileLocation[i + 1].Split(' ').Where(x => !string.IsNullOrEmpty(x)).ToArray();
                             // A card with a continuation row is treated as one set.
@@ -223,9 +224,9 @@ namespace Rebar
                                     case "1":
                                         card.BLength = data[7];
                                         card.isBlankB = false;
-                                        // Only bar types 1 and 2 advance i, so only they consume
-                                        // the continuation row. For any other type the -1 row is
-                                        // read again as a card of its own on the next pass.
+                                        // Types 1 and 2 advance i here and the other types
+                                        // below, so the continuation row is consumed and not
+                                        // read again as a card of its own.
                                         i++;
                                         // Type 1 takes its B maximum from token 7 of the
                                         // continuation row.
@@ -265,6 +266,9 @@ namespace Rebar
                         }
                         else
                         {
+                            // Other bar types read no maximum, so their continuation row is
+                            // skipped and the card is read from its own row.
+                            if (continued) i++;
                             // Get Card data based on bar name
                             switch (card.BarType)
                             {

@@ -269,6 +269,23 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void BoxCulvertImportSkipsTheContinuationRowOfAnotherBarType()
+        {
+            string file = Path.Combine(dir, "box.PRN");
+            File.WriteAllLines(file, new[]
+            {
+                "5 101 x 10 3 0 0 12.5 0 0 0 0 0 0 0 0",
+                "-1 101 x 10 3 0 0 14 0 0 0 0 0 0 0 0",
+            });
+            using (new ModalDriver().OnFileDialog(d => file))
+                Click("pelteLinBoxCulvertToolStripMenuItem_Click");
+            Unit box = ModalDriver.Field<System.Collections.Generic.List<Unit>>(form, "allUnits").Single(u => u.Name == "Box Culvert");
+            Card card = box.SubUnits.Single().Cards.Single();
+            Assert.Equal("12.5", card.BLength);
+            Assert.False(card.isBlankB);
+        }
+
+        [Fact]
         public void LegacyImportReadsUnitsCommentsAndListsUnsupportedBarTypes()
         {
             string file = Path.Combine(dir, "old.INP");
