@@ -79,6 +79,7 @@ namespace Rebar
                 }
                 else if (UnitMouseOver != null && selectedTreeNode != null)
                 {
+                    TVunits.SelectedNode = UnitMouseOver;
                     contextMenuStrip2.Show(TVunits, e.Location);
                     renameSubUnitToolStripMenuItem.Enabled = true;
                 }
@@ -239,6 +240,12 @@ namespace Rebar
                 if (DGVCards.SelectedRows.Count > 0)
                 {
                     rowIndexFromMouseDown = DGVCards.HitTest(e.X, e.Y).RowIndex;
+                    // Over a header or empty space there is no row to paste at.
+                    if (rowIndexFromMouseDown < 0)
+                    {
+                        pasteCutRowsToolStripMenuItem.Visible = false;
+                        pasteCopiedRowsToolStripMenuItem.Visible = false;
+                    }
                     contextMenuStrip1.Show(DGVCards.PointToScreen(e.Location));
                 }
             }
@@ -353,8 +360,10 @@ namespace Rebar
         /// </summary>
         private void DGVCards_CurrentCellDirtyStateChanged(object sender, EventArgs e)
         {
-            // rowIndex is -1 when the mouse is over a header, so no commit or validation runs
-            // then.
+            int rowIndex = DGVCards.CurrentCell.RowIndex;
+            int columnIndex = DGVCards.CurrentCell.ColumnIndex;
+            // rowIndex is the edited cell's row; it is -1 for a header, so no commit or validation
+            // runs then.
             if (rowIndex >= 0)
             {
                 // Ends the current edit of the current cell
@@ -387,7 +396,7 @@ namespace Rebar
                                 {
                                     // CalcBendLength returns -1 for a bend that is not allowed;
                                     // the edited cell is then cleared instead of being kept.
-                                    if (CalcBendLength(Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["A"].Value), Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["BarSize"].Value)) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == Convert.ToDouble(-1))
                                     {
                                         // Editing column 0 checks both A and G, because the bar
                                         // size set there affects both bends.
@@ -404,7 +413,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["G"].Value.ToString() != "")
                                 {
-                                    if (CalcBendLength(Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["G"].Value), Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["BarSize"].Value)) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == Convert.ToDouble(-1))
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }
@@ -423,7 +432,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["A"].Value.ToString() != "")
                                 {
-                                    if (CalcBendLength(Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["A"].Value), Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["BarSize"].Value)) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == Convert.ToDouble(-1))
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }
@@ -441,7 +450,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["G"].Value.ToString() != "")
                                 {
-                                    if (CalcBendLength(Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["G"].Value), Convert.ToInt32(DGVCards.Rows[rowIndex].Cells["BarSize"].Value)) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == Convert.ToDouble(-1))
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }

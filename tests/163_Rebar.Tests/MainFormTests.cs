@@ -184,6 +184,22 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void ADecimalBendStyleIsClearedInsteadOfFailing()
+        {
+            CreateStructure("Wall");
+            AddUnit("Wall", "Stem", 1);
+            SelectUnit("Wall", "Stem[1]");
+            int row = Grid.Rows.Add("5", "C1", "4", "4", "0", "0", "0", "2", "", "3");
+            ModalDriver.Call(form, "UpdateCellsThatAreReadOnly", row);
+            Grid.CurrentCell = Grid.Rows[row].Cells["A"];
+            Grid.Rows[row].Cells["A"].Value = "2.5";
+
+            ModalDriver.Call(form, "DGVCards_CurrentCellDirtyStateChanged", Grid, EventArgs.Empty);
+
+            Assert.Equal("", Grid.Rows[row].Cells["A"].Value);
+        }
+
+        [Fact]
         public void CompatibleReportWritesTheScheduleSheet()
         {
             CreateStructure("Culvert");
