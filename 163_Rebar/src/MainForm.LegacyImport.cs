@@ -40,8 +40,8 @@ namespace Rebar
 
                     for (int i = 0; i < textlines.Length; i++)
                     {
-                        // Assumes every line has at least one character. An empty line makes
-                        // Substring(0, 1) throw and ends the import at that point.
+                        // Empty lines hold no row and are skipped.
+                        if (textlines[i].Length == 0) continue;
                         string firstChar = textlines[i].Substring(0, 1);
 
                         // A "*" row closes the current unit and starts a new one, numbered one
@@ -215,9 +215,8 @@ namespace Rebar
 
                             // A bar type that is not an integer, including a blank, makes
                             // Convert.ToInt32 throw here, outside every try. Types outside 1 to 43
-                            // are listed for the user, no card is added, and i does not move past
-                            // the paired max row. That row is then read as a row of its own,
-                            // starting from its first character.
+                            // are listed for the user, no card is added, and i moves past the
+                            // paired max row so it is not read as a row of its own.
                             if (Convert.ToInt32(c.BarType) < 1 || Convert.ToInt32(c.BarType) > 43)
                             {
                                 UnsupportedBarType ubt = new UnsupportedBarType
@@ -228,6 +227,7 @@ namespace Rebar
                                     BarType = c.BarType
                                 };
                                 unsupportedRows.Add(ubt);
+                                i++;
                             }
                             else
                             {
@@ -237,9 +237,8 @@ namespace Rebar
                                 // loop then moves past it.
                                 try
                                 {
-                                    // Bar type 8 is in the 1 to 43 range but has no case here, so
-                                    // i is not advanced for its max row. The flag switch below
-                                    // still treats 8 like 5.
+                                    // Bar type 8 is read like 5, as the flag switch below also
+                                    // treats it.
                                     switch (c.BarType)
                                     {
                                         // These types have one leg, B. The max value is always
@@ -274,8 +273,7 @@ namespace Rebar
                                             // a row that ends exactly at the last character of a
                                             // field, such as 33 characters for C, still reads it,
                                             // while a row of exactly 32 characters skips it. The
-                                            // fixed-bar path uses the field start (len > 27)
-                                            // instead.
+                                            // fixed-bar path uses the same tests.
                                             if (varies_len > 32) { c.CLength = ConvertLengthTo3Decimals(textlines[i].Substring(27, 6).Trim()); c.isBlankC = false; }
                                             // A length of 70 or 71 gives a short N from
                                             // Substring(69, 3). Lengths above 71 read all three
@@ -314,6 +312,7 @@ namespace Rebar
                                         case "5":
                                         case "6":
                                         case "7":
+                                        case "8":
                                         case "26":
                                         case "28":
                                         case "29":
@@ -718,39 +717,38 @@ namespace Rebar
 
                                 int len = textlines[i].Length;
 
-                                // Each leg is read only if the row goes past that field's start,
-                                // and each test is nested in the previous one. So legs fill from B
-                                // rightward with no gaps. A row that ends inside a field makes
-                                // that Substring throw: for example, a 30-character row reaches
-                                // Substring(27, 6) and fails.
-                                if (len > 27)
+                                // Each leg is read only if the row reaches that field's last
+                                // character, and each test is nested in the previous one. So legs
+                                // fill from B rightward with no gaps. A field cut short by the end
+                                // of the row is not read, nor is any field after it.
+                                if (len > 32)
                                 {
                                     c.CLength = ConvertLengthTo3Decimals(textlines[i].Substring(27, 6).Trim());
-                                    if (len > 33)
+                                    if (len > 38)
                                     {
                                         c.DLength = ConvertLengthTo3Decimals(textlines[i].Substring(33, 6).Trim());
-                                        if (len > 39)
+                                        if (len > 44)
                                         {
                                             c.ELength = ConvertLengthTo3Decimals(textlines[i].Substring(39, 6).Trim());
-                                            if (len > 45)
+                                            if (len > 50)
                                             {
                                                 c.FLength = ConvertLengthTo3Decimals(textlines[i].Substring(45, 6).Trim());
-                                                if (len > 51)
+                                                if (len > 56)
                                                 {
                                                     c.HLength = ConvertLengthTo3Decimals(textlines[i].Substring(51, 6).Trim());
-                                                    if (len > 57)
+                                                    if (len > 62)
                                                     {
                                                         c.JLength = ConvertLengthTo3Decimals(textlines[i].Substring(57, 6).Trim());
-                                                        if (len > 63)
+                                                        if (len > 68)
                                                         {
                                                             c.KLength = ConvertLengthTo3Decimals(textlines[i].Substring(63, 6).Trim());
-                                                            if (len > 69)
+                                                            if (len > 71)
                                                             {
                                                                 // N and O are kept as raw trimmed text. They are not
                                                                 // passed through ConvertLengthTo3Decimals like the
                                                                 // legs.
                                                                 c.NLength = textlines[i].Substring(69, 3).Trim();
-                                                                if (len > 72)
+                                                                if (len > 74)
                                                                 {
                                                                     c.OLength = textlines[i].Substring(72, 3).Trim();
                                                                 }

@@ -327,6 +327,16 @@ namespace Rebar.Tests
         }
 
         [Fact]
+        public void LegacyImportSkipsABlankLine()
+        {
+            string file = Path.Combine(dir, "blank.INP");
+            File.WriteAllLines(file, new[] { "U    2 WALL", "", "Z", "" });
+            using (new ModalDriver().OnFileDialog(d => file))
+                Click("legacyRebarFilesToolStripMenuItem_Click");
+            Assert.Equal(new[] { "Unit 1", "  WALL[2]" }, TreeTexts());
+        }
+
+        [Fact]
         public void LegacyImportNumbersTheUnitAfterAStarRowOnePastTheLast()
         {
             string file = Path.Combine(dir, "two.INP");
