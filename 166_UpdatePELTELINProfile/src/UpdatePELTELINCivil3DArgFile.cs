@@ -44,9 +44,9 @@ namespace UpdatePELTELINProfile
                 text = sr.ReadToEnd();
             }
 
-	    // Doubles each backslash so the replacement matches the escaped form used in the file,
-	    // e.g. C:\Tools becomes C:\\Tools.
-	    replacement = replacement.Replace("\\", "\\\\");
+	    // Doubles each backslash and adds a trailing separator so the replacement matches the escaped form used in the file,
+	    // e.g. C:\Tools becomes C:\\Tools\\.
+	    replacement = replacement.Replace("\\", "\\\\") + "\\\\";
             // The file is read fully and closed above before this writer truncates it.
             using (StreamWriter sw = new StreamWriter(FilePath))
             {

@@ -41,7 +41,7 @@ namespace UpdatePELTELINProfile.Tests
             var install = MakeInstall();
             Assert.Equal(0, Run(install, "Civil3D"));
             var expected = install.Replace("\\", "\\\\").ToUpper();
-            Assert.Equal("\"ACAD\"=\"" + expected + "Support;" + expected + "Fonts\"", Read(install, "PELTELIN2026C3D.arg"));
+            Assert.Equal("\"ACAD\"=\"" + expected + "\\\\Support;" + expected + "\\\\Fonts\"", Read(install, "PELTELIN2026C3D.arg"));
             Assert.Equal(Original, Read(install, "PELTELIN2026Acad.arg"));
         }
 
