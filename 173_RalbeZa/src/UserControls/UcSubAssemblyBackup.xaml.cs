@@ -191,11 +191,9 @@ namespace RalbeZa.UserControls
                                 if (data.DLL.Contains("PELTELINSubassemblies"))
                                 {
                                     string filenameonly = System.IO.Path.GetFileName(data.DLL);
-                                    // The source is rebuilt from the file name alone, under a
-                                    // folder keyed to the current year, e.g.
-                                    // C:\ProgramData\Autodesk\C3D
-                                    // <year>\enu\PELTELINSubassemblies\X.dll.
-                                    string PELTELINSubassemblyFile = @"C:\ProgramData\Autodesk\C3D " + DateTime.Now.Year.ToString() + @"\enu\PELTELINSubassemblies\" + filenameonly;
+                                    // The source is the assembly path recorded for the item,
+                                    // e.g. ...\enu\PELTELINSubassemblies\X.dll.
+                                    string PELTELINSubassemblyFile = data.DLL;
                                     System.IO.FileInfo dllFile = new System.IO.FileInfo(PELTELINSubassemblyFile);
                                     // A file already staged under the same name is skipped, so
                                     // repeated records copy only once.
@@ -229,6 +227,10 @@ namespace RalbeZa.UserControls
                 catch (Autodesk.AutoCAD.Runtime.Exception ex)
                 {
                     System.Windows.MessageBox.Show("Error Packaging file(s)" + ex.InnerException.ToString(), "Error Packaging file(s)", MessageBoxButton.OK);
+                }
+                catch (System.Exception ex)
+                {
+                    System.Windows.MessageBox.Show("Error Packaging file(s)" + ex.Message, "Error Packaging file(s)", MessageBoxButton.OK);
                 }
             }
             else
