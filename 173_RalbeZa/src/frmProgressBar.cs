@@ -15,6 +15,9 @@ namespace RalbeZa
     {
         private ProgressBar progressBar1;
         private PictureBox pictureBoxHolder;
+        private const int WmSysCommand = 0x0112;
+        private const int ScClose = 0xF060;
+        private bool userCloseRequest;
         /// <summary>
         /// Required designer variable.
         /// </summary>
@@ -30,13 +33,22 @@ namespace RalbeZa
             this.ControlBox = false;// prevent user from taking action via cancel
         }
 
+        protected override void WndProc(ref Message m)
+        {
+            if (m.Msg == WmSysCommand && (m.WParam.ToInt64() & 0xFFF0) == ScClose) this.userCloseRequest = true;
+            base.WndProc(ref m);
+        }
+
         
         /// <summary>
-        /// Every close request raised through Close asks for confirmation, and answering No keeps
-        /// the window open.
+        /// A close request made by the user through the window's system close command asks for
+        /// confirmation, and answering No keeps the window open.
         /// </summary>
         private void frmProgressBar_FormClosing(object sender, FormClosingEventArgs e)
         {
+            bool userClose = this.userCloseRequest;
+            this.userCloseRequest = false;
+            if (!userClose || e.CloseReason != CloseReason.UserClosing) return;
             if (MessageBox.Show("Are you sure you want to close?", "Confirm Close", MessageBoxButtons.YesNo) == DialogResult.Yes)
             {
                 // close it
