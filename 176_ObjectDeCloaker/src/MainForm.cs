@@ -18,7 +18,7 @@ namespace ObjectDeCloaker
         /// weight dialog.
         /// </summary>
         public Color color;
-        public LineWeight lineWeight;
+        public LineWeight lineWeight = LineWeight.ByLayer;
         private ColorDialog colorDialog1;
         private Button buttonColor;
         private Button buttonProcess;
