@@ -143,6 +143,12 @@ public partial class GeoTechToolsForm : Form
     /// </summary>
     private void buttonPlaceBorings_Click(object sender, EventArgs e)
     {
+        double blockScale;
+        if (checkBoxPlace2D.Checked && !double.TryParse(textBoxBlockScale.Text, out blockScale))
+        {
+            MessageBox.Show("Please enter a block scale.");
+            return;
+        }
         // The cursor is restored at the end of this handler.
         Cursor.Current = Cursors.WaitCursor;
         List<string> errors = new List<string>();
@@ -471,7 +477,10 @@ public partial class GeoTechToolsForm : Form
 
             // This raises comboBoxAlignments_SelectedIndexChanged, which may enable the place
             // button.
-            comboBoxAlignments.SelectedIndex = 0;
+            if (comboBoxAlignments.Items.Count > 0)
+            {
+                comboBoxAlignments.SelectedIndex = 0;
+            }
             textBoxSampleLineLeft.Enabled = true;
             textBoxSampleLineRight.Enabled = true;
         }

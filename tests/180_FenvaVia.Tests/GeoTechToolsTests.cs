@@ -151,6 +151,27 @@ namespace FenvaVia.Tests
         }
 
         [Fact]
+        public void GeoTechTools_PlaceWithTheBlockScaleCleared_AsksForAScaleAndPlacesNothing()
+        {
+            MakeDrawing("FL83-EF");
+            MakeBoreholes(true);
+            AcadSession session;
+            using (var driver = new ModalDriver().OnFileDialog(d => boreholes))
+            {
+                session = Run("NETLOAD " + Plugin, "OPEN " + drawing, "GeoTechTools");
+                var form = OpenForm<GeoTechToolsForm>();
+                F<Button>(form, "buttonBrowse").PerformClick();
+                F<TextBox>(form, "textBoxBlockScale").Text = "";
+                F<CheckBox>(form, "checkBoxPlace2D").Checked = true;
+                F<Button>(form, "buttonPlaceBorings").PerformClick();
+                Assert.Equal(new[] { "Please enter a block scale." }, driver.Messages);
+                form.Dispose();
+            }
+            session.Execute("SAVE");
+            Assert.Empty(Entities().OfType<BlockReference>());
+        }
+
+        [Fact]
         public void GeoTechTools_BrowseFileMissingLocation_ListsTheBoringsAndLeavesPlacementOff()
         {
             MakeDrawing("FL83-EF");
