@@ -330,6 +330,7 @@ namespace FenvaVia
                         Color Stratacolor = new Color();
 
                         Autodesk.Civil.DatabaseServices.Entity entity = tr.GetObject(objectID, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Entity;
+                        if (entity == null) continue;
                         ObjectId testid = entity.Id;
 
                         // The layer decides which rank dictionary, label list and property set
@@ -591,7 +592,7 @@ namespace FenvaVia
             {
                 Autodesk.Aec.DatabaseServices.Entity entity = tr.GetObject(id, OpenMode.ForWrite) as Autodesk.Aec.DatabaseServices.Entity;
 
-                string ttype = entity.DisplayName.ToString();
+                string ttype = entity == null ? "" : entity.DisplayName.ToString();
                 if (ttype.Contains("Cylinder"))
                 {
                     ids.Add(id);
@@ -602,6 +603,8 @@ namespace FenvaVia
 
 
             }
+            tr.Commit();
+            tr.Dispose();
             return ids;
         }
         /// <summary>
