@@ -1010,9 +1010,9 @@ namespace BELTALOR.Helpers
             try
             {
                 string temp = XmlHelper.GetAttributeValue(doc, xpath, attribute_name);
-                // Parsing follows the current culture; a missing or bad value returns
+                // Parsing uses the invariant culture; a missing or bad value returns
                 // default_value.
-                att_value = double.Parse(temp);
+                att_value = double.Parse(temp, System.Globalization.CultureInfo.InvariantCulture);
             }
             catch
             {

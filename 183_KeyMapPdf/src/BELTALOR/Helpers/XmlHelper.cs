@@ -682,7 +682,7 @@ namespace BELTALOR.Helpers
             double result = default_value;
             try
             {
-                result = double.Parse(GetAttributeValue(doc, xpath, attribute_name));
+                result = double.Parse(GetAttributeValue(doc, xpath, attribute_name), System.Globalization.CultureInfo.InvariantCulture);
             }
             catch { }
             return result;
