@@ -59,7 +59,7 @@ namespace KeyMapPdf
             mfrm.clipSquare.CreateTransientSquare(oMSApp);
             
             // Redraw screen
-            oMSApp.RedrawAllViews(MsdDrawingMode.MsdDrawingModeNormal);
+            oMSApp.RedrawAllViews(MsdDrawingMode.msdDrawingModeNormal);
         }
 
         public void Keyin(string Keyin)

@@ -199,7 +199,7 @@ namespace PlaceBlockGroup
 			{
 				placeElement.Element.Redraw(DrawMode);
 				
-				if (DrawMode == MsdDrawingMode.MsdDrawingModeNormal)
+				if (DrawMode == MsdDrawingMode.msdDrawingModeNormal)
 				{
                     Program.microstation.ActiveModelReference.AddElement(placeElement.Element);
                     // The graphic group is set after AddElement, and Rewrite is needed to store

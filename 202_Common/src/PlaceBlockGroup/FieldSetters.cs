@@ -168,7 +168,7 @@ namespace PlaceBlockGroup
 
             // The old graphics are erased before the text changes and redrawn afterwards, so the
             // view does not keep the stale text.
-            cellElement.Redraw(MsdDrawingMode.MsdDrawingModeErase);
+            cellElement.Redraw(MsdDrawingMode.msdDrawingModeErase);
 
             try
             {
@@ -195,7 +195,7 @@ namespace PlaceBlockGroup
                         break;
                     }
                 }
-                cellElement.Redraw(MsdDrawingMode.MsdDrawingModeNormal);
+                cellElement.Redraw(MsdDrawingMode.msdDrawingModeNormal);
                 return cellElement;
             }
             catch (Exception exception)

@@ -7,14 +7,12 @@ namespace Bentley.Interop.MicroStationDGN
         msdDrawingModeNormal = 0,
         Normal = 0,
         Erase = 1,
-        MsdDrawingModeErase = 1,
         Hilite = 2,
         msdDrawingModeHilite = 2,
         Temporary = 3,
         TemporaryErase = 4,
         Xor = 6,
         msdDrawingModeOverlay = 8,
-        MsdDrawingModeNormal = 0,
         /// <summary>The long name 216's add-in uses.</summary>
         msdDrawingModeErase = 1,
     }
