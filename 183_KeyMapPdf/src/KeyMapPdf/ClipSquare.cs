@@ -160,8 +160,8 @@ namespace KeyMapPdf
             }
 
             this.size = TopRight.X - lowerLeft.X;
-            this.point.X = lowerLeft.X;
-            this.point.Y = lowerLeft.Y;
+            this.point.X = lowerLeft.X + (this.size / 2);
+            this.point.Y = lowerLeft.Y + (this.size / 2);
         }
     }
 }
