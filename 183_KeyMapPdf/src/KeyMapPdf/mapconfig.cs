@@ -1,4 +1,5 @@
 using KeyMapPdf.BELTALOR.Helpers;
+using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
 using System.Xml;
@@ -29,10 +30,10 @@ namespace KeyMapPdf
                 XmlElement mapOffset = mapConfigSection["mapOffset"];
                 XmlElement mapSize = mapConfigSection["mapSize"];
 
-                MapOffset.X = double.Parse(mapOffset.GetAttribute("x"));
-                MapOffset.Y = double.Parse(mapOffset.GetAttribute("y"));
-                MapOffset.Z = double.Parse(mapOffset.GetAttribute("z"));
-                MapSize.Inches = double.Parse(mapSize.GetAttribute("inches"));
+                MapOffset.X = double.Parse(mapOffset.GetAttribute("x"), CultureInfo.InvariantCulture);
+                MapOffset.Y = double.Parse(mapOffset.GetAttribute("y"), CultureInfo.InvariantCulture);
+                MapOffset.Z = double.Parse(mapOffset.GetAttribute("z"), CultureInfo.InvariantCulture);
+                MapSize.Inches = double.Parse(mapSize.GetAttribute("inches"), CultureInfo.InvariantCulture);
                 return 1;
             }
         }
