@@ -48,9 +48,12 @@ namespace LevelAddEdit
 
             DgnFile dgnfile = Session.Instance.GetActiveDgnFile();
             FileLevelCache fileLevelCache = Session.Instance.GetActiveDgnFile().GetLevelCache();
-            // The result is used without a null check, so a name that matches no level fails on
-            // the next line.
+            // A name that matches no level returns null before any edit is made.
             LevelHandle levelHandle = fileLevelCache.GetLevelByName(levelData.levelName, true);
+            if (levelHandle == null || !levelHandle.IsValid)
+            {
+                return null;
+            }
             EditLevelHandle eLevelHandle = levelHandle.GetEditHandle();
             LevelDefinitionColor levelColor = new LevelDefinitionColor(levelData.color, Session.Instance.GetActiveDgnFile());
             eLevelHandle.SetByLevelColor(levelColor);
@@ -88,9 +91,9 @@ namespace LevelAddEdit
             {
                 // Prefixing ## turns the create restriction line into a comment, which lifts the
                 // restriction.
-                lines = lines.Replace("_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE");
+                lines = lines.Replace("##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE").Replace("_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE");
                 System.IO.File.WriteAllText(path, lines);
-                lines = lines.Replace("_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE");
+                lines = lines.Replace("##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE").Replace("_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE");
                 System.IO.File.WriteAllText(path, lines);
             }
         }

@@ -14,11 +14,11 @@ namespace LevelAddEdit
             var lines = System.IO.File.ReadAllText(path);
             if (lines.Contains("_USTN_CAPABILITY"))
             {
-                lines = lines.Replace("_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE");
+                lines = lines.Replace("##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE").Replace("_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE", "##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE");
                 // The file is written after each replacement, so a failure on the second write
                 // leaves only the first change saved.
                 System.IO.File.WriteAllText(path, lines);
-                lines = lines.Replace("_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE");
+                lines = lines.Replace("##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE").Replace("_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE", "##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE");
                 System.IO.File.WriteAllText(path, lines);
             }
         }

@@ -69,7 +69,8 @@ namespace LevelAddEdit.Tests
         [Fact]
         public void EditLevel_FailsForALevelThatIsNotThere()
         {
-            Assert.ThrowsAny<Exception>(() => AddEditLevel.EditLevel(new LevelData { levelName = "NOPE" }, true));
+            Assert.Null(AddEditLevel.EditLevel(new LevelData { levelName = "NOPE" }, true));
+            Assert.Null(HostRuntime.ActiveDesign.FindLevel("NOPE"));
         }
 
         [Fact]
@@ -82,6 +83,19 @@ namespace LevelAddEdit.Tests
             AddEditLevel.UnlockLevels(cfg);
             Assert.Equal("##_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE\n##_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE\nOTHER = 1\n", File.ReadAllText(cfg));
 
+            AddEditLevel.LockLevels(cfg);
+            Assert.Equal(text, File.ReadAllText(cfg));
+        }
+
+        [Fact]
+        public void UnlockTwiceThenLock_RestoresTheCapabilityLines()
+        {
+            string cfg = Path.Combine(dir, "PELTELIN.cfg");
+            string text = "_USTN_CAPABILITY \t\t= -CAPABILITY_LEVELS_CREATE\n_USTN_CAPABILITY \t\t> +CAPABILITY_ALLOW_LEVELS_DELETE\n";
+            File.WriteAllText(cfg, text);
+
+            AddEditLevel.UnlockLevels(cfg);
+            AddEditLevel.UnlockLevels(cfg);
             AddEditLevel.LockLevels(cfg);
             Assert.Equal(text, File.ReadAllText(cfg));
         }
