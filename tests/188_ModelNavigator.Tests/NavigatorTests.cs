@@ -68,6 +68,19 @@ namespace ModelNavigator.Tests
         }
 
         [Fact]
+        public void FirstAndPrevious_OnAnEmptyList_DoNothing()
+        {
+            Ustation.Ustation.Run("file new \"" + Path.Combine(dir, "other.dgn") + "\"");
+            Box("checkBoxDesign").Checked = false;
+            Assert.Empty(Listed);
+
+            Click("buttonPrevious");
+            Click("buttonFirstModel");
+            Assert.Equal(-1, Combo.SelectedIndex);
+            Assert.Equal("Default", HostRuntime.ActiveModel.Name);
+        }
+
+        [Fact]
         public void ClearingTheDesignBox_ActivatesTheFirstListedModel()
         {
             Box("checkBoxDesign").Checked = false;

@@ -214,7 +214,7 @@ namespace ModelNavigator
     private void buttonPrevious_Click (object sender, EventArgs e)
     {
       // The guard keeps the index at 0 or above even if the button is clicked at the first item.
-      if (comboBoxModelNames.SelectedIndex != 0)
+      if (comboBoxModelNames.SelectedIndex > 0)
       { 
         comboBoxModelNames.SelectedIndex = comboBoxModelNames.SelectedIndex - 1;
       }
@@ -236,7 +236,8 @@ namespace ModelNavigator
 
     private void buttonFirstModel_Click (object sender, EventArgs e)
     {
-      comboBoxModelNames.SelectedIndex = 0;
+      if (comboBoxModelNames.Items.Count > 0)
+        comboBoxModelNames.SelectedIndex = 0;
 
     } // buttonFirstModel_Click
 
