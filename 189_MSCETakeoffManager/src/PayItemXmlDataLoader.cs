@@ -112,14 +112,13 @@ namespace MSCETakeoffManager
 
                             var computeMethodSplit = item.computeMethod.ToUpper();
                             // This keeps the compute method text before the first '='; for
-                            // example, "AB=C" gives "AB". A compute method with no '=' makes
-                            // IndexOf return -1, and Remove then throws
-                            // ArgumentOutOfRangeException.
-                            var computeMethod = computeMethodSplit.Remove(computeMethodSplit.IndexOf("="));
+                            // example, "AB=C" gives "AB". A compute method with no '=' is
+                            // kept whole.
+                            var computeMethod = computeMethodSplit.IndexOf("=") >= 0 ? computeMethodSplit.Remove(computeMethodSplit.IndexOf("=")) : computeMethodSplit;
 
                             #region Adhocs
                             // Adhoc Element
-                            foreach (var adhoc in item.Adhocs.Elements())
+                            foreach (var adhoc in (item.Adhocs != null ? item.Adhocs.Elements() : Enumerable.Empty<XElement>()))
                             {
                                 var adhocName = adhoc.Attribute("Name").Value.ToUpper();
                                 var adhocValue = adhoc.Attribute("Value").Value;

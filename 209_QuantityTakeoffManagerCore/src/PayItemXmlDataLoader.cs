@@ -77,7 +77,7 @@ namespace QuantityTakeoffManagerCore
                                 payItemData.ComputeMethodData.ComputeMethod = payItem.computeMethod.ToUpper();
                                 payItemData.ComputeMethodData.ComputeMethodDescription = payItem.computeMethodDescription;
 
-                                foreach (XElement w in payItem.Adhocs.Elements())
+                                foreach (XElement w in (payItem.Adhocs != null ? payItem.Adhocs.Elements() : Enumerable.Empty<XElement>()))
                                 {
                                     var name = w.Attribute("Name").Value.ToUpper();
                                     var value = w.Attribute("Value").Value;

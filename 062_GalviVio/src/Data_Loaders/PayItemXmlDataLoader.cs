@@ -79,7 +79,7 @@ namespace GalviVio.Data_Loaders {
                                         payItem.ComputeMethodData.UnitOfMeasure = element.unitOfMeasure.ToUpper();
                                         payItem.ComputeMethodData.ComputeMethod = element.computeMethod.ToUpper();
                                         payItem.ComputeMethodData.ComputeMethodDescription = element.computeMethodDescription;
-                                        foreach (XElement adhoc in element.Adhocs.Elements()) {
+                                        foreach (XElement adhoc in (element.Adhocs != null ? element.Adhocs.Elements() : Enumerable.Empty<XElement>())) {
                                             // Only the name is upper-cased; the value is stored as
                                             // written in the catalog.
                                             string adhocName = adhoc.Attribute("Name").Value.ToUpper(), adhocValue = adhoc.Attribute("Value").Value;
