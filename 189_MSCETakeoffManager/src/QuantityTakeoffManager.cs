@@ -751,7 +751,7 @@ namespace MSCETakeoffManager
                     CurveVector arcElementCurveVector = arcElement.GetCurveVector();
                     LoadCurveVectorData(alignment, elementQuantityData, arcElementCurveVector, unitsPerMeter);
                     break;
-                case "bsplinecurvelement":
+                case "bsplinecurveelement":
                     BSplineCurveElement bsplineCurveElement = (Bentley.DgnPlatformNET.Elements.BSplineCurveElement)elementQuantityData.Element;
                     CurveVector bsplineCurveElementCurveVector = bsplineCurveElement.GetCurveVector();
                     LoadCurveVectorData(alignment, elementQuantityData, bsplineCurveElementCurveVector, unitsPerMeter);
@@ -766,7 +766,7 @@ namespace MSCETakeoffManager
                     CurveVector complexStringElementCurveVector = complexStringElement.GetCurveVector();
                     LoadCurveVectorData(alignment, elementQuantityData, complexStringElementCurveVector, unitsPerMeter);
                     break;
-                case "curvelement":
+                case "curveelement":
                     CurveElement curveElement = (Bentley.DgnPlatformNET.Elements.CurveElement)elementQuantityData.Element;
                     CurveVector curveElementCurveVector = curveElement.GetCurveVector();
                     LoadCurveVectorData(alignment, elementQuantityData, curveElementCurveVector, unitsPerMeter);
