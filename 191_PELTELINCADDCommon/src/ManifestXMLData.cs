@@ -38,9 +38,8 @@ namespace PELTELIN.CADD.Common
         public string CreatedBy
         {
             get { return createdBy; }
-            // The incoming value is ignored, so reading a manifest always replaces CreatedBy with
-            // this assembly's name.
-            set { createdBy = Assembly.GetExecutingAssembly().GetName().Name; }
+            // The incoming value is kept, so reading a manifest preserves its CreatedBy.
+            set { createdBy = value; }
         }
 
         private string version = Assembly.GetExecutingAssembly().GetName().Version.ToString();
@@ -49,9 +48,8 @@ namespace PELTELIN.CADD.Common
         public string Version
         {
             get { return version; }
-            // The incoming value is ignored, so the version read from a file is lost and the
-            // running assembly's version is kept.
-            set { version = Assembly.GetExecutingAssembly().GetName().Version.ToString(); }
+            // The incoming value is kept, so the version read from a file is preserved.
+            set { version = value; }
         }
 
         /*---------SubSet---------------*/

@@ -171,7 +171,7 @@ namespace PELTELIN.CADD.Common
         private string softwareVersion = Assembly.GetExecutingAssembly().GetName().Version.ToString();
         
         /// <summary>
-        /// Unlike the manifest, these setters keep the value read from the file, trimmed.
+        /// These setters keep the value read from the file, trimmed.
         /// </summary>
         [XmlAttribute("Version")]
         public string SoftwareVersion
