@@ -143,9 +143,8 @@ namespace PELTELIN.CADD.Common
         public string CreateDateTime
         {
             get { return createDateTime; }
-            // The incoming value is ignored, so reading a file sets CreateDateTime to the moment
-            // of reading, not the stored time.
-            set { createDateTime = DateTime.Now.ToString("o"); }
+            // The incoming value is kept, so reading a file restores the stored time.
+            set { createDateTime = value; }
         }
 
 

@@ -100,6 +100,18 @@ namespace PELTELIN.CADD.Common.Tests
             Assert.Equal("S-1", sheet.SheetNumber);
             Assert.Equal("Leon", sheet.County);
         }
+
+        [Fact]
+        public void SSOManifest_Deserialize_KeepsTheStoredCreationTime()
+        {
+            string path = Path.Combine(TempDir(), "sso.xml");
+            File.WriteAllText(path, "<SSOManifest ProjectKey=\"K1\" CreateDateTime=\"2020-01-02T03:04:05.0000000+00:00\"><ForeignSheets/></SSOManifest>");
+
+            using (var util = new SSOManifestXMLUtilities())
+            {
+                Assert.Equal("2020-01-02T03:04:05.0000000+00:00", util.DeserializeSSOManifestXMLFile(path).CreateDateTime);
+            }
+        }
     }
 
     public class PayItemXmlDataLoaderTests
