@@ -80,7 +80,7 @@ namespace PELTELIN.CADD.Common
             ManifestXMLData manifestXMLData = null;
 
             //0) Create a FileStream object and specify the file to be loaded.
-            using (FileStream fs = new FileStream(manifestXmlFilePath, FileMode.Open))
+            using (FileStream fs = new FileStream(manifestXmlFilePath, FileMode.Open, FileAccess.Read))
             {
                 //1) Call Deserialize() on the XmlSerializer
                 manifestXMLData = (ManifestXMLData)serializer.Deserialize(fs);

@@ -58,7 +58,7 @@ namespace PELTELIN.CADD.Common
 
             // FileMode.Open throws FileNotFoundException for a missing file; the using block
             // closes the stream on every exit path.
-            using (FileStream fs = new FileStream(ssoManifestFilePath, FileMode.Open))
+            using (FileStream fs = new FileStream(ssoManifestFilePath, FileMode.Open, FileAccess.Read))
             {
                 ssoManifestXMLData = (SSOManifestXMLData)serializer.Deserialize(fs);
             }
