@@ -114,7 +114,7 @@ namespace PELTELIN.CADD.Common
         public class SignedFileXMLData
         {
             /// <summary>
-            /// Not written to XML; it is the only input to GetHashCode.
+            /// Not written to XML; it is not used by GetHashCode.
             /// </summary>
             [XmlIgnore]
             public int value;
@@ -158,11 +158,11 @@ namespace PELTELIN.CADD.Common
             }
 
             /// <summary>
-            /// URL-equal entries hash alike only if their value fields are also equal.
+            /// URL-equal entries hash alike, matching Equals.
             /// </summary>
             public override int GetHashCode()
             {
-                return value;
+                return URL.ToUpper().GetHashCode();
             }
         }
 
