@@ -146,6 +146,10 @@ namespace PELTELIN.CADD.Common.Xml
             this.Description.SeasonHiWaterDate = borehole.Description.SeasonHiWaterDate;
             this.Description.ArtesianDepth = borehole.Description.ArtesianDepth;
             this.Description.ArtesianHead = borehole.Description.ArtesianHead;
+            foreach (BoreHoleCustomLabel label in borehole.Description.CustomLabels)
+            {
+                this.Description.CustomLabels.Add(new BoreHoleCustomLabel { Label = label.Label, Value = label.Value });
+            }
 
             // copy the location
             this.Location.Elevation = borehole.Location.Elevation;
