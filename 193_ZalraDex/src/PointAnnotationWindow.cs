@@ -116,7 +116,11 @@ namespace ZalraDex
 
                         if (CheckBoxAnnoOffset.IsChecked == true)
                         {
-                            int offsetSide = 0;
+                            DPoint3d sidePt = new DPoint3d();
+                            sidePt.X = GeometryHelper.ConvertUORToMeter(point.Easting);
+                            sidePt.Y = GeometryHelper.ConvertUORToMeter(point.Northing);
+                            LinearPoint sideHit = selectedAlignment.Alignment.LinearGeometry.ProjectPointOnPerpendicular(sidePt);
+                            int offsetSide = Math.Sign(sideHit.IsOnExtension ? sideHit.OffsetOnExtension : sideHit.Offset);
                             if (CheckBoxUsePrefixSuffixForSide.IsChecked == true)
                             {
                                 if (offsetSide < 0) //LeftOffsets are negative
@@ -167,7 +171,7 @@ namespace ZalraDex
                         pt.X = easting;
                         pt.Z = elevation;
 
-                        GeoPoint3D loc = gcs.LatLongFromCartesian(ref pt);
+                        GeoPoint3D loc = gcs.LatLongFromMasterUnits(ref pt);
                         latitude = loc.Latitude;
                         formattedLatitude = this.FormatAngle(latitude);
                         longitude = loc.Longitude;
