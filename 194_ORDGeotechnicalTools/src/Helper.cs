@@ -307,7 +307,7 @@ namespace ORDGeotechnicalTools
                     }
                 }
                 // we did not find a match
-                foreach (StationEquationStartEnd stationEquationStartEnd1 in stationEquations)
+                foreach (StationEquationStartEnd stationEquationStartEnd1 in Enumerable.Reverse(stationEquations))
                 {
                     if (station >= stationEquationStartEnd1.startEquationStation)
                     {
@@ -322,9 +322,9 @@ namespace ORDGeotechnicalTools
                 stationString = stationString.Replace("+", string.Empty);
                 double station = 0;
                 double.TryParse(stationString, out station);
-                double startStation = alignment.Stationing.StartStation;
+                double startStation = alignment.Stationing?.StartStation ?? 0;
                 double stationStripped = GeometryHelper.ConvertMasterToMeter(station);
-                double distanceAlongCorrectedForStationEquations = stationStripped - startStation + alignment.Stationing.DistanceAlong;
+                double distanceAlongCorrectedForStationEquations = stationStripped - startStation + (alignment.Stationing?.DistanceAlong ?? 0);
                 return distanceAlongCorrectedForStationEquations;
             }
             return distanceAlong;
