@@ -193,9 +193,8 @@ namespace ORDGeotechnicalTools
             ItemType result = null;
 
             ItemTypeLibrary lib = null;
-            // lib is reassigned inside the loop, so only the object from this first lookup is
-            // disposed when the using block ends.
-            using (lib = ItemTypeLibrary.FindByName(libraryName, Session.Instance.GetActiveDgnFile()))
+            // lib is not disposed here, so the returned item type stays valid for the caller.
+            lib = ItemTypeLibrary.FindByName(libraryName, Session.Instance.GetActiveDgnFile());
             {
                 if (lib != null) 
                 {                  
@@ -218,13 +217,12 @@ namespace ORDGeotechnicalTools
                         if (lib != null)
                         {
                             // The library found in a DgnLib is cloned and written into the active
-                            // file. The item type returned below still comes from the DgnLib copy,
-                            // not the clone.
+                            // file. The item type returned below comes from the clone.
                             var cloneLibrary = lib.CloneForFile(Session.Instance.GetActiveDgnFile());                           
                             cloneLibrary.Write();
 
 
-                            ItemType itemType = lib.GetItemTypeByName(itemTypeName);
+                            ItemType itemType = cloneLibrary.GetItemTypeByName(itemTypeName);
                             if (itemType != null)
                             {
                                 result = itemType;
