@@ -130,6 +130,16 @@ namespace PavementMarkingToolsCore.Tests
         }
 
         [Fact]
+        public void FdotStripeXData_ListsEveryValueOfTheRecordAStripeGets()
+        {
+            ObjectId line = AddLine(new Point3d(0, 0, 0), new Point3d(10, 0, 0));
+            StripingUtilityDWG.AddStripeXrecord(line, Marking("0711 11 125", "SOLID, WHITE, 12", "PMK_SEPARATION"), "Ramp A");
+            string text = Run("FDOTSTRIPEXDATA", Curve(line).Handle.ToString());
+            Assert.Contains("Ramp A", text);
+            Assert.DoesNotContain("; error", text);
+        }
+
+        [Fact]
         public void Separation_DrawsStripesAtTheSpacingBetweenBothEdges()
         {
             ObjectId edge1 = AddLine(new Point3d(0, 0, 0), new Point3d(100, 0, 0));

@@ -570,14 +570,14 @@ namespace PavementMarkingTool.Drawing
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, str));
 
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOPayItemFormulaParameters"));
-                // The value here is a string even though the code is the 16-bit integer one. The
-                // same holds for the group below.
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                // The value here is a 16-bit integer to match the code. The same holds for the
+                // group below.
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id));
 
                 // AeccUiQTOEntityPayItemData only contains the PayItemNumber.
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id)); //PavtPayItem
             }
             catch (System.Exception ex)
@@ -1053,7 +1053,7 @@ namespace PavementMarkingTool.Drawing
                 // buffer here.
                 Entity ent = (Entity)tr.GetObject(entyId, OpenMode.ForRead, true);
                 ResultBuffer rb = ent.XData;
-                return rb.AsArray();
+                return rb == null ? null : rb.AsArray();
             }
         }
 
@@ -1088,7 +1088,7 @@ namespace PavementMarkingTool.Drawing
 
                     foreach (TypedValue tv in tvList)
                     {
-                        string strval = String.Format("{0} {1}", PropertyNames[indexer], tv.ToString());
+                        string strval = String.Format("{0} {1}", indexer < PropertyNames.Count ? PropertyNames[indexer] : string.Empty, tv.ToString());
                         Active.InfoMessage(strval);
                         indexer++;
                     }

@@ -108,7 +108,7 @@ namespace PavementMarkingToolsCore.Drawing
 
                     foreach (TypedValue tv in tvList)
                     {
-                        string strval = String.Format("{0} {1}", PropertyNames[indexer], tv.ToString());
+                        string strval = String.Format("{0} {1}", indexer < PropertyNames.Count ? PropertyNames[indexer] : string.Empty, tv.ToString());
                         Active.InfoMessage(strval);
                         indexer++;
                     }
