@@ -123,6 +123,8 @@ namespace PavementMarkingTool
                         return;
                     }
 
+                    startpoint = polylineEntity.StartPoint;
+                    endpoint = polylineEntity.EndPoint;
                     curveEntity1 = polylineEntity;
 
                     StripingUtilityDWG.UpdateFirstUserControlValues(payItemNumberString);
@@ -169,8 +171,13 @@ namespace PavementMarkingTool
                     return;
                 }
 
-                // This throws when no alignment is selected; the outer catch only logs it, so
-                // nothing is drawn and no message is shown.
+                // The user is told to select an alignment when none is selected.
+                if (AlignmentCombo.SelectedItem is null)
+                {
+                    Active.InfoMessage("Select alignment and try again.");
+                    CleanUpCurveEntities();
+                    return;
+                }
                 string selectedAlignmentStr = AlignmentCombo.SelectedItem.ToString();
 
                 DivergeStripes.Draw(Program.iStripe, avgArcCenterLine, curveEntity1, curveEntity2, selectedAlignmentStr);

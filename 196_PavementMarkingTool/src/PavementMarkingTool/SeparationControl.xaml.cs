@@ -117,6 +117,8 @@ namespace PavementMarkingTool
                         CleanUpCurveEntities();
                         return;
                     }
+                    startpoint = cEntity.StartPoint;
+                    endpoint = cEntity.EndPoint;
                     curveEntity1 = cEntity;
                     StripingUtilityDWG.UpdateFirstUserControlValues(EntityType);
                     StripingUtilityDWG.FormatPointFieldContent(selAlignment1, curveEntity1);
@@ -158,8 +160,14 @@ namespace PavementMarkingTool
                     CleanUpCurveEntities();
                     return;
                 }
-                // SelectedItem is null when no alignment is selected, and ToString then throws.
-                // The catch below only logs that error.
+                // SelectedItem is null when no alignment is selected, so the user is asked to
+                // select one before drawing.
+                if (AlignmentCombo.SelectedItem is null)
+                {
+                    Active.InfoMessage("Select alignment and try again.");
+                    CleanUpCurveEntities();
+                    return;
+                }
                 var alignmentName = AlignmentCombo.SelectedItem.ToString();
                 SeparationStripes.DrawByEntity(Program.iStripe, centerLine, curveEntity1, curveEntity2, alignmentName);
                 
