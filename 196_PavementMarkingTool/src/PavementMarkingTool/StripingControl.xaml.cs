@@ -804,8 +804,8 @@ namespace PavementMarkingTool
         }
 
         /// <summary>
-        /// Returns true once a valid stripe entity is picked, even if its pay item cannot be found
-        /// in the database. The transaction is never committed, so disposing it only ends the read.
+        /// Returns true once a valid stripe entity is picked and its pay item is found in the
+        /// database. The transaction is never committed, so disposing it only ends the read.
         /// </summary>
         private bool SelectStripePaymentMarking(ref PavementMarking pavementMarking)
         {
@@ -842,7 +842,7 @@ namespace PavementMarkingTool
 
                 pavementMarking = GetPavementMarking(pavement.PayItem, pavement.Description);
 
-                return true;
+                return pavementMarking != null;
             }
         }
 
