@@ -174,20 +174,20 @@ namespace BraviLia
         public static Alignment FindAlignmentByName(string name)
         {
 
-            // A plain name is searched only in the active geometric model, by substring. A
-            // qualified name skips straight to the attachments.
+            // A plain name is searched first in the active geometric model, by substring, then in
+            // the attachments. A qualified name skips straight to the attachments.
             if (false == name.Contains(":"))
             {
                 var geomodel = ConsensusConnectionEdit.GetActive().GetActiveGeometricModel();
 
-                if (geomodel == null)
-                    return null;
-
-                foreach (var alignment in geomodel.Alignments)
+                if (geomodel != null)
                 {
-                    if (alignment.Name.Contains(name))
+                    foreach (var alignment in geomodel.Alignments)
                     {
-                        return alignment;
+                        if (alignment.Name.Contains(name))
+                        {
+                            return alignment;
+                        }
                     }
                 }
             }

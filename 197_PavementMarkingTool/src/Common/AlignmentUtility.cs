@@ -23,8 +23,8 @@ public static partial class AlignmentUtility
     public static List<string> AlignmentNames { get; private set; } = new List<string>();
 
     /// <summary>
-    /// When caching is on, the names are loaded once. AlignmentExists then answers from that list
-    /// and no longer scans attachments.
+    /// When caching is on, the names are loaded once. AlignmentExists then answers bare names from
+    /// that list and scans attachments only for qualified names.
     /// </summary>
     public static void UseCache(bool value)
     {
@@ -165,13 +165,13 @@ public static partial class AlignmentUtility
             using (ConsensusConnection cc = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
             {
                 GeometricModel model = cc.GetActiveGeometricModel();
-                if (model == null)
-                    return null;
-
-                foreach (var alignment in model.Alignments)
+                if (model != null)
                 {
-                    if (alignment.Name.Contains(name))
-                        return alignment;               
+                    foreach (var alignment in model.Alignments)
+                    {
+                        if (alignment.Name.Contains(name))
+                            return alignment;               
+                    }
                 }
             }
         }
@@ -425,9 +425,9 @@ public static partial class AlignmentUtility
 
     public static bool AlignmentExists(string name)
     {
-        // In cached mode the lookup depends on the name format used when the cache was loaded.
-        // Without the cache, only attachments are scanned, using qualified names.
-        if (_useCache)
+        // In cached mode bare names are looked up in the cached list, which holds bare names only.
+        // Otherwise only attachments are scanned, using qualified names.
+        if (_useCache && !(name?.Contains(":") ?? false))
             return AlignmentNames.Contains(name);
 
         List<DgnAttachment> attachments = DesignModelUtility.GetFilteredDgnAttachmentsFromActiveDgnModel(DgnAttachmentFilter);

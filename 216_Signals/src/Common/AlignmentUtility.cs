@@ -22,8 +22,8 @@ namespace Common
     internal static class AlignmentUtility
     {
         /// <summary>
-        /// When true, AlignmentExists answers from AlignmentNames and does not open the drawing, so
-        /// the list has to be reloaded after alignments are added or renamed.
+        /// When true, AlignmentExists answers bare names from AlignmentNames and does not open the
+        /// drawing for them, so the list has to be reloaded after alignments are added or renamed.
         /// </summary>
         private static bool _useCache = false;
 
@@ -222,16 +222,18 @@ namespace Common
                 using (ConsensusConnection connection = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
                 {
                     GeometricModel activeModel = connection.GetActiveGeometricModel();
-                    if (activeModel == null)
-                        return null;
 
                     // In the active model this is a substring match, so "CL" finds the first
-                    // alignment whose name contains it, such as "CL-1".
-                    foreach (Alignment alignment in activeModel.Alignments)
+                    // alignment whose name contains it, such as "CL-1". Without an active
+                    // geometric model only the attachments are searched.
+                    if (activeModel != null)
                     {
-                        if (alignment.Name.Contains(name))
+                        foreach (Alignment alignment in activeModel.Alignments)
                         {
-                            return alignment;
+                            if (alignment.Name.Contains(name))
+                            {
+                                return alignment;
+                            }
                         }
                     }
                 }
@@ -504,9 +506,9 @@ namespace Common
         /// <returns></returns>
         public static bool AlignmentExists(string name)
         {
-            // When the cache is on, the name must appear exactly as it is stored in
-            // AlignmentNames.
-            if (_useCache)
+            // When the cache is on, a bare name must appear exactly as it is stored in
+            // AlignmentNames, which holds bare names only; a qualified name is looked up below.
+            if (_useCache && !(name?.Contains(":") ?? false))
                 return AlignmentNames.Contains(name);
 
             List<DgnAttachment> attachments = DesignModelUtility.GetFilteredDgnAttachmentsFromActiveDgnModel(DgnAttachmentFilter);
