@@ -266,7 +266,7 @@ namespace PavementMarkingTool
                 folders.Add(dirs[i]);
             }
 
-            folders.Sort();
+            folders.Sort(CompareVersionFolders);
 
             // A single folder is the current version alone, so there is nothing to copy.
             if (folders.Count < 2)
@@ -283,6 +283,22 @@ namespace PavementMarkingTool
 
             // Copies without overwrite. The target was checked as absent above.
             File.Copy(old, fileName);
+        }
+
+        /// <summary>
+        /// Orders version folders by their numeric version. Folders whose names are not versions
+        /// sort before those that are, by text.
+        /// </summary>
+        private static int CompareVersionFolders(string a, string b)
+        {
+            Version va, vb;
+            bool pa = Version.TryParse(Path.GetFileName(a), out va);
+            bool pb = Version.TryParse(Path.GetFileName(b), out vb);
+            if (pa && pb)
+                return va.CompareTo(vb);
+            if (pa != pb)
+                return pa ? 1 : -1;
+            return string.Compare(a, b);
         }
     }
 
