@@ -117,6 +117,7 @@ namespace PavementMarkingTool
             Element target = Element;
             AppliedItem.ScheduleDelete(target);
             target.ReplaceInModel(Element);
+            AppliedItem = null;
         }
 
         protected IDgnECInstance GetAppliedItem()

@@ -286,6 +286,8 @@ namespace Signals
 
             _ = e.ReplaceInModel(Element);
 
+            AppliedItem = null;
+
         }
 
 
