@@ -629,6 +629,8 @@ namespace PavementMarkingTool
                     {
                         // An arc takes three consecutive points (start, mid, end) and advances the
                         // index by two, so its end point is shared as the start of the next piece.
+                        if (curIdx + 2 > intersectionpoints.Count - 1)
+                            break;
                         ArcElement newArc = Program.microstation.CreateArcElement3(null, intersectionpoints[curIdx], intersectionpoints[curIdx + 1], intersectionpoints[curIdx + 2]);
                         newChains.Add(newArc);
                         curIdx = curIdx + 2;
