@@ -51,7 +51,6 @@ namespace PavementMarkingTool
 
             PayItemItemTypes.ActivePoint3dOnPayItemElement = tempPoint;
             Accepted = true;
-            Accept(e, ref Point, Program.microstation.CommandState.LastView());
 
         }
         public void LocateReset()
