@@ -174,7 +174,7 @@ namespace PavementMarkingTool
 
             string layerName = payItem.attributes.Layer;
 
-            var regex = new Regex("(?<stripeLength>\\w+)-(?<skipLength>\\w+)", RegexOptions.ECMAScript);                        
+            var regex = new Regex("(?<stripeLength>\\d+)-(?<skipLength>\\d+)", RegexOptions.ECMAScript);                        
           
             Match match = regex.Match(layerName);
             if (!match.Success)
