@@ -652,10 +652,12 @@ namespace PavementMarkingTool
                     string payItemDescription = baseItemTypeInstance.GetStringArrayPropertyValue("PayItems", i, "PayItemDescription");
 
                     // Entries whose number or description is empty are skipped. The PayItem that
-                    // is added carries neither value.
+                    // is added carries both values.
                     if (!String.IsNullOrEmpty(payItemNumber) && !String.IsNullOrEmpty(payItemDescription))
                     {
-                        Common.PayItem payitem = new Common.PayItem();
+                        Common.PayItem payitem = new Common.PayItem { attributes = new Common.Attributes() };
+                        payitem.attributes.Id = payItemNumber;
+                        payitem.attributes.Description = payItemDescription;
                         payitems.Add(new PavementMarking(payitem));
                     }
                 }
