@@ -146,6 +146,23 @@ namespace PavementMarkingTool.Tests
             Assert.Single(label.Select(e => e.Values["graphicGroup"]).Distinct());
         }
 
+        /// <summary>PlaceLabelStripe on a stripe whose pay item the database lacks: no label is built, so the data point
+        /// places nothing.</summary>
+        [Fact]
+        public void PlaceLabelStripe_OnAStripeNotInTheDatabase_PlacesNothing()
+        {
+            Program.Stripe00 = Marking("0711 11 125", "SKIP_6_WHITE", "Line,Skip,White,Dashed,6");
+            StripeUtility.StripingMethod = Program.StripingMethodFreeformLine;
+            StripeUtility.StartStripeCommand(null);
+            Ustation.Ustation.Run("point absolute 0,20", "point absolute 50,20", "reset");
+            long before = HostRuntime.ActiveModel.Elements.Max(e => e.Id);
+
+            string output = Ustation.Ustation.Run("PavementMarkingTool PlaceLabelStripe", "point absolute 25,20", "point absolute 40,40");
+
+            Assert.Contains("ItemType not found", output);
+            Assert.Empty(Stripes(before));
+        }
+
         /// <summary>Without a stripe 1 pay item no command starts.</summary>
         [Fact]
         public void StartStripeCommand_WithoutAFirstStripe_StartsNothing()

@@ -35,6 +35,10 @@ namespace PavementMarkingTool
 
         public void DataPoint(ref Point3d point, View view)
         {
+            // Nothing is placed when Start could not build a label.
+            if (string.IsNullOrEmpty(label))
+                return;
+
             // Drawing in normal mode adds the elements, which sets TextElement and TextPoint for
             // the leader command that follows.
             DrawStripeLabel(ref point, view, MsdDrawingMode.msdDrawingModeNormal);
@@ -122,8 +126,7 @@ namespace PavementMarkingTool
         private string GetRPMInfoFromGG(int gg)
         {
             // Returns the first RPM text found in the given graphic group as ", RPM " plus the
-            // part after the first comma. If no cell qualifies, it returns the last raw
-            // description read, or an empty string.
+            // part after the first comma. If no cell qualifies, it returns an empty string.
             var rpmtext = string.Empty;
             var esc = new ElementScanCriteriaClass();
             esc.ExcludeAllTypes();
@@ -156,7 +159,7 @@ namespace PavementMarkingTool
                 }
             }
 
-            return rpmtext;
+            return string.Empty;
         }
         //-------------------------------------------------------------
         private double AngleFromPoints(Point3d p0, Point3d p1)
