@@ -286,9 +286,9 @@ namespace PavementMarkingTool
             {
                 v1.Y = v0.Y;
             }
-            Point3d zVector = v0;
-            // zVector is v0 lifted one unit in Z, not a unit direction, so the cross product is
-            // only a rough perpendicular. The rotation that follows sets the final angle.
+            Point3d zVector = Program.microstation.Point3dFromXYZ(0, 0, 0);
+            // zVector is the unit Z direction, so the cross product is a perpendicular in the
+            // XY plane. The rotation that follows sets the final angle.
             zVector.Z = zVector.Z + 1;
 
             Point3d chordVector = Program.microstation.Point3dSubtract(ref v0, ref v1);
@@ -364,9 +364,8 @@ namespace PavementMarkingTool
                         var separationLineStart = GetLineIntercept(stripeStart, Program.fdotpmt.separation_firstline, line, Program.fdotpmt.firstelementtype);
                         var separationLineEnd = GetLineIntercept(stripeStart, Program.fdotpmt.separation_secondline, line, Program.fdotpmt.secondelementtype);
                         var seperationLine = Program.microstation.CreateLineElement2(null, ref separationLineStart, ref separationLineEnd);
-                        // A stripe shorter than 0.0001 is skipped, and the distance does not
-                        // advance. Later turns of the loop then retry the same point, so a skip
-                        // ends the remaining stripes.
+                        // A stripe shorter than 0.0001 is skipped, and the distance still
+                        // advances, so later turns of the loop move on to the next point.
                         if (seperationLine.Length >= 0.0001)
                         {
                             seperationLine.Level = Levels.LevelFromName(StripeLevel);
@@ -381,9 +380,9 @@ namespace PavementMarkingTool
                                 var itemType = new PayItemItemTypes("inside");
                                 itemType.Attach(seperationLine);
                             }
-                            // A negative spacing gives a negative count, so the loop does not run.
-                            separationDistance += SeparationSpacing;
                         }
+                        // A negative spacing gives a negative count, so the loop does not run.
+                        separationDistance += SeparationSpacing;
                     }
                 }
             }
