@@ -96,8 +96,8 @@ namespace PavementMarkingTool
             {
                 main.stripingUC.APC00.IsExpanded = true;
             }
-            // Stripes 01 to 05 are only ever switched on and expanded here. A stripe whose flag is
-            // false keeps its current checkbox and expander state.
+            // Stripes 01 to 05 are switched on and expanded here. A stripe whose flag is false is
+            // unchecked and its expander collapsed.
             if (Settings.Default.userStripe01)
             {
                 main.stripingUC.CheckBoxStripe01.IsChecked = true;
@@ -105,6 +105,11 @@ namespace PavementMarkingTool
                 {
                     main.stripingUC.APC01.IsExpanded = true;
                 }
+            }
+            else
+            {
+                main.stripingUC.CheckBoxStripe01.IsChecked = false;
+                main.stripingUC.APC01.IsExpanded = false;
             }
             if (Settings.Default.userStripe02)
             {
@@ -114,6 +119,11 @@ namespace PavementMarkingTool
                     main.stripingUC.APC02.IsExpanded = true;
                 }
             }
+            else
+            {
+                main.stripingUC.CheckBoxStripe02.IsChecked = false;
+                main.stripingUC.APC02.IsExpanded = false;
+            }
             if (Settings.Default.userStripe03)
             {
                 main.stripingUC.CheckBoxStripe03.IsChecked = true;
@@ -121,6 +131,11 @@ namespace PavementMarkingTool
                 {
                     main.stripingUC.APC03.IsExpanded = true;
                 }
+            }
+            else
+            {
+                main.stripingUC.CheckBoxStripe03.IsChecked = false;
+                main.stripingUC.APC03.IsExpanded = false;
             }
             if (Settings.Default.userStripe04)
             {
@@ -130,6 +145,11 @@ namespace PavementMarkingTool
                     main.stripingUC.APC04.IsExpanded = true;
                 }
             }
+            else
+            {
+                main.stripingUC.CheckBoxStripe04.IsChecked = false;
+                main.stripingUC.APC04.IsExpanded = false;
+            }
             if (Settings.Default.userStripe05)
             {
                 main.stripingUC.CheckBoxStripe05.IsChecked = true;
@@ -137,6 +157,11 @@ namespace PavementMarkingTool
                 {
                     main.stripingUC.APC05.IsExpanded = true;
                 }
+            }
+            else
+            {
+                main.stripingUC.CheckBoxStripe05.IsChecked = false;
+                main.stripingUC.APC05.IsExpanded = false;
             }
             Program.mainform.divergeUC.ComboBoxChevronStripe.Text = temp.DivergePayitemDisplay;
             Program.mainform.divergeUC.ComboBoxChevronType.Text = temp.userDivergeType;
