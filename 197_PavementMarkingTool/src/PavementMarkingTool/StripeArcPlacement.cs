@@ -77,7 +77,7 @@ namespace PavementMarkingTool
 
             // The end nearer the arc start comes first, so the new arc runs in the same direction
             // as the source arc.
-            if ( Program.microstation.Point3dDistance( firstPoint, ArcElement.EndPoint )
+            if ( Program.microstation.Point3dDistance( secondPoint, ArcElement.StartPoint )
                 < startGap )
             {
                 Point3d tempPoint = firstPoint;
