@@ -45,7 +45,7 @@ namespace PavementMarkingTool
 
         private void StripeElementPoints(MsdDrawingMode drawMode)
         {
-            if (SelectedElement == null) { return; }
+            if (SelectedElement == null || SelectedView == null) { return; }
 
             if (SelectedElement.IsLineElement())
             {
@@ -265,7 +265,7 @@ namespace PavementMarkingTool
             {
                 StripeElementPoints(MsdDrawingMode.msdDrawingModeNormal);
             }
-            else if (StripeUtility.StripingMethodAlignment)
+            else if (StripeUtility.StripingMethodAlignment && SelectedView != null)
             {
                 DrawUsingAlignment(MsdDrawingMode.msdDrawingModeNormal);
             }
