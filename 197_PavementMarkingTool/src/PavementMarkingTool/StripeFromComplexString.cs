@@ -69,6 +69,7 @@ namespace PavementMarkingTool
 
                 // The end buffer is checked against the last part alone; when only one part exists
                 // it is trimmed at both ends.
+                lastElement = elements[elements.Count - 1];
                 double.TryParse(Properties.Settings.Default.userStripeEndBuffer, out tempDouble);
                 double endBuffer = tempDouble > 0d ? tempDouble : 0d;
                 if (endBuffer > 0d)
