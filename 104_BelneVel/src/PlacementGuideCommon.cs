@@ -319,13 +319,13 @@ namespace BelneVel
 
                 // aecc data
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOPayItemFormulaParameters"));
-                // These integers are passed as strings, so the value type differs from the integer
-                // 12 in the first group.
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                // These integers are passed as 16-bit integers, like the integer 12 in the first
+                // group.
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, post.PayName));
 
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, post.PayName));
 
                 // Start a transaction

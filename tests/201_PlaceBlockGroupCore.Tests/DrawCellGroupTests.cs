@@ -144,6 +144,15 @@ namespace PlaceBlockGroupCore.Tests
             Assert.Single(Inserts(session));
         }
 
+        [Fact]
+        public void DrawCellGroup_PlacesTheMarkerAtUnitScale()
+        {
+            // The pay item names no scale: the marker goes in at scale 1.
+            var (session, output) = Run(Params("Once", 10), "PELTELINDrawCellGroup");
+            Assert.True(session.LastError == null, output);
+            Assert.Equal(1.0, Inserts(session).Single().ScaleFactors.X);
+        }
+
         [Theory]
         [InlineData("End Points", "0,100")]        // one at each end of the element
         [InlineData("Even", "5,35,65,95")]         // 30 apart, the remainder split between both ends

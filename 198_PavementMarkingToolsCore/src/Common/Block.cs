@@ -19,23 +19,23 @@ public class Block {
     public string Id { get; set; }
     public string Name { get; set; }
     public string Description { get; set; }
-    public Scale3d Scale { get; set; }
+    public Scale3d Scale { get; set; } = new Scale3d(1.0);
     public string LibraryFilePath { get; set; }
     public string Level { get; set; }
     public PayItem payitem { get; set; }
     public string UnitOfMeasure { get; set; }
     /// <summary>
-    /// Static, so every Block shares the last alignment name passed to a constructor, and SetXData
-    /// writes that name whatever instance calls it.
+    /// Held per instance, so SetXData writes the alignment name passed to this block's
+    /// constructor.
     /// </summary>
-    private static string Alignmentname { get; set; }
+    private string Alignmentname { get; set; }
     #endregion
 
     #region Constructors
     public Block() { }
 
     public Block(string alignmentname) {
-        Block.Alignmentname = alignmentname;
+        Alignmentname = alignmentname;
     }
 
     /// <summary>
@@ -74,7 +74,7 @@ public class Block {
         bool yes = false;
 
         //Working with blocks
-        Database sourceDb = new Database(false, true);
+        using Database sourceDb = new Database(false, true);
         // Opened read-only with shared read access, so the library file can stay open elsewhere.
         sourceDb.ReadDwgFile(LibraryFilePath, FileShare.Read, true, "");
 
@@ -177,11 +177,11 @@ public class Block {
             rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, 12));
             foreach (string value in values) rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, value));
             rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, appnames[2]));
-            // These integer codes are given as strings here, unlike the integer 12 above.
-            rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+            // These integer codes are given as 16-bit integers, like the integer 12 above.
+            rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
             rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
             rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, appnames[1]));
-            rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+            rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
             rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
         }
         catch (System.Exception ex)
@@ -267,7 +267,7 @@ public class Block {
                             // Set properties for the BlockReference
                             br.Rotation = rotation;
                             // Scale is never set by BuildPIBlock or CreateEmptyBlock, so their
-                            // blocks keep the default Scale3d.
+                            // blocks keep the unit scale the property starts with.
                             br.ScaleFactors = Scale;
 
                             // Set the layer if it exists

@@ -67,7 +67,7 @@ namespace Common
                 return display;
             }
         }
-        public Scale3d Scale { get; set; }
+        public Scale3d Scale { get; set; } = new Scale3d(1.0);
 
         //Copy block from library
         public bool CopyBlockToLocal()
@@ -248,7 +248,7 @@ namespace Common
                                 // Set properties for the BlockReference
                                 br.Rotation = rotation;
                                 // Scale is never set by BuildPIBlock or CreateEmptyBlock, so their
-                                // blocks keep the default Scale3d.
+                                // blocks keep the unit scale the property starts with.
                                 br.ScaleFactors = Scale;
 
                                 // Set the layer if it exists
