@@ -106,8 +106,8 @@ public partial class DivergeControl : UserControl
             // Prompt for entity points if not already set
             Curve curve = null;
             string description = string.Empty;
-            // If element 1 was never picked, the user is prompted here. The picked curve is then
-            // used whole, because the stored start and end points are not updated on this path.
+            // If element 1 was never picked, the user is prompted here. The stored start and end
+            // points are then set to the picked curve's ends, so it is used whole.
             if (curveEntity1 == null)
             {
                 StripingUtilityDWG.PromptUserForEntity(ref curve, ref selAlignment1, ref description);
@@ -116,6 +116,8 @@ public partial class DivergeControl : UserControl
                 {
                     return;
                 }
+                startpoint = curve.StartPoint;
+                endpoint = curve.EndPoint;
                 curveEntity1 = curve;
 
                 StripingUtilityDWG.UpdateFirstUserControlValues(description);
