@@ -61,14 +61,14 @@ namespace PavementMarkingToolsCore.Drawing
                     rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, str));
 
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOPayItemFormulaParameters"));
-                // The value here is a string even though the code is the 16-bit integer one. The
-                // same holds for the group below.
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                // The value here is a 16-bit integer, as its code asks. The same holds for the
+                // group below.
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id));
 
                 // AeccUiQTOEntityPayItemData only contains the PayItemNumber.
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id)); //PavtPayItem
             }
             catch (System.Exception ex)

@@ -494,12 +494,12 @@ namespace PavementMarkingToolsCore.Drawing
                 foreach (string s in tv) rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, s));
 
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOPayItemFormulaParameters"));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "1"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id));
 
 
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, "2"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
                 rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, pm.PavementPayItem.attributes.Id));
 
                 // Additional pay items
