@@ -268,5 +268,14 @@ namespace PavementMarkingToolsCore.Tests
                 finally { key.DeleteValue("Custom", false); }
             }
         }
+
+        [Fact]
+        public void PavementMarking_OnANamedLayerWithADash_HasNoDashOrSkip()
+        {
+            // Only numbers around the dash give the dash and skip lengths; a layer named with words is solid.
+            PavementMarking marking = Marking("0711 11 123", "SOLID, WHITE, 6", "PMK-SOLID");
+            Assert.Equal(0, marking.StripeLength);
+            Assert.Equal(0, marking.SkipLength);
+        }
     }
 }

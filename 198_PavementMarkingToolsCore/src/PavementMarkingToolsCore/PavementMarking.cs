@@ -172,7 +172,7 @@ namespace PavementMarkingToolsCore
             this.StripeLength = 0.0;
             this.SkipLength = 0.0;
             string layer = payItem.attributes.Layer;
-            string regPattern = @"(?<stripeLength>\w+)-(?<skipLength>\w+)";
+            string regPattern = @"(?<stripeLength>\d+)-(?<skipLength>\d+)";
             Regex reg = new Regex(regPattern, RegexOptions.ECMAScript);
             Match match = reg.Match(layer);
             if (!match.Success) return;
