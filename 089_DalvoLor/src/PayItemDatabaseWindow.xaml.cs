@@ -247,10 +247,9 @@ namespace DalvoLor
             {
                 TreeViewItem treeSelection = new TreeViewItem();
                 treeSelection = (TreeViewItem)TreeViewPayItem.SelectedItem;
-                // With nothing selected the dialog stays open.
-                if (treeSelection == null) return;
+                // With nothing selected, or a category node (no Tag), the dialog stays open.
+                if (treeSelection == null || treeSelection.Tag == null) return;
                 SelectedPayItem = treeSelection.Header.ToString();
-                // Category nodes carry no Tag, so choosing one leaves SelectedPayItem2 null.
                 SelectedPayItem2 = (PayItem)treeSelection.Tag;
                 this.DialogResult = true;
                 Close();

@@ -212,11 +212,11 @@ namespace BelneVel.Forms
             try
             {
                 TreeViewItem item = new TreeViewItem();
-                // SelectedItem can be a category node, which sets SelectedPayItem2 to null but
-                // still closes with DialogResult true.
+                // SelectedItem can be a category node, which has no Tag; the dialog then stays
+                // open.
                 item = (TreeViewItem)TreeViewPayItem.SelectedItem;
 
-                if (item == null) return;
+                if (item == null || item.Tag == null) return;
 
                 SelectedPayItem = item.Header.ToString();
                 SelectedPayItem2 = (Common.PayItem)item.Tag;

@@ -207,8 +207,8 @@ namespace PavementMarkingToolsCore
         }
 
         /// <summary>
-        /// Only nodes created for pay items carry a Tag, so choosing a category node gives
-        /// SelectedPayItem2 a null value.
+        /// Only nodes created for pay items carry a Tag, so choosing a category node leaves
+        /// the dialog open.
         /// </summary>
         private void SelectPayItem()
         {
@@ -216,7 +216,7 @@ namespace PavementMarkingToolsCore
             {
                 TreeViewItem item = new TreeViewItem();
                 item = (TreeViewItem)this.TreeViewPayItem.SelectedItem;
-                if (item == null) { return; }
+                if (item == null || !(item.Tag is Common.PayItem)) { return; }
 
                 this.SelectedPayItem = item.Header.ToString();
                 this.SelectedPayItem2 = (Common.PayItem)item.Tag;
