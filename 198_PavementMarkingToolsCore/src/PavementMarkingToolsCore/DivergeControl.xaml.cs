@@ -159,7 +159,13 @@ public partial class DivergeControl : UserControl
                 return;
             }
 
-            // This throws if no alignment is selected. The exception is caught and only logged.
+            // SelectedItem is null when no alignment is selected. In that case the user is told
+            // to pick one and nothing is drawn.
+            if (AlignmentCombo.SelectedItem == null)
+            {
+                Active.InfoMessage("Select alignment and try again.");
+                return;
+            }
             string alignmentName = AlignmentCombo.SelectedItem.ToString();
             DivergeStripes.Draw(Program.iStripe, centerLine, curveEntity1, curveEntity2, alignmentName);
 

@@ -155,16 +155,17 @@ namespace PavementMarkingToolsCore
                 //check if stored values are null
                 if (curveEntity1 == null)
                 {
-                    // The first curve is only prompted for when none is stored. In this path
-                    // startpoint and endpoint are not set from the entity, unlike
-                    // ButtonSelectEntity1_Click, so a later draw trims with whatever points are
-                    // already held.
+                    // The first curve is only prompted for when none is stored. As in
+                    // ButtonSelectEntity1_Click, the trim range is reset to the whole curve.
                     StripingUtilityDWG.PromptUserForEntity(ref entity, ref selAlignment1, ref s);
 
                     if (entity == null)
                     {
                         return;
                     }
+
+                    startpoint = entity.StartPoint;
+                    endpoint = entity.EndPoint;
 
                     //store stripe centerline here
                     curveEntity1 = entity;
@@ -216,8 +217,13 @@ namespace PavementMarkingToolsCore
                     return;
                 }
 
-                // SelectedItem is null when the alignment combo has no selection. The resulting
-                // exception is caught and only logged, and nothing is drawn.
+                // SelectedItem is null when the alignment combo has no selection. In that case the
+                // user is told to pick one and nothing is drawn.
+                if (AlignmentCombo.SelectedItem == null)
+                {
+                    Active.InfoMessage("Select alignment and try again.");
+                    return;
+                }
                 var alignmentName = AlignmentCombo.SelectedItem.ToString();
 
                 //draw
