@@ -465,6 +465,8 @@ namespace PavementMarkingToolsCore
                         }
 
                         curveEntity1 = tempCurveEntity1;
+                        userSelectedStartPoint = curveEntity1.StartPoint;
+                        userSelectedEndPoint = curveEntity1.EndPoint;
 
                         StripingUtilityDWG.UpdateFirstUserControlValues(tempElement);
                         StripingUtilityDWG.FormatPointFieldContent(selAlignment, curveEntity1);
@@ -913,9 +915,13 @@ namespace PavementMarkingToolsCore
                         return false;
                     }
 
-                    // This returns true once the entity is a valid stripe, even if its pay item is
-                    // not found in the database. The marking can then be null.
+                    // This returns true only when the stripe's pay item is found in the database.
                     pavementMarking = GetPavementMarking(pavementMarkingEntity.PayItem, pavementMarkingEntity.Description);
+                    if (pavementMarking == null)
+                    {
+                        Active.InfoMessage("Pay item of the selected stripe was not found in the pay item database.");
+                        return false;
+                    }
                     return true;
                 }
             }
@@ -1127,6 +1133,8 @@ namespace PavementMarkingToolsCore
                 return;
             }
             curveEntity1 = tempCurveEntity1;           
+            userSelectedStartPoint = curveEntity1.StartPoint;
+            userSelectedEndPoint = curveEntity1.EndPoint;
             StripingUtilityDWG.UpdateFirstUserControlValues(tempElement);
 
             if (StripeUtility.StripingMethodAlignment)
@@ -1180,6 +1188,8 @@ namespace PavementMarkingToolsCore
                     // Only the alignment method uses the alignment's base curve as the striping
                     // reference. Other methods keep the entity the user picked.
                     curveEntity1 = selectedAlignment.Value.BaseCurve;
+                    userSelectedStartPoint = curveEntity1.StartPoint;
+                    userSelectedEndPoint = curveEntity1.EndPoint;
                     Settings.Default.userStripeElementId = selectedAlignment.Key;
                 }
 
@@ -1207,6 +1217,8 @@ namespace PavementMarkingToolsCore
                     if (StripeUtility.StripingMethodAlignment)
                     {
                         curveEntity1 = selectedAlignment.Value.BaseCurve;
+                        userSelectedStartPoint = curveEntity1.StartPoint;
+                        userSelectedEndPoint = curveEntity1.EndPoint;
                         Settings.Default.userStripeElementId = selectedAlignment.Key;
                     }
 
