@@ -54,10 +54,11 @@ Public Class Pline
 
         Using tranTinHull As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
 
-            For Each vert In poly3d
+            Dim last As Integer = If(poly3d.Closed, CInt(poly3d.EndParam) - 1, CInt(poly3d.EndParam))
+            For i As Integer = CInt(poly3d.StartParam) To last
                 'add the points to a point3dcollection and convert it into a polyline2d.
-                Dim vertex3d As PolylineVertex3d = CType(vert, PolylineVertex3d)
-                pt3ds.Add(New Point3d(vertex3d.Position.X, vertex3d.Position.Y, 0))
+                Dim vertex3d As Point3d = poly3d.GetPointAtParameter(i)
+                pt3ds.Add(New Point3d(vertex3d.X, vertex3d.Y, 0))
             Next
 
             boundaryPoly = New Polyline2d(Poly2dType.SimplePoly, pt3ds, 0, False, 0, 0, Nothing)

@@ -19,8 +19,10 @@ Public Class classPLine
 
             ' Use the vertices of the 3D polyline's to make a Point3dCollection
             ' These are assumed to be in the WCS.
-            For Each pv As PolylineVertex3d In poly3d
-                vertices.Add(New Point3d(pv.Position.X, pv.Position.Y, 0.0))
+            Dim last As Integer = If(poly3d.Closed, CInt(poly3d.EndParam) - 1, CInt(poly3d.EndParam))
+            For i As Integer = CInt(poly3d.StartParam) To last
+                Dim pv As Point3d = poly3d.GetPointAtParameter(i)
+                vertices.Add(New Point3d(pv.X, pv.Y, 0.0))
             Next
 
             ' Create a 2D polyline from the Point3dCollection

@@ -283,9 +283,11 @@ namespace Common
             GeoPoint3dCollection midPoints = new GeoPoint3dCollection();
             using (Transaction tr = Active.Database.TransactionManager.StartTransaction())
             {
-                foreach (PolylineVertex3d vert in poly3d)
+                int last = poly3d.Closed ? (int)poly3d.EndParam - 1 : (int)poly3d.EndParam;
+                for (int i = (int)poly3d.StartParam; i <= last; i++)
                 {
-                    midPoints.Add(new GeoPoint(vert.Position.X, vert.Position.Y, 0));
+                    var vert = poly3d.GetPointAtParameter(i);
+                    midPoints.Add(new GeoPoint(vert.X, vert.Y, 0));
                 }
                 plLine2D = new Polyline2d(Poly2dType.SimplePoly, midPoints, 0, false, 0, 0, null);
                 tr.Commit();                
