@@ -61,7 +61,7 @@ namespace PlaceBlockGroup
             // A new empty drawing with defaults, used only to render this one block.
             using (Database db = new Database(true, false))
             {
-                Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.GetDocument(db);
+                Document doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument;
                 using (doc.LockDocument())
                 {
                     // The scale is set up before the block is cloned, so annotative blocks can
