@@ -88,7 +88,16 @@ namespace PlaceBlockGroupCore
             // to read the library and is disposed of afterwards.
             using (Database db = new Database(false, true))
             {
-                db.ReadDwgFile(Properties.Settings.Default.userCustomLibrary, System.IO.FileShare.Read, true, "");
+                try
+                {
+                    db.ReadDwgFile(Properties.Settings.Default.userCustomLibrary, System.IO.FileShare.Read, true, "");
+                }
+                catch (Autodesk.AutoCAD.Runtime.Exception ex)
+                {
+                    Common.LogUtility.LogError("PBG [BuildListBoxCollection]: Unable to read library: " + ex.Message);
+                    SetLabelStatus("Unable to read library: " + Properties.Settings.Default.userCustomLibrary);
+                    return;
+                }
                 using (acadTransaction myT = db.TransactionManager.StartOpenCloseTransaction())
                 {
                     foreach (ObjectId blkDef in(BlockTable)myT.GetObject(db.BlockTableId, OpenMode.ForWrite))
