@@ -232,15 +232,15 @@ namespace PlaceBlockGroup.Drawing
                 return null;
             }
 
-            var posCurve = (Curve)posOffsetCurves[0];
-            var negCurve = (Curve)negOffsetCurves[0];
+            var posCurve = posOffsetCurves.Count > 0 ? (Curve)posOffsetCurves[0] : null;
+            var negCurve = negOffsetCurves.Count > 0 ? (Curve)negOffsetCurves[0] : null;
 
-            var posDist = 0.0;
-            var negDist = 0.0;
+            var posDist = double.MaxValue;
+            var negDist = double.MaxValue;
 
             if (posCurve != null)
             {
-                var posPoint = posCurve.GetPointAtDist(distAtPoint);
+                var posPoint = distAtPoint > posCurve.GetDistAtPoint(posCurve.EndPoint) ? posCurve.EndPoint : posCurve.GetPointAtDist(distAtPoint);
 
                 // Offsets on the inner side of a bend are shorter than the source curve, so the
                 // source distance can run past their end. In that case the offset curve's end
@@ -255,7 +255,7 @@ namespace PlaceBlockGroup.Drawing
 
             if (negCurve != null)
             {
-                var negPoint = negCurve.GetPointAtDist(distAtPoint);
+                var negPoint = distAtPoint > negCurve.GetDistAtPoint(negCurve.EndPoint) ? negCurve.EndPoint : negCurve.GetPointAtDist(distAtPoint);
 
                 if (distAtPoint > negCurve.GetDistAtPoint(negCurve.EndPoint))
                 {
@@ -270,8 +270,8 @@ namespace PlaceBlockGroup.Drawing
                 return posCurve;
             }
 
-            // The negative side also wins a tie, including when both distances stay 0.0 because
-            // neither offset curve was produced.
+            // The negative side also wins a tie, including when both distances stay at their
+            // initial value because neither offset curve was produced.
             offset = -offset;
             return negCurve;
         }
