@@ -520,9 +520,9 @@ namespace PlaceBlockGroup.Drawing
               PlaceBlockRules(ref sp_vars);
               if (sp_vars.placeBlock)
               {
-                // The distance passed here is added to the projection of point. The offset is
-                // therefore counted twice: once in sp_vars.distance and once through point.
-                DrawBlockByCurve(sp_vars.curve, sp_vars.distance, point, DrawDownstreamBlock);
+                // The distance passed here is added to the projection of point, so only the
+                // offset from the center distance is passed.
+                DrawBlockByCurve(sp_vars.curve, sp_vars.distance - curr_vars.distance, point, DrawDownstreamBlock);
               }
             }
             else
@@ -539,11 +539,11 @@ namespace PlaceBlockGroup.Drawing
           if (!curr_vars.exit)
           {
             PlaceBlockRules(ref curr_vars);
-            // The center block is drawn whenever a curve is set, whatever the PlaceBlockRules
-            // result. Its exit flag still drives loop termination.
-            if (curr_vars.curve != null)
+            // The center block is drawn only when PlaceBlockRules allows it. Its exit flag
+            // still drives loop termination.
+            if (curr_vars.placeBlock)
             {
-              DrawBlockByCurve(curr_vars.curve, curr_vars.distance, point, DrawCenterBlock);
+              DrawBlockByCurve(curr_vars.curve, 0.0, point, DrawCenterBlock);
             }
           }
           else
@@ -569,19 +569,7 @@ namespace PlaceBlockGroup.Drawing
               PlaceBlockRules(ref prev_vars);
               if (prev_vars.placeBlock)
               {
-                DrawBlockByCurve(prev_vars.curve, prev_vars.distance, point, DrawUpstreamBlock);
-              }
-
-              // Once an upstream block is placed, the center distance also advances by
-              // UpstreamSpacing. The next step therefore moves by SpacingAmount plus
-              // UpstreamSpacing.
-              if (Direction.Equals("-"))
-              {
-                curr_vars.distance -= UpstreamSpacing;
-              }
-              else
-              {
-                curr_vars.distance += UpstreamSpacing;
+                DrawBlockByCurve(prev_vars.curve, prev_vars.distance - curr_vars.distance, point, DrawUpstreamBlock);
               }
 
 
@@ -598,7 +586,7 @@ namespace PlaceBlockGroup.Drawing
 
           curr_vars.distance += SpacingAmount;
           // Past the curve end, GetPointAtDist would throw. The loop stops before it gets there.
-          if (curr_vars.distance < curr_vars.curve.GetDistAtPoint(curr_vars.curve.EndPoint))
+          if (curr_vars.distance >= 0.0 && curr_vars.distance < curr_vars.curve.GetDistAtPoint(curr_vars.curve.EndPoint))
           {
             point = curr_vars.curve.GetPointAtDist(curr_vars.distance);
           }
@@ -640,9 +628,9 @@ namespace PlaceBlockGroup.Drawing
           ep = ActualCenterOffsetEndPoint;
         }
 
-        // The total is the curve distance to ep, measured from the curve start, not from sp. The
+        // The total is the curve length between sp and ep. The
         // begin buffer does not shorten this length.
-        double totalDistance = curve.GetDistAtPoint(ep);
+        double totalDistance = Math.Abs(curve.GetDistAtPoint(ep) - curve.GetDistAtPoint(sp));
         // Truncates toward zero, so a remainder shorter than one spacing adds no extra block.
         int spacingCount = (int)(totalDistance / spacing);
         int blockCount = spacingCount + 1;
@@ -698,13 +686,15 @@ namespace PlaceBlockGroup.Drawing
 
         Point3d point = placeVars.curve.GetPointAtDist(placeVars.distance);
 
-        // In the "-" direction the length used is the distance to sp, because placement runs from
-        // sp back toward 0.
-        SpacingAmount = GetEvenSpaceBetweenBlocks(placeVars.curve.GetDistAtPoint(placeVars.ep));
-
+        // In the "-" direction placement runs from sp back to ep, so the same length is used and
+        // the spacing is negated.
         if (Direction.Equals("-"))
         {
-          SpacingAmount = -1.0 * GetEvenSpaceBetweenBlocks(placeVars.curve.GetDistAtPoint(placeVars.sp));
+          SpacingAmount = -1.0 * GetEvenSpaceBetweenBlocks(placeVars.curve.GetDistAtPoint(placeVars.sp) - placeVars.curve.GetDistAtPoint(placeVars.ep));
+        }
+        else
+        {
+          SpacingAmount = GetEvenSpaceBetweenBlocks(placeVars.curve.GetDistAtPoint(placeVars.ep) - placeVars.curve.GetDistAtPoint(placeVars.sp));
         }
 
         double PrevDistance = 0.0;
@@ -751,7 +741,7 @@ namespace PlaceBlockGroup.Drawing
           }
           PrevDistance = placeVars.distance;
           placeVars.distance += SpacingAmount;
-          if (placeVars.distance < placeVars.curve.GetDistAtPoint(placeVars.curve.EndPoint))
+          if (placeVars.distance >= 0.0 && placeVars.distance < placeVars.curve.GetDistAtPoint(placeVars.curve.EndPoint))
           {
             point = placeVars.curve.GetPointAtDist(placeVars.distance);
           }
@@ -798,11 +788,11 @@ namespace PlaceBlockGroup.Drawing
 
         if (CenterBlockOffsetCurve != null)
         {
-          DrawBlockByCurve(CenterBlockOffsetCurve, distance, PointOnUserSelectedCurve, DrawCenterBlock);
+          DrawBlockByCurve(CenterBlockOffsetCurve, distance - CenterBlockOffsetCurve.GetDistAtPoint(ActualCenterOffsetStartPoint), PointOnUserSelectedCurve, DrawCenterBlock);
         }
         else
         {
-          DrawBlockByCurve(CurveEntity, distance, PointOnUserSelectedCurve, DrawCenterBlock);
+          DrawBlockByCurve(CurveEntity, distance - CurveEntity.GetDistAtPoint(ActualStartingPoint), PointOnUserSelectedCurve, DrawCenterBlock);
         }
 
         if (DownstreamBlock != null && Settings.Default.userEnableDownstreamCell)
@@ -921,8 +911,7 @@ namespace PlaceBlockGroup.Drawing
         distToMaxPoint = -BlockExtentsDistanceToMaxPointFromOrigin(block);
       }
 
-      // If the shifted distance falls off the curve, point stays at the origin. The result is then
-      // based on the curve distance to the origin, and that call can itself throw.
+      // If the shifted distance falls off the curve, the unclamped distance is used.
       try
       {
         distAtCurve = curve.GetDistAtPoint(actPoint) + distToMaxPoint;
@@ -931,7 +920,7 @@ namespace PlaceBlockGroup.Drawing
       catch
       {
       }
-      return curve.GetDistAtPoint(point) - (factor * spacing);
+      return distAtCurve - (factor * spacing);
     }
     /// <summary>
     /// Picks the first center distance from the justification settings. A companion block, or the
@@ -1043,8 +1032,8 @@ namespace PlaceBlockGroup.Drawing
     }
 
     /// <summary>
-    /// Returns the absolute X distance from the block origin to the max extents X. Both this method
-    /// and the Min variant read MaxPoint.X, so they return the same value. Any extents failure
+    /// Returns the absolute X distance from the block origin to the max extents X. The Min variant
+    /// reads MinPoint.X instead. Any extents failure
     /// gives 0.
     /// </summary>
     private double BlockExtentsDistanceToMaxPointFromOrigin(Block block)
@@ -1067,7 +1056,7 @@ namespace PlaceBlockGroup.Drawing
 
     }
     /// <summary>
-    /// This function measures the distance from block orgin to max point of block
+    /// This function measures the distance from block orgin to min point of block
     /// extents. The block orgin is taken as 0.0.
     /// </summary>
     /// <param name="block"></param>
@@ -1081,7 +1070,7 @@ namespace PlaceBlockGroup.Drawing
 
       Point3d block_orgin = new Point3d(0.0, 0.0, 0.0);
 
-      double result = obj_extents.MaxPoint.X - block_orgin.X;
+      double result = obj_extents.MinPoint.X - block_orgin.X;
       if (result < 0.0)
       {
         result = -1.0 * result;
