@@ -19,8 +19,8 @@ namespace PavementMarkingToolsCore
         public Point3d GetPointOnCurve(Curve CurveEntity)
         {
             // Falls back to the start point when the prompt is cancelled or fails, so callers
-            // always get a point on the curve.
-            Point3d result = CurveEntity.StartPoint;
+            // always get a point on the curve; with no curve, the origin.
+            Point3d result = CurveEntity != null ? CurveEntity.StartPoint : Point3d.Origin;
             // The monitor reads CurveEntity, which is assigned inside the try below; the finally
             // block always detaches it.
             Active.Editor.PointMonitor += new PointMonitorEventHandler(SelectPointOnCurve_PointMonitor);

@@ -21,9 +21,8 @@ namespace PlaceBlockGroupCore.Drawing
 
         public Point3d GetPointOnCurve(Curve CurveEntity)
         {
-            // Reads StartPoint before the null check, so a null curve throws here rather than
-            // being skipped.
-            var _pointOnCurve = CurveEntity.StartPoint;
+            // Falls back to the origin when no curve is given, so a null curve is skipped below.
+            var _pointOnCurve = CurveEntity != null ? CurveEntity.StartPoint : Point3d.Origin;
             Active.Editor.PointMonitor += SelectPointOnCurve_PointMonitor;
             try
             {
@@ -118,9 +117,9 @@ namespace PlaceBlockGroupCore.Drawing
         {
             using (var t = Active.Document.TransactionManager.StartTransaction())
             {
-                // Direct cast: a curve that is not an alignment throws here, outside the try
-                // blocks, so the null check below never fires for a non-null curve.
-                var alignment = (Alignment) CurveEntity;
+                // A curve that is not an alignment yields null here, so the null check below
+                // skips the station text for it.
+                var alignment = CurveEntity as Alignment;
 
                 var _station = 0.0;
                 var _offset = 0.0;
