@@ -919,7 +919,7 @@ namespace PlaceBlockGroupCore
                 upstreamBlockCollection.Add(new Block(alignment)
                 {
                     Id = Settings.Default.userCustomUpstreamPayItemNumber,
-                    Name = Settings.Default.userCustomUpstreamPayItemNumber,
+                    Name = Settings.Default.userCustomUpstreamCellName,
                     Description = Settings.Default.userCustomUpstreamPayItemDesc,
                     LibraryFilePath = lp,
                     UnitOfMeasure = Settings.Default.userCustomUpstreamUOM,
@@ -982,7 +982,7 @@ namespace PlaceBlockGroupCore
                 downstreamBlockCollection.Add(new Block(alignment)
                 {
                     Id = Settings.Default.userCustomDownstreamPayItemNumber,
-                    Name = Settings.Default.userCustomDownstreamPayItemNumber,
+                    Name = Settings.Default.userCustomDownstreamCellName,
                     Description = Settings.Default.userCustomDownstreamPayItemDesc,
                     LibraryFilePath = lp,
                     UnitOfMeasure = Settings.Default.userCustomDownstreamUOM,

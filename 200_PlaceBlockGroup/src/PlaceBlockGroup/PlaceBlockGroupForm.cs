@@ -926,7 +926,7 @@ namespace PlaceBlockGroup
                 string selectValue = AlignmentComboC3d.Text;
                 // The block takes the alignment name from the combo text at the moment of the
                 // pick.
-                upstreamBlockCollection.Add(new Block(selectValue) { Id = Settings.Default.userCustomUpstreamPayItemNumber, Name = Settings.Default.userCustomUpstreamPayItemNumber, Description = Settings.Default.userCustomUpstreamPayItemDesc
+                upstreamBlockCollection.Add(new Block(selectValue) { Id = Settings.Default.userCustomUpstreamPayItemNumber, Name = Settings.Default.userCustomUpstreamCellName, Description = Settings.Default.userCustomUpstreamPayItemDesc
                     , LibraryFilePath = Settings.Default.userCustomLibrary, UnitOfMeasure = Settings.Default.userCustomUpstreamUOM
                     ,payitem= new PayItem() {  attributes = new Attributes() {  Id= Settings.Default.userCustomUpstreamPayItemNumber, Description = Settings.Default.userCustomUpstreamPayItemDesc, Layer = "" } }
                 });
@@ -973,7 +973,7 @@ namespace PlaceBlockGroup
                 Settings.Default.userCustomDownstreamCellName = Settings.Default.userCustomCellName;
                 PopulateActiveDownstreamCustomCellImage();
                 string selectValue = AlignmentComboC3d.Text;
-                downstreamBlockCollection.Add(new Block(selectValue) { Id = Settings.Default.userCustomDownstreamPayItemNumber,  Name = Settings.Default.userCustomDownstreamPayItemNumber, Description = Settings.Default.userCustomDownstreamPayItemDesc
+                downstreamBlockCollection.Add(new Block(selectValue) { Id = Settings.Default.userCustomDownstreamPayItemNumber,  Name = Settings.Default.userCustomDownstreamCellName, Description = Settings.Default.userCustomDownstreamPayItemDesc
                     , LibraryFilePath = Settings.Default.userCustomLibrary, UnitOfMeasure = Settings.Default.userCustomDownstreamUOM
                     ,
                     payitem = new PayItem()
@@ -1928,9 +1928,8 @@ namespace PlaceBlockGroup
             }
             AlignmentComboC3d.SelectedIndex = filter2.FindIndex(x => x.Equals(alignment.Name));
 
-            // Reads the Alignment property, not the parameter, so Alignment must be set before
-            // this call.
-            curveEntity1 = Alignment.BaseCurve;
+            // Reads the base curve of the alignment passed in.
+            curveEntity1 = alignment.BaseCurve;
             Settings.Default.userElementId = curveEntity1.Id.ToString();
             FormatPointFieldContent(selAlignment, curveEntity1);
 

@@ -1130,7 +1130,7 @@ namespace PlaceBlockGroup
 				upstreamBlockCollection.Add(new Block(Alignment)
 				{
 					Id = Properties.Settings.Default.userCustomUpstreamPayItemNumber,
-					Name = Properties.Settings.Default.userCustomUpstreamPayItemNumber,
+					Name = Properties.Settings.Default.userCustomUpstreamCellName,
 					Description = Properties.Settings.Default.userCustomUpstreamPayItemDesc,
 					LibraryFilePath = DgnFilePath,
 					UnitOfMeasure = Properties.Settings.Default.userCustomUpstreamUOM,
@@ -1215,7 +1215,7 @@ namespace PlaceBlockGroup
 				downstreamBlockCollection.Add(new Block(Alignment)
 				{
 					Id = Properties.Settings.Default.userCustomDownstreamPayItemNumber,
-					Name = Properties.Settings.Default.userCustomDownstreamPayItemNumber,
+					Name = Properties.Settings.Default.userCustomDownstreamCellName,
 					Description = Properties.Settings.Default.userCustomDownstreamPayItemDesc,
 					LibraryFilePath = DgnFilePath,
 					UnitOfMeasure = Properties.Settings.Default.userCustomDownstreamUOM,
