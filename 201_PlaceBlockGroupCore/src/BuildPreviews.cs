@@ -76,7 +76,7 @@ namespace PlaceBlockGroupCore
             // nothing is added to the user's drawing.
             using (var db = new Database(true, false)) //this Database will be used to create the preview. Param 1: indicates the Database construction should create the standard Named Object Dictionary 
             {
-                var doc = Application.DocumentManager.GetDocument(db); //new database does not have a document associated with it. Get the Document for db.
+                var doc = Application.DocumentManager.MdiActiveDocument; //new database does not have a document associated with it. Use the active Document.
                 using (doc.LockDocument())
                 {
 
@@ -276,9 +276,9 @@ namespace PlaceBlockGroupCore
                                     {
                                         using (BlockReference bref = new BlockReference(new GEO.Point3d(0, 0, 0), bt2[blockName]))
                                         {
-                                            // A non-annotative reference gets the current
+                                            // An annotative reference gets the current
                                             // annotation scale added as a context.
-                                            if (bref.Annotative == AnnotativeStates.False)
+                                            if (bref.Annotative == AnnotativeStates.True)
                                             {
                                                 bref.AddContext(Active.Database.Cannoscale);
                                             }
