@@ -268,8 +268,8 @@ Partial Public Class DrawBlockGroupForm
                 editor.WriteMessage(vbCrLf & "More than one positive or negitive offset curve found.")
                 Return Nothing
             Else
-                Dim offsetPos As Curve = TryCast(allPosOffsets(0), Curve)
-                Dim offsetNeg As Curve = TryCast(allNegOffsets(0), Curve)
+                Dim offsetPos As Curve = If(allPosOffsets.Count > 0, TryCast(allPosOffsets(0), Curve), Nothing)
+                Dim offsetNeg As Curve = If(allNegOffsets.Count > 0, TryCast(allNegOffsets(0), Curve), Nothing)
                 Dim offsetPosDist As Double = 0
                 Dim offsetNegDist As Double = 0
                 If offsetPos IsNot Nothing Then
@@ -293,7 +293,7 @@ Partial Public Class DrawBlockGroupForm
                     End If
                     offsetNegDist = closestPointOnOffsetNeg.DistanceTo(lastCursorPoint)
                 End If
-                If offsetPosDist < offsetNegDist Then
+                If offsetNeg Is Nothing OrElse (offsetPos IsNot Nothing AndAlso offsetPosDist < offsetNegDist) Then
                     offset = offset
                     Return offsetPos
                 Else

@@ -249,8 +249,8 @@ namespace PlaceBlockGroupCore.Drawing
                 return null;
             }
 
-            Curve positiveOffsetCurve = (Curve)positiveOffsets[0];
-            Curve negitiveOffsetCurve = (Curve)negativeOffsets[0];
+            Curve positiveOffsetCurve = positiveOffsets.Count > 0 ? (Curve)positiveOffsets[0] : null;
+            Curve negitiveOffsetCurve = negativeOffsets.Count > 0 ? (Curve)negativeOffsets[0] : null;
 
             double closestPositiveDistance = 0.0;
             double closestNegitiveDistance = 0.0;
@@ -284,7 +284,7 @@ namespace PlaceBlockGroupCore.Drawing
             }
 
             // On a tie, including both distances left at zero, the negative side is chosen.
-            if (closestPositiveDistance < closestNegitiveDistance)
+            if (negitiveOffsetCurve == null || (positiveOffsetCurve != null && closestPositiveDistance < closestNegitiveDistance))
                 return positiveOffsetCurve;
             else
             {
