@@ -324,8 +324,7 @@ namespace PlaceBlockGroupCore.Drawing
             // This id text is what the panel shows as the placement element.
             id = objectId.ToString();
             var workingDatabase = HostApplicationServices.WorkingDatabase;
-            using (var transaction = workingDatabase.TransactionManager.StartTransaction())
-                curve1 = transaction.GetObject(objectId, OpenMode.ForRead) as Curve;
+            curve1 = objectId.Open(OpenMode.ForRead) as Curve;
             return true;
         }
 
