@@ -365,12 +365,12 @@ Public Class Draw
                 End If
 
                 'dividide the total of the space into like parts for proper spacing so the whole block distance distance has been covered.
-                Dim totalDistance As Double = placementCurve.GetDistAtPoint(actualEndPoint)
+                Dim totalDistance As Double = Math.Abs(placementCurve.GetDistAtPoint(actualEndPoint) - placementCurve.GetDistAtPoint(actualStartPoint))
                 Dim spaceBetweenBlocks As Double
 
                 ' SpacingAmount must be nonzero, because a zero makes the quotient infinite and
-                ' CInt throws. totalDistance is measured from the curve's own start, not from
-                ' actualStartPoint.
+                ' CInt throws. totalDistance is measured between actualStartPoint and
+                ' actualEndPoint.
                 Dim numberOfBlocks = CInt(Fix(totalDistance / SpacingAmount))
                 Dim totalNumberOfBlocksToIterateThrough As Integer = numberOfBlocks + 1
                 ' The length left over after whole spacings is split evenly between the two ends.

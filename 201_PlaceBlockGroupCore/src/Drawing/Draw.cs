@@ -428,10 +428,9 @@ namespace PlaceBlockGroupCore.Drawing
                     {
                         PlaceBlockRules(ref center);
 
-                        // The center block is drawn whenever the curve exists, without checking
-                        // center.placeBlock. Only center.exit, set by PlaceBlockRules, stops
-                        // further center passes.
-                        if (center.curve != null)
+                        // The center block is drawn only when center.placeBlock is set. Only
+                        // center.exit, set by PlaceBlockRules, stops further center passes.
+                        if (center.curve != null && center.placeBlock)
                             this.DrawBlockByCurveIncrement(center.curve, center.distance, sp, this.DrawCenterBlock);
                     }
                     else
@@ -475,11 +474,11 @@ namespace PlaceBlockGroupCore.Drawing
 
                     Console.WriteLine($"center Distance addign SpacingAmount: {center.distance}");
 
-                    // This only guards the high end of the curve. For "-", a distance dropping
-                    // below zero is caught by the exit flags instead.
-                    if (center.distance < center.curve.GetDistAtPoint(center.curve.EndPoint))
+                    // The point lookup is skipped below zero. Only the high end of the curve ends
+                    // the loop here. For "-", the exit flags end it instead.
+                    if (center.distance >= 0 && center.distance < center.curve.GetDistAtPoint(center.curve.EndPoint))
                         sp = center.curve.GetPointAtDist(center.distance);
-                    else
+                    else if (center.distance >= 0)
                         loop = false;
 
                     if (downstream.exit && center.exit && upstream.exit)
@@ -518,10 +517,9 @@ namespace PlaceBlockGroupCore.Drawing
 
                 }
 
-                // The total is measured from the curve start to ep, not from sp, so a begin buffer
-                // is not subtracted here. A SpacingAmount of 0 makes the division produce
+                // The total is measured between sp and ep. A SpacingAmount of 0 makes the division produce
                 // Infinity, and the int cast of that is undefined.
-                var totalDist = curve.GetDistAtPoint(ep);
+                var totalDist = Math.Abs(curve.GetDistAtPoint(ep) - curve.GetDistAtPoint(sp));
 
                 var count = (int) (totalDist/incrementDist);
 
@@ -585,12 +583,12 @@ namespace PlaceBlockGroupCore.Drawing
 
                 var sp = center.curve.GetPointAtDist(center.distance);
 
-                // In the "-" direction the spacing is computed from the start distance, which is
-                // the larger one, and made negative so the distance decreases.
-                SpacingAmount = GetEvenSpaceBetweenBlocks(center.curve.GetDistAtPoint(center.ep));
-
+                // The spacing is computed over the length between sp and ep. In the "-" direction
+                // it is made negative so the distance decreases.
                 if (Direction.Equals("-"))
-                    SpacingAmount = -1 * GetEvenSpaceBetweenBlocks(center.curve.GetDistAtPoint(center.sp));
+                    SpacingAmount = -1 * GetEvenSpaceBetweenBlocks(center.curve.GetDistAtPoint(center.sp) - center.curve.GetDistAtPoint(center.ep));
+                else
+                    SpacingAmount = GetEvenSpaceBetweenBlocks(center.curve.GetDistAtPoint(center.ep) - center.curve.GetDistAtPoint(center.sp));
 
                 double previousDist = 0;
                 var loop = true;
@@ -638,7 +636,7 @@ namespace PlaceBlockGroupCore.Drawing
                     previousDist = center.distance;
                     center.distance += SpacingAmount;
 
-                    if (center.distance < center.curve.GetDistAtPoint(center.curve.EndPoint))
+                    if (center.distance >= 0 && center.distance < center.curve.GetDistAtPoint(center.curve.EndPoint))
                         sp = center.curve.GetPointAtDist(center.distance);
                     else
                         loop = false;
@@ -676,10 +674,12 @@ namespace PlaceBlockGroupCore.Drawing
                 var distOnCurve = this.GetCenterBlockDistanceByBlockJustification();
 
 
+                // DrawBlockByCurve adds the distance to the picked point's, so only the
+                // justification's offset from the start distance is passed.
                 if (CenterBlockOffsetCurve != null)
-                    this.DrawBlockByCurve(CenterBlockOffsetCurve, distOnCurve, PointOnUserSelectedCurve, this.DrawCenterBlock);
+                    this.DrawBlockByCurve(CenterBlockOffsetCurve, distOnCurve - CenterBlockOffsetCurve.GetDistAtPoint(ActualCenterOffsetStartPoint), PointOnUserSelectedCurve, this.DrawCenterBlock);
                 else
-                    this.DrawBlockByCurve(CurveEntity, distOnCurve, PointOnUserSelectedCurve, this.DrawCenterBlock);
+                    this.DrawBlockByCurve(CurveEntity, distOnCurve - CurveEntity.GetDistAtPoint(ActualStartingPoint), PointOnUserSelectedCurve, this.DrawCenterBlock);
 
                 if (DownstreamBlock != null && Properties.Settings.Default.userEnableDownstreamCell)
                 {
@@ -763,8 +763,8 @@ namespace PlaceBlockGroupCore.Drawing
         /// <summary>
         /// Gives the center distance when the justification is set on a side block's edge. The
         /// block's extent along X is added from actPoint (negated as max-X when factor &lt; 0),
-        /// then factor × spacing is subtracted. If the distance falls off the curve, the catch
-        /// leaves point at the origin, and the distance is then measured to that point.
+        /// then factor × spacing is subtracted. If the distance falls off the curve, the
+        /// unclamped distance is used.
         /// </summary>
         private double GetDistToCenterPoint(Curve curve, Block block, Point3d actPoint, double spacing, double factor)
         {
@@ -786,7 +786,7 @@ namespace PlaceBlockGroupCore.Drawing
             {
             }
 
-            return curve.GetDistAtPoint(point) - (factor * spacing);
+            return blockOffsets - (factor * spacing);
         }
 
         /// <summary>
@@ -915,8 +915,8 @@ namespace PlaceBlockGroupCore.Drawing
         }
 
         /// <summary>
-        /// This also reads MaxPoint.X, so for any block it returns the same value as
-        /// BlockExtentsDistanceToMaxPointFromOrigin.
+        /// Returns the absolute X of the block's min extent, measured from an insertion at the
+        /// origin. Returns 0 when the block is not defined in the drawing.
         /// </summary>
         private double BlockExtentsDistanceToMinPointFromOrigin(Block block)
         {
@@ -927,7 +927,7 @@ namespace PlaceBlockGroupCore.Drawing
                 return 0;
             }
             var centerPoint = new Point3d(0, 0, 0);
-            var distMaxPointXToOrigin = extents.MaxPoint.X - centerPoint.X;
+            var distMaxPointXToOrigin = extents.MinPoint.X - centerPoint.X;
             
             if (distMaxPointXToOrigin < 0)
                 distMaxPointXToOrigin = -1 * distMaxPointXToOrigin;
