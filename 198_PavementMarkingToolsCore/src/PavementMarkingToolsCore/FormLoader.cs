@@ -58,6 +58,11 @@ namespace PavementMarkingToolsCore
                 string title = string.Format("PELTELIN  Pavement Marking - {0}", settings.VersionName); // Palette title appears in the palette
                 // The fixed GUID lets AutoCAD keep the palette's dock position and size from one
                 // session to the next.
+                if (paletteset != null)
+                {
+                    paletteset.Visible = false;
+                    paletteset.Dispose();
+                }
                 paletteset = new PaletteSet(title, new Guid("1DFD71F4-FFD8-4347-9486-BC2DE8FB812E"));
                 paletteset.Style = PaletteSetStyles.ShowCloseButton | PaletteSetStyles.ShowPropertiesMenu | PaletteSetStyles.Snappable
                     | PaletteSetStyles.ShowAutoHideButton; // Configure appearance and other properties.

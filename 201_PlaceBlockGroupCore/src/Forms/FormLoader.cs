@@ -48,6 +48,11 @@ namespace PlaceBlockGroupCore.Forms
                 var t = $" Place Block Group - {settings.VersionName}";
                 // The fixed GUID lets AutoCAD persist and restore this palette's size, position
                 // and docking between sessions.
+                if (paletteset != null)
+                {
+                    paletteset.Visible = false;
+                    paletteset.Dispose();
+                }
                 paletteset = new PaletteSet(t, new Guid("FFA8B071-1DCA-4F84-8E6B-8F70FB4188A8"));
 
                 paletteset.Style = PaletteSetStyles.ShowPropertiesMenu | PaletteSetStyles.ShowAutoHideButton | PaletteSetStyles.ShowCloseButton | PaletteSetStyles.NameEditable;
