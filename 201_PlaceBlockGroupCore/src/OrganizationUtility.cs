@@ -20,7 +20,7 @@ namespace PlaceBlockGroupCore
             }
 
             // Next check for Registry Key.
-            RegistryKey rkey = Registry.LocalMachine.OpenSubKey(@"Software\PELTELIN\PELTELIN2025.C3D");
+            RegistryKey rkey = Registry.LocalMachine.OpenSubKey(@"Software\PELTELIN\PELTELIN2026.C3D");
             // Missing key or blank value gives an empty string rather than null.
             if (rkey == null)
                 return string.Empty;
