@@ -692,6 +692,9 @@ namespace PlaceBlockGroupCore
                 Settings.Default.userUpstreamCell = "";
                 Settings.Default.userUpstreamDisplayMember = "";
                 Settings.Default.userUpstreamLibrary = "";
+                UpdateSpacingStyle();
+                UpdateJustificationCellItems();
+                UpdateJustificationEdgeItems();
             }
             else
             {
@@ -715,6 +718,9 @@ namespace PlaceBlockGroupCore
                 Settings.Default.userDownstreamCell = "";
                 Settings.Default.userDownstreamDisplayMember = "";
                 Settings.Default.userDownStreamLibrary = "";
+                UpdateSpacingStyle();
+                UpdateJustificationCellItems();
+                UpdateJustificationEdgeItems();
             }
             else
             {
