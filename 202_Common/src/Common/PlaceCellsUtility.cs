@@ -29,11 +29,11 @@ namespace Common
         /// </summary>
         public static void DrawCellGroup(DrawCellGroupParams drawCellGroupParams)
         {
+            bool useCustomOffsets = BlockGroup.Properties.Settings.Default.userCustomCenterDraw; // save current value
             try
             {
                 // Custom center values are switched off so the center cell uses the settings
                 // copied from the parameters. The saved value is put back after drawing.
-                bool useCustomOffsets = BlockGroup.Properties.Settings.Default.userCustomCenterDraw; // save current value
                 BlockGroup.Properties.Settings.Default.userCustomCenterDraw = false;
 
                 // ElementId arrives in a form Convert.ToInt64 accepts. An unconvertible value
@@ -58,14 +58,15 @@ namespace Common
                 AlignmentUtility.UseCache(true);
                 DrawCellGroup(drawCellGroupParams.GraphicGroup, element, ref point, view, InteropEle.MsdDrawingMode.msdDrawingModeNormal);
                 AlignmentUtility.UseCache(false);
-
-                BlockGroup.Properties.Settings.Default.userCustomCenterDraw = useCustomOffsets;
-                
             }
 
             catch(Exception e)
             {
                 BlockGroup.Program.LogEx(e);
+            }
+            finally
+            {
+                BlockGroup.Properties.Settings.Default.userCustomCenterDraw = useCustomOffsets;
             }
         }
 
