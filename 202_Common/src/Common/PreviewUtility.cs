@@ -88,8 +88,9 @@ namespace Common
             // held in memory.
             bitmapImage.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.OnLoad;
 
-            // The stream is still positioned at its end after Save; the image loader is given it
-            // as it stands.
+            // The stream is left at its end by Save; it is rewound so the image loader reads it
+            // from the start.
+            bmpImageAsStream.Position = 0;
             bitmapImage.StreamSource = bmpImageAsStream;
 
             bitmapImage.EndInit();

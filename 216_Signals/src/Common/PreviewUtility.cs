@@ -73,6 +73,7 @@ namespace Common
             var bitmap = new BitmapImage();
             bitmap.BeginInit();
             bitmap.CacheOption = BitmapCacheOption.OnLoad;
+            stream.Position = 0;
             bitmap.StreamSource = stream;
             bitmap.EndInit();
 

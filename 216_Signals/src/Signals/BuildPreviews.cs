@@ -92,6 +92,7 @@ namespace Signals
             // OnLoad reads the whole stream during EndInit, so the image does not depend on the
             // stream afterwards.
             bitmapImage.CacheOption = BitmapCacheOption.OnLoad;
+            memoryStream.Position = 0;
             bitmapImage.StreamSource = memoryStream;
             bitmapImage.EndInit();
             return bitmapImage;
