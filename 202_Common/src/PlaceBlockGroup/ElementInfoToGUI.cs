@@ -22,14 +22,17 @@ namespace PlaceBlockGroup
             long elementId = e.ID64;
             Bentley.DgnPlatformNET.ElementId id = new Bentley.DgnPlatformNET.ElementId(ref elementId);
             Bentley.DgnPlatformNET.Elements.Element element = Program.ActiveDgnModel.FindElementById(id);
-            // When the element is not in the active model, every attachment is searched, including
-            // those whose file is missing.
+            // When the element is not in the active model, every attachment whose model is
+            // loaded is searched.
             if (element == null)
             {
                 // check reference attachments for the element
                 foreach (var attachement in Program.ActiveDgnModel.GetDgnAttachments())
                 {
-                    element = attachement.GetDgnModel().FindElementById(id);
+                    var attachedModel = attachement.GetDgnModel();
+                    if (attachedModel == null)
+                        continue;
+                    element = attachedModel.FindElementById(id);
                     if (element != null)
                         break;
                 }

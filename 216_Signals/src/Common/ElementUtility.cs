@@ -275,7 +275,7 @@ namespace Common
                // The first attachment of the matching file wins, even when the same file is
                // attached more than once.
                if (!string.Equals(srcFileName, daRef.GetDgnFile().GetFileName())) continue;
-                return daRef.GetDgnModel().FindElementById(elementId);
+                return daRef.GetDgnModel()?.FindElementById(elementId);
             }
             return null;
         }
@@ -295,7 +295,7 @@ namespace Common
                 foreach (var daRef in Session.Instance.GetActiveDgnModel().GetDgnAttachments())
                 {
 
-                    dgnElement = daRef.GetDgnModel().FindElementById(elementId);
+                    dgnElement = daRef.GetDgnModel()?.FindElementById(elementId);
                     if (dgnElement != null) return dgnElement;
                 }
             }
@@ -399,7 +399,7 @@ namespace Common
                 var refs = Session.Instance.GetActiveDgnModel().GetDgnAttachments();
                 foreach(var r in refs)
                 {
-                    e = r.GetDgnModel().FindElementById(elementId);
+                    e = r.GetDgnModel()?.FindElementById(elementId);
                     if (e != null) break;
                 }
             }

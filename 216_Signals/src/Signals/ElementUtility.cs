@@ -195,7 +195,7 @@ namespace Signals
             {
                 foreach (DgnModelRef model in Bentley.MstnPlatformNET.Session.Instance.GetActiveDgnModel().GetDgnAttachments())
                 {
-                    theElement = model.GetDgnModel().FindElementById(elementId);
+                    theElement = model.GetDgnModel()?.FindElementById(elementId);
                     if (theElement != null)
                         return theElement;
                 }
@@ -216,7 +216,7 @@ namespace Signals
             {
                 foreach (DgnModelRef model in Bentley.MstnPlatformNET.Session.Instance.GetActiveDgnModel().GetDgnAttachments())
                 {
-                    if (model.GetDgnModel().FindElementById(elementId) != null)
+                    if (model.GetDgnModel()?.FindElementById(elementId) != null)
                         return model.GetDgnFile().GetFileName();
                 }
             }
@@ -267,7 +267,7 @@ namespace Signals
             {
                 foreach (DgnModelRef model in ((DgnModelRef)(Bentley.MstnPlatformNET.Session.Instance.GetActiveDgnModel())).GetDgnAttachments())
                 {
-                    element = model.GetDgnModel().FindElementById(elementId);
+                    element = model.GetDgnModel()?.FindElementById(elementId);
                     if (element != null)
                         break;
                 }
