@@ -44,6 +44,7 @@ namespace PlaceBlockGroup
                         return false;
                     }
                 }
+                return true;
             }
             catch(Exception exception)
             {
@@ -61,10 +62,10 @@ namespace PlaceBlockGroup
                 Element subelement = (Element)subelements.Current;
                 if (subelement.IsComplexShapeElement() && subelement.AsComplexShapeElement().IsClosedElement() && subelement.AsComplexShapeElement().IsHole)
                 {
-                    CheckIfBigShapeEnclosesSmallShape(complexShape, subelement.AsComplexShapeElement());
                     // A hole counts as enclosed when the outer shape's area is at least the hole's
-                    // area. The result of the vertex test just above it is not used.
-                    if (complexShape.Area() >= subelement.AsComplexShapeElement().Area())
+                    // area. The hole's vertices must also lie within the outer shape.
+                    if (CheckIfBigShapeEnclosesSmallShape(complexShape, subelement.AsComplexShapeElement()) &&
+                        complexShape.Area() >= subelement.AsComplexShapeElement().Area())
                     {
                         return true;
                     }

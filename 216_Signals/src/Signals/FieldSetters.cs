@@ -52,8 +52,7 @@ namespace Signals
                 Console.WriteLine("EXCEPTION - CheckIfBigShapeEnclosesSmallShape:" + e.Message);
                 return false;
             }
-            // Every path through this method returns false.
-            return false;
+            return true;
         }
 
         static bool EnclosesShapeWithHole(CellElement cell, ComplexShapeElement complexShape)
@@ -67,10 +66,10 @@ namespace Signals
                 {
                     if (element.AsComplexShapeElement().IsClosedElement() && element.AsComplexShapeElement().IsHole)
                     {
-                        // The result of the enclosure check is discarded, so the decision rests
-                        // only on comparing the areas.
-                        CheckIfBigShapeEnclosesSmallShape(complexShape, element.AsComplexShapeElement());
-                        if (complexShape.Area() >= element.AsComplexShapeElement().Area())
+                        // The hole's vertices must lie within the outer shape, and its area must
+                        // not exceed the outer shape's.
+                        if (CheckIfBigShapeEnclosesSmallShape(complexShape, element.AsComplexShapeElement()) &&
+                            complexShape.Area() >= element.AsComplexShapeElement().Area())
                             return true;
                     }
                 }
