@@ -1564,7 +1564,7 @@ namespace PlaceBlockGroup
 			{
 				if (Properties.Settings.Default.userCustomUpstreamDraw)
 				{
-					if (Properties.Settings.Default.userEnableDownstreamCell && String.IsNullOrWhiteSpace(Properties.Settings.Default.userCustomUpstreamCellName))
+					if (Properties.Settings.Default.userEnableUpstreamCell && String.IsNullOrWhiteSpace(Properties.Settings.Default.userCustomUpstreamCellName))
 					{
 						System.Windows.Forms.MessageBox.Show("Custom Upstream cell name not defined");
 						return false;
