@@ -36,7 +36,7 @@ namespace APP.PeltelinSigns.Forms
                 Resources.MergedDictionaries.Clear();
                 Resources.MergedDictionaries.Add(new ResourceDictionary
                 {
-                    Source = new Uri("pack://application:,,/Peltelin.Signs;component/Forms/" + appColorTheme, UriKind.Absolute)
+                    Source = new Uri("pack://application:,,,/Peltelin.Signs;component/Forms/" + appColorTheme, UriKind.Absolute)
                 });
                 
             }

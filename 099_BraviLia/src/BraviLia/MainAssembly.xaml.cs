@@ -127,7 +127,7 @@ namespace BraviLia
 					return;
 				this.Resources.MergedDictionaries.Add(new ResourceDictionary()
 				{
-					Source = new Uri("pack://application:,,/BraviLia;component/Forms/ThemeDark.xaml", UriKind.Absolute)
+					Source = new Uri("pack://application:,,,/BraviLia;component/Forms/ThemeDark.xaml", UriKind.Absolute)
 				});
 			}
 			catch (Exception ex)

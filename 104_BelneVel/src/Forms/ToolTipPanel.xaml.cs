@@ -18,7 +18,7 @@ namespace BelneVel.Forms
                 // A COLORTHEME of 0 selects the dark dictionary; any other number selects light. A
                 // non-number throws, and the catch only logs it.
                 string theme = int.Parse(Application.GetSystemVariable("COLORTHEME").ToString()) == 0 ? "ThemeDark" : "ThemeLight";
-                string fileName = $"pack://application:,,/Peltelin.Signs;component/Forms/{theme}.xaml";
+                string fileName = $"pack://application:,,,/Peltelin.Signs;component/Forms/{theme}.xaml";
 
                 // Clearing first keeps one theme dictionary, so TooltipBackgroundBrush resolves
                 // from it alone.

@@ -18,7 +18,7 @@ namespace BelneVel.Forms
                 // A COLORTHEME of 0 picks the dark theme and any other value light; a parse
                 // failure is logged and leaves the tooltip without a theme.
                 string theme = int.Parse(Application.GetSystemVariable("COLORTHEME").ToString()) == 0 ? "ThemeDark" : "ThemeLight";
-                string fileName = $"pack://application:,,/Peltelin.Signs;component/Forms/{theme}.xaml";
+                string fileName = $"pack://application:,,,/Peltelin.Signs;component/Forms/{theme}.xaml";
 
                 // Only one theme dictionary is ever merged, which is where the grid's dynamic
                 // background brush comes from.

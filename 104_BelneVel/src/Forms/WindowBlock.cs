@@ -20,7 +20,7 @@ namespace APP.PeltelinSigns.Forms
                 // has no theme brush; the failure is only logged.
                 InitializeComponent();
                 string theme = int.Parse(Application.GetSystemVariable("COLORTHEME").ToString()) == 0 ? "ThemeDark" : "ThemeLight";
-                string fileName = $"pack://application:,,/Peltelin.Signs;component/Forms/{theme}.xaml";
+                string fileName = $"pack://application:,,,/Peltelin.Signs;component/Forms/{theme}.xaml";
 
                 Resources.MergedDictionaries.Clear();
                 Resources.MergedDictionaries.Add(new ResourceDictionary { Source = new Uri(fileName, UriKind.Absolute) });

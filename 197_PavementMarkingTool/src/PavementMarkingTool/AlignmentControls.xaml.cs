@@ -55,7 +55,7 @@ namespace PavementMarkingTool
                 if (Common.ThemeUtility.IsWindowsInDarkMode())
                 {
                     ResourceDictionary dict = new ResourceDictionary();
-                    dict.Source = new Uri("pack://application:,,/PavementMarkingTool.ORD;component/Forms/ThemeDarkMS.xaml", UriKind.Absolute);
+                    dict.Source = new Uri("pack://application:,,,/PavementMarkingTool.ORD;component/Forms/ThemeDarkMS.xaml", UriKind.Absolute);
                     this.Resources.MergedDictionaries.Add(dict);
                 }
 

@@ -305,7 +305,7 @@ namespace PlaceBlockGroup
 			{
 				if (ThemeUtility.IsWindowsInDarkMode())
 				{
-					this.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,/PlaceCellGroupORD;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
+					this.Resources.MergedDictionaries.Add(new ResourceDictionary() { Source = new Uri("pack://application:,,,/PlaceCellGroupORD;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
 				}
 			}
 			catch (Exception ex)

@@ -31,7 +31,7 @@ namespace PlaceBlockGroup
                 if (Common.ThemeUtility.IsWindowsInDarkMode())
                 {
                     System.Diagnostics.Debug.WriteLine("Dark Mode");
-                    Uri uri = new Uri("pack://application:,,/PlaceCellGroupORD;component/Forms/ThemeDark.xaml", UriKind.Absolute);
+                    Uri uri = new Uri("pack://application:,,,/PlaceCellGroupORD;component/Forms/ThemeDark.xaml", UriKind.Absolute);
                     this.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = uri }); 
                 }
                 else 

@@ -75,7 +75,7 @@ namespace APP.PeltelinSigns.Forms
                     // Load Dark Theme Resource Dictionary
                     Resources.MergedDictionaries.Add(new ResourceDictionary
                     {
-                        Source = new Uri("pack://application:,,/BraviLia;component/Forms/ThemeDark.xaml",
+                        Source = new Uri("pack://application:,,,/BraviLia;component/Forms/ThemeDark.xaml",
                             UriKind.Absolute)
                     });
 

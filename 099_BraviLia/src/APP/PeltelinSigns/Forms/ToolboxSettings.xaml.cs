@@ -65,7 +65,7 @@ namespace APP.PeltelinSigns.Forms
                 // the panel keeps the default look.
                 if (Common.ThemeUtility.IsWindowsInDarkMode())
                 {
-                    this.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new Uri("pack://application:,,/BraviLia;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
+                    this.Resources.MergedDictionaries.Add(new System.Windows.ResourceDictionary() { Source = new Uri("pack://application:,,,/BraviLia;component/Forms/ThemeDark.xaml", UriKind.Absolute) });
                 }
             }
             catch (System.Exception ex)
