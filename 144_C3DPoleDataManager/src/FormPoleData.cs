@@ -181,14 +181,10 @@ namespace C3DPoleDataManager
 
                     int startNumber = 1;
                     int poleNumber = 0;
-                    // int.TryParse writes 0 to its out argument when parsing fails, so the 1
-                    // assigned above never survives a blank or non-numeric start box. The first
-                    // row is then numbered 0.
-                    int.TryParse(formPoleRenumber.textBoxStartNumber.Text, out startNumber);
+                    // A blank or non-numeric start or increment box keeps the default 1.
+                    if (!int.TryParse(formPoleRenumber.textBoxStartNumber.Text, out startNumber)) startNumber = 1;
                     int increment = 1;
-                    // A blank or non-numeric increment also becomes 0, not 1, and every selected
-                    // row then gets the same number.
-                    int.TryParse(formPoleRenumber.textBoxIncrement.Text, out increment);
+                    if (!int.TryParse(formPoleRenumber.textBoxIncrement.Text, out increment)) increment = 1;
 
                     bool first = false;
 
@@ -250,9 +246,9 @@ namespace C3DPoleDataManager
 
                     int startNumber = 1;
                     int loadcenterNumber = 0;
-                    int.TryParse(formPoleRenumber.textBoxStartNumber.Text, out startNumber);
+                    if (!int.TryParse(formPoleRenumber.textBoxStartNumber.Text, out startNumber)) startNumber = 1;
                     int increment = 1;
-                    int.TryParse(formPoleRenumber.textBoxIncrement.Text, out increment);
+                    if (!int.TryParse(formPoleRenumber.textBoxIncrement.Text, out increment)) increment = 1;
 
                     bool first = false;
 

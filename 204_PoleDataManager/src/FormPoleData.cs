@@ -613,9 +613,9 @@ namespace PoleDataManager
                     // order become LP-5, LP-7 and LP-9.
                     int startNumber = 1;
                     int currentNumber = 0;
-                    int.TryParse(theFormPoleRenumber.textBoxStartNumber.Text, out startNumber);
+                    if (!int.TryParse(theFormPoleRenumber.textBoxStartNumber.Text, out startNumber)) startNumber = 1;
                     int increment = 1;
-                    int.TryParse(theFormPoleRenumber.textBoxIncrement.Text, out increment);
+                    if (!int.TryParse(theFormPoleRenumber.textBoxIncrement.Text, out increment)) increment = 1;
                     bool firstNumber = false;
                     string prefix = string.Empty;
                     // With an empty prefix box the pole number is the bare number, such as "5".
@@ -686,9 +686,9 @@ namespace PoleDataManager
 
                     int startNumber = 1;
                     int currentNumber = 0;
-                    int.TryParse(theFormPoleRenumber.textBoxStartNumber.Text, out startNumber);
+                    if (!int.TryParse(theFormPoleRenumber.textBoxStartNumber.Text, out startNumber)) startNumber = 1;
                     int increment = 1;
-                    int.TryParse(theFormPoleRenumber.textBoxIncrement.Text, out increment);
+                    if (!int.TryParse(theFormPoleRenumber.textBoxIncrement.Text, out increment)) increment = 1;
                     bool firstNumber = false;
                     //get the selected rows
                     foreach (DataGridViewRow row in theDataGridViewRows)
