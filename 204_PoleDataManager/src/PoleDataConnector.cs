@@ -388,6 +388,7 @@ namespace PoleDataManager
             if (lightPoleDatas.Count > 0)
             {
                 int count = 0;
+                int failed = 0;
                 foreach (LightPoleDataObject lightPoleData in lightPoleDatas)
                 {
                     count++;
@@ -553,14 +554,15 @@ namespace PoleDataManager
                             poleHandler.SetValue(ref val);
                         }
                     }
-                    catch
+                    catch (Exception ex)
                     {
-
+                        failed++;
+                        System.Windows.Forms.MessageBox.Show(ex.Message);
                     }
                 }
 
-                // count is the number of elements attempted, including any whose write failed.
-                MessageCenter.Instance.ShowMessage(MessageType.Information, "Light Poles Processed: " + count, "Loading Pole Data", MessageAlert.None);
+                // count less failed is the number of elements whose write did not fail.
+                MessageCenter.Instance.ShowMessage(MessageType.Information, "Light Poles Processed: " + (count - failed), "Loading Pole Data", MessageAlert.None);
             }
         }
 
@@ -629,9 +631,9 @@ namespace PoleDataManager
                             poleHandler.SetValue(ref val);
                         }
                     }
-                    catch
+                    catch (Exception ex)
                     {
-
+                        System.Windows.Forms.MessageBox.Show(ex.Message);
                     }
                 }
 

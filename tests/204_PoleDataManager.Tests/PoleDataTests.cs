@@ -87,6 +87,21 @@ namespace PoleDataManager.Tests
             form.Close();
         }
 
+        /// <summary>A pole whose element is gone when Process Light Poles writes it back is reported, not passed over.</summary>
+        [Fact]
+        public void ProcessLightPoles_ReportsAPoleItCannotWrite()
+        {
+            Ustation.Ustation.Run("PoleDataManager Dialog");
+            FormPoleData form = Application.OpenForms.OfType<FormPoleData>().Single();
+            Session.Instance.GetActiveDgnModel().GetElements().Single().DeleteFromModel();
+            using (ModalDriver driver = new ModalDriver().OnMessageBox(m => DialogResult.OK))
+            {
+                ModalDriver.Call(form, "buttonProcessLightPoles_Click", null, EventArgs.Empty);
+                Assert.Single(driver.Messages);
+            }
+            form.Dispose();
+        }
+
         /// <summary>Renumber (its dialog answered) numbers the selected poles from the start with the prefix; Label Light
         /// Poles places a text of the number at the pole; closing with unsaved changes asks, and Yes writes them back.</summary>
         [Fact]
