@@ -26,6 +26,7 @@ namespace QuantityTakeoffManagerCore
             DocumentServices.Application.ShowModelessDialog(quantityTakeoffManagerForm);
 
             // Add a handler for the DocumentActivated event.
+            DocumentServices.Core.Application.DocumentManager.DocumentActivated -= DocumentActivatedEventHandler;
             DocumentServices.Core.Application.DocumentManager.DocumentActivated += DocumentActivatedEventHandler;
         }
 
@@ -33,7 +34,7 @@ namespace QuantityTakeoffManagerCore
         public void DocumentActivatedEventHandler(Object senderObj, DocumentServices.DocumentCollectionEventArgs args)
         {
             // Activation can fire without a document, and then there is nothing to list.
-            if (args.Document != null)
+            if (args.Document != null && quantityTakeoffManagerForm != null && !quantityTakeoffManagerForm.IsDisposed)
             {
                 quantityTakeoffManagerForm.InitializeAlignmentsComboBox();
             }
