@@ -11,6 +11,7 @@ namespace MSCETakeoffManager
     using PELTELIN.CADD.Reports;
     using System;
     using System.Collections.Generic;
+    using System.Globalization;
     using System.Linq;
     using RalmeNo = Bentley.RalmeNo;
 
@@ -546,22 +547,22 @@ namespace MSCETakeoffManager
                             // match inside it. Any token that appears inside another token or
                             // inside a function name would be replaced too. A blank string value
                             // leaves a gap in the expression, which NCalc then fails to parse.
-                            expressionToCompute = computeTotalFormula.Replace("ELEMENT_AREA", elementQuantityData.AreaPlanar.ToString())
-                                                                            .Replace("ELEMENT_COUNT", elementQuantityData.Count.ToString())
-                                                                            .Replace("ELEMENT_LENGTH", elementQuantityData.Length.ToString())
+                            expressionToCompute = computeTotalFormula.Replace("ELEMENT_AREA", elementQuantityData.AreaPlanar.ToString(CultureInfo.InvariantCulture))
+                                                                            .Replace("ELEMENT_COUNT", elementQuantityData.Count.ToString(CultureInfo.InvariantCulture))
+                                                                            .Replace("ELEMENT_LENGTH", elementQuantityData.Length.ToString(CultureInfo.InvariantCulture))
                                                                             .Replace("ADDQTY", payItemData.ComputeMethodData.AddQty)
                                                                             .Replace("DAYS", payItemData.ComputeMethodData.Days)
                                                                             .Replace("ITEMTYPE_WIDTH", elementQuantityData.Width)
                                                                             .Replace("LAYERS", payItemData.ComputeMethodData.Layers)
-                                                                            .Replace("PLANAR_AREA", elementQuantityData.AreaPlanar.ToString())
+                                                                            .Replace("PLANAR_AREA", elementQuantityData.AreaPlanar.ToString(CultureInfo.InvariantCulture))
                                                                             .Replace("POUNDS", payItemData.ComputeMethodData.Pounds)
                                                                             .Replace("RATE", payItemData.ComputeMethodData.Rate)
                                                                             .Replace("SKIP", payItemData.ComputeMethodData.Skip)
-                                                                            .Replace("SLOPED_AREA", elementQuantityData.AreaSlope.ToString())
+                                                                            .Replace("SLOPED_AREA", elementQuantityData.AreaSlope.ToString(CultureInfo.InvariantCulture))
                                                                             .Replace("SLOPE", payItemData.ComputeMethodData.Slope)
                                                                             .Replace("STRIPE", payItemData.ComputeMethodData.Stripe)
                                                                             .Replace("THICKNESS", payItemData.ComputeMethodData.Thickness)
-                                                                            .Replace("VOLUME", elementQuantityData.Volume.ToString())
+                                                                            .Replace("VOLUME", elementQuantityData.Volume.ToString(CultureInfo.InvariantCulture))
                                                                             .Replace("WEIGHT", payItemData.ComputeMethodData.Weight)
                                                                             .Replace("CYCLES", elementQuantityData.Cycles)
                                                                             .Replace("QF", payItemData.ComputeMethodData.QuantityFactor)

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Globalization;
 using Autodesk.AutoCAD.DatabaseServices;
 using PELTELIN.CADD.Common;
 using Utilities = GalviVio.Utilities;
@@ -28,8 +29,8 @@ public class QuantityTakeoffManager
             // the helper below starts its own transactions on the same database.
             using (acDoc.LockDocument())
             {
-                // Every object opened here is opened for write, but this transaction is always
-                // aborted at the end, so nothing done through it is saved.
+                // Every object opened here is opened for write, also on a locked layer, but this
+                // transaction is always aborted at the end, so nothing done through it is saved.
                 using (Transaction acTrans = acCurDb.TransactionManager.StartTransaction())
                 {
                     // Get list of elements with Pay Item Data
@@ -42,7 +43,7 @@ public class QuantityTakeoffManager
                         // This object will either be an entity with entity manager xdata and pay item data, 
                         // or it will be an entity with pay item data. That's it. 
                         QuantityTakeoffObjectData quantityTakeoffObjectData = new ();
-                        DBObject dbObject = acTrans.GetObject(objectId, OpenMode.ForWrite);
+                        DBObject dbObject = acTrans.GetObject(objectId, OpenMode.ForWrite, false, true);
                         quantityTakeoffObjectData.ObjectId = objectId;
                         quantityTakeoffObjectData.ObjectType = dbObject.GetType();
                         quantityTakeoffObjectData.ObjectTypeName = dbObject.GetType().Name;
@@ -256,7 +257,7 @@ public class QuantityTakeoffManager
                         IEnumerable<ObjectId> entriesEnumerable = acBlkTblRecModelSpace.Cast<ObjectId>();
                         // Failures in this stage and in the block stage are caught separately. A
                         // failure in one leaves the other to run, and the ids gathered so far are
-                        // still returned, so the result can be partial with no error reported.
+                        // still returned, so the result can be partial; the failure is logged.
                         try
                         {
                             // Where is lazy. The xdata test runs while the foreach below
@@ -272,7 +273,7 @@ public class QuantityTakeoffManager
                             foreach (ObjectId entityWithPayItemXdata in entitiesWithPayItemXdata)
                             {
                                 Entity entityWithPayItemXData =
-                                    (Entity)acTransExplode.GetObject(entityWithPayItemXdata, OpenMode.ForWrite);
+                                    (Entity)acTransExplode.GetObject(entityWithPayItemXdata, OpenMode.ForRead);
 
 
                                 // Add entity to the list only if it is visible
@@ -287,10 +288,14 @@ public class QuantityTakeoffManager
                         catch (Autodesk.AutoCAD.Runtime.Exception ex)
                         {
                             string exceptionStringMessage = ex.Message;
+                            PELTELIN.CADD.Common.Utilities.WriteToLogFile(LogFilePath, exceptionStringMessage, null);
+                            ErrorsFound = true;
                         }
                         catch (Exception ex1)
                         {
                             string exceptionStringMessage1 = ex1.Message;
+                            PELTELIN.CADD.Common.Utilities.WriteToLogFile(LogFilePath, exceptionStringMessage1, null);
+                            ErrorsFound = true;
                         }
 
                         // Get entities with Pay Item data nested in blocks
@@ -311,7 +316,7 @@ public class QuantityTakeoffManager
                             {
                                 // Explode each block
                                 DBObjectCollection explodedBlockEntities = new DBObjectCollection();
-                                Entity acEntity = (Entity)acTransExplode.GetObject(blockId, OpenMode.ForWrite);
+                                Entity acEntity = (Entity)acTransExplode.GetObject(blockId, OpenMode.ForRead);
                                 // Explode returns new entities that are not yet in any database.
                                 // Only the tagged, visible ones are kept.
                                 acEntity.Explode(explodedBlockEntities);
@@ -337,10 +342,14 @@ public class QuantityTakeoffManager
                         catch (Autodesk.AutoCAD.Runtime.Exception ex)
                         {
                             string exceptionStringMessage2 = ex.Message;
+                            PELTELIN.CADD.Common.Utilities.WriteToLogFile(LogFilePath, exceptionStringMessage2, null);
+                            ErrorsFound = true;
                         }
                         catch (Exception ex1)
                         {
                             string exceptionStringMessage3 = ex1.Message;
+                            PELTELIN.CADD.Common.Utilities.WriteToLogFile(LogFilePath, exceptionStringMessage3, null);
+                            ErrorsFound = true;
                         }
 
                         // Committing keeps the exploded copies in this database so their ids stay
@@ -403,7 +412,7 @@ public class QuantityTakeoffManager
                 {
                     if (payItemFound)
                     {
-                        string formulaParamValue = formulaParameterXDataValue.Value.ToString()!;
+                        string formulaParamValue = Convert.ToString(formulaParameterXDataValue.Value, CultureInfo.InvariantCulture)!;
 
                         // A parameter named after the unit of measure, for example "SY", sets a
                         // fixed quantity. ComputePayItemQuantities then uses that value in place
@@ -514,22 +523,22 @@ public class QuantityTakeoffManager
                 var unitOfMeasure = (string)splitStrings[1];
                 var computeMethod = splitStrings[2].TrimEnd(')');
                 // A positive fixed quantity replaces the formula. Example: QuantityValue "10" with
-                // QF "1.5" gives 15. An empty QuantityValue converts to 0, so the formula is used.
-                if (Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue) > 0)
+                // QF "1.5" gives 15. An empty QuantityValue is treated as 0, so the formula is used.
+                if (!String.IsNullOrWhiteSpace(payItemData.ComputeMethodData.QuantityValue) && Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue, CultureInfo.InvariantCulture) > 0)
                 {
                     payItemData.ComputeMethodData.ComputeMethod = (string)unitOfMeasure;
-                    payItemData.ComputedQuantity = Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue) * Convert.ToDouble(payItemData.ComputeMethodData.QuantityFactor);
+                    payItemData.ComputedQuantity = Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue, CultureInfo.InvariantCulture) * Convert.ToDouble(payItemData.ComputeMethodData.QuantityFactor, CultureInfo.InvariantCulture);
                 }
                 else
                 {
                     payItemData.ComputeMethodData.ComputeMethod = (string)computeMethod;
                     // Placeholders are replaced as plain text, and the order matters. ELEMENT_*
                     // tokens go first. QF goes last so it does not hit letters inside values
-                    // already inserted. The numbers are inserted using the current culture's
-                    // ToString, so the expression is written in that culture's number format.
-                    var newComputeMethod = computeMethod.Replace("ELEMENT_AREA", quantityTakeoffObjectData.Area.ToString())
-                                                        .Replace("ELEMENT_COUNT", quantityTakeoffObjectData.Count.ToString())
-                                                        .Replace("ELEMENT_LENGTH", quantityTakeoffObjectData.Length.ToString());
+                    // already inserted. The numbers are inserted using the invariant culture's
+                    // ToString, so the expression is written with a decimal point.
+                    var newComputeMethod = computeMethod.Replace("ELEMENT_AREA", quantityTakeoffObjectData.Area.ToString(CultureInfo.InvariantCulture))
+                                                        .Replace("ELEMENT_COUNT", quantityTakeoffObjectData.Count.ToString(CultureInfo.InvariantCulture))
+                                                        .Replace("ELEMENT_LENGTH", quantityTakeoffObjectData.Length.ToString(CultureInfo.InvariantCulture));
 
                     // Cycles and days come from the Entity Manager data, not from the per-item
                     // overrides. That means CYCLES and DURATION overrides do not change the

@@ -78,6 +78,28 @@ namespace QuantityTakeoffManagerCore.Tests
         }
 
         [Fact]
+        public void ADecimalCommaCulture_ComputesTheSameQuantities()
+        {
+            // A length with a fraction (120.5 x catalog QF 2) and a fractional QF override (50 x 1.5).
+            data.Save(
+                TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220.5, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
+                TakeoffDrawing.Tagged(new Point3d(0, 510, 0), new Point3d(50, 510, 0), "SR", new[] { TakeoffDrawing.Curb }, TakeoffDrawing.Curb, "QF", 1.5));
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            string[][] rows;
+            try
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                using (new ModalDriver())
+                    rows = Compute(Start(), "All", data.Catalog);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+            Assert.Equal(new[] { "241", "75" }, rows.Select(r => r[4]).OrderByDescending(q => q.Length).ToArray());
+        }
+
+        [Fact]
         public void TaggedEntitiesInABlock_AreTakenOffAtTheInsert_AndHiddenOnesAreNot()
         {
             var hidden = TakeoffDrawing.Tagged(new Point3d(0, 10, 0), new Point3d(40, 10, 0), "CL", new[] { TakeoffDrawing.Curb });
