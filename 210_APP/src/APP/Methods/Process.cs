@@ -158,12 +158,15 @@ namespace APP.Methods
             foreach (string p in patterns)
             {
                 string pat = p.Trim();
-                // An empty entry accepts every file, even if a later entry would have been tested.
-                // For example, "*.dgn;;*.x" includes every file, because the loop never gets past
-                // the second entry.
+                // An empty entry is skipped. Every file is accepted only when every entry is
+                // empty.
                 if (pat.Length <= 0)
                 {
-                    return true;
+                    if (pattern.Replace(";", "").Trim().Length <= 0)
+                    {
+                        return true;
+                    }
+                    continue;
                 }
                 if (BRIVABEX.Helpers.StringHelper.CompareFilename(filename, pat))
                 {
