@@ -37,7 +37,15 @@ namespace ResetTextAngle
         protected override void OnRestartTool()
         {
             // Restarting installs a fresh tool, so each restart gets its own options form.
+            form.Close();
             InstallNewInstance();
+        }
+
+        protected override void OnCleanup()
+        {
+            // The options window closes whenever the tool is uninstalled, also when another tool
+            // starts.
+            form.Close();
         }
 
         public static void InstallNewInstance()

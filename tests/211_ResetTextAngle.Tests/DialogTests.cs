@@ -62,5 +62,17 @@ namespace ResetTextAngle.Tests
             Assert.Empty(HostRuntime.Selection);
             Assert.Contains("Tool exited: ProgName", output);
         }
+
+        [Fact]
+        public void Dialog_TypedAgain_ClosesTheOptionsFormOfTheToolItReplaces()
+        {
+            Ustation.Ustation.Run("ResetTextAngle Dialog");
+            Form1 first = Assert.Single(Application.OpenForms.OfType<Form1>());
+
+            Ustation.Ustation.Run("ResetTextAngle Dialog");
+
+            Assert.True(first.IsDisposed);
+            Assert.Single(Application.OpenForms.OfType<Form1>());
+        }
     }
 }

@@ -169,6 +169,9 @@ namespace Bentley.DgnPlatformNET
 
         protected virtual void OnRestartTool() { }
 
+        /// <summary>Called when the tool is uninstalled: it exits, or another tool is installed.</summary>
+        protected virtual void OnCleanup() { }
+
         public abstract StatusInt OnElementModify(Element element);
 
         protected void BeginDynamics()
@@ -183,6 +186,7 @@ namespace Bentley.DgnPlatformNET
             {
                 HostRuntime.ActiveTool = null;
                 HostRuntime.Print("Tool exited: " + GetType().Name);
+                OnCleanup();
             }
         }
 
