@@ -708,7 +708,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 			string					original_sheetnumber_prefix;
 			string					filename;
 			string					sheet_component;
-			string					sort_sequence;
+			string					sort_sequence = null;
 			bool					bSheetComponentOverride;
 			bool					component_changed;
 
@@ -874,6 +874,8 @@ namespace BRIVABEX.SheetInfo.ChildForms
 			}
 			catch (Exception ex)
 			{
+				if (sort_sequence != null)
+					DV.Sort = sort_sequence;
 				App.ShowExceptionBox(ex);
 				return;
 			}

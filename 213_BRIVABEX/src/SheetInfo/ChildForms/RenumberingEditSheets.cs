@@ -943,6 +943,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
                 }
 
             // Do the data updates . . .
+            string savedSort = null;
             try
                 {
                 string SheetNumberSave = this.txtSheetNumber.Text.Trim();
@@ -957,7 +958,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
                 // Clearing the sort keeps each row at a fixed view position while its values are
                 // written. In a sorted view, writing a sort column would move the row mid-loop, so
                 // rows could be skipped or visited twice.
-                string savedSort = this.DV.Sort;
+                savedSort = this.DV.Sort;
 
                 // disable the sorting of the data
                 this.DV.Sort = "";
@@ -1212,6 +1213,10 @@ namespace BRIVABEX.SheetInfo.ChildForms
                 }
             catch (Exception ex)
                 {
+                if (savedSort != null)
+                    {
+                    this.DV.Sort = savedSort;
+                    }
                 App.ShowExceptionBox(ex);
                 return;
                 }

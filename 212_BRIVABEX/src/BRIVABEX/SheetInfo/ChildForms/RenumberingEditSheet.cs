@@ -640,6 +640,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
             //So: All we're supposed to do here is make the changes, and recalc the
             //Sheet Component.
 
+            string sortSave = null;
             try
             {
                 string strSheetNumberNew = txtSheetNumber.Text.Trim();
@@ -658,7 +659,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
                 int q = 0;
 
                 //Save the current sort
-                string sortSave = DV.Sort;
+                sortSave = DV.Sort;
                 // Changing SheetNumber under an active sort could move a row to a new position in
                 // the middle of the loop, so rows might be skipped or visited twice. With the sort
                 // cleared, index i stays tied to the same row through both passes.
@@ -813,6 +814,9 @@ namespace BRIVABEX.SheetInfo.ChildForms
                             //Yep, it needs to be recalculated.
                             strSheetNumberCurrent = DV[i].Row["SheetNumber"].ToString();
                             strFilename = DV[i].Row["Filename"].ToString();
+                            strFilename = strFilename.Replace("/", @"\");
+                            if (strFilename[0] != '\\') strFilename = @"\" + strFilename;
+                            strFilename = App.MainForm.NavigatorRootProjectFolder + strFilename;
                             strSheetComponent = "";
                             intSheetComponentSequence = 0;
                             App.SheetInfo.GetSheetComponentInfo(strSheetNumberCurrent, strFilename, out intSheetComponentSequence, out strSheetComponent);
@@ -836,6 +840,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 			}
             catch (Exception e)
             {
+                if (sortSave != null) DV.Sort = sortSave;
                 App.ShowExceptionBox(e);
                 return;
             }

@@ -766,6 +766,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 				return;
 			}
 
+			string saveSort = null;
 			try
 			{
 				string sn = this.txtSheetNumber.Text.Trim();
@@ -777,7 +778,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 				// Row positions must stay fixed while rows are edited. A sorted view can reorder
 				// rows when a sort column such as SheetNumber changes, which would make index i
 				// skip or repeat rows. The sort is restored after the loop.
-				string saveSort = DV.Sort;
+				saveSort = DV.Sort;
 				DV.Sort = "";
 
 				bool  bChanges = false;
@@ -970,6 +971,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 			}
 			catch (Exception e)
 			{
+				if (saveSort != null) DV.Sort = saveSort;
 				App.ShowExceptionBox(e);
 				return;
 			}
