@@ -953,6 +953,12 @@ namespace BRIVABEX.SheetInfo.ChildForms
 						{
 							sn = DV[i1].Row["SheetNumber"].ToString();
 							string filename = DV[i1].Row["Filename"].ToString();
+							filename = filename.Replace("/","\\");
+							if (filename[0] != '\\')
+							{
+								filename = "\\" + filename;
+							}
+							filename = App.MainForm.NavigatorRootProjectFolder + filename;
 							string updSheetComponent = "";
 							int	   sinfd = 0;
 							App.SheetInfo.GetSheetComponentInfo(sn, filename, out sinfd, out updSheetComponent);
