@@ -174,6 +174,8 @@ namespace BRIVABEX.SheetInfo.Methods
             }
             else
             {
+                App.SendMessage("RestoreMicroStation");
+                App.OpenDesignFile(SavedDgnFilePath, false);
                 throw new System.Exception("_USTN_USERNAME not defined.");
             }
 
@@ -208,6 +210,8 @@ namespace BRIVABEX.SheetInfo.Methods
             if (folder_path.Length<=0)
             {
                 process_report = "Unable to determine directory for index file path:\n" + IndexFullPath;
+                App.SendMessage("RestoreMicroStation");
+                App.OpenDesignFile(SavedDgnFilePath, false);
                 throw new System.Exception(process_report);
             }
 

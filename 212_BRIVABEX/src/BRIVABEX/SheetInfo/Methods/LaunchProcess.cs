@@ -179,14 +179,16 @@ namespace BRIVABEX.SheetInfo.Methods
 
 			// Get MicroStation user name.
 			userNameVariable = this.App.SendMessage("ExpandConfigValue:_USTN_USERNAME");
-			// _USTN_USERNAME is required and becomes the -wu argument; without it this throws.
+			// _USTN_USERNAME is required and becomes the -wu argument; without it the run stops and
+			// the original file is reopened.
 			if (userNameVariable.Length > 0)
 			{
 				userNameVariable = userNameVariable.Trim().ToUpper();
 			}
 			else
 			{
-				throw new System.Exception("_USTN_USERNAME not defined.");
+				this.ReturnToSavedDgn("_USTN_USERNAME not defined.");
+				return;
 			}
 
 			// Get MicroStation cad user name.
@@ -203,7 +205,7 @@ namespace BRIVABEX.SheetInfo.Methods
 			// Get index folder path.
 			target_folder = "";
 			// The batch runs over the index file's folder. A path that can't be parsed leaves the
-			// folder empty and throws below.
+			// folder empty and the run stops below.
 			try
 			{
 				FileInfo file = new System.IO.FileInfo(this.IndexFullPath);
@@ -217,7 +219,8 @@ namespace BRIVABEX.SheetInfo.Methods
 			if (target_folder.Length <= 0)
 			{
 				error_msg = "Unable to determine directory for index file path:\n" + this.IndexFullPath;
-				throw new System.Exception(error_msg);
+				this.ReturnToSavedDgn(error_msg);
+				return;
 			}
 
 			// Get ignore file and folder list.
@@ -394,6 +397,23 @@ namespace BRIVABEX.SheetInfo.Methods
 			// Gives reopening the user's file its own 50 tries.
 			this.FailCount = 0;
 
+			this.OpenSavedDgnTimer = new System.Windows.Forms.Timer();
+			this.OpenSavedDgnTimer.Interval = 100;
+			this.OpenSavedDgnTimer.Tick += new System.EventHandler(this.OpenSavedDgnTimer_Tick);
+			this.OpenSavedDgnTimer.Start();
+		}
+
+		private void ReturnToSavedDgn(string error_msg)
+		{
+			MessageBox.Show(error_msg);
+			this.App.SendMessage("RestoreMicroStation");
+			string res = this.App.SendMessage("OpenMicroStationDesignFile:" + this.SavedDgnFilePath);
+			if (res != "")
+			{
+				MessageBox.Show("Unable to open original design file: " + res + "\n\n" + this.SavedDgnFilePath);
+				return;
+			}
+			this.FailCount = 0;
 			this.OpenSavedDgnTimer = new System.Windows.Forms.Timer();
 			this.OpenSavedDgnTimer.Interval = 100;
 			this.OpenSavedDgnTimer.Tick += new System.EventHandler(this.OpenSavedDgnTimer_Tick);
