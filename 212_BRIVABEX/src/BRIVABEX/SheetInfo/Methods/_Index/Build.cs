@@ -45,10 +45,10 @@ namespace BRIVABEX.SheetInfo.Methods._Index
             App.Index.IndexFullPath = filepath;
             string xpath = "/KeySheetFiles/DgnMetadata";
             XmlNodeList node_list = App.Index.IndexXmlDoc.SelectNodes(xpath);
-            // DgnCounter continues from the number of existing DgnMetadata nodes, so new ref_ids
-            // follow on only if the loaded ids run 1..n. SheetCounter stays at 0, so new sheet
-            // ref_ids start again at 1.
+            // DgnCounter and SheetCounter continue from the number of existing DgnMetadata and
+            // SheetMetadata nodes, so new ref_ids follow on only if the loaded ids run 1..n.
             App.Index.DgnCounter = node_list.Count;
+            App.Index.SheetCounter = App.Index.IndexXmlDoc.SelectNodes("/KeySheetFiles/DgnMetadata/SheetMetadata").Count;
         }
 
         internal void UpdateDgnMetadataNode(XmlNode dgn_metadata_node, string dgn_metadata_xml)
