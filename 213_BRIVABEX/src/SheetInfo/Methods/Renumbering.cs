@@ -170,12 +170,13 @@ namespace BRIVABEX.SheetInfo.Methods
                     try
                     {
                         // The index is saved to its own path. A failure is reported and returns,
-                        // but the design file changes remain.
+                        // but the design file changes remain, so renumbering mode is left first.
                         App.MainForm.CurrentNavigatorIndex.Save(App.MainForm.CurrentNavigatorIndexFullPath);
                     }
                     catch(Exception ex)
                     {
                         App.ShowMessageBox("Error saving the updated index file: \n\n" + ex.Message);
+                        App.MainForm.ExitRenumberingMode();
                         return;
                     }
                     // Reopening the index of the type currently loaded refreshes the views with

@@ -151,8 +151,9 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess {
 					App.MainForm.CurrentNavigatorIndex.Save(App.MainForm.CurrentNavigatorIndexFullPath);
 				} catch (Exception exc) {
 					App.ShowMessageBox("Error saving the updated index file: \n\n" + exc.Message);
-					// Returning here skips the view refresh, but exitRenumberingMode is already
-					// set, so the mode is still exited below.
+					// Returning here skips the view refresh, so the mode is exited before
+					// returning.
+					App.MainForm.ExitRenumberingMode();
 					return;
 				}
 
