@@ -172,6 +172,36 @@ public class SheetInfoLibraryTests : IDisposable
         Assert.Equal(new[] { "File does not exist", "Model does not exist" }, errors.Select(e => e.errorMessage));
     }
 
+    [Fact]
+    public void Sheet_list_loaded_after_the_project_folder_moved_points_the_sheets_at_the_moved_files()
+    {
+        Design("proj/a.dgn", ("S1", "1", 1, "111"));
+        string project = Path.Combine(folder, "proj"), moved = Path.Combine(folder, "moved");
+        Directory.CreateDirectory(Path.Combine(project, "_meta_info"));
+        driver.OnFileDialog(dialog => Path.Combine(project, "_meta_info", "SheetInfo.xlsx"));
+        SI.SaveSheetList(SI.LoadFolderSheetInformation(project), project);
+        Directory.Move(project, moved);
+
+        List<SI> loaded = SI.LoadSheetList(Path.Combine(moved, "_meta_info", "SheetInfo.xlsx"), out List<global::SheetInfo.ProcessError> errors);
+
+        Assert.Empty(errors);
+        Assert.Equal(Path.Combine(moved, "a.dgn"), loaded.Single().fileName);
+    }
+
+    [Fact]
+    public void Update_text_in_sheets_of_another_file_reopens_the_file_and_model_active_at_the_start()
+    {
+        string active = Design("a.dgn", ("S1", "1", 1, "111"), ("S2", "2", 2, "111"));
+        string other = Design("sub/b.dgn", ("B1", "B-1", 3, "222"));
+        HostRuntime.Activate(DesignFileFormat.Load(active));
+        HostRuntime.ActiveModel = HostRuntime.ActiveDesign.FindModel("S2");
+
+        SI.UpdateTextInSheets(new List<SI> { new SI { fileName = other, modelName = "B1" } });
+
+        Assert.Equal(Path.GetFullPath(active), Path.GetFullPath(HostRuntime.ActiveDesign.Path));
+        Assert.Equal("S2", HostRuntime.ActiveModel.Name);
+    }
+
     private static string Pdf(string path, int pages)
     {
         using (var stream = new FileStream(path, FileMode.Create))

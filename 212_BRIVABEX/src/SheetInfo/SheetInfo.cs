@@ -1601,6 +1601,8 @@ namespace SheetInfo
             BE.DesignFile dgnFile = app.ActiveDesignFile;
             BE.DesignFile currentDesignFile = app.ActiveDesignFile;
             BE.ModelReference currentModelReference = app.ActiveModelReference;
+            string currentFileFullName = currentDesignFile.FullName;
+            string currentModelName = currentModelReference.Name;
             string previousFileOpened = string.Empty;
 
             int index = 1;
@@ -1628,12 +1630,18 @@ namespace SheetInfo
                 }
                 index++;
             }
-            // Compares names without path, so a file with the same name in another folder counts
-            // as the original.
-            if (dgnFile.Name != currentDesignFile.Name)
+            // Compares full paths, ignoring case, with the file that was active at the start.
+            if (!string.Equals(dgnFile.FullName, currentFileFullName, StringComparison.OrdinalIgnoreCase))
             {
-                dgnFile = app.OpenDesignFile(currentDesignFile.Name, false, BE.MsdV7Action.MsdV7ActionAsk);
-                currentModelReference.Activate();
+                dgnFile = app.OpenDesignFile(currentFileFullName, false, BE.MsdV7Action.MsdV7ActionAsk);
+                foreach (BE.ModelReference dgnModel in dgnFile.Models)
+                {
+                    if (dgnModel.Name == currentModelName)
+                    {
+                        dgnModel.Activate();
+                        break;
+                    }
+                }
             }
         }
 
@@ -2045,6 +2053,7 @@ namespace SheetInfo
                     {
                         if (ModelExistsInFile(folderPath + info.shortFilename, info.modelName) == true)
                         {
+                            info.fileName = Path.GetFullPath(folderPath + info.shortFilename);
                             returnInfos.Add(info);
                         }
                         else
