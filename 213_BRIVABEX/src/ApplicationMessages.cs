@@ -13,6 +13,7 @@ namespace BRIVABEX
         internal BRIVABEX.Messaging.MessageWindow Messenger;
         internal BRIVABEX.Messaging.MessageWindow XMessenger;
         System.Windows.Forms.Timer MessageTimer;
+        System.Collections.Generic.Queue<string> PendingMessages;
 
         //--------------------------------
 
@@ -49,8 +50,8 @@ namespace BRIVABEX
             //-------
 
             this.MessageTimer = new System.Windows.Forms.Timer();
-            // The timer fires once about 50 ms after Start, because the tick handler stops it
-            // before running the message.
+            // The timer fires about 50 ms after Start and runs one pending message per tick. The
+            // tick handler stops it before running the last pending message.
             this.MessageTimer.Interval = 50;
             this.MessageTimer.Tick += new EventHandler(MessageTimer_Tick);
         }
@@ -64,10 +65,14 @@ namespace BRIVABEX
 
         private void MessageTimer_Tick(object sender, EventArgs e)
         {
-            this.MessageTimer.Stop();
-            // Tag holds a single pending message. A second deferral before the tick replaces the
-            // first, which then never runs.
-            RunMessage(this.MessageTimer.Tag.ToString());
+            // Pending messages are queued, so a second deferral before the tick waits for a later
+            // tick instead of replacing the first.
+            string pending = this.PendingMessages.Dequeue();
+            if (this.PendingMessages.Count == 0)
+            {
+                this.MessageTimer.Stop();
+            }
+            RunMessage(pending);
         }
 
         private string RunMessageTimer(string message_data)
@@ -75,6 +80,11 @@ namespace BRIVABEX
             // The prefix goes on the full "name:data" text. The colon split still works on the
             // second pass, and the data comes through unchanged.
             this.MessageTimer.Tag = "MessageTimer_" + message_data;
+            if (!this.MessageTimer.Enabled)
+            {
+                this.PendingMessages = new System.Collections.Generic.Queue<string>();
+            }
+            this.PendingMessages.Enqueue("MessageTimer_" + message_data);
             this.MessageTimer.Start();
             return "";
         }

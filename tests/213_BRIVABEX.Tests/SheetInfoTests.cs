@@ -125,6 +125,23 @@ public class SheetInfoTests : IDisposable
     }
 
     [Fact]
+    public void Two_messages_deferred_before_the_tick_both_run()
+    {
+        var app = Build(out var messages);
+        messages.RunMessage("ShowMainForm");
+        var shown = app.MainForm.Location;
+        app.HideMainForm();
+        Assert.Equal("", messages.RunMessage("?RELOAD"));
+        Assert.Equal("", messages.RunMessage("?DIALOG"));
+        var timer = (Timer)typeof(BRIVABEX.ApplicationMessages).GetField("MessageTimer", Any).GetValue(messages);
+        var tick = typeof(BRIVABEX.ApplicationMessages).GetMethod("MessageTimer_Tick", Any);
+        for (int i = 0; i < 5 && timer.Enabled; i++) tick.Invoke(messages, new object[] { null, EventArgs.Empty });
+        Assert.False(timer.Enabled);
+        // The reload ran too: it showed the hidden navigator again.
+        Assert.Equal(shown, app.MainForm.Location);
+    }
+
+    [Fact]
     public void Component_index_files_list_each_components_sheets_in_print_order_with_runs_merged()
     {
         var app = Build(out var messages);

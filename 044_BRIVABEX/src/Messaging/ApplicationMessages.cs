@@ -15,6 +15,7 @@ namespace BRIVABEX.Messaging
       internal Application App;
       internal MessageWindow Messenger;
       internal Timer MessageTimer;
+      System.Collections.Generic.Queue<String> PendingMessages;
 
       internal ApplicationMessages(Application app, IntPtr messaging_handle)
       {
@@ -32,13 +33,16 @@ namespace BRIVABEX.Messaging
 
       private void MessageTimer_Tick(object sender, EventArgs e)
       {
-         MessageTimer.Stop();
-         RunMessage(MessageTimer.Tag.ToString());
+         String pending = PendingMessages.Dequeue();
+         if (PendingMessages.Count == 0) MessageTimer.Stop();
+         RunMessage(pending);
       }
 
       private String RunMessageTimer(String message)
       {
          MessageTimer.Tag = "MessageTimer_" + message;
+         if (!MessageTimer.Enabled) PendingMessages = new System.Collections.Generic.Queue<String>();
+         PendingMessages.Enqueue("MessageTimer_" + message);
          MessageTimer.Start();
          return "";
       }

@@ -11,6 +11,7 @@ namespace APP
         internal Application App;
         internal BRIVABEX.Messaging.MessageWindow Messenger;
         internal System.Windows.Forms.Timer MessageTimer;
+        System.Collections.Generic.Queue<string> PendingMessages;
 
         public ApplicationMessages(Application app, IntPtr dll_window_handle)
         {
@@ -26,8 +27,7 @@ namespace APP
 
             MessageTimer = new System.Windows.Forms.Timer();
             // Form-updating messages are deferred by 50 ms, so the reply to the sender goes back
-            // before the work runs. Only one deferred message is held: a second one that arrives
-            // before the tick replaces the first.
+            // before the work runs. Deferred messages are queued and run one a tick, in order.
             MessageTimer.Interval = 50;
             MessageTimer.Tick += new EventHandler(MessageTimer_Tick);
         }
@@ -35,10 +35,12 @@ namespace APP
 
         private void MessageTimer_Tick(object sender, System.EventArgs e)
         {
-            // Stopped first so each deferred message runs only once.
-            MessageTimer.Stop();
+            // Stopped before the last pending message runs, so each deferred message runs only once.
+            string pending = PendingMessages.Dequeue();
+            if (PendingMessages.Count == 0)
+                MessageTimer.Stop();
 
-            RunMessage(MessageTimer.Tag.ToString());
+            RunMessage(pending);
         }
 
         private string Messenger_ReceivedMessageEvent(string message)
@@ -69,6 +71,9 @@ namespace APP
             // of queuing it again. For example, "SetCommandState:x" becomes
             // "MessageTimer_SetCommandState:x".
             MessageTimer.Tag = "MessageTimer_" + message_data;
+            if (!MessageTimer.Enabled)
+                PendingMessages = new System.Collections.Generic.Queue<string>();
+            PendingMessages.Enqueue("MessageTimer_" + message_data);
             MessageTimer.Start();
 
             return "";

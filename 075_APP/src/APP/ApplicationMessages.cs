@@ -14,6 +14,7 @@ namespace APP
 		internal BRIVABEX.Messaging.MessageWindow Messenger;
 		internal BRIVABEX.Messaging.MessageWindow XMessenger;
 		internal System.Windows.Forms.Timer MessageTimer;
+		System.Collections.Generic.Queue<string> PendingMessages;
     
 		internal ApplicationMessages(Application app, IntPtr dll_window_handle)
 		{
@@ -47,8 +48,9 @@ namespace APP
 
     private void MessageTimer_Tick(object sender, EventArgs e)
     {
-      MessageTimer.Stop();
-      RunMessage((string)MessageTimer.Tag);
+      string pending = PendingMessages.Dequeue();
+      if (PendingMessages.Count == 0) MessageTimer.Stop();
+      RunMessage(pending);
     }
 
 		private string Messenger_ReceivedMessageEvent(string message)
@@ -70,12 +72,13 @@ namespace APP
 
     /// <summary>
     /// Defers a message to the next tick, about 50 ms later, outside the sender's call; the sender
-    /// gets "" at once. A second deferral before the tick overwrites Tag, so only the latest one
-    /// runs.
+    /// gets "" at once. A second deferral before the tick is queued and runs on a later tick.
     /// </summary>
     private string RunMessageTimer(string message_data)
     {
       MessageTimer.Tag = "MessageTimer_" + message_data;
+      if (!MessageTimer.Enabled) PendingMessages = new System.Collections.Generic.Queue<string>();
+      PendingMessages.Enqueue("MessageTimer_" + message_data);
       MessageTimer.Start();
       return "";
     }

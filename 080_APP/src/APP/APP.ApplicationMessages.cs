@@ -14,6 +14,7 @@ namespace APP
         internal Application App;
         internal MessageWindow Messenger;
         internal Timer MessageTimer;
+        System.Collections.Generic.Queue<string> PendingMessages;
 
         public ApplicationMessages(Application app,IntPtr dll_window_handle)
         {
@@ -37,13 +38,14 @@ namespace APP
         }
 
         /// <summary>
-        /// Fires once per deferred message; stopping first keeps a slow handler from being
-        /// re-entered by the next tick.
+        /// Fires once per deferred message; stopping before the last one runs keeps a slow handler
+        /// from being re-entered by the next tick.
         /// </summary>
         private void MessageTimer_Tick(object sender, EventArgs e)
         {
-            MessageTimer.Stop();
-            RunMessage(MessageTimer.Tag.ToString());
+            string pending = PendingMessages.Dequeue();
+            if (PendingMessages.Count == 0) MessageTimer.Stop();
+            RunMessage(pending);
         }
 
         string Messenger_ReceivedMessageEvent(string message)
@@ -75,6 +77,8 @@ namespace APP
         string RunMessageTimer(string message_data)
         {
             MessageTimer.Tag = "MessageTimer_" + message_data;
+            if (!MessageTimer.Enabled) PendingMessages = new System.Collections.Generic.Queue<string>();
+            PendingMessages.Enqueue("MessageTimer_" + message_data);
             MessageTimer.Start();
             return "";
         }

@@ -22,6 +22,7 @@ namespace APP
         internal Application App;
         internal BRIVABEX.Messaging.MessageWindow Messenger;
         internal System.Windows.Forms.Timer MessageTimer;
+        System.Collections.Generic.Queue<string> PendingMessages;
         
         #endregion
 
@@ -58,10 +59,13 @@ namespace APP
 
         private void MessageTimer_Tick(object sender, EventArgs e)
         {
-            // Stopped first so each deferral runs once instead of repeating every 50 ms.
-            this.MessageTimer.Stop();
+            // Stopped before the last pending deferral runs, so each runs once instead of
+            // repeating every 50 ms.
+            string pending = this.PendingMessages.Dequeue();
+            if (this.PendingMessages.Count == 0)
+                this.MessageTimer.Stop();
 
-            this.RunMessage(this.MessageTimer.Tag.ToString());
+            this.RunMessage(pending);
         }
         
         #endregion
@@ -69,9 +73,12 @@ namespace APP
 		
 		private string RunMessageTimer(string message_data)
 		{
-			// The Tag holds only one pending command, so a second deferral before the tick
-			// replaces the first.
+			// Pending commands are queued, so a second deferral before the tick waits for a
+			// later tick instead of replacing the first.
 			this.MessageTimer.Tag = "MessageTimer_" + message_data;
+			if (!this.MessageTimer.Enabled)
+				this.PendingMessages = new System.Collections.Generic.Queue<string>();
+			this.PendingMessages.Enqueue("MessageTimer_" + message_data);
 			this.MessageTimer.Start();
 			
 			return "";
