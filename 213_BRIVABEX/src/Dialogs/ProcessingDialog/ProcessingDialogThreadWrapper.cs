@@ -66,7 +66,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
         /// </summary>
         public void Close()
         {
-            DoCloseEvent();
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(DoCloseEvent);
+            else
+                DoCloseEvent();
         }
 
 
@@ -81,7 +84,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 
         public void DoModal()
         {
-            DoModalEvent();
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(DoModalEvent);
+            else
+                DoModalEvent();
 
             ThreadEvent = new AutoResetEvent(false);
             // The wait handle is created after DoModalEvent fires. If the dialog closes before
@@ -92,7 +98,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
         /// <param name="text"></param>
         public void PrependText(string text)
         {
-            PrependTextEvent(text);
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(PrependTextEvent, text);
+            else
+                PrependTextEvent(text);
         }
 
         /// <param name="topmost"></param>

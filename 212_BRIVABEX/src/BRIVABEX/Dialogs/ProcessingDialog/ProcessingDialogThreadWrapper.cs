@@ -35,7 +35,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
         {
             // Raising an event before the dialog has registered its handler throws
             // NullReferenceException. This applies to every wrapper method that raises an event.
-            DoCloseEvent();
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(DoCloseEvent);
+            else
+                DoCloseEvent();
         }
 
         private void ShowProcessingDialog()
@@ -45,7 +48,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 
         public void DoModal()
         {
-            DoModalEvent();
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(DoModalEvent);
+            else
+                DoModalEvent();
             ThreadEvent = new System.Threading.AutoResetEvent(false);
             // Blocks the calling thread until the dialog reports that it has closed.
             ThreadEvent.WaitOne();
@@ -53,7 +59,10 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 
         public void PrependText(string text)
         {
-            PrependTextEvent(text);
+            if (Dialog.InvokeRequired)
+                Dialog.Invoke(PrependTextEvent, text);
+            else
+                PrependTextEvent(text);
         }
 
         public void SetTopMost(bool topmost)
