@@ -106,11 +106,12 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 			this.textBox1.SelectionStart = 0;
 			this.textBox1.SelectionLength = 0;
 
-			// Blocks until the form closes, so the button changes below apply only afterwards.
-			this.ShowDialog();
-
+			// ShowDialog blocks until the form closes, so exit is allowed and the buttons are set first.
+			this.m_allowExit = true;
 			this.btnCancel.Enabled	= false;
 			this.btnFinished.Enabled = true;
+
+			this.ShowDialog();
 		}
 		/// <summary>
 		/// Adds the specified text to the top of the dialog's text area. If the dialog is not open
