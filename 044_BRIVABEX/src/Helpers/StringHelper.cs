@@ -300,7 +300,7 @@ namespace BRIVABEX.Helpers
 			}
 			string[] strarray = search_spec.Split(new char[] { '/' });
 			int text_ptr = 0;
-			bool isMatchType = true;
+			bool isMatchType = !(direction == -1 && strarray.Length % 2 == 0);
 			bool MATCH_NUMBERS = false;
 			foreach (string spec in strarray)
 			{

@@ -371,7 +371,7 @@ namespace BRIVABEX.Helpers
 			string[] subsections = search_spec.Split(new Char[] {'/'});
 
 			int start = 0;
-			bool slashesAreAsterisks = true;
+			bool slashesAreAsterisks = !(-1 == direction && subsections.Length % 2 == 0);
 			bool pound_sign_found = false;
 			foreach(string sub_spec in subsections)
 			{
