@@ -148,9 +148,9 @@ namespace Peltelin.Messaging
             COPYDATASTRUCT mystr = new COPYDATASTRUCT();
             mystr.dwData = this.Handle;
             message_text = message_text + '\0';
-            // cbData is the string length plus one while the string already ends in a null, so two
+            // cbData is the string's byte count plus one while the string already ends in a null, so two
             // terminators are counted; the receiver trims trailing nulls.
-            mystr.cbData = message_text.Length + 1;
+            mystr.cbData = Encoding.Default.GetByteCount(message_text) + 1;
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);
@@ -174,7 +174,7 @@ namespace Peltelin.Messaging
             COPYDATASTRUCT mystr = new COPYDATASTRUCT();
             mystr.dwData = this.Handle;
             message_text = message_text + '\0';
-            mystr.cbData = message_text.Length + 1;
+            mystr.cbData = Encoding.Default.GetByteCount(message_text) + 1;
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);
@@ -198,7 +198,7 @@ namespace Peltelin.Messaging
             COPYDATASTRUCT mystr = new COPYDATASTRUCT();
             mystr.dwData = this.Handle;
             message_text = message_text + '\0';
-            mystr.cbData = message_text.Length + 1;
+            mystr.cbData = Encoding.Default.GetByteCount(message_text) + 1;
             mystr.lpData = Marshal.StringToHGlobalAnsi(message_text);
             IntPtr ptrCopyData = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
             Marshal.StructureToPtr(mystr, ptrCopyData, true);

@@ -175,7 +175,7 @@ namespace BRIVABEX.Messaging
             MessageString = MessageString + '\0';
             // cbData covers the appended null plus one more byte, matching the terminator that the
             // receiving side trims.
-            cdata.cbData = MessageString.Length + 1;
+            cdata.cbData = Encoding.Default.GetByteCount(MessageString) + 1;
             cdata.lpData = Marshal.StringToHGlobalAnsi(MessageString);
             IntPtr cptr = Marshal.AllocHGlobal(Marshal.SizeOf(cdata));
             Marshal.StructureToPtr(cdata, cptr, true);
@@ -202,7 +202,7 @@ namespace BRIVABEX.Messaging
             cdata = new COPYDATASTRUCT();
             cdata.dwData = this.Handle;
             MessageString = MessageString + '\0';
-            cdata.cbData = MessageString.Length + 1;
+            cdata.cbData = Encoding.Default.GetByteCount(MessageString) + 1;
             cdata.lpData = Marshal.StringToHGlobalAnsi(MessageString);
             IntPtr cptr = Marshal.AllocHGlobal(Marshal.SizeOf(cdata));
             Marshal.StructureToPtr(cdata, cptr, true);
@@ -230,7 +230,7 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cdata;
             cdata.dwData = this.Handle;
             MessageString = MessageString + '\0';
-            cdata.cbData = MessageString.Length + 1;
+            cdata.cbData = Encoding.Default.GetByteCount(MessageString) + 1;
             cdata.lpData = Marshal.StringToHGlobalAnsi(MessageString);
             IntPtr cptr = Marshal.AllocHGlobal(Marshal.SizeOf(cdata));
             Marshal.StructureToPtr(cdata, cptr, true);

@@ -137,7 +137,7 @@ namespace BRIVABEX.Messaging
 			COPYDATASTRUCT mystr = new COPYDATASTRUCT();
 			mystr.dwData = this.Handle;
 			str += "\0";
-			mystr.cbData = str.Length + 1;
+			mystr.cbData = Encoding.Default.GetByteCount(str) + 1;
 			mystr.lpData = Marshal.StringToHGlobalAnsi(str);
 			IntPtr myptr = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
 			Marshal.StructureToPtr(mystr,myptr,true);
@@ -156,7 +156,7 @@ namespace BRIVABEX.Messaging
 			COPYDATASTRUCT mystr = new COPYDATASTRUCT();
 			mystr.dwData = this.Handle;
 			str += "\0";
-			mystr.cbData = str.Length + 1;
+			mystr.cbData = Encoding.Default.GetByteCount(str) + 1;
 			mystr.lpData = Marshal.StringToHGlobalAnsi(str);
 			IntPtr myptr = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
 			Marshal.StructureToPtr(mystr,myptr,true);
@@ -179,7 +179,7 @@ namespace BRIVABEX.Messaging
 			COPYDATASTRUCT mystr = new COPYDATASTRUCT();
 			mystr.dwData = this.Handle;
 			str += "\0";
-			mystr.cbData = str.Length + 1;
+			mystr.cbData = Encoding.Default.GetByteCount(str) + 1;
 			mystr.lpData = Marshal.StringToHGlobalAnsi(str);
 			IntPtr myptr = Marshal.AllocHGlobal(Marshal.SizeOf(mystr));
 			Marshal.StructureToPtr(mystr,myptr,true);

@@ -177,7 +177,7 @@ namespace BRIVABEX.Messaging
             Packet = Packet+'\0';
             // The length covers the added null plus the one that StringToHGlobalAnsi appends; e.g.
             // "REPLY:ok" gives 8 + 1 + 1 = 10 bytes.
-            cds.cbData = Packet.Length+1; 
+            cds.cbData = System.Text.Encoding.Default.GetByteCount(Packet)+1; 
             cds.lpData = Marshal.StringToHGlobalAnsi(Packet); 
 
             IntPtr myStructure = Marshal.AllocHGlobal( 
@@ -205,7 +205,7 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cds; 
             cds.dwData = this.Handle; 
             Packet = Packet+'\0';
-            cds.cbData = Packet.Length+1; 
+            cds.cbData = System.Text.Encoding.Default.GetByteCount(Packet)+1; 
             cds.lpData = Marshal.StringToHGlobalAnsi(Packet); 
 
             IntPtr myStructure = Marshal.AllocHGlobal( 
@@ -234,7 +234,7 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cds; 
             cds.dwData = this.Handle; 
             Packet = Packet+'\0';
-            cds.cbData = Packet.Length+1; 
+            cds.cbData = System.Text.Encoding.Default.GetByteCount(Packet)+1; 
             cds.lpData = Marshal.StringToHGlobalAnsi(Packet); 
 
             IntPtr myStructure = Marshal.AllocHGlobal( 

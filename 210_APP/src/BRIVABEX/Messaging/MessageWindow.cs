@@ -151,10 +151,10 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cds;
             cds.dwData = this.Handle;							//UNIQUE NUMBER OF OUR WINDOW (HANDLE)
             data += '\0';										//MUST APPEND NULL TO STRING SO C++ CAN READ IT
-            // Length counts chars. This assumes one byte per char in the ANSI buffer. With the NUL
-            // already appended, cbData is one byte more than the string, covering the terminator
+            // The ANSI byte count, not the char count, since a character may take two bytes. With the
+            // NUL already appended, cbData is one byte more than the string, covering the terminator
             // that StringToHGlobalAnsi adds.
-            cds.cbData = data.Length + 1;						//LENGTH OF STRING (INCLUDING NULL)
+            cds.cbData = Encoding.Default.GetByteCount(data) + 1;						//LENGTH OF STRING (INCLUDING NULL)
             cds.lpData = Marshal.StringToHGlobalAnsi(data);
 
             ResponseData = "";
@@ -186,7 +186,7 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cds;
             cds.dwData = this.Handle;							//UNIQUE NUMBER OF OUR WINDOW (HANDLE)
             data += '\0';										//MUST APPEND NULL TO STRING SO C++ CAN READ IT
-            cds.cbData = data.Length + 1;						//LENGTH OF STRING (INCLUDING NULL)
+            cds.cbData = Encoding.Default.GetByteCount(data) + 1;						//LENGTH OF STRING (INCLUDING NULL)
             cds.lpData = Marshal.StringToHGlobalAnsi(data);
 
             //SET WAITING FOR RESPONSE AND RESPONSE MESSAGE
@@ -217,7 +217,7 @@ namespace BRIVABEX.Messaging
             COPYDATASTRUCT cds;
             cds.dwData = this.Handle;							//UNIQUE NUMBER OF OUR WINDOW (HANDLE)
             data += '\0';										//MUST APPEND NULL TO STRING SO C++ CAN READ IT
-            cds.cbData = data.Length + 1;						//LENGTH OF STRING (INCLUDING NULL)
+            cds.cbData = Encoding.Default.GetByteCount(data) + 1;						//LENGTH OF STRING (INCLUDING NULL)
             cds.lpData = Marshal.StringToHGlobalAnsi(data);
 
             ResponseData = "";
