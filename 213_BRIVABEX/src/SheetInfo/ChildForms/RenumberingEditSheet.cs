@@ -856,6 +856,12 @@ namespace BRIVABEX.SheetInfo.ChildForms
 						{
 							sheetnumber = DV[row_index].Row["SheetNumber"].ToString();
 							filename = DV[row_index].Row["Filename"].ToString();
+							filename = filename.Replace("/", @"\");
+
+							if (filename[0] != '\\')
+								filename = @"\" + filename;
+
+							filename = App.MainForm.NavigatorRootProjectFolder + filename;
 							sheetcomponent = "";
 							iSeq = 0;
 
