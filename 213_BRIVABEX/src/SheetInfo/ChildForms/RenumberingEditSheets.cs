@@ -1190,6 +1190,12 @@ namespace BRIVABEX.SheetInfo.ChildForms
                             {
                             SheetNumberSave = this.DV[i].Row["SheetNumber"].ToString();
                             string FileName = this.DV[i].Row["Filename"].ToString();
+                            FileName = FileName.Replace("/", "\\");
+                            if (FileName[0] != '\\')
+                                {
+                                FileName = "\\" + FileName;
+                                }
+                            FileName = App.MainForm.NavigatorRootProjectFolder + FileName;
                             string SaveComponent = "";
                             int SaveValue = 0;
                             // The sequence is recalculated from the stored sheet number, after

@@ -531,6 +531,10 @@ namespace BRIVABEX.SheetInfo.Methods
 						{
 							string component = "";
 							int sequence = 0;
+							filename = filename.Replace("/", @"\");
+							if (filename[0] != '\\')
+								filename = @"\" + filename;
+							filename = App.MainForm.NavigatorRootProjectFolder + filename;
 							App.SheetInfo.GetSheetComponentInfo(sheet_number, filename, out sequence, out component);
 							dv[i].Row["SheetComponentSequence"] = sequence.ToString();
 							dv[i].Row["SheetComponent"] = component;
