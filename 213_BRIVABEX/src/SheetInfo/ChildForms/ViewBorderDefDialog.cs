@@ -466,6 +466,7 @@ namespace BRIVABEX.SheetInfo.ChildForms
 		private void btnSave_Click(object sender, System.EventArgs e)
 		{
 			string				docfilepath		= "";
+			bool				project_saved	= true;
 
 			try
 			{
@@ -508,17 +509,24 @@ namespace BRIVABEX.SheetInfo.ChildForms
 													"project",
 													"/SheetInfoProjectSettings/MergeSettings/SearchCriteria/SheetBoundaries"
 													))
-						SaveBoundaryDefinitions(docfilepath,
+						project_saved = SaveBoundaryDefinitions(docfilepath,
 												"project",
 												"/SheetInfoSettingsMetaData/SearchCriteria/SheetBoundaries"
 												);
 				}
 			}
 			catch
-			{}
+			{
+				project_saved = false;
+			}
 
 			//Load the new updated settings
 			App.SheetInfo.SetProjectPaths();
+			if(!project_saved)
+			{
+				MessageBox.Show(this, "The project border definitions could not be saved.", this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+				return;
+			}
 			this.Close();
 		}
 
