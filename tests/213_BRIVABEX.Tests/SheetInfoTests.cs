@@ -142,6 +142,22 @@ public class SheetInfoTests : IDisposable
     }
 
     [Fact]
+    public void Sheets_appended_to_a_loaded_index_continue_its_sheet_ids()
+    {
+        var app = Build(out _);
+        string path = Path.Combine(Path.GetTempPath(), "sheetinfo-index-" + Guid.NewGuid().ToString("N") + ".xml");
+        File.WriteAllText(path, "<KeySheetFiles><DgnMetadata ref_id='1'><SheetMetadata ref_id='1' /><SheetMetadata ref_id='2' /></DgnMetadata></KeySheetFiles>");
+        try
+        {
+            app.Index.Build.LoadFromFile(path);
+            var dgn = app.Index.IndexXmlDoc.SelectSingleNode("/KeySheetFiles/DgnMetadata");
+            app.Index.Build.AppendSheetMetadataNodes(dgn, "<SheetMetadata />");
+            Assert.Equal(new[] { "1", "2", "3" }, dgn.SelectNodes("SheetMetadata").Cast<System.Xml.XmlNode>().Select(n => n.Attributes["ref_id"].Value));
+        }
+        finally { File.Delete(path); }
+    }
+
+    [Fact]
     public void Component_index_files_list_each_components_sheets_in_print_order_with_runs_merged()
     {
         var app = Build(out var messages);

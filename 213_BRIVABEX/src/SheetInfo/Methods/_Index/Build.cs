@@ -42,8 +42,8 @@ namespace BRIVABEX.SheetInfo.Methods._Index
 
         /// <summary>
         /// Loads an existing index and sets DgnCounter to the number of DgnMetadata nodes already
-        /// present, so appended files continue the numbering. SheetCounter is reset to zero, not
-        /// recounted from the file.
+        /// present, so appended files continue the numbering. SheetCounter is likewise set to the
+        /// number of SheetMetadata nodes already present.
         /// </summary>
         internal void LoadFromFile(string filepath)
         {
@@ -60,6 +60,9 @@ namespace BRIVABEX.SheetInfo.Methods._Index
             string xpath = "/KeySheetFiles/DgnMetadata";
             XmlNodeList dgn_nodes = App.Index.IndexXmlDoc.SelectNodes(xpath);
             App.Index.DgnCounter = dgn_nodes.Count;
+
+            XmlNodeList sheet_nodes = App.Index.IndexXmlDoc.SelectNodes("/KeySheetFiles/DgnMetadata/SheetMetadata");
+            App.Index.SheetCounter = sheet_nodes.Count;
         }
 
         /// <summary>
