@@ -216,6 +216,7 @@ namespace BRIVABEX.SheetInfo.Methods._Process
                 {
                     XmlHelper.SetInnerText(nd_dgn_metadata, "./FileLocation/ProjectRoot", App.ProjectFolderPath);
                 }
+                doc.Save(index_path);
             }
             catch { }
         }
