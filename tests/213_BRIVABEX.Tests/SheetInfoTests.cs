@@ -158,6 +158,23 @@ public class SheetInfoTests : IDisposable
     }
 
     [Fact]
+    public void A_one_line_field_is_written_to_a_sheet_holding_two_of_its_data_fields()
+    {
+        var doc = new System.Xml.XmlDocument();
+        doc.LoadXml("<SheetMetadata><DataFields>" +
+            "<DataField name='SHEETNUMBER' filenumber='0' y='1' text='3' update='no' component='' />" +
+            "<DataField name='SHEETNUMBER' filenumber='0' y='2' text='' update='no' component='' />" +
+            "</DataFields></SheetMetadata>");
+        var sheet = new BRIVABEX.SheetInfo.XmlWrappers.DgnMetadata.SheetNodeWrapper(null, doc.DocumentElement);
+        var field = new BRIVABEX.SheetInfo.XmlWrappers.DgnMetadata.SheetDataField("SHEETNUMBER", 1);
+        field.TextLines[0].Text = "12";
+
+        sheet.SetSheetDataField(field);
+
+        Assert.Contains(doc.SelectNodes("//DataField").Cast<System.Xml.XmlNode>(), n => n.Attributes["text"].Value == "12" && n.Attributes["update"].Value == "yes");
+    }
+
+    [Fact]
     public void Component_index_files_list_each_components_sheets_in_print_order_with_runs_merged()
     {
         var app = Build(out var messages);

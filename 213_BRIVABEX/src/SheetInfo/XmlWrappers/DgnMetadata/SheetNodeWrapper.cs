@@ -927,7 +927,7 @@ namespace BRIVABEX.SheetInfo.XmlWrappers.DgnMetadata
         datafield_nodes[0].Attributes["text"].Value = "";
         datafield_nodes[0].Attributes["update"].Value = "yes";
       }
-      if (!datafield.TextLines[1].ReadOnly)
+      if (datafield.TextLines.Length > 1 && !datafield.TextLines[1].ReadOnly)
       {
         datafield_nodes[1].Attributes["text"].Value = "";
         datafield_nodes[1].Attributes["update"].Value = "yes";
