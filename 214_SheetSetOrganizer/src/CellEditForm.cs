@@ -236,6 +236,8 @@ namespace SheetSetOrganizer
                     {
                         sheetData.AllowPlotting = false;
                     }
+                    Program.mainForm.btnSaveChanges.Enabled = true;
+                    Program.mainForm.saveChangesToolStripMenuItem.Enabled = true;
                 }
                 DialogResult = DialogResult.Cancel;
             }

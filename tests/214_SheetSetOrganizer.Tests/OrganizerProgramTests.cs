@@ -414,5 +414,28 @@ namespace SheetSetOrganizer.Tests
             });
             Assert.Equal("CONTROL SURVEY", title);
         }
+
+        [Fact]
+        public void EditSelectedCells_AllowPlotting_EnablesSaving()
+        {
+            bool allowPlotting = true, saveEnabled = false;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                grid.Rows[0].Selected = true;
+                driver.On<CellEditForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    F<CheckBox>(f, "checkBoxAllowPlotting").Checked = false;
+                    ModalDriver.Call(f, "btnApply_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "editSelectedCellsToolStripMenuItem_DropDownItemClicked", form,
+                    new ToolStripItemClickedEventArgs(new ToolStripMenuItem("Allow Plotting")));
+                allowPlotting = ((PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)grid.Rows[0].DataBoundItem).AllowPlotting;
+                saveEnabled = form.btnSaveChanges.Enabled;
+            });
+            Assert.False(allowPlotting);
+            Assert.True(saveEnabled);
+        }
     }
 }
