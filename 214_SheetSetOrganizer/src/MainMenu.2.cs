@@ -562,11 +562,11 @@ namespace SheetSetOrganizer
 
 					// This builds the root-relative, forward-slash, upper-case form used in the
 					// signatory files. For example, C:\P\plots\01_A with extension .pdf becomes
-					// ./PLOTS/01_A.PDF. The extension is appended after upper-casing, so its case
-					// must already match.
+					// ./PLOTS/01_A.PDF. The extension is upper-cased as well before it is
+					// appended.
 					string strUpper = sheetData.PlotFilePath.ToUpper();
 					string replace = strUpper.Replace(ProjectRoot.ToUpper(), ".");
-					replace = replace.Replace("\\", "/") + sheetData.PlotFileExtension;
+					replace = replace.Replace("\\", "/") + sheetData.PlotFileExtension.ToUpper();
 
 					if (signedProjectFilesList.Contains(replace))
 					{
@@ -861,10 +861,10 @@ namespace SheetSetOrganizer
             string newPlotFileName = componentRefId.PadLeft(2, '0') + "_" + originalSheetNumber + "_" + dwgFileName + "_r" + RevisionNum;
 
             sheetData.PlotFilePath = tempPlotFilePath + newPlotFileName;
-            // PlotFilePath carries no extension here, so the dates are read for the bare name.
+            // PlotFilePath carries no extension here, so the extension is added to read the dates.
             // When no such file exists, File returns its placeholder date instead of throwing.
-            sheetData.PlotFileCreateDate = File.GetCreationTime(sheetData.PlotFilePath);
-            sheetData.PlotFileModifiedDate = File.GetLastWriteTime(sheetData.PlotFilePath);
+            sheetData.PlotFileCreateDate = File.GetCreationTime(sheetData.PlotFilePath + sheetData.PlotFileExtension);
+            sheetData.PlotFileModifiedDate = File.GetLastWriteTime(sheetData.PlotFilePath + sheetData.PlotFileExtension);
         }
 
 		#endregion

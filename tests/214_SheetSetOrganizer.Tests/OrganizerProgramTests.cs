@@ -370,6 +370,28 @@ namespace SheetSetOrganizer.Tests
         }
 
         [Fact]
+        public void OpenProject_MarksASheetWhosePlotFileIsSigned_WhateverTheCaseOfItsExtension()
+        {
+            File.Move(Path.Combine(project, "FOREIGN-1.PDF"), Path.Combine(project, "FOREIGN-1.pdf"));
+            var manifestPath = Path.Combine(project, "_meta_info", "SheetSetOrganizer.xml");
+            using (var utilities = new PELTELIN.CADD.Common.SSOManifestXMLUtilities())
+            {
+                var manifest = utilities.DeserializeSSOManifestXMLFile(manifestPath);
+                manifest.ForeignSheets.ForeignSheetsList[0].FilePath = @".\FOREIGN-1.pdf";
+                utilities.SerializeSSOManifestXMLFile(manifest, manifestPath);
+            }
+            File.WriteAllText(Path.Combine(project, "_meta_info", "signature.xml"),
+                "<Signature><Project.Files><File><URL>./FOREIGN-1.PDF</URL></File></Project.Files></Signature>");
+            bool signed = false;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                signed = ((PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)F<DataGridView>(form, "dataGridViewSheets").Rows[0].DataBoundItem).Signed;
+            });
+            Assert.True(signed);
+        }
+
+        [Fact]
         public void ReNumberSheets_NumbersTheSelectedSheetsFromTheStartWithThePrefix()
         {
             AddSecondForeignSheet();
