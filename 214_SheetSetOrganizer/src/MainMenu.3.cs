@@ -932,10 +932,9 @@ namespace SheetSetOrganizer
                     displayedSheetDataList.Sort();
                     dataGridViewSheets.ClearSelection();
                     dataGridViewSheets.Refresh();
-                    // The selected row object is still the row that was clicked. After the sort,
-                    // the moved sheet shows one row higher, so that index is selected. This only
-                    // holds when the row above in the grid is the sheet it was swapped with.
-                    int newIndex = (dataGridViewSheets.Rows.IndexOf(row) - 1);
+                    // The grid rows follow the displayed list, so the moved sheet's position in
+                    // that list after the sort is the row to select, even when rows are filtered.
+                    int newIndex = displayedSheetDataList.IndexOf(selectedSheetData);
                     dataGridViewSheets.Rows[newIndex].Selected = true;
                 }
             }
