@@ -1604,6 +1604,7 @@ namespace SheetSetOrganizer
             // Each field is written when its control is enabled, that is, when its name was
             // ticked. The same value goes to every sheet, and an empty text box writes an empty
             // string.
+            dataGridViewCustomProperties.EndEdit();
             foreach (ECSO_SheetData sheetData in selectedRowSheetDataList)
             {
                 if (txtSheetTitle.Enabled == true)
@@ -1680,6 +1681,20 @@ namespace SheetSetOrganizer
                 if (chkBoxAllowPlot.Enabled == true)
                 {
                     sheetData.AllowPlotting = chkBoxAllowPlot.Checked;
+                }
+                for (int i = 0; i < tempSheetData.CustomPropertyBagDataList.Count; i++)
+                {
+                    object editTag = dataGridViewCustomProperties.Rows[i].Cells[0].Tag;
+                    if (editTag != null && editTag.ToString() == "Checked")
+                    {
+                        foreach (ECSO_CustomPropertyBagData customPropertyBagData in sheetData.CustomPropertyBagDataList)
+                        {
+                            if (customPropertyBagData.Name == tempSheetData.CustomPropertyBagDataList[i].Name)
+                            {
+                                customPropertyBagData.Value = tempSheetData.CustomPropertyBagDataList[i].Value;
+                            }
+                        }
+                    }
                 }
 
                 // SheetName is rebuilt for every sheet even if the title was not ticked. For

@@ -368,6 +368,7 @@ namespace SheetSetOrganizerCore
         private void btnApply_Click(object sender, EventArgs e)
         {
             bool componentEdited = false;
+            dataGridViewCustomProperties.EndEdit();
             foreach (PELTELIN.CADD.Civil3D.Core.ECSO_SheetData sheetData in selectedRowSheetDataList)
             {
                 // An unticked field keeps each sheet's own value. A ticked field with empty text
@@ -436,6 +437,20 @@ namespace SheetSetOrganizerCore
                 if (txtStructProjectName.Enabled)
                 {
                     sheetData.StructProjectName = txtStructProjectName.Text;
+                }
+                for (int i = 0; i < tempSheetData.CustomPropertyBagDataList.Count; i++)
+                {
+                    object editTag = dataGridViewCustomProperties.Rows[i].Cells[0].Tag;
+                    if (editTag != null && editTag.ToString() == "Checked")
+                    {
+                        foreach (PELTELIN.CADD.Civil3D.Core.ECSO_CustomPropertyBagData customPropertyBagData in sheetData.CustomPropertyBagDataList)
+                        {
+                            if (customPropertyBagData.Name == tempSheetData.CustomPropertyBagDataList[i].Name)
+                            {
+                                customPropertyBagData.Value = tempSheetData.CustomPropertyBagDataList[i].Value;
+                            }
+                        }
+                    }
                 }
 
                 // combine the Number and Title into the name then assign it.

@@ -316,6 +316,30 @@ namespace SheetSetOrganizer.Tests
         }
 
         [Fact]
+        public void EditSelectedSheets_AppliesTheTickedCustomPropertyToTheSheet()
+        {
+            string value = null;
+            RunProgram((form, driver) =>
+            {
+                OpenProject(form);
+                var grid = F<DataGridView>(form, "dataGridViewSheets");
+                grid.Rows[0].Selected = true;
+                var sheet = (PELTELIN.CADD.Civil3D.Core.ECSO_SheetData)grid.Rows[0].DataBoundItem;
+                sheet.CustomPropertyBagDataList.Add(new PELTELIN.CADD.Civil3D.Core.ECSO_CustomPropertyBagData { Name = "Contract", Value = "" });
+                driver.On<MultiEditForm>(f => f.BeginInvoke((Action)(() =>
+                {
+                    var properties = F<DataGridView>(f, "dataGridViewCustomProperties");
+                    ModalDriver.Call(f, "dataGridViewCustomProperties_CellClick", properties, new DataGridViewCellEventArgs(0, 0));
+                    properties.Rows[0].Cells[2].Value = "E-1234";
+                    ModalDriver.Call(f, "btnApply_Click", f, EventArgs.Empty);
+                })));
+                ModalDriver.Call(form, "editSelectedSheetsToolStripMenuItem_Click", form, EventArgs.Empty);
+                value = sheet.CustomPropertyBagDataList.Single().Value;
+            });
+            Assert.Equal("E-1234", value);
+        }
+
+        [Fact]
         public void UserSettings_ShowsOnlyTheTickedColumns()
         {
             string[] visible = null;
