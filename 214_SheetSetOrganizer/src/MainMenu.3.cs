@@ -115,8 +115,7 @@ namespace SheetSetOrganizer
                     btnSaveChanges.Enabled = false;
                     saveChangesToolStripMenuItem.Enabled = false;
 
-                    // A successful save shows this success message here. Callers that show their
-                    // own message on a true result make the user see two.
+                    // A successful save shows this success message here; callers show none.
                     MessageBox.Show("Changes Successfully Saved back to AutoCAD Civil 3D!", "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Information);                
 
                 }
@@ -277,11 +276,8 @@ namespace SheetSetOrganizer
         {
             try
             {
-                if (SaveChanges())
-                {
-                    MessageBox.Show("Changes Successfully saved back to AutoCAD Civil 3D!", "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Information);
-                }
-                else MessageBox.Show("Unable to Save Changes back to AutoCAD Civil 3D!"
+                if (!SaveChanges())
+                    MessageBox.Show("Unable to Save Changes back to AutoCAD Civil 3D!"
                     + "\n\nPlease check Log File for further details.", "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
             catch (Exception ex)

@@ -988,12 +988,7 @@ namespace SheetSetOrganizer
             try
             {
                 //Call function to save changes back to AutoCAD Civil 3D
-                if (SaveChanges())
-                {
-                    MessageBox.Show("Changes Successfully saved back to AutoCAD Civil 3D!",
-                        "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Information);
-                }
-                else
+                if (!SaveChanges())
                 {
                     MessageBox.Show("Unable to Save Changes back to AutoCAD Civil 3D!\n\nPlease check Log File for further details.",
                         "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -1314,6 +1309,7 @@ namespace SheetSetOrganizer
           postCutSheetsList.Sort();
           // The grid is bound to this new list, while masterSheetDataList is not rearranged here.
           dataGridViewSheets.DataSource = postCutSheetsList;
+          cutSheetsDataList.Clear();
 
           dataGridViewSheets.ClearSelection();
           dataGridViewSheets.Refresh();
@@ -1381,7 +1377,7 @@ namespace SheetSetOrganizer
 
           //set focus on selected sheet
           //
-          var selectedRowIndex = dataGridViewSheets.Rows.IndexOf(row) + 1;
+          var selectedRowIndex = dataSource.IndexOf(sheetData);
           dataGridViewSheets.Rows[selectedRowIndex].Selected = true;
         }
       }

@@ -432,15 +432,7 @@ namespace SheetSetOrganizerCore
     {
       try
       {
-        if (SaveChanges())
-        {
-          MessageBox.Show(
-            "Changes Successfully saved back to AutoCAD Civil 3D!",
-            "Save Changes",
-            MessageBoxButtons.OK, MessageBoxIcon.Information
-            );
-        }
-        else
+        if (!SaveChanges())
         {
           MessageBox.Show(
           "Unable to Save Changes back to AutoCAD Civil 3D!\n\n" +
@@ -711,7 +703,7 @@ namespace SheetSetOrganizerCore
 
           //set focus on selected sheet
           //
-          var selectedRowIndex = dataGridViewSheets.Rows.IndexOf(row) - 1;
+          var selectedRowIndex = dataSource.IndexOf(sheetData);
           dataGridViewSheets.Rows[selectedRowIndex].Selected = true;
         }
       }
@@ -773,7 +765,7 @@ namespace SheetSetOrganizerCore
 
           //set focus on selected sheet
           //
-          var selectedRowIndex = dataGridViewSheets.Rows.IndexOf(row) + 1;
+          var selectedRowIndex = dataSource.IndexOf(sheetData);
           dataGridViewSheets.Rows[selectedRowIndex].Selected = true;
         }
       }
@@ -873,6 +865,7 @@ namespace SheetSetOrganizerCore
           postCutSheetsList.Sort();
           // The grid is bound to this new list, while masterSheetDataList is not rearranged here.
           dataGridViewSheets.DataSource = postCutSheetsList;
+          cutSheetsDataList.Clear();
 
           dataGridViewSheets.ClearSelection();
           dataGridViewSheets.Refresh();

@@ -267,12 +267,7 @@ namespace SheetSetOrganizerCore
             try
             {
                 //Call function to save changes back to AutoCAD Civil 3D
-                if (SaveChanges())
-                {
-                    MessageBox.Show("Changes Successfully saved back to AutoCAD Civil 3D!",
-                        "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Information);
-                }
-                else
+                if (!SaveChanges())
                 {
                     MessageBox.Show("Unable to Save Changes back to AutoCAD Civil 3D!\n\nPlease check Log File for further details.",
                         "Save Changes", MessageBoxButtons.OK, MessageBoxIcon.Error);

@@ -188,6 +188,23 @@ namespace SheetSetOrganizerCore.Tests
         }
 
         [Fact]
+        public void InsertCutSheets_Twice_InsertsTheCutSheetsOnce()
+        {
+            using (organizer.Open())
+            {
+                organizer.ShowAllSheets();
+                organizer.Select("2");
+                ModalDriver.Call(organizer.Form, "cutSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+                organizer.Select("1");
+                ModalDriver.Call(organizer.Form, "insertCutSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+                organizer.Select("1");
+                ModalDriver.Call(organizer.Form, "insertCutSheetsToolStripMenuItem_Click", null, EventArgs.Empty);
+
+                Assert.Equal(new[] { "1", "2", "3" }, organizer.Rows.Select(r => r.SheetNumber).OrderBy(n => n));
+            }
+        }
+
+        [Fact]
         public void Exit_WithUnsavedChanges_AsksAndLeavesTheSheetSetWhenDeclined()
         {
             using (var driver = organizer.Open())
