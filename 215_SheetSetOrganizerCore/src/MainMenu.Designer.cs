@@ -492,7 +492,10 @@ namespace SheetSetOrganizerCore
                             if (SheetSetFilesNotReadOnly(projectRoot) == true)
                             {
                                 // Populate SheetSetData from AutoCAD
-                                ExtractSheetSetFileData();
+                                if (ExtractSheetSetFileData() == false)
+                                {
+                                    return loadProjectSuccess;
+                                }
 
                                 if (masterProjectData.HighestRevisionNumber > 0) 
                                 { 
