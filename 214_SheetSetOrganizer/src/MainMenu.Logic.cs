@@ -55,10 +55,10 @@ namespace SheetSetOrganizer
                     plotSheetSetData = new ECSO_PlotSheetSetFileData(sheetData.DstFilePath);
                 }
                 // When the sheet set changes, prevDwgFilePath still holds the previous drawing. A
-                // new drawing group is started only because the path differs. If two sets share
-                // one drawing path consecutively, this test is false and plotDrawingFileData stays
-                // null after the reset above.
+                // new drawing group is started when the path differs or when the reset above has
+                // cleared the group, so two sets sharing one drawing path each get their own group.
                 if (prevDwgFilePath == "" ||
+                    plotDrawingFileData == null ||
                     sheetData.DwgFilePath != prevDwgFilePath)
                 {
                     if (plotDrawingFileData != null)

@@ -205,6 +205,25 @@ namespace SheetSetOrganizerCore.Tests
         }
 
         [Fact]
+        public void PlotData_TwoSheetSetsSharingADrawing_EachGetTheDrawing()
+        {
+            using (organizer.Open())
+            {
+                var first = organizer.Form.MasterSheetDataList.First();
+                var other = new PELTELIN.CADD.Civil3D.Core.ECSO_SheetData
+                {
+                    DstFilePath = first.DstFilePath + ".OTHER", DwgFilePath = first.DwgFilePath, SheetLayoutName = first.SheetLayoutName,
+                };
+
+                var plotData = (PELTELIN.CADD.Civil3D.Core.ECSO_PlotData)ModalDriver.Call(organizer.Form, "ConvertToPlotData",
+                    new System.Collections.Generic.List<PELTELIN.CADD.Civil3D.Core.ECSO_SheetData> { first, other });
+
+                Assert.Equal(2, plotData.PlotSheetSetFileDataList.Count);
+                Assert.All(plotData.PlotSheetSetFileDataList, set => Assert.Equal(first.DwgFilePath, Assert.Single(set.PlotDrawingFileDataList).DrawingFilePath));
+            }
+        }
+
+        [Fact]
         public void Exit_WithUnsavedChanges_AsksAndLeavesTheSheetSetWhenDeclined()
         {
             using (var driver = organizer.Open())
