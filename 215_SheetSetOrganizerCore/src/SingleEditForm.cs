@@ -118,7 +118,6 @@ namespace SheetSetOrganizerCore
             {
                 MessageBox.Show(" Invalid character ' " + e.KeyChar.ToString() + " ' for this field.", "SheetSetOrganizer Character Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
 
-                this.txtSheetTitle.TextChanged -= txtSheetTitle_TextChanged;
                 e.Handled = true;
             }
           
