@@ -81,13 +81,13 @@ namespace PlaceBlockGroupCore.Tests
             Directory.Delete(dir, true);
         }
 
-        private void WritePayItemDatabase(string markerBlock)
+        private void WritePayItemDatabase(string markerBlock, string adhocs = "<Adhocs />")
         {
             File.WriteAllText(payItemDb,
                 "<?xml version=\"1.0\" encoding=\"utf-8\"?><PayitemDatabase>" +
                 "<Category Title=\"Pavement Markings\"><Category Title=\"Pavement Markers\">" +
                 "<PayItem><Attributes><Id>706-1</Id><Description>Raised pavement marker</Description><Layer>0</Layer>" +
-                "<Block>" + markerBlock + "</Block><BlockLibrary>pbg-test-markers.dwg</BlockLibrary><Adhocs /></Attributes></PayItem>" +
+                "<Block>" + markerBlock + "</Block><BlockLibrary>pbg-test-markers.dwg</BlockLibrary>" + adhocs + "</Attributes></PayItem>" +
                 "</Category></Category></PayitemDatabase>");
         }
 
@@ -171,6 +171,22 @@ namespace PlaceBlockGroupCore.Tests
             var (session, output) = Run(Params("Once", 10, "Marker (old) (706-1)"), "PELTELINDrawCellGroup");
             Assert.True(session.LastError == null, output);
             Assert.Single(Inserts(session));
+        }
+
+        [Fact]
+        public void DrawCellGroup_PayItemWithoutAdhocsOrMergeEntry_KeepsItsExtendedData()
+        {
+            // The pay item has no Adhocs and the AEC-merge file lists another item: the marker still carries its pay
+            // item, with the default unit of measure.
+            WritePayItemDatabase("RPM", "");
+            File.WriteAllText(Path.Combine(dir, "Data", "Pay Item Data", "AECMERGE.XML"),
+                "<?xml version=\"1.0\" encoding=\"utf-8\"?><PayItemReference><PayItem><PayItemID><ID>999-9</ID></PayItemID>" +
+                "<UnitOfMeasure units=\"LF\" /></PayItem></PayItemReference>");
+            var (session, output) = Run(Params("Once", 10), "PELTELINDrawCellGroup");
+            Assert.True(session.LastError == null, output);
+            var values = Inserts(session).Single().XData.AsArray().Select(v => Convert.ToString(v.Value)).ToArray();
+            Assert.Contains("PayItem=706-1", values);
+            Assert.Contains("UnitOfMeasure=EA", values);
         }
 
         [Fact]

@@ -28,8 +28,8 @@ using Common.AECObjects;
 namespace Common
 {
     /// <summary>
-    /// One placeable pay-item block. Alignmentname is static, so the most recently constructed
-    /// Block sets the alignment name written by every instance.
+    /// One placeable pay-item block. Each Block keeps the alignment name given to its
+    /// constructor and writes that name.
     /// </summary>
     [Serializable()]
     public class Block
@@ -41,7 +41,7 @@ namespace Common
         public string Level { get; set; }
         public PayItem payitem { get; set; }
         public string UnitOfMeasure { get; set; }
-        private static string Alignmentname { get; set; }
+        private string Alignmentname { get; set; }
         
         /// <summary>
         /// Description if it is not blank, otherwise Name; " (Id)" is appended when Id is not
@@ -73,8 +73,9 @@ namespace Common
         public bool CopyBlockToLocal()
         {
             bool success = false;
-            // The side database is never disposed here.
-            Database locDb = new Database(false, true);
+            // The side database is disposed when the copy is done.
+            using (Database locDb = new Database(false, true))
+            {
             locDb.ReadDwgFile(this.LibraryFilePath, System.IO.FileShare.Read, true, string.Empty);
 
             using (Active.Document.LockDocument())
@@ -114,6 +115,7 @@ namespace Common
                     }
                 }
             }
+            }
             return success;
         }
         //sets the xdata to the entity
@@ -136,16 +138,16 @@ namespace Common
                 xData.Add("AlignmentName=" + Alignmentname);
                 // Each adhoc entry is written as "Name,Type,Locked,Value"; commas inside the
                 // values are not escaped.
-                for (int i = 0; i < payitem.attributes.adhoc.Length; i++)
+                for (int i = 0; payitem.attributes.adhoc != null && i < payitem.attributes.adhoc.Length; i++)
                 {
                     xData.Add("adhoc=" + payitem.attributes.adhoc[i].Name
                         + "," + payitem.attributes.adhoc[i].Type
                         + "," + payitem.attributes.adhoc[i].Locked
                         + "," + payitem.attributes.adhoc[i].Value);
                 }
-                // Throws when the pay item is missing from Program.aecdb; the catch then drops the
-                // remaining xdata groups.
-                UnitOfMeasure = Program.aecdb.payItems.Where(p => p.payItemID.ID == payitem.attributes.Id).FirstOrDefault().unitOfMeasure.units;
+                // When the pay item is missing from Program.aecdb, the unit of measure already set
+                // is kept.
+                UnitOfMeasure = Program.aecdb.payItems.Where(p => p.payItemID.ID == payitem.attributes.Id).FirstOrDefault()?.unitOfMeasure.units ?? UnitOfMeasure;
                 xData.Add("UnitOfMeasure=" + UnitOfMeasure);
 
                 List<string> regAppNames = new List<string>();
