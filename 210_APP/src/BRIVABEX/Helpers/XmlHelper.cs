@@ -546,9 +546,9 @@ namespace BRIVABEX.Helpers
 			attr_value = attr_value.Trim();
 			try
 			{
-				// This parse uses the current culture. For example, "1.5" may fail under a
-				// comma-decimal culture and return default_value.
-				return_value = Double.Parse (attr_value);
+				// This parse uses the invariant culture, so "1.5" reads as 1.5 under any current
+				// culture.
+				return_value = Double.Parse (attr_value, System.Globalization.CultureInfo.InvariantCulture);
 			}
 			catch
 			{

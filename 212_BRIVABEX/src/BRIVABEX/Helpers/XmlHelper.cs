@@ -368,7 +368,7 @@ namespace BRIVABEX.Helpers {
             string strAttr = GetAttributeValue(parentNode, xpath, attribute_name);
             strAttr = strAttr.Trim();
             try {
-                rtn = Convert.ToDouble(strAttr);
+                rtn = Convert.ToDouble(strAttr, System.Globalization.CultureInfo.InvariantCulture);
             }
             catch { rtn = default_value; }
             return rtn;
