@@ -779,11 +779,12 @@ namespace APP.PeltelinSigns.Forms
                     cbClass.Text = panel.ClassName;
                     for (int i = 0; i < cbName.Items.Count; i++)
                     {
-                        // Contains is used because items carry the description suffix. When
-                        // several items contain the name, the last one wins.
-                        if (cbName.Items[i].ToString().Contains(panel.PanelName))
+                        // Items carry the description suffix, so the name part before it is
+                        // compared, and the first equal one is taken.
+                        if (cbName.Items[i].ToString().Split('[')[0].Trim() == panel.PanelName.Trim())
                         {
                             cbName.Text = cbName.Items[i].ToString();
+                            break;
                         }
                     }
                 }
@@ -2045,10 +2046,9 @@ namespace APP.PeltelinSigns.Forms
                     string payname = PeltelinSigns.CurAssembly.Post.PayName;
                     string payitem = PeltelinSigns.CurAssembly.Post.PayItem;
 
-                    // usingDefaultPostSettings is a field set by the post cascade handlers, so
-                    // this branch depends on the last cascade that ran rather than on the assembly
-                    // being opened. It also indexes Panels[0], so an assembly with no panels
-                    // throws here and the catch only logs.
+                    // The defaults are used when the opened assembly's post matches no post
+                    // definition; they need a panel, whose state picks them.
+                    usingDefaultPostSettings = PeltelinSigns.CurAssembly.Panels.Count > 0 && !postDefFilter.Any(a => string.Equals(a.Installation, cbInstallationText, StringComparison.OrdinalIgnoreCase) && string.Equals(a.Mounting, cbMountingText, StringComparison.OrdinalIgnoreCase) && string.Equals(a.SignType, cbSignTypeText, StringComparison.OrdinalIgnoreCase) && string.Equals(a.Option, cbOptionText, StringComparison.OrdinalIgnoreCase));
                     if (usingDefaultPostSettings)
                     {
                         

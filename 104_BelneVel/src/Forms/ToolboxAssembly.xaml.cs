@@ -735,13 +735,13 @@ namespace BelneVel.Forms
 
                 cbApp.Text = item.App;
                 cbClass.Text = item.ClassName;
-                // All names are scanned. The last entry containing the panel name wins, so a name
-                // that is a prefix of others can pick a longer one.
+                // The first entry whose name part equals the panel name is selected.
                 for (int i = 0; i < cbName.Items.Count; i++)
                 {
-                    if (cbName.Items[i].ToString().Contains(item.PanelName))
+                    if (cbName.Items[i].ToString().Split('[')[0].Trim() == item.PanelName.Trim())
                     {
                         cbName.Text = cbName.Items[i].ToString();
+                        break;
                     }
                 }
             }
@@ -1861,15 +1861,14 @@ namespace BelneVel.Forms
                     var postPayItemName = PeltelinSigns.CurAssembly.Post.PayName;
                     var postPayItemValue = PeltelinSigns.CurAssembly.Post.PayItem;
 
-                    // This flag is left over from the last post combo cascade. It is not tied to
-                    // the assembly being loaded. When it is set, the post fields come from the
-                    // defaults for the first panel's state.
+                    // The flag is set when the loaded post matches no definition. When it is set,
+                    // the post fields come from the defaults for the first panel's state.
+                    usingDefaultPostSettings = PeltelinSigns.CurAssembly.Panels.Count > 0 && !postDefFilter.Any(a => string.Equals(a.Installation, postInstallation, StringComparison.OrdinalIgnoreCase) && string.Equals(a.Mounting, postMounting, StringComparison.OrdinalIgnoreCase) && string.Equals(a.SignType, postSignType, StringComparison.OrdinalIgnoreCase) && string.Equals(a.Option, postOption, StringComparison.OrdinalIgnoreCase));
                     if (usingDefaultPostSettings) // Use current panel state only if post settings were not found.
                     {
                         var result = new PeltelinSignsXmlPosts();
                         var lstPostDefaults = result.GetPostDefaults;
-                        // The defaults require at least one panel. With no panels, Panels[0]
-                        // throws and the load ends in the catch.
+                        // The defaults require at least one panel, which the flag ensures.
                         postMounting = lstPostDefaults.FirstOrDefault(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
                         postState = lstPostDefaults.FirstOrDefault(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).state;
                         postSignType = lstPostDefaults.FirstOrDefault(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).signtype; 
