@@ -193,13 +193,13 @@ namespace APP.PeltelinSigns
             try
             {
                 ResultBuffer rb = new ResultBuffer();
-                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[1]));   // sheeting
+                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[0]));   // sheeting
                 rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[10]));   // post configuration
-                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[2]));   // impact dir
-                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[3]));   // length dir
+                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[1]));   // impact dir
+                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[2]));   // length dir
+                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[3]));   // size
                 rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[4]));   // size
-                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[5]));   // size
-                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[6]));   // ps number
+                rb.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[5]));   // ps number
                 long handle = 0;
                 long.TryParse(xdata_parsed[12], out handle);
                 rb.Add(new TypedValue((int)DxfCode.Int64, handle));  // block handle

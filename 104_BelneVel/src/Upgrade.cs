@@ -216,15 +216,14 @@ namespace BelneVel
 
 				ResultBuffer xdata_parsed1 = new ResultBuffer();
 				// The record order is type, family, size1, size2, thickness, weight, length,
-				// handle, which differs from the source indices. The type slot takes index 1, not
-				// index 0.
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[1])); // type
+				// handle, which differs from the source indices. The type slot takes index 0.
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[0])); // type
 				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[10])); // family
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[2])); // size1
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[3])); // size2
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[4])); // thickness
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[5])); // weight
-				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[6])); // length
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[1])); // size1
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[2])); // size2
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[3])); // thickness
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[4])); // weight
+				xdata_parsed1.Add(new TypedValue((int)DxfCode.Text, xdata_parsed[5])); // length
 				long handle = 0;
 				// An unparsable id is stored as 0.
 				long.TryParse(xdata_parsed[12], out handle);

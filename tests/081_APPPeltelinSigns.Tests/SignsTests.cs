@@ -481,6 +481,38 @@ namespace PeltelinSigns.Tests
             Assert.Equal("Stop", panel.PanelDescription);
             Assert.Equal("30", panel.PanelSize);
         }
+
+        /// <summary>The upgrade of a drawing of an older release (run as the document events run it): an old post
+        /// block's data string becomes its Post record, type first.</summary>
+        [Fact]
+        public void Upgrade_AnOldPostBlockKeepsItsTypeAndSizes()
+        {
+            ObjectId postId;
+            using (var tr = Active.Database.TransactionManager.StartTransaction())
+            {
+                var apps = (RegAppTable)tr.GetObject(Active.Database.RegAppTableId, OpenMode.ForWrite);
+                var app = new RegAppTableRecord { Name = "peltelin.signs" };
+                apps.Add(app);
+                tr.AddNewlyCreatedDBObject(app, true);
+                var bt = (BlockTable)tr.GetObject(Active.Database.BlockTableId, OpenMode.ForWrite);
+                var block = new BlockTableRecord { Name = "OLD-POST" };
+                bt.Add(block);
+                tr.AddNewlyCreatedDBObject(block, true);
+                var ms = (BlockTableRecord)tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Active.Database), OpenMode.ForWrite);
+                var post = new BlockReference(new Point3d(10, 10, 0), block.ObjectId);
+                postId = ms.AppendEntity(post);
+                tr.AddNewlyCreatedDBObject(post, true);
+                // type, size1, size2, thickness, weight, length, spacing, station, offset, rotation, family, key, id
+                post.XData = new ResultBuffer(new TypedValue(1001, "peltelin.signs"),
+                                              new TypedValue(1000, "U-CHANNEL;;2;;3;;0.25;;4;;12;;6;;100;;5;;0;;STEEL;;post;;1A"));
+                tr.Commit();
+            }
+
+            typeof(APP.PeltelinSigns.PeltelinSigns).Assembly.GetType("APP.PeltelinSigns.Upgrade")
+                .GetMethod("UpgradeBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).Invoke(null, new object[] { postId });
+            var values = APP.PeltelinSigns.PeltelinSigns.GetXrecordValues(postId, "Post").Select(v => v.Value.ToString());
+            Assert.Equal(new[] { "U-CHANNEL", "STEEL", "2", "3", "0.25", "4", "12" }, values.Take(7));
+        }
     }
 
     /// <summary>The host's COPY, which the stand-in's command line lacks: a copy of the entity of the typed handle, in place.</summary>
