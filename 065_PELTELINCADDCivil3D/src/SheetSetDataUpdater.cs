@@ -308,8 +308,8 @@ namespace PELTELIN.CADD.Civil3D
 
 		/// <summary>
 		/// Opens each sheet set in the project, moves the sheets whose subset was changed, then
-		/// closes the file. Unlike the update methods above, there is no try/catch, so an exception
-		/// leaves the database locked and open.
+		/// closes the file. Unlike the update methods above, there is no try/catch; an exception
+		/// still unlocks and closes the database, then stops the loop.
 		/// </summary>
 		public void SaveSheetSubsetChanges(ECSO_ProjectData projectData)
 		{
@@ -331,17 +331,22 @@ namespace PELTELIN.CADD.Civil3D
 				acSysheetSetDatabase = acSysheetSetMgr.OpenDatabase(sheetSetData.DirectoryPath, false);
 				acSysheetset = acSysheetSetDatabase.GetSheetSet();
 
-				// Lock the database while it is being updated.
-				AutoCADDatabaseUtilities.LockDatabase(acSysheetSetDatabase);
+				try
+				{
+					// Lock the database while it is being updated.
+					AutoCADDatabaseUtilities.LockDatabase(acSysheetSetDatabase);
 
-				// Move the sheets whose subset has changed.
-				ProcessSubsetSheetChanges(acSysheetset, sheetSetData);
+					// Move the sheets whose subset has changed.
+					ProcessSubsetSheetChanges(acSysheetset, sheetSetData);
+				}
+				finally
+				{
+					// Unlock the database once it has been updated.
+					AutoCADDatabaseUtilities.UnlockDatabase(acSysheetSetDatabase);
 
-				// Unlock the database once it has been updated.
-				AutoCADDatabaseUtilities.UnlockDatabase(acSysheetSetDatabase);
-
-				// Close and save the sheetset file.
-				acSysheetSetMgr.Close(acSysheetSetDatabase);
+					// Close and save the sheetset file.
+					acSysheetSetMgr.Close(acSysheetSetDatabase);
+				}
 			} // foreach (ECSO_SheetSetData sheetSetData in projectData.SheetSetDataList)
 		}
 
@@ -487,8 +492,8 @@ namespace PELTELIN.CADD.Civil3D
 
 		/// <summary>
 		/// Writes edited sheet fields back into every sheet set in the project. As with
-		/// SaveSheetSubsetChanges, an exception stops the loop and leaves the current database
-		/// locked.
+		/// SaveSheetSubsetChanges, an exception stops the loop after the current database is
+		/// unlocked and closed.
 		/// </summary>
 		public void SaveSheetDataChanges(ECSO_ProjectData projectData)
 		{
@@ -511,17 +516,22 @@ namespace PELTELIN.CADD.Civil3D
 				acSysheetSetDatabase = acSysheetSetMgr.OpenDatabase(sheetSetData.DirectoryPath, false);
 				acSysheetset = acSysheetSetDatabase.GetSheetSet();
 
-				// Lock the database while it is being updated.
-				AutoCADDatabaseUtilities.LockDatabase(acSysheetSetDatabase);
+				try
+				{
+					// Lock the database while it is being updated.
+					AutoCADDatabaseUtilities.LockDatabase(acSysheetSetDatabase);
 
-				// Process all sheet set components
-				ProcessSheetSetComponents(sheetSetData, acSysheetset);
+					// Process all sheet set components
+					ProcessSheetSetComponents(sheetSetData, acSysheetset);
+				}
+				finally
+				{
+					// Unlock the database once it has been updated.
+					AutoCADDatabaseUtilities.UnlockDatabase(acSysheetSetDatabase);
 
-				// Unlock the database once it has been updated.
-				AutoCADDatabaseUtilities.UnlockDatabase(acSysheetSetDatabase);
-
-				// Close and save the sheetset file.
-				acSysheetSetMgr.Close(acSysheetSetDatabase);
+					// Close and save the sheetset file.
+					acSysheetSetMgr.Close(acSysheetSetDatabase);
+				}
 			} // foreach (ECSO_SheetSetData sheetSetData in projectData.SheetSetDataList)
 		}
 

@@ -286,7 +286,7 @@ namespace SheetSetOrganizerCore
 
         /// <summary>
         /// Opens each sheet set in the project and moves sheets whose subset changed. Nothing
-        /// catches exceptions here, so a failure leaves that database locked and open, and later
+        /// catches exceptions here; a failure still unlocks and closes that database, but later
         /// sheet sets are not processed.
         /// </summary>
         public static void SaveSheetSubsetChanges(ECSO_ProjectData projectData)
@@ -300,17 +300,23 @@ namespace SheetSetOrganizerCore
                 // DirectoryPath is passed straight to OpenDatabase, so it must hold the full path
                 // of the sheet set file.
                 sheetDb = sheetSetMgr.OpenDatabase(sheetSetData.DirectoryPath, false);
-                oSheetSet = (AcSmSheetSet)sheetDb.GetSheetSet();
-                LockDatabase(sheetDb);
-                ProcessSubsetSheetChanges(oSheetSet, sheetSetData);
-                UnlockDatabase(sheetDb);
-                sheetSetMgr.Close(sheetDb);
+                try
+                {
+                    oSheetSet = (AcSmSheetSet)sheetDb.GetSheetSet();
+                    LockDatabase(sheetDb);
+                    ProcessSubsetSheetChanges(oSheetSet, sheetSetData);
+                }
+                finally
+                {
+                    UnlockDatabase(sheetDb);
+                    sheetSetMgr.Close(sheetDb);
+                }
             }
         }
 
         /// <summary>
         /// Writes edited sheet values back into each sheet set. As with subset changes, an
-        /// exception stops the loop and skips the unlock and close for that database.
+        /// exception stops the loop after that database is unlocked and closed.
         /// </summary>
         public static void SaveSheetDataChanges(ECSO_ProjectData projectData)
         {
@@ -321,11 +327,17 @@ namespace SheetSetOrganizerCore
             foreach (ECSO_SheetSetData sheetSetData in projectData.SheetSetDataList)
             {
                 sheetDb = sheetSetMgr.OpenDatabase(sheetSetData.DirectoryPath, false);
-                oSheetSet = (AcSmSheetSet)sheetDb.GetSheetSet();
-                LockDatabase(sheetDb);
-                ProcessSheetSetComponents(sheetSetData, oSheetSet);
-                UnlockDatabase(sheetDb);
-                sheetSetMgr.Close(sheetDb);
+                try
+                {
+                    oSheetSet = (AcSmSheetSet)sheetDb.GetSheetSet();
+                    LockDatabase(sheetDb);
+                    ProcessSheetSetComponents(sheetSetData, oSheetSet);
+                }
+                finally
+                {
+                    UnlockDatabase(sheetDb);
+                    sheetSetMgr.Close(sheetDb);
+                }
             }
         }
 
