@@ -187,7 +187,8 @@ namespace BRIVABEX.SheetInfo.Methods
 			}
 			else
 			{
-				this.ReturnToSavedDgn("_USTN_USERNAME not defined.");
+				MessageBox.Show("_USTN_USERNAME not defined.");
+				this.ReturnToSavedDgn();
 				return;
 			}
 
@@ -219,7 +220,8 @@ namespace BRIVABEX.SheetInfo.Methods
 			if (target_folder.Length <= 0)
 			{
 				error_msg = "Unable to determine directory for index file path:\n" + this.IndexFullPath;
-				this.ReturnToSavedDgn(error_msg);
+				MessageBox.Show(error_msg);
+				this.ReturnToSavedDgn();
 				return;
 			}
 
@@ -383,6 +385,14 @@ namespace BRIVABEX.SheetInfo.Methods
 			logging_node = this.App.AppendLogEntryNode("LaunchProcess.StartAndWait", true);
 			this.App.AppendLogEntry(logging_node, "Restore MicroStation and return to original design file.", this.SavedDgnFilePath);
 
+			this.ReturnToSavedDgn();
+		}
+
+		/// <summary>
+		/// Restores the host and reopens the user's design file; the timer then finishes the run.
+		/// </summary>
+		private void ReturnToSavedDgn()
+		{
 			this.App.SendMessage("RestoreMicroStation");
 
 			// If this fails, the method returns without reloading the index or raising
@@ -397,23 +407,6 @@ namespace BRIVABEX.SheetInfo.Methods
 			// Gives reopening the user's file its own 50 tries.
 			this.FailCount = 0;
 
-			this.OpenSavedDgnTimer = new System.Windows.Forms.Timer();
-			this.OpenSavedDgnTimer.Interval = 100;
-			this.OpenSavedDgnTimer.Tick += new System.EventHandler(this.OpenSavedDgnTimer_Tick);
-			this.OpenSavedDgnTimer.Start();
-		}
-
-		private void ReturnToSavedDgn(string error_msg)
-		{
-			MessageBox.Show(error_msg);
-			this.App.SendMessage("RestoreMicroStation");
-			string res = this.App.SendMessage("OpenMicroStationDesignFile:" + this.SavedDgnFilePath);
-			if (res != "")
-			{
-				MessageBox.Show("Unable to open original design file: " + res + "\n\n" + this.SavedDgnFilePath);
-				return;
-			}
-			this.FailCount = 0;
 			this.OpenSavedDgnTimer = new System.Windows.Forms.Timer();
 			this.OpenSavedDgnTimer.Interval = 100;
 			this.OpenSavedDgnTimer.Tick += new System.EventHandler(this.OpenSavedDgnTimer_Tick);
