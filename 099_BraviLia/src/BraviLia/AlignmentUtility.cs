@@ -67,12 +67,24 @@ namespace BraviLia
         {
             using (ConsensusConnection cc = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
             {
+                // In the active model an exact name wins. Otherwise this is a case-sensitive
+                // substring match on the plain name, so the first alignment whose name contains
+                // the text wins.
                 foreach (var model in cc.GetAllGeometricModels())
                 {
                     foreach (var alignment in model.Alignments)
                     {
-                        // In the active model this is a case-sensitive substring match on the
-                        // plain name, so the first alignment whose name contains the text wins.
+                        if (alignment.Name == name)
+                        {
+                            m_al = alignment;
+                            return true;
+                        }
+                    }
+                }
+                foreach (var model in cc.GetAllGeometricModels())
+                {
+                    foreach (var alignment in model.Alignments)
+                    {
                         if (alignment.Name.Contains(name))
                         {
                             m_al = alignment;
@@ -174,14 +186,22 @@ namespace BraviLia
         public static Alignment FindAlignmentByName(string name)
         {
 
-            // A plain name is searched first in the active geometric model, by substring, then in
-            // the attachments. A qualified name skips straight to the attachments.
+            // A plain name is searched first in the active geometric model, exactly and then by
+            // substring, then in the attachments. A qualified name skips straight to the
+            // attachments.
             if (false == name.Contains(":"))
             {
                 var geomodel = ConsensusConnectionEdit.GetActive().GetActiveGeometricModel();
 
                 if (geomodel != null)
                 {
+                    foreach (var alignment in geomodel.Alignments)
+                    {
+                        if (alignment.Name == name)
+                        {
+                            return alignment;
+                        }
+                    }
                     foreach (var alignment in geomodel.Alignments)
                     {
                         if (alignment.Name.Contains(name))

@@ -158,8 +158,8 @@ public static partial class AlignmentUtility
         if (string.IsNullOrWhiteSpace(name))
             return null;
 
-        // A bare name is tried in the active model first, matching by substring, so "CL" can
-        // return "CL-2" before any exact match in an attachment.
+        // A bare name is tried in the active model first, exactly and then by substring, so "CL"
+        // can return "CL-2" before any exact match in an attachment.
         if (!name.Contains(":")) // search the active dgn file first for local alignments
         {
             using (ConsensusConnection cc = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
@@ -167,6 +167,11 @@ public static partial class AlignmentUtility
                 GeometricModel model = cc.GetActiveGeometricModel();
                 if (model != null)
                 {
+                    foreach (var alignment in model.Alignments)
+                    {
+                        if (alignment.Name == name)
+                            return alignment;
+                    }
                     foreach (var alignment in model.Alignments)
                     {
                         if (alignment.Name.Contains(name))
@@ -301,12 +306,23 @@ public static partial class AlignmentUtility
         using (ConsensusConnection cc = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
         {
             List<GeometricModel> models = cc.GetAllGeometricModels();
+            // Local alignments match an exact name first, then by substring, so the first name
+            // containing the text is chosen.
             foreach (GeometricModel model in models)
             {
                 foreach (Alignment alignment in model.Alignments)
                 {
-                    // Local alignments match by substring, so the first name containing the text
-                    // is chosen.
+                    if (alignment.Name == name)
+                    {
+                        a = alignment;
+                        return true;
+                    }
+                }
+            }
+            foreach (GeometricModel model in models)
+            {
+                foreach (Alignment alignment in model.Alignments)
+                {
                     if (alignment.Name.Contains(name))
                     {
                         a = alignment;
@@ -496,12 +512,12 @@ public static partial class AlignmentUtility
 
     public static string GetStartStation(Alignment alignment)
     {
-        return GetStationFromPoint(alignment, alignment.LinearGeometry.StartPoint, 0);
+        return alignment == null ? string.Empty : GetStationFromPoint(alignment, alignment.LinearGeometry.StartPoint, 0);
     }
 
     public static string GetEndStation(Alignment alignment)
     {
-        return GetStationFromPoint(alignment, alignment.LinearGeometry.EndPoint, 0);
+        return alignment == null ? string.Empty : GetStationFromPoint(alignment, alignment.LinearGeometry.EndPoint, 0);
     }
 
     public static string GetStartStation(string alignmentName)

@@ -223,11 +223,16 @@ namespace Common
                 {
                     GeometricModel activeModel = connection.GetActiveGeometricModel();
 
-                    // In the active model this is a substring match, so "CL" finds the first
-                    // alignment whose name contains it, such as "CL-1". Without an active
-                    // geometric model only the attachments are searched.
+                    // In the active model an exact name wins. Otherwise this is a substring match,
+                    // so "CL" finds the first alignment whose name contains it, such as "CL-1".
+                    // Without an active geometric model only the attachments are searched.
                     if (activeModel != null)
                     {
+                        foreach (Alignment alignment in activeModel.Alignments)
+                        {
+                            if (alignment.Name == name)
+                                return alignment;
+                        }
                         foreach (Alignment alignment in activeModel.Alignments)
                         {
                             if (alignment.Name.Contains(name))
@@ -374,12 +379,23 @@ namespace Common
             using (ConsensusConnection connection = new ConsensusConnection(Session.Instance.GetActiveDgnModelRef()))
             {
                 GeometricModel[] models = connection.GetAllGeometricModels();
+                // In the active model an exact name wins. Otherwise this is a substring match, and
+                // the first alignment whose name contains the text wins.
                 foreach (GeometricModel geometry in models)
                 {
                     foreach (Alignment align in geometry.Alignments)
                     {
-                        // In the active model this is a substring match, and the first alignment
-                        // whose name contains the text wins.
+                        if (align.Name == name)
+                        {
+                            alignment = align;
+                            return true;
+                        }
+                    }
+                }
+                foreach (GeometricModel geometry in models)
+                {
+                    foreach (Alignment align in geometry.Alignments)
+                    {
                         if (align.Name.Contains(name))
                         {
                             alignment = align;
@@ -628,12 +644,12 @@ namespace Common
         public static string GetStartStation(Alignment alignment)
         {
             // Uses precision 0, so ValidStation compares whole-unit remainders.
-            return GetStationFromPoint(alignment, alignment.LinearGeometry.StartPoint, 0);
+            return alignment == null ? string.Empty : GetStationFromPoint(alignment, alignment.LinearGeometry.StartPoint, 0);
         }
 
         public static string GetEndStation(Alignment alignment)
         {
-            return GetStationFromPoint(alignment, alignment.LinearGeometry.EndPoint, 0);
+            return alignment == null ? string.Empty : GetStationFromPoint(alignment, alignment.LinearGeometry.EndPoint, 0);
         }
 
         public static string GetStartStation(string alignmentName)
