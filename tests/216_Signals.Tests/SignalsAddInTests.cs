@@ -210,7 +210,8 @@ namespace Signals.Tests
         }
 
         /// <summary>Place Label: a data point picks a signal, the next places its label there: a cell of an oval border and
-        /// the pay-item numbers as text (in the label style), with the label item type naming the signal.</summary>
+        /// the pay-item numbers as text (in the label style; a quantity factor above one adds its REQ. count), with the
+        /// label item type naming the signal.</summary>
         [Fact]
         public void PlaceLabel_LabelsThePickedSignalWithItsPayItems()
         {
@@ -231,7 +232,7 @@ namespace Signals.Tests
             Assert.Equal(signal.Id.ToString(), label.Values["Label.Id"]);
             var members = CellChildren.Of(label);
             Assert.Contains(members, m => m.Type == "ComplexShape");
-            Assert.Contains(members, m => TextData.Lines(m).Contains("0653 1 11"));
+            Assert.Contains(members, m => TextData.Lines(m).Contains("0653 1 11  2 REQ."));
         }
     }
 }

@@ -342,9 +342,8 @@ namespace Common.Drawing
                     text += $"  {quantityFactor} REQ.";
                 }
 
-                // Only the pay-item number is appended, so the text with the REQ. suffix built
-                // above is not shown.
-                textBlock.AppendText(content);
+                // The pay-item number, with any REQ. suffix built above, is appended as one line.
+                textBlock.AppendText(text);
                 textBlock.AppendLineBreak();
                 index++;
             }
