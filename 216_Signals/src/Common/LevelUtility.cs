@@ -97,14 +97,13 @@ namespace Common
                     return levelId.LevelId;
                 }
 
-                // The library loop reads levelCache, not lCache, so it repeats the active-file
-                // lookup.
+                // The library loop reads lCache, so each library's own levels are looked up.
                 var libs = new DgnLibIterator(DgnLibSelector.AttachmentLevels);
                 foreach (var item in libs)
                 {
                     using (var lCache = item.GetLevelCache())
                     {
-                        levelId = levelCache.GetLevelByName(levelName, true);
+                        levelId = lCache.GetLevelByName(levelName, true);
                         if (levelId.Status == LevelCacheErrorCode.Success)
                         {
                             return levelId.LevelId;
