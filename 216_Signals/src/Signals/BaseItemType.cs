@@ -176,6 +176,10 @@ namespace Signals
 
             ItemTypeLibrary itl = GetItemTypeLibarayByName();
 
+            if (itl is null)
+
+                return null;
+
             foreach (var thisItemType in itl.ItemTypes)
 
             {
@@ -920,7 +924,13 @@ namespace Signals
             var property = AppliedItem.GetPropertyValue(name);
             ObjectUtility.OnValidObject(property, () =>
             {
-                property.SetArrayIndex(priority);
+                ItemTypeLibrary itl = GetItemTypeLibarayByName();
+                foreach (var itemType in itl.ItemTypes)
+                {
+                    if (itemType.Name == TypeName)
+                        SetPropertyPriority(itemType, name, priority);
+                }
+                itl.Write();
                 AppliedItem.WriteChanges();
             });
         }
