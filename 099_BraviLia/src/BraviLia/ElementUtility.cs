@@ -65,6 +65,7 @@ namespace BraviLia
             catch (Exception exception)
             {
                 LogUtility.LogEx(exception);
+                newElement = null;
             }
 
             return newElement;

@@ -164,9 +164,9 @@ namespace Common
             }
             catch (Exception ex)
             {
-                // On failure the result is null or a copy that may be only partly written, so
-                // callers must check it.
+                // On failure the result is null, so callers must check it.
                 LogUtility.LogEx(ex);
+                newElement = null;
             }
             return newElement;
         }

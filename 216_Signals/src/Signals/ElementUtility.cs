@@ -117,6 +117,7 @@ namespace Signals
             catch (Exception ex)
             {
                 LogUtility.LogEx(ex);
+                copyElement = null;
             }
             return copyElement;
         }
