@@ -234,5 +234,30 @@ namespace Signals.Tests
             Assert.Contains(members, m => m.Type == "ComplexShape");
             Assert.Contains(members, m => TextData.Lines(m).Contains("0653 1 11  2 REQ."));
         }
+
+        /// <summary>Place Label on a signal that already has one, in a file whose element ids pass the 32-bit range: the
+        /// old label (found by the signal id it keeps) is deleted once the question is answered OK, and the new one placed.</summary>
+        [Fact]
+        public void PlaceLabel_ReplacesTheLabelOfASignalWithA64BitId()
+        {
+            LoadWithSignalChosen();
+            Ustation.Ustation.Run("textstyle create Label 0.5 0.5");
+            Set("LabelTextStyleName", "Label");
+            Set("LabelLayer", "Default");
+            HostRuntime.ActiveModel.Design.NextElementId = 3000000000;
+            Program.Microstation.CommandState.StartPrimitive(new Draw.PlaceSignal(), false);
+            Ustation.Ustation.Run("point absolute 10,20");
+            Draw.PlaceLabel.InstallNewInstance();
+            Ustation.Ustation.Run("point absolute 10,20", "point absolute 40,60");
+
+            using (new Ustation.ModalDriver())
+            {
+                Draw.PlaceLabel.InstallNewInstance();
+                Ustation.Ustation.Run("point absolute 10,20", "point absolute 40,80");
+            }
+
+            ElementData label = Assert.Single(HostRuntime.ActiveModel.Elements, e => e.Type == "Cell" && e.Values["name"] == "SignalLabel");
+            Assert.Equal(80, label.Points[0].Y / HostRuntime.ActiveModel.UorPerMaster, 3);
+        }
     }
 }

@@ -29,9 +29,8 @@ namespace Signals
                 string value = GetPropertyValue("Id");
                 if (string.IsNullOrEmpty(value))
                     return new ElementId();
-                // Parses as Int32, so stored ids above Int32.MaxValue throw here even though
-                // ElementId is 64-bit.
-                return (ElementId)(Int64)Int32.Parse(value);
+                // Parses as Int64 to match the 64-bit ElementId.
+                return (ElementId)Int64.Parse(value);
             }
             set
             {
