@@ -149,7 +149,8 @@ namespace Signals.Tests
         }
 
         /// <summary>Save Pattern: the place panel's choices (as a temporary signal) are saved under the name in the
-        /// standards folder's SignalDatabase.xml, with their pay items, and found again by that name.</summary>
+        /// standards folder's SignalDatabase.xml, with their pay items, and found again by that name; a name that is part
+        /// of a saved one is a new pattern.</summary>
         [Fact]
         public void SignalPatternDatabase_SavesThePanelChoicesUnderTheName()
         {
@@ -172,6 +173,12 @@ namespace Signals.Tests
             SignalPattern pattern = SignalPatternDatabase.Instance.GetPattern("Corner");
             Assert.Equal(new[] { "0653 1 11", "0653 1 12" }, pattern.PayItems.Select(p => p.PayItemNumber));
             Assert.Equal(45, pattern.RotationAngle);
+            using (Ustation.ModalDriver driver = new Ustation.ModalDriver().OnMessageBox(m => System.Windows.Forms.DialogResult.Yes))
+            {
+                SignalPatternDatabase.Instance.SaveSignalPattern("Corn", signal);
+                Assert.Empty(driver.Messages);
+            }
+            Assert.Equal(new[] { "Corner", "Corn" }, SignalPatternDatabase.Instance.SignalPatterns.Select(p => p.Name));
         }
 
         /// <summary>A linear pay item (conduit): the tool takes data points and, at reset, places the line string through

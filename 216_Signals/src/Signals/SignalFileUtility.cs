@@ -227,8 +227,8 @@ namespace Signals
         /// </summary>
         internal DialogResult SaveSignalPattern(string patternName, SignalItemType signalItemType)
         {
-            // GetPattern matches by substring, so saving "A" can find and overwrite a pattern
-            // named "AB". Line 322 then renames it to "A".
+            // GetPattern matches the whole name, so only a pattern with exactly this name is
+            // overwritten.
             SignalPattern pSignalPattern = GetPattern(patternName);
 
             if (pSignalPattern != null)
@@ -273,9 +273,9 @@ namespace Signals
             if (string.IsNullOrEmpty(patternName)) return null;
             return SignalPatterns.Find(delegate (SignalPattern x)
             {
-                // Contains throws if a stored pattern has a null Name, for example a deserialized
-                // entry with no Name element.
-                return x.Name.Contains(patternName) == true;
+                // A stored pattern with a null Name, for example a deserialized entry with no
+                // Name element, never matches.
+                return string.Equals(x.Name, patternName);
             }); 
         }
        
