@@ -560,7 +560,7 @@ namespace SignsAdminCommon
                 }
 
                 string looblockFolder = sdp.userPanelBlockFolder;
-                oMSApp.AttachCellLibrary(looblockFolder + panel.BlockLibrary, Bentley.Interop.MicroStationDGN.MsdConversionMode.Never);
+                oMSApp.AttachCellLibrary(PanelBlockPath, Bentley.Interop.MicroStationDGN.MsdConversionMode.Never);
                 Bentley.Interop.MicroStationDGN.Point3d origin = oMSApp.Point3dZero();
                 // The cell is created only to read its sub-elements. The origin does not affect
                 // which fields are found.

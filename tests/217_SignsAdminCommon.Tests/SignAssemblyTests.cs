@@ -54,6 +54,22 @@ namespace SignsAdminCommon.Tests
             Assert.Equal(new[] { true, true, false, false, false, false }, panel.FieldsUsed);
         }
 
+        /// <summary>A guide-sign class reads its cell from the user's custom guide file, not the panel library.</summary>
+        [Fact]
+        public void GuidePanelMarksTheGuideCellsDataFields()
+        {
+            string guide = Path.Combine(dir, "guide.cel");
+            Ustation.Ustation.Run("file new \"" + guide + "\"", "model create D1-1", "place text 0,0 \"EXIT __\"", "file save",
+                "file open \"" + Path.Combine(dir, "signs.dgn") + "\"");
+            settings.guideSignClasses.Add("D1");
+            settings.panelDefs.Add(new PanelDef { App = "Regulatory", ClassName = "D1", ClassLibrary = "panels.cel", PanelName = "Exit", PanelBlock = "D1-1" });
+            defaults.userCustomGuide = guide;
+
+            SignPanel panel = new SignPanel(logger, settings, Utilities.ComApp, defaults) { Application = "Regulatory", PanelClass = "D1" };
+            panel.PanelName = "Exit";
+            Assert.Equal(new[] { true, false, false, false, false, false }, panel.FieldsUsed);
+        }
+
         [Fact]
         public void SavedAssemblyOpensWithItsPanelsAndFields()
         {
