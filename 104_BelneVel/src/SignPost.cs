@@ -38,8 +38,8 @@ namespace SignsCommon
             }
         }
         /// <summary>
-        /// Copies only the listed fields. BlockName, PI, Units and PayItems are not copied, so the
-        /// copy starts with an empty block name and its own empty pay item list.
+        /// Copies only the listed fields. PI, Units and PayItems are not copied, so the copy starts
+        /// with its own empty pay item list.
         /// </summary>
         internal SignPost Copy()
         {
@@ -55,6 +55,7 @@ namespace SignsCommon
                 copy.payItem = payItem;
                 copy.payName = payName;
                 copy.assemblyName = assemblyName;
+                copy.blockName = blockName;
                 return copy;
             }
             catch (Exception e)

@@ -173,7 +173,8 @@ namespace SignsAdminCommon
                     option = this.option,
                     payItem = this.payItem,
                     payName = this.payName,
-                    assemblyName = this.assemblyName
+                    assemblyName = this.assemblyName,
+                    blockName = this.blockName
                 };
 
             }

@@ -105,5 +105,18 @@ namespace SignsAdminCommon.Tests
             copy.Panels[0].Fields[0] = "YIELD";
             Assert.Equal("STOP", panel.Fields[0]);
         }
+
+        /// <summary>Copy keeps the post's block that its definition gave.</summary>
+        [Fact]
+        public void CopyKeepsItsPostBlock()
+        {
+            settings.postDefs.Add(new PostDef { Installation = "Ground Mount", Mounting = "Single or Multi-Post", State = "Standard", SignType = "Aluminum", Option = "1", BlockName = "POST-1" });
+            SignAssembly assembly = new SignAssembly(logger, settings, Utilities.ComApp, defaults);
+            assembly.Post.State = "Standard";
+            assembly.Post.SignType = "Aluminum";
+            assembly.Post.Option = "1";
+
+            Assert.Equal("POST-1", assembly.Copy().Post.BlockName);
+        }
     }
 }
