@@ -30,7 +30,7 @@ namespace StandardsLevelUI
 	// Check for -CAPABILITY_LEVELS_CREATE
 	if (!capVarValue.ToLower().Contains("-capability_levels_create"))
 		addCapabilityDetected = true;
-	if (!capVarValue.ToLower().Contains("+capability_allow_levels_delete"))
+	if (!capVarValue.ToLower().Contains("-capability_levels_delete"))
 		delCapabilityDetected = true;
 
 		if (addCapabilityDetected && delCapabilityDetected)

@@ -64,9 +64,21 @@ namespace StandardsLevelUI.Tests
             using (ModalDriver driver = new ModalDriver())
             {
                 Ustation.Ustation.Run("StandardsLevelUI levelUpdate");
-                Assert.Equal(new[] { "Variable _USTN_CAPABILITY is set to not allow:\r\nthe creation of levels\r\nthe deletion of levels\r\nComment out these lines in the PELTELIN.cfg file" }, driver.Messages);
+                Assert.Equal(new[] { "Variable _USTN_CAPABILITY is set to not allow:\r\nthe creation of levels\r\nComment out these lines in the PELTELIN.cfg file" }, driver.Messages);
             }
             Assert.Empty(Application.OpenForms.OfType<LevelUpdateForm>());
+        }
+
+        [Fact]
+        public void LevelUpdate_WhileTheCapabilityAllowsLevelDeletion_OpensTheUpdater()
+        {
+            Ustation.Ustation.Run("define _USTN_CAPABILITY +CAPABILITY_ALLOW_LEVELS_DELETE");
+            using (ModalDriver driver = new ModalDriver())
+            {
+                Ustation.Ustation.Run("StandardsLevelUI levelUpdate");
+                Assert.Empty(driver.Messages);
+            }
+            Assert.Single(Application.OpenForms.OfType<LevelUpdateForm>());
         }
 
         [Fact]
