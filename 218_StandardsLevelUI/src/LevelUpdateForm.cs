@@ -86,12 +86,10 @@ namespace StandardsLevelUI
             FileLevelCache levels = Session.Instance.GetActiveDgnFile().GetLevelCache();
             CADDStandardsXmlSerializer xmlSer = new CADDStandardsXmlSerializer();
 
-            // Deserialization runs before the try, so its exceptions skip the message box below
-            // and pass to the caller.
-            CADDStandardsLookupXmlData standardsLookupXmlData = xmlSer.DeserializeStandardsLookupXmlFile(textBoxSelectedFolder.Text);
-
             try
             {
+                // Deserialization runs inside the try, so its exceptions show the message box below.
+                CADDStandardsLookupXmlData standardsLookupXmlData = xmlSer.DeserializeStandardsLookupXmlFile(textBoxSelectedFolder.Text);
                 List<CADDStandardsLookupXmlData.LevelXmlData> xmlData = standardsLookupXmlData.Levels.LevelsList.Where(item => item.ConnectLevelXmlData.LevelName != "").ToList();
                 List<LevelHandle> lvlHandle = new List<LevelHandle>();
                 foreach (LevelHandle level in levels.GetHandles())
@@ -303,6 +301,9 @@ namespace StandardsLevelUI
                                                 data11.type = "Edit: Number Already Used";
                                                 data11.levelName = xmlLevelDataConvert.levelName;
                                                 data11.levelCode = xmlLevelDataConvert.levelCode.ToString();
+                                                if (errorRunCount > 0)
+                                                    updateReportList(fullReport, xmlLevelDataConvert);
+                                                fullReport.Add(data11);
                                             }
                                             else
                                             {

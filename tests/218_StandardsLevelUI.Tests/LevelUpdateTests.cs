@@ -123,6 +123,33 @@ namespace StandardsLevelUI.Tests
         }
 
         [Fact]
+        public void Run_EditWhoseNumberIsTaken_IsReportedNotMade()
+        {
+            Ustation.Ustation.Run("level create TAKEN");
+            LevelDefinition.Of(HostRuntime.ActiveDesign.FindLevel("TAKEN")).Code = 102;
+
+            string[] rows = Run(false).rows;
+
+            Assert.Contains("Edit: Number Already Used|CURB|102", rows);
+            Assert.NotEqual(102, LevelCodeOf("CURB"));
+        }
+
+        [Fact]
+        public void Run_OnAnUnreadableStandardsFile_TellsWhy()
+        {
+            string bad = Path.Combine(dir, "broken.xml");
+            File.WriteAllText(bad, "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<CADDStandardsLookup>\n  <Levels>\n");
+            Ustation.Ustation.Run("StandardsLevelUI levelUpdate");
+            LevelUpdateForm form = Application.OpenForms.OfType<LevelUpdateForm>().Single();
+            using (ModalDriver driver = new ModalDriver().OnFileDialog(d => bad))
+            {
+                ModalDriver.Field<Button>(form, "buttonFolder").PerformClick();
+                ModalDriver.Field<Button>(form, "buttonRun").PerformClick();
+                Assert.Equal(new[] { "Unable To Delete Levels!", "Unable To Update Level!" }, driver.Messages.Select(m => m.Split('\n')[0]));
+            }
+        }
+
+        [Fact]
         public void Save_WritesTheListToAWorkbook()
         {
             LevelUpdateForm form = Run(false).form;
