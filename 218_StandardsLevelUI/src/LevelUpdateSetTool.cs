@@ -25,6 +25,7 @@ namespace Bentley.MicroStation.Win.StandardsLevelsUI
         // Restart the tool if needed
         protected override void OnRestartTool()
         {
+            levelUpdateForm.Close(); // Close this instance's window before the new instance shows its own
             InstallNewInstance();
         }
         // Install a new tool instance
