@@ -478,7 +478,7 @@ namespace StructuresPayItemStandardBuilder
                             }
                         }
 
-                        string downloadedFilename = Path.GetTempPath() + remoteFilename;
+                        string downloadedFilename = Path.GetTempPath() + Path.GetFileName(remoteFilename);
                         if (downloadedPDFFilenameList.Contains(downloadedFilename) == false)
                         {
                             downloadedPDFFilenameList.Add(downloadedFilename);
@@ -501,7 +501,8 @@ namespace StructuresPayItemStandardBuilder
                 lblStatus.Text = "Generating Bridge PDF files";
                 BuildBridgePDFList(triStateTreeView);
 
-                MergePDFs(bridgePDFList, standardsList, textBoxPDFFilename.Text, downloadedPDFFilenameList, insertFilenamelistFront, insertFilenamelistEnd, crosswalkPath, checkBoxIncludeCrosswalk.Checked);
+                if (!MergePDFs(bridgePDFList, standardsList, textBoxPDFFilename.Text, downloadedPDFFilenameList, insertFilenamelistFront, insertFilenamelistEnd, crosswalkPath, checkBoxIncludeCrosswalk.Checked && crossWalkValid))
+                    MessageBox.Show("One or more bridge PDF files could not be completely generated");
                 lblStatus.Text = "PDF Generation complete";
 
                 if (errorfileDownload.Count > 0)
@@ -525,6 +526,9 @@ namespace StructuresPayItemStandardBuilder
             }
             catch(Exception e)
             {
+                Cursor.Current = Cursors.Default;
+                progressBar1.Visible = false;
+                MessageBox.Show("Unable to generate PDF files: \n" + e.Message);
             }
             
         }
@@ -623,15 +627,17 @@ namespace StructuresPayItemStandardBuilder
                                         IEnumerable<string> fileNames, List<string> prependPDFFilenames, List<string> appendPDFFilenames,
                                         string crosswalkPath, bool IncludeCrosswalk = false)
         {            
+            bool passed = true;
             foreach (KeyValuePair<string, List<string>> kvp in bridgePDFList)
             {
                 if (kvp.Value.Count != 0)
                 {
-                    CreateBridgePDF(kvp, targetPdfFolder, fileNames, prependPDFFilenames, appendPDFFilenames, crosswalkPath, IncludeCrosswalk);
+                    if (!CreateBridgePDF(kvp, targetPdfFolder, fileNames, prependPDFFilenames, appendPDFFilenames, crosswalkPath, IncludeCrosswalk))
+                        passed = false;
                     CreateStandardNumberTextFile(kvp, standardsList, targetPdfFolder, fileNames, IncludeCrosswalk);
                 }
             }
-            return true;
+            return passed;
         }
 
         public static bool CreateBridgePDF(KeyValuePair<string, List<string>> kvp, string pdfFolderName, 
@@ -672,6 +678,16 @@ namespace StructuresPayItemStandardBuilder
                                 pdf.AddDocument(reader);
                                 reader.Close();
                             }                            
+                        }
+                        foreach (string appendPDFFilename in appendPDFFilenames)
+                        {
+                            string appendTempFilename = Path.GetTempPath() + Path.GetFileName(appendPDFFilename);
+                            if (File.Exists(appendTempFilename))
+                            {
+                                reader = new iTextSharp.text.pdf.PdfReader(appendTempFilename);
+                                pdf.AddDocument(reader);
+                                reader.Close();
+                            }
                         }
                 }
                 catch(Exception err)
@@ -976,6 +992,7 @@ namespace StructuresPayItemStandardBuilder
 
         private void checkBoxShowEmptyPayitems_CheckStateChanged(object sender, EventArgs e)
         {
+            triStateTreeView.Nodes.Clear();
             buildTreeview(triStateTreeView.Nodes, bridgeList);
         }
 

@@ -207,5 +207,85 @@ namespace StructuresPayItemStandardBuilder.Tests
                 }, File.ReadAllLines(Path.Combine(output, "B-0101.txt")));
             }
         }
+
+        static Func<string> Process(StandardsServer server, string dir, string output, bool crosswalk)
+        {
+            Func<string> message = null;
+            Ui.Run(() =>
+            {
+                AppSettings.PointAt(server);
+                var form = new MainForm("");
+                form.Show();
+                Ui.AnswerOpenFileDialog(Data.PayItemFile(dir));
+                Ui.Click(form, "buttonPayItemFile_Click");
+                Ui.Get<TreeView>(form, "triStateTreeView").Nodes[0].Checked = true;
+                Ui.Get<TextBox>(form, "textBoxPDFFilename").Text = output;
+                Ui.Get<CheckBox>(form, "checkBoxIncludeCrosswalk").Checked = crosswalk;
+                message = Ui.AnswerMessageBox();
+                Ui.Click(form, "buttonProcess_Click");
+                Assert.False(Ui.Get<ProgressBar>(form, "progressBar1").Visible);
+            });
+            return message;
+        }
+
+        [Fact]
+        public void ProcessAppendsTheBackPdfGivenAsAWebAddressToEachBridgePdf()
+        {
+            using (var server = new StandardsServer())
+            {
+                var output = Data.TempDir();
+                Data.ServeStandards(server);
+                server.Add("/docs/back.pdf", Data.Pdf(777));
+                AppSettings.Set("autoIncludeBackPDFFilename", server.BaseUrl + "/docs/back.pdf");
+                try
+                {
+                    var message = Process(server, Data.TempDir(), output, false);
+                    Assert.Null(message());
+                    Assert.Equal(new double[] { 101, 101, 102, 401, 777 }, Data.PageWidths(Path.Combine(output, "B-0101.pdf")));
+                }
+                finally
+                {
+                    AppSettings.Set("autoIncludeBackPDFFilename", AppSettings.Original("autoIncludeBackPDFFilename"));
+                }
+            }
+        }
+
+        [Fact]
+        public void ProcessLeavesOutACrosswalkThatCouldNotBeDownloaded()
+        {
+            using (var server = new StandardsServer())
+            {
+                var output = Data.TempDir();
+                Data.ServeStandards(server);
+                server.Add(Data.CrosswalkPath, null);
+                var message = Process(server, Data.TempDir(), output, true);
+                Assert.StartsWith("The following files could not be downloaded: \n" + server.BaseUrl + Data.CrosswalkPath + "\n", message());
+                Assert.Equal(new double[] { 101, 101, 102, 401 }, Data.PageWidths(Path.Combine(output, "B-0101.pdf")));
+            }
+        }
+
+        [Fact]
+        public void ProcessIntoAFolderThatIsGoneSaysTheFilesCouldNotBeGenerated()
+        {
+            using (var server = new StandardsServer())
+            {
+                Data.ServeStandards(server);
+                var message = Process(server, Data.TempDir(), Path.Combine(Data.TempDir(), "gone"), false);
+                Assert.StartsWith("Unable to generate PDF files: \n", message());
+            }
+        }
+
+        [Fact]
+        public void ProcessSaysSoWhenADownloadedStandardIsNoPdf()
+        {
+            using (var server = new StandardsServer())
+            {
+                var output = Data.TempDir();
+                Data.ServeStandards(server);
+                server.Add(Data.Fy2022Folder + "B40-401.pdf", System.Text.Encoding.ASCII.GetBytes("not a pdf"));
+                var message = Process(server, Data.TempDir(), output, false);
+                Assert.Equal("One or more bridge PDF files could not be completely generated", message());
+            }
+        }
     }
 }
