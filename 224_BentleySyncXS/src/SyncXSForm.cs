@@ -45,6 +45,7 @@ namespace Bentley.SyncXS
             this.Text = "Synchronize XS Graphics - v" + VersionText;
 
             SyncXSAddIn.MyAddin.NewDesignFileEvent += new Bentley.MicroStation.AddIn.NewDesignFileEventHandler(DesignFileChangedHandler);
+            SyncXSAddIn.MyAddin.ModelChangedEvent -= new Bentley.MicroStation.AddIn.ModelChangedEventHandler(ModelChangedHandler);
             SyncXSAddIn.MyAddin.ModelChangedEvent += new Bentley.MicroStation.AddIn.ModelChangedEventHandler(ModelChangedHandler);
 
             LoadLevelNamesFromFile();
@@ -104,6 +105,7 @@ namespace Bentley.SyncXS
                 mainDialog.AttachAsTopLevelForm(addIn, false);
             }
 
+            addIn.ModelChangedEvent -= new Bentley.MicroStation.AddIn.ModelChangedEventHandler(SyncXSAddIn.MainForm.ModelChangedHandler);
             addIn.ModelChangedEvent += new Bentley.MicroStation.AddIn.ModelChangedEventHandler(SyncXSAddIn.MainForm.ModelChangedHandler);
 
             mainDialog.Show();
@@ -431,7 +433,7 @@ namespace Bentley.SyncXS
                 {
                     if (TargetXS_Data.VerticalScale != SourceXS_Data.VerticalScale)
                     {
-                        POriginDiff.Y += (SourceXS_Data.BottomElevation - TargetXS_Data.BottomElevation) * (SourceXS_Data.VerticalScale - TargetXS_Data.VerticalScale);
+                        POriginDiff.Y += (SourceXS_Data.BottomElevation - TargetXS_Data.BottomElevation) * TargetXS_Data.VerticalScale;
                     }
                     else
                     {
