@@ -559,7 +559,6 @@ namespace SignsAdminCommon
                     return;
                 }
 
-                string looblockFolder = sdp.userPanelBlockFolder;
                 oMSApp.AttachCellLibrary(PanelBlockPath, Bentley.Interop.MicroStationDGN.MsdConversionMode.Never);
                 Bentley.Interop.MicroStationDGN.Point3d origin = oMSApp.Point3dZero();
                 // The cell is created only to read its sub-elements. The origin does not affect
