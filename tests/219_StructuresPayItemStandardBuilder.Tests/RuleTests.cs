@@ -178,23 +178,10 @@ namespace StructuresPayItemStandardBuilder.Tests
         {
             using (var server = new StandardsServer())
             {
-                var dir = Data.TempDir();
                 var output = Data.TempDir();
                 Data.ServeStandards(server);
                 server.Add(Data.Fy2022Folder + "B40-401.pdf", null);
-                Func<string> message = null;
-                Ui.Run(() =>
-                {
-                    AppSettings.PointAt(server);
-                    var form = new MainForm("");
-                    form.Show();
-                    Ui.AnswerOpenFileDialog(Data.PayItemFile(dir));
-                    Ui.Click(form, "buttonPayItemFile_Click");
-                    Ui.Get<TreeView>(form, "triStateTreeView").Nodes[0].Checked = true;
-                    Ui.Get<TextBox>(form, "textBoxPDFFilename").Text = output;
-                    message = Ui.AnswerMessageBox();
-                    Ui.Click(form, "buttonProcess_Click");
-                });
+                var message = Process(server, Data.TempDir(), output, false);
                 Assert.Equal("The following files could not be downloaded: \n" + server.BaseUrl + Data.Fy2022Folder + "B40-401.pdf\n", message());
                 Assert.DoesNotContain(Data.CrosswalkPath, server.Requests);
                 Assert.Equal(new double[] { 101, 101, 102 }, Data.PageWidths(Path.Combine(output, "B-0101.pdf")));
