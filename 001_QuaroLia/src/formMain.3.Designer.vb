@@ -1,4 +1,0 @@
-Partial Class formMain
-    Inherits System.Windows.Forms.Form
-
-End Class
