@@ -2,7 +2,7 @@ Option Compare Text
 Imports System.IO
 Namespace EntityManagerCore
 ''' <summary>
-''' Carried over from the older half's UCEntityManager.11.vb, which this copy lacks: the Group of each listed xdata
+''' Carried over from the older half's UCEntityManager.XDataAndRecentFiles.vb, which this copy lacks: the Group of each listed xdata
 ''' item, and the File menu's recent files (tsi1 to tsi5 are declared in UCEntityManager.vb).
 ''' </summary>
 Partial Public Class UCEntityManager
