@@ -1,5 +1,5 @@
 ' Fields for the controls and components that InitializeComponent (frmMain.Designer.vb) creates and
-' that frmMain.vb, frmMain.2.vb and frmMain.3.vb don't declare, with the Designer's types.
+' that frmMain.vb, frmMain.FileListFields.vb and frmMain.MenuAndSheetFields.vb don't declare, with the Designer's types.
 Partial Public Class frmMain
 
     Private components As System.ComponentModel.IContainer
