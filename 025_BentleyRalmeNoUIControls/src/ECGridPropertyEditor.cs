@@ -875,9 +875,9 @@ namespace Bentley.RalmeNo.UI.Controls
             {
             string newValue;
             TypeConverter typeConverter = ECPropertyPane.GetTypeConverterInstance (propertyValue.Property);
-            ECCustomFormatTypeConverter typeConverter2 = typeConverter as ECCustomFormatTypeConverter;
-            if (typeConverter2 != null)
-                newValue = typeConverter2.ConvertToString (propertyValue, null, 0, System.Globalization.CultureInfo.CurrentUICulture, propertyValue.NativeValue);
+            ECCustomFormatTypeConverter customFormatConverter = typeConverter as ECCustomFormatTypeConverter;
+            if (customFormatConverter != null)
+                newValue = customFormatConverter.ConvertToString (propertyValue, null, 0, System.Globalization.CultureInfo.CurrentUICulture, propertyValue.NativeValue);
             else if (typeConverter != null)
                 newValue = typeConverter.ConvertToString (propertyValue.NativeValue);
             else
@@ -1491,9 +1491,9 @@ namespace Bentley.RalmeNo.UI.Controls
                     // index down keeps the lower indices valid, because RemoveAt only shifts rows
                     // that come after the removed one.
                     int index = 0;
-                    foreach (int index2 in indexesToDelete)
+                    foreach (int queuedIndex in indexesToDelete)
                         {
-                        if (index2 < row.Index)
+                        if (queuedIndex < row.Index)
                             {
                             break;
                             }
