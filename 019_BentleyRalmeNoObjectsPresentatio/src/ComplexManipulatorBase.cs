@@ -713,9 +713,9 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     // A control that is a slave of another selected control is left out. Only the
                     // master is driven, so the two are not moved twice. This is an O(n²) scan over
                     // the selected controls.
-                    foreach (ManipulatorControl control1 in selectedControls)
+                    foreach (ManipulatorControl otherControl in selectedControls)
                     {
-                        if (control != control1 && control.IsSlaveOf(control1))
+                        if (control != otherControl && control.IsSlaveOf(otherControl))
                         {
                             doAdd = false;
                             break;
@@ -1415,14 +1415,14 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 {
                     return;
                 }
-                ObjectReference obj = new ObjectReference(m_objectSpace, ecKey);
-                m_objectHandlerManager.AddManipulatorControlsOfObject(m_objectSpace, obj, manipulator, m_ecInstances);
+                ObjectReference objectReference = new ObjectReference(m_objectSpace, ecKey);
+                m_objectHandlerManager.AddManipulatorControlsOfObject(m_objectSpace, objectReference, manipulator, m_ecInstances);
                 ObjectHandler handler = ObjectHandlerManager.Instance.GetObjectHandler(objectFromKey);
                 if (handler != null)
                 {
                     m_honorNativeManipulatorWhenNoOthers = handler.HonorNativeManipulatorWhenNoOthers(objectFromKey);
                 }
-                FriendsManager.GetInstance().AddManipulatorControlOfFriends(m_objectSpace, obj, manipulator, m_ecInstances);
+                FriendsManager.GetInstance().AddManipulatorControlOfFriends(m_objectSpace, objectReference, manipulator, m_ecInstances);
             }
 
             public void ResolveContextDependantControls(ComplexManipulatorControlCache manipulator, IManipulatorContext context)

@@ -517,11 +517,11 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 LightweightStringType.SetDelegate setDelegate = new LightweightStringType.SetDelegate(SetString);
                 LightweightStringType strType = new LightweightStringType(valueDelegate, setDelegate);
 
-                LightweightProperty prop1 = new LightweightProperty("RootName", strType, (int)RootNavObjectProperties.RootName);
-                prop1.IsReadOnly = true;
-                ECPropertyPane.HideProperty(prop1);
+                LightweightProperty rootNameProperty = new LightweightProperty("RootName", strType, (int)RootNavObjectProperties.RootName);
+                rootNameProperty.IsReadOnly = true;
+                ECPropertyPane.HideProperty(rootNameProperty);
 
-                s_rootNavObjectClass.Add(prop1);
+                s_rootNavObjectClass.Add(rootNameProperty);
             }
 
             return s_rootNavObjectClass;

@@ -141,18 +141,18 @@ namespace Bentley.RalmeNo.Objects.Presentation
 
 			}
 
-			if (ancestorNode is ISequenceOfChange as1)
+			if (ancestorNode is ISequenceOfChange ancestorSequence)
 			{
-				as1.AfterObjectChangedSequence += s_instance.ObjectSpace_AfterObjectChangedSequence;
-				bucket.TrackedRoot.Add(as1);
+				ancestorSequence.AfterObjectChangedSequence += s_instance.ObjectSpace_AfterObjectChangedSequence;
+				bucket.TrackedRoot.Add(ancestorSequence);
 			}
 			else if (ancestorNode.Root != null)
 			{
-				var as2 = ancestorNode.Root as ISequenceOfChange;
-				if (as2 != null)
+				var rootSequence = ancestorNode.Root as ISequenceOfChange;
+				if (rootSequence != null)
 				{
-					as2.AfterObjectChangedSequence += s_instance.ObjectSpace_AfterObjectChangedSequence;
-					bucket.TrackedRoot.Add(as2);
+					rootSequence.AfterObjectChangedSequence += s_instance.ObjectSpace_AfterObjectChangedSequence;
+					bucket.TrackedRoot.Add(rootSequence);
 				}
 			}
 
