@@ -349,30 +349,30 @@ namespace Bentley.RalmeNo.Objects
         /// </summary>
         private object GetObjectList(object instance, DirectedRelationship relation)
         {
-            object obj = null;
+            object objectList = null;
 
             if (m_getObjectListDelegate != null)
             {
-                obj = m_getObjectListDelegate(instance, relation);
+                objectList = m_getObjectListDelegate(instance, relation);
             }
 
-            if (obj == null)
+            if (objectList == null)
             {
                 if (m_getObjectListWithPropertiesDelegate != null)
                 {
-                    obj = m_getObjectListWithPropertiesDelegate(instance, relation);
+                    objectList = m_getObjectListWithPropertiesDelegate(instance, relation);
                 }
             }
 
-            if (obj == null)
+            if (objectList == null)
             {
                 if (m_getNamedObjectListDelegate != null)
                 {
-                    obj = m_getNamedObjectListDelegate(instance, relation);
+                    objectList = m_getNamedObjectListDelegate(instance, relation);
                 }
             }
 
-            return obj;
+            return objectList;
         }
 
         /// <summary>
@@ -381,32 +381,32 @@ namespace Bentley.RalmeNo.Objects
         /// </summary>
         private object GetObjectHolder(object instance, DirectedRelationship relation)
         {
-            object obj = null;
+            object objectHolder = null;
 
-            if (obj == null)
+            if (objectHolder == null)
             {
                 if (m_getObjectHolderDelegate != null)
                 {
-                    obj = m_getObjectHolderDelegate(instance, relation);
+                    objectHolder = m_getObjectHolderDelegate(instance, relation);
                 }
             }
 
-            if (obj == null)
+            if (objectHolder == null)
             {
                 if (m_getObjectHolderWithPropertiesDelegate != null)
                 {
-                    obj = m_getObjectHolderWithPropertiesDelegate(instance, relation);
+                    objectHolder = m_getObjectHolderWithPropertiesDelegate(instance, relation);
                 }
             }
 
-            if (obj == null)
+            if (objectHolder == null)
             {
                 if (m_getNamedObjectHolderDelegate != null)
                 {
-                    obj = m_getNamedObjectHolderDelegate(instance, relation);
+                    objectHolder = m_getNamedObjectHolderDelegate(instance, relation);
                 }
             }
-            return obj;
+            return objectHolder;
         }
 
         /// <summary>
@@ -416,20 +416,20 @@ namespace Bentley.RalmeNo.Objects
         /// </summary>
         private object GetRelationshipObject(object instance, DirectedRelationship relation)
         {
-            object obj = null;
+            object relationshipObject = null;
             // if it is true we have a list if not we have an object
             if ((relation.RelatedDirection == RelatedInstanceDirection.Forward
                 && relation.RelationshipClass.Target.Cardinality.IsUpperLimitUnbounded())
                 || (relation.RelatedDirection == RelatedInstanceDirection.Backward
                 && relation.RelationshipClass.Source.Cardinality.IsUpperLimitUnbounded()))
             {
-                obj = GetObjectList(instance, relation);
+                relationshipObject = GetObjectList(instance, relation);
             }
             else
             {
-                obj = GetObjectHolder(instance, relation);
+                relationshipObject = GetObjectHolder(instance, relation);
             }
-            return obj;
+            return relationshipObject;
         }
 
         private ModelLightweightClass GetBaseClassForRelationship(DirectedRelationship relation)
@@ -479,14 +479,14 @@ namespace Bentley.RalmeNo.Objects
 
         bool ReferenceRelationship(DirectedRelationship relation, object instance)
         {
-            bool flag = false;
+            bool isReferenced = false;
 
             ModelLightweightClass trueClass = GetLightweightClassForRelation(relation);
             if (trueClass != null)
             {
-                flag = trueClass.ReferenceRelationshipObject(relation, instance);
+                isReferenced = trueClass.ReferenceRelationshipObject(relation, instance);
             }
-            return flag;
+            return isReferenced;
         }
 
 
@@ -1444,11 +1444,11 @@ namespace Bentley.RalmeNo.Objects
             Engine.DirectedRelationshipDescriptor relDisc = GetDirectedRelationshipDescriptor(relation);
 
             ModelLightweightClass trueClass = GetLightweightClassForRelation(relation);
-            object obj = null;
+            object relationshipObject = null;
             if (trueClass != null)
             {
-                obj = trueClass.GetRelationshipObject(instance, relation);
-                if (obj == null && !trueClass.HasEnumerableForImplicitRelation(relDisc))
+                relationshipObject = trueClass.GetRelationshipObject(instance, relation);
+                if (relationshipObject == null && !trueClass.HasEnumerableForImplicitRelation(relDisc))
                 {
                     // The relation is removed before being added again because Dictionary.Add
                     // throws on a key that is already present.
@@ -1457,7 +1457,7 @@ namespace Bentley.RalmeNo.Objects
                 }
             }
 
-            return obj;
+            return relationshipObject;
         }
 
         /// <summary>
@@ -1522,14 +1522,14 @@ namespace Bentley.RalmeNo.Objects
             {
                 m_referenceRel = new Dictionary<DirectedRelationship, bool>();
             }
-            bool flag = false;
-            if (!m_referenceRel.TryGetValue(relation, out flag))
+            bool isReferenced = false;
+            if (!m_referenceRel.TryGetValue(relation, out isReferenced))
             {
                 object instance = ((LightweightInstance)CreateInstance()).InstanceData;
-                flag = ReferenceRelationship(relation, instance);
-                m_referenceRel.Add(relation, flag);
+                isReferenced = ReferenceRelationship(relation, instance);
+                m_referenceRel.Add(relation, isReferenced);
             }
-            return flag;
+            return isReferenced;
 
         }
 
