@@ -1002,10 +1002,10 @@ namespace Bentley.RalmeNo.Objects.Engine
 				if (!bucket.IsUnresolved)
 				{
 					// it is important  not to interfere with the avail cache yet
-					object obj = bucket.GetObject();
-					if (obj != null) // could be null in case of a missing, but allowed link inside a relationship
+					object relatedObject = bucket.GetObject();
+					if (relatedObject != null) // could be null in case of a missing, but allowed link inside a relationship
 					{
-						yield return (obj);
+						yield return (relatedObject);
 					}
 				}
 			}
@@ -1170,10 +1170,10 @@ namespace Bentley.RalmeNo.Objects.Engine
 				// leaves the object unchanged.
 				ModelLightweightClass lightweightClass = list.Instance.ECClass as ModelLightweightClass;
 				DirectedRelationshipDescriptor relationInfo = list.Relation;
-				object obj = list.Instance.CLRObject;
+				object clrObject = list.Instance.CLRObject;
 				if (lightweightClass != null)
 				{
-					lightweightClass.SetList(obj, m_originalList, relationInfo);
+					lightweightClass.SetList(clrObject, m_originalList, relationInfo);
 				}
 			}
 		}

@@ -918,11 +918,11 @@ internal 	partial class Instance
                             if(item != null)
                             {
                                 set.Add(itr.Current.ObjectKey, item);
-                                foreach (object obj in m_objectSpace.GetChangeSubstituteObjects(itr.Current.ObjectKey))
+                                foreach (object substituteObject in m_objectSpace.GetChangeSubstituteObjects(itr.Current.ObjectKey))
                                 {
-                                    if (obj != null)
+                                    if (substituteObject != null)
                                     {
-                                    set.Add(m_objectSpace.GetObjectKey(obj), obj);
+                                    set.Add(m_objectSpace.GetObjectKey(substituteObject), substituteObject);
                                     }
                                 }
                             }
@@ -3354,9 +3354,9 @@ internal 	partial class Instance
             listToDetach.Add(this);
             foreach (var list in GetRelations(RelationCategories.Holds | RelationCategories.Embeds, null))
             {
-                foreach (object obj in list)
+                foreach (object relatedObject in list)
                 {
-                    this.m_objectSpace.GetListOfCandidatesToDetach(obj, listToDetach);
+                    this.m_objectSpace.GetListOfCandidatesToDetach(relatedObject, listToDetach);
                 }
             }
         }
