@@ -465,13 +465,13 @@ namespace Bentley.RalmeNo.Objects
                         {
                             iterateList = new ArrayList(copyChildList);
                         }
-                        foreach (object obj in iterateList)
+                        foreach (object child in iterateList)
                         {
                             object copy;
 
                             // Adds only copies that are not already present, so repeated
                             // connection does not duplicate entries.
-                            if (obj != null && m_copies.TryGetValue(obj, out copy) && !copyingChildList.Contains(copy))
+                            if (child != null && m_copies.TryGetValue(child, out copy) && !copyingChildList.Contains(copy))
                             {
                                 copyingChildList.Add(copy);
                             }
