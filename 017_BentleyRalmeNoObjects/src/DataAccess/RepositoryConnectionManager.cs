@@ -155,10 +155,9 @@ namespace Bentley.RalmeNo.Objects.DataAccess
                             MethodInfo method = t.GetMethod("GetInstance", Type.EmptyTypes);
                             if (method != null)
                             {
-                                object obj = method.Invoke(t, null);
                                 // A result of the wrong type throws InvalidCastException, which
                                 // the catch below turns into a null manager.
-                                m_manager = (PersistenceRepositoryManager)obj;
+                                m_manager = (PersistenceRepositoryManager)method.Invoke(t, null);
                                 break;
                             }
                         }
