@@ -394,17 +394,17 @@ namespace Bentley.RalmeNo.Objects.Engine
         /// Byte arrays are compared by content because Equals on arrays only tests reference
         /// identity.
         /// </summary>
-        private static bool AreEqual(Object obj1, Object obj2)
+        private static bool AreEqual(Object firstValue, Object secondValue)
         {
-            byte[] firstObject = obj1 as byte[];
-            byte[] secondObject = obj2 as byte[];
+            byte[] firstObject = firstValue as byte[];
+            byte[] secondObject = secondValue as byte[];
             if (firstObject != null && secondObject != null)
             {
                 return UnSafeCompare(firstObject, secondObject);
             }
             else
             {
-                return obj1.Equals(obj2);
+                return firstValue.Equals(secondValue);
             }
         }
 
