@@ -241,19 +241,19 @@ namespace Bentley.RalmeNo.Objects
                     MemoryStream ms = new MemoryStream (Convert.FromBase64String (value));
                     BinaryFormatter bf = new BinaryFormatter();
                     bf.Binder = new CifTypeMapper();
-                    object obj = null;
+                    object propertyValue = null;
                     try
                         {
-                        obj = bf.Deserialize (ms);
+                        propertyValue = bf.Deserialize (ms);
                         }
                     catch (Exception)
                         {
                         string objectStr = System.Text.Encoding.UTF8.GetString (Convert.FromBase64String (value));
                         }
                     if (m_properties.ContainsKey (name))
-                        m_properties[name] = obj;
+                        m_properties[name] = propertyValue;
                     else
-                        m_properties.Add (name, obj);
+                        m_properties.Add (name, propertyValue);
                     }
                 }
 
@@ -693,9 +693,9 @@ namespace Bentley.RalmeNo.Objects
             {
             for (int i = 0; i < this.m_infos.Count; i++)
                 {
-                var obj = m_infos[i].GetCLRObject<T>();
-                if (obj != null)
-                    yield return obj;
+                var clrObject = m_infos[i].GetCLRObject<T>();
+                if (clrObject != null)
+                    yield return clrObject;
                 }
             }
 

@@ -13,10 +13,10 @@ namespace Bentley.RalmeNo.Objects
         /// </summary>
         private static void CopyNativeValue(this IECPropertyValue v, IECPropertyValue t)
         {
-            object obj;
-            if (v.TryGetNativeValue(out obj))
+            object nativeValue;
+            if (v.TryGetNativeValue(out nativeValue))
             {
-                t.NativeValue = obj;
+                t.NativeValue = nativeValue;
             }
         }
 

@@ -131,9 +131,9 @@ namespace Bentley.RalmeNo.Objects
                 // The offset within the bucket is the flat index less the bucket's start. Buckets
                 // of 2 and 3 with index 4 give bucket 1 at offset 4 - 2 = 2.
                 ModelRelationshipInfoInstance holder = info.GetAt(index - m_infosHolder.GetStartIndex(pos));
-                object obj = InnerList [pos];
+                object referencedObject = InnerList [pos];
                 // A null referenced object marks the reference as unresolved.
-                return new QualifiedReference (obj, holder.GetCLRObject<IModelRelationshipInfoHolder>(), obj == null);
+                return new QualifiedReference (referencedObject, holder.GetCLRObject<IModelRelationshipInfoHolder>(), referencedObject == null);
                 }
 
             return null;
@@ -151,8 +151,8 @@ namespace Bentley.RalmeNo.Objects
                 for (int j = 0; j < info.Count; j++)
                     {
                     ModelRelationshipInfoInstance holder = info.GetAt (j);
-                    object obj = InnerList [i];
-                    yield return new QualifiedReference (obj, holder.GetCLRObject<IModelRelationshipInfoHolder>(), obj == null);
+                    object referencedObject = InnerList [i];
+                    yield return new QualifiedReference (referencedObject, holder.GetCLRObject<IModelRelationshipInfoHolder>(), referencedObject == null);
                     }
                 }
             }
