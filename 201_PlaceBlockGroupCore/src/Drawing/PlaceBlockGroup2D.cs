@@ -3,7 +3,7 @@ using System.Windows.Forms;
 namespace PlaceBlockGroupCore.Drawing
 {
     /// <summary>
-    /// The 2D placement (Drawing/BlockGroupUtility.2.cs): the window placement runs over.
+    /// The 2D placement (Drawing/PlaceBlockGroup2D.Placement.cs): the window placement runs over.
     /// </summary>
     public static partial class PlaceBlockGroup2D
     {
