@@ -391,9 +391,9 @@ namespace Bentley.RalmeNo.Objects
             // A new instance is always created here, so earlier PointerPersistence or traversal
             // settings on rel are overwritten. Call the CanReferenceAnotherModel or
             // SingleEndAndTraversable setters after this.
-            var instance2 = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
-            instance2["UseNewLocalKeyPersistence"].NativeValue = true;
-            rel.SetCustomAttribute(instance2);
+            var relationshipOptions = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
+            relationshipOptions["UseNewLocalKeyPersistence"].NativeValue = true;
+            rel.SetCustomAttribute(relationshipOptions);
             }
 
         private static void SetRelationshipConstraintAttributes(IECRelationshipConstraint relCst)
@@ -967,23 +967,23 @@ namespace Bentley.RalmeNo.Objects
 
             end.SetCustomAttribute(instance);
 
-            IECInstance instance2 = rel.GetCustomAttributes("DgnECRelationshipOptions");
+            IECInstance relationshipOptions = rel.GetCustomAttributes("DgnECRelationshipOptions");
             // A newly created options instance needs UseNewLocalKeyPersistence set again, as
             // SetRelationshipAttributes does. A reused instance keeps whatever value it already
             // had.
-            if (instance2 == null)
+            if (relationshipOptions == null)
                 {
-                instance2 = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
-                instance2["UseNewLocalKeyPersistence"].NativeValue = true;
+                relationshipOptions = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
+                relationshipOptions["UseNewLocalKeyPersistence"].NativeValue = true;
                 }
             if (wantTraverse)
                 {
-                instance2["SameFileDifferentModelBackPointer"].NativeValue = true;
-                instance2["PointerPersistence"].NativeValue = PointerPersistence.FileLocal;
+                relationshipOptions["SameFileDifferentModelBackPointer"].NativeValue = true;
+                relationshipOptions["PointerPersistence"].NativeValue = PointerPersistence.FileLocal;
                 }
             else
-                instance2["PointerPersistence"].NativeValue = PointerPersistence.GuidOnly;
-            rel.SetCustomAttribute(instance2);
+                relationshipOptions["PointerPersistence"].NativeValue = PointerPersistence.GuidOnly;
+            rel.SetCustomAttribute(relationshipOptions);
             }
 
         /// <summary>
@@ -1005,17 +1005,17 @@ namespace Bentley.RalmeNo.Objects
             instance["ForceTraverse"].NativeValue = true;
             end.SetCustomAttribute(instance);
 
-            IECInstance instance2 = rel.GetCustomAttributes("DgnECRelationshipOptions");
-            if (instance2 == null)
+            IECInstance relationshipOptions = rel.GetCustomAttributes("DgnECRelationshipOptions");
+            if (relationshipOptions == null)
                 {
-                instance2 = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
-                instance2["UseNewLocalKeyPersistence"].NativeValue = true;
+                relationshipOptions = StandardSchemas.Bentley_Standard_CustomAttributes["DgnECRelationshipOptions"].CreateInstance();
+                relationshipOptions["UseNewLocalKeyPersistence"].NativeValue = true;
                 }
 
-            instance2["PointerPersistence"].NativeValue = PointerPersistence.GuidOnly;
-            instance2["BidirectionallyTraversable"].NativeValue = true;
+            relationshipOptions["PointerPersistence"].NativeValue = PointerPersistence.GuidOnly;
+            relationshipOptions["BidirectionallyTraversable"].NativeValue = true;
 
-            rel.SetCustomAttribute(instance2);
+            rel.SetCustomAttribute(relationshipOptions);
             }
 
         /// <summary>
