@@ -77,26 +77,26 @@ namespace Bentley.RalmeNo.Objects
                     // Relationship classes never enter either map.
                     if (null != ecClass as IECRelationshipClass)
                         continue;
-                    var ecClass1 = ecClass as TypedLightweightClass;
-                    if (ecClass1 != null)
+                    var typedClass = ecClass as TypedLightweightClass;
+                    if (typedClass != null)
                     {
-                        if (ecClass1.CLRType != null)
+                        if (typedClass.CLRType != null)
                         {
                             // Dictionary.Add throws on a duplicate key, so an EC class already
                             // mapped is only logged.
-                            if (!m_ecToCLR.ContainsKey(ecClass1))
+                            if (!m_ecToCLR.ContainsKey(typedClass))
                             {
-                                ClassMapper.Logger.message(Logging.SEVERITY.DEBUG, "Adding Type {0}", ecClass1.CLRType.FullName);
+                                ClassMapper.Logger.message(Logging.SEVERITY.DEBUG, "Adding Type {0}", typedClass.CLRType.FullName);
                                 // When several EC classes share one CLR type, the first one mapped
                                 // keeps the CLR-to-EC entry; the EC-to-CLR map still holds them
                                 // all.
-                                if (!m_clrToEC.ContainsKey(ecClass1.CLRType))
-                                    m_clrToEC.Add(ecClass1.CLRType, ecClass1);
-                                m_ecToCLR.Add(ecClass1, ecClass1.CLRType);
+                                if (!m_clrToEC.ContainsKey(typedClass.CLRType))
+                                    m_clrToEC.Add(typedClass.CLRType, typedClass);
+                                m_ecToCLR.Add(typedClass, typedClass.CLRType);
                             }
                             else
                             {
-                                ClassMapper.Logger.message(Logging.SEVERITY.DEBUG, "Duplicate Type {0}", ecClass1.CLRType.FullName);
+                                ClassMapper.Logger.message(Logging.SEVERITY.DEBUG, "Duplicate Type {0}", typedClass.CLRType.FullName);
                             }
                         }
                         else

@@ -3616,8 +3616,8 @@ internal 	partial class Instance
 
             foreach (BaseObjectList list in GetRelations(cat, null))
             {
-                DirectedRelationshipDescriptor rel1 = list.Relation;
-                if (!onlyAffectedByChange || !rel1.NoChangePropagationToParent)
+                DirectedRelationshipDescriptor relationDescriptor = list.Relation;
+                if (!onlyAffectedByChange || !relationDescriptor.NoChangePropagationToParent)
                 {
                     IEnumerator<ObjectBucket> itr = list.GetBucketEnumerator();
                     while (itr.MoveNext())

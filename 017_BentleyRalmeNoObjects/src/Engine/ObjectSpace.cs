@@ -4098,16 +4098,16 @@ namespace Bentley.RalmeNo.Objects.Engine
                     }
                     else
                     {
-                        Instance inst2 = GetInstanceInternal(new ObjectKeyInternal(rel.Source), false);
+                        Instance endInstance = GetInstanceInternal(new ObjectKeyInternal(rel.Source), false);
 
-                        if (!inst2.IsPersisting && inst2.State == InstanceState.Deleted)
+                        if (!endInstance.IsPersisting && endInstance.State == InstanceState.Deleted)
                         {
                             continue;
                         }
 
-                        inst2 = GetInstanceInternal(new ObjectKeyInternal(rel.Target), false);
+                        endInstance = GetInstanceInternal(new ObjectKeyInternal(rel.Target), false);
 
-                        if (!inst2.IsPersisting && inst2.State == InstanceState.Deleted)
+                        if (!endInstance.IsPersisting && endInstance.State == InstanceState.Deleted)
                         {
                             continue;
                         }
