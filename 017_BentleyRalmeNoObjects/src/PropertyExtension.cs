@@ -64,18 +64,18 @@ namespace Bentley.RalmeNo.Objects
 
                 foreach (var child in arrayV.ContainedValues)
                 {
-                    IECPropertyValue child2;
+                    IECPropertyValue targetChild;
 
                     if (isExtendingEmptyArray)
                     {
-                        child2 = arrayT.Add();
+                        targetChild = arrayT.Add();
                     }
                     else
                     {
-                        child2 = arrayT[child.ArrayIndex];
+                        targetChild = arrayT[child.ArrayIndex];
                     }
 
-                    child.CopyValue(child2);
+                    child.CopyValue(targetChild);
                 }
 
                 return;
@@ -106,28 +106,28 @@ namespace Bentley.RalmeNo.Objects
                 {
                     // Struct members are matched by property name, so the target struct must have
                     // a member with each source member's name.
-                    IECPropertyValue child2 = tv[child.Property.Name];
+                    IECPropertyValue targetChild = tv[child.Property.Name];
 
-                    var childstruct = child2 as IECStructValue;
+                    var childstruct = targetChild as IECStructValue;
                     if (childstruct != null)
                     {
                         CopyValue(child, childstruct);
                         continue;
                     }
                     
-                    if (child2.IsArray && child.IsArray)
+                    if (targetChild.IsArray && child.IsArray)
                     {
-                        CopyValue(child, child2);
+                        CopyValue(child, targetChild);
                         continue;
                     }
 
                     if (child.IsNull)
                     {
-                        child2.SetToNull();
+                        targetChild.SetToNull();
                         continue;
                     }
 
-                    CopyNativeValue(child, child2);
+                    CopyNativeValue(child, targetChild);
                 }
                 return;
             }
