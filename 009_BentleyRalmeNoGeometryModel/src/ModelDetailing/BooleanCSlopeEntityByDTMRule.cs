@@ -280,7 +280,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 
 			if (null != TargetCSlopeEntity)
 			{
-				bool flag = false;
+				bool targetChanged = false;
 				List<object> clrObject = new List<object>();
 				foreach (ObjectChangeInfo info in changeEvents)
 				{
@@ -290,12 +290,12 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 					}
 					if (TargetCSlopeEntity == (info.CLRObject) || TargetCSlopeSurface == (info.CLRObject))
 					{
-						flag = true;
+						targetChanged = true;
 					}
 				}
 				// Every path after the deletion check returns Rejected, so this branch changes
 				// nothing.
-				if (flag)
+				if (targetChanged)
 				{
 					return TargetEvaluationStatus.Rejected;
 				}
