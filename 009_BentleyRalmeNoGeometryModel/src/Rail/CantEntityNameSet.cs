@@ -25,8 +25,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
         /// </summary>
         internal CantEntity Add(string name, GeometricModel geomModel, ILinearEntity2dFactory factory, LinearEntity2dInPlan alignment, RalmeNo.GeometryModel.DistanceDefinition distanceDefintion)
         {
-            CantEntity obj = new CantEntity(geomModel, factory, alignment, distanceDefintion);
-            return Add(name, obj) as CantEntity;
+            return Add(name, new CantEntity(geomModel, factory, alignment, distanceDefintion)) as CantEntity;
         }
 
         /// <summary>
@@ -37,8 +36,8 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
             get
             {
                 // Any member that is not a CantEntity makes this cast throw while enumerating.
-                foreach (CantEntity obj in this)
-                    yield return obj;
+                foreach (CantEntity cantEntity in this)
+                    yield return cantEntity;
             }
         }
 
