@@ -65,12 +65,12 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         /// </summary>
         private static LWIsNullReturnValue PropertyNull(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
             {
-            DTMGeographicCoordinateSystem obj = instanceData as DTMGeographicCoordinateSystem;
+            DTMGeographicCoordinateSystem coordinateSystem = instanceData as DTMGeographicCoordinateSystem;
             switch ((PropertyIndex)propertyData)
                 {
                 case PropertyIndex.ImageCoordinateSystemName:
                     {
-                    if (obj.ImageCoordinateSystemName != null)
+                    if (coordinateSystem.ImageCoordinateSystemName != null)
                         {
                         return LWIsNullReturnValue.no;
                         }
@@ -78,7 +78,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                     }
                 case PropertyIndex.ImageCoordinateWKT:
                     {
-                    if (obj.ImageCoordinateWKT != null)
+                    if (coordinateSystem.ImageCoordinateWKT != null)
                         {
                         return LWIsNullReturnValue.no;
                         }
@@ -91,12 +91,12 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
         private static string GetStringDelegate(object instanceData, object propertyData, int arrayIndex, IECPropertyValue propVal)
             {
-            DTMGeographicCoordinateSystem file = instanceData as DTMGeographicCoordinateSystem;
+            DTMGeographicCoordinateSystem coordinateSystem = instanceData as DTMGeographicCoordinateSystem;
 
             switch ((PropertyIndex) propertyData)
                 {
-                case PropertyIndex.ImageCoordinateSystemName: return file.ImageCoordinateSystemName;
-                case PropertyIndex.ImageCoordinateWKT: return file.ImageCoordinateWKT;
+                case PropertyIndex.ImageCoordinateSystemName: return coordinateSystem.ImageCoordinateSystemName;
+                case PropertyIndex.ImageCoordinateWKT: return coordinateSystem.ImageCoordinateWKT;
                 // Unknown indexes read as an empty string, while known null fields are returned as
                 // null and are covered by PropertyNull.
                 default: return "";
@@ -106,16 +106,16 @@ namespace Bentley.RalmeNo.GeometryModel.EC
         private static void SetStringDelegate(object instanceData, object propertyData, int arrayIndex,
                                               IECPropertyValue propVal, string value)
             {
-            DTMGeographicCoordinateSystem file = instanceData as DTMGeographicCoordinateSystem;
+            DTMGeographicCoordinateSystem coordinateSystem = instanceData as DTMGeographicCoordinateSystem;
 
             switch ((PropertyIndex) propertyData)
                 {
                 case PropertyIndex.ImageCoordinateSystemName:
                     // Null is stored as given, so the property then reads as null.
-                    file.ImageCoordinateSystemName = value;
+                    coordinateSystem.ImageCoordinateSystemName = value;
                     break;
                 case PropertyIndex.ImageCoordinateWKT:
-                    file.ImageCoordinateWKT = value;
+                    coordinateSystem.ImageCoordinateWKT = value;
                     break;
                 }
             }
