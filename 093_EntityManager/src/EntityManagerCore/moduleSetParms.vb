@@ -76,7 +76,6 @@ Module moduleSetParms
 
         ' One modal dialog is shown per entity, one after another. An empty list opens nothing.
         For Each EA As EntityAttributes In EAs
-            ' Fix issue #51
             ' got to check all makups for all entities whether they have the locked parms
             ' previously it only checked the first entity
             ' if the first entity's markups does not have any ADHOCS defined, all entities were skipped !!!
