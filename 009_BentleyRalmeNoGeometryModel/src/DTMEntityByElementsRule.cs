@@ -213,18 +213,18 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <summary>
         /// Add GeometricEntity to store/update/remove its triangulation into DTM
         /// </summary>
-        /// <param name="obj"></param>
+        /// <param name="entity"></param>
         /// <param name="dtmFeatureType">ByElementsRule Element features type</param>
-        public void AddEntity(Entity obj, DTMFeatureType dtmFeatureType, out bool threedAdded)
+        public void AddEntity(Entity entity, DTMFeatureType dtmFeatureType, out bool threedAdded)
         {
             threedAdded = false;
-            LinearEntity linearEntity = obj as LinearEntity;
-            PointEntity2dInPlan planPointElement = obj as PointEntity2dInPlan;
-            PointEntity3d pointElement3d = obj as PointEntity3d;
-            MeshSurfaceEntity meshSurface = obj as MeshSurfaceEntity;
-            Corridor corridorSurface = obj as Corridor;
-            CivilObject catchUpObj = obj as CivilObject;
-            FlowModelComponent fmc = obj as FlowModelComponent;
+            LinearEntity linearEntity = entity as LinearEntity;
+            PointEntity2dInPlan planPointElement = entity as PointEntity2dInPlan;
+            PointEntity3d pointElement3d = entity as PointEntity3d;
+            MeshSurfaceEntity meshSurface = entity as MeshSurfaceEntity;
+            Corridor corridorSurface = entity as Corridor;
+            CivilObject catchUpObj = entity as CivilObject;
+            FlowModelComponent fmc = entity as FlowModelComponent;
             PointGroup pointGroup = null;
 
             if (pointElement3d != null && pointElement3d.IsPointGroupPoint == true)
@@ -298,14 +298,14 @@ namespace Bentley.RalmeNo.GeometryModel
             }
         }
 
-        public void RemoveEntity(Entity obj)
+        public void RemoveEntity(Entity entity)
         {
-            LinearEntity linearEntity = obj as LinearEntity;
-            PointEntity2dInPlan planPointElement = obj as PointEntity2dInPlan;
-            PointEntity3d pointElement3d = obj as PointEntity3d;
-            MeshSurfaceEntity meshSurface = obj as MeshSurfaceEntity;
-            Corridor corridorSurface = obj as Corridor;
-            CivilObject catchUpObj = obj as CivilObject;
+            LinearEntity linearEntity = entity as LinearEntity;
+            PointEntity2dInPlan planPointElement = entity as PointEntity2dInPlan;
+            PointEntity3d pointElement3d = entity as PointEntity3d;
+            MeshSurfaceEntity meshSurface = entity as MeshSurfaceEntity;
+            Corridor corridorSurface = entity as Corridor;
+            CivilObject catchUpObj = entity as CivilObject;
             if (linearEntity != null)
             {
                 Remove(linearEntity);
@@ -823,8 +823,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 Entity element = list[i] as Entity;
                 if (element != null)
                 {
-                    object obj = list.GetProperty(element, DTMEntityByElementsRule_SourceUserTag);
-                    if (obj != null && (string)obj == sourceUserTagString)
+                    object storedSourceUserTag = list.GetProperty(element, DTMEntityByElementsRule_SourceUserTag);
+                    if (storedSourceUserTag != null && (string)storedSourceUserTag == sourceUserTagString)
                     {
                         DTMFeatureId featureId = DTMFeatureId.FromString((string)list.GetProperty(element, DTMEntityByElementsRule_DTMFeatureId));
                         this.InternalDTM.DeleteFeatureById(featureId);
@@ -1376,11 +1376,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 IList refCollection = ((CivilObject)element).GetReferenceEntities();
                 if (refCollection.Count > 0)
                 {
-                    foreach (object obj in refCollection)
+                    foreach (object reference in refCollection)
                     {
-                        if (obj is LinearEntity)
+                        if (reference is LinearEntity)
                         {
-                            LinearEntity linearEntity = GetLinearEntityReference(obj as LinearEntity, true);
+                            LinearEntity linearEntity = GetLinearEntityReference(reference as LinearEntity, true);
                             if (linearEntity != null)
                             {
                                 oldtype = (DTMFeatureType)m_elementList.GetProperty(linearEntity, DTMEntityByElementsRule_Feature);
@@ -2236,28 +2236,28 @@ namespace Bentley.RalmeNo.GeometryModel
                 // under that condition, including the ones that re-add or replace geometry.
                 if (changeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted)
                 {
-                    object obj = changeInfo.CLRObject;
-                    if (!doneObjects.Contains(obj))
+                    object changedObject = changeInfo.CLRObject;
+                    if (!doneObjects.Contains(changedObject))
                     {
-                        doneObjects.Add(obj);
+                        doneObjects.Add(changedObject);
 
-                        LinearEntity3d linearEntity3d = obj as LinearEntity3d;
-                        LinearEntity2dInPlan linearEntity2dInPlan = obj as LinearEntity2dInPlan;
-                        PointEntity3d pnt3d = obj as PointEntity3d;
-                        PointGroup pointGroup = obj as PointGroup;
-                        MeshSurfaceEntity meshSurfaceEntity = obj as MeshSurfaceEntity;
-                        DTMEntity dtmEntity = obj as DTMEntity;
-                        Corridor corridor = obj as Corridor;
-                        FlowModelComponent flowModelComponent = obj as FlowModelComponent;
-                        DTMEntityByElementsRule thisRule = obj as DTMEntityByElementsRule;
+                        LinearEntity3d linearEntity3d = changedObject as LinearEntity3d;
+                        LinearEntity2dInPlan linearEntity2dInPlan = changedObject as LinearEntity2dInPlan;
+                        PointEntity3d pnt3d = changedObject as PointEntity3d;
+                        PointGroup pointGroup = changedObject as PointGroup;
+                        MeshSurfaceEntity meshSurfaceEntity = changedObject as MeshSurfaceEntity;
+                        DTMEntity dtmEntity = changedObject as DTMEntity;
+                        Corridor corridor = changedObject as Corridor;
+                        FlowModelComponent flowModelComponent = changedObject as FlowModelComponent;
+                        DTMEntityByElementsRule thisRule = changedObject as DTMEntityByElementsRule;
                         if (linearEntity3d != null || linearEntity2dInPlan != null)
                         {
                             apply = true;
                             // Linears are matched by the 3D entity or the plan entity that is
                             // listed, and ChangeLinearEntity ignores any entity that is not in the
                             // list.
-                            ChangeLinearEntity(objectSpace, obj as LinearEntity, geometricSpace);
-                            doneObjects.Add(obj);
+                            ChangeLinearEntity(objectSpace, changedObject as LinearEntity, geometricSpace);
+                            doneObjects.Add(changedObject);
                         }
                         else if (pointGroup != null)
                         {
@@ -2677,9 +2677,9 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         private void UpdateModifiedFeatures(IListWithProperties featureList, RuleFeatures ruleFeatures, double ruleLastModified, IObjectTracker objectSpace, GeometricSpace space)
         {
-            foreach (Object obj in featureList)
+            foreach (Object entity in featureList)
             {
-                string idStr = (string)featureList.GetProperty(obj, DTMEntityByElementsRule_DTMFeatureId);
+                string idStr = (string)featureList.GetProperty(entity, DTMEntityByElementsRule_DTMFeatureId);
                 // Stored ids are numeric strings. Real DTM ids are zero or positive, while the
                 // markers ("-1" to "-5") are negative. This sign test separates the two cases.
                 // Only the Defined mesh, corridor and flow markers carry a user tag worth
@@ -2696,32 +2696,32 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     if (idStr == DTMEntityByElementsRule_DefinedMesh)
                     {
-                        long userTag = (long)featureList.GetProperty(obj, DTMEntityByElementsRule_MeshUserTag);
+                        long userTag = (long)featureList.GetProperty(entity, DTMEntityByElementsRule_MeshUserTag);
                         ruleFeatures.KnownUserTags.Add(userTag, true);
                     }
                     else if (idStr == DTMEntityByElementsRule_DefinedCorridor)
                     {
-                        long userTag = (long)featureList.GetProperty(obj, DTMEntityByElementsRule_CorridorUserTag);
+                        long userTag = (long)featureList.GetProperty(entity, DTMEntityByElementsRule_CorridorUserTag);
                         ruleFeatures.KnownUserTags.Add(userTag, true);
                     }
                     else if (idStr == DTMEntityByElementsRule_DefinedFlowModel)
                     {
-                        long userTag = (long)featureList.GetProperty(obj, DTMEntityByElementsRule_FlowModelComponentUserTag);
+                        long userTag = (long)featureList.GetProperty(entity, DTMEntityByElementsRule_FlowModelComponentUserTag);
                         ruleFeatures.KnownUserTags.Add(userTag, true);
                     }
                 }
                 // An entity is re-applied when it changed after the rule, or when it has never
                 // been stored. New ids are added to KnownFeatures or KnownUserTags, so that the
                 // clean-up pass that follows keeps them.
-                if (((obj as Entity).LastModified > ruleLastModified) || idStr == DTMEntityByElementsRule_UndefinedFeatureId)
+                if (((entity as Entity).LastModified > ruleLastModified) || idStr == DTMEntityByElementsRule_UndefinedFeatureId)
                 {
-                    LinearEntity3d linearEntity3d = obj as LinearEntity3d;
-                    LinearEntity2dInPlan linearEntity2dInPlan = obj as LinearEntity2dInPlan;
+                    LinearEntity3d linearEntity3d = entity as LinearEntity3d;
+                    LinearEntity2dInPlan linearEntity2dInPlan = entity as LinearEntity2dInPlan;
                     if (linearEntity3d != null || linearEntity2dInPlan != null)
                     {
                         if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
                         {
-                            DTMFeatureId idExists = StoreLinearElement(obj as LinearEntity);
+                            DTMFeatureId idExists = StoreLinearElement(entity as LinearEntity);
                             if (!idExists.IsNullId)
                             {
                                 ruleFeatures.KnownFeatures.Add(idExists.Id, true);
@@ -2729,12 +2729,12 @@ namespace Bentley.RalmeNo.GeometryModel
                         }
                         else
                         {
-                            ChangeLinearEntity(objectSpace, obj as LinearEntity, space);
+                            ChangeLinearEntity(objectSpace, entity as LinearEntity, space);
                         }
                     }
                     else
                     {
-                        PointGroup pointGroup = obj as PointGroup;
+                        PointGroup pointGroup = entity as PointGroup;
                         if (pointGroup != null)
                         {
                             if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
@@ -2752,7 +2752,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         }
                         else
                         {
-                            PointEntity3d pointEntity3d = obj as PointEntity3d;
+                            PointEntity3d pointEntity3d = entity as PointEntity3d;
                             if (pointEntity3d != null)
                             {
                                 if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
@@ -2770,7 +2770,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             }
                             else
                             {
-                                MeshSurfaceEntity meshSurface = obj as MeshSurfaceEntity;
+                                MeshSurfaceEntity meshSurface = entity as MeshSurfaceEntity;
                                 if (meshSurface != null)
                                 {
                                     if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
@@ -2788,7 +2788,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 }
                                 else
                                 {
-                                    Corridor corridor = obj as Corridor;
+                                    Corridor corridor = entity as Corridor;
                                     if (corridor != null)
                                     {
                                         if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
@@ -2806,7 +2806,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                     }
                                     else
                                     {
-                                        FlowModelComponent flowModelComponent = obj as FlowModelComponent;
+                                        FlowModelComponent flowModelComponent = entity as FlowModelComponent;
                                         if (flowModelComponent != null)
                                         {
                                             if (idStr == DTMEntityByElementsRule_UndefinedFeatureId)
@@ -3552,8 +3552,8 @@ namespace Bentley.RalmeNo.GeometryModel
             for (int index = m_pointList.Count; index > 0; index--)
             {
                 PointEntity3d point3d = (PointEntity3d)m_pointList[index - 1];
-                Object obj = m_pointList.GetProperty(point3d, DTMEntityByElementsRule_SourceUserTag);
-                if (obj != null && Convert.ToInt64(obj) == importSourceUserTag)
+                Object storedSourceUserTag = m_pointList.GetProperty(point3d, DTMEntityByElementsRule_SourceUserTag);
+                if (storedSourceUserTag != null && Convert.ToInt64(storedSourceUserTag) == importSourceUserTag)
                 {
                     objectSpace.MarkForDeletion(point3d);
                     objectSpace.PersistChanges(point3d);
@@ -3563,8 +3563,8 @@ namespace Bentley.RalmeNo.GeometryModel
             for (int index = m_pointGroupList.Count; index > 0; index--)
             {
                 PointGroup pointGroup = (PointGroup)m_pointGroupList[index - 1];
-                Object obj = m_pointGroupList.GetProperty(pointGroup, DTMEntityByElementsRule_SourceUserTag);
-                if (obj != null && Convert.ToInt64(obj) == importSourceUserTag)
+                Object storedSourceUserTag = m_pointGroupList.GetProperty(pointGroup, DTMEntityByElementsRule_SourceUserTag);
+                if (storedSourceUserTag != null && Convert.ToInt64(storedSourceUserTag) == importSourceUserTag)
                 {
                     objectSpace.MarkForDeletion(pointGroup);
                     objectSpace.PersistChanges(pointGroup);
@@ -3574,8 +3574,8 @@ namespace Bentley.RalmeNo.GeometryModel
             for (int index = m_elementList.Count; index > 0; index--)
             {
                 LinearEntity element = (LinearEntity)m_elementList[index - 1];
-                Object obj = m_elementList.GetProperty(element, DTMEntityByElementsRule_SourceUserTag);
-                if (obj != null && Convert.ToInt64(obj) == importSourceUserTag)
+                Object storedSourceUserTag = m_elementList.GetProperty(element, DTMEntityByElementsRule_SourceUserTag);
+                if (storedSourceUserTag != null && Convert.ToInt64(storedSourceUserTag) == importSourceUserTag)
                 {
                     objectSpace.MarkForDeletion(element);
                     objectSpace.PersistChanges(element);
