@@ -138,67 +138,67 @@ namespace PlaceBlockGroupCore.Drawing
             return text;
         }
 
-        static string StringToMetric(double num)
+        static string StringToMetric(double station)
         {
             // Values below 999 stay plain, with one truncated decimal and padding to two integer
             // digits: 5.67 -> "05.6", 123.45 -> "123.4".
-            if (num < 999)
+            if (station < 999)
             {
-                if (num < 10)
-                    return "0" + (Math.Truncate(num * 10) / 10).ToString();
-                return (Math.Truncate(num*10)/10).ToString();
+                if (station < 10)
+                    return "0" + (Math.Truncate(station * 10) / 10).ToString();
+                return (Math.Truncate(station*10)/10).ToString();
             }
-            num = SetPointDecimalPlace(num);
+            station = SetPointDecimalPlace(station);
 
             // Splits the value into whole thousands and a remainder: 1500 -> "01+500", 250000 ->
             // "250+000".
-            var num2 = num / 1000;
-            var num3 = Math.Truncate(num2);
-            var text = SetMetricString((num2 - num3) * 1000);
-            if (num3 < 10.0)
-                text = string.Concat("0", num3, "+", text);
+            var thousands = station / 1000;
+            var wholeThousands = Math.Truncate(thousands);
+            var text = SetMetricString((thousands - wholeThousands) * 1000);
+            if (wholeThousands < 10.0)
+                text = string.Concat("0", wholeThousands, "+", text);
             else
-                if (num3 < 100.0)
-                    text = string.Concat(num3, "+", text);
+                if (wholeThousands < 100.0)
+                    text = string.Concat(wholeThousands, "+", text);
                 else
                 {
                     // For three-digit thousands both branches give the same digits: 205 is written
                     // as "2" + "0" + "5".
-                    var num4 = Math.Truncate(num3/100);
-                    var num5 = num3 - num4*100;
-                    if (num5 < 10.0)
-                        text = string.Concat(num4, "0", num5, "+", text);
+                    var hundredsDigit = Math.Truncate(wholeThousands/100);
+                    var belowHundred = wholeThousands - hundredsDigit*100;
+                    if (belowHundred < 10.0)
+                        text = string.Concat(hundredsDigit, "0", belowHundred, "+", text);
                     else
-                        text = string.Concat(num3, "+", text);
+                        text = string.Concat(wholeThousands, "+", text);
                 }
             return text;
         }
 
-        static string SetMetricString(double num)
+        static string SetMetricString(double remainder)
         {
             // Pads the remainder to three integer digits: 5 -> "005", 50 -> "050".
-            if (num < 10.0)
-                return "00" + (Math.Truncate(num * 10) / 10);
-            if (num < 100.0)
-                return "0" + (Math.Truncate(num * 10) / 10);
-            return num.ToString();
+            if (remainder < 10.0)
+                return "00" + (Math.Truncate(remainder * 10) / 10);
+            if (remainder < 100.0)
+                return "0" + (Math.Truncate(remainder * 10) / 10);
+            return remainder.ToString();
         }
-        static string SFToMetric(double num)
+        static string SFToMetric(double station)
         {
             // Hundreds go before '+' and the remainder after, with one truncated decimal: 12305.5
             // -> "123+5.50", 12340 -> "123+40".
-            var value = Math.Truncate(num / 100);
-            var text = (Math.Truncate((num - value * 100) * 10) / 10).ToString();
+            var value = Math.Truncate(station / 100);
+            var text = (Math.Truncate((station - value * 100) * 10) / 10).ToString();
             // A three-character remainder such as "5.5" gets a trailing zero.
             if (text.Length == 3)
                 text += "0";
             return $"{value}" + "+" + text;
         }
 
-        static double SetPointDecimalPlace(double num)
+        static double SetPointDecimalPlace(double value)
         {
             // Truncates toward zero to one decimal: 1234.56 -> 1234.5, -1.25 -> -1.2.
-            return Math.Truncate(num * 10) / 10;
+            return Math.Truncate(value * 10) / 10;
         }
 
         public static string GetFormattedStationString(double stationValue)
