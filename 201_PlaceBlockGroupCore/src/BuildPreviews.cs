@@ -121,8 +121,8 @@ namespace PlaceBlockGroupCore
                 {
                     foreach (ObjectId id in cntx_ids)
                     {
-                        DBObject obj = tx.GetObject(id, OpenMode.ForWrite);
-                        obj.Erase();
+                        DBObject scaleContext = tx.GetObject(id, OpenMode.ForWrite);
+                        scaleContext.Erase();
                     }
                     tx.Commit();
                 }

@@ -246,13 +246,13 @@ namespace Common
                 else
                 {
                     //Top level entity
-                    var obj = tr.GetObject(e.Result.ObjectId, OpenMode.ForRead);
-                    var xId = obj.Id;
+                    var pickedObject = tr.GetObject(e.Result.ObjectId, OpenMode.ForRead);
+                    var xId = pickedObject.Id;
                     // Top-level Civil objects are only read for their base curve and message. The
                     // selection itself is not replaced, and curveToClone is not used on this path.
                     if (xId.ObjectClass.DxfName.ToLower().StartsWith("aecc"))
                     {
-                        var alignment = tr.GetObject(obj.Id, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Alignment;
+                        var alignment = tr.GetObject(pickedObject.Id, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Alignment;
                         if (alignment != null)
                         {
                             curveToClone = alignment.BaseCurve;
@@ -260,11 +260,11 @@ namespace Common
                         }
                         else
                         {
-                            var enti = tr.GetObject(obj.Id, OpenMode.ForRead) as Autodesk.Aec.DatabaseServices.Entity;
+                            var enti = tr.GetObject(pickedObject.Id, OpenMode.ForRead) as Autodesk.Aec.DatabaseServices.Entity;
                             if (enti != null)
                             {
                                 curveToClone = enti.BaseCurve;
-                                selectedEntity.Message = $"Object Id: {obj.Id.ToString()}";
+                                selectedEntity.Message = $"Object Id: {pickedObject.Id.ToString()}";
                             }
                         }
                     }
