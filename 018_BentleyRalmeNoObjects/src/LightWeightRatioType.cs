@@ -189,12 +189,12 @@ namespace Bentley.RalmeNo.Objects
         public Bentley.ECObjects.Instance.IECPropertyValue CreateValue(Bentley.ECObjects.Schema.IECProperty property, Bentley.ECObjects.Instance.IECValueContainer container)
         {
             // Only lightweight containers are supported; any other container kind throws.
-            Bentley.ECObjects.Lightweight.IECLightweightContainer container2 = container as Bentley.ECObjects.Lightweight.IECLightweightContainer;
-            if (null != container2)
+            Bentley.ECObjects.Lightweight.IECLightweightContainer lightweightContainer = container as Bentley.ECObjects.Lightweight.IECLightweightContainer;
+            if (null != lightweightContainer)
             {
                 // An array index of -1 marks the value as a plain property rather than an array
                 // member.
-                return new LightweightBinaryFormattableValue(container2, ((Bentley.ECObjects.Lightweight.LightweightProperty)property), -1);
+                return new LightweightBinaryFormattableValue(lightweightContainer, ((Bentley.ECObjects.Lightweight.LightweightProperty)property), -1);
             }
             else
             {

@@ -224,7 +224,7 @@ namespace Bentley.RalmeNo.Objects
                     // element's text is used. Otherwise the incoming string is passed through
                     // unchanged.
                     System.Xml.XmlNode                  baseNode        = xmlDoc.SelectSingleNode (AccessString);
-                    string              value2          = (baseNode == null) ? value : baseNode.InnerText;
+                    string              stringValue     = (baseNode == null) ? value : baseNode.InnerText;
                     LightweightInstance         lwInstance  = this.Instance as LightweightInstance;
                     LightweightProperty         property    = this.Property as LightweightProperty;
                     IECLightweightType          lwType      = Property.Type as IECLightweightType;
@@ -232,7 +232,7 @@ namespace Bentley.RalmeNo.Objects
                     if (null != lwType)
                         {
                         // Goes through SetStringValue, so the text must be in the "int,bool" form.
-                        lwType.SetStringValue (lwInstance.InstanceData, property.PropertyData, ArrayIndex, this, value2);
+                        lwType.SetStringValue (lwInstance.InstanceData, property.PropertyData, ArrayIndex, this, stringValue);
                         }
                     else
                         base.XmlStringValue = value;
