@@ -55,12 +55,10 @@ namespace Bentley.RalmeNo.Objects
             int targetIndex = arrayIndex;
             foreach (TKeyValue kv in m_innerDictionary.Keys)
                 {
-                object obj = kv;
-
                 if (targetIndex == stopIndex)
                     break;
 
-                array.SetValue(obj, targetIndex++);
+                array.SetValue(kv, targetIndex++);
                 }
             }
 
