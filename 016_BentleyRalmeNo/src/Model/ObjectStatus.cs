@@ -138,9 +138,9 @@ namespace Bentley.RalmeNo.Model
 			// Returns a new list, so callers can add or remove entries without changing this
 			// category's own collection.
 			List<ObjectStatus> retList = new List<ObjectStatus>();
-			foreach (ObjectStatus obj in m_statusObjects)
+			foreach (ObjectStatus statusObject in m_statusObjects)
 			{
-				retList.Add(obj);
+				retList.Add(statusObject);
 			}
 			return retList;
 		}

@@ -40,8 +40,8 @@ public sealed class ECCivilModelBinder
           LightweightBooleanType valueType = new LightweightBooleanType (GetBooleanDelegate, SetBooleanDelegate);
           LightweightProperty prop = new LightweightProperty (PROP_CivilModel_Active, valueType, PropertyIndex.IsActive);
           m_class.Add (prop);
-          LightweightBinaryType valueType1 = new LightweightBinaryType (GetBinaryDelegate, SetBinaryDelegate);
-          prop = new LightweightProperty (PROP_CivilModel_SyncId, valueType1, PropertyIndex.SyncId);
+          LightweightBinaryType binaryType = new LightweightBinaryType (GetBinaryDelegate, SetBinaryDelegate);
+          prop = new LightweightProperty (PROP_CivilModel_SyncId, binaryType, PropertyIndex.SyncId);
           m_class.Add (prop);
           // Applied to the SyncId property only, since prop was reassigned just above; the sync id
           // is left out of snapshots.
