@@ -7,7 +7,7 @@ namespace Bentley.RalmeNo.Objects
     // the actual value is not in its option list.
     public class DynamicOptionEntry : OptionEntry<int>, IAssignable
         {
-        // TR #121392: Since AffirmativeNegativeEntry has its own based property,
+        // Since AffirmativeNegativeEntry has its own based property,
         // It can't create a dynamic version of itself from an instance of the base
         // class and therefore this c'tor is required.
         public DynamicOptionEntry(OptionEntryHandle b) : base (b) { }
