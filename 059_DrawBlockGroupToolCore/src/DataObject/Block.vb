@@ -518,20 +518,20 @@ Namespace DataObject
                                         Dim attributeCollection As Autodesk.AutoCAD.DatabaseServices.AttributeCollection = blkRef.AttributeCollection
 
                                         ' Create list of strings
-                                        Dim list As New List(Of String)
+                                        Dim attributeTexts As New List(Of String)
 
                                         If attributeCollection.Count > 0 Then
                                             Dim attributeId As Autodesk.AutoCAD.DatabaseServices.ObjectId
                                             For Each attributeId In attributeCollection
-                                                Dim obj As Autodesk.AutoCAD.DatabaseServices.AttributeReference = _
+                                                Dim attributeRef As Autodesk.AutoCAD.DatabaseServices.AttributeReference = _
                                                     tr.GetObject(attributeId, OpenMode.ForRead)
 
 
                                                 ' Add string to list
-                                                list.Add(obj.TextString)
+                                                attributeTexts.Add(attributeRef.TextString)
 
                                             Next
-                                            Me.Attributes = list
+                                            Me.Attributes = attributeTexts
                                         End If
 
                                     End If
@@ -720,10 +720,10 @@ Namespace DataObject
                             ' references.
                             If Me.Attributes.Count > 0 Then
                                 For Each id As Autodesk.AutoCAD.DatabaseServices.ObjectId In blockRecord
-                                    Dim obj As Autodesk.AutoCAD.DatabaseServices.Entity = id.GetObject(OpenMode.ForRead)
-                                    If TypeOf obj Is Autodesk.AutoCAD.DatabaseServices.AttributeDefinition Then
-                                        obj.UpgradeOpen()
-                                        Dim attDef As Autodesk.AutoCAD.DatabaseServices.AttributeDefinition = DirectCast(obj, Autodesk.AutoCAD.DatabaseServices.AttributeDefinition)
+                                    Dim definitionEntity As Autodesk.AutoCAD.DatabaseServices.Entity = id.GetObject(OpenMode.ForRead)
+                                    If TypeOf definitionEntity Is Autodesk.AutoCAD.DatabaseServices.AttributeDefinition Then
+                                        definitionEntity.UpgradeOpen()
+                                        Dim attDef As Autodesk.AutoCAD.DatabaseServices.AttributeDefinition = DirectCast(definitionEntity, Autodesk.AutoCAD.DatabaseServices.AttributeDefinition)
                                         Dim attRef As New Autodesk.AutoCAD.DatabaseServices.AttributeReference
                                         For Each att As String In Me.Attributes
                                             attRef.SetAttributeFromBlock(attDef, blkRef.BlockTransform)
