@@ -47,27 +47,27 @@ namespace ORDGeotechnicalTools
 					return;
 				}
 				Cursor.Current = Cursors.WaitCursor;
-				int num = 1;
-				foreach (NamedBoundary item in namedBoundaryCollection)
+				int boundaryNumber = 1;
+				foreach (NamedBoundary namedBoundary in namedBoundaryCollection)
 				{
-					string text = "Processing names boundary " + num + " of " + namedBoundaryCollection.Count();
-					MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, text, text, MessageAlert.None);
-					num++;
+					string progressMessage = "Processing names boundary " + boundaryNumber + " of " + namedBoundaryCollection.Count();
+					MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, progressMessage, progressMessage, MessageAlert.None);
+					boundaryNumber++;
 					// A NaN result means the boundary's graphic is not a shape. In that case the
 					// boundary is skipped and its elevation is left as it is.
-					double num2 = GetNamedBoundaryBottomElevation(item);
-					bool flag = false;
+					double bottomElevation = GetNamedBoundaryBottomElevation(namedBoundary);
+					bool lowered = false;
 					// The clearance defaults to 5.0, but TryParse sets its out argument to 0 when
 					// parsing fails. Text that is not a number therefore gives a clearance of
 					// zero, not 5.
-					double result = 5.0;
-					double.TryParse(formAdjustNamedBoundaries.textBoxBottomClearance.Text, out result);
-					if (!double.IsNaN(num2))
+					double bottomClearance = 5.0;
+					double.TryParse(formAdjustNamedBoundaries.textBoxBottomClearance.Text, out bottomClearance);
+					if (!double.IsNaN(bottomElevation))
 					{
 						DRange3d range = default(DRange3d);
-						(item.GraphicalElement as Bentley.DgnPlatformNET.Elements.ShapeElement).CalcElementRange(out range);
+						(namedBoundary.GraphicalElement as Bentley.DgnPlatformNET.Elements.ShapeElement).CalcElementRange(out range);
 						ModelReference activeModelReference = Utilities.ComApp.ActiveModelReference;
-						long id = (long)item.GraphicalElement.ElementId;
+						long id = (long)namedBoundary.GraphicalElement.ElementId;
 						Bentley.Interop.MicroStationDGN.ShapeElement shapeElement = (Bentley.Interop.MicroStationDGN.ShapeElement)(object)activeModelReference.GetElementByID(ref id);
 						// The temporary shape keeps the boundary's plan footprint but stretches it
 						// 5000 units down on vertices 1 and 2 and 5000 units up on vertices 3 and
@@ -87,38 +87,38 @@ namespace ORDGeotechnicalTools
 						// The extended shape is added to the model so it can be found again
 						// through the .NET API by its ID64 for the solid intersection test. It is
 						// removed once all boreholes have been tested against it.
-						Bentley.Interop.MicroStationDGN.ShapeElement shapeElement2 = Utilities.ComApp.CreateShapeElement1(null, ref vertices, MsdFillMode.NotFilled);
-						Utilities.ComApp.ActiveModelReference.AddElement(shapeElement2);
-						Bentley.DgnPlatformNET.Elements.ShapeElement shapeElement3 = (Bentley.DgnPlatformNET.Elements.ShapeElement)Session.Instance.GetActiveDgnModel().FindElementById((ElementId)shapeElement2.ID64);
-						foreach (IDgnECInstance item2 in lithograpyElements)
+						Bentley.Interop.MicroStationDGN.ShapeElement extendedShape = Utilities.ComApp.CreateShapeElement1(null, ref vertices, MsdFillMode.NotFilled);
+						Utilities.ComApp.ActiveModelReference.AddElement(extendedShape);
+						Bentley.DgnPlatformNET.Elements.ShapeElement extendedShapeElement = (Bentley.DgnPlatformNET.Elements.ShapeElement)Session.Instance.GetActiveDgnModel().FindElementById((ElementId)extendedShape.ID64);
+						foreach (IDgnECInstance boreholeElement in lithograpyElements)
 						{
-							if (ElementsIntersect(item2, shapeElement3))
+							if (ElementsIntersect(boreholeElement, extendedShapeElement))
 							{
 								// The borehole bottom is in UORs, so the clearance is converted
 								// from master units first. For example, with 1000 UOR per master
 								// unit and a 5.0 clearance, a cone bottom at -20000 gives a target
 								// of -25000.
-								double num3 = GetBoreholeBottomElevation(item2) - result * (double)Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
+								double targetElevation = GetBoreholeBottomElevation(boreholeElement) - bottomClearance * (double)Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
 								// The boundary only ever moves down. It takes the lowest target
 								// over all intersecting boreholes and stays put if every borehole
 								// already clears it.
-								if (num3 < num2)
+								if (targetElevation < bottomElevation)
 								{
-									num2 = num3;
-									flag = true;
+									bottomElevation = targetElevation;
+									lowered = true;
 								}
 							}
 						}
-						item.GraphicalElement.Dispose();
-						Utilities.ComApp.ActiveModelReference.RemoveElement(shapeElement2);
+						namedBoundary.GraphicalElement.Dispose();
+						Utilities.ComApp.ActiveModelReference.RemoveElement(extendedShape);
 					}
-					if (flag)
+					if (lowered)
 					{
 						// Named-boundary elevations are kept in UORs up to this point. They are
 						// turned back into master units because the COM vertex edit works in
 						// master units.
-						num2 /= (double)Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
-						ChangeNamedBoundaryBottomElevation(item, num2);
+						bottomElevation /= (double)Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
+						ChangeNamedBoundaryBottomElevation(namedBoundary, bottomElevation);
 					}
 				}
 				Cursor.Current = Cursors.Default;
@@ -136,9 +136,9 @@ namespace ORDGeotechnicalTools
 			// caller uses as a signal to skip the boundary.
 			if (namedBoundary.GraphicalElement.TypeName.ToLower() == "shape")
 			{
-				Bentley.DgnPlatformNET.Elements.ShapeElement obj = (Bentley.DgnPlatformNET.Elements.ShapeElement)(object)namedBoundary.GraphicalElement;
+				Bentley.DgnPlatformNET.Elements.ShapeElement shapeElement = (Bentley.DgnPlatformNET.Elements.ShapeElement)(object)namedBoundary.GraphicalElement;
 				DRange3d range = default(DRange3d);
-				obj.CalcElementRange(out range);
+				shapeElement.CalcElementRange(out range);
 				result = range.Low.Z;
 			}
 			return result;
@@ -152,9 +152,9 @@ namespace ORDGeotechnicalTools
 			// comparison with NaN is false, so such an element never lowers a boundary.
 			if (ecInstance.Element.TypeName.ToLower() == "cone")
 			{
-				Bentley.DgnPlatformNET.Elements.ConeElement obj = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)ecInstance.Element;
+				Bentley.DgnPlatformNET.Elements.ConeElement coneElement = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)ecInstance.Element;
 				DRange3d range = default(DRange3d);
-				obj.CalcElementRange(out range);
+				coneElement.CalcElementRange(out range);
 				result = range.Low.Z;
 			}
 			return result;
@@ -189,12 +189,12 @@ namespace ORDGeotechnicalTools
 			bool result = false;
 			if (ecInstance.Element.TypeName.ToLower() == "cone")
 			{
-				Bentley.DgnPlatformNET.Elements.ConeElement obj = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)ecInstance.Element;
+				Bentley.DgnPlatformNET.Elements.ConeElement coneElement = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)ecInstance.Element;
 				// Converting to bodies and running a boolean intersect counts any successful
 				// boolean as an intersection.
 				Convert1.ElementToBody(out var body, shapeElement, true, true, true);
-				Convert1.ElementToBody(out var body2, obj, true, true, true);
-				SolidKernelEntity[] bodies = new SolidKernelEntity[1] { body2 };
+				Convert1.ElementToBody(out var coneBody, coneElement, true, true, true);
+				SolidKernelEntity[] bodies = new SolidKernelEntity[1] { coneBody };
 				if (Modify.BooleanIntersect(ref body, ref bodies, 1) == BentleyStatus.Success)
 				{
 					return true;
@@ -210,40 +210,40 @@ namespace ORDGeotechnicalTools
 			// are placed in a single pass over the visible cones.
 			List<IDgnECInstance> lithograpyElements = GetLithograpyElements();
 			List<IDgnECInstance> waterTableElements = GetWaterTableElements();
-			List<IDgnECInstance> list = new List<IDgnECInstance>();
-			foreach (IDgnECInstance item in lithograpyElements)
+			List<IDgnECInstance> boreholeElements = new List<IDgnECInstance>();
+			foreach (IDgnECInstance lithographyElement in lithograpyElements)
 			{
-				list.Add(item);
+				boreholeElements.Add(lithographyElement);
 			}
-			foreach (IDgnECInstance item2 in waterTableElements)
+			foreach (IDgnECInstance waterTableElement in waterTableElements)
 			{
-				list.Add(item2);
+				boreholeElements.Add(waterTableElement);
 			}
-			List<ModelReference> list2 = new List<ModelReference>();
+			List<ModelReference> drawingModels = new List<ModelReference>();
 			foreach (ModelReference model in Utilities.ComApp.ActiveDesignFile.Models)
 			{
 				if (model.Type == MsdModelType.Drawing)
 				{
-					list2.Add(model);
+					drawingModels.Add(model);
 				}
 			}
-			FormSheetSelector formSheetSelector = new FormSheetSelector(list2);
+			FormSheetSelector formSheetSelector = new FormSheetSelector(drawingModels);
 			if (formSheetSelector.ShowDialog() != DialogResult.OK)
 			{
 				return;
 			}
 			List<ModelReference> returnSheetModels = formSheetSelector.returnSheetModels;
-			foreach (ModelReference item3 in returnSheetModels)
+			foreach (ModelReference sheetModel in returnSheetModels)
 			{
-				List<Bentley.Interop.MicroStationDGN.Element> list3 = new List<Bentley.Interop.MicroStationDGN.Element>();
-				if (item3.Type != MsdModelType.Drawing)
+				List<Bentley.Interop.MicroStationDGN.Element> labelElements = new List<Bentley.Interop.MicroStationDGN.Element>();
+				if (sheetModel.Type != MsdModelType.Drawing)
 				{
 					continue;
 				}
-				Dictionary<string, BoreHoleLabelData> dictionary = new Dictionary<string, BoreHoleLabelData>();
+				Dictionary<string, BoreHoleLabelData> labelDataById = new Dictionary<string, BoreHoleLabelData>();
 				// Each drawing model is activated in turn because the fence, the keyins and
 				// AddElement all act on the active model.
-				item3.Activate();
+				sheetModel.Activate();
 				// 240 is the fallback scale when the model has no readable DesignScale property.
 				// The scale multiplies text height and cell size so labels keep the same plotted
 				// size.
@@ -253,20 +253,20 @@ namespace ORDGeotechnicalTools
 				{
 					scaleFactor = (double)propertyHandler.GetValue();
 				}
-				Dictionary<IDgnECInstance, Range3d> dictionary2 = ComBoreholesVisibleInModel(list);
+				Dictionary<IDgnECInstance, Range3d> visibleBoreholes = ComBoreholesVisibleInModel(boreholeElements);
 				Bentley.Interop.MicroStationDGN.NamedGroupElement namedGroupElement;
-				if (dictionary2.Count <= 0)
+				if (visibleBoreholes.Count <= 0)
 				{
 					// A drawing with no visible boreholes still gets an empty labels group, and
 					// then the next model is processed.
-					namedGroupElement = Helper.CreateNamedGroup(list3, "Borehole Labels: " + DateTime.Now.ToLongTimeString());
+					namedGroupElement = Helper.CreateNamedGroup(labelElements, "Borehole Labels: " + DateTime.Now.ToLongTimeString());
 					continue;
 				}
-				foreach (KeyValuePair<IDgnECInstance, Range3d> item4 in dictionary2)
+				foreach (KeyValuePair<IDgnECInstance, Range3d> visibleBorehole in visibleBoreholes)
 				{
-					bool flag = false;
-					bool flag2 = false;
-					Bentley.DgnPlatformNET.Elements.Element element = item4.Key.Element;
+					bool hasStratum = false;
+					bool hasWaterType = false;
+					Bentley.DgnPlatformNET.Elements.Element element = visibleBorehole.Key.Element;
 					if (element.IsInvisible)
 					{
 						continue;
@@ -279,39 +279,39 @@ namespace ORDGeotechnicalTools
 						// present, water handling is skipped for that cone.
 						if (element.TypeName.ToLower() == "cone" || element.GetType().Name.ToLower().Contains("cone"))
 						{
-							string text = string.Empty;
-							string text2 = string.Empty;
-							string text3 = string.Empty;
-							foreach (IECPropertyValue item5 in item4.Key)
+							string stratum = string.Empty;
+							string waterType = string.Empty;
+							string boreholeId = string.Empty;
+							foreach (IECPropertyValue propertyValue in visibleBorehole.Key)
 							{
-								if (item5.Property.Name.ToLower() == "stratum")
+								if (propertyValue.Property.Name.ToLower() == "stratum")
 								{
-									text = item5.StringValue;
-									flag = true;
+									stratum = propertyValue.StringValue;
+									hasStratum = true;
 								}
-								else if (item5.Property.Name.ToLower() == "type")
+								else if (propertyValue.Property.Name.ToLower() == "type")
 								{
-									text2 = item5.StringValue;
-									flag2 = true;
+									waterType = propertyValue.StringValue;
+									hasWaterType = true;
 								}
-								else if (item5.Property.Name.ToLower() == "boreholeid")
+								else if (propertyValue.Property.Name.ToLower() == "boreholeid")
 								{
-									text3 = item5.StringValue;
+									boreholeId = propertyValue.StringValue;
 								}
 							}
 							BoreHoleLabelData boreHoleLabelData = null;
 							// Label state is shared across all cones with the same BoreholeID, so
 							// the header is placed only once per borehole. Cones with no ID share
 							// the empty-string key.
-							if (!dictionary.ContainsKey(text3))
+							if (!labelDataById.ContainsKey(boreholeId))
 							{
 								boreHoleLabelData = new BoreHoleLabelData();
 							}
 							else
 							{
-								boreHoleLabelData = dictionary[text3];
+								boreHoleLabelData = labelDataById[boreholeId];
 							}
-							if (flag)
+							if (hasStratum)
 							{
 								string keyin = "active level " + Properties.Settings.Default.TextLevelName;
 								Utilities.ComApp.CadInputQueue.SendKeyin(keyin);
@@ -320,63 +320,63 @@ namespace ORDGeotechnicalTools
 								{
 									// The header is placed over the first stratum cone met for the
 									// borehole, 2.5 text heights above that cone's top.
-									boreHoleLabelData.stratumTop = item4.Value.High.Y;
-									double num = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
+									boreHoleLabelData.stratumTop = visibleBorehole.Value.High.Y;
+									double textHeight = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
 									Session.Instance.GetActiveDgnModel().SaveModelSettings();
 									Point3d point = new Point3d
 									{
-										X = item4.Value.Low.X + (item4.Value.High.X - item4.Value.Low.X) / 2.0,
-										Y = item4.Value.High.Y + 2.5 * num,
+										X = visibleBorehole.Value.Low.X + (visibleBorehole.Value.High.X - visibleBorehole.Value.Low.X) / 2.0,
+										Y = visibleBorehole.Value.High.Y + 2.5 * textHeight,
 										Z = 0.0
 									};
-									if (!string.IsNullOrEmpty(text3))
+									if (!string.IsNullOrEmpty(boreholeId))
 									{
-										Bentley.Interop.MicroStationDGN.TextElement textElement = Utilities.ComApp.CreateTextElement1(null, text3, ref point, Utilities.ComApp.Matrix3dIdentity());
+										Bentley.Interop.MicroStationDGN.TextElement textElement = Utilities.ComApp.CreateTextElement1(null, boreholeId, ref point, Utilities.ComApp.Matrix3dIdentity());
 										textElement.TextStyle.Justification = MsdTextJustification.CenterTop;
 										Utilities.ComApp.ActiveModelReference.AddElement(textElement);
-										list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement);
+										labelElements.Add((Bentley.Interop.MicroStationDGN.Element)textElement);
 									}
 									boreHoleLabelData.headerLabelPlaced = true;
 								}
-								Point3d point2 = default(Point3d);
-								point2.X = item4.Value.Low.X + (item4.Value.High.X - item4.Value.Low.X) / 2.0;
-								point2.Y = item4.Value.Low.Y + (item4.Value.High.Y - item4.Value.Low.Y) / 2.0;
-								double x = point2.X;
-								double low = item4.Value.Low.Y;
+								Point3d stratumPoint = default(Point3d);
+								stratumPoint.X = visibleBorehole.Value.Low.X + (visibleBorehole.Value.High.X - visibleBorehole.Value.Low.X) / 2.0;
+								stratumPoint.Y = visibleBorehole.Value.Low.Y + (visibleBorehole.Value.High.Y - visibleBorehole.Value.Low.Y) / 2.0;
+								double x = stratumPoint.X;
+								double low = visibleBorehole.Value.Low.Y;
 								// stratumBottom must start above any real elevation for this
 								// comparison to record the lowest stratum. The "GNE" note is then
 								// placed under it.
-								if (boreHoleLabelData.stratumBottom > item4.Value.Low.Y)
+								if (boreHoleLabelData.stratumBottom > visibleBorehole.Value.Low.Y)
 								{
-									boreHoleLabelData.stratumBottom = item4.Value.Low.Y;
-									boreHoleLabelData.stratumCenter = point2.X;
+									boreHoleLabelData.stratumBottom = visibleBorehole.Value.Low.Y;
+									boreHoleLabelData.stratumCenter = stratumPoint.X;
 								}
 								Point3d[] values = new Point3d[4]
 								{
 									new Point3d
 									{
-										X = item4.Value.Low.X,
-										Y = item4.Value.Low.Y
+										X = visibleBorehole.Value.Low.X,
+										Y = visibleBorehole.Value.Low.Y
 									},
 									new Point3d
 									{
-										X = item4.Value.Low.X,
-										Y = item4.Value.High.Y
+										X = visibleBorehole.Value.Low.X,
+										Y = visibleBorehole.Value.High.Y
 									},
 									new Point3d
 									{
-										X = item4.Value.High.X,
-										Y = item4.Value.High.Y
+										X = visibleBorehole.Value.High.X,
+										Y = visibleBorehole.Value.High.Y
 									},
 									new Point3d
 									{
-										X = item4.Value.High.X,
-										Y = item4.Value.Low.Y
+										X = visibleBorehole.Value.High.X,
+										Y = visibleBorehole.Value.Low.Y
 									}
 								};
 								Array array = Array.CreateInstance(typeof(Point3d), values.Count());
 								values.CopyTo(array, 0);
-								string keyin2 = "textstyle active " + Properties.Settings.Default.TextStyle;
+								string textStyleKeyin = "textstyle active " + Properties.Settings.Default.TextStyle;
 								DgnTextStyle textStyleByName = Helper.GetTextStyleByName(Properties.Settings.Default.TextStyle);
 								// Justification is set on both the named text style and the active
 								// settings so the stratum text is centred on the cone's midpoint.
@@ -384,30 +384,30 @@ namespace ORDGeotechnicalTools
 								Session.Instance.GetActiveDgnModel().SaveModelSettings();
 								Utilities.ComApp.ActiveSettings.TextStyle.Justification = MsdTextJustification.CenterCenter;
 								Matrix3d matrix3dIdentity = Utilities.ComApp.Matrix3dIdentity();
-								string text4 = string.Empty;
+								string stratumText = string.Empty;
 								// A single space stands in for a missing stratum name so a text
 								// element is still created.
-								text4 = ((!string.IsNullOrEmpty(text)) ? text : " ");
-								Bentley.Interop.MicroStationDGN.TextElement textElement2 = Utilities.ComApp.CreateTextElement1(null, text4, ref point2, ref matrix3dIdentity);
-								Utilities.ComApp.ActiveModelReference.AddElement(textElement2);
-								list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement2);
+								stratumText = ((!string.IsNullOrEmpty(stratum)) ? stratum : " ");
+								Bentley.Interop.MicroStationDGN.TextElement stratumTextElement = Utilities.ComApp.CreateTextElement1(null, stratumText, ref stratumPoint, ref matrix3dIdentity);
+								Utilities.ComApp.ActiveModelReference.AddElement(stratumTextElement);
+								labelElements.Add((Bentley.Interop.MicroStationDGN.Element)stratumTextElement);
 							}
-							else if (flag2)
+							else if (hasWaterType)
 							{
 								if (boreHoleLabelData != null)
 								{
 									boreHoleLabelData.waterFound = true;
 								}
-								string keyin3 = "active level " + Properties.Settings.Default.TextLevelName;
-								Utilities.ComApp.CadInputQueue.SendKeyin(keyin3);
+								string keyin = "active level " + Properties.Settings.Default.TextLevelName;
+								Utilities.ComApp.CadInputQueue.SendKeyin(keyin);
 								Session.Instance.GetActiveDgnModel().SaveModelSettings();
-								string text5 = string.Empty;
-								foreach (IECPropertyValue item6 in item4.Key)
+								string waterDate = string.Empty;
+								foreach (IECPropertyValue waterProperty in visibleBorehole.Key)
 								{
-									if (item6.Property.Name.ToLower() == "date")
+									if (waterProperty.Property.Name.ToLower() == "date")
 									{
-										text5 = item6.StringValue;
-										if (string.IsNullOrEmpty(text5))
+										waterDate = waterProperty.StringValue;
+										if (string.IsNullOrEmpty(waterDate))
 										{
 											continue;
 										}
@@ -416,19 +416,19 @@ namespace ORDGeotechnicalTools
 											// A date that cannot be parsed is kept in its raw
 											// form. If several date properties exist, the last one
 											// wins.
-											text5 = Convert.ToDateTime(text5).Date.ToShortDateString();
+											waterDate = Convert.ToDateTime(waterDate).Date.ToShortDateString();
 										}
 										catch
 										{
 										}
 									}
 								}
-								Point3d point3 = default(Point3d);
+								Point3d cellPoint = default(Point3d);
 								// The water cell sits 1 unit to the left of the cone's left edge,
 								// at mid-height. The date text goes a further 1.5 text heights
 								// left and is right-justified.
-								point3.X = item4.Value.Low.X - 1.0;
-								point3.Y = item4.Value.Low.Y + (item4.Value.High.Y - item4.Value.Low.Y) / 2.0;
+								cellPoint.X = visibleBorehole.Value.Low.X - 1.0;
+								cellPoint.Y = visibleBorehole.Value.Low.Y + (visibleBorehole.Value.High.Y - visibleBorehole.Value.Low.Y) / 2.0;
 								Point3d scale = default(Point3d);
 								scale.X = scaleFactor;
 								scale.Y = scaleFactor;
@@ -437,36 +437,36 @@ namespace ORDGeotechnicalTools
 								// "seasonalhiwater" and "twentyfourhourwater" choose the other
 								// cells in geotech.cel.
 								string cellName = "0hr-WaterElev";
-								if (text2.ToLower() == "seasonalhiwater")
+								if (waterType.ToLower() == "seasonalhiwater")
 								{
 									cellName = "SeasonHigh-WaterElev";
 								}
-								else if (text2.ToLower() == "twentyfourhourwater")
+								else if (waterType.ToLower() == "twentyfourhourwater")
 								{
 									cellName = "24hr-WaterElev";
 								}
 								Utilities.ComApp.AttachCellLibrary("geotech.cel");
 								Utilities.ComApp.CadInputQueue.SendKeyin("active level textgeotech");
 								Session.Instance.GetActiveDgnModel().SaveModelSettings();
-								Bentley.Interop.MicroStationDGN.CellElement cellElement = Utilities.ComApp.CreateCellElement2(cellName, ref point3, ref scale, true, Utilities.ComApp.Matrix3dIdentity());
+								Bentley.Interop.MicroStationDGN.CellElement cellElement = Utilities.ComApp.CreateCellElement2(cellName, ref cellPoint, ref scale, true, Utilities.ComApp.Matrix3dIdentity());
 								Utilities.ComApp.ActiveModelReference.AddElement(cellElement);
-								if (!string.IsNullOrWhiteSpace(text5))
+								if (!string.IsNullOrWhiteSpace(waterDate))
 								{
-									double num2 = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
+									double textHeight = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
 									Session.Instance.GetActiveDgnModel().SaveModelSettings();
-									Point3d point4 = point3;
-									point4.X = point3.X - 1.5 * num2;
-									Bentley.Interop.MicroStationDGN.TextElement textElement3 = Utilities.ComApp.CreateTextElement1(null, text5, ref point4, Utilities.ComApp.Matrix3dIdentity());
-									textElement3.TextStyle.Justification = MsdTextJustification.RightCenter;
-									Utilities.ComApp.ActiveModelReference.AddElement(textElement3);
-									list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement3);
+									Point3d datePoint = cellPoint;
+									datePoint.X = cellPoint.X - 1.5 * textHeight;
+									Bentley.Interop.MicroStationDGN.TextElement dateTextElement = Utilities.ComApp.CreateTextElement1(null, waterDate, ref datePoint, Utilities.ComApp.Matrix3dIdentity());
+									dateTextElement.TextStyle.Justification = MsdTextJustification.RightCenter;
+									Utilities.ComApp.ActiveModelReference.AddElement(dateTextElement);
+									labelElements.Add((Bentley.Interop.MicroStationDGN.Element)dateTextElement);
 								}
 							}
 							// The new label data is stored only after the cone is processed, so a
 							// later cone with the same ID sees headerLabelPlaced and waterFound.
-							if (boreHoleLabelData != null && !dictionary.ContainsKey(text3))
+							if (boreHoleLabelData != null && !labelDataById.ContainsKey(boreholeId))
 							{
-								dictionary.Add(text3, boreHoleLabelData);
+								labelDataById.Add(boreholeId, boreHoleLabelData);
 							}
 						}
 					}
@@ -476,62 +476,62 @@ namespace ORDGeotechnicalTools
 				}
 				// Every borehole with no water record gets "GNE" under its lowest stratum, 1.5
 				// text heights down.
-				foreach (KeyValuePair<string, BoreHoleLabelData> item7 in dictionary)
+				foreach (KeyValuePair<string, BoreHoleLabelData> boreholeLabel in labelDataById)
 				{
-					if (!item7.Value.waterFound)
+					if (!boreholeLabel.Value.waterFound)
 					{
-						double num3 = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
+						double textHeight = Utilities.ComApp.ActiveSettings.TextStyle.Height * scaleFactor;
 						Session.Instance.GetActiveDgnModel().SaveModelSettings();
-						Point3d point5;
-						point5.X = item7.Value.stratumCenter;
-						point5.Y = item7.Value.stratumBottom - 1.5 * num3;
-						point5.Z = 0.0;
-						Bentley.Interop.MicroStationDGN.TextElement textElement4 = Utilities.ComApp.CreateTextElement1(null, "GNE", ref point5, Utilities.ComApp.Matrix3dIdentity());
-						textElement4.TextStyle.Justification = MsdTextJustification.CenterTop;
-						Utilities.ComApp.ActiveModelReference.AddElement(textElement4);
-						list3.Add((Bentley.Interop.MicroStationDGN.Element)textElement4);
+						Point3d gnePoint;
+						gnePoint.X = boreholeLabel.Value.stratumCenter;
+						gnePoint.Y = boreholeLabel.Value.stratumBottom - 1.5 * textHeight;
+						gnePoint.Z = 0.0;
+						Bentley.Interop.MicroStationDGN.TextElement gneTextElement = Utilities.ComApp.CreateTextElement1(null, "GNE", ref gnePoint, Utilities.ComApp.Matrix3dIdentity());
+						gneTextElement.TextStyle.Justification = MsdTextJustification.CenterTop;
+						Utilities.ComApp.ActiveModelReference.AddElement(gneTextElement);
+						labelElements.Add((Bentley.Interop.MicroStationDGN.Element)gneTextElement);
 					}
 				}
 				// All labels placed in this model are grouped under a name stamped with the time,
 				// so they can be picked out together.
-				namedGroupElement = Helper.CreateNamedGroup(list3, "Borehole Labels: " + DateTime.Now.ToLongTimeString());
+				namedGroupElement = Helper.CreateNamedGroup(labelElements, "Borehole Labels: " + DateTime.Now.ToLongTimeString());
 			}
 		}
 
 		// Remove borehole labels from the selected models
 		public static void RemoveLabels()
 		{
-			int num = 0;
+			int modelCount = 0;
 			Cursor.Current = Cursors.WaitCursor;
-			List<ModelReference> list = new List<ModelReference>();
+			List<ModelReference> drawingModels = new List<ModelReference>();
 			foreach (ModelReference model in Utilities.ComApp.ActiveDesignFile.Models)
 			{
 				if (model.Type == MsdModelType.Drawing)
 				{
-					list.Add(model);
+					drawingModels.Add(model);
 				}
 			}
-			FormSheetSelector formSheetSelector = new FormSheetSelector(list);
+			FormSheetSelector formSheetSelector = new FormSheetSelector(drawingModels);
 			if (formSheetSelector.ShowDialog() == DialogResult.OK)
 			{
 				List<ModelReference> returnSheetModels = formSheetSelector.returnSheetModels;
-				foreach (ModelReference item in returnSheetModels)
+				foreach (ModelReference sheetModel in returnSheetModels)
 				{
-					string text = "Processing sheet model: " + item.Name;
-					MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, text, text, MessageAlert.None);
-					if (item.Type != MsdModelType.Drawing)
+					string progressMessage = "Processing sheet model: " + sheetModel.Name;
+					MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, progressMessage, progressMessage, MessageAlert.None);
+					if (sheetModel.Type != MsdModelType.Drawing)
 					{
 						continue;
 					}
-					num++;
+					modelCount++;
 					ElementScanCriteria elementScanCriteria = new ElementScanCriteriaClass();
 					elementScanCriteria.ExcludeAllTypes();
 					elementScanCriteria.IncludeOnlyVisible();
 					elementScanCriteria.IncludeType(MsdElementType.Text);
 					elementScanCriteria.IncludeType(MsdElementType.TextNode);
 					elementScanCriteria.IncludeType(MsdElementType.CellHeader);
-					ElementEnumerator elementEnumerator = item.Scan(elementScanCriteria);
-					List<Bentley.Interop.MicroStationDGN.Element> list2 = new List<Bentley.Interop.MicroStationDGN.Element>();
+					ElementEnumerator elementEnumerator = sheetModel.Scan(elementScanCriteria);
+					List<Bentley.Interop.MicroStationDGN.Element> labelElements = new List<Bentley.Interop.MicroStationDGN.Element>();
 					while (elementEnumerator.MoveNext())
 					{
 						Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current;
@@ -540,7 +540,7 @@ namespace ORDGeotechnicalTools
 						// when they are one of the three water cells.
 						if (current.Level != null && (current.Level.Name.ToLower() == "water_px" || current.Level.Name.ToLower() == "textgeotech" || current.Level.Name.ToLower() == "default"))
 						{
-							list2.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
+							labelElements.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
 							continue;
 						}
 						if (current.Type != MsdElementType.CellHeader)
@@ -554,33 +554,33 @@ namespace ORDGeotechnicalTools
 							Bentley.Interop.MicroStationDGN.CellElement cellElement = (Bentley.Interop.MicroStationDGN.CellElement)(object)current;
 							if (cellElement.Name.ToLower() == "24hr-waterelev" || cellElement.Name.ToLower() == "0hr-waterelev" || cellElement.Name.ToLower() == "seasonhigh-waterelev")
 							{
-								list2.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
+								labelElements.Add((Bentley.Interop.MicroStationDGN.Element)elementEnumerator.Current);
 							}
 						}
 						catch
 						{
 						}
 					}
-					// num counts the drawing models visited, whether or not anything was removed
+					// modelCount counts the drawing models visited, whether or not anything was removed
 					// from them.
-					if (list2.Count <= 0)
+					if (labelElements.Count <= 0)
 					{
 						continue;
 					}
-					foreach (Bentley.Interop.MicroStationDGN.Element item2 in list2)
+					foreach (Bentley.Interop.MicroStationDGN.Element labelElement in labelElements)
 					{
-						item.RemoveElement(item2);
+						sheetModel.RemoveElement(labelElement);
 					}
 				}
 			}
 			Cursor.Current = Cursors.Default;
-			MessageBox.Show(num + " models proccessed");
-			MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, num + " models proccessed", num + " models proccessed", MessageAlert.None);
+			MessageBox.Show(modelCount + " models proccessed");
+			MessageCenter.Instance.ShowMessage(MessageType.ProgressBar, modelCount + " models proccessed", modelCount + " models proccessed", MessageAlert.None);
 		}
 
 		private static Dictionary<IDgnECInstance, Range3d> NetBoreholesVisibleInModel(List<IDgnECInstance> lithograpyElements)
 		{
-			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
+			Dictionary<IDgnECInstance, Range3d> visibleBoreholes = new Dictionary<IDgnECInstance, Range3d>();
 			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
 			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			DgnModelRef activeDgnModelRef = Session.Instance.GetActiveDgnModelRef();
@@ -588,46 +588,46 @@ namespace ORDGeotechnicalTools
 			FenceManager.InitFromActiveFence(fenceParameters, includeElements: true, includeReferences: false, FenceClipMode.None);
 			ElementAgenda elementAgenda = new ElementAgenda();
 			FenceManager.BuildAgenda(fenceParameters, elementAgenda, new DgnModelRef[1] { activeDgnModelRef }, false, false, false);
-			List<Bentley.DgnPlatformNET.Elements.Element> list = new List<Bentley.DgnPlatformNET.Elements.Element>();
-			for (uint num = 0u; num < elementAgenda.GetCount(); num++)
+			List<Bentley.DgnPlatformNET.Elements.Element> cones = new List<Bentley.DgnPlatformNET.Elements.Element>();
+			for (uint index = 0u; index < elementAgenda.GetCount(); index++)
 			{
-				Bentley.DgnPlatformNET.Elements.Element entry = elementAgenda.GetEntry(num);
+				Bentley.DgnPlatformNET.Elements.Element entry = elementAgenda.GetEntry(index);
 				if (entry.ElementType != MSElementType.Cone)
 				{
 					continue;
 				}
 				CustomItemHost customItemHost = new CustomItemHost(entry, false);
 				IList<IDgnECInstance> customItems = customItemHost.CustomItems;
-				foreach (IDgnECInstance item in customItems)
+				foreach (IDgnECInstance customItem in customItems)
 				{
-					IEnumerable<IECProperty> enumerable = item.ClassDefinition.Properties(false);
-					foreach (IECProperty item2 in enumerable)
+					IEnumerable<IECProperty> enumerable = customItem.ClassDefinition.Properties(false);
+					foreach (IECProperty property in enumerable)
 					{
-						IECPropertyValue propertyValue = item.GetPropertyValue("BoreholeID");
-						list.Add(entry);
+						IECPropertyValue propertyValue = customItem.GetPropertyValue("BoreholeID");
+						cones.Add(entry);
 						break;
 					}
 				}
 			}
-			return dictionary;
+			return visibleBoreholes;
 		}
 
 		public static void Test()
 		{
-			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
+			Dictionary<IDgnECInstance, Range3d> visibleBoreholes = new Dictionary<IDgnECInstance, Range3d>();
 			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
 			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
-				List<Bentley.Interop.MicroStationDGN.Element> list = new List<Bentley.Interop.MicroStationDGN.Element>();
+				List<Bentley.Interop.MicroStationDGN.Element> cones = new List<Bentley.Interop.MicroStationDGN.Element>();
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
 					Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
 					if (current.Type == MsdElementType.Cone)
 					{
-						list.Add(current);
+						cones.Add(current);
 					}
 				}
 			}
@@ -635,21 +635,21 @@ namespace ORDGeotechnicalTools
 
 		private static Dictionary<IDgnECInstance, Range3d> ComBoreholesVisibleInModelxx(List<IDgnECInstance> lithograpyElements)
 		{
-			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
+			Dictionary<IDgnECInstance, Range3d> visibleBoreholes = new Dictionary<IDgnECInstance, Range3d>();
 			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
 			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
-				List<Bentley.Interop.MicroStationDGN.Element> list = new List<Bentley.Interop.MicroStationDGN.Element>();
+				List<Bentley.Interop.MicroStationDGN.Element> fenceElements = new List<Bentley.Interop.MicroStationDGN.Element>();
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
-					list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
+					fenceElements.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 				}
-				MessageBox.Show("Elements found: " + list.Count);
+				MessageBox.Show("Elements found: " + fenceElements.Count);
 			}
-			return dictionary;
+			return visibleBoreholes;
 		}
 
 		// Dictionary of the boreholes visible in the fenced view and their range.
@@ -658,28 +658,28 @@ namespace ORDGeotechnicalTools
 			// Fitting view 1 and fencing it limits the results to cones visible in the current
 			// drawing model. The commands are queued without waiting, so the fence may not yet
 			// reflect them when it is read.
-			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
+			Dictionary<IDgnECInstance, Range3d> visibleBoreholes = new Dictionary<IDgnECInstance, Range3d>();
 			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
 			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
-			int num = 1;
+			int matchCount = 1;
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
-				List<Bentley.Interop.MicroStationDGN.Element> list = new List<Bentley.Interop.MicroStationDGN.Element>();
+				List<Bentley.Interop.MicroStationDGN.Element> fenceElements = new List<Bentley.Interop.MicroStationDGN.Element>();
 				ElementEnumerator contents = fence.GetContents(true, true);
 				while (contents.MoveNext())
 				{
-					list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
+					fenceElements.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 				}
 				double uorPerMaster = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
 				foreach (IDgnECInstance lithograpyElement in lithograpyElements)
 				{
-					foreach (Bentley.Interop.MicroStationDGN.Element item2 in list)
+					foreach (Bentley.Interop.MicroStationDGN.Element fenceElement in fenceElements)
 					{
 						// A match needs the same element ID, a cone type and a level other than
 						// "default". Because IDs are compared across models, the attachment check
 						// below is also needed.
-						if (item2.ID64 != (long)lithograpyElement.Element.ElementId || lithograpyElement.Element.ElementType != MSElementType.Cone || item2.Level == null || !(item2.Level.Name.ToLower() != "default"))
+						if (fenceElement.ID64 != (long)lithograpyElement.Element.ElementId || lithograpyElement.Element.ElementType != MSElementType.Cone || fenceElement.Level == null || !(fenceElement.Level.Name.ToLower() != "default"))
 						{
 							continue;
 						}
@@ -698,8 +698,8 @@ namespace ORDGeotechnicalTools
 							// The cone is moved into the parent's coordinates before its range is
 							// taken.
 							dgnAttachment.GetTransformToParent(out transform, false);
-							TransformInfo transform2 = new TransformInfo(transform);
-							coneElement.ApplyTransform(transform2);
+							TransformInfo transformInfo = new TransformInfo(transform);
+							coneElement.ApplyTransform(transformInfo);
 							DRange3d range = default(DRange3d);
 							coneElement.CalcElementRange(out range);
 							DPoint3d bottomCenter = coneElement.BottomCenter;
@@ -710,25 +710,25 @@ namespace ORDGeotechnicalTools
 							value.Low.X = range.Low.X / uorPerMaster;
 							value.Low.Y = range.Low.Y / uorPerMaster;
 							value.Low.Z = range.Low.Z / uorPerMaster;
-							double num2 = (value.High.X - value.Low.X) / 3.0;
-							value.Low.X += num2;
-							List<string> list2 = new List<string>();
+							double thirdWidth = (value.High.X - value.Low.X) / 3.0;
+							value.Low.X += thirdWidth;
+							List<string> propertyTexts = new List<string>();
 							DgnECInstanceCollection elementProperties = DgnECManager.Manager.GetElementProperties(coneElement, ECQueryProcessFlags.SearchAllClasses);
-							foreach (IDgnECInstance item3 in elementProperties)
+							foreach (IDgnECInstance instance in elementProperties)
 							{
-								foreach (IECPropertyValue item4 in item3)
+								foreach (IECPropertyValue propertyValue in instance)
 								{
 									try
 									{
-										if (item4.AccessString != null)
+										if (propertyValue.AccessString != null)
 										{
-											if (item4.XmlStringValue != null)
+											if (propertyValue.XmlStringValue != null)
 											{
-												list2.Add(item4.AccessString + "|" + item4.XmlStringValue + "|" + item4.Type);
+												propertyTexts.Add(propertyValue.AccessString + "|" + propertyValue.XmlStringValue + "|" + propertyValue.Type);
 											}
 											else
 											{
-												list2.Add(item4.AccessString + "|null|" + item4.Type);
+												propertyTexts.Add(propertyValue.AccessString + "|null|" + propertyValue.Type);
 											}
 										}
 									}
@@ -737,12 +737,12 @@ namespace ORDGeotechnicalTools
 									}
 								}
 							}
-							num++;
+							matchCount++;
 							// The dictionary value is the COM element's own range, not the
 							// transformed and narrowed range worked out above. Dictionary.Add
 							// throws on a duplicate instance, and that exception is reported
 							// through the message box.
-							dictionary.Add(lithograpyElement, item2.Range);
+							visibleBoreholes.Add(lithograpyElement, fenceElement.Range);
 						}
 						catch (Exception ex2)
 						{
@@ -751,19 +751,19 @@ namespace ORDGeotechnicalTools
 					}
 				}
 			}
-			return dictionary;
+			return visibleBoreholes;
 		}
 
 		private static Dictionary<IDgnECInstance, Range3d> ComBoreholesVisibleInModel2(List<IDgnECInstance> lithograpyElements)
 		{
-			Dictionary<IDgnECInstance, Range3d> dictionary = new Dictionary<IDgnECInstance, Range3d>();
+			Dictionary<IDgnECInstance, Range3d> visibleBoreholes = new Dictionary<IDgnECInstance, Range3d>();
 			Utilities.ComApp.CadInputQueue.SendCommand("fit view extended 1", false);
 			Utilities.ComApp.CadInputQueue.SendCommand("place fence view 1", false);
 			Fence fence = Utilities.ComApp.ActiveDesignFile.Fence;
 			if (fence.IsDefined)
 			{
 				ElementEnumerator contents = fence.GetContents(true, true);
-				List<Bentley.Interop.MicroStationDGN.Element> list = new List<Bentley.Interop.MicroStationDGN.Element>();
+				List<Bentley.Interop.MicroStationDGN.Element> cones = new List<Bentley.Interop.MicroStationDGN.Element>();
 				while (contents.MoveNext())
 				{
 					Bentley.Interop.MicroStationDGN.Element current = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
@@ -771,42 +771,42 @@ namespace ORDGeotechnicalTools
 					{
 						if (current.ID64 == (long)lithograpyElement.Element.ElementId && lithograpyElement.Element.ElementType == MSElementType.Cone)
 						{
-							list.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
+							cones.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 						}
 					}
 				}
-				List<Bentley.Interop.MicroStationDGN.Element> list2 = new List<Bentley.Interop.MicroStationDGN.Element>();
+				List<Bentley.Interop.MicroStationDGN.Element> displayedElements = new List<Bentley.Interop.MicroStationDGN.Element>();
 				Bentley.Interop.MicroStationDGN.View view = Utilities.ComApp.ActiveModelReference.DesignFile.Views[1];
 				while (contents.MoveNext())
 				{
-					Bentley.Interop.MicroStationDGN.Element current2 = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
-					if (current2.Level != null && current2.Level.get_IsEffectivelyDisplayedInView(view))
+					Bentley.Interop.MicroStationDGN.Element displayedElement = (Bentley.Interop.MicroStationDGN.Element)contents.Current;
+					if (displayedElement.Level != null && displayedElement.Level.get_IsEffectivelyDisplayedInView(view))
 					{
-						list2.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
+						displayedElements.Add((Bentley.Interop.MicroStationDGN.Element)contents.Current);
 					}
 				}
 				double uorPerMaster = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
-				foreach (IDgnECInstance lithograpyElement2 in lithograpyElements)
+				foreach (IDgnECInstance boreholeElement in lithograpyElements)
 				{
-					foreach (Bentley.Interop.MicroStationDGN.Element item in list2)
+					foreach (Bentley.Interop.MicroStationDGN.Element fenceElement in displayedElements)
 					{
-						if (item.ID64 != (long)lithograpyElement2.Element.ElementId)
+						if (fenceElement.ID64 != (long)boreholeElement.Element.ElementId)
 						{
 							continue;
 						}
 						try
 						{
-							DgnModelRef dgnModelRef = lithograpyElement2.Element.DgnModelRef;
-							if (lithograpyElement2.Element.DgnModelRef.GetType() != typeof(DgnAttachment))
+							DgnModelRef dgnModelRef = boreholeElement.Element.DgnModelRef;
+							if (boreholeElement.Element.DgnModelRef.GetType() != typeof(DgnAttachment))
 							{
 								continue;
 							}
-							DgnAttachment dgnAttachment = (DgnAttachment)(object)lithograpyElement2.Element.DgnModelRef;
-							Bentley.DgnPlatformNET.Elements.ConeElement coneElement = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)((DgnModelRef)dgnAttachment).GetDgnModel().FindElementById(lithograpyElement2.Element.ElementId);
+							DgnAttachment dgnAttachment = (DgnAttachment)(object)boreholeElement.Element.DgnModelRef;
+							Bentley.DgnPlatformNET.Elements.ConeElement coneElement = (Bentley.DgnPlatformNET.Elements.ConeElement)(object)((DgnModelRef)dgnAttachment).GetDgnModel().FindElementById(boreholeElement.Element.ElementId);
 							DTransform3d transform = default(DTransform3d);
 							dgnAttachment.GetTransformToParent(out transform, false);
-							TransformInfo transform2 = new TransformInfo(transform);
-							coneElement.ApplyTransform(transform2);
+							TransformInfo transformInfo = new TransformInfo(transform);
+							coneElement.ApplyTransform(transformInfo);
 							DRange3d range = default(DRange3d);
 							coneElement.CalcElementRange(out range);
 							DPoint3d bottomCenter = coneElement.BottomCenter;
@@ -817,25 +817,25 @@ namespace ORDGeotechnicalTools
 							value.Low.X = range.Low.X / uorPerMaster;
 							value.Low.Y = range.Low.Y / uorPerMaster;
 							value.Low.Z = range.Low.Z / uorPerMaster;
-							double num = (value.High.X - value.Low.X) / 3.0;
-							value.Low.X += num;
-							List<string> list3 = new List<string>();
+							double thirdWidth = (value.High.X - value.Low.X) / 3.0;
+							value.Low.X += thirdWidth;
+							List<string> propertyTexts = new List<string>();
 							DgnECInstanceCollection elementProperties = DgnECManager.Manager.GetElementProperties(coneElement, ECQueryProcessFlags.SearchAllClasses);
-							foreach (IDgnECInstance item2 in elementProperties)
+							foreach (IDgnECInstance instance in elementProperties)
 							{
-								foreach (IECPropertyValue item3 in item2)
+								foreach (IECPropertyValue propertyValue in instance)
 								{
 									try
 									{
-										if (item3.AccessString != null)
+										if (propertyValue.AccessString != null)
 										{
-											if (item3.XmlStringValue != null)
+											if (propertyValue.XmlStringValue != null)
 											{
-												list3.Add(item3.AccessString + "|" + item3.XmlStringValue + "|" + item3.Type);
+												propertyTexts.Add(propertyValue.AccessString + "|" + propertyValue.XmlStringValue + "|" + propertyValue.Type);
 											}
 											else
 											{
-												list3.Add(item3.AccessString + "|null|" + item3.Type);
+												propertyTexts.Add(propertyValue.AccessString + "|null|" + propertyValue.Type);
 											}
 										}
 									}
@@ -844,9 +844,9 @@ namespace ORDGeotechnicalTools
 									}
 								}
 							}
-							if (!lithograpyElements.Contains(lithograpyElement2))
+							if (!lithograpyElements.Contains(boreholeElement))
 							{
-								dictionary.Add(lithograpyElement2, item.Range);
+								visibleBoreholes.Add(boreholeElement, fenceElement.Range);
 							}
 						}
 						catch (Exception ex2)
@@ -856,18 +856,18 @@ namespace ORDGeotechnicalTools
 					}
 				}
 			}
-			return dictionary;
+			return visibleBoreholes;
 		}
 
 		// Check if element is referenced
 		private static bool IsAttachmentElement(Bentley.DgnPlatformNET.Elements.Element element, DgnModelRef dgnModelRef)
 		{
-			DgnModelRef dgnModelRef2 = element.DgnModelRef;
+			DgnModelRef elementModelRef = element.DgnModelRef;
 			foreach (DgnAttachment dgnAttachment in dgnModelRef.GetDgnAttachments())
 			{
 				// An attachment matches when both the file name and the model name are the same as
 				// those of the element's model.
-				if (((DgnModelRef)dgnAttachment).GetDgnFile().GetFileName() == dgnModelRef2.GetDgnFile().GetFileName() && ((DgnModelRef)dgnAttachment).GetDgnModel().ModelName == dgnModelRef2.GetDgnModel().ModelName)
+				if (((DgnModelRef)dgnAttachment).GetDgnFile().GetFileName() == elementModelRef.GetDgnFile().GetFileName() && ((DgnModelRef)dgnAttachment).GetDgnModel().ModelName == elementModelRef.GetDgnModel().ModelName)
 				{
 					return true;
 				}
@@ -879,10 +879,10 @@ namespace ORDGeotechnicalTools
 		public static List<IDgnECInstance> GetLithograpyElements()
 		{
 			List<string> customSchemasNamesForModel = ItemTypes.GetCustomSchemasNamesForModel();
-			List<IDgnECInstance> list = new List<IDgnECInstance>();
-			foreach (string item in customSchemasNamesForModel)
+			List<IDgnECInstance> elements = new List<IDgnECInstance>();
+			foreach (string schemaName in customSchemasNamesForModel)
 			{
-				IECSchema itemTypeSchema = ItemTypes.GetItemTypeSchema(item);
+				IECSchema itemTypeSchema = ItemTypes.GetItemTypeSchema(schemaName);
 				foreach (IECClass @class in itemTypeSchema.GetClasses())
 				{
 					// Class names are matched without regard to case, and only schemas that define
@@ -894,52 +894,52 @@ namespace ORDGeotechnicalTools
 					// Instances are fetched for the whole schema and then filtered by class. A
 					// schema with several classes named this way would add its instances more than
 					// once.
-					List<IDgnECInstance> itemTypeInstances = ItemTypes.GetItemTypeInstances(item, true);
+					List<IDgnECInstance> itemTypeInstances = ItemTypes.GetItemTypeInstances(schemaName, true);
 					if (itemTypeInstances.Count <= 0)
 					{
 						continue;
 					}
-					foreach (IDgnECInstance item2 in itemTypeInstances)
+					foreach (IDgnECInstance instance in itemTypeInstances)
 					{
-						if (item2.ClassDefinition.Name.ToLower() == "lithography")
+						if (instance.ClassDefinition.Name.ToLower() == "lithography")
 						{
-							list.Add(item2);
+							elements.Add(instance);
 						}
 					}
 				}
 			}
-			return list;
+			return elements;
 		}
 
 		// Get all water table elements in all schemas
 		public static List<IDgnECInstance> GetWaterTableElements()
 		{
 			List<string> customSchemasNamesForModel = ItemTypes.GetCustomSchemasNamesForModel();
-			List<IDgnECInstance> list = new List<IDgnECInstance>();
-			foreach (string item in customSchemasNamesForModel)
+			List<IDgnECInstance> elements = new List<IDgnECInstance>();
+			foreach (string schemaName in customSchemasNamesForModel)
 			{
-				IECSchema itemTypeSchema = ItemTypes.GetItemTypeSchema(item);
+				IECSchema itemTypeSchema = ItemTypes.GetItemTypeSchema(schemaName);
 				foreach (IECClass @class in itemTypeSchema.GetClasses())
 				{
 					if (!(@class.Name.ToLower() == "watertable"))
 					{
 						continue;
 					}
-					List<IDgnECInstance> itemTypeInstances = ItemTypes.GetItemTypeInstances(item, true);
+					List<IDgnECInstance> itemTypeInstances = ItemTypes.GetItemTypeInstances(schemaName, true);
 					if (itemTypeInstances.Count <= 0)
 					{
 						continue;
 					}
-					foreach (IDgnECInstance item2 in itemTypeInstances)
+					foreach (IDgnECInstance instance in itemTypeInstances)
 					{
-						if (item2.ClassDefinition.Name.ToLower() == "watertable")
+						if (instance.ClassDefinition.Name.ToLower() == "watertable")
 						{
-							list.Add(item2);
+							elements.Add(instance);
 						}
 					}
 				}
 			}
-			return list;
+			return elements;
 		}
 	}
 }
