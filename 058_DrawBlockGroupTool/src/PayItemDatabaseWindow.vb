@@ -190,9 +190,8 @@ Public Class PayItemDatabaseWindow
             ' Example: if the variable is C:\X and BlockLibrary is Signs.dwg, the path is
             ' C:\X\Data\Blocks\Signs.dwg.
             Dim PAK_3DC As String = System.Environment.GetEnvironmentVariable("PELTELIN2023.C3D.Local")
-            Dim str As String = String.Format("Data\Blocks\{0}", pi.Attributes.BlockLibrary)
-            Dim blPath As String = IO.Path.Combine(PAK_3DC, str)
-            Return blPath
+            Dim relativeLibraryPath As String = String.Format("Data\Blocks\{0}", pi.Attributes.BlockLibrary)
+            Return IO.Path.Combine(PAK_3DC, relativeLibraryPath)
         Else
             Return String.Empty
         End If
