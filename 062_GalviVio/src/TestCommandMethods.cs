@@ -119,8 +119,8 @@ namespace GalviVio
             {
                 using (Transaction tr = db.TransactionManager.StartTransaction())
                 {
-                    DBObject obj = tr.GetObject(selRes.ObjectId, OpenMode.ForRead);
-                    Polyline poly = obj as Polyline;
+                    DBObject selected = tr.GetObject(selRes.ObjectId, OpenMode.ForRead);
+                    Polyline poly = selected as Polyline;
                     if (poly != null)
                     {
                         int numVerts = poly.NumberOfVertices;
@@ -134,7 +134,7 @@ namespace GalviVio
                     }
                     else
                     {
-                        Polyline2d poly2d = obj as Polyline2d;
+                        Polyline2d poly2d = selected as Polyline2d;
                         if (poly2d != null)
                         {
                             // Enumerating an old-style polyline yields vertex ids, and each one is
@@ -147,7 +147,7 @@ namespace GalviVio
                         }
                         else
                         {
-                            Polyline3d poly3d = obj as Polyline3d;
+                            Polyline3d poly3d = selected as Polyline3d;
                             if (poly3d != null)
                             {
                                 foreach (ObjectId vId in poly3d)
@@ -226,8 +226,8 @@ namespace GalviVio
             {
                 foreach (ObjectId attId in br.AttributeCollection)
                 {
-                    DBObject obj = tr.GetObject(attId, OpenMode.ForRead);
-                    if (obj is AttributeReference ar)
+                    DBObject attribute = tr.GetObject(attId, OpenMode.ForRead);
+                    if (attribute is AttributeReference ar)
                     {
                         ExtractBounds(ar, points);
                     }
