@@ -140,8 +140,7 @@ namespace APP.Landscape.Forms
 			// colon.
 			App.SendMessage("SetAppWindowOwned:" + Handle);
 
-			string str1 = "/LandscapeGlobalDocument/QuantityNotes/QuantityNote";
-			XmlNodeList QuantityNoteList = App.GlobalDocument.SelectNodes(str1);
+			XmlNodeList QuantityNoteList = App.GlobalDocument.SelectNodes("/LandscapeGlobalDocument/QuantityNotes/QuantityNote");
 			// When the list is null, the quantity-label panel is left unfilled and loading stops
 			// after the message.
 			if (QuantityNoteList == null)
