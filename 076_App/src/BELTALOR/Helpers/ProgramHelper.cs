@@ -537,14 +537,14 @@ namespace BELTALOR.Helpers
         {
             // convert Excel's column name to integer
 
-            double num = 0;
+            double columnNumber = 0;
             for (int i = colName.Length; i > 0; i--)
             {
                 char letter = colName[colName.Length - i];
                 int offset = Convert.ToInt32(letter) - Convert.ToInt32('A') + 1;
-                num = num + (offset * Math.Pow(26, Convert.ToDouble(i - 1)));
+                columnNumber = columnNumber + (offset * Math.Pow(26, Convert.ToDouble(i - 1)));
             }
-            return Convert.ToInt32(num);
+            return Convert.ToInt32(columnNumber);
         }
 
 

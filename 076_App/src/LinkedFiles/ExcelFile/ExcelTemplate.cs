@@ -189,26 +189,26 @@ namespace App.LinkedFiles.ExcelFile
         /// Turns a 1-based column number into letters: 1 gives A, 26 gives Z, 27 gives AA, 703
         /// gives AAA.
         /// </summary>
-        private static string GetColumnName(double num) //Key point is double division
+        private static string GetColumnName(double columnNumber) //Key point is double division
         {
             // Switches to a 0-based count so each step can index the letters directly.
-            num--;
+            columnNumber--;
             string columnName = "";
             string charDictionary = "ABCDEFGHIJKLMNOPQRSTUVWXYZ";
 
-            while (num >= 26)
+            while (columnNumber >= 26)
             {
-                double mod = num / 26;
-                double remainder = (num - Math.Floor(mod) * 26);
+                double mod = columnNumber / 26;
+                double remainder = (columnNumber - Math.Floor(mod) * 26);
 
                 columnName = charDictionary[(int)remainder] + columnName;
 
-                // Subtracting 1 from the quotient lets 26 map to Z before AA. For 27: num=26,
-                // remainder 0 gives A, num becomes 0, which gives A, so the result is AA.
-                num = mod - 1;
+                // Subtracting 1 from the quotient lets 26 map to Z before AA. For 27: columnNumber=26,
+                // remainder 0 gives A, columnNumber becomes 0, which gives A, so the result is AA.
+                columnNumber = mod - 1;
             }
 
-            columnName = charDictionary[(int)num] + columnName;
+            columnName = charDictionary[(int)columnNumber] + columnName;
 
             return columnName;
         }

@@ -596,14 +596,14 @@ namespace App.LinkedFiles.ExcelFile
         /// </summary>
         private static int ConvertBase(string input)
         {
-            double num = 0;
+            double columnNumber = 0;
             for (int i = input.Length; i > 0; i--)
             {
                 char c = input[input.Length-i];
                 int value =  Convert.ToInt32(c) - Convert.ToInt32('A') + 1;
-                num += value * Math.Pow(26, Convert.ToDouble(i-1));
+                columnNumber += value * Math.Pow(26, Convert.ToDouble(i-1));
             }
-            return Convert.ToInt32(num);
+            return Convert.ToInt32(columnNumber);
         }
 
         /// <summary>
