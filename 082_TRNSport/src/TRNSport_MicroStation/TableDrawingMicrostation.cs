@@ -20,7 +20,7 @@ namespace TRNSport_Microstation
 		double prev_text_width;
 		Font prev_text_font;
 		TextAlignment prev_alignment;
-		bool flag;
+		bool microStationCreated;
 		Application ustn;
 		MicrostationSettings Settings;
 
@@ -344,13 +344,13 @@ namespace TRNSport_Microstation
 		}
 
 		/// <summary>
-		/// Runs once per instance, guarded by flag. It saves the user's text style before
+		/// Runs once per instance, guarded by microStationCreated. It saves the user's text style before
 		/// overriding it. Width and height are overridden only when positive, and a font is applied
 		/// only when the name is found, TrueType first and then MicroStation fonts.
 		/// </summary>
 		private void CreateMicroStation()
 		{
-			if (flag == false)
+			if (microStationCreated == false)
 			{
 				Logging.NewMethod("MicroTable.cs", "CreateMicroStation");
 				prev_text_height = ustn.ActiveSettings.TextStyle.Height;
@@ -375,7 +375,7 @@ namespace TRNSport_Microstation
 
 				ustn.CadInputQueue.SendKeyin("active tnj lt");
 				ustn.CadInputQueue.SendCommand("ACTIVE LINE SPACE " + Settings.text_line_spacing.ToString(), true);
-				flag = true;
+				microStationCreated = true;
 				Logging.Finished();
 			}
 		}

@@ -61,12 +61,12 @@ namespace TRNSport_AutoCAD.AutoCAD_TableDrawing
         /// </summary>
         private void ProcessEnumerator(ACSMCOMPONENTS24Lib.IAcSmEnumComponent iter, List<ACSMCOMPONENTS24Lib.AcSmSubset> subsets)
         {
-            ACSMCOMPONENTS24Lib.IAcSmComponent obj = iter.Next();
+            ACSMCOMPONENTS24Lib.IAcSmComponent component = iter.Next();
 
-            while (obj != null)
+            while (component != null)
             {
 
-                string compType = obj.GetTypeName();
+                string compType = component.GetTypeName();
 
                 switch (compType)
                 {
@@ -74,7 +74,7 @@ namespace TRNSport_AutoCAD.AutoCAD_TableDrawing
                     case "AcSmSubset":
                         try
                         {
-                            ACSMCOMPONENTS24Lib.AcSmSubset subset = (ACSMCOMPONENTS24Lib.AcSmSubset)obj;
+                            ACSMCOMPONENTS24Lib.AcSmSubset subset = (ACSMCOMPONENTS24Lib.AcSmSubset)component;
 
                             string subset_name = subset.GetName();
 
@@ -92,7 +92,7 @@ namespace TRNSport_AutoCAD.AutoCAD_TableDrawing
                         break;
                 }
 
-                obj = iter.Next();
+                component = iter.Next();
             }
         }
     }
