@@ -3313,10 +3313,10 @@ namespace Peltelin.XS.Dialogs
 			char[] charArray = strDelimiters.ToCharArray();
 			string[] StringHelpers = null;
 			StringHelpers = text_line.Split(charArray);
-			foreach (string str1 in StringHelpers)
+			foreach (string word in StringHelpers)
 			{
 				double numValue;
-				if (double.TryParse(str1, NumberStyles.Any, null, out numValue)) 
+				if (double.TryParse(word, NumberStyles.Any, null, out numValue)) 
 				{
 					strResult = numValue.ToString();
 					break;
