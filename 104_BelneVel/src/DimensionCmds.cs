@@ -88,11 +88,11 @@ namespace BelneVel
                     Point3d centerPoint = blk.Position;
 
                     // look at attribute definition, getting attribute text and properties and set to blockreference
-                    foreach (ObjectId obj in btr)
+                    foreach (ObjectId entityId in btr)
                     {
-                        if (obj.ObjectClass.DxfName != "ATTDEF")
+                        if (entityId.ObjectClass.DxfName != "ATTDEF")
                             continue;
-                        AttributeDefinition attDef = (AttributeDefinition)tr.GetObject(obj, OpenMode.ForWrite);
+                        AttributeDefinition attDef = (AttributeDefinition)tr.GetObject(entityId, OpenMode.ForWrite);
                         if (attDef == null)
                             continue;
 

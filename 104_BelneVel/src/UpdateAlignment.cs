@@ -61,16 +61,16 @@ namespace BelneVel
 
                     List<ObjectId> objIds = new List<ObjectId>();
 
-                    foreach (SelectedObject obj in sr.Value)
+                    foreach (SelectedObject selected in sr.Value)
                     {
                         // ignore any objects that is not a panel or post
-                        if (!PeltelinSigns.ContainsXrecord(obj.ObjectId, "Panel") &&
-                            !PeltelinSigns.ContainsXrecord(obj.ObjectId, "Post"))
+                        if (!PeltelinSigns.ContainsXrecord(selected.ObjectId, "Panel") &&
+                            !PeltelinSigns.ContainsXrecord(selected.ObjectId, "Post"))
                         {
                             continue;
                         }
 
-                        objIds.Add(obj.ObjectId);
+                        objIds.Add(selected.ObjectId);
 
                     }
 

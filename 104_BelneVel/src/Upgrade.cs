@@ -669,11 +669,11 @@ namespace BelneVel
 			{
 				using (Transaction tr = Active.Database.TransactionManager.StartOpenCloseTransaction())
 				{
-					Entity obj = (Entity)tr.GetObject(id, OpenMode.ForRead);
+					Entity entity = (Entity)tr.GetObject(id, OpenMode.ForRead);
 
 					// Returns an empty string when the entity has no data for the application, and
 					// null if reading fails.
-					string xdata = GetXData(obj);
+					string xdata = GetXData(entity);
 
 					tr.Commit();
 					return xdata;
