@@ -1926,9 +1926,9 @@ namespace Bentley.RalmeNo.GeometryModel
 
             foreach (GeometricComponent component in this.NestedComponents)
                 {
-                foreach (var obj in component.GetObjectsToCopy())
+                foreach (var objectToCopy in component.GetObjectsToCopy())
                     {
-                    GeometricComponent.AddToResultList(source, obj);
+                    GeometricComponent.AddToResultList(source, objectToCopy);
                     }
                 }
             return source;

@@ -173,9 +173,9 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // Object settings and name sets of copied entities must resolve in the
                 // destination, so each one is mapped here before the deep copy runs.
-                foreach (object obj in copyList)
+                foreach (object objectToCopy in copyList)
                 {
-                    if (obj is FeaturizedEntity featurizedEntity)
+                    if (objectToCopy is FeaturizedEntity featurizedEntity)
                     {
                         // Each settings object is cloned from the library once. Later entities
                         // sharing the same settings reuse the mapping added below.

@@ -562,9 +562,9 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         // Walks backwards so that RemoveAt does not shift entries not yet checked.
                         for (int index = targetAlias.Count - 1; index >= 0; index--)
                         {
-                            Object obj = targetAlias[index];
+                            Object aliasTarget = targetAlias[index];
 
-                            string key = InstanceIdHelper.GetInstanceId(objectTracker.GetObjectKey(obj));
+                            string key = InstanceIdHelper.GetInstanceId(objectTracker.GetObjectKey(aliasTarget));
                             if (!foundKeys.Contains(key))
                             {
                                 targetAlias.RemoveAt(index);
@@ -1539,8 +1539,8 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 yield return BaseLinEnt3dRule;
 
             foreach (BaseCorridorElement baseCorridorEle in GetBaseCorridorElements())
-                foreach (object obj in baseCorridorEle.GetObjectsToCopy())
-                    yield return obj;
+                foreach (object objectToCopy in baseCorridorEle.GetObjectsToCopy())
+                    yield return objectToCopy;
         }
 
         //------------------------------------------------------------------------
