@@ -220,10 +220,10 @@ namespace Bentley.RalmeNo.GeometryModel
       {
         if (ce.Action == Bentley.EC.Persistence.ChangeSetElementState.Updated)
         {
-          object obj = ce.CLRObject;
-          LinearEntity3d e = obj as LinearEntity3d;
-          DTMPondRule rule = obj as DTMPondRule;
-          DTMEntity dtmEntity = obj as DTMEntity;
+          object changedObject = ce.CLRObject;
+          LinearEntity3d e = changedObject as LinearEntity3d;
+          DTMPondRule rule = changedObject as DTMPondRule;
+          DTMEntity dtmEntity = changedObject as DTMEntity;
 
           if (e != null && e == this.ReferenceEntity)
           {
