@@ -315,9 +315,9 @@ namespace Bentley.RalmeNo.GeometryModel
         private ConstrainedPointEntity2dRule GetContrainedPointRule(Int32 tag)
         {
             // The first entry whose Int32 tag matches wins. Returns null when no entry matches.
-            foreach (Object obj in m_constraintPointList)
+            foreach (Object pointRule in m_constraintPointList)
             {
-                ModelRelationshipInfo mri = m_constraintPointList.GetModelRelationshipFromObject(obj);
+                ModelRelationshipInfo mri = m_constraintPointList.GetModelRelationshipFromObject(pointRule);
 
                 if (mri != null)
                 {
@@ -325,7 +325,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     if (res is Int32)
                     {
                         if ((Int32)res == tag)
-                            return obj as ConstrainedPointEntity2dRule;
+                            return pointRule as ConstrainedPointEntity2dRule;
                     }
                 }
             }
@@ -365,10 +365,10 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <returns></returns>
         public virtual IEnumerable<ConstrainedPointEntity2d> GetConstrainedPoints()
         {
-            foreach (Object obj in m_constraintPointList)
+            foreach (Object pointRule in m_constraintPointList)
             {
                 // Assumes every list entry is a ConstrainedPointEntity2dRule.
-                yield return (obj as ConstrainedPointEntity2dRule).ConstrainedPoint;
+                yield return (pointRule as ConstrainedPointEntity2dRule).ConstrainedPoint;
             }
         }
 

@@ -1220,9 +1220,9 @@ namespace Bentley.RalmeNo.GeometryModel
                     copyList.Add(station.StationRule);
                 }
 
-                foreach (object obj in station.StationEquationList)
+                foreach (object equation in station.StationEquationList)
                 {
-                    AddEntityToCopyList((StationEquation)obj, copyList, noRule, vetoDelegate);
+                    AddEntityToCopyList((StationEquation)equation, copyList, noRule, vetoDelegate);
                 }
             }
 

@@ -96,9 +96,9 @@ namespace Bentley.RalmeNo.GeometryModel
         public IEnumerable<T> GetGeometricEntities<T>() where T : GeometricEntity
         {
             // Lazy, so it reflects the list as it stands at enumeration time.
-            foreach (GeometricEntity obj in GeometricEntities)
+            foreach (GeometricEntity geometricEntity in GeometricEntities)
             {
-                T entity = obj as T;
+                T entity = geometricEntity as T;
                 if(entity != null)
                     yield return entity;
             }
