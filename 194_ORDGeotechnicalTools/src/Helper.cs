@@ -49,13 +49,13 @@ namespace ORDGeotechnicalTools
                 {
                     Bentley.DgnPlatformNET.StatusInt status = Bentley.DgnPlatformNET.StatusInt.Error;
                     libDgnFile.LoadDgnFile(out status);
-                    TextStyleCollection textStyles2 = libDgnFile.GetTextStyles();
-                    string text = libDgnFile.GetFileName();
-                    foreach (DgnTextStyle style2 in textStyles2)
+                    TextStyleCollection libTextStyles = libDgnFile.GetTextStyles();
+                    string libFileName = libDgnFile.GetFileName();
+                    foreach (DgnTextStyle libStyle in libTextStyles)
                     {
-                        if (style2.Name.ToLower() == textStyleName.ToLower())
+                        if (libStyle.Name.ToLower() == textStyleName.ToLower())
                         {
-                            return style2;
+                            return libStyle;
                         }
                     }
                 }
@@ -170,14 +170,14 @@ namespace ORDGeotechnicalTools
             point.Z = 0;
 
             Bentley.Interop.MicroStationDGN.Application app = Utilities.ComApp;
-            GeographicCoordinateSystem gcs2 = app.ActiveModelReference.GetGCS(true);
+            GeographicCoordinateSystem comGcs = app.ActiveModelReference.GetGCS(true);
 
             // Latitude and longitude are written only when the model has a named coordinate
             // system. Otherwise the borehole location keeps its previous values. A degree sign is
             // appended to each value.
-            if (gcs2 != null && !string.IsNullOrEmpty(gcs2.Name))
+            if (comGcs != null && !string.IsNullOrEmpty(comGcs.Name))
             {
-                BCOM.GeoPoint3D coordinatePoint = gcs2.LatLongFromMasterUnits(ref point);
+                BCOM.GeoPoint3D coordinatePoint = comGcs.LatLongFromMasterUnits(ref point);
                 boreHole.Location.Latitude = coordinatePoint.Latitude.ToString() + "°";
                 boreHole.Location.Longitude = coordinatePoint.Longitude.ToString() + "°";
             }
