@@ -579,8 +579,8 @@ Public Class DrawPavementMarkingChevrons
                         refLine.Dispose()
                     End If
                     If offsetCollection.Count > 0 Then
-                        For Each obj As DBObject In offsetCollection
-                            obj.Dispose()
+                        For Each offsetObject As DBObject In offsetCollection
+                            offsetObject.Dispose()
                         Next
                     End If
 
@@ -1061,8 +1061,8 @@ Public Class DrawPavementMarkingChevrons
                         breakLineExtended.Dispose()
                     End If
                     If offsetCollection.Count > 0 Then
-                        For Each obj As DBObject In offsetCollection
-                            obj.Dispose()
+                        For Each offsetObject As DBObject In offsetCollection
+                            offsetObject.Dispose()
                         Next
                     End If
                 End Try
@@ -1092,8 +1092,8 @@ Public Class DrawPavementMarkingChevrons
         Dim pl3d As New Plane()
         Try
             If isSide1 Then
-                For Each obj As SelectedObject In _side1SelectionSet
-                    Dim c As Curve = civilTran.GetObject(obj.ObjectId, OpenMode.ForRead)
+                For Each picked As SelectedObject In _side1SelectionSet
+                    Dim c As Curve = civilTran.GetObject(picked.ObjectId, OpenMode.ForRead)
                     ' The bulge sits on the start vertex so that an arc segment runs from this
                     ' curve's start to its end. The end vertex gets zero bulge for the link to
                     ' the next curve.
@@ -1102,8 +1102,8 @@ Public Class DrawPavementMarkingChevrons
                 Next
                 _side1 = pl
             Else
-                For Each obj As SelectedObject In _side2SelectionSet
-                    Dim c As Curve = civilTran.GetObject(obj.ObjectId, OpenMode.ForRead)
+                For Each picked As SelectedObject In _side2SelectionSet
+                    Dim c As Curve = civilTran.GetObject(picked.ObjectId, OpenMode.ForRead)
                     pl.AddVertexAt(pl.NumberOfVertices, c.StartPoint.Convert2d(pl3d), Pline.BulgeFromCurve(c, False), 0, 0)
                     pl.AddVertexAt(pl.NumberOfVertices, c.EndPoint.Convert2d(pl3d), 0, 0, 0)
                 Next
@@ -1119,9 +1119,9 @@ Public Class DrawPavementMarkingChevrons
     Public Function ValidateSelectionSet(civilTran As Transaction, selection As SelectionSet) As Boolean
         Dim isValid As Boolean = False
         Dim curves = New List(Of Curve)
-        For Each obj As SelectedObject In selection
-            If Not IsDBNull(obj) Then
-                Dim ent As Curve = civilTran.GetObject(obj.ObjectId, OpenMode.ForRead)
+        For Each picked As SelectedObject In selection
+            If Not IsDBNull(picked) Then
+                Dim ent As Curve = civilTran.GetObject(picked.ObjectId, OpenMode.ForRead)
             End If
         Next
         Return isValid

@@ -32,9 +32,9 @@ Public Class XData
 
                         CurrentObjectID = objID
 
-                        Dim obj As DBObject = trans.GetObject(objID, OpenMode.ForWrite)
+                        Dim target As DBObject = trans.GetObject(objID, OpenMode.ForWrite)
                         ' The same buffer is assigned to every object in the array.
-                        obj.XData = rb
+                        target.XData = rb
                     Next
 
                     bRet = True
