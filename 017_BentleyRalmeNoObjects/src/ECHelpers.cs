@@ -274,9 +274,9 @@ namespace Bentley.RalmeNo.Objects
             {
             // The name is added to the list before the file is opened, so a failing FileStream
             // still leaves the name in the caller's list.
-            string str = Bentley.ECObjects.ECObjects.FormatFullSchemaName(schema) + ".ecschema.xml";
-            l.Add(str);
-            return new ECSchemaXmlStreamWriter(new FileStream(Path.Combine(filePath, str), FileMode.Create));
+            string schemaFileName = Bentley.ECObjects.ECObjects.FormatFullSchemaName(schema) + ".ecschema.xml";
+            l.Add(schemaFileName);
+            return new ECSchemaXmlStreamWriter(new FileStream(Path.Combine(filePath, schemaFileName), FileMode.Create));
             }
 
         /// <summary>

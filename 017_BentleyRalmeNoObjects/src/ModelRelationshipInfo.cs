@@ -725,17 +725,17 @@ namespace Bentley.RalmeNo.Objects
         /// <returns>The serialized string.</returns>
         public string Serialize (IECRelationshipClass ecClass)
             {
-            string str = "";
+            string serialized = "";
             foreach (ModelRelationshipInfoInstance info in this.m_infos)
                 {
                 String messageString = info.Serialize(ecClass);
 
                 messageString = "<ECInstance>" + messageString + "</ECInstance>";
 
-                str = str + messageString;
+                serialized = serialized + messageString;
                 }
 
-            return str;
+            return serialized;
             }
 
         /// <summary>

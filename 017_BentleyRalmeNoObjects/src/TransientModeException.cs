@@ -186,14 +186,14 @@ namespace Bentley.RalmeNo.Objects
         {
             get
             {
-                string str = "";
+                string indent = "";
                 // Rebuilt on every line written; m_indent counts levels, e.g. 3 gives twelve
                 // spaces. A zero or negative count gives no indent.
                 for (int i=0; i<m_indent; i++)
                 {
-                    str += "    ";
+                    indent += "    ";
                 }
-                return str;
+                return indent;
             }
         }
         public void WriteLine(string str) { m_sw.WriteLine(IndentString + str); }

@@ -4274,10 +4274,10 @@ namespace Bentley.RalmeNo.Objects.Engine
                     // "ALL" checks every changed object, "CERTIFIEDONLY" checks only certified
                     // ones, and any other value skips the check. The constant debugVariable is
                     // always 0.
-                    string str = NamedSettings.GetVariable("CIF_CHECK_PERSISTENCE_INTEGRITY_LEVEL");
-                    if (str == "ALL")
+                    string levelSetting = NamedSettings.GetVariable("CIF_CHECK_PERSISTENCE_INTEGRITY_LEVEL");
+                    if (levelSetting == "ALL")
                         level = CheckIntegrityLevel.All;
-                    if (str == "CERTIFIEDONLY")
+                    if (levelSetting == "CERTIFIEDONLY")
                         level = CheckIntegrityLevel.CertifiedOnly;
                 }
 
