@@ -56,14 +56,14 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
 
 		#region Private methods and types
 
-        internal IEnumerable<RuleReference> GetInterstedLinksNoSubstitute(ObjectChangeInfo obj)
+        internal IEnumerable<RuleReference> GetInterstedLinksNoSubstitute(ObjectChangeInfo change)
             {
-            return GetInterstedLinksInternalNoSubstitute(obj, false).Result;
+            return GetInterstedLinksInternalNoSubstitute(change, false).Result;
             }
             
-        internal IEnumerable<RuleReference> GetInterstedLinksNoSubstituteForResolvedMode(ObjectChangeInfo obj)
+        internal IEnumerable<RuleReference> GetInterstedLinksNoSubstituteForResolvedMode(ObjectChangeInfo change)
         {
-            return GetInterstedLinksInternalNoSubstitute(obj, true).Result;
+            return GetInterstedLinksInternalNoSubstitute(change, true).Result;
         }
 
         private static RuleReferencesGatherer GetInterstedLinksInternal(Object obj, TypeIndex typeIndex)
@@ -75,11 +75,11 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
         /// Substitution is disabled, and direct references are searched from the changed object.
         /// The change itself is passed as the root, so only rules with an impact from it are kept.
         /// </summary>
-        private static RuleReferencesGatherer GetInterstedLinksInternalNoSubstitute(ObjectChangeInfo obj, bool notInterestedByReadOnlyRelated)
+        private static RuleReferencesGatherer GetInterstedLinksInternalNoSubstitute(ObjectChangeInfo change, bool notInterestedByReadOnlyRelated)
             {
-            bool isSurfaceChange = obj.IsOnPresentation || obj.IsOnRepresentationRelationshipEvenEmbedded;
-            bool isDifferentForPresentationSynchronization = obj.IsDifferentForPresentationSynchronization;
-            return GetInterstedLinksInternal(obj.CLRObject, obj, isSurfaceChange, isDifferentForPresentationSynchronization, TypeIndex.ReferenceDirect, false, notInterestedByReadOnlyRelated);
+            bool isSurfaceChange = change.IsOnPresentation || change.IsOnRepresentationRelationshipEvenEmbedded;
+            bool isDifferentForPresentationSynchronization = change.IsDifferentForPresentationSynchronization;
+            return GetInterstedLinksInternal(change.CLRObject, change, isSurfaceChange, isDifferentForPresentationSynchronization, TypeIndex.ReferenceDirect, false, notInterestedByReadOnlyRelated);
             }
 
         private static RuleReferencesGatherer GetInterstedLinksInternal(Object obj, ObjectChangeInfo rootChange, 
