@@ -1195,13 +1195,13 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 control.Parent = m_parent;
             }
 
-            public void Add(ObjectReference obj, ObjectHandler handler)
+            public void Add(ObjectReference objectReference, ObjectHandler handler)
             {
                 // The first handler registered for an object wins. Later registrations for the
                 // same object are ignored.
-                if (!m_delayedProviders.ContainsKey(obj))
+                if (!m_delayedProviders.ContainsKey(objectReference))
                 {
-                    m_delayedProviders.Add(obj, handler);
+                    m_delayedProviders.Add(objectReference, handler);
                 }
             }
             public void ClearAllControls()
