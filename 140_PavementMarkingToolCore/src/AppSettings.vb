@@ -89,9 +89,9 @@ Partial Public Class AppSettings
 
     Public Function SaveSettings() As Boolean
         Dim writer As System.IO.StreamWriter = Nothing
-        Dim x As System.Xml.Serialization.XmlSerializer = Nothing
+        Dim serializer As System.Xml.Serialization.XmlSerializer = Nothing
         Try
-            x = New System.Xml.Serialization.XmlSerializer(GetType(AppSettings))
+            serializer = New System.Xml.Serialization.XmlSerializer(GetType(AppSettings))
             ' The version number is part of the folder path, so each version reads and writes its
             ' own settings, and a new version starts without the old values.
             Dim configDirectoryPath As String = String.Format("{0}\{1}\{2}\{3}", Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), My.Application.Info.CompanyName, My.Application.Info.ProductName, My.Application.Info.Version)
@@ -101,7 +101,7 @@ Partial Public Class AppSettings
             End If
             ' False overwrites the existing file rather than appending to it.
             writer = New System.IO.StreamWriter(String.Format("{0}\{1}.config", configDirectoryPath, My.Application.Info.ProductName), False)
-            x.Serialize(writer, Me)
+            serializer.Serialize(writer, Me)
             Return True
         Catch ex As Exception
             ' The exception goes back to the caller unchanged; the Finally block still closes the
@@ -115,17 +115,17 @@ Partial Public Class AppSettings
     End Function
 
     Public Function LoadSettings() As Boolean
-        Dim x As System.Xml.Serialization.XmlSerializer = Nothing
+        Dim serializer As System.Xml.Serialization.XmlSerializer = Nothing
         Dim reader As System.IO.FileStream = Nothing
         Dim settings As AppSettings = Nothing
         Try
-            x = New System.Xml.Serialization.XmlSerializer(GetType(AppSettings))
+            serializer = New System.Xml.Serialization.XmlSerializer(GetType(AppSettings))
             ' This path must match the folder and file name that SaveSettings builds, or saved
             ' settings are never found.
             Dim config As New System.IO.FileInfo(String.Format("{0}\{1}\{2}\{3}\{4}.config", Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), My.Application.Info.CompanyName, My.Application.Info.ProductName, My.Application.Info.Version, My.Application.Info.ProductName))
             If config.Exists Then
                 reader = config.OpenRead
-                settings = CType(x.Deserialize(reader), AppSettings)
+                settings = CType(serializer.Deserialize(reader), AppSettings)
 
                 ' Values are copied field by field into this instance, so any new property must
                 ' also be copied here or it will be saved but never loaded.
