@@ -85,12 +85,12 @@ Public Class DivergeControl
     End Sub
 
     Private Sub ButtonSelectPayItem_Click(sender As Object, e As RoutedEventArgs) Handles ButtonSelectPayItem.Click
-        Dim w As New PayItemDatabaseWindow
-        If Not w.DontShow Then
-            w.ShowDialog()
+        Dim payitemWindow As New PayItemDatabaseWindow
+        If Not payitemWindow.DontShow Then
+            payitemWindow.ShowDialog()
 
-            If w.DialogResult Then
-                Dim pm As New PavementMarking(w.SelectedPayItem2)
+            If payitemWindow.DialogResult Then
+                Dim pm As New PavementMarking(payitemWindow.SelectedPayItem2)
                 AddPavementMarkingHistory(AppSettings.HistoryType.chevron, pm)
                 UpdateChevronStripingDropdown(pm)
                 chevrons.PavementMarking = pm
@@ -305,29 +305,29 @@ Public Class DivergeControl
                 chevrons.type = DrawPavementMarkingChevrons.ChevronType.Merge
             End If
 
-            Dim val As String
+            Dim inputText As String
 
-            val = TextBoxDistanceBetweenChevrons.Text
-            If Not IsNumeric(val) Then
+            inputText = TextBoxDistanceBetweenChevrons.Text
+            If Not IsNumeric(inputText) Then
                 MessageBox.Show("Distance between chevrons must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
             End If
             ' Zero passes both checks; only negative values are rejected.
-            If val < 0 Then
+            If inputText < 0 Then
                 MessageBox.Show("Distance between chevrons must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
             End If
             chevrons.DistanceBetweenChevrons = CDbl(TextBoxDistanceBetweenChevrons.Text)
-            val = TextBoxTolerance.Text
-            If Not IsNumeric(val) Then
+            inputText = TextBoxTolerance.Text
+            If Not IsNumeric(inputText) Then
                 MessageBox.Show("Tolerance must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
             End If
             ' As with spacing, a tolerance of zero is accepted.
-            If val < 0 Then
+            If inputText < 0 Then
                 MessageBox.Show("Tolerance must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return

@@ -414,16 +414,16 @@ Public Class PavementMarkingWindow
 #Region "Clear Tools"
     Private Sub UnHighlightElement()
         'Unhighlights and resets the current control primitive flag showing what current type of face is being modified.
-        Dim test As UIElement = GridContent.Children.Item(0)
+        Dim currentControl As UIElement = GridContent.Children.Item(0)
         ' The dispatch uses the type name as a string, so renaming a control class silently skips
         ' its clear.
-        Select Case test.GetType.Name
+        Select Case currentControl.GetType.Name
             Case "StripingControl"
-                CType(test, StripingControl).StripingControl_Clear()
+                CType(currentControl, StripingControl).StripingControl_Clear()
             Case "SeparationControl"
-                CType(test, SeparationControl).SeparationControl_Clear()
+                CType(currentControl, SeparationControl).SeparationControl_Clear()
             Case "DivergeControl"
-                CType(test, DivergeControl).DivergeControl_Clear()
+                CType(currentControl, DivergeControl).DivergeControl_Clear()
         End Select
     End Sub
 

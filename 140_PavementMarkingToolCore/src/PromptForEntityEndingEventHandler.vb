@@ -9,7 +9,7 @@ Partial Public Class PromptForEntityEndingEventHandler
     ''' </summary>
     Public Shared Function GetEntity(ByVal doc As Document, ByVal civilTran As Transaction, ByVal message As String) As DBObject
 
-        Dim obj As DBObject = Nothing
+        Dim pickedObject As DBObject = Nothing
 
         Try
 
@@ -22,10 +22,10 @@ Partial Public Class PromptForEntityEndingEventHandler
             If entRes.Status <> Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
                 Return Nothing
             Else
-                obj = civilTran.GetObject(entRes.ObjectId, OpenMode.ForRead)
+                pickedObject = civilTran.GetObject(entRes.ObjectId, OpenMode.ForRead)
             End If
 
-            Return obj
+            Return pickedObject
         Catch ex As System.Exception
 
             Return Nothing
