@@ -87,44 +87,44 @@ namespace Bentley.RalmeNo.Objects
         {
             // Delete
             var externalChangesDeleted = new List<Object>();
-            foreach (var IECOect in ((ObjectSpace)SynchObjectSpace).GetTransientECInstances(ChangeSetElementState.Deleted))
+            foreach (var ecInstance in ((ObjectSpace)SynchObjectSpace).GetTransientECInstances(ChangeSetElementState.Deleted))
             {
-                ObjectKeyInternal key = new ObjectKeyInternal(IECOect);
+                ObjectKeyInternal key = new ObjectKeyInternal(ecInstance);
                 if (key.IsPersisting)
                 {
                     // Only persisted keys are reported as deletions. Deleted instances that were
                     // never persisted are skipped.
-                    object o = SynchObjectSpace.GetObject(key);                   
+                    object changedObject = SynchObjectSpace.GetObject(key);                   
                     ExternalChangeEvenArgs changeArgs = new ExternalChangeEvenArgs(this.RootObjectSpace, this.SynchObjectSpace, key, ExternalChange.Deletion);
                     // Listeners are looked up by the exact runtime type of the object. A listener
                     // registered for a base type is not called for a derived object.
-                    ExternalChangeListenerManager.Instance.CallListeners(o.GetType(), changeArgs);
-                    externalChangesDeleted.Add(o);
+                    ExternalChangeListenerManager.Instance.CallListeners(changedObject.GetType(), changeArgs);
+                    externalChangesDeleted.Add(changedObject);
                 }
             }
 
             // Modified
             var externalChangesConflicts = new List<Object>();
-            foreach (var IECOect in ((ObjectSpace)SynchObjectSpace).GetTransientECInstances(ChangeSetElementState.Modified))
+            foreach (var ecInstance in ((ObjectSpace)SynchObjectSpace).GetTransientECInstances(ChangeSetElementState.Modified))
             {
-                ObjectKeyInternal key = new ObjectKeyInternal(IECOect);
+                ObjectKeyInternal key = new ObjectKeyInternal(ecInstance);
 
-                object o = SynchObjectSpace.GetObject(key);
+                object changedObject = SynchObjectSpace.GetObject(key);
                 ExternalChangeEvenArgs changeArgs = new ExternalChangeEvenArgs(this.RootObjectSpace, this.SynchObjectSpace, key, ExternalChange.Modification);
-                ExternalChangeListenerManager.Instance.CallListeners(o.GetType(), changeArgs);
+                ExternalChangeListenerManager.Instance.CallListeners(changedObject.GetType(), changeArgs);
 
                 // A listener that sets Action to Reject stops notification, and the exception
                 // propagates out of ProcessChanges.
                 if (changeArgs.Action == ExternalChangeAction.Reject)
                 {
-                    externalChangesConflicts.Add(o);
+                    externalChangesConflicts.Add(changedObject);
                     throw new Exception("Not yet implemented");
                 }
             }
 
-            foreach (object o in externalChangesDeleted)
+            foreach (object deletedObject in externalChangesDeleted)
             {
-                SynchObjectSpace.DetachTransientObject(o);
+                SynchObjectSpace.DetachTransientObject(deletedObject);
             }
         }
 
