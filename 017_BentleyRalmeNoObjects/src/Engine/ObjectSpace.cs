@@ -2169,17 +2169,17 @@ namespace Bentley.RalmeNo.Objects.Engine
 
         internal bool CheckDuplicateCLRObjects()
         {
-            HashSet<object> s = new HashSet<object>();
+            HashSet<object> seenObjects = new HashSet<object>();
 
             foreach (Instance instance in m_instances.Values)
             {
-                object o = instance.CLRObject;
+                object clrObject = instance.CLRObject;
                 // Returns false when two cached instances share the same CLR object.
-                if (s.Contains(o))
+                if (seenObjects.Contains(clrObject))
                 {
                     return false;
                 }
-                s.Add(o);
+                seenObjects.Add(clrObject);
             }
             return true;
         }
