@@ -750,12 +750,12 @@ Public Class QCInspector
                 If btrid.ObjectClass.DxfName.ToLower.StartsWith("aecc_svfigure") = True Or btrid.ObjectClass.DxfName.ToLower.StartsWith("aecc") = False AndAlso btrid.ObjectClass.DxfName.ToLower.StartsWith("viewport") = False Then
 
 
-                    Dim obj As DBObject = btrid.GetObject(OpenMode.ForRead)
+                    Dim topLevelEntity As DBObject = btrid.GetObject(OpenMode.ForRead)
 
                     ' Reset for each top-level entity; CheckObjects sets it when it recurses into
                     ' exploded pieces.
                     Dim isCellSubElement As Boolean = False
-                    CheckObjects(obj, btr, inValidModelLayers, validModelLayers, validLevelNames, criticalLayers, levelList, detailReport,
+                    CheckObjects(topLevelEntity, btr, inValidModelLayers, validModelLayers, validLevelNames, criticalLayers, levelList, detailReport,
                              exceptionList, entErrorList, errorcount, fileExceptions, isCellSubElement, entitycount, rule, invalidLayerEncountered, trans)
                     pm.MeterProgress()
                     System.Windows.Forms.Application.DoEvents()
@@ -806,7 +806,7 @@ Public Class QCInspector
                     blkref2.Explode(objCollection)
 
 
-                    For Each obj As DBObject In objCollection
+                    For Each piece As DBObject In objCollection
                         ' Once set, the flag stays True for the rest of this reference's pieces
                         ' and any nested recursion. scanBlockTableRecord resets it to False for
                         ' every top-level entity.
@@ -817,7 +817,7 @@ Public Class QCInspector
                         ' transaction before it can be reopened by id and checked like any other
                         ' entity. Because the pieces go into the layout being scanned, the layout
                         ' name reported for them is that of the reference.
-                        Dim newObjID As ObjectId = btr.AppendEntity(obj)
+                        Dim newObjID As ObjectId = btr.AppendEntity(piece)
                         Dim dbo As DBObject = trans.GetObject(newObjID, OpenMode.ForRead)
                         trans.AddNewlyCreatedDBObject(dbo, True)
 
