@@ -148,14 +148,14 @@ Public Class MainWindow
                 End If
             Next
 
-            Dim num As Integer = 0
+            Dim profileIndex As Integer = 0
             For Each Folder As String In Folders
                 ' Each offline profile's NTUSER.DAT is mounted as HKU\tempuser0, tempuser1 and so
                 ' on, in the order of Folders. The unload loop below rebuilds the same names from
                 ' the same list, so neither loop may reorder or filter it.
-                Dim tempfolder As String = "load hku\tempuser" & num.ToString & " """ & Folder & "\ntuser.dat"""
+                Dim tempfolder As String = "load hku\tempuser" & profileIndex.ToString & " """ & Folder & "\ntuser.dat"""
                 System.Diagnostics.Process.Start("reg", tempfolder)
-                num = num + 1
+                profileIndex = profileIndex + 1
             Next
 
             ' Allow delete only current user' 
@@ -210,14 +210,14 @@ Public Class MainWindow
                 Dim junk As Integer = 0
             End Try
 
-            num = 0
+            profileIndex = 0
             ' Unloading follows the deletions so the removed keys are written back to each user's
             ' NTUSER.DAT. The pause adds half a second per folder, for example 1.5 s for three.
             For Each Folder As String In Folders
-                Dim tempfolder As String = "unload hku\tempuser" & num.ToString
+                Dim tempfolder As String = "unload hku\tempuser" & profileIndex.ToString
                 System.Diagnostics.Process.Start("reg", tempfolder)
                 System.Threading.Thread.Sleep(500)
-                num = num + 1
+                profileIndex = profileIndex + 1
             Next
 
             Dim WinDir As New DirectoryInfo(WinUsersDir)
