@@ -533,10 +533,10 @@ Public Class frmShowBlocks
 
                                             ' Insert the explosion of the original block into the blank block
                                             ' Add the exploded entities to the box block
-                                            Dim obj As Entity
-                                            For Each obj In BlockCollection
-                                                newBlock.AppendEntity(obj)
-                                                trGood.AddNewlyCreatedDBObject(obj, True)
+                                            Dim blockEntity As Entity
+                                            For Each blockEntity In BlockCollection
+                                                newBlock.AppendEntity(blockEntity)
+                                                trGood.AddNewlyCreatedDBObject(blockEntity, True)
                                             Next
                                             ' Change the listView name
                                             lvi.Tag = newBlock.Name
