@@ -1157,10 +1157,10 @@ Public Class CreateTemplate
     ''' 0 and any number outside 1-7 map to CONTINUOUS, and 1-7 map to DGN1-DGN7. LoadLineTypeTable
     ''' loads those names when the drawing lacks them.
     ''' </summary>
-    Private Function MapLineStyle(ByRef num As Integer) As String
+    Private Function MapLineStyle(ByRef lineStyleNumber As Integer) As String
 
         Try
-            Select Case num
+            Select Case lineStyleNumber
                 Case 0
                     MapLineStyle = "CONTINUOUS"
                     Return MapLineStyle
