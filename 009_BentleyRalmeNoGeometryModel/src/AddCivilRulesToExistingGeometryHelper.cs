@@ -1263,7 +1263,7 @@ namespace Bentley.RalmeNo.GeometryModel
         public BaseLinearEntity2dRule RuleLinearEntity(IObjectSpace objectSpace, GeometricModel geometricModel, LinearEntity2dInPlan linearEntity, ILinearEntity2dFactory factory)
         {
             ComplexRuleEntry.DirectionEnum[] compDirections = null;
-            return CreateRulesInternal(objectSpace, geometricModel.CivilModel, factory, linearEntity, true, false, out compDirections);//passing activeRule as false by default (preserve this change TFS#355454)
+            return CreateRulesInternal(objectSpace, geometricModel.CivilModel, factory, linearEntity, true, false, out compDirections);//passing activeRule as false by default (preserve this change)
         }
 
         private PointEntry CreateInTwoDSpace(TwoDSpace space, G3DPoint_P3d pt)

@@ -384,7 +384,6 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         protected override LinearElement ConstructTarget ()
            {
-            // #179203
             if (null == StartPoint)
                 return null;
 
@@ -497,7 +496,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearElement element = curveResult.GetSolution (Hand.Value, IsReversedArc.Value, IsMajor.Value);
 
 
-            // Exists to address TR# 116422, 116421 & 116423.  Those TRs tested a variety of arcs by various 
+            // Exists for a variety of arcs built by various 
             // criteria (pt & dir, pt & length, pt to, pt as).  In all cases the back element was constructed
             // via start point & length.  The issue was that the back element reference end "constructed" point was 
             // not updated which resulted in subsequent geometry tags

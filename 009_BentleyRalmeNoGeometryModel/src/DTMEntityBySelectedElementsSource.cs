@@ -568,7 +568,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         if (featureType == DTMFeatureType.Island || featureType == DTMFeatureType.VoidLine)
                             featureType = DTMFeatureType.Hole;
 
-                        //TPR #247786 - Replace corridor with boundary
+                        //Replace corridor with boundary
                         DPoint3d corridorStart = corridor.BaseRule.RangeGeometry.StartPoint.Coordinates;
                         DPoint3d corridorEnd = corridor.BaseRule.RangeGeometry.EndPoint.Coordinates;
                         // A corridor whose start and end fall within 0.01 in plan of each other is
@@ -669,7 +669,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                         try
                         {
-                            //TPR #247785 -Corridor Implementation place all corridor points and lines in the DTM
+                            //Corridor Implementation place all corridor points and lines in the DTM
                             foreach (LinearEntity3d l3d in corridor.GetFinalLinearEntities())
                             {                                
                                 List<DPoint3d[]> points = DTMEntityByElementsRule.GetEntityPoints(l3d, DTMFeatureType.Breakline);

@@ -56,7 +56,7 @@ namespace Bentley.RalmeNo.GeometryModel
             : this (civModel, meshComponent, designSurface, null, null, rdTemplate, objectSpace, geometrySpace)
             {
             }
-        // TFS 218192: extracted so we can use this from Evaluate, too.
+        // Extracted so we can use this from Evaluate, too.
         private void ConstructTarget(IObjectTracker objectSpace, GeometricSpace geometricSpace)
             {
             // A boundary warning from an earlier build is cleared first, so it remains only if
@@ -336,7 +336,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // Only the first point array returned for the boundary is used for
                                 // clipping.
                                 dtm.Clip (dtmPoints[0], m_boundaryClipMethod.Value);
-                                dtm.Triangulate(); // TFS 215154: Recalculate convex hull after clearing points.
+                                dtm.Triangulate(); // Recalculate convex hull after clearing points.
                                 }
                             catch
                                 {
@@ -470,7 +470,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                 // When the created entity is not a MeshSurfaceEntity, this cast yields null and
                 // the next line would throw.
-                MeshSurfaceEntity meshSurfaceEntity = surface as MeshSurfaceEntity; // Fixed TFS Bug 177558
+                MeshSurfaceEntity meshSurfaceEntity = surface as MeshSurfaceEntity;
 
                 meshSurfaceEntity.IsSubSurface = true; // template names are subsurfaces
                 meshSurfaceEntity.Depth = layerDepths[index];
@@ -642,7 +642,7 @@ namespace Bentley.RalmeNo.GeometryModel
         #endregion Persistance Accessors
 
         #region Impact Assessors
-        // TFS 213070: we can't even ask for "every change event in the model" because of our hacky dependency monitoring on linear entities and named value collections, so we will just accept them for impact, and always refresh.
+        // We can't even ask for "every change event in the model" because of our hacky dependency monitoring on linear entities and named value collections, so we will just accept them for impact, and always refresh.
         protected override bool HasImpact(Bentley.RalmeNo.Objects.ObjectChangeInfo changeInfo)
             {
             return true;
@@ -667,7 +667,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // PartiallyComplete.
             foreach(ObjectChangeInfo info2 in changeEvents)
                 {
-                //TFS #218192 look for a change to the design surface or boundary, since taht means we just changed what is now an overriden change
+                //look for a change to the design surface or boundary, since taht means we just changed what is now an overriden change
 
                 if ( info2.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified )
                     {
@@ -685,7 +685,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         if (! constructTarget)
                             continue;
 
-                        // TFS 218192: if we changed something that we change, ignore that and make our changes.
+                        // If we changed something that we change, ignore that and make our changes.
                         ConstructTarget(objectSpace, TargetMeshComponent.GeometricSpace);
                         return new RuleEvaluationReport(RuleProcessingStatus.Accepted);
                         }

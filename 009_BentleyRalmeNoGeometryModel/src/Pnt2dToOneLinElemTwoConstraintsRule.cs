@@ -329,7 +329,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (referenceLine != null)
             {
                 // Element is open
-                // TFS# 322554:  extends element to alow target point to be projected onto extended element if target
+                // Extends element to alow target point to be projected onto extended element if target
                 // station is greater than length of associated element.
                 if (!referenceLine.BaseGeometry.IsClosed)
                 {

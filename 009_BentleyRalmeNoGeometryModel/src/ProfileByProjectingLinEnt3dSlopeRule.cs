@@ -349,7 +349,7 @@ namespace Bentley.RalmeNo.GeometryModel
             m_slopeStyle = slopeStyle;
             // The start slope is also stored as the plain slope, so the Slope property returns a
             // value for this construction.
-            SlopeEntry slope = new SlopeEntry(startSlope.Value);    //TFS#50904010 - Copy Start Slope value to Slope Entry.
+            SlopeEntry slope = new SlopeEntry(startSlope.Value);    //Copy Start Slope value to Slope Entry.
             this.AddEntry((uint)EntryTag.Slope, slope);
             this.AddEntry((uint)EntryTag.StartSlope, startSlope);
             this.AddEntry((uint)EntryTag.EndSlope, endSlope);
@@ -1585,7 +1585,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     if (toProjectGeometry.IsClosed ||
                         (toProjectGeometry is CircularArc && ComparisonHelpers.DirectionNearEqual(Math.Abs((toProjectGeometry as CircularArc).SweepAngle), 2 * Math.PI)))
                     {
-                        //TFS#37004101:getting wrong slope value incase of circles wiith chord option
+                        //getting wrong slope value incase of circles wiith chord option
                         streamPointCol = toProjectGeometry.GetLinearPointCollectionBySelection(
                         pointSelectionOption, Helpers.DefaultLinearStroking,
                         Helpers.DefaultCurveStroking, Helpers.DefaultCurveStroking, Helpers.DefaultPointToPointTolerance);
@@ -1839,9 +1839,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 // A distance at a shared boundary between two ranges matches the earlier range
                 // first, because the loop returns the first hit and both range ends are inclusive
                 // within tolerance.
-                if (ComparisonHelpers.DistancesNearEqual(distanceOnToProject, rangeStart) ||   //TFS#53054511
+                if (ComparisonHelpers.DistancesNearEqual(distanceOnToProject, rangeStart) ||
                     ((distanceOnToProject > rangeStart) && ((distanceOnToProject < rangeEnd)
-                    || (ComparisonHelpers.DistancesNearEqual(distanceOnToProject, rangeEnd)))))//TFS#37002435
+                    || (ComparisonHelpers.DistancesNearEqual(distanceOnToProject, rangeEnd)))))
                     return i;
             }
             // -1 means no range covers the distance. CalculateElevationMethod1 then returns the
@@ -1875,7 +1875,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             double midDist = DistanceXYZ.GetDistanceXY(thisGeometry.ProjectPointOnPerpendicular(
                 thisPointCol[thisPointCol.Count / 2].Coordinates).DistanceAlong, distance);
-            // comparison works if this geometry is reverted or not: TFS#37002435
+            // comparison works if this geometry is reverted or not
             if (startDistanceOnThisElement < midDist && midDist < endDistanceOnThisElement)
                 return;
             if (endDistanceOnThisElement < midDist && midDist < startDistanceOnThisElement)
@@ -2022,7 +2022,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     LinearPoint endAlongLinPnt = define.ProjectPointOnPerpendicular(endAlongPt);
                     endAlongPt.Z = define1.GetYAtX(define1.GetChordDistanceFromParameter(endAlongLinPnt.Parameter));
 
-                    // reference for slope must conduct chording: TFS#34031702
+                    // reference for slope must conduct chording
                     targetCrvStrPts.InsertPoint(startAlongPt);
                     targetCrvStrPts.InsertPoint(endAlongPt);
                 }
@@ -2168,7 +2168,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                         start = planL.Coordinates;
                                         start.Z = elevOnProjected;
 
-                                        //TFS#41002164 - We need to adjust the sign only if the design element and the sloping element are not coincident
+                                        //We need to adjust the sign only if the design element and the sloping element are not coincident
                                         if (intersectionCols.Count > 1)
                                         {
                                             closest = intersectionCols.GetNearest(pointToProject.Coordinates);
@@ -2269,10 +2269,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         elevValue = elev;
                     }
                     // only change point of target
-                    pointOnThisCol.SetZForPoint(idxPointOnThis, elevValue); //TFS#34976300
+                    pointOnThisCol.SetZForPoint(idxPointOnThis, elevValue);
                 }
 
-                //TFS#34343260 - Remove the entry from list if its found invalid
+                //Remove the entry from list if its found invalid
                 av.Sort();
                 av.Reverse();
                 foreach (int ind in av)
