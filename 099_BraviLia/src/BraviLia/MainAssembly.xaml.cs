@@ -88,28 +88,28 @@ namespace BraviLia
 				}
 				new global::BraviLia.VersionTools.TransitionPlans.ConnectorUpdaterPlan().ExecutePlan();
 				SignsApp.ModifyEventEnabled = true;
-				bool flag1 = true;
-				string PELTELINSignsRootType1 = OrganizationUtility.PELTELINOrganization();
+				bool allPathsDefined = true;
+				string organizationFolder = OrganizationUtility.PELTELINOrganization();
 				if (SignsApp.microstation.ActiveWorkspace.IsConfigurationVariableDefined("PELTELIN_SIGNS_BROWSE_PATH"))
 					Settings.Default.userBrowse = SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_BROWSE_PATH", true);
 				else
-					flag1 = false;
+					allPathsDefined = false;
 				if (SignsApp.microstation.ActiveWorkspace.IsConfigurationVariableDefined("PELTELIN_SIGNS_PANELCELLS_PATH"))
 					Settings.Default.userPanelBlockFolder = SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_PANELCELLS_PATH", true);
 				else
-					flag1 = false;
+					allPathsDefined = false;
 				if (SignsApp.microstation.ActiveWorkspace.IsConfigurationVariableDefined("PELTELIN_SIGNS_POSTCELLS_FILE"))
-					Settings.Default.userPostBlockLib = PELTELINSignsRootType1 + SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_POSTCELLS_FILE", true);
+					Settings.Default.userPostBlockLib = organizationFolder + SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_POSTCELLS_FILE", true);
 				else
-					flag1 = false;
+					allPathsDefined = false;
 				if (SignsApp.microstation.ActiveWorkspace.IsConfigurationVariableDefined("PELTELIN_SIGNS_GUIDESIGNS_FILE"))
-					Settings.Default.userCustomGuide = PELTELINSignsRootType1 + SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_GUIDESIGNS_FILE", true);
+					Settings.Default.userCustomGuide = organizationFolder + SignsApp.microstation.ActiveWorkspace.ConfigurationVariableValue("PELTELIN_SIGNS_GUIDESIGNS_FILE", true);
 				else
-					flag1 = false;
+					allPathsDefined = false;
 				// When all four configuration variables are defined the constructor returns here,
 				// so Form_Loaded is never attached and the dark theme is not merged; the handler
 				// is attached only when a variable is missing or an exception was caught.
-				if (flag1)
+				if (allPathsDefined)
 					return;
 			}
 			catch (Exception ex)
@@ -166,10 +166,10 @@ namespace BraviLia
 			}
 			else
 			{
-				int num = comboBox.Items.Contains((object)entry)
+				int index = comboBox.Items.Contains((object)entry)
 					? comboBox.Items.IndexOf((object)entry)
 					: comboBox.Items.Add((object)entry);
-				comboBox.SelectedIndex = num;
+				comboBox.SelectedIndex = index;
 			}
 		}
 
@@ -354,14 +354,14 @@ namespace BraviLia
 					this.tbStep.Text = this.lastStep;
 					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation)))
 					{
-						SignPanel signPanel1 = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation));
-						SignPanel signPanel2 = (SignPanel)null;
+						SignPanel movedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation));
+						SignPanel displacedPanel = (SignPanel)null;
 						if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
-							signPanel2 = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
-						signPanel1.Location = location;
-						if (signPanel2 != null)
-							signPanel2.Location = this.relocateLocation;
-						PeltelinSigns.CurPanel = signPanel1;
+							displacedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
+						movedPanel.Location = location;
+						if (displacedPanel != null)
+							displacedPanel.Location = this.relocateLocation;
+						PeltelinSigns.CurPanel = movedPanel;
 						this.RefreshPreviewPanel();
 						this.RefreshPreviewAssembly();
 					}
@@ -403,17 +403,17 @@ namespace BraviLia
 				return;
 			try
 			{
-				string str = this.cbClass.SelectedItem == null ? string.Empty : this.cbClass.SelectedItem.ToString();
+				string previousClass = this.cbClass.SelectedItem == null ? string.Empty : this.cbClass.SelectedItem.ToString();
 				this.cbClass.Items.Clear();
 				if (this.cbApp.SelectedItem == null)
 					return;
 				using (this.Dispatcher.DisableProcessing())
 				{
-					foreach (string str1 in SignsApp.appSettings.GetClasses(this.cbApp.SelectedItem.ToString()))
-						this.cbClass.Items.Add((object)str1);
+					foreach (string className in SignsApp.appSettings.GetClasses(this.cbApp.SelectedItem.ToString()))
+						this.cbClass.Items.Add((object)className);
 					// The previous class is reselected when the new application still offers it.
-					if (!string.IsNullOrEmpty(str) && this.cbClass.Items.Contains((object)str))
-						this.cbClass.Text = str;
+					if (!string.IsNullOrEmpty(previousClass) && this.cbClass.Items.Contains((object)previousClass))
+						this.cbClass.Text = previousClass;
 				}
 				// The dependent selections are cleared only for a user change, marked by focus or
 				// an open drop-down; list refreshes caused by code keep the stored size and state.
@@ -439,9 +439,9 @@ namespace BraviLia
 					return;
 				using (this.Dispatcher.DisableProcessing())
 				{
-					List<string> list = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>((Func<PanelDef, string>)(a => a.PanelName + " [" + a.PanelDesc + "]")).OrderBy<string, string>((Func<string, string>)(x => x), (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
-					foreach (string str in list)
-						this.cbName.Items.Add((object)str);
+					List<string> panelNames = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>((Func<PanelDef, string>)(a => a.PanelName + " [" + a.PanelDesc + "]")).OrderBy<string, string>((Func<string, string>)(x => x), (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
+					foreach (string panelName in panelNames)
+						this.cbName.Items.Add((object)panelName);
 				}
 				if (!this.cbClass.IsFocused && !this.cbClass.IsDropDownOpen)
 					return;
@@ -471,13 +471,13 @@ namespace BraviLia
 					// Items have the form "Name [Description]"; splitting on '[' yields the name
 					// and the bracketed description, which is rebuilt with its leading bracket.
 					string cbNameText = this.cbName.SelectedItem.ToString();
-					string str1 = string.Empty;
-					char[] chArray = new char[1] { '[' };
-					string[] strArray = this.cbName.SelectedItem.ToString().Split(chArray);
-					if (strArray.Length > 1)
+					string panelDescription = string.Empty;
+					char[] separators = new char[1] { '[' };
+					string[] nameParts = this.cbName.SelectedItem.ToString().Split(separators);
+					if (nameParts.Length > 1)
 					{
-						cbNameText = strArray[0].Trim();
-						str1 = "[" + strArray[1].Trim();
+						cbNameText = nameParts[0].Trim();
+						panelDescription = "[" + nameParts[1].Trim();
 					}
 					PanelDef panelDef = SignsApp.appSettings.panelDefs.Find((Predicate<PanelDef>)
 						(a => a.App.Trim() == this.cbApp.SelectedItem.ToString().Trim() 
@@ -485,8 +485,8 @@ namespace BraviLia
 						      && a.PanelName.Trim() == cbNameText.Trim()));
 					PeltelinSigns.CurPanel.PanelNameDesc = this.cbName.SelectedItem.ToString();
 					PeltelinSigns.CurPanel.PanelName = cbNameText;
-					if (strArray.Length > 1)
-						PeltelinSigns.CurPanel.PanelDescription = str1;
+					if (nameParts.Length > 1)
+						PeltelinSigns.CurPanel.PanelDescription = panelDescription;
 					if (panelDef != null)
 					{
 						using (this.Dispatcher.DisableProcessing())
@@ -871,14 +871,14 @@ namespace BraviLia
 				}
 				else
 				{
-					List<string> list = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(
+					List<string> mountings = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(
 						    a => a.Installation == this.cbInstallation.SelectedItem.ToString()))
 						.Select<PostDef, string>((Func<PostDef, string>)(a => a.Mounting)).Distinct<string>().ToList<string>();
 					using (this.Dispatcher.DisableProcessing())
 					{
 						this.cbMounting.Items.Clear();
-						foreach (string str1 in (IEnumerable<string>)list)
-							this.cbMounting.Items.Add((object)str1);
+						foreach (string mounting in (IEnumerable<string>)mountings)
+							this.cbMounting.Items.Add((object)mounting);
 						// The default is forced while the panels are being confirmed, or when the
 						// filtered definitions offer no mounting for this installation; Panels[0]
 						// must exist for this lookup.
@@ -886,10 +886,10 @@ namespace BraviLia
 						{
 							// Like the other handlers this matches state case-insensitively by
 							// containment.
-							string str2 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).mounting;
-							if (!this.cbMounting.Items.Contains((object)str2))
-								this.cbMounting.Items.Add((object)str2);
-							this.cbMounting.SelectedItem = (object)str2;
+							string defaultMounting = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).mounting;
+							if (!this.cbMounting.Items.Contains((object)defaultMounting))
+								this.cbMounting.Items.Add((object)defaultMounting);
+							this.cbMounting.SelectedItem = (object)defaultMounting;
 						}
 					}
 				}
@@ -929,19 +929,19 @@ namespace BraviLia
 				// Matching uses Contains rather than equality, so a short selected value such as a
 				// state of "A" also matches every definition whose state merely contains that
 				// letter.
-				List<string> list = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower())))
+				List<string> signTypes = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower())))
 					.Select<PostDef, string>((Func<PostDef, string>)(a => a.SignType)).Distinct<string>().ToList<string>();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					this.cbSignType.Items.Clear();
-					foreach (string str1 in list)
-						this.cbSignType.Items.Add((object)str1);
+					foreach (string signType in signTypes)
+						this.cbSignType.Items.Add((object)signType);
 					if (!this.IsAssemblyConfirmed || this.cbSignType.Items.Count == 0)
 					{
-						string str2 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).signtype;
-						if (!this.cbSignType.Items.Contains((object)str2))
-							this.cbSignType.Items.Add((object)str2);
-						this.cbSignType.SelectedItem = (object)str2;
+						string defaultSignType = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).signtype;
+						if (!this.cbSignType.Items.Contains((object)defaultSignType))
+							this.cbSignType.Items.Add((object)defaultSignType);
+						this.cbSignType.SelectedItem = (object)defaultSignType;
 					}
 				}
 			}
@@ -959,19 +959,19 @@ namespace BraviLia
 			{
 				if (this.cbInstallation.SelectedItem == null || this.cbMounting.SelectedItem == null || this.cbPostState.SelectedItem == null || this.cbSignType.SelectedItem == null)
 					return;
-				List<string> list = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower()) && a.SignType.ToLower().Contains(this.cbSignType.SelectedItem.ToString().ToLower())))
+				List<string> options = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower()) && a.SignType.ToLower().Contains(this.cbSignType.SelectedItem.ToString().ToLower())))
 					.Select<PostDef, string>((Func<PostDef, string>)(a => a.Option)).Distinct<string>().ToList<string>();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					this.cbOption.Items.Clear();
-					foreach (string str1 in list)
-						this.cbOption.Items.Add((object)str1);
+					foreach (string option in options)
+						this.cbOption.Items.Add((object)option);
 					if (!this.IsAssemblyConfirmed || this.cbOption.Items.Count == 0)
 					{
-						string str2 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).option;
-						if (!this.cbOption.Items.Contains((object)str2))
-							this.cbOption.Items.Add((object)str2);
-						this.cbOption.SelectedItem = (object)str2;
+						string defaultOption = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).option;
+						if (!this.cbOption.Items.Contains((object)defaultOption))
+							this.cbOption.Items.Add((object)defaultOption);
+						this.cbOption.SelectedItem = (object)defaultOption;
 					}
 				}
 			}
@@ -1001,31 +1001,31 @@ namespace BraviLia
 				else
 				{
 					PostDef postDef = (PostDef)null;
-					string installation1 = this.cbInstallation.SelectedItem.ToString();
+					string installation = this.cbInstallation.SelectedItem.ToString();
 					string mounting = this.cbMounting.SelectedItem.ToString();
-					string upper = this.cbPostState.SelectedItem.ToString().ToUpper();
+					string state = this.cbPostState.SelectedItem.ToString().ToUpper();
 					string signType = this.cbSignType.SelectedItem.ToString();
 					string option = this.cbOption.SelectedItem.ToString();
-					foreach (PostDef postDef1 in this.postDefFilter)
+					foreach (PostDef candidate in this.postDefFilter)
 					{
 						// The final pick needs exact case-insensitive equality on all five keys.
 						// The area check is exclusive at AreaMin and inclusive at AreaMax, so an
 						// area equal to AreaMin does not match here even when InRange accepted it
 						// with an inclusive minType.
-						if (postDef1.Installation.Equals(installation1, StringComparison.InvariantCultureIgnoreCase) 
-						    && postDef1.Mounting.Equals(mounting, StringComparison.InvariantCultureIgnoreCase) 
-						    && postDef1.State.Equals(upper, StringComparison.InvariantCultureIgnoreCase) 
-						    && postDef1.SignType.Equals(signType, StringComparison.InvariantCultureIgnoreCase) 
-						    && postDef1.Option.Equals(option, StringComparison.InvariantCultureIgnoreCase) 
-						    && postDef1.AreaMax >= PeltelinSigns.CurAssembly.Area 
-						    && postDef1.AreaMin < PeltelinSigns.CurAssembly.Area)
+						if (candidate.Installation.Equals(installation, StringComparison.InvariantCultureIgnoreCase) 
+						    && candidate.Mounting.Equals(mounting, StringComparison.InvariantCultureIgnoreCase) 
+						    && candidate.State.Equals(state, StringComparison.InvariantCultureIgnoreCase) 
+						    && candidate.SignType.Equals(signType, StringComparison.InvariantCultureIgnoreCase) 
+						    && candidate.Option.Equals(option, StringComparison.InvariantCultureIgnoreCase) 
+						    && candidate.AreaMax >= PeltelinSigns.CurAssembly.Area 
+						    && candidate.AreaMin < PeltelinSigns.CurAssembly.Area)
 						{
-							postDef = postDef1;
+							postDef = candidate;
 							break;
 						}
 					}
 					this.cbPostCellName.Items.Clear();
-					int num = -1;
+					int cellIndex = -1;
 					if (postDef != null)
 					{
 						// Only a new assembly takes the definition's cell name; in edit mode the
@@ -1039,7 +1039,7 @@ namespace BraviLia
 						// matches their bindings in the markup.
 						this.tbPayItemName.Text = postDef.PayItem;
 						this.tbPayItem.Text = postDef.PayName;
-						num = this.cbPostCellName.Items.Add((object)PeltelinSigns.CurAssembly.Post.BlockName);
+						cellIndex = this.cbPostCellName.Items.Add((object)PeltelinSigns.CurAssembly.Post.BlockName);
 					}
 					using (List<string>.Enumerator enumerator = SignsCommon.CheckCellFolderPaths.GetPostCellNamesFromXml().GetEnumerator())
 					{
@@ -1052,9 +1052,9 @@ namespace BraviLia
 					}
 					// Without a matching definition the first cell name read from the XML list is
 					// selected, or nothing when that list is empty.
-					if (num == -1)
-						num = 0;
-					this.cbPostCellName.SelectedIndex = num;
+					if (cellIndex == -1)
+						cellIndex = 0;
+					this.cbPostCellName.SelectedIndex = cellIndex;
 					this.RefreshPreviewPost();
 				}
 			}
@@ -1081,34 +1081,34 @@ namespace BraviLia
 		{
 			try
 			{
-				bool flag = false;
-				string str = "";
+				bool missingField = false;
+				string stepMessage = "";
 				if (string.IsNullOrWhiteSpace(this.tbAssemblyName.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
 				}
 				if (this.tbAssemblyName.Text.Trim().Contains(" "))
 				{
-					flag = true;
-					str = "Remove spaces from name.";
+					missingField = true;
+					stepMessage = "Remove spaces from name.";
 					ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbJustification.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblJustification, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbStructure.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblStructure, "Foreground.Color", false);
 				}
-				if (flag)
+				if (missingField)
 				{
 					this.tbStep.Text = "Set required fields before continuing.";
-					if (str.Trim().Length > 0)
-						this.tbStep.Text = str;
+					if (stepMessage.Trim().Length > 0)
+						this.tbStep.Text = stepMessage;
 					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
 				}
 				else
@@ -1263,33 +1263,33 @@ namespace BraviLia
 		{
 			try
 			{
-				bool flag = false;
+				bool missingField = false;
 				if (string.IsNullOrWhiteSpace(this.cbInstallation.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblInstallation, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbMounting.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblMounting, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbPostState.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblPostState, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbSignType.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblSignType, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbOption.Text))
 				{
-					flag = true;
+					missingField = true;
 					ToolboxCommon.HighlightStep((Control)this.lblOption, "Foreground.Color", false);
 				}
-				if (flag)
+				if (missingField)
 				{
 					this.tbStep.Text = "Set required fields before continuing.";
 					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
@@ -1425,9 +1425,9 @@ namespace BraviLia
 				{
 					// Reference comparison with Brushes.Red and Brushes.Green works because this
 					// class assigns those shared brush instances directly.
-					List<Button> list = this.btnLocations.Where<Button>((Func<Button, bool>)(a => a.BorderBrush != Brushes.Red && a.BorderBrush != Brushes.Green)).OrderByDescending<Button, char>((Func<Button, char>)(a => a.Content.ToString()[0])).ToList<Button>();
-					if (list.Count != 0)
-						return list[0].Content.ToString();
+					List<Button> freeButtons = this.btnLocations.Where<Button>((Func<Button, bool>)(a => a.BorderBrush != Brushes.Red && a.BorderBrush != Brushes.Green)).OrderByDescending<Button, char>((Func<Button, char>)(a => a.Content.ToString()[0])).ToList<Button>();
+					if (freeButtons.Count != 0)
+						return freeButtons[0].Content.ToString();
 				}
 				else
 				{
@@ -1812,14 +1812,14 @@ namespace BraviLia
 		{
 			try
 			{
-				string text = ((TextBox)sender).Text;
-				if (string.IsNullOrWhiteSpace(text))
+				string filterText = ((TextBox)sender).Text;
+				if (string.IsNullOrWhiteSpace(filterText))
 				{
 					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Take<PanelDef>(10);
 				}
 				else
 				{
-					string[] searchStrings = text.Split(' ');
+					string[] searchStrings = filterText.Split(' ');
 					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Where<PanelDef>((Func<PanelDef, bool>)(a => ((IEnumerable<string>)searchStrings).All<string>((Func<string, bool>)(b => a.App.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.ClassName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelDesc.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)))).Take<PanelDef>(10);
 					// Setting a width and then NaN makes each column resize to its new contents.
 					foreach (GridViewColumn column in ((GridView)this.lvPanels.View).Columns)
@@ -1888,14 +1888,14 @@ namespace BraviLia
 		{
 			try
 			{
-				string text = ((TextBox)sender).Text;
-				if (string.IsNullOrWhiteSpace(text))
+				string filterText = ((TextBox)sender).Text;
+				if (string.IsNullOrWhiteSpace(filterText))
 				{
 					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Take<PostDef>(10);
 				}
 				else
 				{
-					string[] searchStrings = text.Split(' ');
+					string[] searchStrings = filterText.Split(' ');
 					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => ((IEnumerable<string>)searchStrings).All<string>((Func<string, bool>)(b => a.Installation.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.Mounting.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.State.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PayItem.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)))).Take<PostDef>(10);
 					foreach (GridViewColumn column in ((GridView)this.lvPosts.View).Columns)
 					{
@@ -1935,13 +1935,13 @@ namespace BraviLia
 		{
 			try
 			{
-				double num = 0.0;
+				double angle = 0.0;
 				char[] charArray = e.Text.Where<char>((Func<char, bool>)(c => char.IsDigit(c) || c == '-' || c == '.')).ToArray<char>();
-				// num stays 0.0, so the range test always passes; only characters other than
+				// angle stays 0.0, so the range test always passes; only characters other than
 				// digits, '-' and '.' are rejected here.
 				if (!(e.Text != new string(charArray)))
 				{
-					if (num > -360.0 && num < 360.0)
+					if (angle > -360.0 && angle < 360.0)
 						return;
 					e.Handled = true;
 					return;
@@ -1972,42 +1972,42 @@ namespace BraviLia
 					PeltelinSigns.CurAssembly = new SignAssembly();
 					PeltelinSigns.CurPanel = new SignPanel();
 					List<long> assemblyPanelIds = PeltelinSigns.GetAssemblyPanelIds(selectedItem.Name);
-					int num = 0;
-					// num advances only on valid panel elements, so panel data is copied in order
+					int panelIndex = 0;
+					// panelIndex advances only on valid panel elements, so panel data is copied in order
 					// onto the first panels of the selected assembly; extra ids beyond the panel
 					// count are ignored.
 					foreach (long id in assemblyPanelIds)
 					{
-						long num1 = id;
-						ElementId elementId1 = new ElementId(ref num1);
-						PanelItemType panelItemType = new PanelItemType(SignsApp.GetActiveDgnModel().FindElementById(elementId1));
-						if (panelItemType.IsValid && selectedItem.Panels.Count > num)
+						long idValue = id;
+						ElementId elementId = new ElementId(ref idValue);
+						PanelItemType panelItemType = new PanelItemType(SignsApp.GetActiveDgnModel().FindElementById(elementId));
+						if (panelItemType.IsValid && selectedItem.Panels.Count > panelIndex)
 						{
-							selectedItem.Panels[num].AssemblyName = panelItemType.AssemblyName;
-							selectedItem.Panels[num].Application = panelItemType.panelApplication;
-							selectedItem.Panels[num].PanelClass = panelItemType.PanelClass;
-							selectedItem.Panels[num].PanelName = panelItemType.PanelName;
-							selectedItem.Panels[num].PanelDescription = panelItemType.PanelDescription;
-							selectedItem.Panels[num].PanelSize = panelItemType.PanelSize;
-							selectedItem.Panels[num].State = panelItemType.State;
-							string str = panelItemType.Front;
-							selectedItem.Panels[num].Front = true;
+							selectedItem.Panels[panelIndex].AssemblyName = panelItemType.AssemblyName;
+							selectedItem.Panels[panelIndex].Application = panelItemType.panelApplication;
+							selectedItem.Panels[panelIndex].PanelClass = panelItemType.PanelClass;
+							selectedItem.Panels[panelIndex].PanelName = panelItemType.PanelName;
+							selectedItem.Panels[panelIndex].PanelDescription = panelItemType.PanelDescription;
+							selectedItem.Panels[panelIndex].PanelSize = panelItemType.PanelSize;
+							selectedItem.Panels[panelIndex].State = panelItemType.State;
+							string front = panelItemType.Front;
+							selectedItem.Panels[panelIndex].Front = true;
 							// Front defaults to true; only the text "false", in any case, marks a
 							// back panel.
-							if (str.ToLower() == "false")
-								selectedItem.Panels[num].Front = false;
-							selectedItem.Panels[num].Row = Convert.ToInt32(panelItemType.Row);
-							selectedItem.Panels[num].Column = Convert.ToInt32(panelItemType.Column);
-							selectedItem.Panels[num].Location = panelItemType.Location;
-							selectedItem.Panels[num].PayItem = panelItemType.PayItemDescription;
-							selectedItem.Panels[num].PayName = panelItemType.PayItemNumber;
-							selectedItem.Panels[num].PanelOnlyPayItem = panelItemType.PayItemNumber + " - " + panelItemType.PayItemDescription;
-							selectedItem.Panels[num].Units = panelItemType.UnitOfMeasure;
-							selectedItem.Panels[num].PanelRotation = panelItemType.PanelRotation;
+							if (front.ToLower() == "false")
+								selectedItem.Panels[panelIndex].Front = false;
+							selectedItem.Panels[panelIndex].Row = Convert.ToInt32(panelItemType.Row);
+							selectedItem.Panels[panelIndex].Column = Convert.ToInt32(panelItemType.Column);
+							selectedItem.Panels[panelIndex].Location = panelItemType.Location;
+							selectedItem.Panels[panelIndex].PayItem = panelItemType.PayItemDescription;
+							selectedItem.Panels[panelIndex].PayName = panelItemType.PayItemNumber;
+							selectedItem.Panels[panelIndex].PanelOnlyPayItem = panelItemType.PayItemNumber + " - " + panelItemType.PayItemDescription;
+							selectedItem.Panels[panelIndex].Units = panelItemType.UnitOfMeasure;
+							selectedItem.Panels[panelIndex].PanelRotation = panelItemType.PanelRotation;
 							SignPanel signPanel = new SignPanel();
-							signPanel = selectedItem.Panels[num];
+							signPanel = selectedItem.Panels[panelIndex];
 							new FieldSetters().SetFields(id, ref signPanel);
-							++num;
+							++panelIndex;
 						}
 					}
 					PeltelinSigns.CurAssembly = selectedItem;
@@ -2158,11 +2158,11 @@ namespace BraviLia
 				placementTarget.ClearValue(Control.BorderBrushProperty);
 				// Computed before removal: when the shown panel is the removed one, the current
 				// panel moves to the first remaining panel or a new one.
-				bool flag = this.tbLocation.Text == PeltelinSigns.CurPanel.Location;
+				bool isShownPanel = this.tbLocation.Text == PeltelinSigns.CurPanel.Location;
 				string location = placementTarget.Content.ToString();
 				if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
 					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)));
-				if (flag)
+				if (isShownPanel)
 					PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.Count != 0
 						? PeltelinSigns.CurAssembly.Panels[0]
 						: new SignPanel();
@@ -2198,8 +2198,8 @@ namespace BraviLia
 			if ((ConsensusItem)alignment == (ConsensusItem)null)
 				return;
 			List<string> stringList = new List<string>();
-			foreach (object obj in (IEnumerable)this.Alignment.Items)
-				stringList.Add(obj.ToString());
+			foreach (object item in (IEnumerable)this.Alignment.Items)
+				stringList.Add(item.ToString());
 			this.Alignment.SelectedIndex = stringList.FindIndex((Predicate<string>)(x => x.Equals(alignment.Name)));
 		}
 
