@@ -589,7 +589,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
         /// <param name="keepOnlyTag"></param>
         protected void PurgeSimilarAndKeepName(string keepOnlyTag)
         {
-            var ggeagg = new List<GeometryAspectReference>();
+            var sameTagReferences = new List<GeometryAspectReference>();
             var isValid = false;
             foreach (var item in this.GeometryAspects.GetReferences())
             {
@@ -601,7 +601,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
                     {
                         isValid = true;
                     }
-                    ggeagg.Add(item);
+                    sameTagReferences.Add(item);
                 }
 
             }
@@ -609,7 +609,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
             // without the exact tag nothing is removed, so a value is never lost by removing every
             // spelling. The non-short-circuit & evaluates both sides, which is harmless here
             // because both are plain locals.
-            if (ggeagg.Count > 1 & isValid)
+            if (sameTagReferences.Count > 1 & isValid)
             {
                 // Each call removes a single variant, so the loop repeats until no variant is
                 // left.
