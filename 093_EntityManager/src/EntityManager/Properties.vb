@@ -156,29 +156,29 @@ Public Class Properties
                 ' turns 1234.567 into "1234.57".
                 If Area <> "" AndAlso Val(Area) > 0 Then
                     r = CDbl(Val(Area))
-                    Dim str As String
+                    Dim numberFormat As String
                     If ClassLabelSettings.DrawingUnits = DrawingUnitType.Feet Then
                         ' The area is divided by 9 only in feet drawings with readout 93; 900
                         ' becomes 100.
-                        If LabelSettings.Readout = CType(93, AreaUnitType) Then
+                        If LabelSettings.Readout = AreaUnitType.SquareYards Then
                             r = r / 9
                         End If
-                        str = "F" & LabelSettings.Precision.ToString
-                        s &= vbLf & "Area" & ControlChars.Tab & r.ToString(str) & " " & ClassLabelSettings.Units(LabelSettings.Readout)
+                        numberFormat = "F" & LabelSettings.Precision.ToString
+                        s &= vbLf & "Area" & ControlChars.Tab & r.ToString(numberFormat) & " " & ClassLabelSettings.Units(LabelSettings.Readout)
                     Else
-                        str = "F" & LabelSettings.Precision.ToString
-                        s &= vbLf & "Area" & ControlChars.Tab & r.ToString(str) & " " & ClassLabelSettings.Units(CType(55, AreaUnitType))
+                        numberFormat = "F" & LabelSettings.Precision.ToString
+                        s &= vbLf & "Area" & ControlChars.Tab & r.ToString(numberFormat) & " " & ClassLabelSettings.Units(AreaUnitType.SquareMeters)
                     End If
                 End If
                 If Length <> "" AndAlso Val(Length) > 0 Then
                     r = CDbl(Val(Length))
-                    Dim str As String
+                    Dim numberFormat As String
                     If ClassLabelSettings.DrawingUnits = DrawingUnitType.Feet Then
-                        str = "F" & LabelSettings.Precision.ToString
-                        s &= vbLf & "Length" & ControlChars.Tab & r.ToString(str) & " " & ClassLabelSettings.Units(CType(30, AreaUnitType))
+                        numberFormat = "F" & LabelSettings.Precision.ToString
+                        s &= vbLf & "Length" & ControlChars.Tab & r.ToString(numberFormat) & " " & ClassLabelSettings.Units(CType(30, AreaUnitType))
                     Else
-                        str = "F" & LabelSettings.Precision.ToString
-                        s &= vbLf & "Length" & ControlChars.Tab & r.ToString(str) & " " & ClassLabelSettings.Units(CType(2, AreaUnitType))
+                        numberFormat = "F" & LabelSettings.Precision.ToString
+                        s &= vbLf & "Length" & ControlChars.Tab & r.ToString(numberFormat) & " " & ClassLabelSettings.Units(CType(2, AreaUnitType))
                     End If
                 End If
 
