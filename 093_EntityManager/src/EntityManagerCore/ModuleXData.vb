@@ -44,8 +44,8 @@ Module moduleXData
         Using tr As Transaction = _doc.TransactionManager.StartOpenCloseTransaction()
 
             Try
-                Dim obj As DBObject = tr.GetObject(sObjectId, OpenMode.ForRead)
-                Dim ent As Entity = CType(obj, Entity)
+                Dim entityObject As DBObject = tr.GetObject(sObjectId, OpenMode.ForRead)
+                Dim ent As Entity = CType(entityObject, Entity)
                 GetEntityTypeObject = ent.GetType.ToString
 
             Finally
@@ -89,13 +89,13 @@ Module moduleXData
 
         Using tr As Transaction = doc.TransactionManager.StartOpenCloseTransaction()
             Try
-                Dim obj As DBObject = tr.GetObject(_id, OpenMode.ForRead)
-                Dim ea = New EntityAttributes(True).LoadAttributesFromXData(obj.XData, "")
+                Dim entityObject As DBObject = tr.GetObject(_id, OpenMode.ForRead)
+                Dim ea = New EntityAttributes(True).LoadAttributesFromXData(entityObject.XData, "")
                 ' When the lookup fails, retry with the pay item taken from the raw xdata, only if
                 ' that yields a non-blank one.
                 If Not FindByItemData(ea, False) Then
-                    If obj.XData IsNot Nothing Then
-                        ea.PayItem = getPayitemFromAeccUiQTOEntityPayItemData(obj.XData)
+                    If entityObject.XData IsNot Nothing Then
+                        ea.PayItem = getPayitemFromAeccUiQTOEntityPayItemData(entityObject.XData)
                         If ea.PayItem <> "" Then
                             FindByItemData(ea, True)
                         End If
@@ -103,11 +103,11 @@ Module moduleXData
                 End If
                 ' With inform set, an object without xdata only clears the list; otherwise the
                 ' list is rebuilt and an empty result is reported.
-                If inform AndAlso obj.XData Is Nothing Then
+                If inform AndAlso entityObject.XData Is Nothing Then
                     frmMain.ListViewProperties.Items.Clear()
                     ed_WriteMessage("No pay item data.")
                 Else
-                    Dim list As Collection = frmMain.RefreshProperties(obj.XData, True)
+                    Dim list As Collection = frmMain.RefreshProperties(entityObject.XData, True)
                     If list.Count = 0 Then
                         ed_WriteMessage("No pay item data.")
                     End If

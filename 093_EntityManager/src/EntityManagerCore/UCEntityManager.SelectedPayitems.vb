@@ -374,10 +374,10 @@ Partial Public Class UCEntityManager
             SpAllNotFiltered = FilterXDataAppsItems(spAll, LoadRegAppNames)
 
             Dim MakeBold As Boolean = False
-            For Each str As myStringPair In SpAllNotFiltered
+            For Each pair As myStringPair In SpAllNotFiltered
                 ' Category and MakeBold are set only by application-name rows. Category carries
                 ' over to the data rows that follow until the next application name.
-                Select Case str.String2
+                Select Case pair.String2
                     Case "ZalroRa"
                         Category = Group.PELTELIN
                         MakeBold = True
@@ -389,24 +389,24 @@ Partial Public Class UCEntityManager
                         MakeBold = True
                 End Select
 
-                If InStr(str.String2, "adhoc", CompareMethod.Text) Then
+                If InStr(pair.String2, "adhoc", CompareMethod.Text) Then
                     Category = Group.Adhocs
                 End If
 
-                Dim lvsubItem1 As String = getValueByIndex(str.String2, 0, "=")
-                Dim lvsubItem2 As String = getValueByIndex(str.String2, 1, "=")
+                Dim lvsubItem1 As String = getValueByIndex(pair.String2, 0, "=")
+                Dim lvsubItem2 As String = getValueByIndex(pair.String2, 1, "=")
 
                 ' When both parts come back equal and non-empty, the row is labelled with the
                 ' group code from String1 instead.
                 If lvsubItem1 = lvsubItem2 And lvsubItem2 <> "" Then
-                    lvsubItem1 = str.String1
+                    lvsubItem1 = pair.String1
                 End If
 
                 Dim lvi1 As ListViewItem = ListViewProperties.Items.Add(lvsubItem1)
                 lvi1.BackColor = BackColorNormal
                 lvi1.ForeColor = ForeColorNormal
 
-                If InStr(str.String2, "PayItem=", CompareMethod.Text) Then
+                If InStr(pair.String2, "PayItem=", CompareMethod.Text) Then
                     lvisAdHocs.Add(lvi1)
                 End If
 
@@ -428,7 +428,7 @@ Partial Public Class UCEntityManager
                     Case Group.PELTELIN
                         ' Only PELTELIN rows holding "PayItem=" with a non-blank value are
                         ' returned in PayItems.
-                        If InStr(str.String2, "PayItem=", CompareMethod.Text) Then
+                        If InStr(pair.String2, "PayItem=", CompareMethod.Text) Then
                             lvi1.Font = New Font(lvi1.Font, FontStyle.Italic)
                             lvi2.ForeColor = Color.Blue
                             lvi2.Font = New Font(lvi2.Font, FontStyle.Underline)

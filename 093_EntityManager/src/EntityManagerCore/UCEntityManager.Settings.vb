@@ -130,13 +130,13 @@ Partial Public Class UCEntityManager
 
                 fav = CType(dict.Value, Favorite)
 
-                Dim obj As Object = moduleSearchPayitems.LocatePayitem(fav.Path, False)
+                Dim located As Object = moduleSearchPayitems.LocatePayitem(fav.Path, False)
 
-                If obj IsNot Nothing Then
+                If located IsNot Nothing Then
 
-                    If obj.GetType Is GetType(ListViewItem) Then
+                    If located.GetType Is GetType(ListViewItem) Then
 
-                        SourceLVI = CType(obj, ListViewItem)
+                        SourceLVI = CType(located, ListViewItem)
 
                         DestinationLVI = New ListViewItem(SourceLVI.Text)
                         ' The name joins the item text and its second column, e.g. "A" and "B"

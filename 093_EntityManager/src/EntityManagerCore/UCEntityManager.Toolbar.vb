@@ -468,19 +468,19 @@ Partial Public Class UCEntityManager
 #Disable Warning BC42023 ' The backslash character in the string is treated literally and does not result in a special character. Consider using the relevant \ constant, vbCr and vbLf intrinsic constants, or a double backslash.
                     ' In VB "\P" is a literal backslash and P, the MText paragraph code, so only
                     ' the first paragraph of the label is parsed.
-                    Dim str As String() = Split(text, "\P")
+                    Dim paragraphs As String() = Split(text, "\P")
 #Enable Warning BC42023 ' The backslash character in the string is treated literally and does not result in a special character. Consider using the relevant \ constant, vbCr and vbLf intrinsic constants, or a double backslash.
                     ' An empty first paragraph leaves quietly, and the transaction is still
                     ' committed below.
-                    If str(0) = "" Then
+                    If paragraphs(0) = "" Then
                         Exit Try
                     End If
 
                     ' InStrRev gives the 1-based position of the last space, which is the 0-based
                     ' start of the text after it. For "Area 2A3F" it returns 5 and Substring(5) is
                     ' "2A3F". With no space it returns 0 and the whole paragraph is used.
-                    Dim index As Integer = InStrRev(str(0), " ")
-                    Dim text_part_of_string As String = str(0).Substring(index)
+                    Dim index As Integer = InStrRev(paragraphs(0), " ")
+                    Dim text_part_of_string As String = paragraphs(0).Substring(index)
                     ' Convert the hexadecimal string to a long integer:
                     Dim longNumber As Long = Convert.ToInt64(text_part_of_string, 16)
                     Dim _handle = New Handle(longNumber) ' Convert handle hexadecimal to object.

@@ -1822,9 +1822,9 @@ Module moduleDatabase
             Next
 
             ' iterate the categories, adding categories and the payitems within them
-            For Each obj As Object In AECCategories.Items
-                If obj.GetType Is GetType(payItemCategorizationRulesCategories) Then
-                    ic = obj
+            For Each categoryItem As Object In AECCategories.Items
+                If categoryItem.GetType Is GetType(payItemCategorizationRulesCategories) Then
+                    ic = categoryItem
                     ' Leaf categories take pay items by range. Categories with children pass the
                     ' work down and hold no items themselves.
                     For Each cat As category In ic.category

@@ -175,7 +175,7 @@ Module moduleEditPayItem
                         myEnum.MoveNext()
                         currentPair = myEnum.Current
                         Dim NumberOfPELTELINPayitemPairs As Integer = currentPair.String2
-                        Dim str As String   'PELTELINPayitem
+                        Dim payitemKey As String   'PELTELINPayitem
 
                         For i As Integer = 1 To NumberOfPELTELINPayitemPairs
                             myEnum.MoveNext()
@@ -185,12 +185,12 @@ Module moduleEditPayItem
                             ' dropping its earlier pairs. A pair before any key line throws and
                             ' ends this block's read; the outer scan then continues.
                             If InStr(currentPair.String2, PayitemCol.PayItem.ToString) > 0 Then
-                                str = currentPair.String2
+                                payitemKey = currentPair.String2
                                 SPp = New StringPairs
-                                If dicPELTELINPayitems.ContainsKey(str) Then
-                                    dicPELTELINPayitems(str) = SPp
+                                If dicPELTELINPayitems.ContainsKey(payitemKey) Then
+                                    dicPELTELINPayitems(payitemKey) = SPp
                                 Else
-                                    dicPELTELINPayitems.Add(str, SPp)
+                                    dicPELTELINPayitems.Add(payitemKey, SPp)
                                 End If
                             Else
                                 SPp.Add(currentPair)

@@ -364,16 +364,16 @@ Module moduleLabel
 
     End Function
 
-    Public Function HasProperty(obj As DBObject, propertyName As String, ByRef value As Object) As Boolean
+    Public Function HasProperty(target As DBObject, propertyName As String, ByRef value As Object) As Boolean
 
         Dim retval As Boolean
-        Dim piInfo() As PropertyInfo = obj.GetType.GetProperties()
+        Dim piInfo() As PropertyInfo = target.GetType.GetProperties()
         Dim result As Object = Nothing
 
         For Each pi In piInfo
             If pi.Name.ToLower = propertyName.ToLower Then
                 Try
-                    result = pi.GetValue(obj, Nothing)
+                    result = pi.GetValue(target, Nothing)
                     value = result
                     retval = True
                 Catch ex As System.Exception

@@ -143,8 +143,8 @@ Module modulePayItemExceptions
                     Dim space As BlockTableRecord = CType(trx.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead), BlockTableRecord)
                     'Find all entities with the same value and put them in a collection
                     For Each ID As ObjectId In space
-                        Dim obj As DBObject = CType(trx.GetObject(ID, OpenMode.ForRead), DBObject)
-                        Dim rb As ResultBuffer = obj.XData
+                        Dim entityObject As DBObject = trx.GetObject(ID, OpenMode.ForRead)
+                        Dim rb As ResultBuffer = entityObject.XData
 
                         If Not rb Is Nothing Then
                             Dim tPayItems As Microsoft.VisualBasic.Collection = getPayItems(rb)
@@ -294,9 +294,9 @@ Module modulePayItemExceptions
             Dim eaAll As EntityAttributes
             Using trx As Transaction = doc.TransactionManager.StartOpenCloseTransaction()
                 Try
-                    Dim obj As DBObject = CType(trx.GetObject(od.ObjectId, OpenMode.ForRead), DBObject)
+                    Dim entityObject As DBObject = trx.GetObject(od.ObjectId, OpenMode.ForRead)
                     eaAll = New EntityAttributes(True)
-                    eaAll = eaAll.LoadAttributesFromXData(obj.XData, "")
+                    eaAll = eaAll.LoadAttributesFromXData(entityObject.XData, "")
                 Finally
                     trx.Commit()
                 End Try

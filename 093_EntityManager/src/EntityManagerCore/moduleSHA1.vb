@@ -11,16 +11,16 @@ Module moduleSHA1
     ''' <summary>
     ''' SHA1 an object
     ''' </summary>
-    ''' <param name="obj"></param>
+    ''' <param name="value"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetHexSHA1(ByVal obj As Object) As String
-        ' Hashes the text form of obj via CStr, not its serialized contents. If CStr fails, "" is
+    Public Function GetHexSHA1(ByVal value As Object) As String
+        ' Hashes the text form of value via CStr, not its serialized contents. If CStr fails, "" is
         ' returned, just as for Nothing.
-        If obj IsNot Nothing Then
+        If value IsNot Nothing Then
             Try
                 Dim SHA As SHA1CryptoServiceProvider = New SHA1CryptoServiceProvider()
-                Dim hash() As Byte = SHA.ComputeHash(ToByteArray(CStr(obj)))
+                Dim hash() As Byte = SHA.ComputeHash(ToByteArray(CStr(value)))
                 Return ToHexString(hash)
             Catch
             End Try

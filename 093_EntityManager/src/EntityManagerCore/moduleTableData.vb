@@ -76,14 +76,14 @@ Module moduleTableData
                                 ' stores the object
                                 'assigns the object to the Tag
                                 .Tag = objectId
-                                Dim obj As DBObject
+                                Dim entityObject As DBObject
                                 ' The object is opened only to read its extended data for the row
                                 ' color.
-                                obj = tr.GetObject(objectId, OpenMode.ForRead)
+                                entityObject = tr.GetObject(objectId, OpenMode.ForRead)
 
                                 Dim xData As ResultBuffer
 
-                                xData = obj.XData
+                                xData = entityObject.XData
 
                                 ' Nothing means no application has attached extended data, so the
                                 ' row is navy; any extended data makes it dark green.
@@ -151,14 +151,14 @@ Module moduleTableData
 
                     ' Enumerating the record yields the id of every entity in model space.
                     For Each objectId As ObjectId In btr
-                        Dim obj As DBObject
+                        Dim entityObject As DBObject
 
                         ' Open the entity for read
-                        obj = tr.GetObject(objectId, OpenMode.ForRead)
+                        entityObject = tr.GetObject(objectId, OpenMode.ForRead)
 
                         Dim xData As ResultBuffer
 
-                        xData = obj.XData
+                        xData = entityObject.XData
 
                         ' In each item, row HandleDefineData the number
                         With frmTableData.ListViewModalSpace.Items.Add(objectId.ObjectClass.DxfName)
