@@ -63,7 +63,7 @@ namespace Bentley.RalmeNo.Objects.DataAccess
     {
         [KeyName("BCO.DynamicObjectHolder")]
         private class InnerAccessor : NamedValueAccessor<DynamicObjectHolder.InnerAccessor, DynamicObjectHolder> { }
-        private object m_obj;
+        private object m_instanceData;
         /// <summary>
         /// Returns null when nothing has been attached.
         /// </summary>
@@ -82,29 +82,29 @@ namespace Bentley.RalmeNo.Objects.DataAccess
                 InnerAccessor.RemoveFrom(instance);
             InnerAccessor.SetIn(instance, new DynamicObjectHolder(lwInstance.InstanceData));
         }
-        private DynamicObjectHolder(object obj)
+        private DynamicObjectHolder(object instanceData)
         {
-            m_obj = obj;
+            m_instanceData = instanceData;
         }
         public void Draw(IViewContext viewContext)
         {
-            GraphicBuilderManager.GetInstance().DrawFromObject(m_obj, viewContext);
+            GraphicBuilderManager.GetInstance().DrawFromObject(m_instanceData, viewContext);
         }
         public bool DrawCut(ICutPlane plane, IViewContext viewContext)
         {
-            return GraphicBuilderManager.GetInstance().DrawCutFromObject(m_obj, plane, viewContext);
+            return GraphicBuilderManager.GetInstance().DrawCutFromObject(m_instanceData, plane, viewContext);
         }
         public bool HasDisplayInfo()
         {
-            return GraphicBuilderManager.GetInstance().HasDisplayInfo(m_obj);
+            return GraphicBuilderManager.GetInstance().HasDisplayInfo(m_instanceData);
         }
         public bool GetDisplayInfo(IDisplayInfo displayInfo)
         {
-            return GraphicBuilderManager.GetInstance().GetDisplayInfoFromObject(m_obj, displayInfo);
+            return GraphicBuilderManager.GetInstance().GetDisplayInfoFromObject(m_instanceData, displayInfo);
         }
         public string GetDescription(int desiredLength)
         {
-            return GraphicBuilderManager.GetInstance().GetDescriptionFromObject(m_obj, desiredLength);
+            return GraphicBuilderManager.GetInstance().GetDescriptionFromObject(m_instanceData, desiredLength);
         }
     }
 }
