@@ -22,15 +22,15 @@ Partial Public Class UCEntityManager
             'Test for pay item or category still exists.
             For Each slFav As DictionaryEntry In moduleMain.slFavorites
                 Dim fav As Favorite = CType(slFav.Value, Favorite)
-                Dim o As Object = moduleSearchPayitems.LocatePayitem(fav.Path, False)
+                Dim located As Object = moduleSearchPayitems.LocatePayitem(fav.Path, False)
 
-                If o IsNot Nothing Then
+                If located IsNot Nothing Then
                     'Update the favorite with latest information
 
-                    If o.GetType Is GetType(ListViewItem) Then
-                        fav.Image = CType(o, ListViewItem).ImageIndex
+                    If located.GetType Is GetType(ListViewItem) Then
+                        fav.Image = CType(located, ListViewItem).ImageIndex
                     Else
-                        fav.Image = CType(o, TreeNode).ImageIndex
+                        fav.Image = CType(located, TreeNode).ImageIndex
                     End If
                     slFavorites.Add(fav.Key, fav)
                 Else
