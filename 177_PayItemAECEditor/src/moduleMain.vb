@@ -93,9 +93,9 @@ Module moduleMain
 
         Dim root As TreeNode = frmMain.TreeViewFloridaCategories.Nodes.Add(My.Settings.FDOTAECMergeTitle)
         If AECCategories IsNot Nothing AndAlso AECCategories.Items IsNot Nothing Then
-            For Each obj As Object In AECCategories.Items
-                If TypeOf obj Is payItemCategorizationRulesCategories Then
-                    For Each cat As category In CType(obj, payItemCategorizationRulesCategories).category
+            For Each categoryItem As Object In AECCategories.Items
+                If TypeOf categoryItem Is payItemCategorizationRulesCategories Then
+                    For Each cat As category In CType(categoryItem, payItemCategorizationRulesCategories).category
                         AddCategory(cat, root)
                     Next
                 End If
