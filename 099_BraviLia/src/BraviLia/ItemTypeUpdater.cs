@@ -422,14 +422,14 @@ namespace BraviLia
             UpdatePostPropertyNames();
             foreach (var ele in modelElements)
             {
-                var item = new PostItemType(ele);
-                if (item.IsValid)
+                var postItem = new PostItemType(ele);
+                if (postItem.IsValid)
                 {
                     AttachNewAttributesToPostElement(ele);
                     continue;
                 }
-                var item2 = new PanelItemType(ele);
-                if (item2.IsValid)
+                var panelItem = new PanelItemType(ele);
+                if (panelItem.IsValid)
                 {
                     AttachNewAttributesToPanelElement(ele);
                 }

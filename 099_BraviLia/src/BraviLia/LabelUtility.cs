@@ -434,9 +434,9 @@ namespace BraviLia
             DPoint3d high = range.High;
             // Each side is padded by half the text height. For example, a range 10 wide and 2 high
             // gives a rectangle 12 wide.
-            double num = range.YSize / 2.0;
-            low.X -= num;
-            high.X += num;
+            double padding = range.YSize / 2.0;
+            low.X -= padding;
+            high.X += padding;
             // Five points, with the last equal to the first, so the shape closes: low-left,
             // low-right, high-right, high-left.
             points[0] = points[1] = points[3] = points[4] = low;

@@ -48,9 +48,9 @@ namespace BraviLia
 
 
         //General Functions
-        public static double ConvertMasterToMeter(double num)
+        public static double ConvertMasterToMeter(double masterValue)
         {
-            return num * m_defaultUnitsToMeters;
+            return masterValue * m_defaultUnitsToMeters;
         }
         /// <summary>
         /// Initialised when the class is first used, which needs an active model at that point.
@@ -61,9 +61,9 @@ namespace BraviLia
         /// <summary>
         /// The inverse of ConvertMasterToMeter. It divides by the same master-to-meter factor.
         /// </summary>
-        public static double ConvertMeterToMaster(double num)
+        public static double ConvertMeterToMaster(double meterValue)
         {
-            return num / m_defaultUnitsToMeters;
+            return meterValue / m_defaultUnitsToMeters;
         }
 
     }

@@ -325,11 +325,11 @@ namespace BraviLia
                 // The name is read first so that a lookup by name can still be made if the linked
                 // assembly is not valid.
                 string currentAssemblyName = new PostItemType(element).AssemblyName;
-                var element1 = PeltelinSigns.FindAssemblyFromPostElement(element);
+                var assemblyElement = PeltelinSigns.FindAssemblyFromPostElement(element);
 
-                if (element1 == null) return;
+                if (assemblyElement == null) return;
 
-                assembly = new AssemblyItemType(element1);
+                assembly = new AssemblyItemType(assemblyElement);
                 if (!assembly.IsValid)
                 {
                     //Backwards compatible with designs before things were in sync.

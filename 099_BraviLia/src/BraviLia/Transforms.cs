@@ -21,11 +21,11 @@ namespace BraviLia
         public static Transform3d Convert(TransformInfo transform)
         {
             Transform3d transform3d = default(Transform3d);
-            double num = Transforms.UorPerMaster();
+            double uorPerMaster = Transforms.UorPerMaster();
             Bentley.GeometryNET.DTransform3d dTransform3d = transform.GetTransform();
-            transform3d.TranslationX = dTransform3d.Translation.X / num;
-            transform3d.TranslationY = dTransform3d.Translation.Y / num;
-            transform3d.TranslationZ = dTransform3d.Translation.Z / num;
+            transform3d.TranslationX = dTransform3d.Translation.X / uorPerMaster;
+            transform3d.TranslationY = dTransform3d.Translation.Y / uorPerMaster;
+            transform3d.TranslationZ = dTransform3d.Translation.Z / uorPerMaster;
             transform3d.RowX.X = dTransform3d.RowX.X;
             transform3d.RowX.Y = dTransform3d.RowX.Y;
             transform3d.RowX.Z = dTransform3d.RowX.Z;
@@ -44,15 +44,15 @@ namespace BraviLia
         /// </summary>
         public static Transform3d ViewRotation(View View)
         {
-            double num = 0;
+            double angle = 0;
             Matrix3d rotation = View.Rotation;
-            if (!SignsApp.microstation.Matrix3dIsXYRotation(ref rotation, ref num))
+            if (!SignsApp.microstation.Matrix3dIsXYRotation(ref rotation, ref angle))
             {
                 return SignsApp.microstation.Transform3dIdentity();
             }
             // The angle is negated so the result undoes the view rotation rather than repeating
             // it.
-            Matrix3d matrix3d = SignsApp.microstation.Matrix3dFromVectorAndRotationAngle(SignsApp.microstation.Point3dFromXYZ(0, 0, 1), 0 - num);
+            Matrix3d matrix3d = SignsApp.microstation.Matrix3dFromVectorAndRotationAngle(SignsApp.microstation.Point3dFromXYZ(0, 0, 1), 0 - angle);
             return SignsApp.microstation.Transform3dFromMatrix3dAndFixedPoint3d(ref matrix3d, SignsApp.microstation.Point3dZero());
         }
     }
