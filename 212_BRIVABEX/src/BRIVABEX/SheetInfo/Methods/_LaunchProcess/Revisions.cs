@@ -36,7 +36,6 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
         internal void ApplyRevisionChanges()
         {
             string basicErrorMessage = "Unable to apply revision changes.\n\n";
-            string str; 
 
             try
             {
@@ -107,8 +106,7 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
             }
             catch(Exception e)
             {
-                str = basicErrorMessage  + e.Message;
-                App.ShowWarningBox(str);
+                App.ShowWarningBox(basicErrorMessage  + e.Message);
                 App.AppendLogEntry(logNode, "Exception", e.Message);		
             }
         }//	END of ApplyRevisionChanges()
@@ -144,9 +142,9 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
                     System.Data.DataRow[] DgnSheetRows = dgnNode.GetChildRows("DgnSheet");
                     foreach(System.Data.DataRow sheetNode in DgnSheetRows)
                     {
-                        string str1 = App.Navigator.BuildDataSet.GetSheetRowFieldString(sheetNode);
-                        string str2 = (string)sheetNode["OriginalFieldString"];
-                        if(str1 != str2)
+                        string currentFieldString = App.Navigator.BuildDataSet.GetSheetRowFieldString(sheetNode);
+                        string originalFieldString = (string)sheetNode["OriginalFieldString"];
+                        if(currentFieldString != originalFieldString)
                         {
                             dgnNode["FileModified"] = true;
                             break;
@@ -164,12 +162,12 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
                 "rev_date");
             // The group key is the upper-cased component, then "|", then the rev date. A component
             // containing "|" would split into the wrong fields when saved.
-            string str = componentName.ToUpper() + "|" + revDate;
+            string groupKey = componentName.ToUpper() + "|" + revDate;
             int x = 0;
             bool found = false;
             foreach(string aStr in RevisionSummaryGroups)
             {
-                if(str == aStr) 
+                if(groupKey == aStr) 
                 {
                     found = true; 
                     break;
@@ -181,19 +179,19 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
             if(found)
             {
                 //	Add the sheet number...
-                string str2 = (string)RevisionSummarySheetNumbers[x];
+                string sheetNumbers = (string)RevisionSummarySheetNumbers[x];
                 // The trims keep the list free of stray commas: "" plus 5 gives "5", then "5" plus
                 // 7 gives "5,7".
-                str2 = str2.Trim(',');
-                str2 = str2 + "," + sheetNumber;
-                str2 = str2.Trim(',');
-                RevisionSummarySheetNumbers[x] = str2;
+                sheetNumbers = sheetNumbers.Trim(',');
+                sheetNumbers = sheetNumbers + "," + sheetNumber;
+                sheetNumbers = sheetNumbers.Trim(',');
+                RevisionSummarySheetNumbers[x] = sheetNumbers;
             }
             //	else add new group/summary element...
             else
             {
                 //	Add the group and the sheet number...
-                RevisionSummaryGroups.Add(str);
+                RevisionSummaryGroups.Add(groupKey);
                 RevisionSummarySheetNumbers.Add(sheetNumber);
             }
         }
@@ -201,21 +199,21 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
         internal void SaveRevisionSummary()
         {
             StreamWriter sw = null;
-            string str;
+            string groupKey;
             for(int x = 0; x < RevisionSummarySheetNumbers.Count; x++)
             {
-                string str2 = RevisionSummarySheetNumbers[x].ToString();
-                string[] arr = str2.Split(',');
+                string sheetNumbers = RevisionSummarySheetNumbers[x].ToString();
+                string[] arr = sheetNumbers.Split(',');
                 ArrayList ar = new ArrayList(arr);
                 // Sheet numbers sort as strings, so "9,10,2" becomes "10,2,9".
                 ar.Sort();
-                str2 = "";
-                foreach(string str3 in ar) 
+                sheetNumbers = "";
+                foreach(string sheetNumber in ar) 
                 {
-                    if(str2.Length > 0) {str2 = str2 + ",";}
-                    str2 = str2 + (string)str3;
+                    if(sheetNumbers.Length > 0) {sheetNumbers = sheetNumbers + ",";}
+                    sheetNumbers = sheetNumbers + sheetNumber;
                 }
-                RevisionSummarySheetNumbers[x] = str2;
+                RevisionSummarySheetNumbers[x] = sheetNumbers;
             }
             try
             {
@@ -232,8 +230,8 @@ namespace BRIVABEX.SheetInfo.Methods._LaunchProcess
                 for(int z = 0; z < RevisionSummaryGroups.Count; z++)
                 {
                     line = "";
-                    str = RevisionSummaryGroups[z].ToString();
-                    aFields = str.Split('|');
+                    groupKey = RevisionSummaryGroups[z].ToString();
+                    aFields = groupKey.Split('|');
                     fileName = aFields[0];
                     revDate = aFields[1];
                     line = fileName + " ";

@@ -257,21 +257,21 @@ namespace BRIVABEX.SheetInfo.Methods._Process
             {
                 // A missing point or attribute, or text that doesn't parse, throws and ends in
                 // false.
-                double num1 = 
+                double coordinate1 = 
                     Double.Parse(point_node_1.Attributes["x"].Value);
-                double num2 = 
+                double coordinate2 = 
                     Double.Parse(point_node_2.Attributes["x"].Value);
                 // Comparison is exact. "1" and "1.0" are equal, but any rounding difference in the
                 // stored text fails.
-                if(num1 != num2) {return false;}
+                if(coordinate1 != coordinate2) {return false;}
 
-                num1 = Double.Parse(point_node_1.Attributes["y"].Value);
-                num2 = Double.Parse(point_node_2.Attributes["y"].Value);
-                if(num1 != num2) {return false;}
+                coordinate1 = Double.Parse(point_node_1.Attributes["y"].Value);
+                coordinate2 = Double.Parse(point_node_2.Attributes["y"].Value);
+                if(coordinate1 != coordinate2) {return false;}
 
-                num1 = Double.Parse(point_node_1.Attributes["z"].Value);
-                num2 = Double.Parse(point_node_2.Attributes["z"].Value);
-                if(num1 != num2) {return false;}
+                coordinate1 = Double.Parse(point_node_1.Attributes["z"].Value);
+                coordinate2 = Double.Parse(point_node_2.Attributes["z"].Value);
+                if(coordinate1 != coordinate2) {return false;}
                 return true;
             }
             catch
