@@ -602,10 +602,10 @@ namespace BRIVABEX
             string value = "";
             try
             {
-                object obj = regkey.GetValue(name);
-                if (obj != null)
+                object registryValue = regkey.GetValue(name);
+                if (registryValue != null)
                 {
-                    value = obj.ToString().Trim();
+                    value = registryValue.ToString().Trim();
                 }
             }
             catch

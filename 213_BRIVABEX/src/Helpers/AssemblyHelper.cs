@@ -70,10 +70,10 @@ namespace BRIVABEX.Helpers
 					{
 						Stream stream = assembly.GetManifestResourceStream(sResName);
 						StreamReader sr = new StreamReader(stream);
-						string str = sr.ReadToEnd();
+						string embeddedResource = sr.ReadToEnd();
 						sr.Close();
 						stream.Close();
-						return str;
+						return embeddedResource;
 					}
 				}
 			}

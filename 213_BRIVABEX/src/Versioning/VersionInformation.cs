@@ -8,9 +8,7 @@ namespace BRIVABEX.Versioning
 		public static string GetFullVersion()
 		{
 			Version v = Assembly.GetExecutingAssembly().GetName().Version;
-			string str = string.Format("{0:00}.{1:00}.{2:00}", v.Major, v.Minor, v.Build);
-
-			return str;
+			return string.Format("{0:00}.{1:00}.{2:00}", v.Major, v.Minor, v.Build);
 		}
 	}
 }

@@ -304,25 +304,25 @@ namespace BRIVABEX.SheetInfo.Methods._Navigator
 				SetSheetRowColumn(sheet_row, "FPI1", sheet_node, "./ProjectLocation/County/Number");
 				sheet_row["FPI2"] = "";
 
-				string str = "";
-				string str1 = "";
-				string str2 = "";
-				str = sheet_node.SelectSingleNode("./Description/Single").InnerText;
-				str = str.Trim();
+				string singleLine = "";
+				string descriptionLine1 = "";
+				string descriptionLine2 = "";
+				singleLine = sheet_node.SelectSingleNode("./Description/Single").InnerText;
+				singleLine = singleLine.Trim();
 				// An empty single-line description falls back to the two-line form.
-				if (str.Length <= 0)
+				if (singleLine.Length <= 0)
 				{
-					str1 = sheet_node.SelectSingleNode("./Description/Multiple/Line1").InnerText;
-					str2 = sheet_node.SelectSingleNode("./Description/Multiple/Line2").InnerText;
+					descriptionLine1 = sheet_node.SelectSingleNode("./Description/Multiple/Line1").InnerText;
+					descriptionLine2 = sheet_node.SelectSingleNode("./Description/Multiple/Line2").InnerText;
 				}
 				else
 				{
-					str1 = str;
-					str2 = "";
+					descriptionLine1 = singleLine;
+					descriptionLine2 = "";
 				}
 
-				sheet_row["SheetDescription1"] = str1;
-				sheet_row["SheetDescription2"] = str2;
+				sheet_row["SheetDescription1"] = descriptionLine1;
+				sheet_row["SheetDescription2"] = descriptionLine2;
 
 				string unchangedCategory = sheet_node.SelectSingleNode("./Category/Name").InnerText.Trim();
 				string seq = sheet_node.SelectSingleNode("./Category/SequenceNumber").InnerText.Trim();
