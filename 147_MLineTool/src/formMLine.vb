@@ -89,20 +89,20 @@ Public Class formMLine
                     String.Format("{0}", (selAlignment.EndingStation).ToString("00+##.##"))
                 Me.TextBoxEndPoint.Tag = selAlignment.EndPoint
             ElseIf AppVars.CurveEntity IsNot Nothing Then
-                Dim p1 As Point3d = AppVars.CurveEntity.StartPoint()
-                Dim p2 As Point3d = AppVars.CurveEntity.EndPoint()
-                Dim x1 As String = p1.X.ToString("0.##")
-                Dim y1 As String = p1.Y.ToString("0.##")
-                Dim z1 As String = p1.Z.ToString("0.##")
-                Dim text1 As String = String.Format("({0}, {1}, {2})", x1, y1, z1)
-                Me.TextBoxBeginPoint.Text = text1
-                Me.TextBoxBeginPoint.Tag = p1
-                Dim x2 As String = p2.X.ToString("0.##")
-                Dim y2 As String = p2.Y.ToString("0.##")
-                Dim z2 As String = p2.Z.ToString("0.##")
-                Dim text2 As String = String.Format("({0}, {1}, {2})", x2, y2, z2)
-                Me.TextBoxEndPoint.Text = text2
-                Me.TextBoxEndPoint.Tag = p2
+                Dim beginPoint As Point3d = AppVars.CurveEntity.StartPoint()
+                Dim endPoint As Point3d = AppVars.CurveEntity.EndPoint()
+                Dim x1 As String = beginPoint.X.ToString("0.##")
+                Dim y1 As String = beginPoint.Y.ToString("0.##")
+                Dim z1 As String = beginPoint.Z.ToString("0.##")
+                Dim beginPointText As String = String.Format("({0}, {1}, {2})", x1, y1, z1)
+                Me.TextBoxBeginPoint.Text = beginPointText
+                Me.TextBoxBeginPoint.Tag = beginPoint
+                Dim x2 As String = endPoint.X.ToString("0.##")
+                Dim y2 As String = endPoint.Y.ToString("0.##")
+                Dim z2 As String = endPoint.Z.ToString("0.##")
+                Dim endPointText As String = String.Format("({0}, {1}, {2})", x2, y2, z2)
+                Me.TextBoxEndPoint.Text = endPointText
+                Me.TextBoxEndPoint.Tag = endPoint
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Windows.Forms.MessageBox.Show("Error Selecting Entity: " & ex.Message)
@@ -126,9 +126,9 @@ Public Class formMLine
             If selAlignment IsNot Nothing Then
                 ' If no name matches the selected alignment, the selection is left as the combo
                 ' box sets it after binding.
-                For Each str As String In Me.comboBoxAssociateAlignment.Items
-                    If String.Equals(str, selAlignment.Name, StringComparison.CurrentCultureIgnoreCase) Then
-                        Me.comboBoxAssociateAlignment.SelectedItem = str
+                For Each alignmentName As String In Me.comboBoxAssociateAlignment.Items
+                    If String.Equals(alignmentName, selAlignment.Name, StringComparison.CurrentCultureIgnoreCase) Then
+                        Me.comboBoxAssociateAlignment.SelectedItem = alignmentName
                     End If
                 Next
 
