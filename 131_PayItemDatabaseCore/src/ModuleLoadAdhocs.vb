@@ -69,12 +69,12 @@ Module moduleLoadAdhocs
                                     If CMSplit.Length > 1 Then
                                         Dim vars As List(Of String) = getComputeMethodVariables(udefs.getComputeMethod(CMSplit(0)))
 
-                                        Dim x As Integer = 1
+                                        Dim valueIndex As Integer = 1
                                         For Each v As String In vars
                                             CType(Parms.Item(de.Key), List(Of NameValuePair)).Add(
-                                                New NameValuePair(v, CMSplit(x))
+                                                New NameValuePair(v, CMSplit(valueIndex))
                                             )
-                                            x += 1
+                                            valueIndex += 1
                                         Next
                                     End If
                                     ' Also drops any pending type 2/5 value.
@@ -120,13 +120,13 @@ Module moduleLoadAdhocs
     Private Function getComputeMethodVariables(ByVal ComputeMethod As String) As List(Of String)
         Dim vars As New List(Of String)
         Try
-            Dim x As String()
+            Dim tokens As String()
             Dim delim() As Char = "*/-+()[]".ToCharArray
-            x = ComputeMethod.Split({"="}, StringSplitOptions.None)
+            tokens = ComputeMethod.Split({"="}, StringSplitOptions.None)
 
-            x = x(1).Split(delim, StringSplitOptions.RemoveEmptyEntries)
+            tokens = tokens(1).Split(delim, StringSplitOptions.RemoveEmptyEntries)
 
-            For Each v As String In x
+            For Each v As String In tokens
                 v = v.ToLower
                 If InStr(v, "element_") < 1 Then
                     If Not IsNumeric(v) Then
@@ -151,11 +151,11 @@ Module moduleLoadAdhocs
         Dim sp As New StringPairs
         If _ea Is Nothing Then Return Nothing
 
-        Dim x As SortedList = getAdhocParms(_ea)
+        Dim adhocParms As SortedList = getAdhocParms(_ea)
         Try
             Dim icount As Integer = 0
 
-            Dim en = x.GetEnumerator()
+            Dim en = adhocParms.GetEnumerator()
             While en.MoveNext()
                 Dim de As DictionaryEntry = CType(en.Current(), DictionaryEntry)
                 icount += CType(de.Value, List(Of NameValuePair)).Count
@@ -165,33 +165,33 @@ Module moduleLoadAdhocs
 
                 sp.Add(New myStringPair(CInt(DxfCode.Start), "AeccUiQTOPayItemFormulaParameters"))
                 sp.Add(New myStringPair(CInt(DxfCode.Int16), "1"))
-                sp.Add(New myStringPair(CInt(DxfCode.Int16), x.Count))
+                sp.Add(New myStringPair(CInt(DxfCode.Int16), adhocParms.Count))
 
-                Dim x1 As DictionaryEntry
-                For Each x1 In x
-                    sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataAsciiString), x1.Key))
+                Dim parmEntry As DictionaryEntry
+                For Each parmEntry In adhocParms
+                    sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataAsciiString), parmEntry.Key))
                     Dim QF As String = "0"
-                    Dim nvp1 As NameValuePair = Nothing
+                    Dim qfPair As NameValuePair = Nothing
                     ' Only the last "qf" pair is removed; earlier ones are written as ordinary
                     ' parameters. Its value also overwrites _ea.QuantityFactor, which then becomes
                     ' the fallback for keys later in sorted order.
-                    For Each nvp As NameValuePair In CType(x1.Value, List(Of NameValuePair))
+                    For Each nvp As NameValuePair In CType(parmEntry.Value, List(Of NameValuePair))
                         If nvp.Name.ToLower = "qf" Then
                             QF = nvp.Value
                             _ea.QuantityFactor = nvp.Value
-                            nvp1 = nvp ' must keep it like this because I can not lose the fact that it is looking for the qf
+                            qfPair = nvp ' must keep it like this because I can not lose the fact that it is looking for the qf
                         End If
 
                     Next
-                    If nvp1 IsNot Nothing Then
-                        CType(x1.Value, List(Of NameValuePair)).Remove(nvp1)
+                    If qfPair IsNot Nothing Then
+                        CType(parmEntry.Value, List(Of NameValuePair)).Remove(qfPair)
                     End If
 
                     ' The +1 counts the QF pair always written after the loop, so two parameters
                     ' give 3.
-                    sp.Add(New myStringPair(CInt(DxfCode.Int16), CType(x1.Value, List(Of NameValuePair)).Count + 1))
+                    sp.Add(New myStringPair(CInt(DxfCode.Int16), CType(parmEntry.Value, List(Of NameValuePair)).Count + 1))
 
-                    For Each nvp As NameValuePair In CType(x1.Value, List(Of NameValuePair))
+                    For Each nvp As NameValuePair In CType(parmEntry.Value, List(Of NameValuePair))
                         sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataAsciiString), nvp.Name))
                         sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataReal), CDbl(nvp.Value)))
                     Next
@@ -213,7 +213,7 @@ Module moduleLoadAdhocs
             End If
             sp.Add(New myStringPair(CInt(DxfCode.Start), "AeccUiQTOEntityPayItemData"))
 
-            Dim en2 = x.GetEnumerator()
+            Dim en2 = adhocParms.GetEnumerator()
             While en2.MoveNext()
                 Dim de As DictionaryEntry = CType(en2.Current(), DictionaryEntry)
                 sp.Add(New myStringPair(CInt(DxfCode.Int16), "2"))
