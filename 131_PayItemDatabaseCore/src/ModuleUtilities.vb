@@ -21,11 +21,11 @@ Module moduleUtilities
 
     End Function
 
-    Public Function Compress(ByRef s1 As String) As String
+    Public Function Compress(ByRef value As String) As String
         Dim s As String = ""
         Try
 
-            For Each t As String In Split(s1, " ")
+            For Each t As String In Split(value, " ")
                 If Not t = "" Then s = s & t & " "
             Next
 
@@ -36,7 +36,7 @@ Module moduleUtilities
         Catch ex As Exception
 
         End Try
-        Return s1
+        Return value
 
     End Function
 

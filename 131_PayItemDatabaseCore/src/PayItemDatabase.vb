@@ -179,15 +179,15 @@ End Class
             Using sr As New FileStream(InputName, FileMode.Open, FileAccess.Read)
 
                 Dim Serial As New XmlSerializer(GetType(PayitemCategory))
-                Dim payitem1 As PayitemCategory
-                payitem1 = CType(Serial.Deserialize(sr), PayitemCategory)
+                Dim rootCategory As PayitemCategory
+                rootCategory = CType(Serial.Deserialize(sr), PayitemCategory)
 
-                payitem1.Filename = InputName
+                rootCategory.Filename = InputName
 
-                Dim cats() As PayitemCategory = payitem1.Categories
-                payitem1.RecurseCategories(cats)
+                Dim cats() As PayitemCategory = rootCategory.Categories
+                rootCategory.RecurseCategories(cats)
 
-                Return payitem1
+                Return rootCategory
             End Using
 
         Catch enf As FileNotFoundException
@@ -310,8 +310,7 @@ End Class
 
         Dim Found As Boolean = PayItemsList.Contains(pi, pic)
         If Found Then
-            Dim x As Payitem = PayItemsList.Find(AddressOf FindPayItem)
-            Return x
+            Return PayItemsList.Find(AddressOf FindPayItem)
         End If
         Return Nothing
 

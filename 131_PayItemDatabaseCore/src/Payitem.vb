@@ -62,8 +62,8 @@ Public Class Payitem
             End If
 
             results = New Autodesk.AutoCAD.DatabaseServices.ResultBuffer
-            Dim s1 As StringPairs = Nothing
-            s1 = LoadAdhocStringPairs(Me.Attributes)
+            Dim adhocPairs As StringPairs = Nothing
+            adhocPairs = LoadAdhocStringPairs(Me.Attributes)
 
             ' first record is the schema name
             results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(1001, "ZalroRa"))
@@ -97,10 +97,10 @@ Public Class Payitem
                 Next
             End If
 
-            For Each o As Object In s1
+            For Each pair As Object In adhocPairs
                 ' The late-bound String1 supplies the group code and String2 the value. These
                 ' records come after the counted ones.
-                results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(o.String1, o.String2))
+                results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(pair.String1, pair.String2))
             Next
 
         Catch
