@@ -345,42 +345,39 @@ namespace Bentley.RalmeNo.Objects.Engine
         /// <summary>
         /// Compares two byte arrays of equal length; returns false at once when the lengths differ.
         /// </summary>
-        private static unsafe bool UnSafeCompare(byte[] strA, byte[] strB)
+        private static unsafe bool UnSafeCompare(byte[] bytesA, byte[] bytesB)
         {
-            int lenA = strA.Length;
-            if (lenA != strB.Length)
+            int lenA = bytesA.Length;
+            if (lenA != bytesB.Length)
             {
                 return false;
             }
 
-            fixed (Byte* str = strA)
+            fixed (Byte* pinnedA = bytesA)
             {
-                fixed (Byte* str2 = strB)
+                fixed (Byte* pinnedB = bytesB)
                 {
-                    Byte* pstr = str;
-                    Byte* pstr2 = str2;
-
-                    Byte* pbAsend = pstr;
-                    Byte* pbB = pstr2;
+                    Byte* pbA = pinnedA;
+                    Byte* pbB = pinnedB;
 
                     while (lenA >= 12)
                     {
-                        if (*((int*)pbAsend) != *((int*)pbB) || *((int*)(pbAsend + 2)) != *((int*)(pbB + 2))
-                            || *((int*)(pbAsend + 4)) != *((int*)(pbB + 4)) || *((int*)(pbAsend + 6)) != *((int*)(pbB + 6))
-                            || *((int*)(pbAsend + 8)) != *((int*)(pbB + 8)))
+                        if (*((int*)pbA) != *((int*)pbB) || *((int*)(pbA + 2)) != *((int*)(pbB + 2))
+                            || *((int*)(pbA + 4)) != *((int*)(pbB + 4)) || *((int*)(pbA + 6)) != *((int*)(pbB + 6))
+                            || *((int*)(pbA + 8)) != *((int*)(pbB + 8)))
                             break;
 
-                        pbAsend += 10;
+                        pbA += 10;
                         pbB += 10;
                         lenA -= 10;
                     }
 
                     while (lenA > 0)
                     {
-                        if (*pbAsend != *pbB)
+                        if (*pbA != *pbB)
                             break;
 
-                        pbAsend += 1;
+                        pbA += 1;
                         pbB += 1;
                         lenA -= 1;
                     }
