@@ -209,11 +209,11 @@ Public Class PayitemCategory
     Private Function RecursePayitems(ByVal category As PayitemCategory, ByVal piname As String) As Payitem
         ' called if we recurse to the bottom of the category as well as if the incoming category does not have categories.
         If category.PayItems IsNot Nothing Then
-            For Each Payitem2 As Payitem In category.PayItems
+            For Each candidate As Payitem In category.PayItems
                 ' This match is exact and case-sensitive, unlike SearchForPayItem, which trims and
                 ' ignores case.
-                If Payitem2.Attributes.Id = piname Then
-                    Return Payitem2
+                If candidate.Attributes.Id = piname Then
+                    Return candidate
                 End If
             Next
         End If
@@ -316,8 +316,8 @@ Public Class Payitem
             End If
 
             results = New Autodesk.AutoCAD.DatabaseServices.ResultBuffer
-            Dim s1 As StringPairs = Nothing
-            s1 = LoadAdhocStringPairs(Me.Attributes)
+            Dim adhocPairs As StringPairs = Nothing
+            adhocPairs = LoadAdhocStringPairs(Me.Attributes)
 
             ' first record is the schema name
             results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(1001, "ZalroRa"))
@@ -351,10 +351,10 @@ Public Class Payitem
                 Next
             End If
 
-            For Each o As Object In s1
+            For Each pair As Object In adhocPairs
                 ' The late-bound String1 supplies the group code and String2 the value. These
                 ' records come after the counted ones.
-                results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(o.String1, o.String2))
+                results.Add(New Autodesk.AutoCAD.DatabaseServices.TypedValue(pair.String1, pair.String2))
             Next
 
         Catch

@@ -131,13 +131,13 @@ Module moduleLoadAdhocs
         End If
         Dim Parms As SortedList = getAdhocParms(_ea)
         Try
-            Dim l As Integer = 0
+            Dim pairCount As Integer = 0
             For Each _parm As DictionaryEntry In Parms
-                l = l + CType(_parm.Value, List(Of NameValuePair)).Count
+                pairCount = pairCount + CType(_parm.Value, List(Of NameValuePair)).Count
             Next
             ' The formula block is written only if some pair exists. The entity data block below
             ' is always written.
-            If l > 0 Then
+            If pairCount > 0 Then
                 sp.Add(New myStringPair(1001, "AeccUiQTOPayItemFormulaParameters"))
                 sp.Add(New myStringPair(1070, "1"))
                 sp.Add(New myStringPair(1070, Parms.Count))

@@ -21,21 +21,21 @@ Module moduleUtilities
         Return True
     End Function
     ''' <summary>
-    ''' Collapses runs of spaces to one and trims. Tabs are kept, and s1 is not changed.
+    ''' Collapses runs of spaces to one and trims. Tabs are kept, and value is not changed.
     ''' </summary>
-    Public Function Compress(ByRef s1 As String) As String
+    Public Function Compress(ByRef value As String) As String
         Dim newString As String = ""
         Try
-            For Each s As String In Split(s1, " ")
+            For Each s As String In Split(value, " ")
                 If s <> "" Then
                     newString = newString & s & " "
                 End If
             Next
             Return Trim(newString)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            Return s1
+            Return value
         Catch ex As Exception
-            Return s1
+            Return value
         End Try
 
     End Function
