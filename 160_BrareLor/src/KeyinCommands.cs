@@ -139,17 +139,17 @@ namespace BrareLor {
                     ws.Column("D").Width = 40;
                     ws.Column("E").Width = 20;
                     ws.Column("F").Width = 20;
-                    foreach (DrainageOutfallObject obj in outfallObjects) {
-                        ws.Cell("A" + row.ToString()).Value = obj.OutfallInfo;
-                        ws.Cell("B" + row.ToString()).Value = obj.Description;
+                    foreach (DrainageOutfallObject outfall in outfallObjects) {
+                        ws.Cell("A" + row.ToString()).Value = outfall.OutfallInfo;
+                        ws.Cell("B" + row.ToString()).Value = outfall.Description;
                         // string.Format writes null as empty, so an element with neither
                         // coordinate gives ", ".
-                        ws.Cell("C" + row.ToString()).Value = string.Format("{0}, {1}", obj.Latitude, obj.Longitude);
+                        ws.Cell("C" + row.ToString()).Value = string.Format("{0}, {1}", outfall.Latitude, outfall.Longitude);
                         // For example, "CL-1 / 10+00 / 25" is alignment, station and offset. If
                         // all three are missing, the cell reads " /  / ".
-                        ws.Cell("D" + row.ToString()).Value = string.Format("{0} / {1} / {2}", obj.AssociatedAlignment, obj.Station, obj.Offset);
-                        ws.Cell("E" + row.ToString()).Value = obj.DrainageArea;
-                        ws.Cell("F" + row.ToString()).Value = obj.ReceivingWater;
+                        ws.Cell("D" + row.ToString()).Value = string.Format("{0} / {1} / {2}", outfall.AssociatedAlignment, outfall.Station, outfall.Offset);
+                        ws.Cell("E" + row.ToString()).Value = outfall.DrainageArea;
+                        ws.Cell("F" + row.ToString()).Value = outfall.ReceivingWater;
                         row++;
                     }
                     try {
