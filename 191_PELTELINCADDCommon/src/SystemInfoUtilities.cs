@@ -189,8 +189,8 @@ namespace PELTELIN.CADD.Common
 
             // Each %NAME% is replaced only if that variable exists; unknown names stay as written.
             string str = "My system drive is %SystemDrive% and my system root is %SystemRoot%";
-            string str2 = Environment.ExpandEnvironmentVariables(str);
-            Console.WriteLine("ExpandEnvironmentVariables: {0}  {1}", newline, str2);
+            string expanded = Environment.ExpandEnvironmentVariables(str);
+            Console.WriteLine("ExpandEnvironmentVariables: {0}  {1}", newline, expanded);
 
             // Prints an empty value when TEMP is not set, because the missing variable comes back
             // as null.
@@ -208,8 +208,8 @@ namespace PELTELIN.CADD.Common
             Console.WriteLine("GetFolderPath: {0}", Environment.GetFolderPath(Environment.SpecialFolder.System));
 
             // On Windows these are drive roots such as "C:\", joined with commas.
-            string[] str3 = Environment.GetLogicalDrives();
-            Console.WriteLine("GetLogicalDrives: {0}", String.Join(", ", str3));
+            string[] drives = Environment.GetLogicalDrives();
+            Console.WriteLine("GetLogicalDrives: {0}", String.Join(", ", drives));
         }
     }
 }
