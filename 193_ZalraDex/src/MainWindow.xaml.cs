@@ -353,10 +353,10 @@ namespace ZalraDex
                     // file is deleted once the dialog call returns.
                     String tmpFullFilePath = Path.GetTempPath() + @"TempPointReport.csv";
                     StringBuilder outPath = new StringBuilder(1024);
-                    uint flag = 2241;
+                    uint saveDialogFlags = 2241;
                     File.WriteAllText(tmpFullFilePath, csvContent.ToString());
                     var retSave = ODOTPWWrappers.PWWrappers.aaApi_SaveDocumentDlg2((System.IntPtr) 0, NULL,
-                    flag, ref theObjectId, ref theObjectRevisionId, tmpFullFilePath, "PointReport.csv", "PointReport",
+                    saveDialogFlags, ref theObjectId, ref theObjectRevisionId, tmpFullFilePath, "PointReport.csv", "PointReport",
                     "PointReport.csv", "CSV (Comma delimited) (*.csv)", (System.IntPtr)0, (System.IntPtr)0, outPath,1024);
                     File.Delete(tmpFullFilePath);
                     return;
