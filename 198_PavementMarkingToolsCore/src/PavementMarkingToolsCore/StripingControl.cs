@@ -1080,8 +1080,8 @@ namespace PavementMarkingToolsCore
         private void SetAlignmentComboBox(Alignment alignment)
         {
             var itemsSource = new List<string>();
-            foreach (var obj in AlignmentComboBox.Items)
-                itemsSource.Add(obj.ToString());
+            foreach (var item in AlignmentComboBox.Items)
+                itemsSource.Add(item.ToString());
 
             // The combo shows the alignment by setting its Text to the alignment name. The match
             // relies on the items displaying their Key.
