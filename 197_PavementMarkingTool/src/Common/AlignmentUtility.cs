@@ -468,14 +468,14 @@ public static partial class AlignmentUtility
         return false;
     }
 
-    public static double ConvertMasterToMeter(double num)
+    public static double ConvertMasterToMeter(double masterValue)
     {
-        return num * Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
+        return masterValue * Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
     }
 
-    public static double ConvertMeterToMaster(double num)
+    public static double ConvertMeterToMaster(double meterValue)
     {
-        return num / Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
+        return meterValue / Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
     }
 
     public static string GetStation(Alignment alignment, DPoint3d point, int precision)

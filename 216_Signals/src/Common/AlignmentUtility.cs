@@ -550,18 +550,18 @@ namespace Common
             return false;
         }
 
-        public static double ConvertMasterToMeter(double num)
+        public static double ConvertMasterToMeter(double masterValue)
         {
             double masterUnitsToMeters = Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
             // The alignment geometry is in meters and drawing points are in master units. Example:
             // with a factor of 0.3048, 100 master units is 30.48 m.
-            return num * masterUnitsToMeters;
+            return masterValue * masterUnitsToMeters;
         }
 
-        public static double ConvertMeterToMaster(double num)
+        public static double ConvertMeterToMaster(double meterValue)
         {
             double masterUnitsToMeters = Bentley.RalmeNo.Formatting.FormatSettingsConstants.GetMasterUnitsToMeters();
-            return num / masterUnitsToMeters;
+            return meterValue / masterUnitsToMeters;
         }
 
         /// <summary>

@@ -350,9 +350,9 @@ namespace Common.Drawing
 
             // All lines go into one text element, so their spacing depends on the LineSpacing set
             // earlier.
-            TextHandlerBase text1 = TextHandlerBase.CreateElement(null, textBlock);
-            ElementUtility.SetSymbologyByLevel(text1, LabelLayer);
-            Children.Add(text1);
+            TextHandlerBase textElement = TextHandlerBase.CreateElement(null, textBlock);
+            ElementUtility.SetSymbologyByLevel(textElement, LabelLayer);
+            Children.Add(textElement);
 
             return CreateCell(Children); ;
         }
