@@ -610,7 +610,7 @@ namespace Bentley.RalmeNo.Objects
                     // The child hasn't been copied. If we have a mapping, we try to get the equivalent.
                     if (m_contextMapping != null)
                     {
-                        copy = m_contextMapping.GetEquivalent(child as object);
+                        copy = m_contextMapping.GetEquivalent(child);
                         
                         if ((copy != null) && !list.Contains(copy))
                         {
@@ -656,7 +656,7 @@ namespace Bentley.RalmeNo.Objects
                     // The child hasn't been copied. If we have a mapping, we try to get the equivalent.
                     if (m_contextMapping != null)
                     {
-                        copy = m_contextMapping.GetEquivalent(child as object);
+                        copy = m_contextMapping.GetEquivalent(child);
 
                         if (copy != null && !list.Contains(copy))
                         {
