@@ -2404,12 +2404,12 @@ Public Class GraphicsPlane
         Dim iHeight, iWidth As Double
 
         Try
-            Dim str As String = e.Button.Name
-            If str = Me.toolBarZoomDynamic.Name Then
+            Dim buttonName As String = e.Button.Name
+            If buttonName = Me.toolBarZoomDynamic.Name Then
                 cmd = CommandState.ZOOMDYNAMIC
                 ShowMeasurementToolStripMenuItem.Checked = False
                 ShowElevationToolStripMenuItem.Checked = False
-            ElseIf str = toolBarZoomAll.Name Then
+            ElseIf buttonName = toolBarZoomAll.Name Then
                 cmd = CommandState.ZOOMEXTENTS
                 If Me.CrossSectionObjects.Count > 0 Then
                     ZoomToDesignObjects(moduleMain.frmMain.CheckBoxZoomToDesign.Checked)
@@ -2419,7 +2419,7 @@ Public Class GraphicsPlane
                     RedrawAll()
                 End If
 
-            ElseIf str = toolBarZoomIn.Name Then
+            ElseIf buttonName = toolBarZoomIn.Name Then
                 ' iHeight holds a quarter of the X span and iWidth a quarter of the Y span. Zoom
                 ' in removes a quarter from each side, halving the window (200 to 100). Zoom out
                 ' adds a quarter to each side (200 to 300), so one step in and one step out do not
@@ -2428,36 +2428,36 @@ Public Class GraphicsPlane
                 iWidth = (extentsY - originY) / 4
                 ZoomCoordinates(originX + iHeight, originY + iWidth, extentsX - iHeight, extentsY - iWidth)
                 RedrawAll()
-            ElseIf str = toolBarZoomOut.Name Then
+            ElseIf buttonName = toolBarZoomOut.Name Then
                 iHeight = (extentsX - originX) / 4
                 iWidth = (extentsY - originY) / 4
                 ZoomCoordinates(originX - iHeight, originY - iWidth, extentsX + iHeight, extentsY + iWidth)
                 RedrawAll()
-            ElseIf str = Me.ToolBarNext.Name Then
+            ElseIf buttonName = Me.ToolBarNext.Name Then
                 ' The index moves first and SetViewByIndex clamps it. Previous at 0 stays at 0,
                 ' and Next past the end stays on the last view.
                 iViewNdx += 1
                 cmd = CommandState.ZOOMNEXT
                 SetViewByIndex(iViewNdx)
-            ElseIf str = ToolBarPrevious.Name Then
+            ElseIf buttonName = ToolBarPrevious.Name Then
                 iViewNdx -= 1
                 cmd = CommandState.ZOOMPREV
                 SetViewByIndex(iViewNdx)
-            ElseIf str = Me.toolBarZoomReCenter.Name Then
+            ElseIf buttonName = Me.toolBarZoomReCenter.Name Then
                 ' Re-center only arms the command; the next mouse-up on the plane performs the
                 ' move.
                 cmd = CommandState.ZOOMCENTER
 
-            ElseIf str = Me.ToolBarButtonLeft.Name Then
+            ElseIf buttonName = Me.ToolBarButtonLeft.Name Then
                 cmd = CommandState.ZOOMLEFT
                 MoveWindow()
-            ElseIf str = Me.ToolBarButtonRight.Name Then
+            ElseIf buttonName = Me.ToolBarButtonRight.Name Then
                 cmd = CommandState.ZOOMRIGHT
                 MoveWindow()
-            ElseIf str = Me.ToolBarButtonUp.Name Then
+            ElseIf buttonName = Me.ToolBarButtonUp.Name Then
                 cmd = CommandState.ZOOMUP
                 MoveWindow()
-            ElseIf str = Me.ToolBarButtonDown.Name Then
+            ElseIf buttonName = Me.ToolBarButtonDown.Name Then
                 cmd = CommandState.ZOOMDOWN
                 MoveWindow()
             End If

@@ -84,16 +84,16 @@ Public Class formMain
     End Sub
 
     Private Sub ReadmeToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReadmeToolStripMenuItem.Click
-        Dim obj As New formBrowser
-        obj.ShowDialog(Me)
+        Dim browser As New formBrowser
+        browser.ShowDialog(Me)
     End Sub
     Private Sub LogFileToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LogFileToolStripMenuItem.Click
         moduleMain.OpenLogFile()
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
-        Dim obj As New AboutBox1
-        obj.ShowDialog(Me)
+        Dim aboutBox As New AboutBox1
+        aboutBox.ShowDialog(Me)
     End Sub
 
     Private Sub ContextMenuStripTreeView_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ContextMenuStripTreeView.Opening

@@ -1015,14 +1015,14 @@ Module moduleLoadXML
             ' @pntSurv attribute: Monument type styling
             ' @pointGeometry attribute: 
 
-            Dim text As String = current.Name
+            Dim groupText As String = current.Name
 
             If current.Attributes.GetNamedItem("name") IsNot Nothing Then
-                text &= " - " & current.Attributes.GetNamedItem("name").Value
+                groupText &= " - " & current.Attributes.GetNamedItem("name").Value
             End If
 
 
-            Dim cgGroup As New TreeNode(text, 0, 0)
+            Dim cgGroup As New TreeNode(groupText, 0, 0)
             cgGroup.Checked = True
 
 
