@@ -55,23 +55,23 @@ namespace Bentley.RalmeNo.LinearGeometry
             {
                 // The array is sized from the count taken here. The enumerator reads Count again
                 // on each step.
-                int num = NativeLinearGeometry.GetCount(this.m_linearPointsP);
-                DPoint3d[] array = new DPoint3d[num];
+                int pointCount = NativeLinearGeometry.GetCount(this.m_linearPointsP);
+                DPoint3d[] array = new DPoint3d[pointCount];
                 System.Collections.IEnumerator enumerator = this.GetEnumerator();
                 enumerator.Reset();
                 // Starts at -1 and is pre-incremented, so the first point goes into slot 0. An
                 // empty collection returns a zero-length array.
-                int num2 = -1;
+                int pointIndex = -1;
                 if (enumerator.MoveNext())
                 {
                     do
                     {
-                        ++num2;
+                        ++pointIndex;
                         // The non-generic Current returns object, so the cast recovers the
                         // LinearPoint.
                         LinearPoint linearPoint = enumerator.Current as LinearPoint;
                         DPoint3d pointOnExtension = linearPoint.PointOnExtension;
-                        array[num2] = pointOnExtension;
+                        array[pointIndex] = pointOnExtension;
                     }
                     while (enumerator.MoveNext());
                 }
@@ -610,14 +610,14 @@ namespace Bentley.RalmeNo.LinearGeometry
                 points[2] = range.High;
                 points[3].X = range.High.X;
                 points[3].Y = range.High.Y;
-                double num = 0.0;
+                double maxDistance = 0.0;
                 int i = 0;
                 do
                 {
-                    double num2 = points[i].DistanceXY(origin);
-                    if (num2 > num)
+                    double distance = points[i].DistanceXY(origin);
+                    if (distance > maxDistance)
                     {
-                        num = num2;
+                        maxDistance = distance;
                     }
                     i++;
                 }
@@ -625,7 +625,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 // Normalizing first makes the incoming length of vect irrelevant; only its
                 // direction is used.
                 vect.NormalizeInPlace();
-                vect.ScaleInPlace(num * 2.0);
+                vect.ScaleInPlace(maxDistance * 2.0);
                 DPoint3d endPoint = DPoint3d.Add(origin, vect);
                 Line otherElement = Line.Create1(origin, endPoint);
                 return Intersect(otherElement, ptToPtTolerance);
@@ -738,17 +738,15 @@ namespace Bentley.RalmeNo.LinearGeometry
             /// </summary>
             public unsafe bool Equals(object obj, double tolerance)
             {
-                bool flag = this.GetType() != obj.GetType();
                 bool result;
-                if (flag)
+                if (this.GetType() != obj.GetType())
                 {
                     result = false;
                 }
                 else
                 {
                     LinearElement otherEl = obj as LinearElement;
-                    bool flag2 = otherEl == null;
-                    if (flag2)
+                    if (otherEl == null)
                     {
                         result = false;
                     }
@@ -757,15 +755,13 @@ namespace Bentley.RalmeNo.LinearGeometry
                         // A wrapper without a native element cannot be compared, so this throws
                         // rather than returning false.
                         IBcLinearEl* ptr = this.getBcLinearEl();
-                        bool flag3 = ptr == null;
-                        if (flag3)
+                        if (ptr == null)
                         {
                             throw new Exception("No native element reference.");
                         }
 
                         IBcLinearEl* ptr2 = otherEl.getBcLinearEl();
-                        bool flag4 = ptr2 == null;
-                        if (flag4)
+                        if (ptr2 == null)
                         {
                             throw new Exception("No native element reference.");
                         }
@@ -781,9 +777,8 @@ namespace Bentley.RalmeNo.LinearGeometry
             public override unsafe bool Equals(object otherObject)
             {
                 LinearElement otherEl = otherObject as LinearElement;
-                bool flag = otherEl == null;
                 bool result;
-                if (flag)
+                if (otherEl == null)
                 {
                     result = false;
                 }
@@ -792,15 +787,13 @@ namespace Bentley.RalmeNo.LinearGeometry
                     // Throws when either side has no native element. A non-LinearElement argument
                     // still returns false before this check.
                     IBcLinearEl* ptr = this.getBcLinearEl();
-                    bool flag2 = ptr == null;
-                    if (flag2)
+                    if (ptr == null)
                     {
                         throw new Exception("No native element reference.");
                     }
 
                     IBcLinearEl* ptr2 = otherEl.getBcLinearEl();
-                    bool flag3 = ptr2 == null;
-                    if (flag3)
+                    if (ptr2 == null)
                     {
                         throw new Exception("No native element reference.");
                     }
@@ -888,11 +881,10 @@ namespace Bentley.RalmeNo.LinearGeometry
                     case PointSelectionOption.Ends:
                         {
                             // Ends means the points at distance 0 and at the full Length.
-                            double num3 = this.Length;
                             double[] distArray = new double[]
                             {
                                 0.0,
-                                num3,
+                                this.Length,
                             };
                             double tolerance = Base.__TOL__;
                             return this.StrokeByDistances(distArray, tolerance);
