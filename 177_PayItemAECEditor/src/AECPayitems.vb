@@ -56,11 +56,11 @@ Public Class AECPayItems
         Dim InStream As System.IO.StreamReader
         Try
             InStream = New System.IO.StreamReader(InputName)
-            Dim x As XmlSerializer = New XmlSerializer(GetType(AECPayItems))
+            Dim serializer As XmlSerializer = New XmlSerializer(GetType(AECPayItems))
             Try
                 ' Filename is XmlIgnore, so it is set here after loading. A later Write() with no
                 ' name saves back to this same path.
-                Dim output As AECPayItems = DirectCast(x.Deserialize(New NamespaceIgnore(InStream)), AECPayItems)
+                Dim output As AECPayItems = DirectCast(serializer.Deserialize(New NamespaceIgnore(InStream)), AECPayItems)
                 output.Filename = InputName
                 Return output
             Catch ex As Exception
@@ -82,8 +82,8 @@ Public Class AECPayItems
             ' The existing file is overwritten, not appended to. True is returned only after the
             ' writer has been disposed.
             Using Outstream As New System.IO.StreamWriter(OutputName, False)
-                Dim x As XmlSerializer = New XmlSerializer(GetType(AECPayItems))
-                x.Serialize(Outstream, Me)
+                Dim serializer As XmlSerializer = New XmlSerializer(GetType(AECPayItems))
+                serializer.Serialize(Outstream, Me)
             End Using
             Return True
         Catch uae As System.UnauthorizedAccessException
@@ -170,8 +170,8 @@ Public Class AECPayItems
         ''' original, so editing one edits both. Index, Found and Tag are not copied.
         ''' </summary>
         Public Function Clone() As PayItem
-            Dim tmp As PayItem = New PayItem
-            With tmp
+            Dim copy As PayItem = New PayItem
+            With copy
                 .PayItemID = New PayItemReferencePayItemPayItemID
                 .PayItemID.ID = PayItemID.ID
                 .PayItemID.Type = PayItemID.Type
@@ -207,7 +207,7 @@ Public Class AECPayItems
                 End If
 
             End With
-            Return tmp
+            Return copy
         End Function
         Private quantityFactorField As String
         Private roundingField As String
@@ -236,8 +236,8 @@ Public Class AECPayItems
             Try
                 Dim OutStream As New System.IO.StreamWriter(fn, False)
                 Try
-                    Dim x As XmlSerializer = New XmlSerializer(GetType(PayItem))
-                    x.Serialize(OutStream, Me)
+                    Dim serializer As XmlSerializer = New XmlSerializer(GetType(PayItem))
+                    serializer.Serialize(OutStream, Me)
                 Catch ex As Exception
                     MsgBox("Failed to open stream for data. " & "Reason: " & ex.Message)
                 Finally

@@ -44,14 +44,13 @@ Module moduleUtilities
         Return Trim(s).Replace("""", "")
     End Function
     Public Function Quote(s As String) As String
-        Dim r As String = """" & Trim(s) & """"
-        Return r
+        Return """" & Trim(s) & """"
     End Function
-    Public Function Compress(ByRef s1 As String) As String
+    Public Function Compress(ByRef value As String) As String
         Dim result As String = ""
         Try
             ' Runs of spaces give empty parts, which are skipped; "a   b " becomes "a b".
-            Dim parts() = Split(s1, " ")
+            Dim parts() = Split(value, " ")
             For Each p In parts
                 If p <> "" Then
                     result = result & p & " "
@@ -62,7 +61,7 @@ Module moduleUtilities
         Catch ex As Exception
 
         End Try
-        Return s1
+        Return value
     End Function
  
  
