@@ -37,9 +37,9 @@ namespace Bentley.TerrainModelNET
         {
             get
             {
-                long num = utorMdlBcdtmFeatureGetUserTag(m_dtmFeature);
+                long userTag = utorMdlBcdtmFeatureGetUserTag(m_dtmFeature);
                 GC.KeepAlive(this);
-                return num;
+                return userTag;
             }
         }
 
@@ -202,11 +202,11 @@ namespace Bentley.TerrainModelNET
             // The point count is read on every call, so the range follows the native line's
             // current state. An enumerator at -1 over 3 points yields indices 0, 1 and 2. With 0
             // points, the first call returns false.
-            int num = utorMdlBcdtmDrapedLineGetNumPoints(m_dtmDrapedLine);
-            int num2 = m_index;
-            if (num2 < num - 1)
+            int pointCount = utorMdlBcdtmDrapedLineGetNumPoints(m_dtmDrapedLine);
+            int currentIndex = m_index;
+            if (currentIndex < pointCount - 1)
             {
-                m_index = num2 + 1;
+                m_index = currentIndex + 1;
                 GC.KeepAlive(this);
                 return true;
             }
@@ -305,9 +305,9 @@ namespace Bentley.TerrainModelNET
                     // A null handle is treated as a disposed mesh.
                     throw new Exception("Mesh was disposed");
                 }
-                int num = utorMdlBcdtmMeshGetPointCount(mesh);
+                int pointCount = utorMdlBcdtmMeshGetPointCount(mesh);
                 GC.KeepAlive(this);
-                return num;
+                return pointCount;
             }
         }
 
@@ -323,9 +323,9 @@ namespace Bentley.TerrainModelNET
                 {
                     throw new Exception("Mesh was disposed");
                 }
-                int num = utorMdlBcdtmMeshGetFaceCount(mesh);
+                int faceCount = utorMdlBcdtmMeshGetFaceCount(mesh);
                 GC.KeepAlive(this);
-                return num;
+                return faceCount;
             }
         }
 
@@ -365,49 +365,49 @@ namespace Bentley.TerrainModelNET
                 // to v0.
                 for (int j = 0; j < 3; j++)
                 {
-                    int num;
+                    int sideEndIndex;
                     if (j < 2)
                     {
-                        num = GetFace(i).GetMeshPointIndex(j + 1);
+                        sideEndIndex = GetFace(i).GetMeshPointIndex(j + 1);
                     }
                     else
                     {
-                        num = GetFace(i).GetMeshPointIndex(0);
+                        sideEndIndex = GetFace(i).GetMeshPointIndex(0);
                     }
                     // Orders the pair so that the same edge met from either face lands in the same
                     // slot.
-                    if (meshPointIndex < num)
+                    if (meshPointIndex < sideEndIndex)
                     {
                         if (array[meshPointIndex] == null)
                         {
                             array[meshPointIndex] = new ArrayList();
-                            array[meshPointIndex].Add(num);
+                            array[meshPointIndex].Add(sideEndIndex);
                             m_edgeCount++;
                         }
-                        else if (!array[meshPointIndex].Contains(num))
+                        else if (!array[meshPointIndex].Contains(sideEndIndex))
                         {
-                            array[meshPointIndex].Add(num);
+                            array[meshPointIndex].Add(sideEndIndex);
                             m_edgeCount++;
                         }
                     }
-                    else if (array[num] == null)
+                    else if (array[sideEndIndex] == null)
                     {
-                        array[num] = new ArrayList();
-                        array[num].Add(meshPointIndex);
+                        array[sideEndIndex] = new ArrayList();
+                        array[sideEndIndex].Add(meshPointIndex);
                         m_edgeCount++;
                     }
-                    else if (!array[num].Contains(meshPointIndex))
+                    else if (!array[sideEndIndex].Contains(meshPointIndex))
                     {
-                        array[num].Add(meshPointIndex);
+                        array[sideEndIndex].Add(meshPointIndex);
                         m_edgeCount++;
                     }
                     // The end of this side becomes the start of the next one.
-                    meshPointIndex = num;
+                    meshPointIndex = sideEndIndex;
                 }
             }
             // Edges come out sorted by smaller endpoint, then in the order they were first met.
             m_edges = new MeshEdge[m_edgeCount];
-            int num2 = 0;
+            int edgeIndex = 0;
             for (int i = 0; i < array.Length; i++)
             {
                 ArrayList arrayList = array[i];
@@ -415,8 +415,8 @@ namespace Bentley.TerrainModelNET
                 {
                     for (int j = 0; j < arrayList.Count; j++)
                     {
-                        m_edges[num2] = new MeshEdge(i, (int)array[i][j]);
-                        num2++;
+                        m_edges[edgeIndex] = new MeshEdge(i, (int)array[i][j]);
+                        edgeIndex++;
                     }
                 }
             }
