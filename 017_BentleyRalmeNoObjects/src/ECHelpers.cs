@@ -270,12 +270,12 @@ namespace Bentley.RalmeNo.Objects
 
         #region WriteSchema Methods
 
-        private static ECSchemaXmlStreamWriter OpenXMLWriter(IECSchema schema, string filePath, IList<String> l)
+        private static ECSchemaXmlStreamWriter OpenXMLWriter(IECSchema schema, string filePath, IList<String> fileNames)
             {
             // The name is added to the list before the file is opened, so a failing FileStream
             // still leaves the name in the caller's list.
             string schemaFileName = Bentley.ECObjects.ECObjects.FormatFullSchemaName(schema) + ".ecschema.xml";
-            l.Add(schemaFileName);
+            fileNames.Add(schemaFileName);
             return new ECSchemaXmlStreamWriter(new FileStream(Path.Combine(filePath, schemaFileName), FileMode.Create));
             }
 
@@ -348,7 +348,7 @@ namespace Bentley.RalmeNo.Objects
         /// </summary>
         public static IList<String> WriteSchema(IECSchema schema, string filePath, bool formatted, bool wipeProductInfo = false)
             {
-            var l = new List<string>();
+            var fileNames = new List<string>();
             // A null path falls back to a CIF_Model_Schema folder under the user temp path.
             // CreateDirectory does nothing if that folder already exists.
             if (filePath == null)
@@ -356,7 +356,7 @@ namespace Bentley.RalmeNo.Objects
                 filePath = Path.Combine(Path.GetTempPath(), "CIF_Model_Schema");
                 Directory.CreateDirectory(filePath);
                 }
-            ECSchemaXmlStreamWriter xmlWriter = OpenXMLWriter(schema, filePath, l);
+            ECSchemaXmlStreamWriter xmlWriter = OpenXMLWriter(schema, filePath, fileNames);
             xmlWriter.Unformatted = !formatted;
             WriteSchemaInternal(schema, xmlWriter, false, wipeProductInfo);
             // The writer must be closed before references are written. Otherwise the file stays
@@ -367,9 +367,9 @@ namespace Bentley.RalmeNo.Objects
                 {
                 // wipeProductInfo and formatting are passed down, so every referenced schema file
                 // is written the same way.
-                l.AddRange(WriteSchema(referencedSchema, filePath, formatted, wipeProductInfo));
+                fileNames.AddRange(WriteSchema(referencedSchema, filePath, formatted, wipeProductInfo));
                 }
-            return l;
+            return fileNames;
             }
 
         #endregion
