@@ -414,26 +414,26 @@ namespace PlaceBlockGroupCore
 
             if(payitems.Count == 1)
             {
-                var v = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
-                LoadCenterBlock(v);
+                var payItem = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
+                LoadCenterBlock(payItem);
             }
 
             if(payitems.Count == 2)
             {
-                var v = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
-                LoadUpstreamBlock(v);
-                v = pid.GetPayItem(payitems[1].PayItemNumber, payitems[1].PayItemDescription);
-                LoadCenterBlock(v);
+                var payItem = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
+                LoadUpstreamBlock(payItem);
+                payItem = pid.GetPayItem(payitems[1].PayItemNumber, payitems[1].PayItemDescription);
+                LoadCenterBlock(payItem);
             }
             
             if(payitems.Count >= 3)
             {
-                var v = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
-                LoadUpstreamBlock(v);
-                v = pid.GetPayItem(payitems[1].PayItemNumber, payitems[1].PayItemDescription);
-                LoadCenterBlock(v);
-                v = pid.GetPayItem(payitems[2].PayItemNumber, payitems[2].PayItemDescription);
-                LoadDownstreamBlock(v);
+                var payItem = pid.GetPayItem(payitems[0].PayItemNumber, payitems[0].PayItemDescription);
+                LoadUpstreamBlock(payItem);
+                payItem = pid.GetPayItem(payitems[1].PayItemNumber, payitems[1].PayItemDescription);
+                LoadCenterBlock(payItem);
+                payItem = pid.GetPayItem(payitems[2].PayItemNumber, payitems[2].PayItemDescription);
+                LoadDownstreamBlock(payItem);
             }
         }
         

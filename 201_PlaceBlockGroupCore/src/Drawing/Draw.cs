@@ -248,7 +248,7 @@ namespace PlaceBlockGroupCore.Drawing
                 {
                     var groupDict = (DBDictionary)trans.GetObject(Active.Database.GroupDictionaryId, OpenMode.ForRead);
 
-                    int x = 0;
+                    int suffix = 0;
                     var loop = false;
 
                     while (!loop)
@@ -259,8 +259,8 @@ namespace PlaceBlockGroupCore.Drawing
                             {
                                 loop = false;
                                 Active.InfoMessage("Group name already exists, trying different name...");
-                                x++;
-                                grpName = "UnnamedBlockGroup" + x;
+                                suffix++;
+                                grpName = "UnnamedBlockGroup" + suffix;
                             }
                             else
                             {
@@ -268,7 +268,7 @@ namespace PlaceBlockGroupCore.Drawing
                                 loop = true;
                                 break;
                             }
-                            if (x >= 100)
+                            if (suffix >= 100)
                             {
                                 Active.InfoMessage("Could not find a suitable group name, you will have to manually create the group.");
                                 loop = false;

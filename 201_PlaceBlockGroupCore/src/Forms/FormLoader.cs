@@ -45,7 +45,7 @@ namespace PlaceBlockGroupCore.Forms
             {
                 var settings = new AppSettings();
                 // Create the PaletteSet object and initialize it.  
-                var t = $" Place Block Group - {settings.VersionName}";
+                var title = $" Place Block Group - {settings.VersionName}";
                 // The fixed GUID lets AutoCAD persist and restore this palette's size, position
                 // and docking between sessions.
                 if (paletteset != null)
@@ -53,7 +53,7 @@ namespace PlaceBlockGroupCore.Forms
                     paletteset.Visible = false;
                     paletteset.Dispose();
                 }
-                paletteset = new PaletteSet(t, new Guid("FFA8B071-1DCA-4F84-8E6B-8F70FB4188A8"));
+                paletteset = new PaletteSet(title, new Guid("FFA8B071-1DCA-4F84-8E6B-8F70FB4188A8"));
 
                 paletteset.Style = PaletteSetStyles.ShowPropertiesMenu | PaletteSetStyles.ShowAutoHideButton | PaletteSetStyles.ShowCloseButton | PaletteSetStyles.NameEditable;
 
