@@ -110,8 +110,8 @@ Public Class FolderAttributeInfo
     End Function
     Public Function getIndex(ByVal RelativeName As String) As Integer
         Try
-            Dim obj As Object = SortedRFName(RelativeName.ToLower)
-            If Not (obj Is Nothing) Then Return CInt(obj)
+            Dim fileIndex As Object = SortedRFName(RelativeName.ToLower)
+            If Not (fileIndex Is Nothing) Then Return CInt(fileIndex)
             Return (-1)
         Catch ex As Exception
             Return -1
@@ -120,8 +120,8 @@ Public Class FolderAttributeInfo
     End Function
     Public Function getAttributes(ByVal RelativeName As String) As AttributeInfo2004
         Try
-            Dim obj As Object = SortedRFName(RelativeName.ToLower) ' New file must be updated with the Discpline Number
-            If Not (obj Is Nothing) Then Return Files(CInt(obj))
+            Dim fileIndex As Object = SortedRFName(RelativeName.ToLower) ' New file must be updated with the Discpline Number
+            If Not (fileIndex Is Nothing) Then Return Files(CInt(fileIndex))
             Return Nothing
         Catch ex As Exception
             Return Nothing

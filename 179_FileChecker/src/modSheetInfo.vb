@@ -329,21 +329,21 @@ NewNamingCheck:
         Dim j As Integer = 0
 
         AlphaNumericFormatted = ""
-        Dim str As String = ""
+        Dim sheetNumber As String = ""
         Dim i As Integer = 0
         Try
-            str = istr.Replace(" ", "").Trim
+            sheetNumber = istr.Replace(" ", "").Trim
 
             If istr = "" Then GoTo Warn
-            If Not Char.IsDigit(str, 0) Then
+            If Not Char.IsDigit(sheetNumber, 0) Then
                 i = 1
                 ' When the number does not start with a digit, its first character and one hyphen
                 ' right after it are left out of the key. So "S-12A" is scanned from "1", and
                 ' "AB12" is scanned from "B".
-                If str.Substring(i, 1) = "-" Then i += 1
+                If sheetNumber.Substring(i, 1) = "-" Then i += 1
             End If
 
-            t = ASCIINumeric(str.Substring(i, 1))
+            t = ASCIINumeric(sheetNumber.Substring(i, 1))
             ss = New SheetSort("", t)
             ' sr(0) takes the type of the first kept character, so the Case t branch below appends
             ' that character and its run to group 0.
@@ -360,8 +360,8 @@ Warn:
             ' current group. A hyphen, or a switch between letters and digits, starts the next
             ' group. Unknown characters such as "." or "_" are skipped without splitting a group,
             ' so "1.2" gives the single group "12".
-            For i = i To Len(str) - 1
-                ss = New SheetSort(str.Substring(i, 1), TypeASCIINumeric.Determine)
+            For i = i To Len(sheetNumber) - 1
+                ss = New SheetSort(sheetNumber.Substring(i, 1), TypeASCIINumeric.Determine)
                 Select Case ss.Type
 
                     Case t 'numeric and numeric or alphabetic and alphabetic
