@@ -425,10 +425,10 @@ Partial Public Class DrawBlockGroupForm
                             e.Context.DrawContext.Geometry.Draw(txt)
                             txt.Dispose()
                         End If
-                        Dim l As New Line(curPoint, pointOnCurve)
-                        l.Color = Color.FromColor(System.Drawing.Color.Red)
-                        e.Context.DrawContext.Geometry.Draw(l)
-                        l.Dispose()
+                        Dim guideLine As New Line(curPoint, pointOnCurve)
+                        guideLine.Color = Color.FromColor(System.Drawing.Color.Red)
+                        e.Context.DrawContext.Geometry.Draw(guideLine)
+                        guideLine.Dispose()
                         Dim circ As New Circle(pointOnCurve, Vector3d.ZAxis, dx)
                         circ.Color = Color.FromColor(System.Drawing.Color.Red)
                         e.Context.DrawContext.Geometry.Draw(circ)
@@ -466,49 +466,49 @@ Partial Public Class DrawBlockGroupForm
     ''' Blank text boxes leave the pattern's default values in place.
     ''' </summary>
     Private Sub btnSavePattern_Click(sender As System.Object, e As System.EventArgs) Handles btnSavePattern.Click
-        Dim l As New Pattern
+        Dim savedPattern As New Pattern
         If CheckboxEnableUpstreamBlock.Checked = True AndAlso DropDownUpstreamBlock.Items.Count > 0 Then
 
-            l.UpstreamChecked = True
+            savedPattern.UpstreamChecked = True
             Dim copiedBlock As Block
             Dim item As Block = UpstreamBlockCollection.GetBlockByBlockName(CType(DropDownUpstreamBlock.SelectedItem, Block).BlockName)
             copiedBlock = item
-            l.UpstreamBlock = copiedBlock
-            l.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
+            savedPattern.UpstreamBlock = copiedBlock
+            savedPattern.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
             If Not String.IsNullOrWhiteSpace(TextBoxUpstreamBlockOffset.Text) Then
                 ' Double.Parse uses the current culture. Non-numeric text throws here, before
                 ' Save, so no pattern is written.
-                l.UpstreamOffset = Double.Parse(TextBoxUpstreamBlockOffset.Text)
+                savedPattern.UpstreamOffset = Double.Parse(TextBoxUpstreamBlockOffset.Text)
             End If
             If Not String.IsNullOrWhiteSpace(TextBoxUpstreamBlockSpacing.Text) Then
-                l.UpstreamSpacing = Double.Parse(TextBoxUpstreamBlockSpacing.Text)
+                savedPattern.UpstreamSpacing = Double.Parse(TextBoxUpstreamBlockSpacing.Text)
             End If
         End If
         If DropDownCenterBlock.Items.Count > 0 Then
             Dim copiedBlock As Block
             Dim item As Block = CenterBlockCollection.GetBlockByBlockName(CType(DropDownCenterBlock.SelectedItem, Block).BlockName)
             copiedBlock = item
-            l.CenterBlock = copiedBlock
+            savedPattern.CenterBlock = copiedBlock
             If Not String.IsNullOrWhiteSpace(TextBoxCenterBlockOffset.Text) Then
-                l.CenterOffset = Double.Parse(TextBoxCenterBlockOffset.Text)
+                savedPattern.CenterOffset = Double.Parse(TextBoxCenterBlockOffset.Text)
             End If
         End If
         If CheckboxEnableDownstreamBlock.Checked = True AndAlso DropDownDownstreamBlock.Items.Count > 0 Then
-            l.DownstreamChecked = True
+            savedPattern.DownstreamChecked = True
             Dim copiedBlock As Block
             Dim item As Block = DownstreamBlockCollection.GetBlockByBlockName(CType(DropDownDownstreamBlock.SelectedItem, Block).BlockName)
             copiedBlock = item
-            l.DownstreamBlock = copiedBlock
-            l.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
+            savedPattern.DownstreamBlock = copiedBlock
+            savedPattern.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
             If Not String.IsNullOrWhiteSpace(TextBoxDownStreamBlockOffset.Text) Then
-                l.DownstreamOffset = Double.Parse(TextBoxDownStreamBlockOffset.Text)
+                savedPattern.DownstreamOffset = Double.Parse(TextBoxDownStreamBlockOffset.Text)
             End If
             If Not String.IsNullOrWhiteSpace(TextBoxDownstreamBlockSpacing.Text) Then
-                l.DownstreamSpacing = Double.Parse(TextBoxDownstreamBlockSpacing.Text)
+                savedPattern.DownstreamSpacing = Double.Parse(TextBoxDownstreamBlockSpacing.Text)
             End If
         End If
 
-        l.Save()
+        savedPattern.Save()
 
     End Sub
 
@@ -516,15 +516,15 @@ Partial Public Class DrawBlockGroupForm
     ''' When Open yields Nothing, the form is left unchanged.
     ''' </summary>
     Private Sub btnLoadPattern_Click(sender As System.Object, e As System.EventArgs) Handles btnLoadPattern.Click
-        Dim l As New Pattern
-        l = Pattern.Open()
-        If l IsNot Nothing Then
+        Dim loadedPattern As New Pattern
+        loadedPattern = Pattern.Open()
+        If loadedPattern IsNot Nothing Then
 
-            If l.UpstreamChecked = True Then
+            If loadedPattern.UpstreamChecked = True Then
                 ' Each enabled list is replaced by just the saved block, so the drop-down offers
                 ' only that block after loading.
                 UpstreamBlockCollection.Clear()
-                Dim item As Block = l.UpstreamBlock
+                Dim item As Block = loadedPattern.UpstreamBlock
                 ' Rebuilds the XData from the stored pay item, since only the pay item is carried
                 ' in the pattern.
                 If item.PayItem IsNot Nothing Then item.BlockXData = item.PayItem.ResultBuffer(Nothing)
@@ -533,13 +533,13 @@ Partial Public Class DrawBlockGroupForm
                 ' item that equals it.
                 UpstreamSelectedBlock = item
                 FillUpstreamBlockDropDown(UpstreamBlockCollection)
-                CheckboxEnableUpstreamBlock.Checked = l.UpstreamChecked
-                TextBoxUpstreamBlockOffset.Text = l.UpstreamOffset.ToString
-                TextBoxUpstreamBlockSpacing.Text = l.UpstreamSpacing.ToString
+                CheckboxEnableUpstreamBlock.Checked = loadedPattern.UpstreamChecked
+                TextBoxUpstreamBlockOffset.Text = loadedPattern.UpstreamOffset.ToString
+                TextBoxUpstreamBlockSpacing.Text = loadedPattern.UpstreamSpacing.ToString
                 ' Placement is matched by its exact text. When no item matches, the current
                 ' selection stays.
                 For Each placement As String In DropDownUpstreamBlockPlacement.Items
-                    If placement = l.UpstreamPlacement Then
+                    If placement = loadedPattern.UpstreamPlacement Then
                         DropDownUpstreamBlockPlacement.SelectedItem = placement
                         Exit For
                     End If
@@ -547,28 +547,28 @@ Partial Public Class DrawBlockGroupForm
 
             End If
 
-            If l.CenterBlock IsNot Nothing Then
+            If loadedPattern.CenterBlock IsNot Nothing Then
                 CenterBlockCollection.Clear()
-                Dim item As Block = l.CenterBlock
+                Dim item As Block = loadedPattern.CenterBlock
                 If item.PayItem IsNot Nothing Then item.BlockXData = item.PayItem.ResultBuffer(Nothing)
                 CenterBlockCollection.Add(item)
                 CenterSelectedBlock = item
                 FillCenterBlockDropDown(CenterBlockCollection)
-                TextBoxCenterBlockOffset.Text = l.CenterOffset.ToString
+                TextBoxCenterBlockOffset.Text = loadedPattern.CenterOffset.ToString
             End If
 
-            If l.DownstreamChecked = True Then
+            If loadedPattern.DownstreamChecked = True Then
                 DownstreamBlockCollection.Clear()
-                Dim item As Block = l.DownstreamBlock
+                Dim item As Block = loadedPattern.DownstreamBlock
                 If item.PayItem IsNot Nothing Then item.BlockXData = item.PayItem.ResultBuffer(Nothing)
                 DownstreamBlockCollection.Add(item)
                 DownstreamSelectedBlock = item
                 FillDownstreamBlockDropDown(DownstreamBlockCollection)
-                CheckboxEnableDownstreamBlock.Checked = l.DownstreamChecked
-                TextBoxDownStreamBlockOffset.Text = l.DownstreamOffset.ToString
-                TextBoxDownstreamBlockSpacing.Text = l.DownstreamSpacing.ToString
+                CheckboxEnableDownstreamBlock.Checked = loadedPattern.DownstreamChecked
+                TextBoxDownStreamBlockOffset.Text = loadedPattern.DownstreamOffset.ToString
+                TextBoxDownstreamBlockSpacing.Text = loadedPattern.DownstreamSpacing.ToString
                 For Each placement As String In DropDownDownstreamBlockPlacement.Items
-                    If placement = l.DownstreamPlacement Then
+                    If placement = loadedPattern.DownstreamPlacement Then
                         DropDownDownstreamBlockPlacement.SelectedItem = placement
                         Exit For
                     End If
