@@ -324,10 +324,10 @@ Partial Public Class DrawBlockGroupForm
 
                     End If
                     ' draw a line from the cursor point to the location tha will be offset
-                    Dim l As New AcadDB.Line(cursorLocation, pointOnCurve)
-                    l.Color = Color.FromColor(System.Drawing.Color.Red)
-                    e.Context.DrawContext.Geometry.Draw(l)
-                    l.Dispose()
+                    Dim guideLine As New AcadDB.Line(cursorLocation, pointOnCurve)
+                    guideLine.Color = Color.FromColor(System.Drawing.Color.Red)
+                    e.Context.DrawContext.Geometry.Draw(guideLine)
+                    guideLine.Dispose()
 
                     ' circle around the point on the curve
                     Dim lCircle As New AcadDB.Circle(pointOnCurve, AcadGeo.Vector3d.ZAxis, xOffset)
