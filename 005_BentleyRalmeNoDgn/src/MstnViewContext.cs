@@ -37,15 +37,15 @@ namespace Bentley.RalmeNo.Dgn
 
         public unsafe MstnViewContext(Bentley.DgnPlatform.ElementHandle* elem, Bentley.DgnPlatform.ViewContext* viewContext) : this(viewContext)
         {
-            bool flag = false;
+            bool constructed = false;
             try
             {
                 this.m_elem = elem;
-                flag = true;
+                constructed = true;
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
                     ((IDisposable)this).Dispose();
                 }
@@ -163,9 +163,9 @@ namespace Bentley.RalmeNo.Dgn
             {
                 // The native draw purpose is cast to DrawPurpose by number, so the two enums must
                 // keep the same numbering.
-                int num = (int)this.m_native->GetDrawPurpose();
+                int drawPurpose = (int)this.m_native->GetDrawPurpose();
                 GC.KeepAlive(this);
-                return (DrawPurpose)num;
+                return (DrawPurpose)drawPurpose;
             }
         }
 
@@ -184,21 +184,20 @@ namespace Bentley.RalmeNo.Dgn
         /// </summary>
         public virtual void DrawSprite(DPoint3d origin, double maxSize, ISprite[] sprite)
         {
-			ISprite sprite2 = null;
-			DPoint3d t = new DPoint3d(maxSize, maxSize, maxSize);
-			DPoint3d point = t;
-			if ((int)this.DrawPurpose != 20)
+			ISprite spriteToDraw = null;
+			DPoint3d point = new DPoint3d(maxSize, maxSize, maxSize);
+			if (this.DrawPurpose != DrawPurpose.RangeCalculation)
 			{
 				int i = 0;
 				if (0 < sprite.Length)
 				{
 					while (i < sprite.Length)
 					{
-						sprite2 = sprite[i];
-						Size size = sprite2.Size;
+						spriteToDraw = sprite[i];
+						Size size = spriteToDraw.Size;
 						DPoint3d scale = this.Viewport.Scale;
-						double num = (double)size.Width;
-						if (num / scale.X < maxSize)
+						double pixelWidth = (double)size.Width;
+						if (pixelWidth / scale.X < maxSize)
 						{
 							break;
 						}
@@ -218,16 +217,16 @@ namespace Bentley.RalmeNo.Dgn
 				{
 					return;
 				}
-				sprite2 = sprite[0];
+				spriteToDraw = sprite[0];
 			}
-			// Purposes other than 20 and 22 draw the sprite image. Those two draw its outline as a
-			// closed shape instead.
-			if ((int)this.DrawPurpose != 22 && (int)this.DrawPurpose != 20)
+			// Purposes other than RangeCalculation and Pick draw the sprite image. Those two draw its
+			// outline as a closed shape instead.
+			if (this.DrawPurpose != DrawPurpose.Pick && this.DrawPurpose != DrawPurpose.RangeCalculation)
 			{
 				DPoint3d scale2 = this.Viewport.Scale;
 				if (scale2.X > point.X * 0.5)
 				{
-					this.ViewDraw.DrawSprite(sprite2, origin, 0);
+					this.ViewDraw.DrawSprite(spriteToDraw, origin, 0);
 				}
 				return;
 			}
@@ -235,22 +234,18 @@ namespace Bentley.RalmeNo.Dgn
 			// world units by dividing by point.X. Example: hotspot (16,16), size 32x32 and scale 4
 			// give corners from -4 to +4 around origin in X and Y.
 			DPoint3d[] array = new DPoint3d[4];
-			double num2 = -sprite2.HotSpot.X;
-			double num3 = -sprite2.HotSpot.Y;
-			double width = (double)sprite2.Size.Width + num2;
-			double height = (double)sprite2.Size.Height + num3;
-			num2 /= point.X;
-			num3 /= point.X;
+			double offsetX = -spriteToDraw.HotSpot.X;
+			double offsetY = -spriteToDraw.HotSpot.Y;
+			double width = (double)spriteToDraw.Size.Width + offsetX;
+			double height = (double)spriteToDraw.Size.Height + offsetY;
+			offsetX /= point.X;
+			offsetY /= point.X;
 			width /= point.X;
 			height /= point.X;
-			DPoint3d dpoint3d = new DPoint3d(origin.X + num2, origin.Y + num3, origin.Z);
-			array[0] = dpoint3d;
-			DPoint3d dpoint3d2 = new DPoint3d(origin.X + num2, origin.Y + height, origin.Z);
-			array[1] = dpoint3d2;
-			DPoint3d dpoint3d3 = new DPoint3d(origin.X + width, origin.Y + height, origin.Z);
-			array[2] = dpoint3d3;
-			DPoint3d dpoint3d4 = new DPoint3d(origin.X + width, origin.Y + num3, origin.Z);
-			array[3] = dpoint3d4;
+			array[0] = new DPoint3d(origin.X + offsetX, origin.Y + offsetY, origin.Z);
+			array[1] = new DPoint3d(origin.X + offsetX, origin.Y + height, origin.Z);
+			array[2] = new DPoint3d(origin.X + width, origin.Y + height, origin.Z);
+			array[3] = new DPoint3d(origin.X + width, origin.Y + offsetY, origin.Z);
 			this.ViewDraw.DrawShape3d(array, true);
 		}
 
@@ -283,9 +278,9 @@ namespace Bentley.RalmeNo.Dgn
             get
             {
                 // Builds a new wrapper over the native display params on every read.
-                MstnElemDisplayParams params2 = new MstnElemDisplayParams(this.m_native->GetDisplayParamsCP());
+                MstnElemDisplayParams displayParams = new MstnElemDisplayParams(this.m_native->GetDisplayParamsCP());
                 GC.KeepAlive(this);
-                return params2;
+                return displayParams;
             }
         }
 
@@ -299,9 +294,9 @@ namespace Bentley.RalmeNo.Dgn
         {
             get
             {
-                byte num = (byte)this.m_native->GetCurrentHiliteState();
+                byte hiliteState = (byte)this.m_native->GetCurrentHiliteState();
                 GC.KeepAlive(this);
-                return (ObjectHiliteState)num;
+                return (ObjectHiliteState)hiliteState;
             }
         }
 
@@ -310,9 +305,9 @@ namespace Bentley.RalmeNo.Dgn
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool flag = this.m_native->IsViewIndependent();
+                bool isViewIndependent = this.m_native->IsViewIndependent();
                 GC.KeepAlive(this);
-                return flag;
+                return isViewIndependent;
             }
         }
 
@@ -321,9 +316,9 @@ namespace Bentley.RalmeNo.Dgn
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool flag = this.m_native->Is3dView();
+                bool is3dView = this.m_native->Is3dView();
                 GC.KeepAlive(this);
-                return flag;
+                return is3dView;
             }
         }
 
@@ -332,9 +327,9 @@ namespace Bentley.RalmeNo.Dgn
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool flag = this.m_native->IsCameraOn();
+                bool isCameraOn = this.m_native->IsCameraOn();
                 GC.KeepAlive(this);
-                return flag;
+                return isCameraOn;
             }
         }
 
