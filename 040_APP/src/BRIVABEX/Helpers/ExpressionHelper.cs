@@ -32,7 +32,7 @@ namespace BRIVABEX.Helpers
 				return null;
 			try
 				{
-				string str = expression.ToUpper();
+				string upperExpression = expression.ToUpper();
 				start = start.ToUpper();
 				open = open.ToUpper();
 				close = close.ToUpper();
@@ -41,14 +41,14 @@ namespace BRIVABEX.Helpers
 					open = start;
 
 				ArrayList results=new ArrayList();
-				string str2="";
+				string segment="";
 				int j=0;
 				int i=0;
 				int next_index=0;
 				int len=0;
 				do
 					{
-					i = str.IndexOf(start,i);
+					i = upperExpression.IndexOf(start,i);
 				
 					int openindex=0,closeindex=0;
 					if(match_start_with_close)
@@ -61,7 +61,7 @@ namespace BRIVABEX.Helpers
 						openindex = i + start.Length;
 						if(openindex < expression.Length)
 							{
-							openindex = str.IndexOf(open,openindex);
+							openindex = upperExpression.IndexOf(open,openindex);
 							openindex += open.Length;
 							closeindex = openindex;
 							}
@@ -82,32 +82,32 @@ namespace BRIVABEX.Helpers
 						if(next_index + 1 < i)
 							{
 							j = i - next_index-1;
-							str2 = expression.Substring(next_index + 1, j);
+							segment = expression.Substring(next_index + 1, j);
 							}
 						else
 							{
-							str2 = "";
+							segment = "";
 							}
 						}
 					else
 						{
 						if(i > 0)
 							{
-							str2 = expression.Substring(0, i);
+							segment = expression.Substring(0, i);
 							}
 						else
 							{
-							str2 = "";
+							segment = "";
 							}
 						}
 					while(true)// to emurate the complex exprssion like ((A=6)|((B>7) && (C=10)))
 						{
-						closeindex = str.IndexOf(close,closeindex);
+						closeindex = upperExpression.IndexOf(close,closeindex);
 						if(closeindex < 0)
 							throw new Exception("Invalid Expression");
 				
 					
-						openindex = str.IndexOf(open,openindex);
+						openindex = upperExpression.IndexOf(open,openindex);
 						if(openindex < 0 || openindex >= closeindex)
 							break;
 						openindex++;
@@ -115,23 +115,23 @@ namespace BRIVABEX.Helpers
 						
 						}
 				
-					if(str2.Length > 0)
+					if(segment.Length > 0)
 						{
-						results.Add("-" + str2);
+						results.Add("-" + segment);
 						}
 					next_index = closeindex + close.Length-1;
 					len = next_index - i + 1;
-					str2 = expression.Substring(i, len);
+					segment = expression.Substring(i, len);
 				
-					results.Add("+" + str2);
+					results.Add("+" + segment);
 					i = next_index + 1;
 					}
 				while(next_index < expression.Length - 1);
 
 				if(next_index + 1 < expression.Length)
 					{ // we have lost part of expressiom
-						str2 = expression.Substring(next_index+1) ;
-						results.Add("-" + str2); // the rest of expression is constant
+						segment = expression.Substring(next_index+1) ;
+						results.Add("-" + segment); // the rest of expression is constant
 					}
 				if(results.Count > 0)
 					{
@@ -149,27 +149,27 @@ namespace BRIVABEX.Helpers
 
 		public static bool EvaluateComplexLogicalExpression(string expression)
 			{
-			string str="";
+			string simpleExpression="";
 			
 			bool val=false;
 			try
 			{
 				string[] outstring = SplitLogicalExpression(expression,"(","",")");
-				if(outstring == (string[])null)
+				if(outstring == null)
 					throw new Exception("");
 				foreach(string s in outstring)
 				{
 				if(s[0] == '-')
-					str += s.Substring(1);
+					simpleExpression += s.Substring(1);
 				if(s[0] == '+')
 					{
 					if(EvaluateComplexLogicalExpression(s.Substring(2,s.Length-3)))
-						str += "1";
+						simpleExpression += "1";
 					else
-						str += "0";
+						simpleExpression += "0";
 					}
 				}
-				val = EvaluateSimpleLogicalExpression(str);
+				val = EvaluateSimpleLogicalExpression(simpleExpression);
 			}
 			catch
 			{

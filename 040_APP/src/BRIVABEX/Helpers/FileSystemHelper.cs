@@ -84,18 +84,18 @@ namespace BRIVABEX.Helpers
 			}
 		internal static string AppendSuffixToFileName(string fullpath, string filename_suffix)
 			{
-			string str="";
+			string new_fullpath="";
 			int pos = fullpath.LastIndexOf(".");
 			int lastslash = fullpath.Replace("/","\\").LastIndexOf("\\");
 			if(pos > lastslash)
 				{
-				str = fullpath.Substring(0,pos) ;
-				str += filename_suffix;
-				str += fullpath.Substring(pos);
+				new_fullpath = fullpath.Substring(0,pos) ;
+				new_fullpath += filename_suffix;
+				new_fullpath += fullpath.Substring(pos);
 				}
 			else
-				str = fullpath + filename_suffix;
-			return str;
+				new_fullpath = fullpath + filename_suffix;
+			return new_fullpath;
 			}
 
 		internal static string ReplaceExtension(string filename, string new_extension)
