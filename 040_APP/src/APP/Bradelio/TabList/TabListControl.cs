@@ -149,16 +149,16 @@ namespace APP.Bradelio.TabList
 							// example, "255,128" gives (255,128,0). Out-of-range values make
 							// FromArgb throw, and the color is left unchanged.
 							string[] ss = back_color.Split(new char[] { ',' });
-							int i1 = 0;
-							if (ss.Length >= 1) int.TryParse(ss[0], out i1);
-							int i2 = 0;
-							if (ss.Length >= 2) int.TryParse(ss[1], out i2);
-							int i3 = 0;
-							if (ss.Length >= 3) int.TryParse(ss[2], out i3);
+							int red = 0;
+							if (ss.Length >= 1) int.TryParse(ss[0], out red);
+							int green = 0;
+							if (ss.Length >= 2) int.TryParse(ss[1], out green);
+							int blue = 0;
+							if (ss.Length >= 3) int.TryParse(ss[2], out blue);
 
 							if (back_color != "")
 							{
-								item.BackColor = Color.FromArgb(i1, i2, i3);
+								item.BackColor = Color.FromArgb(red, green, blue);
 							}
 						}
 						else
@@ -177,17 +177,17 @@ namespace APP.Bradelio.TabList
 						if (fore_color.IndexOf(",") >= 0)
 						{
 							string[] ss = fore_color.Split(new char[] { ',' });
-							int i1 = 0;
-							if (ss.Length >= 1) int.TryParse(ss[0], out i1);
-							int i2 = 0;
-							if (ss.Length >= 2) int.TryParse(ss[1], out i2);
-							int i3 = 0;
-							if (ss.Length >= 3) int.TryParse(ss[2], out i3);
+							int red = 0;
+							if (ss.Length >= 1) int.TryParse(ss[0], out red);
+							int green = 0;
+							if (ss.Length >= 2) int.TryParse(ss[1], out green);
+							int blue = 0;
+							if (ss.Length >= 3) int.TryParse(ss[2], out blue);
 
 
 							if (fore_color != "")
 							{
-								item.ForeColor = Color.FromArgb(i1, i2, i3);
+								item.ForeColor = Color.FromArgb(red, green, blue);
 							}
 						}
 						else

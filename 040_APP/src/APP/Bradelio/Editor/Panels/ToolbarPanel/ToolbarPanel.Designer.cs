@@ -311,8 +311,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel
                 if (filepath.ToUpper().EndsWith(".MNU"))
                 {
                     document = this.LoadObsoleteMenuFile(filepath);
-                    string str = XmlHelper.GetAttributeValue(document, "/Menu", "display") + ".xml";
-                    filepath = Directory.GetParent(filepath).Parent.FullName + @"\" + str;
+                    string menuFileName = XmlHelper.GetAttributeValue(document, "/Menu", "display") + ".xml";
+                    filepath = Directory.GetParent(filepath).Parent.FullName + @"\" + menuFileName;
                     document.Save(filepath);
                 }
                 if (document == null)
@@ -345,11 +345,11 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel
         internal void AddToRecentlyOpened(string filepath)
         {
             ArrayList toolbarEditorRecentFiles = this.App.Editor.UserSettings.ToolbarEditorRecentFiles;
-            for (int num = 1; num <= toolbarEditorRecentFiles.Count; num++)
+            for (int position = 1; position <= toolbarEditorRecentFiles.Count; position++)
             {
-                if (((string)toolbarEditorRecentFiles[num - 1]) == filepath)
+                if (((string)toolbarEditorRecentFiles[position - 1]) == filepath)
                 {
-                    toolbarEditorRecentFiles.RemoveAt(num - 1);
+                    toolbarEditorRecentFiles.RemoveAt(position - 1);
                 }
             }
             toolbarEditorRecentFiles.Add(filepath);
@@ -533,20 +533,20 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel
                         text = text + "*";
                     }
                     this.DocumentTabs.SelectedTab.Text = text;
-                    string str2 = currentPanel.DocPath.Trim();
-                    if (str2 == "")
+                    string documentPath = currentPanel.DocPath.Trim();
+                    if (documentPath == "")
                     {
-                        str2 = "Untitled";
+                        documentPath = "Untitled";
                     }
                     if (currentPanel.IsMenuEditor)
                     {
-                        this.App.Editor.Text = "Menu Editor - " + str2;
+                        this.App.Editor.Text = "Menu Editor - " + documentPath;
                         this.App.Editor.SetMainMenu("MenuEditor");
                         return;
                     }
                     if (currentPanel.IsButtonEditor)
                     {
-                        this.App.Editor.Text = "Button Editor - " + str2;
+                        this.App.Editor.Text = "Button Editor - " + documentPath;
                         this.App.Editor.SetMainMenu("ButtonEditor");
                         return;
                     }
@@ -609,12 +609,12 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel
             if (this.DocumentTabs.Tabs.Count > 0)
             {
                 int count = this.DocumentTabs.Tabs.Count;
-                int num2 = 0;
-                while (num2 < count)
+                int closedCount = 0;
+                while (closedCount < count)
                 {
                     this.DocumentTabs.SelectedTabIndex = 0;
                     this.CloseCurrentDocument();
-                    num2++;
+                    closedCount++;
                 }
             }
         }
