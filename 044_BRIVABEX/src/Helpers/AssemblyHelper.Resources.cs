@@ -24,19 +24,19 @@ namespace BRIVABEX.Helpers
             {
                if (s.ToUpper() == embeddedResourceName.ToUpper())
                {
-                  Stream str = myAssy.GetManifestResourceStream(s);
-                  BinaryReader br = new BinaryReader(str);
+                  Stream stream = myAssy.GetManifestResourceStream(s);
+                  BinaryReader br = new BinaryReader(stream);
 
                   FileStream fs = new FileStream(filepath, FileMode.Create);
                   BinaryWriter bw = new BinaryWriter(fs);
                   // Reads the whole stream in one call; the int cast limits this to resources
                   // under 2 GB.
-                  bw.Write(br.ReadBytes((int)str.Length));
+                  bw.Write(br.ReadBytes((int)stream.Length));
                   bw.Flush();
                   bw.Close();
                   fs.Close();
                   br.Close();
-                  str.Close();
+                  stream.Close();
                   break;
                }
             }
@@ -61,11 +61,11 @@ namespace BRIVABEX.Helpers
             {
                if (s.ToUpper() == embeddedResourceName.ToUpper())
                {
-                  Stream str = myAssy.GetManifestResourceStream(s);
-                  StreamReader sr = new StreamReader(str);
+                  Stream stream = myAssy.GetManifestResourceStream(s);
+                  StreamReader sr = new StreamReader(stream);
                   String embeddedResource = sr.ReadToEnd();
                   sr.Close();
-                  str.Close();
+                  stream.Close();
                   return embeddedResource;
                }
             }

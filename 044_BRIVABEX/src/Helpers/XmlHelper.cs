@@ -141,13 +141,13 @@ namespace BRIVABEX.Helpers
 				attr2 = query_node.Attributes[attr1.Name];
 				if (attr2 == null) return false;
 			}
-			bool flag;
+			bool assertion_passed;
 			foreach (XmlNode node1 in test_node.ChildNodes)
 			{
 				if (node1.NodeType == XmlNodeType.Element)
 				{
-					flag = ValidateDocument_ProcessNode(xmldoc, test_xpath, node1);
-					if (!flag)
+					assertion_passed = ValidateDocument_ProcessNode(xmldoc, test_xpath, node1);
+					if (!assertion_passed)
 					{
 						return false;
 					}
