@@ -92,8 +92,8 @@ namespace APP.PeltelinSigns.Forms
 
             // The ORD organization label is bound OneWay to this setting, so assigning it here is
             // what fills the label.
-            string str = Common.OrganizationUtility.PELTELINOrganization();
-            Cadmanage.Properties.Settings.Default.ORDOrganization = str;
+            string organization = Common.OrganizationUtility.PELTELINOrganization();
+            Cadmanage.Properties.Settings.Default.ORDOrganization = organization;
             labelPanelBlockFolder.Content = "Panel Cell Folder:";
             labelPostBlockLib.Content = "Post Cell Library:";
 
