@@ -18,16 +18,14 @@ namespace Bentley.RalmeNo.Dgn
             {
                 Bentley.DgnPlatform.MSElementDescr* value = this.m_dscr;
                 Bentley.DgnPlatform.MSElementDescr* originalDscr = this.m_originalDscr;
-                bool flag = value != (Bentley.DgnPlatform.MSElementDescr*)0;
-                if (flag)
+                if (value != (Bentley.DgnPlatform.MSElementDescr*)0)
                 {
                     // The current descriptor is released only when owned; a borrowed one is just
                     // dropped. The original descriptor is always released when set.
                     bool ownsDescriptor = this.m_ownsDescriptor;
                     if (ownsDescriptor)
                     {
-                        bool flag2 = disposing;
-                        if (flag2)
+                        if (disposing)
                         {
                             NativeMethods.ReleaseElementDescr(value);
                         }
@@ -38,11 +36,9 @@ namespace Bentley.RalmeNo.Dgn
                     }
                     this.m_dscr = (Bentley.DgnPlatform.MSElementDescr*)0;
                 }
-                bool flag3 = originalDscr != (Bentley.DgnPlatform.MSElementDescr*)0;
-                if (flag3)
+                if (originalDscr != (Bentley.DgnPlatform.MSElementDescr*)0)
                 {
-                    bool flag4 = disposing;
-                    if (flag4)
+                    if (disposing)
                     {
                         NativeMethods.ReleaseElementDescr(originalDscr);
                     }
@@ -53,13 +49,11 @@ namespace Bentley.RalmeNo.Dgn
                     this.m_originalDscr = (Bentley.DgnPlatform.MSElementDescr*)0;
                 }
                 Bentley.XAttributeCrcList* dtmXAttributeCrcs = this.m_dtmXAttributeCrcs;
-                bool flag5 = dtmXAttributeCrcs != (Bentley.XAttributeCrcList*)0;
-                if (flag5)
+                if (dtmXAttributeCrcs != (Bentley.XAttributeCrcList*)0)
                 {
-                    Bentley.XAttributeCrcList* ptr = dtmXAttributeCrcs;
                     // Destroy runs before Delete, which only frees the list's block.
-                    NativeMethods.DestroyXAttributeCrcList((Bentley.XAttributeCrcListBase*)ptr);
-                    NativeMethods.Delete((void*)ptr, 8ul);
+                    NativeMethods.DestroyXAttributeCrcList((Bentley.XAttributeCrcListBase*)dtmXAttributeCrcs);
+                    NativeMethods.Delete((void*)dtmXAttributeCrcs, 8ul);
                     this.m_dtmXAttributeCrcs = (Bentley.XAttributeCrcList*)0;
                 }
                 GC.KeepAlive(this);
@@ -76,8 +70,8 @@ namespace Bentley.RalmeNo.Dgn
             GC.SuppressFinalize(this);
             unsafe
             {
-                bool flag = this.m_originalDscr != (Bentley.DgnPlatform.MSElementDescr*)0 || (this.m_ownsDescriptor && !(this.m_dscr == (Bentley.DgnPlatform.MSElementDescr*)0)) || this.m_dtmXAttributeCrcs != (Bentley.XAttributeCrcList*)0;
-                if (flag)
+                bool needsFinalization = this.m_originalDscr != (Bentley.DgnPlatform.MSElementDescr*)0 || (this.m_ownsDescriptor && !(this.m_dscr == (Bentley.DgnPlatform.MSElementDescr*)0)) || this.m_dtmXAttributeCrcs != (Bentley.XAttributeCrcList*)0;
+                if (needsFinalization)
                 {
                     GC.ReRegisterForFinalize(this);
                     this.m_marshaller = NativeMethods.GetReleaseMarshaller();
@@ -203,22 +197,18 @@ namespace Bentley.RalmeNo.Dgn
                 // new one and updating finalization. Assigning the same pointer keeps it. In every
                 // case the dirty flag is cleared and the owner is notified.
                 Bentley.DgnPlatform.MSElementDescr* dscr = this.m_dscr;
-                bool flag = dscr != value;
-                if (flag)
+                if (dscr != value)
                 {
-                    Bentley.DgnPlatform.MSElementDescr* ptr = dscr;
-                    bool flag2 = ptr != (Bentley.DgnPlatform.MSElementDescr*)0 && this.m_ownsDescriptor;
-                    if (flag2)
+                    if (dscr != (Bentley.DgnPlatform.MSElementDescr*)0 && this.m_ownsDescriptor)
                     {
-                        NativeMethods.ReleaseElementDescr(ptr);
+                        NativeMethods.ReleaseElementDescr(dscr);
                     }
                     this.m_dscr = value;
                     this.AdjustFinalizeRequirement();
                 }
                 this.m_isDirty = false;
                 IElementHolderOwner owner = this.m_owner;
-                bool flag3 = owner != null;
-                if (flag3)
+                if (owner != null)
                 {
                     owner.DescriptorChanged(this);
                 }
@@ -237,8 +227,7 @@ namespace Bentley.RalmeNo.Dgn
             this.m_dscr = (Bentley.DgnPlatform.MSElementDescr*)0;
             this.AdjustFinalizeRequirement();
             IElementHolderOwner owner = this.m_owner;
-            bool flag = owner != null;
-            if (flag)
+            if (owner != null)
             {
                 owner.DescriptorChanged(this);
             }
@@ -250,9 +239,9 @@ namespace Bentley.RalmeNo.Dgn
         /// true comes from Dispose(); false comes from the finalization path.
         /// </summary>
         [HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 this.OnDispose();
             }
