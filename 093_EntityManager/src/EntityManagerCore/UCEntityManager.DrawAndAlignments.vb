@@ -342,11 +342,11 @@ Partial Public Class UCEntityManager
                 ' The drag text is a comma-separated list of row indexes into lvPayitems, for
                 ' example "3,7,". Empty pieces are skipped, and a non-numeric piece ends the loop
                 ' through the catch.
-                Dim s As String() = Split(e.Data.GetData(DataFormats.Text).ToString, ",", , CompareMethod.Text)
-                For Each x As String In s
-                    If x <> "" Then
+                Dim rowIndexes As String() = Split(e.Data.GetData(DataFormats.Text).ToString, ",", , CompareMethod.Text)
+                For Each rowIndex As String In rowIndexes
+                    If rowIndex <> "" Then
                         Dim ea As EntityAttributes
-                        ea = CType(lvPayitems.Items.Item(CInt(x)).Tag, EntityAttributes)
+                        ea = CType(lvPayitems.Items.Item(CInt(rowIndex)).Tag, EntityAttributes)
                         ' Pay items are attached only while a current object exists. Otherwise the
                         ' drop is ignored.
                         If CurrentObjectID <> Nothing Then
