@@ -513,8 +513,8 @@ Partial Public Class UCEntityManager
 
             Using doc.LockDocument()
                 Using tr As Transaction = doc.TransactionManager.StartOpenCloseTransaction
-                    Dim obj As DBObject = tr.GetObject(id, OpenMode.ForRead)
-                    Dim ent As Autodesk.AutoCAD.DatabaseServices.Entity = CType(obj, Autodesk.AutoCAD.DatabaseServices.Entity)
+                    Dim entityObject As DBObject = tr.GetObject(id, OpenMode.ForRead)
+                    Dim ent As Autodesk.AutoCAD.DatabaseServices.Entity = CType(entityObject, Autodesk.AutoCAD.DatabaseServices.Entity)
 
                     ext = ent.GeometricExtents
 
@@ -548,17 +548,17 @@ Partial Public Class UCEntityManager
 
         Try
             If e.Data.GetDataPresent(DataFormats.Text) Then
-                Dim str() As String
+                Dim rowIndexes() As String
 
                 ' The dropped text is a comma-separated list of lvPayitems indices. Empty pieces
                 ' are skipped, so "0,2," appends items 0 and 2.
-                str = Split(e.Data.GetData(DataFormats.Text).ToString, ",")
+                rowIndexes = Split(e.Data.GetData(DataFormats.Text).ToString, ",")
 
-                For Each s In str
-                    If s <> "" Then
+                For Each rowIndex In rowIndexes
+                    If rowIndex <> "" Then
                         ' A piece that is not an integer throws; the error is logged and the
                         ' remaining pieces are skipped.
-                        Dim ea As EntityAttributes = lvPayitems.Items.Item(CType(s, Integer)).Tag
+                        Dim ea As EntityAttributes = lvPayitems.Items.Item(CType(rowIndex, Integer)).Tag
                         ' Pay items are only appended while an object is current.
                         If CurrentObjectID <> Nothing Then AppendPayItemToObject(ea)
                     End If

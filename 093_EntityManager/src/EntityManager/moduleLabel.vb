@@ -38,7 +38,7 @@ Module moduleLabel
         Dim Label As String
         Dim IDStr As String
         Dim AreaStr As String
-        Dim obj As Object = Nothing
+        Dim propertyValue As Object = Nothing
         Dim wasLabelProcessed As Boolean = False
 
         Try
@@ -54,15 +54,15 @@ Module moduleLabel
                             ' Create new Hatch properties
                             Dim tmpProperties As EntityAttributes = New EntityAttributes(True)
                             Dim thisProperty As Properties = New Properties(tmpProperties.LoadAttributesFromXData(dbObject.XData, ""))
-                            If HasProperty(dbObject, "Handle", obj) Then
-                                thisProperty.Handle = obj.ToString
+                            If HasProperty(dbObject, "Handle", propertyValue) Then
+                                thisProperty.Handle = propertyValue.ToString
                                 ' hNames lists handles to leave out. Nothing labels every id.
                                 If hNames Is Nothing OrElse Not hNames.Contains(thisProperty.Handle) Then
                                     AreaCenter = getEntityCenterPoint(tr1, dbObject)
                                     ' An origin centre means no GeometricExtents could be read,
                                     ' and such objects are skipped without a label.
                                     If AreaCenter.Equals(New Point3d(0, 0, 0)) Then Continue For
-                                    If HasProperty(dbObject, "Area", obj) Then thisProperty.Area = obj.ToString
+                                    If HasProperty(dbObject, "Area", propertyValue) Then thisProperty.Area = propertyValue.ToString
                                     ' Build the ID string
                                     IDStr = Trim(Trim(LabelSettings.IDPrefix) & " " & thisProperty.Handle)
 
@@ -159,13 +159,13 @@ Module moduleLabel
         For Each prop As PropertyInfo In dbObject.GetType.GetProperties
             If prop.Name.ToLower = "geometricextents" Then
                 Try
-                    Dim obj As Object = prop.GetValue(dbObject, Nothing)
+                    Dim oVal As Object = prop.GetValue(dbObject, Nothing)
                     Dim tmpExtents As Extents3d
                     ' A null value falls back to a default Extents3d.
-                    If obj Is Nothing Then
+                    If oVal Is Nothing Then
                         tmpExtents = New Extents3d()
                     Else
-                        tmpExtents = CType(obj, Extents3d)
+                        tmpExtents = CType(oVal, Extents3d)
                     End If
                     Dim gExt As Extents3d = tmpExtents
                     minPt = gExt.MinPoint
@@ -188,19 +188,19 @@ Module moduleLabel
         Return ctrPt
     End Function
 
-    Public Function HasProperty(ByVal obj As DBObject, _
+    Public Function HasProperty(ByVal target As DBObject, _
                              ByVal propertyName As String, _
                              ByRef value As Object) As Boolean
         ' Matching ignores case. On every failure path value is reset to Nothing so the caller
         ' never sees a stale value.
-        Dim pros() As PropertyInfo = obj.GetType().GetProperties()
+        Dim pros() As PropertyInfo = target.GetType().GetProperties()
         Dim pro As PropertyInfo
         Dim tmpValue As Object = Nothing
 
         For Each pro In pros
             If pro.Name.ToLower() = propertyName.ToLower() Then
                 Try
-                    tmpValue = pro.GetValue(obj, Nothing)
+                    tmpValue = pro.GetValue(target, Nothing)
                     value = tmpValue
                     Return True
                 Catch ex As System.Exception

@@ -5,15 +5,15 @@ Imports System.Runtime.Serialization.Formatters.Binary
 Namespace EntityManager
 Module moduleSHA1
     ''' <summary>
-    ''' Hashes the BinaryFormatter serialization of obj. Nothing, or a type that can't be
+    ''' Hashes the BinaryFormatter serialization of value. Nothing, or a type that can't be
     ''' serialized, gives an empty string. A String argument goes to the file overload instead.
     ''' </summary>
-    Public Function GetHexSHA1(ByVal obj As Object) As String
-        If obj IsNot Nothing Then
+    Public Function GetHexSHA1(ByVal value As Object) As String
+        If value IsNot Nothing Then
             Try
                 Dim sha As HashAlgorithm
                 sha = New SHA1CryptoServiceProvider
-                Return ToHexString(sha.ComputeHash(ToByteArray(obj)))
+                Return ToHexString(sha.ComputeHash(ToByteArray(value)))
             Catch ex As Exception
                 'do nothing
             End Try
@@ -125,11 +125,11 @@ Module moduleSHA1
         Return ""
     End Function
 
-    Private Function ToByteArray(ByVal obj As Object) As Byte()
-        If obj IsNot Nothing Then
+    Private Function ToByteArray(ByVal value As Object) As Byte()
+        If value IsNot Nothing Then
             Dim ms As MemoryStream = New MemoryStream
             Dim bf As BinaryFormatter = New BinaryFormatter
-            bf.Serialize(ms, obj)
+            bf.Serialize(ms, value)
             Return ms.ToArray
         Else
             Return New Byte() {""}
