@@ -29,30 +29,29 @@ namespace Bentley.RalmeNo.Dgn
             unsafe
             {
                 Bentley.DgnPlatform.CIF.PointDefinition* native = (Bentley.DgnPlatform.CIF.PointDefinition*)NativeMethods.New(144ul);
-                // flag is set only once construction has finished. If ConstructPointDefinition
-                // throws, the finally block deletes the raw block so it does not leak. If
-                // allocation returns null, the wrapper holds a null pointer.
-                bool flag = false;
+                // constructed is set only once construction has finished. If
+                // ConstructPointDefinition throws, the finally block deletes the raw block so it does
+                // not leak. If allocation returns null, the wrapper holds a null pointer.
+                bool constructed = false;
                 try
                 {
-                    bool flag2 = native == null;
                     Bentley.DgnPlatform.CIF.PointDefinition* pointDefinition;
-                    if (flag2)
+                    if (native == null)
                     {
                         pointDefinition = (Bentley.DgnPlatform.CIF.PointDefinition*)0;
-                        flag = true;
+                        constructed = true;
                     }
                     else
                     {
                         pointDefinition = NativeMethods.ConstructPointDefinition(native);
-                        flag = true;
+                        constructed = true;
                     }
                     this.m_pointDefinition = pointDefinition;
                     this.m_ownsDef = true;
                 }
                 finally
                 {
-                    if (!flag)
+                    if (!constructed)
                     {
                         NativeMethods.Delete((void*)native, 144ul);
                     }
@@ -115,8 +114,8 @@ namespace Bentley.RalmeNo.Dgn
                 {
                     // The type is read as the first 16-bit field of the native struct, so this
                     // requires a non-null definition.
-                    short num = *(short*)this.m_pointDefinition;
-                    return (PointDefinitionType)num;
+                    short typeCode = *(short*)this.m_pointDefinition;
+                    return (PointDefinitionType)typeCode;
                 }
             }
             set
@@ -138,9 +137,9 @@ namespace Bentley.RalmeNo.Dgn
         }
 
         [HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 this.FreeNative();
             }
