@@ -17,9 +17,9 @@ namespace Bentley.RalmeNo.Dgn
         /// <summary>
         /// Only explicit disposal releases the native object; the false path does nothing.
         /// </summary>
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 this.ReleaseNative();
             }
@@ -44,9 +44,9 @@ namespace Bentley.RalmeNo.Dgn
             return (IntPtr)((void*)this.m_nativeFrameMargins);
         }
 
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 this.ReleaseNative();
             }

@@ -26,27 +26,27 @@ namespace Bentley.RalmeNo.Dgn
             // The same byte count is passed to deallocate below; both must match the size of
             // UnitsConverter.
             Bentley.Cif.Dgn.UnitsConverter* ptr = (Bentley.Cif.Dgn.UnitsConverter*)Malloc.allocate(40);
-            bool flag = false;
+            bool constructed = false;
             try
             {
                 Bentley.Cif.Dgn.UnitsConverter* converter;
                 if (ptr != null)
                 {
                     converter = Bentley.Cif.Dgn.UnitsConverter.Construct(ptr, pView);
-                    flag = true;
+                    constructed = true;
                 }
                 else
                 {
                     converter = (Bentley.Cif.Dgn.UnitsConverter*)0;
-                    flag = true;
+                    constructed = true;
                 }
                 converterPtr = converter;
             }
             finally
             {
-                // flag is set only after Construct returns, so the buffer is freed only when
+                // constructed is set only after Construct returns, so the buffer is freed only when
                 // Construct throws.
-                if (!flag)
+                if (!constructed)
                 {
                     Malloc.deallocate((void*)ptr, 40);
                 }
