@@ -33,11 +33,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         }
 
         [HandleProcessCorruptedStateExceptionsAttribute]
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             // Either flag value leads to Cleanup, so disposing releases the same native data
             // regardless of the caller.
-            if (A_0)
+            if (disposing)
             {
                 DisposeManaged();
             }

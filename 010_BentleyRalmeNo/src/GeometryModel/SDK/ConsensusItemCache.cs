@@ -11,11 +11,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         /// Passes the flag to the native singleton; the behaviour for true and false is defined
         /// natively.
         /// </summary>
-        public static void StopClearingCache([MarshalAs(UnmanagedType.U1)] bool flag)
+        public static void StopClearingCache([MarshalAs(UnmanagedType.U1)] bool stop)
         {
             unsafe
             {
-                Cif.GeometryModel.SDK.ConsensusItemCache.StopClearingCache(Bentley.Cif.GeometryModel.SDK.ConsensusItemCache.GetInstance(), flag);
+                Cif.GeometryModel.SDK.ConsensusItemCache.StopClearingCache(Bentley.Cif.GeometryModel.SDK.ConsensusItemCache.GetInstance(), stop);
             }
         }
 

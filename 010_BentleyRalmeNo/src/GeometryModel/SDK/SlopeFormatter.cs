@@ -65,10 +65,10 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 
         [HandleProcessCorruptedStateExceptions]
 
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             // Both explicit disposal and finalization take the same release path.
-            if (A_0)
+            if (disposing)
             {
                 InternalDispose();
             }

@@ -52,11 +52,11 @@ public virtual unsafe nint GetNative()
 protected virtual
 void            Dispose
 (
-bool            A_0
+bool            disposing
 )
     {
     // Native memory is released only on the explicit Dispose path.
-    if ((A_0))
+    if ((disposing))
         {
         DeleteNative();
         }
@@ -201,10 +201,10 @@ bool                IsStationEquation
 protected virtual
 void            Dispose
 (
-bool            A_0
+bool            disposing
 )
     {
-    if ((A_0))
+    if ((disposing))
         {
         DestroyInstance();
         }
@@ -278,11 +278,11 @@ void                ReleaseNative
 protected virtual
 void            Dispose
 (
-bool            A_0
+bool            disposing
 )
     {
     // Both the disposing and the non-disposing paths release the native formatter.
-    if ((A_0))
+    if ((disposing))
         {
         DestroyInstance();
         }

@@ -33,10 +33,10 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         }
 
         [HandleProcessCorruptedStateExceptionsAttribute]
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             // Both branches reach Cleanup, so native data is released whichever flag is passed.
-            if (A_0)
+            if (disposing)
             {
                 DisposeManaged();
             }
