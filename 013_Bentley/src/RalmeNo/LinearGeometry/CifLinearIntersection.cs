@@ -26,9 +26,9 @@ namespace Bentley.RalmeNo.LinearGeometry
             }
 
         [ExceptionServices.HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool disposing)
             {
-            if (A_0)
+            if (disposing)
                 {
                 ReleaseNative ();
                 GC.SuppressFinalize (this);
@@ -176,9 +176,9 @@ namespace Bentley.RalmeNo.LinearGeometry
             }
 
         [ExceptionServices.HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool disposing)
             {
-            if (A_0)
+            if (disposing)
                 {
                 ReleaseNative ();
                 GC.SuppressFinalize (this);

@@ -98,9 +98,9 @@ namespace Bentley.RalmeNo.LinearGeometry
     public unsafe partial class Curvature : IDisposable
         {
         [ExceptionServices.HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose ([InteropServices.MarshalAs (InteropServices.UnmanagedType.U1)] bool disposing)
             {
-            if (A_0)
+            if (disposing)
                 {
                 NativeDispose ();
                 }
