@@ -41,10 +41,10 @@ namespace Bentley.TerrainModelNET.Formats
             GC.KeepAlive(this);
             }
         [System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose ([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]Boolean A_0)
+        protected virtual void Dispose ([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]Boolean disposing)
             {
             // Either flag value ends in destructor, because the false branch re-enters with true.
-            if (A_0)
+            if (disposing)
                 {
                 destructor();
                 }

@@ -44,11 +44,11 @@ namespace Bentley.TerrainModelNET.Formats
             GC.KeepAlive(this);
             }
         [System.Runtime.ExceptionServices.HandleProcessCorruptedStateExceptions]
-        protected virtual void Dispose ([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]Boolean A_0)
+        protected virtual void Dispose ([System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]Boolean disposing)
             {
             // Both branches end in destructor, because the false branch goes through finalizer,
             // which calls Dispose(true).
-            if (A_0)
+            if (disposing)
                 {
                 destructor();
                 }
