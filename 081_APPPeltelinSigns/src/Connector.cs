@@ -199,13 +199,13 @@ namespace APP.PeltelinSigns
                             continue;
 
                         Xrecord xrecord = (Xrecord)trans.GetObject(dict.GetAt("Connector"), OpenMode.ForRead, false);
-                        TypedValue[] array = xrecord.Data.AsArray();
+                        TypedValue[] connectorValues = xrecord.Data.AsArray();
                         Handle handle;
                         ObjectId id;
 
                         // Index 3 is the first panel handle stored on the connector. A panel that
                         // was stored later in the record is not matched.
-                        handle = new Handle(Convert.ToInt64(array[3].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[3].Value.ToString(), 16));
                         id = ObjectId.Null;
                         Active.Database.TryGetObjectId(handle, out id);
 
@@ -254,21 +254,21 @@ namespace APP.PeltelinSigns
                             continue;
 
                         Xrecord xrecord = (Xrecord)trans.GetObject(dict.GetAt("Connector"), OpenMode.ForRead, false);
-                        TypedValue[] array = xrecord.Data.AsArray();
+                        TypedValue[] connectorValues = xrecord.Data.AsArray();
                         Handle handle;
                         ObjectId id;
 
                         // Index 1 is the post handle and index 0 the xref handle, or empty. This
                         // matches the layout written by AddConnectorXrecord.
-                        handle = new Handle(Convert.ToInt64(array[1].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[1].Value.ToString(), 16));
                         id = ObjectId.Null;
-                        if (string.IsNullOrWhiteSpace(array[0].Value.ToString()))
+                        if (string.IsNullOrWhiteSpace(connectorValues[0].Value.ToString()))
                         {
                             Active.Database.TryGetObjectId(handle, out id);
                         }
                         else
                         {
-                            id = PeltelinSigns.GetXrefChildId(new Handle(Convert.ToInt64(array[0].Value.ToString(), 16)), handle);
+                            id = PeltelinSigns.GetXrefChildId(new Handle(Convert.ToInt64(connectorValues[0].Value.ToString(), 16)), handle);
                         }
 
                         if (postId != id)
@@ -276,7 +276,7 @@ namespace APP.PeltelinSigns
 
                         // Index 3 is the first panel handle. Only the first panel of a connector
                         // is compared, so a match on any later panel is not found here.
-                        handle = new Handle(Convert.ToInt64(array[3].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[3].Value.ToString(), 16));
                         id = ObjectId.Null;
                         Active.Database.TryGetObjectId(handle, out id);
 
@@ -592,18 +592,18 @@ namespace APP.PeltelinSigns
                     // The connector Xrecord layout is [0] xref handle, or empty when the post is
                     // in this drawing, [1] post handle, then one empty and one panel handle per
                     // panel from index 2 on. The loop below steps by 2 and reads the odd index.
-                    TypedValue[] array = xrecord.Data.AsArray();
-                    Handle handle = new Handle(Convert.ToInt64(array[1].Value.ToString(), 16));
+                    TypedValue[] connectorValues = xrecord.Data.AsArray();
+                    Handle handle = new Handle(Convert.ToInt64(connectorValues[1].Value.ToString(), 16));
 
                     // An empty xref slot means the post handle belongs to this database. Otherwise
                     // the post handle is resolved inside the xref through GetXrefChildId.
-                    if (string.IsNullOrWhiteSpace(array[0].Value.ToString()))
+                    if (string.IsNullOrWhiteSpace(connectorValues[0].Value.ToString()))
                     {
                         Active.Database.TryGetObjectId(handle, out postId);
                     }
                     else
                     {
-                        Handle xHandle = new Handle(Convert.ToInt64(array[0].Value.ToString(), 16));
+                        Handle xHandle = new Handle(Convert.ToInt64(connectorValues[0].Value.ToString(), 16));
                         ObjectId xId = ObjectId.Null;
 
                         Active.Database.TryGetObjectId(xHandle, out xId);
@@ -623,10 +623,10 @@ namespace APP.PeltelinSigns
 
                     // Panels whose handles no longer resolve to live objects are skipped, so the
                     // list can come back shorter than what was stored, or empty.
-                    for (int i = 2; i < array.Length; i += 2)
+                    for (int i = 2; i < connectorValues.Length; i += 2)
                     {
                         ObjectId id = ObjectId.Null;
-                        handle = new Handle(Convert.ToInt64(array[i + 1].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[i + 1].Value.ToString(), 16));
 
                         Active.Database.TryGetObjectId(handle, out id);
 
@@ -744,19 +744,19 @@ namespace APP.PeltelinSigns
                             continue;
 
                         Xrecord xrecord = (Xrecord)trans.GetObject(dict.GetAt("Connector"), OpenMode.ForRead, false);
-                        TypedValue[] array = xrecord.Data.AsArray();
+                        TypedValue[] connectorValues = xrecord.Data.AsArray();
                         Handle handle;
                         ObjectId id;
 
-                        handle = new Handle(Convert.ToInt64(array[1].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[1].Value.ToString(), 16));
                         id = ObjectId.Null;
-                        if (string.IsNullOrWhiteSpace(array[0].Value.ToString()))
+                        if (string.IsNullOrWhiteSpace(connectorValues[0].Value.ToString()))
                         {
                             Active.Database.TryGetObjectId(handle, out id);
                         }
                         else
                         {
-                            id = PeltelinSigns.GetXrefChildId(new Handle(Convert.ToInt64(array[0].Value.ToString(), 16)), handle);
+                            id = PeltelinSigns.GetXrefChildId(new Handle(Convert.ToInt64(connectorValues[0].Value.ToString(), 16)), handle);
                         }
 
                         // Any connector to this post is erased, whatever panels it links, so a
@@ -769,7 +769,7 @@ namespace APP.PeltelinSigns
 
                         // Only the first stored panel (index 3) is compared against the given
                         // panels.
-                        handle = new Handle(Convert.ToInt64(array[3].Value.ToString(), 16));
+                        handle = new Handle(Convert.ToInt64(connectorValues[3].Value.ToString(), 16));
                         id = ObjectId.Null;
                         Active.Database.TryGetObjectId(handle, out id);
 

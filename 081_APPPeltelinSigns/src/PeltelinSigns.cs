@@ -169,9 +169,9 @@ namespace APP.PeltelinSigns
             if (id.IsNull || id.IsErased) return false;
             using (Transaction tr = id.Database.TransactionManager.StartOpenCloseTransaction())
             {
-                var obj = tr.GetObject(id, OpenMode.ForRead);
-                if (obj.ExtensionDictionary.IsNull) return false;
-                var ed = (DBDictionary)tr.GetObject(obj.ExtensionDictionary, OpenMode.ForRead);
+                var dbObject = tr.GetObject(id, OpenMode.ForRead);
+                if (dbObject.ExtensionDictionary.IsNull) return false;
+                var ed = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForRead);
                 return ed.Contains(key);
             }
         }
@@ -180,8 +180,8 @@ namespace APP.PeltelinSigns
         {
             using (Transaction tr = id.Database.TransactionManager.StartOpenCloseTransaction())
             {
-                var obj = tr.GetObject(id, OpenMode.ForRead);
-                var ed = (DBDictionary)tr.GetObject(obj.ExtensionDictionary, OpenMode.ForRead);
+                var dbObject = tr.GetObject(id, OpenMode.ForRead);
+                var ed = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForRead);
                 var xrec = (Xrecord)tr.GetObject(ed.GetAt(key), OpenMode.ForRead);
                 return xrec.Data?.AsArray() ?? new TypedValue[0];
             }
@@ -192,9 +192,9 @@ namespace APP.PeltelinSigns
         {
             using (Transaction tr = id.Database.TransactionManager.StartTransaction())
             {
-                var obj = tr.GetObject(id, OpenMode.ForWrite);
-                if (obj.ExtensionDictionary.IsNull) obj.CreateExtensionDictionary();
-                var ed = (DBDictionary)tr.GetObject(obj.ExtensionDictionary, OpenMode.ForWrite);
+                var dbObject = tr.GetObject(id, OpenMode.ForWrite);
+                if (dbObject.ExtensionDictionary.IsNull) dbObject.CreateExtensionDictionary();
+                var ed = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForWrite);
                 var xrec = new Xrecord { Data = values };
                 ed.SetAt(key, xrec);
                 tr.AddNewlyCreatedDBObject(xrec, true);
@@ -209,8 +209,8 @@ namespace APP.PeltelinSigns
             if (!ContainsXrecord(id, key)) return;
             using (Transaction tr = id.Database.TransactionManager.StartTransaction())
             {
-                var obj = tr.GetObject(id, OpenMode.ForRead);
-                var ed = (DBDictionary)tr.GetObject(obj.ExtensionDictionary, OpenMode.ForWrite);
+                var dbObject = tr.GetObject(id, OpenMode.ForRead);
+                var ed = (DBDictionary)tr.GetObject(dbObject.ExtensionDictionary, OpenMode.ForWrite);
                 tr.GetObject(ed.GetAt(key), OpenMode.ForWrite).Erase();
                 ed.Remove(key);
                 tr.Commit();

@@ -105,24 +105,24 @@ namespace APP.PeltelinSigns
 
                         using (Transaction xRefTr = xRefDb.TransactionManager.StartTransaction())
                         {
-                            DBObject obj = xRefTr.GetObject(entId, OpenMode.ForRead);
+                            DBObject pickedObject = xRefTr.GetObject(entId, OpenMode.ForRead);
 
                             // Civil objects have DXF names that start with "aecc"; an alignment
                             // gives its base curve, and any other civil entity falls back to its
                             // own base curve.
-                            if (obj.Id.ObjectClass.DxfName.ToLower().StartsWith("aecc"))
+                            if (pickedObject.Id.ObjectClass.DxfName.ToLower().StartsWith("aecc"))
                             {
-                                DBObject readObj = (DBObject)xRefTr.GetObject(obj.Id, OpenMode.ForRead);
+                                DBObject readObj = xRefTr.GetObject(pickedObject.Id, OpenMode.ForRead);
                                 if (readObj != null)
                                 {
                                     Alignment aecAlignment = readObj as Alignment;
                                     if (aecAlignment == null)
                                     {
-                                        Autodesk.Civil.DatabaseServices.Entity aecEntity = xRefTr.GetObject(obj.Id, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Entity;
+                                        Autodesk.Civil.DatabaseServices.Entity aecEntity = xRefTr.GetObject(pickedObject.Id, OpenMode.ForRead) as Autodesk.Civil.DatabaseServices.Entity;
                                         if (aecEntity != null)
                                         {
                                             selectedCurve = aecEntity.BaseCurve;
-                                            selectedEntity.Message = "Object Id: " + obj.Id;
+                                            selectedEntity.Message = "Object Id: " + pickedObject.Id;
                                         }
                                     }
                                     else
@@ -137,13 +137,13 @@ namespace APP.PeltelinSigns
                                 Curve curve = null;
 
                                 // A picked 3D polyline vertex stands for its owning polyline.
-                                if (obj is PolylineVertex3d)
+                                if (pickedObject is PolylineVertex3d)
                                 {
-                                    curve = xRefTr.GetObject(obj.OwnerId, OpenMode.ForRead) as Curve;
+                                    curve = xRefTr.GetObject(pickedObject.OwnerId, OpenMode.ForRead) as Curve;
                                 }
                                 else
                                 {
-                                    curve = xRefTr.GetObject(obj.Id, OpenMode.ForRead) as Curve;
+                                    curve = xRefTr.GetObject(pickedObject.Id, OpenMode.ForRead) as Curve;
                                 }
 
                                 if (curve != null)
@@ -151,7 +151,7 @@ namespace APP.PeltelinSigns
                                     // The curve is cloned because an object that belongs to the
                                     // xref database cannot be appended to the host drawing.
                                     selectedCurve = curve.Clone() as Curve;
-                                    selectedEntity.Message = "Object Id: " + obj.Id;
+                                    selectedEntity.Message = "Object Id: " + pickedObject.Id;
                                 }
                             }
 
@@ -197,15 +197,15 @@ namespace APP.PeltelinSigns
                     catch { }
                     finally { HostApplicationServices.WorkingDatabase = db; }
                 }
-                else //if obj is not part of an xref'd file
+                else //if pickedObject is not part of an xref'd file
                 {
-                    DBObject obj = tr.GetObject(e.Result.ObjectId, OpenMode.ForRead);
+                    DBObject pickedObject = tr.GetObject(e.Result.ObjectId, OpenMode.ForRead);
 
                     // In the host drawing only alignments are handled; the inner else branch is
                     // reached only if the cast gives null.
-                    if (obj.Id.ObjectClass.DxfName.ToLower().StartsWith("aecc") && tr.GetObject(obj.Id, OpenMode.ForRead) is Alignment)
+                    if (pickedObject.Id.ObjectClass.DxfName.ToLower().StartsWith("aecc") && tr.GetObject(pickedObject.Id, OpenMode.ForRead) is Alignment)
                     {
-                        Alignment aecAlignment = (Alignment)tr.GetObject(obj.Id, OpenMode.ForRead);
+                        Alignment aecAlignment = (Alignment)tr.GetObject(pickedObject.Id, OpenMode.ForRead);
                         if (aecAlignment != null)
                         {
                             selectedCurve = aecAlignment.BaseCurve;
@@ -213,11 +213,11 @@ namespace APP.PeltelinSigns
                         }
                         else
                         {
-                            Autodesk.Aec.DatabaseServices.Entity aecEntity = (Autodesk.Aec.DatabaseServices.Entity)tr.GetObject(obj.Id, OpenMode.ForRead);
+                            Autodesk.Aec.DatabaseServices.Entity aecEntity = (Autodesk.Aec.DatabaseServices.Entity)tr.GetObject(pickedObject.Id, OpenMode.ForRead);
                             if (aecEntity != null)
                             {
                                 selectedCurve = aecEntity.BaseCurve;
-                                selectedEntity.Message = "Object Id: " + obj.Id;
+                                selectedEntity.Message = "Object Id: " + pickedObject.Id;
                             }
                         }
                     }

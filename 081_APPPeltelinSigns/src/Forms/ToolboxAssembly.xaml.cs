@@ -2732,12 +2732,12 @@ namespace APP.PeltelinSigns.Forms
                     {
                         // Insert this spec class where it goes in the alphabet
                         int alphaIndex = 0;
-                        foreach (string str in cbClass.Items)
+                        foreach (string className in cbClass.Items)
                         {
                             // Finds the first item that sorts after "Spec" under culture-aware
                             // CompareTo and inserts before it. Inserting keeps the list
                             // alphabetical only if it is already sorted.
-                            if (str.CompareTo("Spec") == 1)
+                            if (className.CompareTo("Spec") == 1)
                             {
                                 break;
                             }
