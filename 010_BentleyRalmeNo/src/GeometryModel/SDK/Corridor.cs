@@ -74,10 +74,10 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             ObjectKey key = DgnPersistenceManager.GetInstance().ActiveConnection.GetECObjectKey(Element);
             // whichFeatures crosses the boundary as its integer value, so the enum numbering must
             // stay aligned with what the roadway designer expects.
-            object obj = RDManager.Instance.GetXSCutPoints(key, distAlong, leftWidth, rightWidth, leftOffset, (int)whichFeatures, namedSecondaryAlignments);
+            object cutPoints = RDManager.Instance.GetXSCutPoints(key, distAlong, leftWidth, rightWidth, leftOffset, (int)whichFeatures, namedSecondaryAlignments);
             // "as" yields null rather than throwing when the result is not an XSCutPoint array, so
             // callers must handle a null return as well as an empty array.
-            return obj as XSCutPoint[];
+            return cutPoints as XSCutPoint[];
         }
 
         /// <summary>
