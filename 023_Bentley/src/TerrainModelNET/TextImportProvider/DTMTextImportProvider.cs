@@ -94,8 +94,8 @@ namespace Bentley.TerrainModelNET.TextImportProvider
                 {
                     Assembly assembly = Assembly.LoadFile(assemblyPath);
                     System.Type type = assembly.GetType("Bentley.RalmeNo.TerrainModel.ImportExport.Text.DTMTextFileFilter", false);
-                    object obj = Activator.CreateInstance(type, ctorArgs);
-                    m_textFilter = obj as IDTMTextFileFilter;
+                    object filter = Activator.CreateInstance(type, ctorArgs);
+                    m_textFilter = filter as IDTMTextFileFilter;
                     m_surfaceFilters.Add(fileName.ToUpper(), m_textFilter);
                 }
                 catch { }
