@@ -534,9 +534,9 @@ namespace Bentley.RalmeNo
                             System.Collections.IEnumerable aspectValueList = aspectValue as System.Collections.IEnumerable;
                             if (aspectValueList != null)
                             {
-                                foreach (object obj in aspectValueList)
+                                foreach (object listedValue in aspectValueList)
                                 {
-                                    if (object.Equals(obj, filterPropertyValue))
+                                    if (object.Equals(listedValue, filterPropertyValue))
                                     {
                                         plugInObjects.Add(InstantiatePlugIn(plugIn));
                                         break;
