@@ -439,18 +439,18 @@ Partial Public Class formMain
 
         sw.WriteLine(strHeader)
 
-        Dim str As String = ""
+        Dim strRow As String = ""
 
         For Each LVI As ListViewItem In lv.Items
             For j As Integer = 0 To LVI.SubItems.Count - 1
                 If j = 0 Then
-                    str = LVI.SubItems(j).Text
+                    strRow = LVI.SubItems(j).Text
                 Else
-                    str = str & ", " & LVI.SubItems(j).Text
+                    strRow = strRow & ", " & LVI.SubItems(j).Text
                 End If
             Next
 
-            sw.WriteLine(str)
+            sw.WriteLine(strRow)
             i += 1
         Next
 
@@ -512,18 +512,18 @@ Partial Public Class formMain
 
                         sw.WriteLine(strHeader)
 
-                        Dim str As String = ""
+                        Dim strRow As String = ""
 
                         For Each LVI As ListViewItem In ListViewPointNames.Items
                             For j As Integer = 0 To LVI.SubItems.Count - 1
                                 If j = 0 Then
-                                    str = LVI.SubItems(j).Text
+                                    strRow = LVI.SubItems(j).Text
                                 Else
-                                    str = str & ", " & LVI.SubItems(j).Text
+                                    strRow = strRow & ", " & LVI.SubItems(j).Text
                                 End If
                             Next
 
-                            sw.WriteLine(str)
+                            sw.WriteLine(strRow)
                             i += 1
                         Next
 
