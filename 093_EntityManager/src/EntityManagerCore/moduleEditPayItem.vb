@@ -240,12 +240,12 @@ Module moduleEditPayItem
                             ' Converted implicitly from text. Non-numeric text throws and ends
                             ' this block.
                             Dim NumberOfPayitemFormulaPairs As Integer = currentPair.String2
-                            Dim ik As String    'Payitem
+                            Dim payitemKey As String    'Payitem
 
                             For i As Integer = 1 To NumberOfPayitemFormulaPairs
                                 myEnum.MoveNext()
                                 currentPair = myEnum.Current
-                                ik = currentPair.String2
+                                payitemKey = currentPair.String2
 
                                 myEnum.MoveNext()
                                 currentPair = myEnum.Current
@@ -265,10 +265,10 @@ Module moduleEditPayItem
                                 Next
 
                                 ' A later block for the same pay item replaces earlier parameters.
-                                If dicPayitems.ContainsKey(ik) Then
-                                    dicPayitems(ik) = SPp
+                                If dicPayitems.ContainsKey(payitemKey) Then
+                                    dicPayitems(payitemKey) = SPp
                                 Else
-                                    dicPayitems.Add(ik, SPp)
+                                    dicPayitems.Add(payitemKey, SPp)
                                 End If
 
                             Next
