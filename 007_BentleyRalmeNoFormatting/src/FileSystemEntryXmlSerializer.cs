@@ -16,16 +16,16 @@ namespace Bentley.RalmeNo.Formatting
         public object Deserialize(object oldValue, string xml)
         {
             string[] values = xml.Split(new [] { ',' });
-            string str = string.Empty;
+            string path = string.Empty;
             bool isFrozen = false;
             if (values.Length > 1)
             {
                 // The text was written as UTF-16 bytes and then base64, so commas inside the path
                 // cannot break the split.
-                str = Encoding.Unicode.GetString(Convert.FromBase64String(values[0]));
+                path = Encoding.Unicode.GetString(Convert.FromBase64String(values[0]));
                 isFrozen = bool.Parse(values[1]);
             }
-            return new FileSystemEntry(str,isFrozen);
+            return new FileSystemEntry(path,isFrozen);
 
         }
 

@@ -147,28 +147,28 @@ namespace Bentley.RalmeNo.Formatting
             {
                 ExceptionManager.Instance.ManagedVoidCallBack(() =>
                 {
-                    string str = value; 
+                    string xmlValue = value; 
 
                     // Struct XML can hold nested elements, so the end is found from the last
                     // occurrence of the access string and not from a fixed length.
-                    if (str.StartsWith("<" + AccessString))
+                    if (xmlValue.StartsWith("<" + AccessString))
                     {
-                        if (str.Length > AccessString.Length * 2 + 5)
+                        if (xmlValue.Length > AccessString.Length * 2 + 5)
                         {
                             int start = AccessString.Length + 2;
                             // The 2 is for the "</" before the closing name. For "ab":
                             // "<ab><c/></ab>" gives start 4 and last index 11, so the length is 5,
                             // giving "<c/>".
-                            int length = str.LastIndexOf(AccessString) - 2 - start;
-                            str = str.Substring(start, length);
+                            int length = xmlValue.LastIndexOf(AccessString) - 2 - start;
+                            xmlValue = xmlValue.Substring(start, length);
                         }
                         else
-                            str = string.Empty;
+                            xmlValue = string.Empty;
                     }
 
                     var memberType = MemberType;
                     if (memberType != null)
-                        memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, str);
+                        memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, xmlValue);
                     else
                         base.XmlStringValue = value;
                 });

@@ -185,20 +185,20 @@ namespace Bentley.RalmeNo.Formatting
                     // Strips a wrapping "<Access>...</Access>" element. The 5 is for "<", ">",
                     // "</" and ">". For "ab": "<ab>x</ab>" has length 10, which is more than 9, so
                     // 1 character is taken from index 4, giving "x".
-                    string str = value; 
-                    if (str.StartsWith("<" + AccessString))
+                    string xmlValue = value; 
+                    if (xmlValue.StartsWith("<" + AccessString))
                     {
                         // A wrapper with empty content, or a shorter one, becomes an empty string.
-                        if (str.Length > AccessString.Length * 2 + 5)
-                            str = str.Substring(AccessString.Length + 2, str.Length - (AccessString.Length * 2 + 5));
+                        if (xmlValue.Length > AccessString.Length * 2 + 5)
+                            xmlValue = xmlValue.Substring(AccessString.Length + 2, xmlValue.Length - (AccessString.Length * 2 + 5));
                         else
-                            str = string.Empty;
+                            xmlValue = string.Empty;
                     }
 
                     var memberType = MemberType;
                     // With no member type the XML value is passed to the base class.
                     if (memberType != null)
-                        memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, str);
+                        memberType.SetXmlStringValue(InstanceData, PropertyData, ArrayIndex, this, xmlValue);
                     else
                         base.XmlStringValue = value;
                 });

@@ -16,16 +16,16 @@ namespace Bentley.RalmeNo.Formatting
         public object Deserialize(object oldValue, string xml)
         {
             string[] values = xml.Split(new [] { ',' });
-            string str = string.Empty;
+            string text = string.Empty;
             bool isFrozen = false;
             if (values.Length > 1)
             {
                 // Decode base64, then read the bytes as UTF-16, in the reverse order from
                 // Serialize.
-                str = Encoding.Unicode.GetString(Convert.FromBase64String(values[0]));
+                text = Encoding.Unicode.GetString(Convert.FromBase64String(values[0]));
                 isFrozen = bool.Parse(values[1]);
             }
-            return new StringEntry(str,isFrozen);
+            return new StringEntry(text,isFrozen);
 
         }
 
