@@ -602,13 +602,13 @@ Partial Public Class formMain
                     .SubItems(2).ForeColor = Color.Green
 
                     Try  'LVI.tag contains object from inroads
-                        Dim o As Object = LVI.Tag
+                        Dim templatePoint As Object = LVI.Tag
                         ' The Tag is late bound through Option Strict Off, so featureName is
                         ' resolved at run time. A Tag that is Nothing or lacks the member throws,
                         ' and that exception is caught per item, so the other selected rows are
                         ' still processed.
-                        o.featureName = .SubItems(1).Text
-                        o.styleConstraintName = .SubItems(2).Text
+                        templatePoint.featureName = .SubItems(1).Text
+                        templatePoint.styleConstraintName = .SubItems(2).Text
 
                     Catch ex As Exception
                         ToolStripStatusLabel1.Text = "Failed to update Point Feature Style and/or Style Constraints."
@@ -640,23 +640,23 @@ Partial Public Class formMain
                         .SubItems(2).Text = ComboBoxMaterialsConverted.Text
                         .SubItems(2).ForeColor = Color.Green
 
-                        Dim o As Object = LVI.Tag
+                        Dim templateComponent As Object = LVI.Tag
                         ' Column 0 is never edited here, so this writes back the name the row
                         ' already shows.
-                        o.name = .SubItems(0).Text
+                        templateComponent.name = .SubItems(0).Text
 
                         ' Only the first end condition target (index 0) is rewritten. Rows whose
                         ' column 1 holds the EndConditionNotDefined marker keep their target text.
                         If .SubItems(1).Text <> My.Resources.EndConditionNotDefined Then
                             .SubItems(1).Text = ComboBoxEndConditionTargetConverted.Text
                             .SubItems(1).ForeColor = Color.Green
-                            o.EndConditionTarget(0).targetName = .SubItems(1).Text
+                            templateComponent.EndConditionTarget(0).targetName = .SubItems(1).Text
                         End If
 
                         ' The material is written to the object last. If the name or target
                         ' assignment throws, the object keeps its old material even though column
                         ' 2 already shows the new one in green.
-                        o.material = .SubItems(2).Text
+                        templateComponent.material = .SubItems(2).Text
 
                     Catch ex As Exception
                         ' Any failure in the steps above for this row is reported here, and the
