@@ -38,10 +38,10 @@ namespace b
         protected ModuleLoadExceptionHandlerException(SerializationInfo info, StreamingContext context)
             : base(info, context)
         {
-            string str;
+            string key;
             Type type = typeof(Exception);
-            str = "NestedException";
-            this.NestedException = (Exception) info.GetValue(str, type);
+            key = "NestedException";
+            this.NestedException = (Exception) info.GetValue(key, type);
         }
 
         public ModuleLoadExceptionHandlerException(string message, Exception innerException, Exception nestedException)
