@@ -911,18 +911,18 @@ namespace SheetSetOrganizerCore
 
         #endregion
 
-        private bool DataGridViewColumnSelector(bool var)
+        private bool DataGridViewColumnSelector(bool createSelector)
         {
             // A selector is built only when true is passed. It is not kept or shown here, and the
             // argument is returned unchanged.
-            if (var == true)
+            if (createSelector == true)
             {
                 DataGridViewColumnSelector dgvColumnSelector = new DataGridViewColumnSelector(dataGridViewSheets);
                 dgvColumnSelector.MaxHeight = 100;
                 dgvColumnSelector.Width = 200;
             }
 
-            return var;
+            return createSelector;
         }
     }
 }
