@@ -198,7 +198,6 @@ namespace SheetSetOrganizerCore
             string SERVERENVIRONMENT = 		      Environment.GetEnvironmentVariable(MainMenu.ReleaseVersion +                   ".SERVER");
             string SERVERREGISTRY = 		      PELTELIN.CADD.Common.Core.Utilities.ReadFromLocalMachineRegistry("SOFTWARE\\PELTELIN\\" + MainMenu.ReleaseVersion,                 MainMenu.ReleaseVersion +                   ".SERVER");
 
-            // 5/16/2024 #767
             mruManager.LoadSettingsFromRegistry();
 
             // Load user settings for the displayed sheet columns.
@@ -309,7 +308,7 @@ namespace SheetSetOrganizerCore
                 btnSelectAllSheets.Enabled = true;
                 btnDeselectAllSheets.Enabled = true;
                 btnInvertSheetSelection.Enabled = true;
-                DataGridViewColumnSelector(true);               // 5/16/2024 #75
+                DataGridViewColumnSelector(true);
             }
             else
             {
@@ -319,7 +318,7 @@ namespace SheetSetOrganizerCore
 
         private void DisableSheetDisplayControls()
         {
-            DataGridViewColumnSelector(false);              // 5/16/2024 #75
+            DataGridViewColumnSelector(false);
             
             editToolStripMenuItem.Enabled = false;
             reOrderSheetsToolStripMenuItem.Enabled = false;

@@ -8,7 +8,7 @@ using System.IO;
 
 namespace BRIVABEX.SheetInfo.Excel
 {  
-    // Ticket #2343 allow a user to export one or more component reports
+    // Allow a user to export one or more component reports
     public class ComponentReports
     {
         // Trigger from the UI...
