@@ -53,15 +53,15 @@ Module modGeneral
     ''' Date: 2017.12.08
     ''' </remarks>
     Public Function ReplaceReservedXMLCharacters(ByVal str As String) As String
-        Dim boolo1 As Integer
-        Dim boolo2 As Integer
+        Dim firstQuote As Integer
+        Dim lastQuote As Integer
         Dim a As String()
         a = str.Split(New [Char]() {CType(Microsoft.VisualBasic.Constants.vbCrLf, Char), CType(Microsoft.VisualBasic.Constants.vbLf, Char)}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each stringrow As String In a
-            boolo1 = stringrow.IndexOf(""""c)
-            boolo2 = stringrow.LastIndexOf(""""c)
-            If boolo1 > 0 And boolo1 < boolo2 Then
+            firstQuote = stringrow.IndexOf(""""c)
+            lastQuote = stringrow.LastIndexOf(""""c)
+            If firstQuote > 0 And firstQuote < lastQuote Then
                 stringrow.Replace("&", "&amp;")
                 stringrow.Replace("'", "&apos;")
                 stringrow.Replace(Chr(34), "&quot;")
