@@ -94,10 +94,10 @@ Module moduleProcessTemplateLibaryComponents
             Next
         End If
         If Not Cat.Template Is Nothing Then
-            For Each tmp As CategoryTemplate In Cat.Template
-                If Not tmp.Components Is Nothing Then
-                    For Each gc As CategoryTemplateComponentsComponent In tmp.Components
-                        ProcessComponent(gc)
+            For Each catTemplate As CategoryTemplate In Cat.Template
+                If Not catTemplate.Components Is Nothing Then
+                    For Each templateComponent As CategoryTemplateComponentsComponent In catTemplate.Components
+                        ProcessComponent(templateComponent)
                     Next
                 End If
             Next

@@ -91,10 +91,10 @@ Module moduleProcessTemplateLibraryPoints
             Next
         End If
         If Not Cat.Template Is Nothing Then
-            For Each tmp As CategoryTemplate In Cat.Template
-                If Not tmp.Points Is Nothing Then
-                    For Each gc As CategoryTemplatePointsPoint In tmp.Points
-                        ProcessPoint(gc)
+            For Each catTemplate As CategoryTemplate In Cat.Template
+                If Not catTemplate.Points Is Nothing Then
+                    For Each templatePoint As CategoryTemplatePointsPoint In catTemplate.Points
+                        ProcessPoint(templatePoint)
                     Next
                 End If
             Next
