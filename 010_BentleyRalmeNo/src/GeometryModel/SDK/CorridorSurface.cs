@@ -29,11 +29,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
                 {
                 // Reads through m_native directly; it is a native corridor surface because the
                 // constructor only accepts one.
-                bool tmp = Module1.bia((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
+                bool isClosed = Module1.bia((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
                 // Keeps the wrapper alive until the native call returns, so the native surface
                 // cannot be freed mid-read.
                 GC.KeepAlive(this);
-                return tmp;
+                return isClosed;
                 }
             }
         /// <summary>
