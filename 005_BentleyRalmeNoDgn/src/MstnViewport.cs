@@ -216,9 +216,9 @@ namespace Bentley.RalmeNo.Dgn
         {
         get
             {
-            Graphics.TransparentColor val = Graphics.TransparentColor.FromTrgb(Module1.ayf(m_mstnViewport));
+            Graphics.TransparentColor backgroundColor = Graphics.TransparentColor.FromTrgb(Module1.ayf(m_mstnViewport));
             GC.KeepAlive(this);
-            return val;
+            return backgroundColor;
             }
         }
 
@@ -226,35 +226,35 @@ namespace Bentley.RalmeNo.Dgn
         {
         get
             {
-            Graphics.TransparentColor val = Graphics.TransparentColor.FromTrgb(Module1.axr(m_mstnViewport));
+            Graphics.TransparentColor contrastColor = Graphics.TransparentColor.FromTrgb(Module1.axr(m_mstnViewport));
             GC.KeepAlive(this);
-            return val;
+            return contrastColor;
             }
         }
 
     virtual public unsafe Graphics.TransparentColor AdjustColorForContrast(Graphics.TransparentColor thisColor, Graphics.TransparentColor againstColor)
         {
-        Graphics.TransparentColor val = Graphics.TransparentColor.FromTrgb(
+        Graphics.TransparentColor adjustedColor = Graphics.TransparentColor.FromTrgb(
             Module1.ayg(m_mstnViewport, thisColor.ToTrgb(), againstColor.ToTrgb()));
         GC.KeepAlive(this);
-        return val;
+        return adjustedColor;
         }
 
     virtual public unsafe Graphics.TransparentColor GetMenuColor(int menuNumber)
         {
-        Graphics.TransparentColor val = Graphics.TransparentColor.FromTrgb(
+        Graphics.TransparentColor menuColor = Graphics.TransparentColor.FromTrgb(
             Module1.axq(m_mstnViewport, menuNumber));
         GC.KeepAlive(this);
-        return val;
+        return menuColor;
         }
 
     virtual public unsafe Graphics.IViewOutput ViewOutput
         {
         get
             {
-            MstnViewOutput val = new MstnViewOutput(Module1.arv(m_mstnViewport));
+            MstnViewOutput viewOutput = new MstnViewOutput(Module1.arv(m_mstnViewport));
             GC.KeepAlive(this);
-            return val;
+            return viewOutput;
             }
         }
 
@@ -264,8 +264,7 @@ namespace Bentley.RalmeNo.Dgn
         // as long as the host keeps the view.
         get
             {
-            IntPtr val = new IntPtr(m_mstnViewport);
-            return val;
+            return new IntPtr(m_mstnViewport);
             }
         }
 
@@ -334,9 +333,9 @@ namespace Bentley.RalmeNo.Dgn
         {
         get
             {
-            Graphics.ViewRotationType val = (Graphics.ViewRotationType)Module1.axn(m_mstnViewport);
+            Graphics.ViewRotationType rotation = (Graphics.ViewRotationType)Module1.axn(m_mstnViewport);
             GC.KeepAlive(this);
-            return val;
+            return rotation;
             }
         }
 
