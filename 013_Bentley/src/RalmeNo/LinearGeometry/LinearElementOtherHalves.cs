@@ -298,9 +298,9 @@ namespace Bentley.RalmeNo.LinearGeometry
             {
                 unsafe
                 {
-                    var val = Module1.pe((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
+                    var isClockWise = Module1.pe((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
                     GC.KeepAlive(this);
-                    return val;
+                    return isClockWise;
                 }
             }
         }
@@ -309,9 +309,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             unsafe
             {
-                var val = Module1.pc((IBcLinearElClosed*)Module1.sf(getBcLinearEl()), strokingTolerance, tol);
+                var area = Module1.pc((IBcLinearElClosed*)Module1.sf(getBcLinearEl()), strokingTolerance, tol);
                 GC.KeepAlive(this);
-                return val;
+                return area;
             }
         }
 
@@ -321,9 +321,9 @@ namespace Bentley.RalmeNo.LinearGeometry
             {
                 unsafe
                 {
-                    var val = NativeLinearGeometry.CalculateArea((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
+                    var area = NativeLinearGeometry.CalculateArea((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
                     GC.KeepAlive(this);
-                    return val;
+                    return area;
                 }
             }
         }
@@ -336,26 +336,26 @@ namespace Bentley.RalmeNo.LinearGeometry
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                var val = Module1.pe((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
+                var isClockWise = Module1.pe((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
                 GC.KeepAlive(this);
-                return val;
+                return isClockWise;
             }
         }
 
         public virtual double GetBestApproximatedArea(double strokingTolerance, double tol)
         {
-            var val = Module1.pc((IBcLinearElClosed*)Module1.sf(getBcLinearEl()), strokingTolerance, tol);
+            var area = Module1.pc((IBcLinearElClosed*)Module1.sf(getBcLinearEl()), strokingTolerance, tol);
             GC.KeepAlive(this);
-            return val;
+            return area;
         }
 
         public virtual double Area
         {
             get
             {
-                var val = NativeLinearGeometry.CalculateArea((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
+                var area = NativeLinearGeometry.CalculateArea((IBcLinearElClosed*)Module1.sf(getBcLinearEl()));
                 GC.KeepAlive(this);
-                return val;
+                return area;
             }
         }
     }
@@ -372,9 +372,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         [return: MarshalAs(UnmanagedType.U1)]
         public virtual bool IsDefinedAtX(double x, double ptToPtTolerance)
         {
-            var val = NativeLinearGeometry.IsDefinedAtX((IBcVLinearEl*)getBcLinearEl(), x, ptToPtTolerance);
+            var isDefined = NativeLinearGeometry.IsDefinedAtX((IBcVLinearEl*)getBcLinearEl(), x, ptToPtTolerance);
             GC.KeepAlive(this);
-            return val;
+            return isDefined;
         }
     }
 
@@ -385,9 +385,9 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             get
             {
-                var val = (SpiralType)NativeLinearGeometry.GetSpiralType(GetUnmanagedSpiral());
+                var spiralType = (SpiralType)NativeLinearGeometry.GetSpiralType(GetUnmanagedSpiral());
                 GC.KeepAlive(this);
-                return val;
+                return spiralType;
             }
         }
     }
