@@ -111,12 +111,12 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             {
                 // The value is read straight from the native corridor on every access, so repeated
                 // reads can change if the model changes between them.
-                double val = Module1.bhi((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
+                double maximumLeftOffset = Module1.bhi((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
                 // Keeps this wrapper reachable until the native call has returned. Without it, the
                 // garbage collector could collect the wrapper while its raw pointer is still in
                 // use, because after the pointer is loaded nothing else refers to this.
                 GC.KeepAlive(this);
-                return val;
+                return maximumLeftOffset;
             }
         }
 
@@ -134,11 +134,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             {
                 // The value is read from the native corridor on every access. The same
                 // reachability rule as for the left offset applies.
-                double val = Module1.bhh((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
+                double maximumRightOffset = Module1.bhh((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
                 // Must come after the native call so the wrapper cannot be collected while the raw
                 // pointer is in use.
                 GC.KeepAlive(this);
-                return val;
+                return maximumRightOffset;
             }
         }
         #endregion
@@ -154,11 +154,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             get
             {
                 // The value is read from the native corridor on every access and is not cached.
-                double val = Module1.bhg((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
+                double maximumTemplateHeight = Module1.bhg((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
                 // Must come after the native call so the wrapper cannot be collected while the raw
                 // pointer is in use.
                 GC.KeepAlive(this);
-                return val;
+                return maximumTemplateHeight;
             }
         }
         #endregion
@@ -174,11 +174,11 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             get
             {
                 // The value is read from the native corridor on every access and is not cached.
-                double val = Module1.bhf((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
+                double lowestTemplateProfile = Module1.bhf((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
                 // Must come after the native call so the wrapper cannot be collected while the raw
                 // pointer is in use.
                 GC.KeepAlive(this);
-                return val;
+                return lowestTemplateProfile;
             }
         }
         #endregion  
@@ -195,12 +195,12 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             {
                 // The native subtype is read first and converted afterwards, so the keep-alive
                 // below covers the whole native access.
-                Bentley.Cif.GeometryModel.SDK.Corridor.CorridorSubType val = Module1.bhe((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
+                Bentley.Cif.GeometryModel.SDK.Corridor.CorridorSubType subType = Module1.bhe((Bentley.Cif.GeometryModel.SDK.Corridor*) this.m_native);
                 GC.KeepAlive(this);
                 // The conversion is by numeric value only. The managed values 0, 1 and 2 must keep
                 // matching the native enum, or a corridor will report the wrong kind without any
                 // error.
-                return (Bentley.RalmeNo.GeometryModel.SDK.Corridor.CorridorSubType) val;
+                return (Bentley.RalmeNo.GeometryModel.SDK.Corridor.CorridorSubType) subType;
             }
         }
         #endregion  

@@ -46,9 +46,9 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
                 // The native enum is cast straight to MaterialPartSubtype, so the two enums must
                 // keep the same numeric values: None 0, Replaced 1, RemovedAndReplaced 2, Removed
                 // 3.
-                Bentley.Cif.GeometryModel.SDK.CorridorSurface.MaterialSubtype tmp = Module1.bhz((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
+                Bentley.Cif.GeometryModel.SDK.CorridorSurface.MaterialSubtype subtype = Module1.bhz((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
                 GC.KeepAlive(this);
-                return (MaterialPartSubtype)tmp;
+                return (MaterialPartSubtype)subtype;
                 }
             // The setter is empty, so assigning has no effect.
             set
@@ -84,9 +84,9 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             get
                 {
                 // Read from the native model; this wrapper does not compute the volume.
-                double tmp = Module1.bhw((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
+                double volume = Module1.bhw((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
                 GC.KeepAlive(this);
-                return tmp;
+                return volume;
                 }
             }
         /// <summary>
@@ -96,9 +96,9 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             {
             get
                 {
-                double tmp = Module1.bhv((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
+                double depth = Module1.bhv((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
                 GC.KeepAlive(this);
-                return tmp;
+                return depth;
                 }
             }
         /// <summary>
@@ -109,9 +109,9 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
             [return: MarshalAsAttribute(UnmanagedType.U1)]
             get
                 {
-                bool tmp = Module1.bhu((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
+                bool isSubSurface = Module1.bhu((Bentley.Cif.GeometryModel.SDK.CorridorSurface*)m_native);
                 GC.KeepAlive(this);
-                return tmp;
+                return isSubSurface;
                 }
             }
 
