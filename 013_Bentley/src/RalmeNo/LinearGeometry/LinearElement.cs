@@ -56,7 +56,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 // The array is sized from the count taken here. The enumerator reads Count again
                 // on each step.
                 int pointCount = NativeLinearGeometry.GetCount(this.m_linearPointsP);
-                DPoint3d[] array = new DPoint3d[pointCount];
+                DPoint3d[] vertices = new DPoint3d[pointCount];
                 System.Collections.IEnumerator enumerator = this.GetEnumerator();
                 enumerator.Reset();
                 // Starts at -1 and is pre-incremented, so the first point goes into slot 0. An
@@ -71,12 +71,12 @@ namespace Bentley.RalmeNo.LinearGeometry
                         // LinearPoint.
                         LinearPoint linearPoint = enumerator.Current as LinearPoint;
                         DPoint3d pointOnExtension = linearPoint.PointOnExtension;
-                        array[pointIndex] = pointOnExtension;
+                        vertices[pointIndex] = pointOnExtension;
                     }
                     while (enumerator.MoveNext());
                 }
                 GC.KeepAlive(this);
-                return array;
+                return vertices;
             }
 
             public LinearElement LinearElement => this.m_Element;
@@ -754,19 +754,19 @@ namespace Bentley.RalmeNo.LinearGeometry
                     {
                         // A wrapper without a native element cannot be compared, so this throws
                         // rather than returning false.
-                        IBcLinearEl* ptr = this.getBcLinearEl();
-                        if (ptr == null)
+                        IBcLinearEl* thisNative = this.getBcLinearEl();
+                        if (thisNative == null)
                         {
                             throw new Exception("No native element reference.");
                         }
 
-                        IBcLinearEl* ptr2 = otherEl.getBcLinearEl();
-                        if (ptr2 == null)
+                        IBcLinearEl* otherNative = otherEl.getBcLinearEl();
+                        if (otherNative == null)
                         {
                             throw new Exception("No native element reference.");
                         }
 
-                        result = NativeLinearGeometry.IsEqual(ptr, ptr2, tolerance);
+                        result = NativeLinearGeometry.IsEqual(thisNative, otherNative, tolerance);
                     }
                 }
 
@@ -786,19 +786,19 @@ namespace Bentley.RalmeNo.LinearGeometry
                 {
                     // Throws when either side has no native element. A non-LinearElement argument
                     // still returns false before this check.
-                    IBcLinearEl* ptr = this.getBcLinearEl();
-                    if (ptr == null)
+                    IBcLinearEl* thisNative = this.getBcLinearEl();
+                    if (thisNative == null)
                     {
                         throw new Exception("No native element reference.");
                     }
 
-                    IBcLinearEl* ptr2 = otherEl.getBcLinearEl();
-                    if (ptr2 == null)
+                    IBcLinearEl* otherNative = otherEl.getBcLinearEl();
+                    if (otherNative == null)
                     {
                         throw new Exception("No native element reference.");
                     }
 
-                    result = NativeLinearGeometry.IsEqual(ptr, ptr2);
+                    result = NativeLinearGeometry.IsEqual(thisNative, otherNative);
                 }
 
                 GC.KeepAlive(this);
