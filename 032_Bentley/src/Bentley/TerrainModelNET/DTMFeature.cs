@@ -356,7 +356,7 @@ namespace Bentley.TerrainModelNET
             // Slots are indexed by 1-based mesh point index, hence the extra entry; slot 0 stays
             // unused. Each slot lists the larger endpoints of edges whose smaller endpoint is that
             // index.
-            ArrayList[] array = new ArrayList[PointCount + 1];
+            ArrayList[] edgeEndsByPoint = new ArrayList[PointCount + 1];
             m_edgeCount = 0;
             for (int i = 0; i < FaceCount; i++)
             {
@@ -378,27 +378,27 @@ namespace Bentley.TerrainModelNET
                     // slot.
                     if (meshPointIndex < sideEndIndex)
                     {
-                        if (array[meshPointIndex] == null)
+                        if (edgeEndsByPoint[meshPointIndex] == null)
                         {
-                            array[meshPointIndex] = new ArrayList();
-                            array[meshPointIndex].Add(sideEndIndex);
+                            edgeEndsByPoint[meshPointIndex] = new ArrayList();
+                            edgeEndsByPoint[meshPointIndex].Add(sideEndIndex);
                             m_edgeCount++;
                         }
-                        else if (!array[meshPointIndex].Contains(sideEndIndex))
+                        else if (!edgeEndsByPoint[meshPointIndex].Contains(sideEndIndex))
                         {
-                            array[meshPointIndex].Add(sideEndIndex);
+                            edgeEndsByPoint[meshPointIndex].Add(sideEndIndex);
                             m_edgeCount++;
                         }
                     }
-                    else if (array[sideEndIndex] == null)
+                    else if (edgeEndsByPoint[sideEndIndex] == null)
                     {
-                        array[sideEndIndex] = new ArrayList();
-                        array[sideEndIndex].Add(meshPointIndex);
+                        edgeEndsByPoint[sideEndIndex] = new ArrayList();
+                        edgeEndsByPoint[sideEndIndex].Add(meshPointIndex);
                         m_edgeCount++;
                     }
-                    else if (!array[sideEndIndex].Contains(meshPointIndex))
+                    else if (!edgeEndsByPoint[sideEndIndex].Contains(meshPointIndex))
                     {
-                        array[sideEndIndex].Add(meshPointIndex);
+                        edgeEndsByPoint[sideEndIndex].Add(meshPointIndex);
                         m_edgeCount++;
                     }
                     // The end of this side becomes the start of the next one.
@@ -408,14 +408,14 @@ namespace Bentley.TerrainModelNET
             // Edges come out sorted by smaller endpoint, then in the order they were first met.
             m_edges = new MeshEdge[m_edgeCount];
             int edgeIndex = 0;
-            for (int i = 0; i < array.Length; i++)
+            for (int i = 0; i < edgeEndsByPoint.Length; i++)
             {
-                ArrayList arrayList = array[i];
+                ArrayList arrayList = edgeEndsByPoint[i];
                 if (arrayList != null)
                 {
                     for (int j = 0; j < arrayList.Count; j++)
                     {
-                        m_edges[edgeIndex] = new MeshEdge(i, (int)array[i][j]);
+                        m_edges[edgeIndex] = new MeshEdge(i, (int)edgeEndsByPoint[i][j]);
                         edgeIndex++;
                     }
                 }
@@ -425,13 +425,11 @@ namespace Bentley.TerrainModelNET
         public DPoint3d[] GetEdge(int index)
         {
             BuildEdges();
-            DPoint3d[] array = new DPoint3d[2];
+            DPoint3d[] edgePoints = new DPoint3d[2];
             // Edge vertices are 1-based mesh indices, while GetPoint takes a 0-based index.
-            DPoint3d dPoint3d = this.GetPoint(m_edges[index].Vertex1 - 1);
-            array[0] = dPoint3d;
-            DPoint3d dPoint3d2 = this.GetPoint(m_edges[index].Vertex2 - 1);
-            array[1] = dPoint3d2;
-            return array;
+            edgePoints[0] = this.GetPoint(m_edges[index].Vertex1 - 1);
+            edgePoints[1] = this.GetPoint(m_edges[index].Vertex2 - 1);
+            return edgePoints;
         }
 
         [HandleProcessCorruptedStateExceptions]
