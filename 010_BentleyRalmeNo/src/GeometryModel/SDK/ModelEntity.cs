@@ -14,12 +14,12 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 			get
 			{
 				//The following fixed statement pins the location of the m_native variable in memory, so that it will not be moved by garbage collection.
-				fixed (Cif.SDK.ConsensusItem** ptr = &m_native)
+				fixed (Cif.SDK.ConsensusItem** nativeSlot = &m_native)
 				{
-					Cif.SDK.ConsensusItem* native = *ptr;
-					DgnPlatform.ElementHandle* ptr2 = global::Module1.btv(native);
-					nint modelRef = new IntPtr((void*)global::Module1.btu(ptr2));
-					nint elementRef = new IntPtr((void*)global::Module1.btt(ptr2));
+					Cif.SDK.ConsensusItem* native = *nativeSlot;
+					DgnPlatform.ElementHandle* elementHandle = global::Module1.btv(native);
+					nint modelRef = new IntPtr((void*)global::Module1.btu(elementHandle));
+					nint elementRef = new IntPtr((void*)global::Module1.btt(elementHandle));
 					// Both references come from the same element handle, so the element and model
 					// always match.
 					DgnPlatformNET.Elements.Element result = DgnPlatformNET.Elements.Element.GetFromElementRefAndModelRef(elementRef, modelRef);
