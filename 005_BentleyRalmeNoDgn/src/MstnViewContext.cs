@@ -223,8 +223,8 @@ namespace Bentley.RalmeNo.Dgn
 			// outline as a closed shape instead.
 			if (this.DrawPurpose != DrawPurpose.Pick && this.DrawPurpose != DrawPurpose.RangeCalculation)
 			{
-				DPoint3d scale2 = this.Viewport.Scale;
-				if (scale2.X > point.X * 0.5)
+				DPoint3d viewScale = this.Viewport.Scale;
+				if (viewScale.X > point.X * 0.5)
 				{
 					this.ViewDraw.DrawSprite(spriteToDraw, origin, 0);
 				}
