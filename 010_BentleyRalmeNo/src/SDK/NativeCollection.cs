@@ -40,9 +40,9 @@ namespace Bentley.RalmeNo.SDK
                 {
                     // The native result is stored first so that the keep-alive runs before the
                     // method returns.
-                    Boolean b = global::Module1.aus((Bentley.Cif.SDK.ObjectCollectionBase*)m_col);
+                    Boolean moved = global::Module1.aus((Bentley.Cif.SDK.ObjectCollectionBase*)m_col);
                     GC.KeepAlive(this);
-                    return b;
+                    return moved;
                 }
                 else
                 {
