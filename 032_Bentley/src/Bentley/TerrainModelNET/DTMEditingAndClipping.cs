@@ -31,11 +31,11 @@ namespace Bentley.TerrainModelNET
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
             int status;
-            fixed (DPoint3d* p = array)
+            fixed (DPoint3d* p = pointArray)
             {
-                status = (int)DTMEditingNative.replaceFeaturePoints(Handle, featureId.Id, p, array.Length);
+                status = (int)DTMEditingNative.replaceFeaturePoints(Handle, featureId.Id, p, pointArray.Length);
             }
             if (status == 0)
                 Changed();
@@ -48,10 +48,10 @@ namespace Bentley.TerrainModelNET
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
-            fixed (DPoint3d* p = array)
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
+            fixed (DPoint3d* p = pointArray)
             {
-                DTMException.CheckForErrorStatus((int)DTMEditingNative.clip(Handle, p, array.Length, (int)method));
+                DTMException.CheckForErrorStatus((int)DTMEditingNative.clip(Handle, p, pointArray.Length, (int)method));
             }
             Changed();
         }
@@ -61,11 +61,11 @@ namespace Bentley.TerrainModelNET
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
             BcDTM* clipped = null;
-            fixed (DPoint3d* p = array)
+            fixed (DPoint3d* p = pointArray)
             {
-                DTMException.CheckForErrorStatus((int)DTMEditingNative.cloneAndClip(Handle, p, array.Length, (int)method, &clipped));
+                DTMException.CheckForErrorStatus((int)DTMEditingNative.cloneAndClip(Handle, p, pointArray.Length, (int)method, &clipped));
             }
             GC.KeepAlive(this);
             return new DTM(clipped);
