@@ -23,11 +23,11 @@ namespace Bentley.TerrainModelNET
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
             long id;
-            fixed (DPoint3d* p = array)
+            fixed (DPoint3d* p = pointArray)
             {
-                DTMException.CheckForErrorStatus((int)DTMFeatureNative.addLinearFeature(Handle, (global::DTMFeatureType)featureType, p, array.Length, userTag, &id));
+                DTMException.CheckForErrorStatus((int)DTMFeatureNative.addLinearFeature(Handle, (global::DTMFeatureType)featureType, p, pointArray.Length, userTag, &id));
             }
             Changed();
             return new DTMFeatureId(id);
@@ -38,11 +38,11 @@ namespace Bentley.TerrainModelNET
         {
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
             long id;
-            fixed (DPoint3d* p = array)
+            fixed (DPoint3d* p = pointArray)
             {
-                DTMException.CheckForErrorStatus((int)DTMFeatureNative.addPointFeature(Handle, p, array.Length, userTag, &id));
+                DTMException.CheckForErrorStatus((int)DTMFeatureNative.addPointFeature(Handle, p, pointArray.Length, userTag, &id));
             }
             Changed();
             return new DTMFeatureId(id);

@@ -143,11 +143,11 @@ namespace Bentley.TerrainModelNET
             if (points == null)
                 throw ThrowingPolicy.Apply(new ArgumentNullException("points"));
             CheckIsTriangulated();
-            DPoint3d[] array = new List<DPoint3d>(points).ToArray();
+            DPoint3d[] pointArray = new List<DPoint3d>(points).ToArray();
             BcDTMDrapedLine* drapedLine;
-            fixed (DPoint3d* pts = array)
+            fixed (DPoint3d* pts = pointArray)
             {
-                drapedLine = Module1.drapeLinearPoints(Handle, pts, array.Length);
+                drapedLine = Module1.drapeLinearPoints(Handle, pts, pointArray.Length);
             }
             GC.KeepAlive(this);
             if (null == drapedLine)
