@@ -233,7 +233,7 @@ namespace Bentley.RalmeNo.Dgn
 			// Outline corners are the hotspot offset and the sprite size, converted from pixels to
 			// world units by dividing by point.X. Example: hotspot (16,16), size 32x32 and scale 4
 			// give corners from -4 to +4 around origin in X and Y.
-			DPoint3d[] array = new DPoint3d[4];
+			DPoint3d[] outline = new DPoint3d[4];
 			double offsetX = -spriteToDraw.HotSpot.X;
 			double offsetY = -spriteToDraw.HotSpot.Y;
 			double width = (double)spriteToDraw.Size.Width + offsetX;
@@ -242,11 +242,11 @@ namespace Bentley.RalmeNo.Dgn
 			offsetY /= point.X;
 			width /= point.X;
 			height /= point.X;
-			array[0] = new DPoint3d(origin.X + offsetX, origin.Y + offsetY, origin.Z);
-			array[1] = new DPoint3d(origin.X + offsetX, origin.Y + height, origin.Z);
-			array[2] = new DPoint3d(origin.X + width, origin.Y + height, origin.Z);
-			array[3] = new DPoint3d(origin.X + width, origin.Y + offsetY, origin.Z);
-			this.ViewDraw.DrawShape3d(array, true);
+			outline[0] = new DPoint3d(origin.X + offsetX, origin.Y + offsetY, origin.Z);
+			outline[1] = new DPoint3d(origin.X + offsetX, origin.Y + height, origin.Z);
+			outline[2] = new DPoint3d(origin.X + width, origin.Y + height, origin.Z);
+			outline[3] = new DPoint3d(origin.X + width, origin.Y + offsetY, origin.Z);
+			this.ViewDraw.DrawShape3d(outline, true);
 		}
 
         /// <summary>
