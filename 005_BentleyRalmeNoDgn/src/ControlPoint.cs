@@ -25,14 +25,14 @@ namespace Bentley.RalmeNo.Dgn
             Bentley.DgnPlatform.Viewport* pView = (inViewport as MstnViewport).NativeViewport;
             // The same byte count is passed to deallocate below; both must match the size of
             // UnitsConverter.
-            Bentley.Cif.Dgn.UnitsConverter* ptr = (Bentley.Cif.Dgn.UnitsConverter*)Malloc.allocate(40);
+            Bentley.Cif.Dgn.UnitsConverter* buffer = (Bentley.Cif.Dgn.UnitsConverter*)Malloc.allocate(40);
             bool constructed = false;
             try
             {
                 Bentley.Cif.Dgn.UnitsConverter* converter;
-                if (ptr != null)
+                if (buffer != null)
                 {
-                    converter = Bentley.Cif.Dgn.UnitsConverter.Construct(ptr, pView);
+                    converter = Bentley.Cif.Dgn.UnitsConverter.Construct(buffer, pView);
                     constructed = true;
                 }
                 else
@@ -48,7 +48,7 @@ namespace Bentley.RalmeNo.Dgn
                 // Construct throws.
                 if (!constructed)
                 {
-                    Malloc.deallocate((void*)ptr, 40);
+                    Malloc.deallocate((void*)buffer, 40);
                 }
             }
             this.m_conv = converterPtr;
