@@ -18,7 +18,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             using (CantCalculator mainline = CreateSimpleCant(mainlinePoints, centerToCenter, rotateAbout))
             {
-                BcCant* projected = NativeCantK2.CreateProjectedCant(mainline.GetNative(), mainlineGeometry.GetNativeElement(), geometry.GetNativeElement(),
+                BcCant* projected = NativeCant.CreateProjectedCant(mainline.GetNative(), mainlineGeometry.GetNativeElement(), geometry.GetNativeElement(),
                     startStation, stopStation);
                 GC.KeepAlive(mainline);
                 GC.KeepAlive(mainlineGeometry);
@@ -34,7 +34,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             double mainlineStation, cant;
             int transition, curvature;
             bool adverse, scissors;
-            bool exists = NativeCantK2.GetMainlinePoint(m_native, station, &mainlineStation, &cant, &transition, &curvature, &adverse, &scissors);
+            bool exists = NativeCant.GetMainlinePoint(m_native, station, &mainlineStation, &cant, &transition, &curvature, &adverse, &scissors);
             GC.KeepAlive(this);
             found.m_station = mainlineStation;
             found.m_cant = cant;
@@ -50,7 +50,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         public unsafe void ComputeCantAtStation(double station, out double leftRail, out double rightRail, out double center)
         {
             double left, right, middle;
-            NativeCantK2.ComputeCantAtStation(m_native, station, &left, &right, &middle);
+            NativeCant.ComputeCantAtStation(m_native, station, &left, &right, &middle);
             GC.KeepAlive(this);
             leftRail = left;
             rightRail = right;
@@ -73,7 +73,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         }
     }
 
-    internal static unsafe class NativeCantK2
+    internal static unsafe class NativeCant
     {
         [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig), SuppressUnmanagedCodeSecurity]
         internal static extern BcCant* CreateProjectedCant(BcCant* mainline, IBcLinearEl* mainlineGeometry, IBcLinearEl* geometry, double startStation, double stopStation);

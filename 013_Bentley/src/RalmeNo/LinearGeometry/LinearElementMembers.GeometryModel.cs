@@ -36,7 +36,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     {
         /// <summary>A copy of the collection's points, on the same element.</summary>
         public unsafe LinearPointCollection(LinearPointCollection other)
-            : this(NativeLinearElementK2.ClonePointArray(other.GetNativePointArray()), other.m_Element)
+            : this(NativeLinearElement.ClonePointArray(other.GetNativePointArray()), other.m_Element)
         {
             GC.KeepAlive(other);
         }
@@ -59,7 +59,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             IBcLinearElPointArray* onThis;
             IBcLinearElPointArray* onOther;
             bool reversed;
-            bool found = NativeLinearElementK2.ProjectPointArrays(m_linearPointsP, other.GetNativePointArray(), (int)option, allowExtension, tolerance,
+            bool found = NativeLinearElement.ProjectPointArrays(m_linearPointsP, other.GetNativePointArray(), (int)option, allowExtension, tolerance,
                 &onThis, &onOther, &reversed);
             GC.KeepAlive(this);
             GC.KeepAlive(other);
@@ -159,14 +159,14 @@ namespace Bentley.RalmeNo.LinearGeometry
             var pairs = new List<DoubleValuePair>();
             if (other == null)
                 return pairs;
-            int count = NativeLinearElementK2.GetMatchCount(getBcLinearEl(), other.getBcLinearEl(), byPosition);
+            int count = NativeLinearElement.GetMatchCount(getBcLinearEl(), other.getBcLinearEl(), byPosition);
             if (count > 0)
             {
                 double[] values1 = new double[count];
                 double[] values2 = new double[count];
                 fixed (double* values1P = values1)
                 fixed (double* values2P = values2)
-                    count = NativeLinearElementK2.GetMatches(getBcLinearEl(), other.getBcLinearEl(), byPosition, values1P, values2P, count);
+                    count = NativeLinearElement.GetMatches(getBcLinearEl(), other.getBcLinearEl(), byPosition, values1P, values2P, count);
                 for (int i = 0; i < count; i++)
                     pairs.Add(new DoubleValuePair(values1[i], values2[i]));
             }
@@ -178,7 +178,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>The points at the connections of the kinds given.</summary>
         public unsafe LinearPointCollection StrokeByConnectionPoints(ConnectionPointTypes types)
         {
-            return Points(NativeLinearElementK2.StrokeByConnectionPoints(getBcLinearEl(), (int)types));
+            return Points(NativeLinearElement.StrokeByConnectionPoints(getBcLinearEl(), (int)types));
         }
 
         /// <summary>Writes the element's kind, length and ends.</summary>
@@ -194,7 +194,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>The projection of these points on the other collection segment by segment (a pair of collections per segment).</summary>
         public unsafe LinearPointProjectionBySegmentsResult ProjectBySegments(LinearPointCollection other, double tolerance)
         {
-            int count = NativeLinearElementK2.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance, null, null, null, 0);
+            int count = NativeLinearElement.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance, null, null, null, 0);
             var onThis = new IntPtr[Math.Max(count, 0)];
             var onOther = new IntPtr[onThis.Length];
             var reversed = new bool[onThis.Length];
@@ -203,7 +203,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 fixed (IntPtr* onThisP = onThis)
                 fixed (IntPtr* onOtherP = onOther)
                 fixed (bool* reversedP = reversed)
-                    count = NativeLinearElementK2.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance,
+                    count = NativeLinearElement.ProjectPointArraysBySegments(m_linearPointsP, other.GetNativePointArray(), tolerance,
                         (IBcLinearElPointArray**)onThisP, (IBcLinearElPointArray**)onOtherP, reversedP, onThis.Length);
             }
             GC.KeepAlive(this);
@@ -251,7 +251,7 @@ namespace Bentley.RalmeNo.LinearGeometry
     {
         /// <summary>A closed line string through the points (closed back to the first).</summary>
         public ClosedLineString(DPoint3d[] points)
-            : this(NativeLinearElementK2.ClosedLineString(points))
+            : this(NativeLinearElement.ClosedLineString(points))
         {
         }
 
@@ -275,7 +275,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>The complex as a curve set of the given kind.</summary>
         public LinearElement ConvertToCurveSetComplex(CurveSetType type)
         {
-            var converted = NativeLinearElementK2.ConvertToCurveSetComplex(getBcLinearEl(), (int)type);
+            var converted = NativeLinearElement.ConvertToCurveSetComplex(getBcLinearEl(), (int)type);
             GC.KeepAlive(this);
             return CreateManagedGeometry(converted);
         }
@@ -285,7 +285,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             get
             {
-                var type = (CurveSetType)NativeLinearElementK2.GetCurveSetType(getBcLinearEl());
+                var type = (CurveSetType)NativeLinearElement.GetCurveSetType(getBcLinearEl());
                 GC.KeepAlive(this);
                 return type;
             }
@@ -312,13 +312,13 @@ namespace Bentley.RalmeNo.LinearGeometry
         /// <summary>The component the parameter of the complex falls in.</summary>
         public LinearElement GetSubLinearElementAtParameter(double parameter)
         {
-            var component = NativeLinearElementK2.GetSubElementAtParameter(getBcLinearEl(), parameter);
+            var component = NativeLinearElement.GetSubElementAtParameter(getBcLinearEl(), parameter);
             GC.KeepAlive(this);
             return CreateManagedGeometry(component);
         }
     }
 
-    internal static unsafe class NativeLinearElementK2
+    internal static unsafe class NativeLinearElement
     {
         internal static IBcLinearClosedLineString* ClosedLineString(DPoint3d[] points)
         {
