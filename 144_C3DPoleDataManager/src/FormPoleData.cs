@@ -337,11 +337,11 @@ namespace C3DPoleDataManager
                         {
                             // Only the number columns use NaturalStringComparer. Every other text
                             // column below uses the default string comparer.
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleNumber, new NaturalStringComparer()));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleNumber, new NaturalStringComparer()));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleNumber, new NaturalStringComparer()));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleNumber, new NaturalStringComparer()));
                         }
                         break;
                     }
@@ -349,11 +349,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.easting));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.easting));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.easting));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.easting));
                         }
                         break;
                     }
@@ -361,11 +361,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.northing));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.northing));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.northing));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.northing));
                         }
                         break;
                     }
@@ -376,11 +376,11 @@ namespace C3DPoleDataManager
                             // The default string comparer compares character by character, so "10"
                             // sorts before "9", and a null key sorts before any text when
                             // ascending.
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.alignment));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.alignment));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.alignment));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.alignment));
                         }
                         break;
                     }
@@ -388,11 +388,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.station));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.station));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.station));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.station));
                         }
                         break;
                     }
@@ -400,11 +400,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.offset));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.offset));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.offset));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.offset));
                         }
                         break;
                     }
@@ -412,11 +412,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.foundationType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.foundationType));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.foundationType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.foundationType));
                         }
                         break;
                     }
@@ -424,11 +424,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.armLength));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.armLength));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.armLength));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.armLength));
                         }
                         break;
                     }
@@ -436,11 +436,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.armRise));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.armRise));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.armRise));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.armRise));
                         }
                         break;
                     }
@@ -448,11 +448,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMountingHeight));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMountingHeight));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMountingHeight));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMountingHeight));
                         }
                         break;
                     }
@@ -460,11 +460,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.numberOfLuminaires));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.numberOfLuminaires));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.numberOfLuminaires));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.numberOfLuminaires));
                         }
                         break;
                     }
@@ -472,11 +472,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireType));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireType));
                         }
                         break;
                     }
@@ -486,11 +486,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMakeModel));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMakeModel));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMakeModel));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireMakeModel));
                         }
                         break;
                     }
@@ -498,11 +498,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireLumens));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireLumens));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireLumens));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireLumens));
                         }
                         break;
                     }
@@ -510,11 +510,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireIESDistributionType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireIESDistributionType));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireIESDistributionType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireIESDistributionType));
                         }
 
                         break;
@@ -523,11 +523,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireCCT));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireCCT));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireCCT));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireCCT));
                         }
                         break;
                     }
@@ -535,11 +535,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy((LightPoleDataObject x) => x.luminaireTilt));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy((LightPoleDataObject x) => x.luminaireTilt));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending((LightPoleDataObject x) => x.luminaireTilt));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending((LightPoleDataObject x) => x.luminaireTilt));
                         }
                         break;
                     }
@@ -547,11 +547,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireWattage));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireWattage));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireWattage));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireWattage));
                         }
                         break;
                     }
@@ -559,11 +559,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireVoltage));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireVoltage));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireVoltage));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.luminaireVoltage));
                         }
                         break;
                     }
@@ -571,11 +571,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.loadCenterNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.loadCenterNumber));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.loadCenterNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.loadCenterNumber));
                         }
                         break;
                     }
@@ -583,11 +583,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.circuitNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.circuitNumber));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.circuitNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.circuitNumber));
                         }
                         break;
                     }
@@ -595,11 +595,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.payItemNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.payItemNumber));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.payItemNumber));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.payItemNumber));
                         }
 
 
@@ -609,11 +609,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleOwner));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleOwner));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleOwner));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleOwner));
                         }
                         break;
                     }
@@ -621,11 +621,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleType));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleType));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, string>((LightPoleDataObject x) => x.poleType));
                         }
 
                         break;
@@ -634,11 +634,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.latitude));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.latitude));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.latitude));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.latitude));
                         }
                         break;
                     }
@@ -646,11 +646,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.longitude));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderBy<LightPoleDataObject, double>((LightPoleDataObject x) => x.longitude));
                         }
                         else
                         {
-                            sortedList = (List<LightPoleDataObject>)Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.longitude));
+                            sortedList = Enumerable.ToList<LightPoleDataObject>(sortedList.OrderByDescending<LightPoleDataObject, double>((LightPoleDataObject x) => x.longitude));
                         }
                         break;
                     }
@@ -731,11 +731,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.loadCenterNumber, new NaturalStringComparer()));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.loadCenterNumber, new NaturalStringComparer()));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.loadCenterNumber, new NaturalStringComparer()));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.loadCenterNumber, new NaturalStringComparer()));
                         }
                         break;
                     }
@@ -743,11 +743,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.easting));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.easting));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.easting));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.easting));
                         }
                         break;
                     }
@@ -755,11 +755,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.northing));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.northing));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.northing));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.northing));
                         }
                         break;
                     }
@@ -767,11 +767,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.alignment));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.alignment));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.alignment));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.alignment));
                         }
                         break;
                     }
@@ -779,11 +779,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.station));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.station));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.station));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.station));
                         }
                         break;
                     }
@@ -791,11 +791,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.offset));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.offset));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.offset));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.offset));
                         }
                         break;
                     }
@@ -803,11 +803,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.payItemNumber));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.payItemNumber));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.payItemNumber));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, string>((LoadCenterDataObject x) => x.payItemNumber));
                         }
 
 
@@ -818,11 +818,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.latitude));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.latitude));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.latitude));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.latitude));
                         }
                         break;
                     }
@@ -830,11 +830,11 @@ namespace C3DPoleDataManager
                     {
                         if (listSortDirection == ListSortDirection.Ascending)
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.longitude));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderBy<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.longitude));
                         }
                         else
                         {
-                            sortedList = (List<LoadCenterDataObject>)Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.longitude));
+                            sortedList = Enumerable.ToList<LoadCenterDataObject>(sortedList.OrderByDescending<LoadCenterDataObject, double>((LoadCenterDataObject x) => x.longitude));
                         }
                         break;
                     }
