@@ -86,14 +86,14 @@ namespace APP
 		internal string RunMessage(string message_data)
 		{
 			string message = "";
-			string message2 = "";
+			string payload = "";
 			// Splits at the first colon only, e.g. "SetCommandState:a:b" gives "SetCommandState"
 			// and payload "a:b". Without a colon the payload is empty.
 			int pos = message_data.IndexOf(":");
 			if (pos >= 0)
 			{
 				message = message_data.Substring(0, pos);
-				message2 = message_data.Substring(pos + 1);
+				payload = message_data.Substring(pos + 1);
 			}
 			else
 			{
@@ -129,7 +129,7 @@ namespace APP
 			}
 			if (message == "ShowMessageBox")
 			{
-				App.ShowMessageBox(message2);
+				App.ShowMessageBox(payload);
 				return "";
 			}
 			// Fixed reply; no application state is read.
@@ -157,7 +157,7 @@ namespace APP
 				ad_hocs_doc.LoadXml("<Adhocs></Adhocs>");
 				// Items sit under Category/Items, so the category is the grandparent. If no item
 				// has this ref_id, item_node is null and the next line throws.
-				XmlNode item_node = App.GlobalDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + message2 + "']");
+				XmlNode item_node = App.GlobalDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + payload + "']");
 				string category_title = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(item_node.ParentNode.ParentNode, "name");
 				XmlNodeList field_nodes = App.BuildMethods.SelectFieldNodes(category_title);
 				XmlNode ad_hocs_node = ad_hocs_doc.SelectSingleNode("/Adhocs");
@@ -167,7 +167,7 @@ namespace APP
 				BRIVABEX.Helpers.XmlHelper.AppendAttribute(ad_hocs_node, "element_id", "");
 				BRIVABEX.Helpers.XmlHelper.AppendAttribute(ad_hocs_node, "is_reference", "");
 				BRIVABEX.Helpers.XmlHelper.AppendAttribute(ad_hocs_node, "item_id", "");
-				XmlNode project_item_node = App.ProjectDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + message2 + "']");
+				XmlNode project_item_node = App.ProjectDocument.SelectSingleNode("//Categories/Category/Items/Item[@ref_id='" + payload + "']");
 				string setting_name = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(project_item_node, "setting_name");
 				XmlNode ad_hoc_node = BRIVABEX.Helpers.XmlHelper.CreateChildNode(ad_hocs_doc, "Adhoc");
 				BRIVABEX.Helpers.XmlHelper.AppendAttribute(ad_hoc_node, "name", "PeltelinLandscape_Placement");
@@ -186,7 +186,7 @@ namespace APP
 			if (message == "EditExistingAdhocs")
 			{
 				App.MainForm.RemoveCurrentCommand();
-        App.MainForm.ExistingItemSettings.BuildItemFields(message2);
+        App.MainForm.ExistingItemSettings.BuildItemFields(payload);
         App.MainForm.ShowExistingItemSettings();
 				return "SUCCESS";
 			}
@@ -196,7 +196,7 @@ namespace APP
 				XmlDocument adhocs_doc = new XmlDocument();
 				// With no resolver, external DTDs and entities in the payload are not fetched.
 				adhocs_doc.XmlResolver = null;
-				adhocs_doc.LoadXml(message2);
+				adhocs_doc.LoadXml(payload);
 				XmlNode adhocs_node = adhocs_doc.SelectSingleNode("/Adhocs");
 				string reference_item_id = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(adhocs_node, "item_id");
 				string path = "//Item[@ref_id='" + reference_item_id + "']";
@@ -245,7 +245,7 @@ namespace APP
 
 			if (message == "SetCommandState")
 			{
-				App.SetCommandState(message2);
+				App.SetCommandState(payload);
 				return "SUCCESS";
 			}
 

@@ -1701,11 +1701,10 @@ namespace APP.Landscape.Forms.ToolbarChildForms
             {
                 string category_name = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(CatNode, "name");
                 string xpath = "/LandscapeGlobalDocument/Categories/Category[@name='" + category_name + "']/Fields";
-                string xpath1 = "Items";
                 // Each category gets the Global field definitions so the stylesheet can label
                 // values. Categories with no Item children are removed from the report.
                 XmlNode FieldsNode = BRIVABEX.Helpers.XmlHelper.CreateChildNode(CatNode, "Fields", false);
-                if (CatNode.SelectSingleNode(xpath1).HasChildNodes)
+                if (CatNode.SelectSingleNode("Items").HasChildNodes)
                 {
                     FieldsNode.InnerXml = this.App.GlobalDocument.SelectSingleNode(xpath).InnerXml;
                 }
