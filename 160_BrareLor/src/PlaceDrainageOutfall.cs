@@ -177,12 +177,11 @@ namespace BrareLor
                     // The cell is added before its annotation flag is set, so the Rewrite below
                     // updates an element already in the model.
                     app.ActiveModelReference.AddElement(cellElement);
-                    var propertyHandler2 = Utilities.ComApp.CreatePropertyHandler(cellElement);
-                    if (propertyHandler2 != null && propertyHandler2.SelectByAccessString("IsAnnotation"))
+                    var annotationPropertyHandler = Utilities.ComApp.CreatePropertyHandler(cellElement);
+                    if (annotationPropertyHandler != null && annotationPropertyHandler.SelectByAccessString("IsAnnotation"))
                     {
-                        Bentley.Interop.MicroStationDGN.PropertyHandler propertyHandler1 = propertyHandler2;
                         object value = true;
-                        propertyHandler1.SetValue(ref value);
+                        annotationPropertyHandler.SetValue(ref value);
                         cellElement.Rewrite();
                     }
 
