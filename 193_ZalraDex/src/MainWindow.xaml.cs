@@ -631,16 +631,16 @@ namespace ZalraDex
             // processed.
             foreach (DgnAttachment dgnAttachment in GeometryHelper.m_activeModel.GetDgnAttachments())
                 {
-                string[] files2 = dgnAttachment.AttachFileName.Split('\\');
-                var fileName2 = files2[files2.Count() - 1];
+                string[] attachmentPathParts = dgnAttachment.AttachFileName.Split('\\');
+                var attachmentFileName = attachmentPathParts[attachmentPathParts.Count() - 1];
 
                 try
                     {
                     var dgnModel = dgnAttachment.GetDgnModel();
-                    ReadGeometryPoints(dgnModel, fileName2);
+                    ReadGeometryPoints(dgnModel, attachmentFileName);
                     if (Globals.readSurveyCodes)
                         {
-                        ReadSurveyPoints(dgnModel, fileName2);
+                        ReadSurveyPoints(dgnModel, attachmentFileName);
                         }
                     }
                 catch (Exception)
