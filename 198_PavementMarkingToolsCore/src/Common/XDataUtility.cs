@@ -15,9 +15,9 @@ namespace Common
         {
             using (Transaction tr = id.Database.TransactionManager.StartTransaction())
             {
-                DBObject obj = tr.GetObject(id, OpenMode.ForWrite);
-                if (obj.ExtensionDictionary.IsNull) obj.CreateExtensionDictionary();
-                DBDictionary dictionary = (DBDictionary)tr.GetObject(obj.ExtensionDictionary, OpenMode.ForWrite);
+                DBObject entity = tr.GetObject(id, OpenMode.ForWrite);
+                if (entity.ExtensionDictionary.IsNull) entity.CreateExtensionDictionary();
+                DBDictionary dictionary = (DBDictionary)tr.GetObject(entity.ExtensionDictionary, OpenMode.ForWrite);
                 Xrecord record = new Xrecord { Data = values };
                 dictionary.SetAt(key, record);
                 tr.AddNewlyCreatedDBObject(record, true);
