@@ -243,11 +243,11 @@ namespace PlaceBlockGroup
                     if (ItemTypeUtility.CreateNewLibrary(LibraryName, out message))
                     {
                         Program.Log(message);
-                        using (var lib2 = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
+                        using (var newLibrary = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
                         {
-                            if (lib2 != null)
+                            if (newLibrary != null)
                             {
-                                CreateLightPoleProperties(lib2);
+                                CreateLightPoleProperties(newLibrary);
                             }
                         }
                     }
@@ -277,11 +277,11 @@ namespace PlaceBlockGroup
                     if (ItemTypeUtility.CreateNewLibrary(LibraryName, out message))
                     {
                         Program.Log(message);
-                        using (var lib2 = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
+                        using (var newLibrary = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
                         {
-                            if (lib2 != null)
+                            if (newLibrary != null)
                             {
-                                CreateLoadCenterProperties(lib2);
+                                CreateLoadCenterProperties(newLibrary);
                             }
                         }
                     }
@@ -315,11 +315,11 @@ namespace PlaceBlockGroup
                     if (ItemTypeUtility.CreateNewLibrary(LibraryName, out message))
                     {
                         Program.Log(message);
-                        using (var lib2 = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
+                        using (var newLibrary = ItemTypeUtility.GetItemTypeLibarayByName(LibraryName))
                         {
-                            if (lib2 != null)
+                            if (newLibrary != null)
                             {
-                                CreatePayItemProperties(lib2);
+                                CreatePayItemProperties(newLibrary);
                             }
                         }
                     }
