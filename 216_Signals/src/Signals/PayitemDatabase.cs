@@ -28,12 +28,12 @@ namespace Signals
             Properties.Settings.Default.Save();
 
             string path = PayItemDBUtility.GetDatabaseLocation("payitemdb.xml");
-            string path2 = PayItemDBUtility.GetDatabaseLocation("MastArmsDB.xml");
+            string mastArmsPath = PayItemDBUtility.GetDatabaseLocation("MastArmsDB.xml");
             // The first file that loads becomes the instance; later files only add their
             // Signalization subcategories, and need a Signalization category in both files or a
             // null exception follows.
             ReadInstance(path);
-            ReadInstance(path2);
+            ReadInstance(mastArmsPath);
 
             // A missing file only shows a message, so an empty database is returned rather than
             // null.
