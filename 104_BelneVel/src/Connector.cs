@@ -877,14 +877,14 @@ namespace BelneVel
               foreach (ObjectId brId in xrefTblRec)
               {
                 if (brId.ObjectClass.DxfName != "INSERT") continue;
-                var br2 = (BlockReference)tr.GetObject(brId, OpenMode.ForRead);
+                var nestedBlockRef = (BlockReference)tr.GetObject(brId, OpenMode.ForRead);
                 var ext = new Extents3d();
-                if (!br2.Bounds.HasValue) continue;
-                ext = br2.GeometricExtents;
+                if (!nestedBlockRef.Bounds.HasValue) continue;
+                ext = nestedBlockRef.GeometricExtents;
                 // The nested block's extents are in the xref's space and are moved into this
                 // drawing by the outer reference's transform.
                 ext.TransformBy(br.CompoundObjectTransform);
-                blockXref.AddBlock(entId, brId, br.Name, br2.Name, ext.MinPoint.X, (ext.MinPoint.X + ext.MaxPoint.X) / 2.0, ext.MaxPoint.X, ext.MinPoint.Y, (ext.MinPoint.Y + ext.MaxPoint.Y) / 2.0, ext.MaxPoint.Y);
+                blockXref.AddBlock(entId, brId, br.Name, nestedBlockRef.Name, ext.MinPoint.X, (ext.MinPoint.X + ext.MaxPoint.X) / 2.0, ext.MaxPoint.X, ext.MinPoint.Y, (ext.MinPoint.Y + ext.MaxPoint.Y) / 2.0, ext.MaxPoint.Y);
               }
             }
             tr.Commit();
