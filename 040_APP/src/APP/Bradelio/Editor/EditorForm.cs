@@ -2061,11 +2061,11 @@ namespace APP.Bradelio.Editor
 
 				// Inserting at index 0 reverses the stored order. For a list of A, B, C the menu
 				// shows C, B, A.
-				this.MM2_FileOpenRecent.MenuItems.Add(0, (MenuItem)recent.CloneMenu());
+				this.MM2_FileOpenRecent.MenuItems.Add(0, recent.CloneMenu());
 				
-				this.MM3_FileOpenRecent.MenuItems.Add(0, (MenuItem)recent.CloneMenu());
+				this.MM3_FileOpenRecent.MenuItems.Add(0, recent.CloneMenu());
 				
-				this.MM4_FileOpenRecent.MenuItems.Add(0, (MenuItem)recent.CloneMenu());
+				this.MM4_FileOpenRecent.MenuItems.Add(0, recent.CloneMenu());
 			}
 		}
 
@@ -2081,7 +2081,7 @@ namespace APP.Bradelio.Editor
 			{
 				MenuItem recent = new MenuItem((string)val, new EventHandler(this.Recent_File_Click_Tablist));
 
-				this.MM5_FileOpenRecent.MenuItems.Add(0, (MenuItem)recent.CloneMenu());
+				this.MM5_FileOpenRecent.MenuItems.Add(0, recent.CloneMenu());
 			}
 		}
 
