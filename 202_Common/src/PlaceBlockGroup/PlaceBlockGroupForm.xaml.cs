@@ -1654,8 +1654,6 @@ namespace PlaceBlockGroup
 
 				foreach (Block b in blockList)
 				{
-					var val = b.Id;
-
 					// Skips the first entry. AddItemsToPayItemsList puts the combo selection there
 					// when payItemsList starts empty, so Program.BlockItemTypesList ends up
 					// holding only the extra pay items from the list view.
@@ -1686,8 +1684,6 @@ namespace PlaceBlockGroup
 
 				foreach (Block b in blockList)
 				{
-					var val = b.Id;
-
 					if (blockList.IndexOf(b) != 0)
 					{
 						Program.BlockItemTypesListUpStream.Add(new Block()
@@ -1712,8 +1708,6 @@ namespace PlaceBlockGroup
 
 				foreach (Block b in blockList)
 				{
-					var val = b.Id;
-
 					if (blockList.IndexOf(b) != 0)
 					{
 						Program.BlockItemTypesListDownStream.Add(new Block()
