@@ -41,7 +41,7 @@ namespace Bentley.InRoads.Sdk.Cogo
          unsafe
          {
             System.IntPtr ptrNew = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(newName);
-            void* lpNew = (void*)ptrNew.ToPointer();
+            void* lpNew = ptrNew.ToPointer();
 
             // The status is returned as well as checked, but since CheckStandard comes first, only
             // a passing status is ever returned.
@@ -78,7 +78,7 @@ namespace Bentley.InRoads.Sdk.Cogo
       {
          // Enumerates the list built at construction or by the last UpdateAlignments, which can
          // differ from Count.
-         return (IEnumerator)Alignments.GetEnumerator();
+         return Alignments.GetEnumerator();
       }
 
       #endregion
@@ -110,7 +110,7 @@ namespace Bentley.InRoads.Sdk.Cogo
             int count;
             ALGalign** alignmentList;
             System.IntPtr ptrname = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(filename);
-            void* lpname = (void*)ptrname.ToPointer();
+            void* lpname = ptrname.ToPointer();
 
             // The list is rebuilt first so the export covers the alignments the project holds
             // right now.
@@ -124,7 +124,7 @@ namespace Bentley.InRoads.Sdk.Cogo
 
             for (i = 0; i < count; i++)
             {
-               alignmentList[i] = (Bentley.InRoads.Sdk.ALGalign*)Alignments[i].UnmanagedPointer;
+               alignmentList[i] = Alignments[i].UnmanagedPointer;
             }
 
             // If this throws, the pointer array and the file name buffer below are not freed.

@@ -116,7 +116,7 @@ namespace Bentley.InRoads.Sdk.Cogo
          {
             ALGproject* tmpProjectPointer;
             System.IntPtr ptrFilename = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(filename);
-            void* lpFilename = (void*)ptrFilename.ToPointer();
+            void* lpFilename = ptrFilename.ToPointer();
 
             // The file name buffer is already allocated, so this throw leaks it.
             if (!Error.CheckBool(InRoadsSDKPort.scadSDK_cogoIsValidProjectPointer(ProjectPointer)))

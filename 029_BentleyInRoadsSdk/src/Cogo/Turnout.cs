@@ -202,7 +202,7 @@ namespace Bentley.InRoads.Sdk.Cogo
       {
          // Walks the list captured at construction less the turnouts deleted through this
          // collection; turnouts added since are not in it.
-         return (IEnumerator)Alignments.GetEnumerator();
+         return Alignments.GetEnumerator();
       }
 
       #endregion

@@ -25,7 +25,7 @@ namespace Bentley.InRoads.Sdk.Cogo
         {
             // Returns the list filled when the collection was built, so alignments added later are
             // not seen.
-            return (System.Collections.IEnumerator)Alignments.GetEnumerator();
+            return Alignments.GetEnumerator();
         }
 
         public int Count

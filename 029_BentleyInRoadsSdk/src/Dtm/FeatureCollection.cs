@@ -14,7 +14,7 @@ namespace Bentley.InRoads.Sdk.Dtm
             // The list is refreshed from the surface before every enumeration, so each foreach
             // sees the current features.
             Update();
-            return (System.Collections.IEnumerator)Features.GetEnumerator();
+            return Features.GetEnumerator();
         }
         #endregion
 

@@ -36,7 +36,7 @@ namespace Bentley.InRoads.Sdk.Dtm
       /// <returns>Returns an IEnumerator over this collection</returns>
       public virtual IEnumerator GetEnumerator()
       {
-         return (IEnumerator)Surfaces.GetEnumerator();
+         return Surfaces.GetEnumerator();
       }
 
       #endregion
@@ -54,7 +54,7 @@ namespace Bentley.InRoads.Sdk.Dtm
          unsafe
          {
             System.IntPtr ptrFilename = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(filename);
-            void* lpFilename = (void*)ptrFilename.ToPointer();
+            void* lpFilename = ptrFilename.ToPointer();
             System.IntPtr ptrSeed = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(featureSeedName);
             char* lpSeed = (char*)ptrSeed.ToPointer();
 

@@ -34,7 +34,7 @@ namespace Bentley.InRoads.Sdk.Utilities
                // The name is copied to unmanaged memory as UTF-16 because the engine takes a wide
                // character pointer.
                System.IntPtr ptrFilter = System.Runtime.InteropServices.Marshal.StringToHGlobalUni(value);
-               void* lpFilter = (void*)ptrFilter.ToPointer();
+               void* lpFilter = ptrFilter.ToPointer();
                InRoadsSDKPort.scadSDK_featureFiltersSetActive((char*)lpFilter);
                // If the engine call throws, this free is skipped and the buffer leaks.
                System.Runtime.InteropServices.Marshal.FreeHGlobal(ptrFilter);
@@ -51,7 +51,7 @@ namespace Bentley.InRoads.Sdk.Utilities
       {
          // Enumerates the names captured at construction; filters added later are not seen until a
          // new collection is made.
-         return (IEnumerator)FeatureFilters.GetEnumerator();
+         return FeatureFilters.GetEnumerator();
       }
 
       #endregion
