@@ -909,7 +909,7 @@ namespace BRIVABEX
                 foreach (string id in ComponentIDs)
                 {
                     i++;
-                    item = (string)id;
+                    item = id;
                     item = item.Trim();
                     if (component_id == item)
                     {

@@ -110,7 +110,7 @@ namespace BRIVABEX.SheetInfo.Methods._Process
                     this.App.AppendLogEntry(this.LogNode, "Load project index to extract primary component.", this.App.ProjectIndexPath);
                     // The primary component only applies when a project index exists at the
                     // project path; otherwise the index is saved without it.
-                    int project_primary_component = (int)this.App.Index.PrimaryComponents.DeterminePrimaryComponent(this.App.ProjectIndexPath);
+                    int project_primary_component = this.App.Index.PrimaryComponents.DeterminePrimaryComponent(this.App.ProjectIndexPath);
                     this.App.Index.PrimaryComponents.ApplyPrimaryComponent(this.App.Index.IndexXmlDoc, project_primary_component);
                 }
 
