@@ -267,7 +267,7 @@ namespace APP
                 {
                     MessageBoxEx.Icon = MessageBoxExIcon.Information;
                 }
-                MessageBoxEx.SetApplicationObject((object)this);
+                MessageBoxEx.SetApplicationObject(this);
                 MessageBoxEx.DoLayout();
                 int x = 0, y = 0;
                 if (ChildForm != null && ChildForm.Visible == true)

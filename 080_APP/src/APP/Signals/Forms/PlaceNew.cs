@@ -89,8 +89,8 @@ namespace APP.Signals.Forms
 			// 
 			// groupBox2
 			// 
-			this.groupBox2.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right));
+			this.groupBox2.Anchor = (System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
+				| System.Windows.Forms.AnchorStyles.Right;
 			this.groupBox2.Location = new System.Drawing.Point(-8, 228);
 			this.groupBox2.Name = "groupBox2";
 			this.groupBox2.Size = new System.Drawing.Size(508, 4);
@@ -111,8 +111,8 @@ namespace APP.Signals.Forms
 			// 
 			// groupBox1
 			// 
-			this.groupBox1.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right)));
+			this.groupBox1.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+				| System.Windows.Forms.AnchorStyles.Right);
 			this.groupBox1.Location = new System.Drawing.Point(0, 40);
 			this.groupBox1.Name = "groupBox1";
 			this.groupBox1.Size = new System.Drawing.Size(504, 4);
@@ -121,8 +121,8 @@ namespace APP.Signals.Forms
 			// 
 			// cboPayItems
 			// 
-			this.cboPayItems.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right)));
+			this.cboPayItems.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+				| System.Windows.Forms.AnchorStyles.Right);
 			this.cboPayItems.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.cboPayItems.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.75F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((System.Byte)(0)));
 			this.cboPayItems.Location = new System.Drawing.Point(68, 12);
@@ -142,9 +142,9 @@ namespace APP.Signals.Forms
 			// 
 			// panControls
 			// 
-			this.panControls.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+			this.panControls.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
 				| System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right)));
+				| System.Windows.Forms.AnchorStyles.Right);
 			this.panControls.BackColor = System.Drawing.Color.Gainsboro;
 			this.panControls.Location = new System.Drawing.Point(0, 44);
 			this.panControls.Name = "panControls";
@@ -354,8 +354,8 @@ namespace APP.Signals.Forms
 				cbo.MaxDropDownItems = 20;
 				cbo.TabIndex = ControlCount;
 				cbo.SelectedIndexChanged += new EventHandler(cboControl_SelectedIndexChanged);
-				cbo.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-					| System.Windows.Forms.AnchorStyles.Right)));
+				cbo.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+					| System.Windows.Forms.AnchorStyles.Right);
 
 				string StringDisplay = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(control_node, "display");
 
@@ -376,7 +376,7 @@ namespace APP.Signals.Forms
 				btn.ImageList = imageList1;
 				btn.ImageIndex = 0;
 				btn.ImageAlign = ContentAlignment.BottomRight;
-				btn.Anchor = ((System.Windows.Forms.AnchorStyles)(System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right));
+				btn.Anchor = System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right;
 				btn.Click += new EventHandler(btnControl_Click);
 				// Shown only after an option with a notag_cell is chosen; its Tag then carries
 				// that cell name.
@@ -437,8 +437,8 @@ namespace APP.Signals.Forms
 				// The value is committed when focus leaves, not on each keystroke, so the later
 				// controls refresh once per edit.
 				txt.Leave += new EventHandler(txtControl_Leave);
-				txt.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-					| System.Windows.Forms.AnchorStyles.Right)));
+				txt.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+					| System.Windows.Forms.AnchorStyles.Right);
 
 				string StringDisplay = BRIVABEX.Helpers.XmlHelper.GetAttributeValue(control_node, "display");
 
