@@ -1717,14 +1717,14 @@ namespace PlaceBlockGroupCore
             foreach (var item in AlignmentCombo.Items)
                 list1.Add(item.ToString());
             // FindIndex gives -1 for an unknown name, which clears the combo selection.
-            AlignmentCombo.SelectedIndex = list1.FindIndex((Predicate<string>)(x => x.Equals(alignment.Name)));
+            AlignmentCombo.SelectedIndex = list1.FindIndex(x => x.Equals(alignment.Name));
 
             List<string> list2 = new List<string>();
             foreach (var item in AlignmentComboC3d.Items)
                 list2.Add(item.ToString());
             // A changed index raises AlignmentCombo_SelectionChanged, which looks the alignment up
             // and calls back here. That second pass sets the same index and raises nothing.
-            AlignmentComboC3d.SelectedIndex = list2.FindIndex((Predicate<string>)(x => x.Equals(alignment.Name)));
+            AlignmentComboC3d.SelectedIndex = list2.FindIndex(x => x.Equals(alignment.Name));
             curveEntity1 = alignment.BaseCurve;
             Settings.Default.userElementId = curveEntity1.Id.ToString();
             FormatPointFieldContent(selAlignment, curveEntity1);

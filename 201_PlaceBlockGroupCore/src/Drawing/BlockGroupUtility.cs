@@ -260,7 +260,7 @@ namespace PlaceBlockGroupCore.Drawing
             // The document lock covers only the selection prompt.
             using (doc.LockDocument())
             {
-                promptSelectionResult = doc.Editor.GetSelectionEntityOfTypes(ppo, (AcceptedTypeFilter)typefilterIn);
+                promptSelectionResult = doc.Editor.GetSelectionEntityOfTypes(ppo, typefilterIn);
             }
 
             // Enter and cancel both end here with curve null; the prompt tells the user that Enter
@@ -298,25 +298,25 @@ namespace PlaceBlockGroupCore.Drawing
                 TypeFilter = Editor2dUtility.LinesAndPolylinesFilter(),
                 AcceptedTypes = AcceptedTypeFilter.TypeAccepted.CivilAlignment
             };
-            PromptSelectionResult selectionEntityOfTypes = editor.GetSelectionEntityOfTypes(ppo, (AcceptedTypeFilter)typefilterIn);
+            PromptSelectionResult selectionEntityOfTypes = editor.GetSelectionEntityOfTypes(ppo, typefilterIn);
             if (selectionEntityOfTypes.Status != PromptStatus.OK)
             {
-                selAlignment = (Alignment)null;
-                curve1 = (Curve)null;
+                selAlignment = null;
+                curve1 = null;
                 return false;
             }
             var value = selectionEntityOfTypes.Value;
             if (value == null || value.Count != 1)
             {
-                selAlignment = (Alignment)null;
-                curve1 = (Curve)null;
+                selAlignment = null;
+                curve1 = null;
                 return false;
             }
             var index = value[0];
             if (index == null || index.ObjectId.Handle == default(Handle))
             {
-                selAlignment = (Alignment)null;
-                curve1 = (Curve)null;
+                selAlignment = null;
+                curve1 = null;
                 return false;
             }
             var objectId = index.ObjectId;
