@@ -145,7 +145,7 @@ namespace BraviLia
 		private void buttonNew_Click(object sender, RoutedEventArgs e)
 		{
 			PeltelinSigns.Mode = "Create";
-			this.EditAssembly = (SignAssembly)null;
+			this.EditAssembly = null;
 			this.expAssembly.Visibility = Visibility.Visible;
 			this.expAssembly.IsExpanded = true;
 			this.tbStep.Text = "Set assembly settings.";
@@ -355,7 +355,7 @@ namespace BraviLia
 					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation)))
 					{
 						SignPanel movedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation));
-						SignPanel displacedPanel = (SignPanel)null;
+						SignPanel displacedPanel = null;
 						if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
 							displacedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
 						movedPanel.Location = location;
@@ -420,7 +420,7 @@ namespace BraviLia
 				if (!this.cbApp.IsFocused && !this.cbApp.IsDropDownOpen)
 					return;
 				PeltelinSigns.CurPanel.PanelSize = string.Empty;
-				this.cbPanelState.SelectedItem = (object)null;
+				this.cbPanelState.SelectedItem = null;
 			}
 			catch (Exception ex)
 			{
@@ -446,7 +446,7 @@ namespace BraviLia
 				if (!this.cbClass.IsFocused && !this.cbClass.IsDropDownOpen)
 					return;
 				PeltelinSigns.CurPanel.PanelSize = string.Empty;
-				this.cbPanelState.SelectedItem = (object)null;
+				this.cbPanelState.SelectedItem = null;
 			}
 			catch (Exception ex)
 			{
@@ -463,7 +463,7 @@ namespace BraviLia
 				this.cbSize.Items.Clear();
 				if (this.cbName.SelectedItem == null)
 				{
-					this.imgPanel.Source = (ImageSource)null;
+					this.imgPanel.Source = null;
 					this.gbPanel.Visibility = Visibility.Collapsed;
 				}
 				else
@@ -502,7 +502,7 @@ namespace BraviLia
 					if (this.cbName.IsFocused || this.cbName.IsDropDownOpen)
 					{
 						PeltelinSigns.CurPanel.PanelSize = string.Empty;
-						this.cbPanelState.SelectedItem = (object)null;
+						this.cbPanelState.SelectedItem = null;
 						new FieldSetters().SetFields(PeltelinSigns.CurPanel);
 					}
 					this.RefreshPreviewPanel();
@@ -714,7 +714,7 @@ namespace BraviLia
 
 		private void SetModeNull()
 		{
-			PeltelinSigns.Mode = (string)null;
+			PeltelinSigns.Mode = null;
 			this.tbAssemblies.Visibility = Visibility.Visible;
 			this.cbAssemblies.Visibility = Visibility.Visible;
 			this.buttonNew.Visibility = Visibility.Visible;
@@ -805,7 +805,7 @@ namespace BraviLia
 				this.expPostPayItems.Visibility = Visibility.Collapsed;
 				this.expPlacement.Visibility = Visibility.Collapsed;
 				this.expPostPayItems.IsEnabled = true;
-				this.cbAssemblies.SelectedItem = (object)null;
+				this.cbAssemblies.SelectedItem = null;
 			}
 			catch (Exception ex)
 			{
@@ -996,11 +996,11 @@ namespace BraviLia
 				// cbMounting.SelectedItem is read below, so a null mounting throws into the catch.
 				if (this.cbOption.SelectedItem == null || this.cbInstallation.SelectedItem == null || this.cbPostState.SelectedItem == null || this.cbSignType.SelectedItem == null || this.cbOption.SelectedItem == null)
 				{
-					this.imgPost.Source = (ImageSource)null;
+					this.imgPost.Source = null;
 				}
 				else
 				{
-					PostDef postDef = (PostDef)null;
+					PostDef postDef = null;
 					string installation = this.cbInstallation.SelectedItem.ToString();
 					string mounting = this.cbMounting.SelectedItem.ToString();
 					string state = this.cbPostState.SelectedItem.ToString().ToUpper();
@@ -1449,7 +1449,7 @@ namespace BraviLia
 			{
 				LogUtility.Log("ToolboxAssembly - GetFreeLocation: " + ex.Message);
 			}
-			return (string)null;
+			return null;
 		}
 
 		private void ClearAllPositions()
@@ -1517,7 +1517,7 @@ namespace BraviLia
 			{
 				if (this.imgPanel == null)
 					return;
-				this.imgPanel.Source = (ImageSource)null;
+				this.imgPanel.Source = null;
 				this.imgPanel.Source = (ImageSource)BuildPreviews.BuildPreview(PeltelinSigns.CurPanel);
 				if (this.imgPanel.Source != null)
 					this.gbPanel.Visibility = Visibility.Visible;
@@ -1758,7 +1758,7 @@ namespace BraviLia
 				string assemblyName = PeltelinSigns.CurAssembly.Name;
 				PeltelinSigns.Mode = "View";
 				this.InitializeState();
-				this.cbAssemblies.SelectedItem = (object)null;
+				this.cbAssemblies.SelectedItem = null;
 				if (PeltelinSigns.Assemblies.Any<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName)))
 					this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName));
 				this.SetAssemblyFromSelected();
@@ -1775,9 +1775,9 @@ namespace BraviLia
 		/// </summary>
 		private void InitializeState()
 		{
-			this.EditAssembly = (SignAssembly)null;
-			PeltelinSigns.CurAssembly = (SignAssembly)null;
-			PeltelinSigns.CurPanel = (SignPanel)null;
+			this.EditAssembly = null;
+			PeltelinSigns.CurAssembly = null;
+			PeltelinSigns.CurPanel = null;
 			SignsApp.Assembly2ConnectCell = null;
 			PeltelinSigns.ImportAssembliesFromDrawing();
 			this.ClearAllPositions();
@@ -2209,7 +2209,7 @@ namespace BraviLia
 
 		private void OnAssemblySelected(string assemblyName)
 		{
-			this.cbAssemblies.SelectedItem = (object)null;
+			this.cbAssemblies.SelectedItem = null;
 			if (PeltelinSigns.Assemblies.Any<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName)))
 				this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName));
 			if (this.cbAssemblies.SelectedItem == null)
