@@ -201,7 +201,7 @@ namespace BraviLia
 				// Only post definitions whose area and width ranges contain the opened assembly's
 				// values stay in the filter, so the installation list below offers only posts
 				// sized for this assembly.
-				this.postDefFilter = this.xmlPostDefs.Where<PostDef>((Func<PostDef, bool>)(a => this.InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && this.InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType))).ToList<PostDef>();
+				this.postDefFilter = this.xmlPostDefs.Where<PostDef>(a => this.InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && this.InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType)).ToList<PostDef>();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					string name = PeltelinSigns.CurAssembly.Name;
@@ -212,7 +212,7 @@ namespace BraviLia
 					string option = PeltelinSigns.CurAssembly.Post.Option;
 					string blockName = PeltelinSigns.CurAssembly.Post.BlockName;
 					this.cbInstallation.Items.Clear();
-					foreach (string installationName in this.postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+					foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 					{
 						this.cbInstallation.Items.Add((object)installationName);
 					}
@@ -352,12 +352,12 @@ namespace BraviLia
 				if (this.panelMode == "Relocate")
 				{
 					this.tbStep.Text = this.lastStep;
-					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation)))
+					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == this.relocateLocation))
 					{
-						SignPanel movedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == this.relocateLocation));
+						SignPanel movedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == this.relocateLocation);
 						SignPanel displacedPanel = null;
-						if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
-							displacedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
+						if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == location))
+							displacedPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == location);
 						movedPanel.Location = location;
 						if (displacedPanel != null)
 							displacedPanel.Location = this.relocateLocation;
@@ -370,16 +370,16 @@ namespace BraviLia
 				{
 					// In view mode First throws when no panel is at the clicked location; the
 					// catch logs it.
-					PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
+					PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == location);
 					this.RefreshPreviewPanel();
 				}
 				else
 				{
 					if (PeltelinSigns.Mode != "Create" && PeltelinSigns.Mode != "Edit")
 						return;
-					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
+					if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == location))
 					{
-						PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location));
+						PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == location);
 					}
 					else
 					{
@@ -439,7 +439,7 @@ namespace BraviLia
 					return;
 				using (this.Dispatcher.DisableProcessing())
 				{
-					List<string> panelNames = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>((Func<PanelDef, string>)(a => a.PanelName + " [" + a.PanelDesc + "]")).OrderBy<string, string>((Func<string, string>)(x => x), (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
+					List<string> panelNames = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>(a => a.PanelName + " [" + a.PanelDesc + "]").OrderBy<string, string>(x => x, (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
 					foreach (string panelName in panelNames)
 						this.cbName.Items.Add((object)panelName);
 				}
@@ -479,10 +479,10 @@ namespace BraviLia
 						cbNameText = nameParts[0].Trim();
 						panelDescription = "[" + nameParts[1].Trim();
 					}
-					PanelDef panelDef = SignsApp.appSettings.panelDefs.Find((Predicate<PanelDef>)
-						(a => a.App.Trim() == this.cbApp.SelectedItem.ToString().Trim() 
+					PanelDef panelDef = SignsApp.appSettings.panelDefs.Find(
+						a => a.App.Trim() == this.cbApp.SelectedItem.ToString().Trim() 
 						      && a.ClassName.Trim() == this.cbClass.SelectedItem.ToString().Trim() 
-						      && a.PanelName.Trim() == cbNameText.Trim()));
+						      && a.PanelName.Trim() == cbNameText.Trim());
 					PeltelinSigns.CurPanel.PanelNameDesc = this.cbName.SelectedItem.ToString();
 					PeltelinSigns.CurPanel.PanelName = cbNameText;
 					if (nameParts.Length > 1)
@@ -533,15 +533,15 @@ namespace BraviLia
 					SignPanel panel = panel1;
 					// A front panel is mirrored only when no back panel already holds the same row
 					// and column, so running Mirror twice adds nothing new.
-					if (panel.Front && !PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(
-						    a => !a.Front && a.Column == panel.Column && a.Row == panel.Row)))
+					if (panel.Front && !PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(
+						    a => !a.Front && a.Column == panel.Column && a.Row == panel.Row))
 					{
 						SignPanel mirror = panel.Copy();
 						// The back location keeps everything after the first character, so
 						// "F(2,1)" becomes "B(2,1)".
 						mirror.Location = "B" + panel.Location.Substring(1);
 						PeltelinSigns.CurAssembly.Panels.Add(mirror);
-						this.btnLocations.Find((Predicate<Button>)(a => a.Content.ToString() == mirror.Location))
+						this.btnLocations.Find(a => a.Content.ToString() == mirror.Location)
 							.BorderBrush = (Brush)Brushes.Green;
 					}
 				}
@@ -871,9 +871,9 @@ namespace BraviLia
 				}
 				else
 				{
-					List<string> mountings = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(
-						    a => a.Installation == this.cbInstallation.SelectedItem.ToString()))
-						.Select<PostDef, string>((Func<PostDef, string>)(a => a.Mounting)).Distinct<string>().ToList<string>();
+					List<string> mountings = this.postDefFilter.Where<PostDef>(
+						    a => a.Installation == this.cbInstallation.SelectedItem.ToString())
+						.Select<PostDef, string>(a => a.Mounting).Distinct<string>().ToList<string>();
 					using (this.Dispatcher.DisableProcessing())
 					{
 						this.cbMounting.Items.Clear();
@@ -886,7 +886,7 @@ namespace BraviLia
 						{
 							// Like the other handlers this matches state case-insensitively by
 							// containment.
-							string defaultMounting = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).mounting;
+							string defaultMounting = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
 							if (!this.cbMounting.Items.Contains((object)defaultMounting))
 								this.cbMounting.Items.Add((object)defaultMounting);
 							this.cbMounting.SelectedItem = (object)defaultMounting;
@@ -929,8 +929,8 @@ namespace BraviLia
 				// Matching uses Contains rather than equality, so a short selected value such as a
 				// state of "A" also matches every definition whose state merely contains that
 				// letter.
-				List<string> signTypes = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower())))
-					.Select<PostDef, string>((Func<PostDef, string>)(a => a.SignType)).Distinct<string>().ToList<string>();
+				List<string> signTypes = this.postDefFilter.Where<PostDef>(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower()))
+					.Select<PostDef, string>(a => a.SignType).Distinct<string>().ToList<string>();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					this.cbSignType.Items.Clear();
@@ -938,7 +938,7 @@ namespace BraviLia
 						this.cbSignType.Items.Add((object)signType);
 					if (!this.IsAssemblyConfirmed || this.cbSignType.Items.Count == 0)
 					{
-						string defaultSignType = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).signtype;
+						string defaultSignType = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).signtype;
 						if (!this.cbSignType.Items.Contains((object)defaultSignType))
 							this.cbSignType.Items.Add((object)defaultSignType);
 						this.cbSignType.SelectedItem = (object)defaultSignType;
@@ -959,8 +959,8 @@ namespace BraviLia
 			{
 				if (this.cbInstallation.SelectedItem == null || this.cbMounting.SelectedItem == null || this.cbPostState.SelectedItem == null || this.cbSignType.SelectedItem == null)
 					return;
-				List<string> options = this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower()) && a.SignType.ToLower().Contains(this.cbSignType.SelectedItem.ToString().ToLower())))
-					.Select<PostDef, string>((Func<PostDef, string>)(a => a.Option)).Distinct<string>().ToList<string>();
+				List<string> options = this.postDefFilter.Where<PostDef>(a => a.Installation.ToLower().Contains(this.cbInstallation.SelectedItem.ToString().ToLower()) && a.Mounting.ToLower().Contains(this.cbMounting.SelectedItem.ToString().ToLower()) && a.State.ToLower().Contains(this.cbPostState.SelectedItem.ToString().ToLower()) && a.SignType.ToLower().Contains(this.cbSignType.SelectedItem.ToString().ToLower()))
+					.Select<PostDef, string>(a => a.Option).Distinct<string>().ToList<string>();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					this.cbOption.Items.Clear();
@@ -968,7 +968,7 @@ namespace BraviLia
 						this.cbOption.Items.Add((object)option);
 					if (!this.IsAssemblyConfirmed || this.cbOption.Items.Count == 0)
 					{
-						string defaultOption = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).option;
+						string defaultOption = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).option;
 						if (!this.cbOption.Items.Contains((object)defaultOption))
 							this.cbOption.Items.Add((object)defaultOption);
 						this.cbOption.SelectedItem = (object)defaultOption;
@@ -1115,7 +1115,7 @@ namespace BraviLia
 				{
 					// Duplicate names are rejected only outside edit mode, compared
 					// case-insensitively against assemblies in the drawing.
-					if (PeltelinSigns.Mode != "Edit" && PeltelinSigns.Assemblies.Any<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name.ToLower() == this.tbAssemblyName.Text.ToLower())))
+					if (PeltelinSigns.Mode != "Edit" && PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name.ToLower() == this.tbAssemblyName.Text.ToLower()))
 					{
 						ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
 						this.tbStep.Text = "Name already exists.";
@@ -1130,7 +1130,7 @@ namespace BraviLia
 						{
 							this.SetPostModeEdit(true);
 							this.cbInstallation.Items.Clear();
-							foreach (string installation in this.postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+							foreach (string installation in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 								this.cbInstallation.Items.Add((object)installation);
 						}
 						else
@@ -1180,17 +1180,17 @@ namespace BraviLia
 				ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", true);
 				// Recomputed on each confirm because panels added or removed since the last filter
 				// change the assembly's area and width.
-				this.postDefFilter = this.xmlPostDefs.Where<PostDef>((Func<PostDef, bool>)(a => this.InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && this.InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType))).ToList<PostDef>();
+				this.postDefFilter = this.xmlPostDefs.Where<PostDef>(a => this.InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && this.InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType)).ToList<PostDef>();
 				this.cbInstallation.Items.Clear();
 				using (this.Dispatcher.DisableProcessing())
 				{
 					// This loop fills from postDefFilter, adding each installation name once.
-					foreach (string installationName in this.postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+					foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 						this.cbInstallation.Items.Add((object)installationName);
 					// Picks the first post default whose state contains the first panel's state,
 					// case-insensitively. FirstOrDefault returns null when none match, and reading
 					// installation then throws into the catch below.
-					string installation1 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>((Func<PostDefaults, bool>)(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower()))).installation;
+					string installation1 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).installation;
 					if (!this.cbInstallation.Items.Contains((object)installation1))
 						this.cbInstallation.Items.Add((object)installation1);
 					this.cbInstallation.SelectedItem = (object)installation1;
@@ -1348,20 +1348,20 @@ namespace BraviLia
 			try
 			{
 				bool errorExists = false;
-				Action<string, Control> errorAndHighlightIfEmptyText = (Action<string, Control>)((text, control) =>
+				Action<string, Control> errorAndHighlightIfEmptyText = (text, control) =>
 				{
 					if (!string.IsNullOrWhiteSpace(text))
 						return;
 					errorExists = true;
 					ToolboxCommon.HighlightStep(control, "Foreground.Color", false);
-				});
-				Action<int, string, Control> highlightIfFieldNotUsedAndEmptystring = (Action<int, string, Control>)((panelField, text, control) =>
+				};
+				Action<int, string, Control> highlightIfFieldNotUsedAndEmptystring = (panelField, text, control) =>
 				{
 					if (!PeltelinSigns.CurPanel.FieldsUsed[panelField] || !string.IsNullOrWhiteSpace(text))
 						return;
 					errorExists = true;
 					ToolboxCommon.HighlightStep(control, "Foreground.Color", false);
-				});
+				};
 				
 				errorAndHighlightIfEmptyText(this.tbLocation.Text, (Control)this.lblLocation);
 				errorAndHighlightIfEmptyText(this.cbApp.Text, (Control)this.lblApp);
@@ -1383,11 +1383,11 @@ namespace BraviLia
 				}
 				// One panel per location: a panel already at this location is replaced rather than
 				// duplicated.
-				if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == PeltelinSigns.CurPanel.Location)))
-					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == PeltelinSigns.CurPanel.Location)));
+				if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == PeltelinSigns.CurPanel.Location))
+					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == PeltelinSigns.CurPanel.Location));
 				// Find returns null when no location button has this text, and setting BorderBrush
 				// then throws into the catch before the panel is added.
-				this.btnLocations.Find((Predicate<Button>)(a => a.Content.ToString() == this.tbLocation.Text)).BorderBrush = (Brush)Brushes.Green;
+				this.btnLocations.Find(a => a.Content.ToString() == this.tbLocation.Text).BorderBrush = (Brush)Brushes.Green;
 				PeltelinSigns.CurAssembly.Panels.Add(PeltelinSigns.CurPanel);
 				string location = PeltelinSigns.CurPanel.Location;
 				string panelClass = PeltelinSigns.CurPanel.PanelClass;
@@ -1425,7 +1425,7 @@ namespace BraviLia
 				{
 					// Reference comparison with Brushes.Red and Brushes.Green works because this
 					// class assigns those shared brush instances directly.
-					List<Button> freeButtons = this.btnLocations.Where<Button>((Func<Button, bool>)(a => a.BorderBrush != Brushes.Red && a.BorderBrush != Brushes.Green)).OrderByDescending<Button, char>((Func<Button, char>)(a => a.Content.ToString()[0])).ToList<Button>();
+					List<Button> freeButtons = this.btnLocations.Where<Button>(a => a.BorderBrush != Brushes.Red && a.BorderBrush != Brushes.Green).OrderByDescending<Button, char>(a => a.Content.ToString()[0]).ToList<Button>();
 					if (freeButtons.Count != 0)
 						return freeButtons[0].Content.ToString();
 				}
@@ -1633,7 +1633,7 @@ namespace BraviLia
 									btn.IsEnabled = false;
 									btn.BorderBrush = (Brush)Brushes.Yellow;
 								}
-								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == btn.Content.ToString())))
+								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
 									btn.IsEnabled = true;
 									btn.BorderBrush = (Brush)Brushes.Green;
@@ -1663,7 +1663,7 @@ namespace BraviLia
 									btn.IsEnabled = true;
 									btn.BorderBrush = (Brush)Brushes.Yellow;
 								}
-								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == btn.Content.ToString())))
+								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
 									btn.IsEnabled = true;
 									btn.BorderBrush = (Brush)Brushes.Green;
@@ -1690,7 +1690,7 @@ namespace BraviLia
 								Button btn = enumerator.Current;
 								if (PeltelinSigns.CurPanel.Location == btn.Content.ToString())
 									btn.BorderBrush = (Brush)Brushes.Yellow;
-								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == btn.Content.ToString())))
+								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
 									btn.BorderBrush = (Brush)Brushes.Green;
 								}
@@ -1759,8 +1759,8 @@ namespace BraviLia
 				PeltelinSigns.Mode = "View";
 				this.InitializeState();
 				this.cbAssemblies.SelectedItem = null;
-				if (PeltelinSigns.Assemblies.Any<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName)))
-					this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName));
+				if (PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name == assemblyName))
+					this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
 				this.SetAssemblyFromSelected();
 			}
 			catch (Exception ex)
@@ -1820,7 +1820,7 @@ namespace BraviLia
 				else
 				{
 					string[] searchStrings = filterText.Split(' ');
-					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Where<PanelDef>((Func<PanelDef, bool>)(a => ((IEnumerable<string>)searchStrings).All<string>((Func<string, bool>)(b => a.App.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.ClassName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelDesc.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)))).Take<PanelDef>(10);
+					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Where<PanelDef>(a => ((IEnumerable<string>)searchStrings).All<string>(b => a.App.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.ClassName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelDesc.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PanelDef>(10);
 					// Setting a width and then NaN makes each column resize to its new contents.
 					foreach (GridViewColumn column in ((GridView)this.lvPanels.View).Columns)
 					{
@@ -1896,7 +1896,7 @@ namespace BraviLia
 				else
 				{
 					string[] searchStrings = filterText.Split(' ');
-					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Where<PostDef>((Func<PostDef, bool>)(a => ((IEnumerable<string>)searchStrings).All<string>((Func<string, bool>)(b => a.Installation.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.Mounting.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.State.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PayItem.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)))).Take<PostDef>(10);
+					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Where<PostDef>(a => ((IEnumerable<string>)searchStrings).All<string>(b => a.Installation.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.Mounting.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.State.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PayItem.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PostDef>(10);
 					foreach (GridViewColumn column in ((GridView)this.lvPosts.View).Columns)
 					{
 						column.Width = column.ActualWidth;
@@ -1936,7 +1936,7 @@ namespace BraviLia
 			try
 			{
 				double angle = 0.0;
-				char[] charArray = e.Text.Where<char>((Func<char, bool>)(c => char.IsDigit(c) || c == '-' || c == '.')).ToArray<char>();
+				char[] charArray = e.Text.Where<char>(c => char.IsDigit(c) || c == '-' || c == '.').ToArray<char>();
 				// angle stays 0.0, so the range test always passes; only characters other than
 				// digits, '-' and '.' are rejected here.
 				if (!(e.Text != new string(charArray)))
@@ -2038,7 +2038,7 @@ namespace BraviLia
 				// Clearing the installation list can push empty values back through the bindings,
 				// so the post values are saved above and written back below.
 				this.cbInstallation.Items.Clear();
-				foreach (string installationName in this.postDefFilter.Select<PostDef, string>((Func<PostDef, string>)(a => a.Installation)).Distinct<string>().ToList<string>())
+				foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 				{
 					this.cbInstallation.Items.Add((object)installationName);
 				}
@@ -2160,8 +2160,8 @@ namespace BraviLia
 				// panel moves to the first remaining panel or a new one.
 				bool isShownPanel = this.tbLocation.Text == PeltelinSigns.CurPanel.Location;
 				string location = placementTarget.Content.ToString();
-				if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)))
-					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>((Func<SignPanel, bool>)(a => a.Location == location)));
+				if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == location))
+					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == location));
 				if (isShownPanel)
 					PeltelinSigns.CurPanel = PeltelinSigns.CurAssembly.Panels.Count != 0
 						? PeltelinSigns.CurAssembly.Panels[0]
@@ -2200,7 +2200,7 @@ namespace BraviLia
 			List<string> stringList = new List<string>();
 			foreach (object item in (IEnumerable)this.Alignment.Items)
 				stringList.Add(item.ToString());
-			this.Alignment.SelectedIndex = stringList.FindIndex((Predicate<string>)(x => x.Equals(alignment.Name)));
+			this.Alignment.SelectedIndex = stringList.FindIndex(x => x.Equals(alignment.Name));
 		}
 
 		private void ImageAlignment_MouseDown(object sender, MouseButtonEventArgs e) => SelectAlignment.InstallNewInstance(new AlignmentSelected(this.OnAlignmentSelected));
@@ -2210,8 +2210,8 @@ namespace BraviLia
 		private void OnAssemblySelected(string assemblyName)
 		{
 			this.cbAssemblies.SelectedItem = null;
-			if (PeltelinSigns.Assemblies.Any<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName)))
-				this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>((Func<SignAssembly, bool>)(a => a.Name == assemblyName));
+			if (PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name == assemblyName))
+				this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
 			if (this.cbAssemblies.SelectedItem == null)
 				return;
 			PeltelinSigns.Mode = "Edit";
