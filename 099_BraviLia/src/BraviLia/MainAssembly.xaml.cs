@@ -166,9 +166,9 @@ namespace BraviLia
 			}
 			else
 			{
-				int index = comboBox.Items.Contains((object)entry)
-					? comboBox.Items.IndexOf((object)entry)
-					: comboBox.Items.Add((object)entry);
+				int index = comboBox.Items.Contains(entry)
+					? comboBox.Items.IndexOf(entry)
+					: comboBox.Items.Add(entry);
 				comboBox.SelectedIndex = index;
 			}
 		}
@@ -214,7 +214,7 @@ namespace BraviLia
 					this.cbInstallation.Items.Clear();
 					foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 					{
-						this.cbInstallation.Items.Add((object)installationName);
+						this.cbInstallation.Items.Add(installationName);
 					}
 					this.AddAndSetToComboBox(installation, this.cbInstallation);
 					this.AddAndSetToComboBox(mounting, this.cbMounting);
@@ -245,7 +245,7 @@ namespace BraviLia
 				this.expPostPayItems.IsEnabled = true;
 				this.expPostPayItems.IsExpanded = true;
 				this.expPostPayItems.Visibility = Visibility.Visible;
-				this.payItemsListView.ItemsSource = (IEnumerable)PeltelinSigns.CurAssembly.Post.PayItems;
+				this.payItemsListView.ItemsSource = PeltelinSigns.CurAssembly.Post.PayItems;
 				this.expPlacement.IsEnabled = true;
 				this.expPlacement.IsExpanded = true;
 				this.expPlacement.Visibility = Visibility.Visible;
@@ -410,9 +410,9 @@ namespace BraviLia
 				using (this.Dispatcher.DisableProcessing())
 				{
 					foreach (string className in SignsApp.appSettings.GetClasses(this.cbApp.SelectedItem.ToString()))
-						this.cbClass.Items.Add((object)className);
+						this.cbClass.Items.Add(className);
 					// The previous class is reselected when the new application still offers it.
-					if (!string.IsNullOrEmpty(previousClass) && this.cbClass.Items.Contains((object)previousClass))
+					if (!string.IsNullOrEmpty(previousClass) && this.cbClass.Items.Contains(previousClass))
 						this.cbClass.Text = previousClass;
 				}
 				// The dependent selections are cleared only for a user change, marked by focus or
@@ -439,9 +439,9 @@ namespace BraviLia
 					return;
 				using (this.Dispatcher.DisableProcessing())
 				{
-					List<string> panelNames = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>(a => a.PanelName + " [" + a.PanelDesc + "]").OrderBy<string, string>(x => x, (IComparer<string>)new Common.Forms.NaturalStringComparer()).ToList<string>();
+					List<string> panelNames = SignsApp.appSettings.GetPanelNameDefs(this.cbApp.SelectedItem.ToString(), this.cbClass.SelectedItem.ToString()).Select<PanelDef, string>(a => a.PanelName + " [" + a.PanelDesc + "]").OrderBy<string, string>(x => x, new Common.Forms.NaturalStringComparer()).ToList<string>();
 					foreach (string panelName in panelNames)
-						this.cbName.Items.Add((object)panelName);
+						this.cbName.Items.Add(panelName);
 				}
 				if (!this.cbClass.IsFocused && !this.cbClass.IsDropDownOpen)
 					return;
@@ -492,11 +492,11 @@ namespace BraviLia
 						using (this.Dispatcher.DisableProcessing())
 						{
 							foreach (string size in panelDef.Sizes)
-								this.cbSize.Items.Add((object)size);
+								this.cbSize.Items.Add(size);
 							// "N/A" keeps the size list non-empty for panel definitions with no
 							// sizes.
 							if (this.cbSize.Items.Count == 0)
-								this.cbSize.Items.Add((object)"N/A");
+								this.cbSize.Items.Add("N/A");
 						}
 					}
 					if (this.cbName.IsFocused || this.cbName.IsDropDownOpen)
@@ -542,7 +542,7 @@ namespace BraviLia
 						mirror.Location = "B" + panel.Location.Substring(1);
 						PeltelinSigns.CurAssembly.Panels.Add(mirror);
 						this.btnLocations.Find(a => a.Content.ToString() == mirror.Location)
-							.BorderBrush = (Brush)Brushes.Green;
+							.BorderBrush = Brushes.Green;
 					}
 				}
 				this.RefreshPreviewAssembly();
@@ -878,7 +878,7 @@ namespace BraviLia
 					{
 						this.cbMounting.Items.Clear();
 						foreach (string mounting in (IEnumerable<string>)mountings)
-							this.cbMounting.Items.Add((object)mounting);
+							this.cbMounting.Items.Add(mounting);
 						// The default is forced while the panels are being confirmed, or when the
 						// filtered definitions offer no mounting for this installation; Panels[0]
 						// must exist for this lookup.
@@ -887,9 +887,9 @@ namespace BraviLia
 							// Like the other handlers this matches state case-insensitively by
 							// containment.
 							string defaultMounting = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).mounting;
-							if (!this.cbMounting.Items.Contains((object)defaultMounting))
-								this.cbMounting.Items.Add((object)defaultMounting);
-							this.cbMounting.SelectedItem = (object)defaultMounting;
+							if (!this.cbMounting.Items.Contains(defaultMounting))
+								this.cbMounting.Items.Add(defaultMounting);
+							this.cbMounting.SelectedItem = defaultMounting;
 						}
 					}
 				}
@@ -935,13 +935,13 @@ namespace BraviLia
 				{
 					this.cbSignType.Items.Clear();
 					foreach (string signType in signTypes)
-						this.cbSignType.Items.Add((object)signType);
+						this.cbSignType.Items.Add(signType);
 					if (!this.IsAssemblyConfirmed || this.cbSignType.Items.Count == 0)
 					{
 						string defaultSignType = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).signtype;
-						if (!this.cbSignType.Items.Contains((object)defaultSignType))
-							this.cbSignType.Items.Add((object)defaultSignType);
-						this.cbSignType.SelectedItem = (object)defaultSignType;
+						if (!this.cbSignType.Items.Contains(defaultSignType))
+							this.cbSignType.Items.Add(defaultSignType);
+						this.cbSignType.SelectedItem = defaultSignType;
 					}
 				}
 			}
@@ -965,13 +965,13 @@ namespace BraviLia
 				{
 					this.cbOption.Items.Clear();
 					foreach (string option in options)
-						this.cbOption.Items.Add((object)option);
+						this.cbOption.Items.Add(option);
 					if (!this.IsAssemblyConfirmed || this.cbOption.Items.Count == 0)
 					{
 						string defaultOption = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).option;
-						if (!this.cbOption.Items.Contains((object)defaultOption))
-							this.cbOption.Items.Add((object)defaultOption);
-						this.cbOption.SelectedItem = (object)defaultOption;
+						if (!this.cbOption.Items.Contains(defaultOption))
+							this.cbOption.Items.Add(defaultOption);
+						this.cbOption.SelectedItem = defaultOption;
 					}
 				}
 			}
@@ -1039,15 +1039,15 @@ namespace BraviLia
 						// matches their bindings in the markup.
 						this.tbPayItemName.Text = postDef.PayItem;
 						this.tbPayItem.Text = postDef.PayName;
-						cellIndex = this.cbPostCellName.Items.Add((object)PeltelinSigns.CurAssembly.Post.BlockName);
+						cellIndex = this.cbPostCellName.Items.Add(PeltelinSigns.CurAssembly.Post.BlockName);
 					}
 					using (List<string>.Enumerator enumerator = SignsCommon.CheckCellFolderPaths.GetPostCellNamesFromXml().GetEnumerator())
 					{
 						while (enumerator.MoveNext())
 						{
 							string current = enumerator.Current;
-							if (!this.cbPostCellName.Items.Contains((object)current))
-								this.cbPostCellName.Items.Add((object)current);
+							if (!this.cbPostCellName.Items.Contains(current))
+								this.cbPostCellName.Items.Add(current);
 						}
 					}
 					// Without a matching definition the first cell name read from the XML list is
@@ -1086,30 +1086,30 @@ namespace BraviLia
 				if (string.IsNullOrWhiteSpace(this.tbAssemblyName.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblAssemblyName, "Foreground.Color", false);
 				}
 				if (this.tbAssemblyName.Text.Trim().Contains(" "))
 				{
 					missingField = true;
 					stepMessage = "Remove spaces from name.";
-					ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblAssemblyName, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbJustification.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblJustification, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblJustification, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbStructure.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblStructure, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblStructure, "Foreground.Color", false);
 				}
 				if (missingField)
 				{
 					this.tbStep.Text = "Set required fields before continuing.";
 					if (stepMessage.Trim().Length > 0)
 						this.tbStep.Text = stepMessage;
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 				}
 				else
 				{
@@ -1117,9 +1117,9 @@ namespace BraviLia
 					// case-insensitively against assemblies in the drawing.
 					if (PeltelinSigns.Mode != "Edit" && PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name.ToLower() == this.tbAssemblyName.Text.ToLower()))
 					{
-						ToolboxCommon.HighlightStep((Control)this.lblAssemblyName, "Foreground.Color", false);
+						ToolboxCommon.HighlightStep(this.lblAssemblyName, "Foreground.Color", false);
 						this.tbStep.Text = "Name already exists.";
-						ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+						ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 					}
 					else
 					{
@@ -1131,7 +1131,7 @@ namespace BraviLia
 							this.SetPostModeEdit(true);
 							this.cbInstallation.Items.Clear();
 							foreach (string installation in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
-								this.cbInstallation.Items.Add((object)installation);
+								this.cbInstallation.Items.Add(installation);
 						}
 						else
 						{
@@ -1149,9 +1149,9 @@ namespace BraviLia
 								? "Add next panel or confirm assembly."
 								: "Add first panel.";
 							this.buttonAddPanel.Content = PeltelinSigns.CurAssembly.Panels.Count == 0
-								? (object)"Add First Panel"
-								: (object)"Add Next Panel";
-							ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", true);
+								? "Add First Panel"
+								: "Add Next Panel";
+							ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", true);
 						}
 					}
 				}
@@ -1173,11 +1173,11 @@ namespace BraviLia
 				if (PeltelinSigns.CurAssembly.Panels.Count == 0)
 				{
 					this.tbStep.Text = "Add at least one panel to assembly.";
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 					return;
 				}
 				this.tbStep.Text = "Set post options.";
-				ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", true);
+				ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", true);
 				// Recomputed on each confirm because panels added or removed since the last filter
 				// change the assembly's area and width.
 				this.postDefFilter = this.xmlPostDefs.Where<PostDef>(a => this.InRange(PeltelinSigns.CurAssembly.Area, a.AreaMin, a.AreaMax, a.AreaMinType, a.AreaMaxType) && this.InRange(PeltelinSigns.CurAssembly.Width, a.WidthMin, a.WidthMax, a.WidthMinType, a.WidthMaxType)).ToList<PostDef>();
@@ -1186,14 +1186,14 @@ namespace BraviLia
 				{
 					// This loop fills from postDefFilter, adding each installation name once.
 					foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
-						this.cbInstallation.Items.Add((object)installationName);
+						this.cbInstallation.Items.Add(installationName);
 					// Picks the first post default whose state contains the first panel's state,
 					// case-insensitively. FirstOrDefault returns null when none match, and reading
 					// installation then throws into the catch below.
 					string installation1 = new PeltelinSignsXmlPosts().GetPostDefaults.FirstOrDefault<PostDefaults>(x => x.state.ToLower().Contains(PeltelinSigns.CurAssembly.Panels[0].State.ToLower())).installation;
-					if (!this.cbInstallation.Items.Contains((object)installation1))
-						this.cbInstallation.Items.Add((object)installation1);
-					this.cbInstallation.SelectedItem = (object)installation1;
+					if (!this.cbInstallation.Items.Contains(installation1))
+						this.cbInstallation.Items.Add(installation1);
+					this.cbInstallation.SelectedItem = installation1;
 				}
 				this.expAssembly.IsEnabled = true;
 				this.expAssembly.IsExpanded = false;
@@ -1267,32 +1267,32 @@ namespace BraviLia
 				if (string.IsNullOrWhiteSpace(this.cbInstallation.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblInstallation, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblInstallation, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbMounting.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblMounting, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblMounting, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbPostState.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblPostState, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblPostState, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbSignType.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblSignType, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblSignType, "Foreground.Color", false);
 				}
 				if (string.IsNullOrWhiteSpace(this.cbOption.Text))
 				{
 					missingField = true;
-					ToolboxCommon.HighlightStep((Control)this.lblOption, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblOption, "Foreground.Color", false);
 				}
 				if (missingField)
 				{
 					this.tbStep.Text = "Set required fields before continuing.";
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 				}
 				else
 				{
@@ -1334,7 +1334,7 @@ namespace BraviLia
 							this.buttonPostPlacement.Visibility = Visibility.Collapsed;
 						this.tbStep.Text = "Place panel(s) and post.";
 					}
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", true);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", true);
 				}
 			}
 			catch (Exception ex)
@@ -1363,22 +1363,22 @@ namespace BraviLia
 					ToolboxCommon.HighlightStep(control, "Foreground.Color", false);
 				};
 				
-				errorAndHighlightIfEmptyText(this.tbLocation.Text, (Control)this.lblLocation);
-				errorAndHighlightIfEmptyText(this.cbApp.Text, (Control)this.lblApp);
-				errorAndHighlightIfEmptyText(this.cbClass.Text, (Control)this.lblClass);
-				errorAndHighlightIfEmptyText(this.cbName.Text, (Control)this.lblName);
-				errorAndHighlightIfEmptyText(PeltelinSigns.CurPanel.PanelSize, (Control)this.lblSize);
-				errorAndHighlightIfEmptyText(this.cbPanelState.Text, (Control)this.lblPanelState);
-				highlightIfFieldNotUsedAndEmptystring(0, this.tbField1.Text, (Control)this.lblField1);
-				highlightIfFieldNotUsedAndEmptystring(1, this.tbField2.Text, (Control)this.lblField2);
-				highlightIfFieldNotUsedAndEmptystring(2, this.tbField3.Text, (Control)this.lblField3);
-				highlightIfFieldNotUsedAndEmptystring(3, this.tbField4.Text, (Control)this.lblField4);
-				highlightIfFieldNotUsedAndEmptystring(4, this.tbField5.Text, (Control)this.lblField5);
-				highlightIfFieldNotUsedAndEmptystring(5, this.tbField6.Text, (Control)this.lblField6);
+				errorAndHighlightIfEmptyText(this.tbLocation.Text, this.lblLocation);
+				errorAndHighlightIfEmptyText(this.cbApp.Text, this.lblApp);
+				errorAndHighlightIfEmptyText(this.cbClass.Text, this.lblClass);
+				errorAndHighlightIfEmptyText(this.cbName.Text, this.lblName);
+				errorAndHighlightIfEmptyText(PeltelinSigns.CurPanel.PanelSize, this.lblSize);
+				errorAndHighlightIfEmptyText(this.cbPanelState.Text, this.lblPanelState);
+				highlightIfFieldNotUsedAndEmptystring(0, this.tbField1.Text, this.lblField1);
+				highlightIfFieldNotUsedAndEmptystring(1, this.tbField2.Text, this.lblField2);
+				highlightIfFieldNotUsedAndEmptystring(2, this.tbField3.Text, this.lblField3);
+				highlightIfFieldNotUsedAndEmptystring(3, this.tbField4.Text, this.lblField4);
+				highlightIfFieldNotUsedAndEmptystring(4, this.tbField5.Text, this.lblField5);
+				highlightIfFieldNotUsedAndEmptystring(5, this.tbField6.Text, this.lblField6);
 				if (errorExists)
 				{
 					this.tbStep.Text = "Set required fields before continuing.";
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 					return;
 				}
 				// One panel per location: a panel already at this location is replaced rather than
@@ -1387,7 +1387,7 @@ namespace BraviLia
 					PeltelinSigns.CurAssembly.Panels.Remove(PeltelinSigns.CurAssembly.Panels.First<SignPanel>(a => a.Location == PeltelinSigns.CurPanel.Location));
 				// Find returns null when no location button has this text, and setting BorderBrush
 				// then throws into the catch before the panel is added.
-				this.btnLocations.Find(a => a.Content.ToString() == this.tbLocation.Text).BorderBrush = (Brush)Brushes.Green;
+				this.btnLocations.Find(a => a.Content.ToString() == this.tbLocation.Text).BorderBrush = Brushes.Green;
 				PeltelinSigns.CurAssembly.Panels.Add(PeltelinSigns.CurPanel);
 				string location = PeltelinSigns.CurPanel.Location;
 				string panelClass = PeltelinSigns.CurPanel.PanelClass;
@@ -1400,9 +1400,9 @@ namespace BraviLia
 					? "Add next panel or confirm assembly."
 					: "Add first panel.";
 				this.buttonAddPanel.Content = PeltelinSigns.CurAssembly.Panels.Count == 0
-					? (object)"Add First Panel"
-					: (object)"Add Next Panel";
-				ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", true);
+					? "Add First Panel"
+					: "Add Next Panel";
+				ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", true);
 				this.RefreshPreviewAssembly();
 			}
 			catch (Exception ex)
@@ -1471,7 +1471,7 @@ namespace BraviLia
 				if (PeltelinSigns.AssemblyExistsInDrawing(PeltelinSigns.CurAssembly.Name))
 				{
 					this.tbStep.Text = "Assembly already exists.";
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 					return;
 				}
 			}
@@ -1518,7 +1518,7 @@ namespace BraviLia
 				if (this.imgPanel == null)
 					return;
 				this.imgPanel.Source = null;
-				this.imgPanel.Source = (ImageSource)BuildPreviews.BuildPreview(PeltelinSigns.CurPanel);
+				this.imgPanel.Source = BuildPreviews.BuildPreview(PeltelinSigns.CurPanel);
 				if (this.imgPanel.Source != null)
 					this.gbPanel.Visibility = Visibility.Visible;
 				else
@@ -1537,7 +1537,7 @@ namespace BraviLia
 			{
 				if (this.imgAssembly == null)
 					return;
-				this.imgAssembly.Source = (ImageSource)BuildPreviews.BuildPreview(PeltelinSigns.CurAssembly);
+				this.imgAssembly.Source = BuildPreviews.BuildPreview(PeltelinSigns.CurAssembly);
 				if (this.imgAssembly.Source != null)
 					this.gbAssembly.Visibility = Visibility.Visible;
 				else
@@ -1567,7 +1567,7 @@ namespace BraviLia
 				}
 				BitmapImage bitmapImage = BuildPreviews.BuildPreview(PeltelinSigns.CurAssembly.Post);
 				if (bitmapImage != null)
-					this.imgPost.Source = (ImageSource) bitmapImage;
+					this.imgPost.Source = bitmapImage;
 			}
 			catch (Exception ex)
 			{
@@ -1631,12 +1631,12 @@ namespace BraviLia
 								if (this.relocateLocation == btn.Content.ToString())
 								{
 									btn.IsEnabled = false;
-									btn.BorderBrush = (Brush)Brushes.Yellow;
+									btn.BorderBrush = Brushes.Yellow;
 								}
 								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
 									btn.IsEnabled = true;
-									btn.BorderBrush = (Brush)Brushes.Green;
+									btn.BorderBrush = Brushes.Green;
 								}
 								else
 								{
@@ -1661,12 +1661,12 @@ namespace BraviLia
 								if (PeltelinSigns.CurPanel.Location == btn.Content.ToString())
 								{
 									btn.IsEnabled = true;
-									btn.BorderBrush = (Brush)Brushes.Yellow;
+									btn.BorderBrush = Brushes.Yellow;
 								}
 								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
 									btn.IsEnabled = true;
-									btn.BorderBrush = (Brush)Brushes.Green;
+									btn.BorderBrush = Brushes.Green;
 								}
 								else
 								{
@@ -1689,10 +1689,10 @@ namespace BraviLia
 							{
 								Button btn = enumerator.Current;
 								if (PeltelinSigns.CurPanel.Location == btn.Content.ToString())
-									btn.BorderBrush = (Brush)Brushes.Yellow;
+									btn.BorderBrush = Brushes.Yellow;
 								else if (PeltelinSigns.CurAssembly.Panels.Any<SignPanel>(a => a.Location == btn.Content.ToString()))
 								{
-									btn.BorderBrush = (Brush)Brushes.Green;
+									btn.BorderBrush = Brushes.Green;
 								}
 								else
 								{
@@ -1760,7 +1760,7 @@ namespace BraviLia
 				this.InitializeState();
 				this.cbAssemblies.SelectedItem = null;
 				if (PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name == assemblyName))
-					this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
+					this.cbAssemblies.SelectedItem = PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
 				this.SetAssemblyFromSelected();
 			}
 			catch (Exception ex)
@@ -1799,8 +1799,8 @@ namespace BraviLia
 		{
 			try
 			{
-				FocusManager.SetFocusedElement((DependencyObject)this, (IInputElement)this.tbPanelFilter);
-				Keyboard.Focus((IInputElement)this.tbPanelFilter);
+				FocusManager.SetFocusedElement(this, this.tbPanelFilter);
+				Keyboard.Focus(this.tbPanelFilter);
 			}
 			catch (Exception ex)
 			{
@@ -1815,12 +1815,12 @@ namespace BraviLia
 				string filterText = ((TextBox)sender).Text;
 				if (string.IsNullOrWhiteSpace(filterText))
 				{
-					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Take<PanelDef>(10);
+					this.lvPanels.ItemsSource = SignsApp.appSettings.panelDefs.Take<PanelDef>(10);
 				}
 				else
 				{
 					string[] searchStrings = filterText.Split(' ');
-					this.lvPanels.ItemsSource = (IEnumerable)SignsApp.appSettings.panelDefs.Where<PanelDef>(a => ((IEnumerable<string>)searchStrings).All<string>(b => a.App.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.ClassName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelDesc.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PanelDef>(10);
+					this.lvPanels.ItemsSource = SignsApp.appSettings.panelDefs.Where<PanelDef>(a => searchStrings.All<string>(b => a.App.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.ClassName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelName.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PanelDesc.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PanelDef>(10);
 					// Setting a width and then NaN makes each column resize to its new contents.
 					foreach (GridViewColumn column in ((GridView)this.lvPanels.View).Columns)
 					{
@@ -1875,8 +1875,8 @@ namespace BraviLia
 		{
 			try
 			{
-				FocusManager.SetFocusedElement((DependencyObject)this, (IInputElement)this.tbPostFilter);
-				Keyboard.Focus((IInputElement)this.tbPostFilter);
+				FocusManager.SetFocusedElement(this, this.tbPostFilter);
+				Keyboard.Focus(this.tbPostFilter);
 			}
 			catch (Exception ex)
 			{
@@ -1891,12 +1891,12 @@ namespace BraviLia
 				string filterText = ((TextBox)sender).Text;
 				if (string.IsNullOrWhiteSpace(filterText))
 				{
-					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Take<PostDef>(10);
+					this.lvPosts.ItemsSource = this.postDefFilter.Take<PostDef>(10);
 				}
 				else
 				{
 					string[] searchStrings = filterText.Split(' ');
-					this.lvPosts.ItemsSource = (IEnumerable)this.postDefFilter.Where<PostDef>(a => ((IEnumerable<string>)searchStrings).All<string>(b => a.Installation.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.Mounting.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.State.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PayItem.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PostDef>(10);
+					this.lvPosts.ItemsSource = this.postDefFilter.Where<PostDef>(a => searchStrings.All<string>(b => a.Installation.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.Mounting.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.State.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0 || a.PayItem.IndexOf(b, StringComparison.OrdinalIgnoreCase) >= 0)).Take<PostDef>(10);
 					foreach (GridViewColumn column in ((GridView)this.lvPosts.View).Columns)
 					{
 						column.Width = column.ActualWidth;
@@ -2040,7 +2040,7 @@ namespace BraviLia
 				this.cbInstallation.Items.Clear();
 				foreach (string installationName in this.postDefFilter.Select<PostDef, string>(a => a.Installation).Distinct<string>().ToList<string>())
 				{
-					this.cbInstallation.Items.Add((object)installationName);
+					this.cbInstallation.Items.Add(installationName);
 				}
 				
 				PeltelinSigns.CurAssembly.Post.Installation = installation;
@@ -2113,9 +2113,9 @@ namespace BraviLia
 					this.tbAngle.Text = "0.0";
 				else if (!double.TryParse(this.tbAngle.Text, out double _))
 				{
-					ToolboxCommon.HighlightStep((Control)this.lblAngle, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.lblAngle, "Foreground.Color", false);
 					this.tbStep.Text = "Set angle before continuing.";
-					ToolboxCommon.HighlightStep((Control)this.tbStep, "Foreground.Color", false);
+					ToolboxCommon.HighlightStep(this.tbStep, "Foreground.Color", false);
 					return;
 				}
 				if (Settings.Default.userActiveAlignmentName.Trim().Length > 0)
@@ -2198,7 +2198,7 @@ namespace BraviLia
 			if ((ConsensusItem)alignment == (ConsensusItem)null)
 				return;
 			List<string> stringList = new List<string>();
-			foreach (object item in (IEnumerable)this.Alignment.Items)
+			foreach (object item in this.Alignment.Items)
 				stringList.Add(item.ToString());
 			this.Alignment.SelectedIndex = stringList.FindIndex(x => x.Equals(alignment.Name));
 		}
@@ -2211,7 +2211,7 @@ namespace BraviLia
 		{
 			this.cbAssemblies.SelectedItem = null;
 			if (PeltelinSigns.Assemblies.Any<SignAssembly>(a => a.Name == assemblyName))
-				this.cbAssemblies.SelectedItem = (object)PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
+				this.cbAssemblies.SelectedItem = PeltelinSigns.Assemblies.First<SignAssembly>(a => a.Name == assemblyName);
 			if (this.cbAssemblies.SelectedItem == null)
 				return;
 			PeltelinSigns.Mode = "Edit";
