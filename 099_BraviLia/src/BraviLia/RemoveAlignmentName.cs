@@ -21,7 +21,7 @@ namespace BraviLia
                 long id = e.ID64;
                 ElementId id1 = new ElementId(ref id);
 
-                DgnModel acm = (DgnModel)SignsApp.GetActiveDgnModel();
+                DgnModel acm = SignsApp.GetActiveDgnModel();
                 Bentley.DgnPlatformNET.Elements.Element elem = acm.FindElementById(id1);
                 SignsApp.microstation.MessageCenter.AddMessage("Remove Alignment Name ", "", MsdMessageCenterPriority.msdMessageCenterPriorityInfo, false);
                 PostItemType itemType = new PostItemType(elem);

@@ -128,7 +128,7 @@ namespace BraviLia
             // CloseMainForm before the file changes.
             ModifyEventEnabled = false;
             mainForm = new MainForm();
-            ((Form)mainForm).Show();
+            mainForm.Show();
         }
 
         /// <summary>
