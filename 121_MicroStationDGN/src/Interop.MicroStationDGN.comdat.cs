@@ -5,7 +5,7 @@ namespace MicroStationDGN
     /// so members are bound through these DispIds and this declaration order.
     /// </summary>
     [System.Runtime.InteropServices.ComImport]
-    [System.Runtime.InteropServices.TypeLibType((short)4288)]
+    [System.Runtime.InteropServices.TypeLibType(4288)]
     [System.Runtime.InteropServices.Guid("17D4C2A8-A33B-471A-9844-B2234B033829")]
     public interface _Items
     {
@@ -38,7 +38,7 @@ namespace MicroStationDGN
     }
 
     [System.Runtime.InteropServices.ComImport]
-    [System.Runtime.InteropServices.TypeLibType((short)4288)]
+    [System.Runtime.InteropServices.TypeLibType(4288)]
     [System.Runtime.InteropServices.Guid("51186D24-E7EE-11D4-A8DE-00508B4D8FED")]
     public interface _Level
     {
@@ -48,7 +48,7 @@ namespace MicroStationDGN
         /// Size is expected to describe how much of it the call may fill.
         /// </summary>
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
-        [System.Runtime.InteropServices.TypeLibFunc((short)65)]
+        [System.Runtime.InteropServices.TypeLibFunc(65)]
         [System.Runtime.InteropServices.DispId(1610743808)]
         void _GetLevelData([System.Runtime.InteropServices.In, System.Runtime.InteropServices.Out] ref int pVal, [System.Runtime.InteropServices.In] int Size);
         /// <summary>
@@ -83,7 +83,7 @@ namespace MicroStationDGN
     }
 
     [System.Runtime.InteropServices.ComImport]
-    [System.Runtime.InteropServices.TypeLibType((short)4288)]
+    [System.Runtime.InteropServices.TypeLibType(4288)]
     [System.Runtime.InteropServices.Guid("A110FAE4-1C68-11D5-A919-00508B4D8FED")]
     public interface _Levels : System.Collections.IEnumerable
     {
@@ -94,7 +94,7 @@ namespace MicroStationDGN
         /// </summary>
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispId(-4)]
-        [System.Runtime.InteropServices.TypeLibFunc((short)1088)]
+        [System.Runtime.InteropServices.TypeLibFunc(1088)]
         [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.CustomMarshaler, MarshalType = "System.Runtime.InteropServices.CustomMarshalers.EnumeratorToEnumVariantMarshaler, CustomMarshalers, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")]
         new System.Collections.IEnumerator GetEnumerator();
         /// <summary>
@@ -103,7 +103,7 @@ namespace MicroStationDGN
         /// </summary>
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispId(1610743811)]
-        [System.Runtime.InteropServices.TypeLibFunc((short)64)]
+        [System.Runtime.InteropServices.TypeLibFunc(64)]
         void Refresh();
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispId(1610743815)]

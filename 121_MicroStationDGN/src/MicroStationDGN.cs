@@ -75,7 +75,7 @@ namespace MicroStationDGN
     /// InterfaceType 1 binds through the IUnknown vtable instead of IDispatch, so these methods
     /// carry no DispIds. Their declaration order alone decides which host slot each one maps to.
     /// </summary>
-    [ComImport, TypeLibType((short) 0x80), Guid("D2F54DCC-10CB-4F85-AE5C-94739B211723"), InterfaceType((short) 1)]
+    [ComImport, TypeLibType(0x80), Guid("D2F54DCC-10CB-4F85-AE5C-94739B211723"), InterfaceType(1)]
     public interface IPrintEvents
     {
         [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
@@ -180,7 +180,7 @@ namespace MicroStationDGN
     /// object registered under this Guid. Every member is extern, so the COM object does all the
     /// work behind each call.
     /// </summary>
-    [ComImport, Guid("07461CDA-4B98-42FD-A862-8C45C4345AD7"), TypeLibType((short) 2), ClassInterface((short) 0)]
+    [ComImport, Guid("07461CDA-4B98-42FD-A862-8C45C4345AD7"), TypeLibType(2), ClassInterface((short) 0)]
     public class InterpolationCurveClass : _InterpolationCurve, InterpolationCurve
     {
         [TypeLibFunc(0x41), DispId(0x60020000), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
@@ -209,7 +209,7 @@ namespace MicroStationDGN
         public virtual extern InterpolationCurve Copy();
     }
 
-    [ComImport, TypeLibType((short) 0x10c0), Guid("9DFFE7B0-C996-4D3F-817A-4B82D19B768A")]
+    [ComImport, TypeLibType(0x10c0), Guid("9DFFE7B0-C996-4D3F-817A-4B82D19B768A")]
     public interface IntersectableElement
     {
         [TypeLibFunc(0x41), DispId(0x60020000), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
@@ -246,7 +246,7 @@ namespace MicroStationDGN
         [DispId(0x60020010)]
         int DisplayPriority { [DispId(0x60020010), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)] get; [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime), DispId(0x60020010)] [param: In] set; }
         [DispId(0x60020012)]
-        bool IsSmartSolidElement { [TypeLibFunc((short) 0x400), DispId(0x60020012), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)] get; }
+        bool IsSmartSolidElement { [TypeLibFunc(0x400), DispId(0x60020012), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)] get; }
         [DispId(0x60020014), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         [return: MarshalAs(UnmanagedType.Interface)]
         LineStyleParameters GetLineStyleParameters();

@@ -9,7 +9,7 @@ namespace MicroStationDGN
     /// ComImport with this Guid binds the interface to the existing COM type; changing the Guid
     /// breaks the binding.
     /// </summary>
-    [Guid("729F5596-AF9D-4774-A06E-05116295496A"), TypeLibType((short) 0x10c0), ComImport]
+    [Guid("729F5596-AF9D-4774-A06E-05116295496A"), TypeLibType(0x10c0), ComImport]
     public interface _SmartSolid
     {
         /// <summary>
