@@ -84,13 +84,13 @@ namespace Bentley.RalmeNo.Formatting
                     return 0;
                     }
                 // Otherwise ordering falls to the entries' own comparison.
-                return ((IComparable) this.Entry).CompareTo (entry.Entry);
+                return this.Entry.CompareTo (entry.Entry);
                 }
             // A non-handle argument is compared directly against the wrapped entry.
-            return ((IComparable) this.Entry).CompareTo (obj);
+            return this.Entry.CompareTo (obj);
             }
 
-        public IValueProvider Provider => (IValueProvider)m_entry;
+        public IValueProvider Provider => m_entry;
         public Type ProviderType => EntryType;
 
         bool IECStructSerializer.LoadFromStruct (IECStructValue iecStruct, object context)

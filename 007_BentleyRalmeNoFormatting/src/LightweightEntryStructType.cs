@@ -478,7 +478,7 @@ namespace Bentley.RalmeNo.Formatting
                     return ecconv.ConvertToString(propVal, null, 0, System.Globalization.CultureInfo.CurrentCulture,
                         isConvHandled?new EntryHandle<TEntry>(entry):(object)entry);
                 }
-                return strConverter.ConvertToString(isConvHandled?new EntryHandle<TEntry>(entry):(object)entry);
+                return strConverter.ConvertToString(isConvHandled?new EntryHandle<TEntry>(entry):entry);
             }
             return entry.ToString();
         }

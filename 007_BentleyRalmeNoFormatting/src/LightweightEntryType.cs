@@ -302,7 +302,7 @@ namespace Bentley.RalmeNo.Formatting
 
             if (converter == null || !converter.CanConvertTo(typeof(String)))
             {
-                return ((object)entry).ToString();
+                return entry.ToString();
             }
 
             ECCustomFormatTypeConverter customConverter = converter as ECCustomFormatTypeConverter;
