@@ -45,7 +45,7 @@ namespace MSCETakeoffManager
                     // Merge into one result
 
                     var results = from item in AECMERGE.Descendants("PayItem")
-                                  where (string)item.Element("PayItemID").Element("ID").Value == payItemData.PayItemNumber
+                                  where item.Element("PayItemID").Element("ID").Value == payItemData.PayItemNumber
                                   select new
                                   {
                                       // Every matching PayItem needs PayItemID/ID, PayItemID/Type,
@@ -54,15 +54,15 @@ namespace MSCETakeoffManager
                                       // ComputeMethod3D and ComputeMethodDescription. If any is
                                       // missing, .Value throws when the query is enumerated. IDs
                                       // are compared as exact, case-sensitive strings.
-                                      payItemType = (string)item.Element("PayItemID").Element("Type").Value,
-                                      groupId = (string)item.Element("GroupId").Value,
-                                      specBookVersion = (string)item.Element("SpecBookVersion").Value,
-                                      description = (string)item.Element("PayItemDescription").Value,
-                                      unitOfMeasure = (string)item.Element("UnitOfMeasure").Attribute("units").Value,
-                                      computeMethod = (string)item.Element("ComputeMethod").Value,
-                                      computeMethod3D = (string)item.Element("ComputeMethod3D").Value,
-                                      computeMethodDescription = (string)item.Element("ComputeMethodDescription").Value,
-                                      Adhocs = (XElement)item.Element("Adhocs"),
+                                      payItemType = item.Element("PayItemID").Element("Type").Value,
+                                      groupId = item.Element("GroupId").Value,
+                                      specBookVersion = item.Element("SpecBookVersion").Value,
+                                      description = item.Element("PayItemDescription").Value,
+                                      unitOfMeasure = item.Element("UnitOfMeasure").Attribute("units").Value,
+                                      computeMethod = item.Element("ComputeMethod").Value,
+                                      computeMethod3D = item.Element("ComputeMethod3D").Value,
+                                      computeMethodDescription = item.Element("ComputeMethodDescription").Value,
+                                      Adhocs = item.Element("Adhocs"),
                                   };
 
                     if (File.Exists(projectSpecificPayItemsFilePath))
@@ -71,18 +71,18 @@ namespace MSCETakeoffManager
                         // between pay items are picked up.
                         XDocument projectSpecificImages = XDocument.Load(projectSpecificPayItemsFilePath);
                         var resultsExtra = from item in projectSpecificImages.Descendants("PayItem")
-                                           where (string)item.Element("PayItemID").Element("ID").Value == payItemData.PayItemNumber
+                                           where item.Element("PayItemID").Element("ID").Value == payItemData.PayItemNumber
                                            select new
                                            {
-                                               payItemType = (string)item.Element("PayItemID").Element("Type").Value,
-                                               groupId = (string)item.Element("GroupId").Value,
-                                               specBookVersion = (string)item.Element("SpecBookVersion").Value,
-                                               description = (string)item.Element("PayItemDescription").Value,
-                                               unitOfMeasure = (string)item.Element("UnitOfMeasure").Attribute("units").Value,
-                                               computeMethod = (string)item.Element("ComputeMethod").Value,
-                                               computeMethod3D = (string)item.Element("ComputeMethod3D").Value,
-                                               computeMethodDescription = (string)item.Element("ComputeMethodDescription").Value,
-                                               Adhocs = (XElement)item.Element("Adhocs"),
+                                               payItemType = item.Element("PayItemID").Element("Type").Value,
+                                               groupId = item.Element("GroupId").Value,
+                                               specBookVersion = item.Element("SpecBookVersion").Value,
+                                               description = item.Element("PayItemDescription").Value,
+                                               unitOfMeasure = item.Element("UnitOfMeasure").Attribute("units").Value,
+                                               computeMethod = item.Element("ComputeMethod").Value,
+                                               computeMethod3D = item.Element("ComputeMethod3D").Value,
+                                               computeMethodDescription = item.Element("ComputeMethodDescription").Value,
+                                               Adhocs = item.Element("Adhocs"),
                                            };
 
                         // Catalogue matches come first and project matches after them. Each match
@@ -229,7 +229,7 @@ namespace MSCETakeoffManager
             XDocument AECMERGE = XDocument.Load(AecMergeFilePath);
 
             var results = from item in AECMERGE.Descendants("PayItem")
-                          where (string)item.Element("PayItemID").Element("ID").Value == payItemNumber
+                          where item.Element("PayItemID").Element("ID").Value == payItemNumber
                           select item;
 
             #region Project pay items check
@@ -239,7 +239,7 @@ namespace MSCETakeoffManager
                 XDocument projectSpecificImages = XDocument.Load(projectSpecificPayItemsFilePath);
 
                 var resultsExtra = from item in projectSpecificImages.Descendants("PayItem")
-                                   where (string)item.Element("PayItemID").Element("ID").Value == payItemNumber
+                                   where item.Element("PayItemID").Element("ID").Value == payItemNumber
                                    select item;
 
                 results = results.Concat(resultsExtra);
