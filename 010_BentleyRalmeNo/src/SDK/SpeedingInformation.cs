@@ -50,7 +50,7 @@ namespace Bentley.RalmeNo.SDK
      {
      // The non-generic path returns the same typed enumerator, so both foreach forms walk the same
      // cursor.
-     return (System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SpeedColumn>)GetEnumeratorExp ();
+     return GetEnumeratorExp ();
      }
    }
 

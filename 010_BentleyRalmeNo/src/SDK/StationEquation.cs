@@ -44,7 +44,7 @@ namespace Bentley.RalmeNo.SDK
    ///<summary>Create an enumerator to enumerate the geometry in this collection.</summary>
    public virtual System.Collections.IEnumerator GetEnumerator ()
      {
-     return (System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.StationEquation>)GetEnumeratorExp ();
+     return GetEnumeratorExp ();
      }
    }
 

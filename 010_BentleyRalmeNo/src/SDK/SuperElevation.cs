@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.SDK
    public virtual System.Collections.IEnumerator GetEnumerator ()
      {
      // The non-generic enumerator is the typed one, so both forms share state.
-     return (System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevation>)GetEnumeratorExp ();
+     return GetEnumeratorExp ();
      }
    }
 
@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.SDK
    ///<summary>Create an enumerator to enumerate the geometry in this collection.</summary>
    public virtual System.Collections.IEnumerator GetEnumerator ()
      {
-     return (System.Collections.Generic.IEnumerator<global::Bentley.RalmeNo.GeometryModel.SDK.SuperElevationTransition>)GetEnumeratorExp ();
+     return GetEnumeratorExp ();
      }
    }
 

@@ -219,7 +219,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         {
             // A null next point means this is the last station point, so the length is zero and
             // native code is not called.
-            if ((RalmeNo.SDK.ConsensusItem)null != (RalmeNo.SDK.ConsensusItem)nextPoint)
+            if (null != nextPoint)
             {
                 // Both points' native handles are passed; the next point must belong to the same
                 // cant to give a meaningful length.
@@ -241,7 +241,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         {
             // Zero is returned for a null next point, so a last point and a flat segment both read
             // as 0.
-            if ((RalmeNo.SDK.ConsensusItem)null != (RalmeNo.SDK.ConsensusItem)nextPoint)
+            if (null != nextPoint)
             {
                 double dTmp = Module1.baw(GetNativeP(), nextPoint.GetNativeP());
                 GC.KeepAlive(this);
@@ -264,7 +264,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         {
             // Returns zero when no next point is given instead of calling native code with a null
             // handle.
-            if ((RalmeNo.SDK.ConsensusItem)null != (RalmeNo.SDK.ConsensusItem)nextPoint)
+            if (null != nextPoint)
             {
                 double dTmp = Module1.bav(GetNativeP(), nextPoint.GetNativeP());
                 GC.KeepAlive(this);
@@ -285,7 +285,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
         {
             // Null next point gives zero; otherwise the gradient is computed natively between the
             // two points.
-            if ((RalmeNo.SDK.ConsensusItem)null != (RalmeNo.SDK.ConsensusItem)nextPoint)
+            if (null != nextPoint)
             {
                 double dTmp = Module1.bau(GetNativeP(), nextPoint.GetNativeP());
                 GC.KeepAlive(this);
