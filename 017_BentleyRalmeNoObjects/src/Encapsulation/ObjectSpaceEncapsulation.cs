@@ -469,12 +469,12 @@ namespace Bentley.RalmeNo.Objects.Encapsulation
         /// </summary>
         public bool TryGetExtendedData<Type>(object obj, out Type data) where Type : class
         {
-            return ((IObjectTracker)(RealObjectSpace)).TryGetExtendedData<Type>(obj, out data);
+            return RealObjectSpace.TryGetExtendedData<Type>(obj, out data);
         }
 
         public void SetExtendedData<Type>(object obj, IExtendedDataProvider<Type> data) where Type : class
         {
-            ((IObjectTracker)(RealObjectSpace)).SetExtendedData<Type>(obj, data);
+            RealObjectSpace.SetExtendedData<Type>(obj, data);
         }
 
         public IObjectSpace ObjectSpace_TempDoNotUse

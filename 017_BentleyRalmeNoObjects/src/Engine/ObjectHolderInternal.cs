@@ -207,7 +207,7 @@ namespace Bentley.RalmeNo.Objects.Engine
         /// </summary>
         internal void ReplaceKeyAndCreateReplacedBucket(ObjectKeyInternal ecKey, bool persisted)
         {
-            var bucket = new ObjectBucket(ecKey, (BaseObjectList)this, persisted) ;
+            var bucket = new ObjectBucket(ecKey, this, persisted) ;
             this.ReplaceOrCreateBucketForHolder(bucket, persisted) ;
         }
     }

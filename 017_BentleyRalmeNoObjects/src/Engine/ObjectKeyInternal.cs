@@ -256,7 +256,7 @@ namespace Bentley.RalmeNo.Objects.Engine
             }
             // The mapped class is assumed to be a ModelLightweightClass; if it is not,
             // GetInstanceId throws.
-            ModelLightweightClass ecClass = objectSpace.Context.Mapper.GetECClass(domainObject.GetType()) as ModelLightweightClass;
+            ModelLightweightClass ecClass = objectSpace.Context.Mapper.GetECClass(domainObject.GetType());
             string instanceId = null;
             InstanceIdDescriptor idd = ecClass.GetInstanceId(domainObject);
             if (idd != null)

@@ -4142,7 +4142,7 @@ namespace Bentley.RalmeNo.Objects.Engine
                 Instance parentInstInternal = GetInstanceInternal(key, false);
                 IECInstance parentInst = parentInstInternal.ECInstance;
 
-                if (!newChangeSet.InChangeSet((IECInstance)parentInst))
+                if (!newChangeSet.InChangeSet(parentInst))
                 {
                     // A new parent missing from the changes cannot be added as modified. It is
                     // skipped, and the formatted message is discarded.
@@ -4152,7 +4152,7 @@ namespace Bentley.RalmeNo.Objects.Engine
                     }
                     else
                     {
-                        newChangeSet.Add((IECInstance)parentInst, ChangeSetElementState.Modified);
+                        newChangeSet.Add(parentInst, ChangeSetElementState.Modified);
                     }
                 }
                 else

@@ -50,7 +50,7 @@ namespace Bentley.RalmeNo.Objects.Engine
 
             DependentObjectsFilter filter = gatherer.Filter;
 
-            var ecClass = ClassMapper.Instance.GetECClass (obj.GetType ()) as ModelLightweightClass;
+            var ecClass = ClassMapper.Instance.GetECClass (obj.GetType ());
             if (ecClass == null)
                 return;
 
@@ -64,7 +64,7 @@ namespace Bentley.RalmeNo.Objects.Engine
 
         internal void OnRootChanges (object obj)
             {
-            var ecClass = ClassMapper.Instance.GetECClass (obj.GetType ()) as ModelLightweightClass;
+            var ecClass = ClassMapper.Instance.GetECClass (obj.GetType ());
             if (ecClass == null)
                 return;
 
