@@ -256,7 +256,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                                                 1, 1, null,
                                                 StringLocalizer.Instance, this); // use StringLocalizer.Instance to translate the items
                 rename.IsEnabled = true;
-                actionList.Add(rename as Action);
+                actionList.Add(rename);
             }
             return 0;
         }

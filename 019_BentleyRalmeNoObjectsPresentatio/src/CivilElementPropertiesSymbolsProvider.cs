@@ -429,7 +429,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     if (objKey == null)
                         return null;
                     var instances =
-                        ObjectHandlerManager.Instance.GetPropertiesForPropertyPane((ObjectKey)objKey, false);
+                        ObjectHandlerManager.Instance.GetPropertiesForPropertyPane(objKey, false);
                     foreach (IECInstance ecInstance in instances)
                     {
                         if (ecInstance.ClassDefinition.Is(property.ClassDefinition))

@@ -981,7 +981,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                     {
                         // This is a reference comparison on the CLR object. A different object
                         // that merely holds equal data does not count.
-                        if ((object)uniqueTarget.CLRObject == ManipulatedObject)
+                        if (uniqueTarget.CLRObject == ManipulatedObject)
                         {
                             m_isRequiredRuleEvaluated = true;
                             break;

@@ -40,7 +40,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
           // its children pass the filter.
           IEditActionSubMenu subMenu = actionArray.CreateEditActionSubMenu (EditActionPriority.Default, action.ActionName);
           addActionsToArray (action.Children, subMenu);
-          actionArray.AddEditAction((IEditAction)subMenu);
+          actionArray.AddEditAction(subMenu);
           }
         else
           actionArray.AddEditAction(actionArray.CreateEditAction(EditActionPriority.Default, action.ActionName, true,

@@ -97,7 +97,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             string keyInString;
             if (ecKey.IsObjectSpaceKey)
             {
-                var inst = ((IObjectTracker)objectSpace).GetObject(ecKey);
+                var inst = objectSpace.GetObject(ecKey);
                 if (!ObjectHandlerManager.Instance.IsResolved(objectSpace, inst))
                     return;
                 

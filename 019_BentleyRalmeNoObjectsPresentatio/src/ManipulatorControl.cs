@@ -207,7 +207,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         /// </summary>
         public IObjectManipulator Parent
         {
-            get { return m_parent as IObjectManipulator; }
+            get { return m_parent; }
             // A parent that is not a ComplexManipulatorBase is stored as null, so Parent and
             // ManipulatedObject then return null.
             internal set { m_parent = value as ComplexManipulatorBase; }

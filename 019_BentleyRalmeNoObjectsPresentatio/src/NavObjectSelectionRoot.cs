@@ -60,13 +60,13 @@ namespace Bentley.RalmeNo.Objects.Presentation
         public virtual void OnBeginSequenceOfChanges() {
             // No handlers attached means no event is raised; the sequence still proceeds.
             if (this.BeforeObjectChangedSequence != null) {
-                this.BeforeObjectChangedSequence.Invoke((Object)this, new EventArgs());
+                this.BeforeObjectChangedSequence.Invoke(this, new EventArgs());
             }
         }
 
         public virtual void OnEndSequenceOfChanges() {
             if (this.AfterObjectChangedSequence != null) {
-                this.AfterObjectChangedSequence.Invoke((Object)this, new EventArgs());
+                this.AfterObjectChangedSequence.Invoke(this, new EventArgs());
             }
         }
     }

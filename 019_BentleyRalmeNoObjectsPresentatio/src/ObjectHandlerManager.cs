@@ -1419,7 +1419,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                             {
                             if (ecCustomAttributeInstance[s_CustomTypeAttributePropertyName].IntValue == (int)CustomPropertyTypes.Station || ecCustomAttributeInstance[s_CustomTypeAttributePropertyName].IntValue == (int)CustomPropertyTypes.DistanceAlong)
                                 {
-                                IFormatFlagsProvider useFormatting = lwFreezable as IFormatFlagsProvider;
+                                IFormatFlagsProvider useFormatting = lwFreezable;
                                 if (useFormatting != null)
                                     {
                                     if (!target.ExtendedData.ContainsKey(v.AccessString))
@@ -3061,7 +3061,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             // A Type passed as the object is looked up as itself. Lookup is by exact type, and no
             // base types are tried.
             Type objType = obj as Type;
-            if ((Type)null == objType)
+            if (null == objType)
                 {
                 objType = obj.GetType();
                 }
@@ -3072,7 +3072,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
         private HandlerBucket GetHandlerBucket(Type objType, bool createIfDoesNotExist)
             {
             // A null type throws when createIfDoesNotExist is set and gives null otherwise.
-            if (objType != (Type)null)
+            if (objType != null)
                 {
                 if(m_handlers.ContainsKey(objType))
                     {
@@ -3304,7 +3304,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             {
             HandlerBucket curHandlerBucket = null;
             Type objType = freindsObj as Type;
-            if ((Type)null != objType)
+            if (null != objType)
                 {
                 curHandlerBucket = GetHandlerBucket(objType, false);
                 }
@@ -3920,7 +3920,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
             public override ObjectKey GetObjectKeyFromObject(object obj)
                 {
                 Type type = obj as Type;
-                if ((Type)null != type)
+                if (null != type)
                     {
                     return new TypeKey(type);
                     }
@@ -3931,7 +3931,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
                 // With throwOnError false, an unknown name gives null rather than an exception, so
                 // other key spaces and InstanceIdHelper still get a chance.
                 Type type = Type.GetType(stringKey, false);
-                if ((Type)null != type)
+                if (null != type)
                     {
                     return new TypeKey(type);
                     }

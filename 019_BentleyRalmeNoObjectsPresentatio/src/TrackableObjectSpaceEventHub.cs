@@ -62,7 +62,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
 					}
 					// Only queued entries under a matching parent that hold a NavObject reach here.
 					string name = (childNodeCahce.civilObject as NavObject).UniqueTypeName + (string.IsNullOrEmpty((childNodeCahce.civilObject as NavObject).Name) ? "" : (childNodeCahce.civilObject as NavObject).Name);
-					string newName = (newNodeChild as NavObject).UniqueTypeName + (string.IsNullOrEmpty((newNodeChild as NavObject).Name) ? "" : (newNodeChild as NavObject).Name);
+					string newName = newNodeChild.UniqueTypeName + (string.IsNullOrEmpty(newNodeChild.Name) ? "" : newNodeChild.Name);
 
 					// The assignment records whether a match was found, so the fallback add below
 					// is skipped after a replace.
