@@ -75,7 +75,7 @@ namespace Bentley.RalmeNo.Dgn
         /// </summary>
         public void Initialize()
         {
-            PreferencesManager.Instance.AddWorkspacePreferencesProvider((IPreferencesProvider)this);
+            PreferencesManager.Instance.AddWorkspacePreferencesProvider(this);
         }
 
 		/// <summary>
