@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
         public AnnotationDefinition Add(string name)
         {
-            return Add(name, (NamedEntity)AnnotationDefinition.Create()) as AnnotationDefinition;
+            return Add(name, AnnotationDefinition.Create()) as AnnotationDefinition;
         }
 
         public new AnnotationDefinition Get(string name)

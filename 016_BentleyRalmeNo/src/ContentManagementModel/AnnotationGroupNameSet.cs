@@ -23,7 +23,7 @@ public class AnnotationGroupNameSet : NamedEntitySetEmbedding
   /// </summary>
   public AnnotationGroup Add (string name)
     {
-    return Add((string) name, (NamedEntity) AnnotationGroup.Create()) as AnnotationGroup;
+    return Add(name, AnnotationGroup.Create()) as AnnotationGroup;
     }
     
   /// <summary>

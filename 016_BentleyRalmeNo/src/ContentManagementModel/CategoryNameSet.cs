@@ -26,7 +26,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
         public Category Add(string name)
         {
-            return Add(name, (NamedEntity)Category.Create()) as Category;
+            return Add(name, Category.Create()) as Category;
         }
 
         public new Category Get(string name)

@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
         public LabelDefinition Add(string name)
         {
-            return Add(name, (NamedEntity)LabelDefinition.Create()) as LabelDefinition;
+            return Add(name, LabelDefinition.Create()) as LabelDefinition;
         }
 
         public new LabelDefinition Get(string name)

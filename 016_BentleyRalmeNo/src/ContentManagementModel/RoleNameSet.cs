@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
 
         public Role Add(string name)
         {
-            return Add(name, (NamedEntity)Role.Create()) as Role;
+            return Add(name, Role.Create()) as Role;
         }
 
         public new Role Get(string name)

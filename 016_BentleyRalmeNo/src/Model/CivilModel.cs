@@ -318,7 +318,7 @@ namespace Bentley.RalmeNo.Model
                 return datasetModel;
             if (createIfDontExist)
             {
-                DataSetModel model = (DataSetModel)datasetModelFactory.CreateDataSetModel();
+                DataSetModel model = datasetModelFactory.CreateDataSetModel();
                 if (model != null)
                 {
                     // The list can be nulled through the internal setter, so it is recreated

@@ -62,7 +62,7 @@ namespace Bentley.RalmeNo.Model
 
         internal static void Register(IECSchema schema)
         {
-            ModelRelationshipInfoInstance.AddClass<Entry>(schema, (Func<Entry>)null);
+            ModelRelationshipInfoInstance.AddClass<Entry>(schema, null);
         }
 
         /// <summary>

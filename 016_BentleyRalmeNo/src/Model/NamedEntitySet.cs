@@ -120,7 +120,7 @@ namespace Bentley.RalmeNo.Model
         {
             get
             {
-                return ((ICollection)m_entityList).Count;
+                return m_entityList.Count;
             }
         }
 
@@ -239,7 +239,7 @@ namespace Bentley.RalmeNo.Model
         /// <returns>An iterator</returns>
         public IEnumerator GetEnumerator()
         {
-            return ((IEnumerable)Entities).GetEnumerator();
+            return Entities.GetEnumerator();
         }
 
         /// <summary>
