@@ -364,7 +364,7 @@ namespace APP.PeltelinSigns
 
                     // Entities without bounds, such as an empty block, cannot be placed, so null
                     // is returned.
-                    if (postEntity.Bounds == (Extents3d?)null)
+                    if (postEntity.Bounds == null)
                     {
                         trans.Commit();
                         return null;
@@ -384,7 +384,7 @@ namespace APP.PeltelinSigns
 
                     for (int i = 0; i < panelEntities.Count; i++)
                     {
-                        if (panelEntities[i].Bounds == (Extents3d?)null)
+                        if (panelEntities[i].Bounds == null)
                             continue;
 
                         // A new Extents3d is a zero box at the origin, so the first panel's box
@@ -1053,7 +1053,7 @@ namespace APP.PeltelinSigns
                                 BlockReference blockReference = (BlockReference)trans.GetObject(objXrefId, OpenMode.ForRead);
                                 Extents3d extents = new Extents3d();
 
-                                if (blockReference.Bounds == (Extents3d?)null)
+                                if (blockReference.Bounds == null)
                                     continue;
 
                                 extents = blockReference.GeometricExtents;

@@ -703,7 +703,7 @@ namespace APP.PeltelinSigns
                             TypedValue[] TVs = ((Xrecord)trans.GetObject(ed.GetAt("Alignment"), OpenMode.ForRead)).Data.AsArray();
                             // The Alignment xrecord's first value is a handle written as hex text,
                             // so it is parsed with base 16.
-                            Handle handle = new Handle(Convert.ToInt64((((TypedValue)TVs[0]).Value).ToString(), 16));
+                            Handle handle = new Handle(Convert.ToInt64((TVs[0].Value).ToString(), 16));
                             ObjectId alignId = ObjectId.Null;
                             e.Database.TryGetObjectId(handle, out alignId);
                             // Handles of erased or missing alignments are skipped and the search
@@ -957,7 +957,7 @@ namespace APP.PeltelinSigns
                         return "N/A";
                     }
                     TypedValue[] TVs = ((Xrecord)trans.GetObject(ed.GetAt("Alignment"), OpenMode.ForRead)).Data.AsArray();
-                    Handle handle = new Handle(Convert.ToInt64((((TypedValue)TVs[0]).Value).ToString(), 16));
+                    Handle handle = new Handle(Convert.ToInt64((TVs[0].Value).ToString(), 16));
                     ObjectId alignId = ObjectId.Null;
                     Active.Database.TryGetObjectId(handle, out alignId);
                     if (alignId.IsNull || !alignId.IsValid || alignId.IsErased || alignId.IsEffectivelyErased)

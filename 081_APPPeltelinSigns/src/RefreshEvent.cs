@@ -929,7 +929,7 @@ namespace APP.PeltelinSigns
 
                                         foreach (ObjectId compId in lStyle.GetComponents(LabelStyleComponentType.Text))
                                         {
-                                            LabelStyleTextComponent lSTC = (LabelStyleTextComponent)(LabelStyleTextComponent)trans.GetObject(compId, OpenMode.ForWrite);
+                                            LabelStyleTextComponent lSTC = (LabelStyleTextComponent)trans.GetObject(compId, OpenMode.ForWrite);
                                             string curText = label.GetTextComponentOverride(compId);
 
                                             if (curText.StartsWith("STA. "))

@@ -268,11 +268,11 @@ namespace APP.PeltelinSigns.Forms
                 IssueRow row = (IssueRow)item.Content;
                 if (row.actionType == "Label")
                 {
-                    cleanUp.FocusSignLabels((ObjectId)row.objId);
+                    cleanUp.FocusSignLabels(row.objId);
                 }
                 else if (row.actionType == "Orphan")
                 {
-                    cleanUp.FocusLabel((ObjectId)row.objId);
+                    cleanUp.FocusLabel(row.objId);
                 }
                 else if (row.actionType == "Assembly")
                 {
