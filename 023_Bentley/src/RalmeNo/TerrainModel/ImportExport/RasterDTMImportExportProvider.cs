@@ -175,7 +175,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             // This lookup creates the filter entry that the unit lookup and import rely on, and
             // later calls reuse the same filter object. Entries are never removed.
             if (m_surfaceFilters.ContainsKey(fileName.ToUpper()))
-                surfaceFileFilter = (SurfaceFileFilter)this.m_surfaceFilters[fileName.ToUpper()];
+                surfaceFileFilter = this.m_surfaceFilters[fileName.ToUpper()];
             else
             {
                 // The filter is built from the upper-cased name, not the original casing.
