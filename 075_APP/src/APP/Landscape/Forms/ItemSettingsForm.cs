@@ -525,7 +525,7 @@ namespace APP.Landscape.Forms
 				// Each field is taken to be a label plus one value control, so 6 controls give 3
 				// columns. Names must be TYPE_N with N counting from 1. LBL_N gives column N's
 				// name and any other prefix gives its value.
-				int col_cnt = (int)(panDynamicFields.Controls.Count / 2);
+				int col_cnt = panDynamicFields.Controls.Count / 2;
 				string[] proj_col_names = new string[col_cnt];
 				string[] proj_col_values = new string[col_cnt];
 				foreach (Control v in panDynamicFields.Controls)

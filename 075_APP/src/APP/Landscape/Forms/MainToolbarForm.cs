@@ -647,20 +647,20 @@ namespace APP.Landscape.Forms
 			int keyvalue = (int) e.KeyChar;
 			// known keyevent values//			
 			//tab = 9 //enter = 13// space = 32//esc = 27
-			if (keyvalue == (int) 27) 
+			if (keyvalue == 27) 
 				{
 				e.Handled = true;
 				this.txtShortcut.Text = "";
 				return;			
 				}
 
-			if (keyvalue == (int) 32)
+			if (keyvalue == 32)
 				{
 				// Space submits the same way as Enter.
-				keyvalue = (int) 13;
+				keyvalue = 13;
 				}
 			
-			if (keyvalue == (int) 13)
+			if (keyvalue == 13)
 				{
 				e.Handled = true;
 				this.txtShortcut.Text = "";
