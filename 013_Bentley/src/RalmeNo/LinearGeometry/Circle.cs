@@ -18,7 +18,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             // Unlike the other wrappers there is no GC.KeepAlive here, so callers rely on their
             // own reference to this object staying alive.
-            return (BCCircle*)Module1.pg(getBcLinearEl());
+            return Module1.pg(getBcLinearEl());
         }
 
         /// <summary>
@@ -68,7 +68,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             // Circles are sent to the CircularArc overload of Visit, so visitors have no separate
             // circle case.
-            visitor.Visit((CircularArc)this);
+            visitor.Visit(this);
         }
 
         #endregion

@@ -395,7 +395,7 @@ namespace Bentley.RalmeNo.LinearGeometry
         {
             // A closed arc may be swapped for an equivalent complex so that it can be stroked as
             // separate pieces.
-            var reducedEl = (ReplaceClosedArcWithComplex(true)) as LinearElement;
+            var reducedEl = ReplaceClosedArcWithComplex(true);
             // Reference comparison: when no swap happened, the element returned is this same arc.
             // Comparing as object keeps any overloaded equality out of it.
             if ((object)this == (object)reducedEl)

@@ -108,7 +108,7 @@ namespace Bentley.RalmeNo.LinearGeometry
                 {
                 int count = Module1.bcLinearElCollection_getSize (m_unmanaged);
                 System.GC.KeepAlive (this);
-                return (int)count;
+                return count;
                 }
             }
 

@@ -20,12 +20,12 @@ namespace Bentley.RalmeNo.LinearGeometry
             // A positive radius tries direction -1 first, and a negative radius tries +1 first. If
             // that fails, the opposite direction is tried.
             int sign = radius > 0 ? -1 : 1;
-            ProfileCircularArc arc1 = ProfileCircularArc.Create1(startPoint, endPoint, radius, (double)sign);
+            ProfileCircularArc arc1 = ProfileCircularArc.Create1(startPoint, endPoint, radius, sign);
             // Only a minor arc is accepted, meaning its absolute sweep is below pi. If neither
             // direction gives one, the method returns null.
             if (arc1 != null && Math.Abs(arc1.SweepAngle) < Math.PI)
                 return arc1;
-            ProfileCircularArc arc2 = ProfileCircularArc.Create1(startPoint, endPoint, radius, (double)-sign);
+            ProfileCircularArc arc2 = ProfileCircularArc.Create1(startPoint, endPoint, radius, -sign);
             if (arc2 != null && Math.Abs(arc2.SweepAngle) < Math.PI)
                 return arc2;
             return null;
