@@ -111,11 +111,11 @@ namespace PELTELIN.ECPropertyInspector
             {
                 FormECProperties form = new FormECProperties();
                 form.AttachAsTopLevelForm(FDOTECPropertyInspector.Instance(), true);
-                (form as FormECProperties).labelPropertyCount.Text = "Property Count: " + myProperties.Count.ToString();
+                form.labelPropertyCount.Text = "Property Count: " + myProperties.Count.ToString();
                 foreach (string property in myProperties)
                 {
                     string[] propsplit = property.Split('|');
-                    (form as FormECProperties).dataGridViewECProperties.Rows.Add(
+                    form.dataGridViewECProperties.Rows.Add(
                         propsplit[0],
                         propsplit[1],
                         propsplit[2]);
@@ -159,11 +159,11 @@ namespace PELTELIN.ECPropertyInspector
             {
                 FormECProperties form = new FormECProperties();
                 form.AttachAsTopLevelForm(FDOTECPropertyInspector.Instance(), true);
-                (form as FormECProperties).labelPropertyCount.Text = "Property Count: " + myProperties.Count.ToString();
+                form.labelPropertyCount.Text = "Property Count: " + myProperties.Count.ToString();
                 foreach (string property in myProperties)
                 {
                     string[] propsplit = property.Split('|');
-                    (form as FormECProperties).dataGridViewECProperties.Rows.Add(
+                    form.dataGridViewECProperties.Rows.Add(
                         propsplit[0],
                         propsplit[1],
                         propsplit[2]);
