@@ -333,7 +333,7 @@ namespace App.Forms
             if (selectLastRow && dataGridView1.Rows.Count > 0)
             {
                 // With 3 rows this selects index 2. Selecting does not clear other selected rows.
-                dataGridView1.Rows[(int)(dataGridView1.Rows.Count - 1)].Selected = true;
+                dataGridView1.Rows[dataGridView1.Rows.Count - 1].Selected = true;
                 dataGridView1.CurrentCell = dataGridView1[0, dataGridView1.Rows.Count - 1];
             }
 
@@ -758,7 +758,7 @@ namespace App.Forms
                     if (row.Selected)
                     {
                         long id = (long)row.Cells["ID"].Value;
-                        string sids = (string)row.Cells["SecondaryIDs"].Value.ToString();
+                        string sids = row.Cells["SecondaryIDs"].Value.ToString();
                         ids.Add(id);
                         secondaryIDs.Add(sids);
                     }
@@ -888,7 +888,7 @@ namespace App.Forms
             {
                 Application.Settings.Reload();
                 UserSettingsForm frm = new UserSettingsForm();
-                ((Form)frm).ShowDialog(this);
+                frm.ShowDialog(this);
             }
             catch (Exception ex)
             {
@@ -904,7 +904,7 @@ namespace App.Forms
             {
                 Application.Settings.Reload();
                 ProjectSettingsForm frm = new ProjectSettingsForm();
-                ((Form)frm).ShowDialog(this);
+                frm.ShowDialog(this);
             }
             catch (Exception ex)
             {
