@@ -34,7 +34,7 @@ namespace Bentley.TerrainModelNET.Formats
                 {
                 tmp = m_unmanaged;
                 _InteropMethods.destructImagePPConverter((NativeValue8B*)tmp);
-                _InteropMethods.Delete((void*)tmp, 8ul);
+                _InteropMethods.Delete(tmp, 8ul);
                 m_unmanaged = null;
                 }
             // Keeps this object reachable until the native release has finished.
@@ -75,7 +75,7 @@ namespace Bentley.TerrainModelNET.Formats
                 // m_unmanaged without a null check, so they require an undisposed instance.
                 UInt64 managedReturnValue = _InteropMethods.getWidth3(_InteropMethods.getStreamConverter((NativeValue8B*)m_unmanaged));
                 GC.KeepAlive(this);
-                return (ulong)managedReturnValue;
+                return managedReturnValue;
                 }
             }
         public ulong Height
@@ -84,7 +84,7 @@ namespace Bentley.TerrainModelNET.Formats
                 {
                 UInt64 managedReturnValue = _InteropMethods.getHeight3(_InteropMethods.getStreamConverter((NativeValue8B*)m_unmanaged));
                 GC.KeepAlive(this);
-                return (ulong)managedReturnValue;
+                return managedReturnValue;
                 }
             }
         public ulong NumberOfPixels
@@ -93,7 +93,7 @@ namespace Bentley.TerrainModelNET.Formats
                 {
                 UInt64 managedReturnValue = _InteropMethods.getNumberOfPixels3(_InteropMethods.getStreamConverter((NativeValue8B*)m_unmanaged));
                 GC.KeepAlive(this);
-                return (ulong)managedReturnValue;
+                return managedReturnValue;
                 }
             }
         }

@@ -38,7 +38,7 @@ namespace Bentley.TerrainModelNET.Formats
             if (tmp != null)
                 {
                 _InteropMethods.destructTerrainImporter(tmp);
-                _InteropMethods.Delete((void*)tmp, 16ul);
+                _InteropMethods.Delete(tmp, 16ul);
                 }
             m_unmanaged = null;
             // Keeps this object reachable until the native block has been released, so a finalizer
