@@ -258,7 +258,7 @@ namespace Bentley.GeoCoordinatesNET
         {
             BaseGCS intialSelection = (BaseGCS)userArg;
             // A null key name never matches, and matching is case-sensitive through String.Equals.
-            if ((String)null != keyName && keyName.Equals(intialSelection.Name))
+            if (null != keyName && keyName.Equals(intialSelection.Name))
             {
                 if (null == memberNode)
                 {
@@ -723,7 +723,7 @@ namespace Bentley.GeoCoordinatesNET
 
                     memberNode = treeNode as MemberTreeNode;
                     if (null != memberNode
-                        && (String)null != memberNode.KeyName
+                        && null != memberNode.KeyName
                         && memberNode.KeyName.Equals(gcsToAdd.Name)
                        )
                     {
@@ -857,14 +857,14 @@ namespace Bentley.GeoCoordinatesNET
             // leaves the effect at None.
             if (iData.GetDataPresent(typeof(GroupTreeNode)))
             {
-                data = (Object)iData.GetData(typeof(GroupTreeNode));
+                data = iData.GetData(typeof(GroupTreeNode));
 
                 groupNode = data as GroupTreeNode;
                 dataNode = groupNode;
             }
             else if (iData.GetDataPresent(typeof(MemberTreeNode)))
             {
-                data = (Object)iData.GetData(typeof(MemberTreeNode));
+                data = iData.GetData(typeof(MemberTreeNode));
 
                 memberNode = data as MemberTreeNode;
                 dataNode = memberNode;
@@ -1027,14 +1027,14 @@ namespace Bentley.GeoCoordinatesNET
 
             if (iData.GetDataPresent(typeof(GroupTreeNode)))
             {
-                data = (Object)iData.GetData(typeof(GroupTreeNode));
+                data = iData.GetData(typeof(GroupTreeNode));
 
                 groupNode = data as GroupTreeNode;
                 dataTreeNode = groupNode;
             }
             else if (iData.GetDataPresent(typeof(MemberTreeNode)))
             {
-                data = (Object)iData.GetData(typeof(MemberTreeNode));
+                data = iData.GetData(typeof(MemberTreeNode));
 
                 memberNode = data as MemberTreeNode;
                 dataTreeNode = memberNode;
