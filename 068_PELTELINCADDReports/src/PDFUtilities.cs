@@ -494,11 +494,11 @@ namespace PELTELIN.CADD.Reports
                                     // types get one extra decimal below. For example, with 2
                                     // decimals, 12.3456 prints as "12.35" for a count unit and
                                     // "12.346" for any other unit.
-                                    value = Math.Round(summaryTableData.QuantityP, (int)decimals).ToString($"F{decimals}");
+                                    value = Math.Round(summaryTableData.QuantityP, decimals).ToString($"F{decimals}");
                                 }
                                 else
                                 {
-                                    value = Math.Round(summaryTableData.QuantityP, (int)decimals+1).ToString($"F{decimals+1}");
+                                    value = Math.Round(summaryTableData.QuantityP, decimals+1).ToString($"F{decimals+1}");
                                 }
                             }
                         }
@@ -513,7 +513,7 @@ namespace PELTELIN.CADD.Reports
 
                             if (Double.TryParse(summaryTableData.TotalQuantityP, out double dresult))
                             {
-                                value = Math.Round(dresult, (int)decimals).ToString($"F{decimals}");
+                                value = Math.Round(dresult, decimals).ToString($"F{decimals}");
                             }
                         }
                         else if (reportColumn.Name == "TotalQuantityF")
@@ -540,11 +540,11 @@ namespace PELTELIN.CADD.Reports
 
                                 if (ExcelUtilities.GetUnitOfMeasureType(globalSecondaryUoM) == "Count")
                                 {
-                                    value = Math.Round(summaryTableData.SecondaryQuantityP, (int)decimals).ToString($"F{decimals}");
+                                    value = Math.Round(summaryTableData.SecondaryQuantityP, decimals).ToString($"F{decimals}");
                                 }
                                 else
                                 {
-                                    value = Math.Round(summaryTableData.SecondaryQuantityP, (int)decimals + 1).ToString($"F{decimals + 1}");
+                                    value = Math.Round(summaryTableData.SecondaryQuantityP, decimals + 1).ToString($"F{decimals + 1}");
                                 }
                             }
                         }
