@@ -51,7 +51,7 @@ namespace Bentley.RalmeNo.Objects
             // Summed as long so a large arrayIndex plus Count cannot overflow int. Items that
             // don't fit are dropped, not reported. For example, length 5, index 3 and Count 4 give
             // stopIndex 5, so only two items are copied.
-            int stopIndex = (int)Math.Min((long)array.Length, (long)arrayIndex + m_innerDictionary.Count);
+            int stopIndex = (int)Math.Min(array.Length, (long)arrayIndex + m_innerDictionary.Count);
             int targetIndex = arrayIndex;
             foreach (TKeyValue kv in m_innerDictionary.Keys)
                 {

@@ -48,7 +48,7 @@ namespace Bentley.RalmeNo.Objects
             // Passing a non-pair object throws here, while null returns false.
             SchemaNameClassNamePair equalTest = (SchemaNameClassNamePair)obj;
 
-            if (equalTest == (SchemaNameClassNamePair)null)
+            if (equalTest == null)
                 return false;
 
             return (m_className == equalTest.m_className) && (m_schemaName == equalTest.m_schemaName);
