@@ -25,12 +25,12 @@ namespace Bentley.RalmeNo.Graphics
         /// <summary>
         /// Line color.
         /// </summary>
-        public const int LineColorRGB = (int) 0x0000ff00;
+        public const int LineColorRGB = 0x0000ff00;
 
         /// <summary>
         /// Fill color.
         /// </summary>
-        public const int FillColorRGB = (int) 0x0000ff00;
+        public const int FillColorRGB = 0x0000ff00;
 
         /// <summary>
         /// Line width for exaggeration lines in Exaggeration civil commands.

@@ -94,7 +94,7 @@ namespace Bentley.RalmeNo.Graphics
         /// </summary>
         public uint ToTrgb ()
             {
-            return MakeColorTransparency ((uint) m_blue << 16 | (uint) m_green << 8 | (uint) m_red, m_transparency);
+            return MakeColorTransparency ((uint) m_blue << 16 | (uint) m_green << 8 | m_red, m_transparency);
             }
 
         /// <summary>
@@ -125,7 +125,7 @@ namespace Bentley.RalmeNo.Graphics
             get
                 {
                 // The result is always fully opaque; transparency is dropped.
-                return Color.FromArgb ((int) R, (int) G, (int) B);
+                return Color.FromArgb (R, G, B);
                 }
             }
 
