@@ -11,7 +11,7 @@ namespace PavementMarkingTool
         /// expanded.
         /// </summary>
         public static readonly DependencyProperty IsExpandedProperty = DependencyProperty.Register(
-            "IsExpanded", typeof(bool), typeof(AdditionalPayItemsControl), new FrameworkPropertyMetadata((bool)true, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
+            "IsExpanded", typeof(bool), typeof(AdditionalPayItemsControl), new FrameworkPropertyMetadata(true, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
         public bool IsExpanded
         {
             get { return ((bool)(this.GetValue(AdditionalPayItemsControl.IsExpandedProperty))); }
@@ -24,7 +24,7 @@ namespace PavementMarkingTool
         public string Header
         {
             get { return ((string)(this.GetValue(AdditionalPayItemsControl.HeaderProperty))); }
-            set { this.SetValue(AdditionalPayItemsControl.HeaderProperty, (object)value); }
+            set { this.SetValue(AdditionalPayItemsControl.HeaderProperty, value); }
         }
 
         /// <summary>
@@ -32,11 +32,11 @@ namespace PavementMarkingTool
         /// </summary>
         public static readonly DependencyProperty ExtraPayItemsProperty = DependencyProperty.Register(
             "ExtraPayItems", typeof(ObservableCollection<PavementMarking>), typeof(AdditionalPayItemsControl), new PropertyMetadata(
-                (ObservableCollection<PavementMarking>)null, null, null));
+                null, null, null));
         public ObservableCollection<PavementMarking> ExtraPayItems
         {
             get { return ((ObservableCollection<PavementMarking>)(this.GetValue(AdditionalPayItemsControl.ExtraPayItemsProperty))); }
-            set { this.SetValue(AdditionalPayItemsControl.ExtraPayItemsProperty, (object)value); }
+            set { this.SetValue(AdditionalPayItemsControl.ExtraPayItemsProperty, value); }
         }
 
         public AdditionalPayItemsControl()

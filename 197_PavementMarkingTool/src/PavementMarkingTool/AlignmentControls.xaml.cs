@@ -17,10 +17,10 @@ namespace PavementMarkingTool
         /// owner.
         /// </summary>
         public static readonly DependencyProperty AlignmentNameProperty = DependencyProperty.Register(
-            "AlignmentName", typeof(string), typeof(AlignmentControls), new FrameworkPropertyMetadata((string)null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
+            "AlignmentName", typeof(string), typeof(AlignmentControls), new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
 
         public static readonly DependencyProperty AlignmentNamesProperty = DependencyProperty.Register(
-            "AlignmentNames", typeof(ObservableCollection<string>), typeof(AlignmentControls), new FrameworkPropertyMetadata((ObservableCollection<string>)null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
+            "AlignmentNames", typeof(ObservableCollection<string>), typeof(AlignmentControls), new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
 
         /// <summary>
         /// Plain property, not a dependency property, so bindings are not told when it changes.
