@@ -52,12 +52,12 @@ namespace StructuresPayItemStandardBuilder
             standardNumberDescriptionList.Sort();
             InitializeComponent();
             triStateTreeView = new TriStateTreeView();
-            triStateTreeView.Font = new Font(StructuresPayItemStandardBuilder.Properties.Settings.Default.fontfamily, (float)StructuresPayItemStandardBuilder.Properties.Settings.Default.fontsize);
+            triStateTreeView.Font = new Font(StructuresPayItemStandardBuilder.Properties.Settings.Default.fontfamily, StructuresPayItemStandardBuilder.Properties.Settings.Default.fontsize);
             triStateTreeView.AutoSize = true;
             triStateTreeView.Location = new System.Drawing.Point(12, 95);
             triStateTreeView.Name = "triStatetriStateTreeView";
             triStateTreeView.Size = new System.Drawing.Size(755, 330);
-            triStateTreeView.Anchor = ((AnchorStyles)(((AnchorStyles.Top | AnchorStyles.Bottom) | AnchorStyles.Left) | AnchorStyles.Right));
+            triStateTreeView.Anchor = ((AnchorStyles.Top | AnchorStyles.Bottom) | AnchorStyles.Left) | AnchorStyles.Right;
             triStateTreeView.TabIndex = 0;
             this.Controls.Add(triStateTreeView);
             comboBoxYear.Items.Clear();

@@ -13,7 +13,7 @@ namespace StructuresPayItemStandardBuilder
         public formLegend()
         {
             InitializeComponent();
-            Font treeFont = new Font(Properties.Settings.Default.fontfamily, (float)Properties.Settings.Default.fontsize);
+            Font treeFont = new Font(Properties.Settings.Default.fontfamily, Properties.Settings.Default.fontsize);
             labelBridge.Font = new Font(treeFont, FontStyle.Bold | FontStyle.Underline);
             labelPayItem.Font = new Font(treeFont, FontStyle.Bold);
             labelPayItem.ForeColor = Color.DarkGreen;
