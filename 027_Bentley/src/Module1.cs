@@ -114,7 +114,7 @@ internal class Module1
     }
     catch
     {
-      Module1.delete((void*) memory, 48UL);
+      Module1.delete(memory, 48UL);
       throw;
     }
     try
