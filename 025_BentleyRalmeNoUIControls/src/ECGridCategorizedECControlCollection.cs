@@ -14,7 +14,7 @@ namespace Bentley.RalmeNo.UI.Controls
         /// No context menu provider is passed to the base.
         /// </summary>
         internal ECGridCategorizedECControlCollection(ECGridPropertyEditor ecGridEditor, IECPresentationFilter filter)
-            : base(filter, (IECContextMenuProvider)null)
+            : base(filter, null)
         {
             m_ecGridEditor = ecGridEditor;
         }

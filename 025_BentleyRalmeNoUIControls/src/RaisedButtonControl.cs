@@ -53,7 +53,7 @@ namespace Bentley.RalmeNo.UI.Controls
         /// Text is always measured and drawn with this fixed font; the control's Font and Text
         /// properties are not used for painting.
         /// </summary>
-        private Font            m_font              = new System.Drawing.Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold, GraphicsUnit.Point, ((byte)(0)));
+        private Font            m_font              = new System.Drawing.Font("Microsoft Sans Serif", 8.25F, FontStyle.Bold, GraphicsUnit.Point, 0);
 
         private Image mm_buttonImage;
 
