@@ -520,18 +520,18 @@ public class QuantityTakeoffManager
                 // Example: "(A,SY,ELEMENT_AREA*QF)" gives unit "SY" and formula "ELEMENT_AREA*QF".
                 // A formula that contains commas is cut at the first of them.
                 var splitStrings = payItemData.ComputeMethodData.ComputeMethod.Split([","], StringSplitOptions.None);
-                var unitOfMeasure = (string)splitStrings[1];
+                var unitOfMeasure = splitStrings[1];
                 var computeMethod = splitStrings[2].TrimEnd(')');
                 // A positive fixed quantity replaces the formula. Example: QuantityValue "10" with
                 // QF "1.5" gives 15. An empty QuantityValue is treated as 0, so the formula is used.
                 if (!String.IsNullOrWhiteSpace(payItemData.ComputeMethodData.QuantityValue) && Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue, CultureInfo.InvariantCulture) > 0)
                 {
-                    payItemData.ComputeMethodData.ComputeMethod = (string)unitOfMeasure;
+                    payItemData.ComputeMethodData.ComputeMethod = unitOfMeasure;
                     payItemData.ComputedQuantity = Convert.ToDouble(payItemData.ComputeMethodData.QuantityValue, CultureInfo.InvariantCulture) * Convert.ToDouble(payItemData.ComputeMethodData.QuantityFactor, CultureInfo.InvariantCulture);
                 }
                 else
                 {
-                    payItemData.ComputeMethodData.ComputeMethod = (string)computeMethod;
+                    payItemData.ComputeMethodData.ComputeMethod = computeMethod;
                     // Placeholders are replaced as plain text, and the order matters. ELEMENT_*
                     // tokens go first. QF goes last so it does not hit letters inside values
                     // already inserted. The numbers are inserted using the invariant culture's
