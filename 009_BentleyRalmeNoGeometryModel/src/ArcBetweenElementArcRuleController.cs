@@ -76,7 +76,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // Creates the holder on first read if it is still unset; End has no such guard and
                 // returns whatever the field holds.
-                PointEntryHolder.CreateIfUndefined(ref m_start, (GeometricRuleController)this);
+                PointEntryHolder.CreateIfUndefined(ref m_start, this);
                 return m_start;
             }
         }
@@ -104,8 +104,8 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Each holder is created only while its field is unset, so repeated calls keep the
             // existing holders and their values.
-            PointEntryHolder.CreateIfUndefined(ref m_start, (GeometricRuleController)this);
-            PointEntryHolder.CreateIfUndefined(ref m_end, (GeometricRuleController)this);
+            PointEntryHolder.CreateIfUndefined(ref m_start, this);
+            PointEntryHolder.CreateIfUndefined(ref m_end, this);
         }
 
         /// <summary>
@@ -248,8 +248,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 // first and then rebuilt from these coordinates.
                 m_start = null;
                 m_end = null;
-                PointEntryHolder.CreateIfUndefined(ref m_start, transition.StartPoint.Coordinates, (GeometricRuleController)this);
-                PointEntryHolder.CreateIfUndefined(ref m_end, transition.EndPoint.Coordinates, (GeometricRuleController)this);
+                PointEntryHolder.CreateIfUndefined(ref m_start, transition.StartPoint.Coordinates, this);
+                PointEntryHolder.CreateIfUndefined(ref m_end, transition.EndPoint.Coordinates, this);
             }
         }
 

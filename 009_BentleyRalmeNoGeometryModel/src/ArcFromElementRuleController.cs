@@ -1572,17 +1572,17 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Spiral transitions store only the defining value.
                     case TransitionDefinitionMethod.CurveLength:
                         m_backTransitionCurveLength = new EntryHolder<DistanceEntry>((backTransition.Entry as DistanceEntry).ShallowCopy() as DistanceEntry);
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((backTransition.RadiusEntry as RadiusEntry).ShallowCopy() as RadiusEntry);
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>(backTransition.RadiusEntry.ShallowCopy() as RadiusEntry);
                         break;
 
                     case TransitionDefinitionMethod.CurveDeflection:
                         m_backTransitionCurveDeflection = new EntryHolder<AngleEntry>((backTransition.Entry as AngleEntry).ShallowCopy() as AngleEntry);
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((backTransition.RadiusEntry as RadiusEntry).ShallowCopy() as RadiusEntry);
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>(backTransition.RadiusEntry.ShallowCopy() as RadiusEntry);
                         break;
 
                     case TransitionDefinitionMethod.CurveDeltaR:
                         m_backTransitionCurveDeltaR = new EntryHolder<DistanceEntry>((backTransition.Entry as DistanceEntry).ShallowCopy() as DistanceEntry);
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((backTransition.RadiusEntry as RadiusEntry).ShallowCopy() as RadiusEntry);
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>(backTransition.RadiusEntry.ShallowCopy() as RadiusEntry);
                         break;
                     }
                 }

@@ -105,11 +105,11 @@ namespace Bentley.RalmeNo.GeometryModel
                     bool cancel = false;
                     // Only a change to a trim option is tried in a dynamic transaction, so a
                     // cancelled persist can be rolled back.
-                    objectSpace.StartDynamicTransaction((CheckStopProcessingRule)null);
+                    objectSpace.StartDynamicTransaction(null);
                     try
                     {
                         m_truncateOption.Entry.Value = outputOption;
-                        (CurrentRule as ProfileByElementRule).SetTruncateOption(m_truncateOption.Entry);
+                        CurrentRule.SetTruncateOption(m_truncateOption.Entry);
                         objectSpace.PersistChanges(CurrentRule);
                         if (objectSpace.CurrentTransactionState.Status == Bentley.RalmeNo.Objects.TransactionStatus.InterruptedByCheckStop)
                         {
@@ -130,12 +130,12 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                     {
                         m_truncateOption.Entry.Value = outputOption;
-                        (CurrentRule as ProfileByElementRule).SetTruncateOption(objectSpace, m_truncateOption.Entry.Value);
+                        CurrentRule.SetTruncateOption(objectSpace, m_truncateOption.Entry.Value);
                     }
                 }
                 else
                 {
-                    (CurrentRule as ProfileByElementRule).SetTruncateOption(objectSpace, m_truncateOption.Entry.Value);
+                    CurrentRule.SetTruncateOption(objectSpace, m_truncateOption.Entry.Value);
                 }
 
             }
@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public void SetOffset(DeltaZEntry val)
         {
-            (CurrentRule as ProfileByElementRule).SetBackOffset(val);
+            CurrentRule.SetBackOffset(val);
         }
 
         /// <summary>
@@ -196,7 +196,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             get
             {
-                return (CurrentRule as SuperBaseProfileEntityRule).TargetProfileEntity;
+                return CurrentRule.TargetProfileEntity;
             }
         }
 

@@ -87,7 +87,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // This throws if the rule is not a BaseLinearEntity2dRule. Unlike the other
                 // controller, there is no null-rule check.
-                get { return (CurrentRule as BaseLinearEntity2dRule).TargetLinearEntity; }
+                get { return CurrentRule.TargetLinearEntity; }
             }
 
             /// <summary>

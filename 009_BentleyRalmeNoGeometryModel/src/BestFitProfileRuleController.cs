@@ -146,14 +146,14 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     // The single-element constructor takes none of the envelope or length entries,
                     // so their values are ignored for this option.
-                    CurrentRule = new BestFitProfileRule(CivilModel, (LinearEntity2d)m_element, ProfileCenter, CurrentDistanceDefinition, m_factory);
+                    CurrentRule = new BestFitProfileRule(CivilModel, m_element, ProfileCenter, CurrentDistanceDefinition, m_factory);
                     }
                 //multi element best fit
                 else if (BestFit.Entry.Value == BestFitProfileOption.MultiElementBestFit)
                     {
                     // The entries are passed as they stand rather than copied, so later edits
                     // through the holders may reach the new rule.
-                    CurrentRule = new BestFitProfileRule(CivilModel, (LinearEntity2d)m_element, ProfileCenter, CurrentDistanceDefinition, DesirableCrestLength.Entry, DesirableSagLength.Entry, MinimumLength.Entry, UpperEnvelope.Entry, LowerEnvelope.Entry, m_factory); 
+                    CurrentRule = new BestFitProfileRule(CivilModel, m_element, ProfileCenter, CurrentDistanceDefinition, DesirableCrestLength.Entry, DesirableSagLength.Entry, MinimumLength.Entry, UpperEnvelope.Entry, LowerEnvelope.Entry, m_factory); 
                     }
                 m_forceNewRuleOnUpdate = false;
                 }  

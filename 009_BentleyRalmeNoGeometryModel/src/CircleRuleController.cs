@@ -118,7 +118,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     return null;
                 }
-                return this.CurrentRule.TargetLinearEntity as LinearEntity2d;
+                return this.CurrentRule.TargetLinearEntity;
             }
         }
 
@@ -130,7 +130,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     return null;
                 }
-                LinearEntity2d linear = CurrentRule.TargetLinearEntity as LinearEntity2d;
+                LinearEntity2d linear = CurrentRule.TargetLinearEntity;
                 if (linear == null)
                 {
                     return null;

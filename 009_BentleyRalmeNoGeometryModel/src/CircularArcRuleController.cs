@@ -1421,7 +1421,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // The hand and the direction or sweep entries come from the arc rule itself, not from
             // the circle rule.
-            m_arcType = new OptionEntryHolder<OptionEntry<Hand>>((OptionEntry<Hand>)CurrentRule.Hand);
+            m_arcType = new OptionEntryHolder<OptionEntry<Hand>>(CurrentRule.Hand);
 
             ArcDefinition arcDef = CurrentRule.GetArcDefinition();
             if (arcDef.StartDirectionMethod == ArcDefinitionMethod.Direction)

@@ -1066,17 +1066,17 @@ namespace Bentley.RalmeNo.GeometryModel
                         m_backTransitionCurveLength = new EntryHolder<DistanceEntry>((DistanceEntry)((DistanceEntry)backTransitionDefinition.Entry).ShallowCopy());
                         // Curve methods also take the transition radius. A null RadiusEntry here
                         // would throw on the copy.
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)backTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)backTransitionDefinition.RadiusEntry.ShallowCopy());
                         backComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                     case TransitionDefinitionMethod.CurveDeflection:
                         m_backTransitionCurveDeflection = new EntryHolder<AngleEntry>((AngleEntry)((AngleEntry)backTransitionDefinition.Entry).ShallowCopy());
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)backTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)backTransitionDefinition.RadiusEntry.ShallowCopy());
                         backComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                     case TransitionDefinitionMethod.CurveDeltaR:
                         m_backTransitionCurveDeltaR = new EntryHolder<DistanceEntry>((DistanceEntry)((DistanceEntry)backTransitionDefinition.Entry).ShallowCopy());
-                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)backTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_backTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)backTransitionDefinition.RadiusEntry.ShallowCopy());
                         backComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                 }
@@ -1153,17 +1153,17 @@ namespace Bentley.RalmeNo.GeometryModel
                         break;
                     case TransitionDefinitionMethod.CurveLength:
                         m_aheadTransitionCurveLength = new EntryHolder<DistanceEntry>((DistanceEntry)((DistanceEntry)aheadTransitionDefinition.Entry).ShallowCopy());
-                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)aheadTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)aheadTransitionDefinition.RadiusEntry.ShallowCopy());
                         aheadComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                     case TransitionDefinitionMethod.CurveDeflection:
                         m_aheadTransitionCurveDeflection = new EntryHolder<AngleEntry>((AngleEntry)((AngleEntry)aheadTransitionDefinition.Entry).ShallowCopy());
-                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)aheadTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)aheadTransitionDefinition.RadiusEntry.ShallowCopy());
                         aheadComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                     case TransitionDefinitionMethod.CurveDeltaR:
                         m_aheadTransitionCurveDeltaR = new EntryHolder<DistanceEntry>((DistanceEntry)((DistanceEntry)aheadTransitionDefinition.Entry).ShallowCopy());
-                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)((RadiusEntry)aheadTransitionDefinition.RadiusEntry).ShallowCopy());
+                        m_aheadTransitionRadius = new EntryHolder<RadiusEntry>((RadiusEntry)aheadTransitionDefinition.RadiusEntry.ShallowCopy());
                         aheadComplexTransition = ArcTransitionCurveAllowedGeometry.CircularArc;
                         break;
                 }

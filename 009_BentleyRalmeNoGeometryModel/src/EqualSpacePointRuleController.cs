@@ -156,7 +156,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             m_factory, m_referenceElement, m_numberOfPoints.Entry,Interval.Entry,StartDistance.Entry, EndDistance.Entry,
                             Offset.Entry,
                             IsCardinalPoint.Entry,
-                            m_constrainedPointFactory as IConstrainedPointEntity2dFactory, SpacingOption.Entry,
+                            m_constrainedPointFactory, SpacingOption.Entry,
                             StartMethodOption.Entry,
                             Rotation.Entry);
                         break;

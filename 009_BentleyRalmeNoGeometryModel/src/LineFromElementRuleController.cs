@@ -938,7 +938,7 @@ namespace Bentley.RalmeNo.GeometryModel
                                       generatedGeometry.Length+1);
                 // Extending the end line backwards lets it reach the start line's tangent where
                 // they meet.
-                iLine = (Line)((LinearElement)iLine).ExtendOrTrimBegin (generatedGeometry.Length* 100);
+                iLine = (Line)iLine.ExtendOrTrimBegin (generatedGeometry.Length* 100);
                 
                 // The total deflection is the angle between the start and end tangent directions.
                 m_totalDeflection = new EntryHolder<AngleEntry> (new AngleEntry (BCMath.AngleBetweenDirections (eLine.Direction, iLine.Direction)));

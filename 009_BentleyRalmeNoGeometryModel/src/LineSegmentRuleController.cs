@@ -185,8 +185,8 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="val">DistanceEntry.</param>
         public void SetLengthValue(DistanceEntry val)
         {
-            LineSegmentRule currentRule = CurrentRule as Bentley.RalmeNo.GeometryModel.LineSegmentRule;
-            LinearElement linearElement = TargetLine as LinearElement;
+            LineSegmentRule currentRule = CurrentRule;
+            LinearElement linearElement = TargetLine;
             double signedDistance = currentRule.GetSignedDistance();
             // Keeps the current orientation of the signed distance while taking the magnitude from
             // the new length. A zero distance counts as positive. Example: current -12.5, new
@@ -258,7 +258,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="val">DirectionEntry.</param>
         public void SetDirectionValue(DirectionEntry val)
         {
-            LineSegmentRule currentRule = CurrentRule as Bentley.RalmeNo.GeometryModel.LineSegmentRule;
+            LineSegmentRule currentRule = CurrentRule;
             Line targetLine = TargetLine;
             if (currentRule.Tag == ComplexPIHelper.TAG_PIBasedLineRule)
             {
@@ -344,7 +344,7 @@ namespace Bentley.RalmeNo.GeometryModel
         //transform to line by origin point through point
         private void TransformToOriginThroughPoint()
         {
-            LineSegmentRule currentRule = CurrentRule as LineSegmentRule;
+            LineSegmentRule currentRule = CurrentRule;
             SegmentDefinition segment = new SegmentDefinition();
             LineByOriginThroughPointRule lineRule = currentRule.LineRule as LineByOriginThroughPointRule;
             Line line;
@@ -470,7 +470,7 @@ namespace Bentley.RalmeNo.GeometryModel
         //do set start point
         public void SetStartPoint()
         {
-            Line line = TargetLine as Line;
+            Line line = TargetLine;
             // With a distance-defined end, the end point entry is refreshed from the evaluated
             // geometry before the rule is converted to point/point.
             if (CurrentRule.EndSegmentDefinitionMethod.Value == SegmentDefinitionMethod.Distance)
@@ -502,8 +502,8 @@ namespace Bentley.RalmeNo.GeometryModel
         //do set end point
         public void SetEndPoint()
         {
-            Line line1 = TargetLine as Line;
-            LinearElement linearElement = line1 as LinearElement;
+            Line line1 = TargetLine;
+            LinearElement linearElement = line1;
             SegmentDefinition segment = new SegmentDefinition();
             // Same conversion rule as SetStartPoint. It applies when the end is passive, when the
             // rule is not point/point, or when a distance is involved.
@@ -838,7 +838,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (m_signedDistance == null)
             {
                 m_signedDistance = new EntryHolder<SignedDistanceEntry>(distance == null ? new SignedDistanceEntry(0) :
-                    (SignedDistanceEntry)distance);
+                    distance);
             }
             if (m_length == null)
             {
@@ -847,7 +847,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (m_direction == null)
             {
                 m_direction = new EntryHolder<DirectionEntry>(direction == null ? new DirectionEntry(0) :
-                    (DirectionEntry)direction);
+                    direction);
             }
             PointEntryHolder.CreateIfUndefined(ref m_startPoint, this);
             PointEntryHolder.CreateIfUndefined(ref m_endPoint, this);
@@ -908,7 +908,7 @@ namespace Bentley.RalmeNo.GeometryModel
         //Set all passive entries
         private void SetPassiveEntries()
         {
-            Line line = TargetLine as Line;
+            Line line = TargetLine;
             if (line == null)
                 return;
             // Everything starts passive, and only the defining inputs of the current rule type

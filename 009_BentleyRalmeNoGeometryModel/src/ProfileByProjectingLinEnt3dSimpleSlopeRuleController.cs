@@ -208,11 +208,11 @@ namespace Bentley.RalmeNo.GeometryModel
                 // The 3D element takes precedence; the plan element is used only when no 3D
                 // element is set.
                 if (m_element3d !=null)
-                    CurrentRule = new ProfileByProjectingLinEnt3dSimpleSlopeRule(CivilModel, m_element3d, (LinearEntity2d)m_element, Slope.Entry.DeepCopy() as SlopeEntry,
+                    CurrentRule = new ProfileByProjectingLinEnt3dSimpleSlopeRule(CivilModel, m_element3d, m_element, Slope.Entry.DeepCopy() as SlopeEntry,
                         Deltaz.Entry.DeepCopy() as DeltaZEntry, ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry, null, m_factory);
              
                 else
-                    CurrentRule = new ProfileByProjectingLinEnt3dSimpleSlopeRule(CivilModel, m_element2d, (LinearEntity2d)m_element, Slope.Entry.DeepCopy() as SlopeEntry,
+                    CurrentRule = new ProfileByProjectingLinEnt3dSimpleSlopeRule(CivilModel, m_element2d, m_element, Slope.Entry.DeepCopy() as SlopeEntry,
                         Deltaz.Entry.DeepCopy() as DeltaZEntry, ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry, null, m_factory);
                 m_forceNewRuleOnUpdate = false;
                 }

@@ -510,7 +510,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                     {
                         CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element3d, m_element2d, m_element2dForSlope,
-                                                                        (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry, SlopeStyle.Entry,
+                                                                        m_element, SlopeDefnitionMethod.Entry, SlopeStyle.Entry,
                                                                         StartSlope.Entry, EndSlope.Entry, SlopeReferencingTarget.Entry,
                                                                         Deltaz.Entry, ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry,
                                                                         CurrentDistanceDefinition, m_factory);
@@ -523,14 +523,14 @@ namespace Bentley.RalmeNo.GeometryModel
                         variableSlopeDefinition.AddDistanceAlongSlopeEntity(m_startDistance.Entry, m_endDistance.Entry, m_slopeStyle.Entry);
 
                         CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element3d, m_element2d, m_element2dForSlope,
-                                                                (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry, variableSlopeDefinition,
+                                                                m_element, SlopeDefnitionMethod.Entry, variableSlopeDefinition,
                                                                 StartVerticalOffset.Entry, EndVerticalOffset.Entry, Deltaz.Entry,
                                                                  ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry, CurrentDistanceDefinition, m_factory);
                     }
                     else
                     {
                         CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element3d, m_element2d, m_element2dForSlope,
-                                                                        (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry, SlopeStyle.Entry,
+                                                                        m_element, SlopeDefnitionMethod.Entry, SlopeStyle.Entry,
                                                                         StartVerticalOffset.Entry, EndVerticalOffset.Entry, Deltaz.Entry,
                                                                         ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry, CurrentDistanceDefinition, m_factory);
                     }
@@ -546,7 +546,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         if (m_element2d != null && m_element3d == null)
                         {
                             CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element2d, m_element2dForSlope,
-                                                                (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry,
+                                                                m_element, SlopeDefnitionMethod.Entry,
                                                                 variableSlopeDefinition, Deltaz.Entry,
                                                                 ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry,
                                                                 CurrentDistanceDefinition, m_factory);
@@ -554,7 +554,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         else if (m_element3d != null)
                         {
                             CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element3d, m_element2dForSlope,
-                                                                (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry,
+                                                                m_element, SlopeDefnitionMethod.Entry,
                                                                 variableSlopeDefinition, Deltaz.Entry,
                                                                 ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry,
                                                                 CurrentDistanceDefinition, m_factory);
@@ -563,7 +563,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else if (m_element2d != null && m_element3d == null)
                     {
                         CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element2d,
-                                                                (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry,
+                                                                m_element, SlopeDefnitionMethod.Entry,
                                                                 variableSlopeDefinition, Deltaz.Entry,
                                                                 ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry,
                                                                 CurrentDistanceDefinition, m_factory);
@@ -571,7 +571,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else if (m_element3d != null)
                     {
                         CurrentRule = new ProfileByProjectingLinEnt3dSlopeRule(CivilModel, m_element3d,
-                                                                (LinearEntity2d)m_element, SlopeDefnitionMethod.Entry,
+                                                                m_element, SlopeDefnitionMethod.Entry,
                                                                 variableSlopeDefinition, Deltaz.Entry,
                                                                 ElementPointSelectionOption.Entry, ProfileAdjustmentOption.Entry,
                                                                 CurrentDistanceDefinition, m_factory);

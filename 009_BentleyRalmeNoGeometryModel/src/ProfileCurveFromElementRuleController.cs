@@ -348,7 +348,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_startPoint = PointEntryHolder.CreateFromShallowCopy (CurrentRule.StartPoint, this);
 
             if (null != CurrentRule.BackOffset)
-                m_backOffset = new EntryHolder<DeltaZEntry> ((DeltaZEntry) ((DeltaZEntry) CurrentRule.BackOffset).ShallowCopy ());
+                m_backOffset = new EntryHolder<DeltaZEntry> ((DeltaZEntry) CurrentRule.BackOffset.ShallowCopy ());
 
             if (null != CurrentRule.Length)
                 {
@@ -418,7 +418,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_transitionSolution   = new OptionEntryHolder<OptionEntry<ProfileCurveFromElementRule.SolutionSelection>> (new OptionEntry<ProfileCurveFromElementRule.SolutionSelection>(ProfileCurveFromElementRule.SolutionSelection.Sag));
 
             if (m_curveGeometry == null)
-                m_curveGeometry    = new OptionEntryHolder<OptionEntry<ProfileCurveGeometry>> (new OptionEntry<ProfileCurveGeometry>((CurrentRule != null) ? (ProfileCurveGeometry) CurrentRule.CurveGeometry.Value : ProfileCurveGeometry.VerticalParabola));
+                m_curveGeometry    = new OptionEntryHolder<OptionEntry<ProfileCurveGeometry>> (new OptionEntry<ProfileCurveGeometry>((CurrentRule != null) ? CurrentRule.CurveGeometry.Value : ProfileCurveGeometry.VerticalParabola));
 
             PointEntryHolder.CreateIfUndefined (ref m_startPoint, this);
             PointEntryHolder.CreateIfUndefined (ref m_endPoint, this);

@@ -219,7 +219,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     }
                 else if (!Length.IsPassive)
                     {
-                    CurrentRule = new ProfileLineToElementRule(CivilModel, m_backElement, Offset.Entry, EndPoint.Entry, (DistanceEntry)Length.Entry, BackSnap.EntryIfValid,
+                    CurrentRule = new ProfileLineToElementRule(CivilModel, m_backElement, Offset.Entry, EndPoint.Entry, Length.Entry, BackSnap.EntryIfValid,
                         m_truncateOption.Entry, m_profileToSolutionSelection, m_factory, m_constrainedPointFactory);
                     }
                 else if (!DeltaSlope.IsPassive)
@@ -235,7 +235,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             else
                 {
-                var rule = CurrentRule as ProfileLineToElementRule;
+                var rule = CurrentRule;
 
                 rule.SetBackComponentSnapPoint(BackSnap.EntryIfValid);
                 rule.SolutionSelect.Value = m_profileToSolutionSelection.Value;

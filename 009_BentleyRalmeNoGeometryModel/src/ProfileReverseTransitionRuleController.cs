@@ -416,7 +416,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     break;
             }
 
-            ((ProfileTransitionRule)CurrentRule).SetTruncateOption(m_truncateOption.Entry);
+            CurrentRule.SetTruncateOption(m_truncateOption.Entry);
         }
         /// <summary>
         /// Sets the transition type value

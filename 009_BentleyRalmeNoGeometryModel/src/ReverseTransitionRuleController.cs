@@ -551,8 +551,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 // When the rule has a start point but no start distance, the distance is found by
                 // projecting the point onto the back element. It is stored in the rule as
                 // tentative, and the copy is taken only after that store.
-                double startDistanceValue = ((ReverseTransitionRule)CurrentRule).BackElement.BaseGeometry.ProjectPointOnPerpendicular(m_startPoint.Value).DistanceAlong;
-                ((ReverseTransitionRule)CurrentRule).SetStartDistance(new DistanceAlongEntry(startDistanceValue, Entry.DistanceMeasureOption.Tentative));
+                double startDistanceValue = CurrentRule.BackElement.BaseGeometry.ProjectPointOnPerpendicular(m_startPoint.Value).DistanceAlong;
+                CurrentRule.SetStartDistance(new DistanceAlongEntry(startDistanceValue, Entry.DistanceMeasureOption.Tentative));
                 m_startDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentRule.StartDistance.ShallowCopy());
             }
 
@@ -569,8 +569,8 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // This mirrors the start distance, but projects the end point onto the ahead
                 // element.
-                double endDistanceValue = ((ReverseTransitionRule)CurrentRule).AheadElement.BaseGeometry.ProjectPointOnPerpendicular(m_endPoint.Value).DistanceAlong;
-                ((ReverseTransitionRule)CurrentRule).SetEndDistance(new DistanceAlongEntry(endDistanceValue, Entry.DistanceMeasureOption.Tentative));
+                double endDistanceValue = CurrentRule.AheadElement.BaseGeometry.ProjectPointOnPerpendicular(m_endPoint.Value).DistanceAlong;
+                CurrentRule.SetEndDistance(new DistanceAlongEntry(endDistanceValue, Entry.DistanceMeasureOption.Tentative));
                 m_endDistance = new EntryHolder<DistanceAlongEntry>((DistanceAlongEntry)CurrentRule.EndDistance.ShallowCopy());
             }
 

@@ -117,7 +117,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
             {
                 // The holder is created on first access, so this getter never returns null.
-                PointEntryHolder.CreateIfUndefined(ref m_endPoint, this as GeometricRuleController);
+                PointEntryHolder.CreateIfUndefined(ref m_endPoint, this);
                 return m_endPoint;
             }
         }
@@ -127,7 +127,7 @@ namespace Bentley.RalmeNo.GeometryModel
             get
             {
                 // The holder is created on first access, so this getter never returns null.
-                PointEntryHolder.CreateIfUndefined(ref m_startPoint, this as GeometricRuleController);
+                PointEntryHolder.CreateIfUndefined(ref m_startPoint, this);
                 return m_startPoint;
             }
         }
@@ -361,7 +361,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 return;
             }
 
-            SpiralFromElementRule matchRule = this.CurrentRule as SpiralFromElementRule;
+            SpiralFromElementRule matchRule = this.CurrentRule;
 
             // The transition definition is replaced on every update. Radius and points are set
             // only when they are editable and missing from the rule, so existing rule values are
@@ -491,8 +491,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_backOffset = new EntryHolder<OffsetEntry>(this.CurrentRule == null ? new OffsetEntry(0.0) : new OffsetEntry(this.CurrentRule.BackOffset.Value));
             }
 
-            PointEntryHolder.CreateIfUndefined(ref m_endPoint, this as GeometricRuleController);
-            PointEntryHolder.CreateIfUndefined(ref m_startPoint, this as GeometricRuleController);
+            PointEntryHolder.CreateIfUndefined(ref m_endPoint, this);
+            PointEntryHolder.CreateIfUndefined(ref m_startPoint, this);
 
             // Left is the default hand when no value is available.
             if (m_hand == null)
