@@ -293,7 +293,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // The profile is cloned because the shift below must not be written back to the
                 // stored profile entity.
-                LinearElement profileGeometry = (ActiveProfileEntity.ProfileGeometry as LinearElement).Clone() as ProfileElement;
+                LinearElement profileGeometry = ActiveProfileEntity.ProfileGeometry.Clone() as ProfileElement;
 
                 if (planGeometry == null || profileGeometry == null)
                     return null;

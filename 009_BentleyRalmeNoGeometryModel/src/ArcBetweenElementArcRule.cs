@@ -227,7 +227,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // A too small spiral tangent angle is logged at the middle of the previous target
                 // when one exists, else at the near point.
-                if (((ICurveConstructor)GeometryConstructor).GetEvaluationError() == ErrorStatus.SmallSpiralTangentAngle)
+                if (GeometryConstructor.GetEvaluationError() == ErrorStatus.SmallSpiralTangentAngle)
                 {
                     DPoint3d logicalPt = GeometryConstructor.NearPoint;
                     if (TargetLinearEntity.BaseGeometry != null)

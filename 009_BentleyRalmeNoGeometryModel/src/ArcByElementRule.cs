@@ -395,9 +395,9 @@ namespace Bentley.RalmeNo.GeometryModel
     /// The type of this entry depends on BackTaperDefinitionMethod; GetBackTaperDefinition reads it
     /// back by that method.
     /// </summary>
-    public Entry BackTaperEntry1 { get { return (Entry)GetEntry((UInt32)EntryTag.BackTaperEntry1); } }
+    public Entry BackTaperEntry1 { get { return GetEntry((UInt32)EntryTag.BackTaperEntry1); } }
 
-    public Entry BackTaperEntry2 { get { return (Entry)GetEntry((UInt32)EntryTag.BackTaperEntry2); } }
+    public Entry BackTaperEntry2 { get { return GetEntry((UInt32)EntryTag.BackTaperEntry2); } }
 
     public OptionEntry<TaperDefinitionMethod> BackTaperDefinitionMethod
       {
@@ -405,7 +405,7 @@ namespace Bentley.RalmeNo.GeometryModel
       set { m_backTaperDefinition = value; }
       }
 
-    public Entry BackTransitionAheadSpiralEntry { get { return (Entry)GetEntry((UInt32)EntryTag.BackTransitionAheadSpiralEntry); } }
+    public Entry BackTransitionAheadSpiralEntry { get { return GetEntry((UInt32)EntryTag.BackTransitionAheadSpiralEntry); } }
 
     /// <summary>
     /// This getter uses a hard cast and not "as". An entry of another type stored under this tag
@@ -1342,7 +1342,7 @@ namespace Bentley.RalmeNo.GeometryModel
     /// </summary>
     internal void SetBackTransitionIntermediateElementLength(DistanceEntry lengthEntry)
       {
-      Entry entry = (Entry)GetEntry((UInt32)EntryTag.BackTransitionIntermediateElementLength);
+      Entry entry = GetEntry((UInt32)EntryTag.BackTransitionIntermediateElementLength);
 
       if (entry == null)
         {

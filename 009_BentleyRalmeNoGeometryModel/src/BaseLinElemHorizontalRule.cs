@@ -223,7 +223,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     TargetLinearEntity.State = geomtricEntityMostUnderfinedState;
                     if (geomtricEntityMostUnderfinedState != State.Invalid)
                     {
-                        LinearEntity2d targetLinearEntity = TargetLinearEntity as LinearEntity2d;
+                        LinearEntity2d targetLinearEntity = TargetLinearEntity;
                         // The result geometry is assigned only when the state is not Invalid and
                         // the geometry differs from the current one. An unchanged result leaves
                         // the target geometry as it is, and an invalid state keeps the old

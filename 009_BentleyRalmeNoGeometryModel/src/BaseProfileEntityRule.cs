@@ -72,7 +72,7 @@ namespace Bentley.RalmeNo.GeometryModel
             ProfileElement geometry = new ProfileLine(new DPoint3d(0.0, 0.0, 0.0), new DPoint3d(100.0, 0.0, 0.0));
 
             ProfileEntity element = null;
-            element = factory.CreateProfileEntity(geometry) as ProfileEntity;
+            element = factory.CreateProfileEntity(geometry);
             element.State = Bentley.RalmeNo.GeometryModel.State.UnDefined;
 
             // Both factory branches always apply this rule's GeometryClass, whereas the template

@@ -93,8 +93,8 @@ namespace Bentley.RalmeNo.GeometryModel
         // element.
         if (intersectionCollection.Count == 0 && allowExtension && firstLinearElement.Length > 0 && secondLinearElement.Length > 0)
           {
-          LinearElement extendedFirstElement = Helpers.ExtendElement ((LinearElement) firstLinearElement);
-          LinearElement extendedSecondElement = Helpers.ExtendElement ((LinearElement) secondLinearElement);
+          LinearElement extendedFirstElement = Helpers.ExtendElement (firstLinearElement);
+          LinearElement extendedSecondElement = Helpers.ExtendElement (secondLinearElement);
 
           intersectionCollection = extendedFirstElement.Intersect (extendedSecondElement);
           }

@@ -115,7 +115,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (booleanCutter != null)
             {
-                this.AddNotMandatoryReferenceEntity((uint)ReferenceTags.ReferenceBooleanCutter, (Entity)booleanCutter);
+                this.AddNotMandatoryReferenceEntity((uint)ReferenceTags.ReferenceBooleanCutter, booleanCutter);
             }
         }
 

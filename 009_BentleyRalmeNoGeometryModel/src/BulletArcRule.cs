@@ -655,7 +655,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			ComplexConstructions.TLCLTFromAnyToAnyConstructor constructor = new ComplexConstructions.TLCLTFromAnyToAnyConstructor(firstElement, offsetFromStartElement, true);
 			// The near point sits 10 units along the line from the crossing toward the target. It
 			// picks the sector the fitted curve must lie in.
-			constructor.NearPoint = ((Line)line).GetPointAtDistanceOffset(10.0, 0.0).Coordinates;
+			constructor.NearPoint = line.GetPointAtDistanceOffset(10.0, 0.0).Coordinates;
 			constructor.Radius = Radius.Value;
 			ComplexConstructions.TransitionSector newSector = constructor.GetNearPointSector();
 
@@ -713,7 +713,7 @@ namespace Bentley.RalmeNo.GeometryModel
 			CircularArc firstElement = CircularArc.Create12(tanPoint, distance, startFlow, 3 * Math.PI / 2, spinDirection);
 
 			// find tangent points between circular arc and plane element, if error, stop
-			LinearIntersectionCollection intersections2 = ((LinearElement)firstElement).Intersect(offsetFromEndElement);
+			LinearIntersectionCollection intersections2 = firstElement.Intersect(offsetFromEndElement);
 			if (intersections2.Count == 0)
 				return null;	// no solution possible in this direction
 			if (intersections2.Count == 2)
@@ -738,7 +738,7 @@ namespace Bentley.RalmeNo.GeometryModel
 				return null;
 
 			CircularArc target = (solution as LinearComplex).GetSubLinearElements()[0] as CircularArc;
-			LinearPoint lp = ((LinearElement)firstElement).ProjectPointOnPerpendicular(target.StartPoint.Coordinates);
+			LinearPoint lp = firstElement.ProjectPointOnPerpendicular(target.StartPoint.Coordinates);
 			if (lp.IsOnExtension && lp.DistanceOnExtension < 0)
 				return null;
 

@@ -43,7 +43,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <param name="radius">A Radius distance geometry entry.</param>
         /// <param name="factory">PointEntry2d factory to create new target entities.</param>
         public CircleByCenterRadiusRule(CivilModel civilModel, PointEntry centerPnt2d, RadiusEntry radius, IPointEntity2dFactory factory)
-            : base(civilModel, (DistanceParameter)radius.Parameter)
+            : base(civilModel, radius.Parameter)
         {
             AddEntry((uint)EntryTag.CenterPoint, centerPnt2d.ShallowCopy());
             AddEntry((uint)EntryTag.Radius, radius.ShallowCopy());

@@ -114,7 +114,7 @@ namespace Bentley.RalmeNo.GeometryModel
             Boolean startPointIsConstraint,
             IPointEntity2dFactory factory,
             IConstrainedPointEntity2dFactory constrainedPointEntity2dFactory)
-            : base(civilModel, (DistanceParameter)radius.Parameter)
+            : base(civilModel, radius.Parameter)
         {
             // The constrained point is created first with a zero placeholder location;
             // ConstructTargets at the end evaluates the circle, and a single-element solution

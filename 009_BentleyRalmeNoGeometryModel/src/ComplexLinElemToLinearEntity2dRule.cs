@@ -801,7 +801,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 if (complexRuleEntry.LinearEntity2d != null)
                 {
-                    LinearEntity2d entityInPlan = complexRuleEntry.LinearEntity2d as LinearEntity2d;
+                    LinearEntity2d entityInPlan = complexRuleEntry.LinearEntity2d;
                     // A valid piece that is not exactly one interval is drawn as construction; an
                     // invalid piece, or one with exactly one interval, is set back to normal.
                     if (entityInPlan.IntervalsCount != 1 && entityInPlan.State == State.Valid)

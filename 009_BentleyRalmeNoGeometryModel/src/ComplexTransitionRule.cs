@@ -832,7 +832,7 @@ namespace Bentley.RalmeNo.GeometryModel
         internal override Taper GetAheadTaper()
         {
             TaperDefinition aheadTaperDefinition = GetAheadTaperDefinition();
-            Taper taper = (Taper)aheadTaperDefinition.GetTaper();
+            Taper taper = aheadTaperDefinition.GetTaper();
             // The ahead offset replaces the taper's own offset here in the same way.
             taper.Offset = (double)this.AheadOffset.Value;
             taper.EndOffsetRelativeToBaseElement = aheadTaperDefinition.GetEndOffsetRelativeToBaseElemenOption();

@@ -110,7 +110,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 return;
 
             DTMEntity dtmEntity = TargetDTMEntity;
-            dtmEntity.RemoveSource ((IDTMSource)this);
+            dtmEntity.RemoveSource (this);
             DTM tmpDTM = dtmEntity.DTM;
             TriangulateDTM (tmpDTM);
             dtmEntity.Touch ();
@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         DTMEntityErrorAdapter IDTMSource.GetDTMEntityErrorAdapter()
             {
-            return new DTMEntityRuleErrorAdapter ((DTMEntityRule)this);
+            return new DTMEntityRuleErrorAdapter (this);
             }
 
         DTMEntityReportHelper IDTMSource.GetDTMEntityReportHelper()

@@ -123,7 +123,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 m_templateIsImperial = isImperial;
                 if (m_templateIsImperial)
-                    xml = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner) RDManager.Instance).ConvertTemplate (xml, true);
+                    xml = RDManager.Instance.ConvertTemplate (xml, true);
                 }
             else
                 xml = m_templateXMLFragment;
@@ -549,7 +549,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // When a point style has no object settings, the entry is null and no item types are
             // taken from it.
             factory.SetItemTypesFromInfo (arg.pointFeatures[arg.index]?.ExtractItemTypeInfo(), StringLocalizer.Instance);
-            LinearEntity3d entity3d = ((ILinearEntity3dFactory) TargetMeshComponent.GetFeaturizedLinearEntity3dFactory (uniqueName, factory)).CreateLinearEntity3d (linestring);
+            LinearEntity3d entity3d = TargetMeshComponent.GetFeaturizedLinearEntity3dFactory (uniqueName, factory).CreateLinearEntity3d (linestring);
             entity3d.GetTemplateProperties().TopMesh = arg.index == 0;
             entity3d.GetTemplateProperties().BottomMesh = arg.index == (arg.layerDepths.Count - 1);
             TargetMeshComponent.AddLinear3d (entity3d);

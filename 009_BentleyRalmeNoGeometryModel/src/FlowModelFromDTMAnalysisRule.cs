@@ -42,7 +42,7 @@ namespace Bentley.RalmeNo.GeometryModel
         private List<DPoint3d[]> m_flowLines;
         private IObjectHolder m_targetComponentHolder = new ObjectHolder();
         private IObjectHolder m_targetDeltaDTMEntityHolder = new ObjectHolder();
-        private IList m_userPoints = (IList)new List<object>();
+        private IList m_userPoints = new List<object>();
         private BoolEntry m_useEASlope = new BoolEntry(false);
         private SlopeEntry m_falseRidgeSlope = new SlopeEntry(0.0);
         private OptionEntry<FlowLineWaterDepthFormulaOption> m_formula = new OptionEntry<FlowLineWaterDepthFormulaOption>(FlowLineWaterDepthFormulaOption.Gallaway);

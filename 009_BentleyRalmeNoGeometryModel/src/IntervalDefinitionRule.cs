@@ -634,7 +634,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     else
                         imdRI.ExtendOrTrimMethod.Value = IntervalMarkerDefinition.ExtendOrTrimMethod.BySignedStartDistance;
 
-                    imdRI.Entity = entity as Entity;
+                    imdRI.Entity = entity;
                 }
                 else
                 {

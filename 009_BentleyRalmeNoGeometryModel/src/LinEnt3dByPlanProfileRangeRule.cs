@@ -242,8 +242,8 @@ namespace Bentley.RalmeNo.GeometryModel
          {
                // Cut distances are base distances used directly on the plan definition, on its
                // centerline at offset 0.
-               LinearPoint startPoint = ((ProfiledElement)compound).PlanDefinition.GetPointAtDistanceOffset(this.StartCutDistance, 0.0);
-               LinearPoint endPoint = ((ProfiledElement)compound).PlanDefinition.GetPointAtDistanceOffset(this.EndCutDistance, 0.0);
+               LinearPoint startPoint = compound.PlanDefinition.GetPointAtDistanceOffset(this.StartCutDistance, 0.0);
+               LinearPoint endPoint = compound.PlanDefinition.GetPointAtDistanceOffset(this.EndCutDistance, 0.0);
                // Exact points at the range ends are inserted before trimming, so the trimmed
                // string starts and ends at the cut distances and not at the nearest stroked
                // vertex.

@@ -98,7 +98,7 @@ namespace Bentley.RalmeNo.GeometryModel
                    aheadArcReference,
                    aheadOffset,
                    aheadTransitionDefinition,
-                   (OptionEntry<TransitionExtendOrTrimElementOption>) null,                   
+                    null,                   
                    constrainedPointEntity2dFactory )
             {
             if (backSnapPoint != null)

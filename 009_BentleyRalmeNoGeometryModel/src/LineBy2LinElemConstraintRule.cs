@@ -277,10 +277,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // A complex element is reduced with Helpers.SingleArcInComplex before the tangent line
             // is built.
             if (baseElement is Bentley.RalmeNo.LinearGeometry.LinearComplex)
-                baseElement = (Bentley.RalmeNo.LinearGeometry.LinearElement)Helpers.SingleArcInComplex(baseElement);
+                baseElement = Helpers.SingleArcInComplex(baseElement);
 
             if (aheadElement is Bentley.RalmeNo.LinearGeometry.LinearComplex)
-                aheadElement = (Bentley.RalmeNo.LinearGeometry.LinearElement)Helpers.SingleArcInComplex(aheadElement);
+                aheadElement = Helpers.SingleArcInComplex(aheadElement);
 
                      
 

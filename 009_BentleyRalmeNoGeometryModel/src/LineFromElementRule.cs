@@ -459,7 +459,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                if ((PointEntry)this.StartPoint != startPoint)
+                if (this.StartPoint != startPoint)
                 {
                     ReplaceEntry((UInt32)EntryTag.StartPoint, this.StartPoint, startPoint.ShallowCopy());
                 }
@@ -474,7 +474,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                if ((AngleEntry)this.Skew != skew)
+                if (this.Skew != skew)
                 {
                     ReplaceEntry((UInt32)EntryTag.Skew, this.Skew, skew.ShallowCopy());
                 }
@@ -489,7 +489,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                if ((SignedDistanceEntry)this.EndOffset != endOffset)
+                if (this.EndOffset != endOffset)
                 {
                     ReplaceEntry((UInt32)EntryTag.EndOffset, this.EndOffset, endOffset.ShallowCopy());
                 }
@@ -504,7 +504,7 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             else
             {
-                if ((SignedDistanceEntry)this.StartOffset != startOffset)
+                if (this.StartOffset != startOffset)
                 {
                     ReplaceEntry((UInt32)EntryTag.StartOffset, this.StartOffset, startOffset.ShallowCopy());
                 }

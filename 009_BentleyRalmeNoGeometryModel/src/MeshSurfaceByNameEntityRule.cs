@@ -169,7 +169,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     DTMEntity tinSurface = entity as DTMEntity;
                     MeshElement meshElement = new MeshElement(Bentley.RalmeNo.TerrainModel.CivilDTM.CreatePolyface(tinSurface.DTM));
-                    unitSurface = ((tinSurface.GeometricSpace as ThreeDSpace).GetMeshSurfaceEntityFactory().CreateMeshSurfaceEntity(meshElement)) as MeshSurfaceEntity;
+                    unitSurface = (tinSurface.GeometricSpace as ThreeDSpace).GetMeshSurfaceEntityFactory().CreateMeshSurfaceEntity(meshElement);
                     unitSurface.GeometryClass = GeometryClass.InternalConstruction;
                     }
 
@@ -191,7 +191,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     DTMEntity tinSurface = entity as DTMEntity;
                     MeshElement meshElement = new MeshElement(Bentley.RalmeNo.TerrainModel.CivilDTM.CreatePolyface(tinSurface.DTM));
-                    unitSurface = ((tinSurface.GeometricSpace as ThreeDSpace).GetMeshSurfaceEntityFactory().CreateMeshSurfaceEntity(meshElement)) as MeshSurfaceEntity;
+                    unitSurface = (tinSurface.GeometricSpace as ThreeDSpace).GetMeshSurfaceEntityFactory().CreateMeshSurfaceEntity(meshElement);
                     unitSurface.GeometryClass = GeometryClass.InternalConstruction;
                     }
                 // Reversing the index order flips every face normal, so this surface enters the

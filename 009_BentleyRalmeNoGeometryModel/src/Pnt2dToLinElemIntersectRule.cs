@@ -270,7 +270,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
         // The pick depends on m_nearPoint, so the result of the previous run steers which crossing
         // is kept.
-        targetPnt = (DPoint3d)CrossProductFromIntersection(intersection, m_nearPoint);
+        targetPnt = CrossProductFromIntersection(intersection, m_nearPoint);
         }
 
       // Stores the result, so the next evaluation with several crossings starts from this point.

@@ -461,8 +461,8 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     CentroidAccumulator accumulator = new CentroidAccumulator();
                     DPoint3d arcCentre = arc.CenterPoint;
-                    var start = ((LinearElement)arc).StartPoint.Coordinates;
-                    var end = ((LinearElement)arc).EndPoint.Coordinates;
+                    var start = arc.StartPoint.Coordinates;
+                    var end = arc.EndPoint.Coordinates;
                     var ellipse = default(DEllipse3d);
                     if (DEllipse3d.TryCircularArcFromCenterStartEnd(arcCentre, start, end, out ellipse))
                         accumulator.AccumulateSweptArea(ref ellipse);
@@ -477,7 +477,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         {
                         // Default code
                         double decimalPrecision = 0.001;
-                        centre = ((LinearElement)arc).GetCentroid(decimalPrecision);
+                        centre = arc.GetCentroid(decimalPrecision);
                         }
 
                     }
@@ -855,7 +855,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         GeometricEntity ISnapMode.Reference1
             {
-            get { return (GeometricEntity)this.ReferenceLinearElement; }
+            get { return this.ReferenceLinearElement; }
             }
 
         GeometricEntity ISnapMode.Reference2

@@ -386,17 +386,17 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 report.AddLog(true, this, " : Missing ReferencedPoint.");
             }
-            if (EntryRefPnt as BaseDoubleEntry == null)
+            if (EntryRefPnt == null)
             {
                 report.AddLog(true, this, " : Missing EntryRefPnt.");
             }
             // In station mode this property builds its entry from the constrained point, so the
             // check passes whenever that point exists.
-            if (EntryLinElem as BaseDoubleEntry == null)
+            if (EntryLinElem == null)
             {
                 report.AddLog(true, this, " : Missing EntryLinElem.");
             }
-            if (OriginRotation as AngleEntry == null)
+            if (OriginRotation == null)
             {
                 report.AddLog(true, this, " : Missing OriginRotation.");
             }

@@ -151,15 +151,15 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // Each check adds its own log entry, so a rule missing several entries reports all of
             // them, not just the first.
-            if ((PointEntry) (ReferencePoint) == null)
+            if (ReferencePoint == null)
             {
                 report.AddLog(true, this, " : Missing ReferencePointEntry.");
             }
-            if ((DistanceEntry) (Distance) == null)
+            if (Distance == null)
             {
                 report.AddLog(true, this, " : Missing Distance.");
             }
-            if ((DirectionEntry) (Direction) == null)
+            if (Direction == null)
             {
                 report.AddLog(true, this, " : Missing Direction.");
             }

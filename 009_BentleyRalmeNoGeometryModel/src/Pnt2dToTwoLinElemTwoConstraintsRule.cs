@@ -118,7 +118,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearEntity3d linearElement3d = referenceLinElemOne as LinearEntity3d;
                 if (linearElement3d != null)
                 {
-                    linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan as LinearEntity2d;
+                    linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan;
                 }
 
                 // If neither a 2d element nor a plan parent is found, no constrained point is
@@ -149,7 +149,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearEntity3d linearElement3d = referenceLinElemTwo as LinearEntity3d;
                 if (linearElement3d != null)
                 {
-                    linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan as LinearEntity2d;
+                    linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan;
                 }
 
                 if (linearElement != null)
@@ -526,7 +526,7 @@ namespace Bentley.RalmeNo.GeometryModel
             LinearEntity3d linearElement3d = entity as LinearEntity3d;
             if (linearElement3d != null)
             {
-                linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan as LinearEntity2d;
+                linearElement = linearElement3d.ParentActiveLinearEntity2dInPlan;
             }
 
             // An entity that is not Valid gives null, and ConstructTarget then returns the

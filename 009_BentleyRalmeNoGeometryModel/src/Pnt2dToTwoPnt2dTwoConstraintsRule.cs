@@ -303,19 +303,19 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 report.AddLog(true, this, " : Missing ReferencePointTwo.");
             }
-            if (Entry1 as BaseDoubleEntry == null)
+            if (Entry1 == null)
             {
                 report.AddLog(true, this, " : Missing Entry1.");
             }
-            if (OriginRotation1 as AngleEntry == null)
+            if (OriginRotation1 == null)
             {
                 report.AddLog(true, this, " : Missing OriginRotation1.");
             }
-            if (Entry2 as BaseDoubleEntry == null)
+            if (Entry2 == null)
             {
                 report.AddLog(true, this, " : Missing Entry2.");
             }
-            if (OriginRotation2 as AngleEntry == null)
+            if (OriginRotation2 == null)
             {
                 report.AddLog(true, this, " : Missing OriginRotation2.");
             }

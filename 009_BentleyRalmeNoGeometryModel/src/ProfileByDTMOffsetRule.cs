@@ -419,9 +419,9 @@ namespace Bentley.RalmeNo.GeometryModel
             // The end is cut first, while distances still count from the original start; cutting
             // the start first would shift the values that endDist is measured against.
             if (!Double.IsNaN(endDist))
-                refLinearElement = (LinearElement)refLinearElement.GetPartialByDistances(refLinearElement.StartPoint.DistanceAlong, endDist);
+                refLinearElement = refLinearElement.GetPartialByDistances(refLinearElement.StartPoint.DistanceAlong, endDist);
             if (!Double.IsNaN(startDist))
-                refLinearElement = (LinearElement)refLinearElement.GetPartialByDistances(startDist, refLinearElement.EndPoint.DistanceAlong);
+                refLinearElement = refLinearElement.GetPartialByDistances(startDist, refLinearElement.EndPoint.DistanceAlong);
 
             // This keeps the reference before the offset; the offset clipping below projects onto
             // it.

@@ -563,7 +563,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 result = line.Project(onPointCollection, ProjectionBackOption.None, true, ComparisonHelpers.DISTANCE_TOLERANCE);
             }
 
-            ProfiledElement pe = (ProfiledElement)this.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement;
+            ProfiledElement pe = this.ToProjectReferenceLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement;
             // The reference plan element takes its Z from the points projected onto the line.
             pe.SetPointsZ(result.PointOnThis);
             
@@ -589,14 +589,14 @@ namespace Bentley.RalmeNo.GeometryModel
 
                     // These are the start and end points found on the third entity's plan,
                     // measured as distances along it.
-                    Double x11 = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).PlanDefinition.ProjectPointOnPerpendicular(pt1).DistanceAlong;
-                    Double xn1 = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).PlanDefinition.ProjectPointOnPerpendicular(pt2).DistanceAlong;
-                    Double y11 = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).GetZAtDistance(x11);
+                    Double x11 = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.PlanDefinition.ProjectPointOnPerpendicular(pt1).DistanceAlong;
+                    Double xn1 = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.PlanDefinition.ProjectPointOnPerpendicular(pt2).DistanceAlong;
+                    Double y11 = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.GetZAtDistance(x11);
                     // The slope is sampled 0.001 before the start and 0.001 after the end, so that
                     // a grade break exactly at an end gives the outward grade.
-                    Double zz1 = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).ProfileDefinition.GetSlopeAtX(x11 - 0.001);
-                    Double ynn = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).GetZAtDistance(xn1);
-                    Double znn = ((ProfiledElement)this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement).ProfileDefinition.GetSlopeAtX(xn1 + 0.001);
+                    Double zz1 = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.ProfileDefinition.GetSlopeAtX(x11 - 0.001);
+                    Double ynn = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.GetZAtDistance(xn1);
+                    Double znn = this.ToUseLinearEntity3dParentLinearEntity2dInPlan.ActiveCompoundElement.ProfileDefinition.GetSlopeAtX(xn1 + 0.001);
 
                     // The cubic is fitted in local distance, from 0 to xn - x1, so it is later
                     // evaluated at nn, not at the station.

@@ -2140,8 +2140,8 @@ namespace Bentley.RalmeNo.GeometryModel
                                 // The line is extended by 1,000,000 at each end so that a
                                 // for-slope element lying beyond the segment between the two
                                 // points can still be hit.
-                                vertLine = (Line)((Line)vertLine).ExtendOrTrimBegin(1000000);
-                                vertLine = (Line)((Line)vertLine).ExtendOrTrimEnd(1000000);
+                                vertLine = (Line)vertLine.ExtendOrTrimBegin(1000000);
+                                vertLine = (Line)vertLine.ExtendOrTrimEnd(1000000);
                                 intersectionCol = toProjectPlanGeometry.Intersect(vertLine);
                                 if (intersectionCol.Count > 0)
                                 {
@@ -2300,7 +2300,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 pointOnThisCol.SetRangeByParam(localDistanece, thisRangeDistance);
                 if (pointOnThisCol.Count > 1)
                 {
-                    ProfileElement resultProfileForAll = (ProfileElement)Helpers.ApplyProfileAdjustment(pointOnThisCol.Profile, profileAdjustment);
+                    ProfileElement resultProfileForAll = Helpers.ApplyProfileAdjustment(pointOnThisCol.Profile, profileAdjustment);
                     resultProfileForAll = resultProfileForAll.GetShiftedProfileAlongX(offsetStartDistance);
                     resProfElements.Add(resultProfileForAll);
                 }
@@ -2335,8 +2335,8 @@ namespace Bentley.RalmeNo.GeometryModel
                                 if (lastLine.Intersect(nextLine).Count > 0)
                                 {
                                     DPoint3d intBothPt = lastLine.Intersect(nextLine)[0].PointOn1.Coordinates;
-                                    resProfElements[lastEl] = (ProfileElement)resProfElements[lastEl].ExtendOrTrimEndByPointByVerticalProjection(intBothPt);
-                                    resProfElements[i] = (ProfileElement)resProfElements[i].ExtendOrTrimBeginByPointByVerticalProjection(intBothPt);
+                                    resProfElements[lastEl] = resProfElements[lastEl].ExtendOrTrimEndByPointByVerticalProjection(intBothPt);
+                                    resProfElements[i] = resProfElements[i].ExtendOrTrimBeginByPointByVerticalProjection(intBothPt);
                                 }
                             }
                         }
@@ -2353,7 +2353,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         if (referenceLinearElement.StartPoint.Coordinates.DistanceXY(ptThis) < Helpers.DefaultPointToPointTolerance)
                         {
                             ptThis = new DPoint3d(referenceLinearElement.Length, 0);
-                            resProfElements[i] = (ProfileElement)resProfElements[i].ExtendOrTrimEndByPointByVerticalProjection(ptThis);
+                            resProfElements[i] = resProfElements[i].ExtendOrTrimEndByPointByVerticalProjection(ptThis);
                         }
                     }
                 }

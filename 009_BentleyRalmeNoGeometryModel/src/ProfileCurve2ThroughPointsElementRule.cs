@@ -99,7 +99,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Arc of circle goes to its own constructor; every other geometry value is built as a
             // parabola.
             if (CurveGeometry.Value == ProfileCurveGeometry.ArcOfCircle)
-                return (ProfileElement)ConstructCircularArc();
+                return ConstructCircularArc();
 
             // The tangent construction can return several candidates; an empty array means no
             // curve fits and null is returned.

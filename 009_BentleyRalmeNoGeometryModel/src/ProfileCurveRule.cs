@@ -464,12 +464,12 @@ namespace Bentley.RalmeNo.GeometryModel
                             // Otherwise null is returned.
                             if (alignment.Length > 0 && Math.Abs(alignment[0].SweepAngle) < Math.PI)
                                 {
-                                if ((alignment[0] as LinearElement).EndPoint.Coordinates.DistanceXY(pt) < 0.01)
+                                if (alignment[0].EndPoint.Coordinates.DistanceXY(pt) < 0.01)
                                     return alignment[0];
                                 }
                             if (alignment.Length > 1 && Math.Abs(alignment[1].SweepAngle) < Math.PI)
                                 {
-                                if ((alignment[1] as LinearElement).EndPoint.Coordinates.DistanceXY(pt) < 0.01)
+                                if (alignment[1].EndPoint.Coordinates.DistanceXY(pt) < 0.01)
                                     return alignment[1];
                                 }
                             return null;
@@ -521,12 +521,12 @@ namespace Bentley.RalmeNo.GeometryModel
                             ProfileCircularArc[] alignment = ProfileCircularArcConstructor.CreateTangentCircularArc(Helpers.ExtendElement(StartReferencedElement.BaseGeometry) as ProfileElement, circleCenter, pt);
                             if (alignment.Length > 0 && Math.Abs(alignment[0].SweepAngle) < Math.PI)
                                 {
-                                if ((alignment[0] as LinearElement).EndPoint.Coordinates.DistanceXY(pt) < 0.01)
+                                if (alignment[0].EndPoint.Coordinates.DistanceXY(pt) < 0.01)
                                     return alignment[0];
                                 }
                             if (alignment.Length > 1 && Math.Abs(alignment[1].SweepAngle) < Math.PI)
                                 {
-                                if ((alignment[1] as LinearElement).EndPoint.Coordinates.DistanceXY(pt) < 0.01)
+                                if (alignment[1].EndPoint.Coordinates.DistanceXY(pt) < 0.01)
                                     return alignment[1];
                                 }
                             return null;

@@ -768,7 +768,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // A non-zero back offset shifts the element vertically before solving, so the joining
             // point lies on the offset element.
             if (BackOffset.Value != 0)
-                backElement = backElement.GetOffsetProfile(BackOffset.Value) as ProfileElement;
+                backElement = backElement.GetOffsetProfile(BackOffset.Value);
 
             // Other element types fall through and produce no target.
             if (backElement is ProfileParabola)

@@ -318,7 +318,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 if (null != BackOffset && null != BackElement)
                 {
                     // A null offset or back element leaves the result null.
-                    linearScope = ((BackElement as ProfileEntity).BaseProfileGeometry as linear.ProfileElement).GetOffsetProfile(BackOffset.Value);
+                    linearScope = (BackElement as ProfileEntity).BaseProfileGeometry.GetOffsetProfile(BackOffset.Value);
                 }
                 if (linearScope is linear.ProfileComplex)
                 {
@@ -330,7 +330,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // A complex holding a single line string is used as that line string.
                     if (elms.Length == 1 && elms[0] is linear.ProfileLineString)
                     {
-                        linearScope = elms[0] as linear.ProfileElement;
+                        linearScope = elms[0];
                     }
                     else
                     {
@@ -1259,7 +1259,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // The signed length points the tangent toward increasing X when going forward
                     // and toward decreasing X otherwise.
                     double len = isForward ? linearTransitionLength : -linearTransitionLength;
-                    linear.ProfileElement[] t = (linear.ProfileElement[])linear.ProfileLineConstructor.CreateTangentLineWithLength(profileCurve, tempEnd, len);
+                    linear.ProfileElement[] t = linear.ProfileLineConstructor.CreateTangentLineWithLength(profileCurve, tempEnd, len);
                     foreach (var item in t)
                     {
                         // Candidates that cannot be trimmed to end at the trial point are dropped.

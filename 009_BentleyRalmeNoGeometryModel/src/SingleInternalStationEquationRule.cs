@@ -306,7 +306,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Target fillet rules are collected the same way as the source ones.
             foreach (var linearEntity in targetGeometricRule.LinearEntity2dInPlanList)
             {
-                FilletRule rule = (linearEntity as LinearEntity2dInPlan).GeometricRule as FilletRule;
+                FilletRule rule = linearEntity.GeometricRule as FilletRule;
                 if (rule != null)
                     targetFilletRules.Add(rule);
             }

@@ -111,7 +111,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // The status is looked up by tag first, and only then read as a geometric status.
                 if (GetTargetEntity<ObjectStatus>(requiredEntityTag) != null)
                 {
-                    currentStatus = GetTargetEntity<GeometricObjectStatus>((uint)requiredEntityTag);
+                    currentStatus = GetTargetEntity<GeometricObjectStatus>(requiredEntityTag);
                 }
 
                 // A status is created once per tag; later failures only move its sprite so

@@ -45,7 +45,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // Entries are stored as shallow copies, so later replacing the caller's entry object
             // does not change this rule.
             AddEntry((uint)EntryTag.StartPoint, startPoint.ShallowCopy());
-            AddEntry((uint)EntryTag.Radius, ((Entry)radius).ShallowCopy());
+            AddEntry((uint)EntryTag.Radius, radius.ShallowCopy());
             AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, endPoint.ShallowCopy());
             // The transition is set before CreateGeometry, because ConstructTarget reads it to
             // build the spiral.
@@ -243,8 +243,8 @@ namespace Bentley.RalmeNo.GeometryModel
             }
             // Reference comparison: passing the stored entry again does nothing, and a new entry
             // replaces it.
-            if ((Entry)EndPoint != (Entry)endPoint)
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndPoint, endPoint.ShallowCopy());
+            if (EndPoint != endPoint)
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndPoint, endPoint.ShallowCopy());
         }
 
         /// <summary>
@@ -257,8 +257,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 AddEntry((uint)EntryTag.StartPoint, startPoint.ShallowCopy());
                 return;
             }
-            if ((Entry)StartPoint != (Entry)startPoint)
-                ReplaceEntry((uint)EntryTag.StartPoint, (Entry)StartPoint, startPoint.ShallowCopy());
+            if (StartPoint != startPoint)
+                ReplaceEntry((uint)EntryTag.StartPoint, StartPoint, startPoint.ShallowCopy());
         }
 
         /// <summary>
@@ -268,11 +268,11 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (GetEntry((uint)EntryTag.Radius) == null)
             {
-                AddEntry((uint)EntryTag.Radius, ((Entry)radius).ShallowCopy());
+                AddEntry((uint)EntryTag.Radius, radius.ShallowCopy());
                 return;
             }
-            if ((Entry)Radius != (Entry)radius)
-                ReplaceEntry((uint)EntryTag.Radius, (Entry)Radius, ((Entry)radius).ShallowCopy());
+            if (Radius != radius)
+                ReplaceEntry((uint)EntryTag.Radius, Radius, radius.ShallowCopy());
         }
 
         /// <summary>
@@ -285,28 +285,28 @@ namespace Bentley.RalmeNo.GeometryModel
             Entry current = GetEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection);
             if (current == null)
             {
-                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ((Entry)sweepangle).ShallowCopy());
+                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, sweepangle.ShallowCopy());
                 return;
             }
             if (current is PointEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndPoint, ((Entry)sweepangle).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndPoint, sweepangle.ShallowCopy());
                 return;
             }
             if (current is DistanceEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcLength, ((Entry)sweepangle).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcLength, sweepangle.ShallowCopy());
                 return;
             }
             if (current is DirectionEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndDirection, ((Entry)sweepangle).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndDirection, sweepangle.ShallowCopy());
                 return;
             }
             // Reached only when the current entry is already an AngleEntry; an identical entry is
             // left in place.
-            if ((Entry)ArcSweepAngle != (Entry)sweepangle)
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcSweepAngle, ((Entry)sweepangle).ShallowCopy());
+            if (ArcSweepAngle != sweepangle)
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcSweepAngle, sweepangle.ShallowCopy());
         }
 
         /// <summary>
@@ -318,26 +318,26 @@ namespace Bentley.RalmeNo.GeometryModel
             Entry current = GetEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection);
             if (current == null)
             {
-                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ((Entry)length).ShallowCopy());
+                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, length.ShallowCopy());
                 return;
             }
             if (current is PointEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndPoint, ((Entry)length).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndPoint, length.ShallowCopy());
                 return;
             }
             if (current is AngleEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcSweepAngle, ((Entry)length).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcSweepAngle, length.ShallowCopy());
                 return;
             }
             if (current is DirectionEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndDirection, ((Entry)length).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndDirection, length.ShallowCopy());
                 return;
             }
-            if ((Entry)ArcLength != (Entry)length)
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcLength, ((Entry)length).ShallowCopy());
+            if (ArcLength != length)
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcLength, length.ShallowCopy());
         }
 
         /// <summary>
@@ -349,26 +349,26 @@ namespace Bentley.RalmeNo.GeometryModel
             Entry current = GetEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection);
             if (current == null)
             {
-                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ((Entry)endDirection).ShallowCopy());
+                AddEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, endDirection.ShallowCopy());
                 return;
             }
             if (current is PointEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndPoint, ((Entry)endDirection).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndPoint, endDirection.ShallowCopy());
                 return;
             }
             if (current is AngleEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcSweepAngle, ((Entry)endDirection).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcSweepAngle, endDirection.ShallowCopy());
                 return;
             }
             if (current is DistanceEntry)
             {
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)ArcLength, ((Entry)endDirection).ShallowCopy());
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, ArcLength, endDirection.ShallowCopy());
                 return;
             }
-            if ((Entry)EndDirection != (Entry)endDirection)
-                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, (Entry)EndDirection, ((Entry)endDirection).ShallowCopy());
+            if (EndDirection != endDirection)
+                ReplaceEntry((uint)EntryTag.EndPointOrLengthOrSweepAngleOrEndDirection, EndDirection, endDirection.ShallowCopy());
         }
 
         /// <summary>
@@ -384,7 +384,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// </summary>
         public override TransitionDefinition GetBackTransitionDefinition()
         {
-            return GetBackTransitionDefinition(m_backTransitionDefinition.Value, BackTransitionEntry, (RadiusEntry)null);
+            return GetBackTransitionDefinition(m_backTransitionDefinition.Value, BackTransitionEntry, null);
         }
 
         /// <summary>
@@ -422,14 +422,14 @@ namespace Bentley.RalmeNo.GeometryModel
         protected override void CheckIntegrity(ModelIntegrityReport report)
         {
             base.CheckIntegrity(report);
-            if ((Entry)Radius == null)
+            if (Radius == null)
                 report.AddLog(true, this, " : Missing Radius.");
-            if ((Entry)StartPoint == null)
+            if (StartPoint == null)
                 report.AddLog(true, this, " : Missing StartPoint.");
-            if ((Entry)BackOffset == null)
+            if (BackOffset == null)
                 report.AddLog(true, this, " : Missing BackOffset.");
             // Any one of the four end definitions is enough, since they share one entry tag.
-            if ((Entry)EndPoint == null && (Entry)ArcLength == null && (Entry)ArcSweepAngle == null && (Entry)EndDirection == null)
+            if (EndPoint == null && ArcLength == null && ArcSweepAngle == null && EndDirection == null)
                 report.AddLog(true, this, " : Missing EndPoint Or Length Or SweepAngle Or EndDirection.");
         }
 
@@ -489,7 +489,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             // The start coordinates are the projected point, not the raw start point, so the
             // spiral lies on the back element.
-            LinearElement transition = ((BaseTransitionLink)GetBackTransitionDefinition().SimpleTransitionLink).GetTransitionElement(projectedPoint.Coordinates, startRadius, endRadius, direction, Hand.Value);
+            LinearElement transition = GetBackTransitionDefinition().SimpleTransitionLink.GetTransitionElement(projectedPoint.Coordinates, startRadius, endRadius, direction, Hand.Value);
             if (transition != null)
                 BackElementConstrainedPoint.SetCoordinates(transition.StartPoint.Coordinates);
             else
@@ -523,7 +523,7 @@ namespace Bentley.RalmeNo.GeometryModel
         LinearElement IGeometryTagProvider.GetGeometryFromTag(GeometryTag tag)
         {
             // Reference comparison: only the shared Tags.BackTransition instance matches.
-            if ((object)tag == (object)Tags.BackTransition)
+            if (tag == Tags.BackTransition)
                 return GetBackTransitionGeometry();
             return null;
         }
