@@ -813,7 +813,7 @@ namespace Bentley
 
                         foreach (SurfaceEntity s in meshEntList)
                         {
-                            SurfaceEntity meshSurface = s as SurfaceEntity;
+                            SurfaceEntity meshSurface = s;
                             if (meshSurface is MeshSurfaceEntity)
                                 polyFaces.Add((meshSurface as MeshSurfaceEntity).Surface.Polyface);
                         }

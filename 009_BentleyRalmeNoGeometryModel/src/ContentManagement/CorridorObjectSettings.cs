@@ -114,13 +114,13 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
             // A null reference on the source keeps this object's current value instead of clearing
             // it.
             if (sourceCorridorObject.TopMeshObjectSettings != null)
-                TopMeshObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.TopMeshObjectSettings) as ObjectSettings;
+                TopMeshObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.TopMeshObjectSettings);
             if (sourceCorridorObject.BottomMeshObjectSettings != null)
-                BottomMeshObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.BottomMeshObjectSettings) as ObjectSettings;
+                BottomMeshObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.BottomMeshObjectSettings);
             if (sourceCorridorObject.MajorContourObjectSettings != null)
-                MajorContourObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.MajorContourObjectSettings) as ObjectSettings;
+                MajorContourObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.MajorContourObjectSettings);
             if (sourceCorridorObject.MinorContourObjectSettings != null)
-                MinorContourObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.MinorContourObjectSettings) as ObjectSettings;
+                MinorContourObjectSettings = ContentManagementModel.ContentManagementModel.AddObjectSettingsFromLibrary(targetObjectSpace, targetModel, libraryObjectSpace, sourceCorridorObject.MinorContourObjectSettings);
 
             // Templates are re-resolved against the target model's root file. If that model or its
             // root file is null, the setter does nothing and the template is not copied.

@@ -66,7 +66,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
             if (propertyType == PropertyIndex.ReverseStatus)
             {
-                (instanceData as BaseLinearEntity2dRule).ReverseStatus = (bool)value;
+                (instanceData as BaseLinearEntity2dRule).ReverseStatus = value;
             }
         }
         #endregion

@@ -67,7 +67,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 switch (properyType)
                 {
                     case PropertyIndex.NextTag:
-                        userTag.NextTag = (long)value;
+                        userTag.NextTag = value;
                         return;
                     case PropertyIndex.TagRange:
                         // The long is cast straight to DTMFeatureUserTagRange without a range
@@ -92,7 +92,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                 switch (properyType)
                 {
                     case PropertyIndex.NextTag:
-                        return (long)userTag.NextTag;
+                        return userTag.NextTag;
                     case PropertyIndex.TagRange:
                         return (long)userTag.TagRange;
                 }

@@ -233,7 +233,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             public override void RestoreObjectFrom (object obj)
                 {
                 base.RestoreObjectFrom (obj);
-                var gSnapShot = this as SnapShot;
+                var gSnapShot = this;
                 var dObj      = (GeometricEntity) obj;
                 dObj.GeometryClass = gSnapShot.m_geometryClass;
                 }

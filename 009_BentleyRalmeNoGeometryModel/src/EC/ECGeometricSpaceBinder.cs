@@ -40,7 +40,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                     // The class is abstract, so no factory is given and no GeometricSpace is
                     // created directly. Derived space classes supply their own factories.
                     m_class = ModelLightweightClass.CreateAbstract<GeometricSpace>(CLASS_GeometricSpace, ECClassBinder<ECEntityBinder>.Class);
-                    ModelLightweightClass modelLightweightClass = m_class as ModelLightweightClass;
+                    ModelLightweightClass modelLightweightClass = m_class;
                     // Marks the class with the model attribute through the shared helper.
                     ECHelpers.SetClassIsModelAttribute(modelLightweightClass);
 

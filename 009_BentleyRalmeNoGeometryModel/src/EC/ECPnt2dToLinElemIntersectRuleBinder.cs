@@ -232,7 +232,7 @@ namespace Bentley.RalmeNo.GeometryModel.EC
             switch ((PropertyIndex)propertyData)
             {
                 case PropertyIndex.IntersectionProductSign:
-                   (instanceData as Pnt2dToLinElemIntersectRule).IntersectionProductSign = (int)value;
+                   (instanceData as Pnt2dToLinElemIntersectRule).IntersectionProductSign = value;
                 break;
             }
         }

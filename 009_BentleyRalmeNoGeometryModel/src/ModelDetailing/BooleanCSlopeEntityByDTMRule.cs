@@ -103,7 +103,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
 		/// <param name="cslopeEntity">CSlope Entity.</param>
 		/// <param name="objectSpace">Object Space.</param>
 		public BooleanCSlopeEntityByDTMRule(CivilModel civilModel, ThreeDSpace threeDSpace, SurfaceEntity surfaceEntity, ConicSlopeEntity cslopeEntity, IObjectTracker objectSpace)
-			: base(civilModel, (SurfaceEntity)null, objectSpace)
+			: base(civilModel, null, objectSpace)
     {
       m_forceClosedBooleanMeshShape = true;
       if (null != cslopeEntity)

@@ -122,7 +122,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
             // ApplyBooleanResultToObject depends on that name to find the surface.
             string name = GetNextAvailableComponentName(prefixName, "");
             MeshSurfaceEntity meshSurfaceEntity = GetFeaturizedMeshSurfaceEntityFactory(name, featureFactory).CreateMeshSurfaceEntity(mesh);
-            AddMeshSurface((MeshSurfaceEntity)meshSurfaceEntity);
+            AddMeshSurface(meshSurfaceEntity);
         }
         internal void AddLinear3d(string prefixName, Bentley.RalmeNo.LinearGeometry.LinearElement lingstring, Model.IFeatureFactory featureFactory)
         {

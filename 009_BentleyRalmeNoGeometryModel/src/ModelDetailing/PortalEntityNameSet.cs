@@ -28,7 +28,7 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing
         {
             // The geometric space becomes the portal's context, and the set stores the portal
             // under the given name. The name set decides what happens on a duplicate name.
-            PortalEntity newEntity = new PortalEntity(geomSpace) as PortalEntity;
+            PortalEntity newEntity = new PortalEntity(geomSpace);
             return Add(name, newEntity) as PortalEntity;
         }
     }

@@ -1420,7 +1420,7 @@ namespace Bentley.RalmeNo.GeometryModel.Rail
 
             PlanSpace planSpace = this.Alignment.GeometricSpace as PlanSpace;
             if (planSpace != null)
-                retVal = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, (BaseConstrainedPointOwnerRule)this.CantRule, this.Alignment, lp);
+                retVal = planSpace.CreateConstrainedPointEntity2d(int.MaxValue, this.CantRule, this.Alignment, lp);
 
             return retVal;
             }

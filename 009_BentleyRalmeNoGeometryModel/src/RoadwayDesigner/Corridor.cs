@@ -679,7 +679,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         {
             if (this.BaseRule != null)
             {
-                LinearEntity baseRef = this.BaseRule.BaseHorizontal as LinearEntity;
+                LinearEntity baseRef = this.BaseRule.BaseHorizontal;
                 if (baseRef != null && baseRef.GeometryClass == GeometryClass.Construction)
                 {
                     yield return baseRef;
@@ -707,7 +707,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             }
             if (this.BaseRule != null)
             {
-                LinearEntity baseRef = this.BaseRule.BaseHorizontal as LinearEntity;
+                LinearEntity baseRef = this.BaseRule.BaseHorizontal;
                 if (baseRef != null && baseRef.GeometryClass == GeometryClass.Construction)
                 {
                     yield return baseRef;
@@ -2515,7 +2515,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
             foreach (GeometricEntityReference linkObject in GetGeometricEntityReferences(LinearEntity2dTag))
             {
-                LinearEntity3d geomEntity = (linkObject.ReferencedGeometricEntity as LinearEntity2dInPlan).ActiveLinearEntity3d as LinearEntity3d;
+                LinearEntity3d geomEntity = (linkObject.ReferencedGeometricEntity as LinearEntity2dInPlan).ActiveLinearEntity3d;
                 if (geomEntity != null)
                 {
                     yield return geomEntity;

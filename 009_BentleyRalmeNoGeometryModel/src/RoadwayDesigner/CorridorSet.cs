@@ -65,11 +65,11 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 {
                     if (cor.BaseRule.GetType() == typeof(CorridorRule))
                     {
-                        cor.CorridorRule.GetXml(objectSpace, irdDocument, (XmlNode)rdRootEle);
+                        cor.CorridorRule.GetXml(objectSpace, irdDocument, rdRootEle);
                     }
                     else
                     {
-                        cor.ApplyTemplateRule.GetXml(objectSpace, irdDocument, (XmlNode)rdRootEle);
+                        cor.ApplyTemplateRule.GetXml(objectSpace, irdDocument, rdRootEle);
                     }
                 }
             }
@@ -100,11 +100,11 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 // CorridorRule or GetType throws.
                 if (cor.CorridorRule.GetType() == typeof(CorridorRule))
                 {
-                    cor.CorridorRule.GetXml(objectSpace, irdDocument, (XmlNode)rdRootEle);
+                    cor.CorridorRule.GetXml(objectSpace, irdDocument, rdRootEle);
                 }
                 else
                 {
-                    cor.ApplyTemplateRule.GetXml(objectSpace, irdDocument, (XmlNode)rdRootEle);
+                    cor.ApplyTemplateRule.GetXml(objectSpace, irdDocument, rdRootEle);
                 }
             }
             return irdDocument.OuterXml;

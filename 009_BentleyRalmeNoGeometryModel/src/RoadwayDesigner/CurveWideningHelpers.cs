@@ -21,7 +21,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         public static void LoadTable(String wideningTableFileName, IList wideningTable, ref bool useCant)
         {
             useCant = false;
-            string pathName = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetDmsPath(wideningTableFileName);
+            string pathName = RDManager.Instance.GetDmsPath(wideningTableFileName);
             if (File.Exists(pathName))
             {
                 using (StreamReader reader = new StreamReader(pathName))
@@ -194,7 +194,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                                                 /// 
                                                 int geomIndex = begin;
 
-                                                double cant = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).ComputeCantByIndex(baseHorizontalName, geomIndex);
+                                                double cant = RDManager.Instance.ComputeCantByIndex(baseHorizontalName, geomIndex);
                                                 crvInfo.AppliedCant = cant;
                                             }
                                         }
@@ -226,7 +226,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                                                 /// 
                                                 int geomIndex = ii;
 
-                                                double cant = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).ComputeCantByIndex(baseHorizontalName, geomIndex);
+                                                double cant = RDManager.Instance.ComputeCantByIndex(baseHorizontalName, geomIndex);
                                                 if (Math.Abs(cant) > Math.Abs(crvInfo.AppliedCant))
                                                 {
                                                     crvInfo.AppliedCant = cant; /// Store the max cant for this curve set  
@@ -277,7 +277,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
         public static void AddPointControls(CurveWidening curveWidening, IObjectTracker objectSpace, IList curveInfoArray, IList wideningTable, bool useCant, IList pointControlRules)
         {
-            TemplatePointData templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;
+            TemplatePointData templateDictionary = RDManager.Instance.GetTemplatePointData;
             ObjectKey baseObjectKey = objectSpace.GetObjectKey(curveWidening.CorridorRule.TargetCorridor);            
             if (baseObjectKey != null)
             {
@@ -514,7 +514,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
         private static void AddControls(CurveWidening curveWidening, IObjectTracker objectSpace, double dWidth, CurveSetInfo crvInfo, IList pointControlRules)
         {
-            TemplatePointData templateDictionary = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetTemplatePointData;            
+            TemplatePointData templateDictionary = RDManager.Instance.GetTemplatePointData;            
             ObjectKey baseObjectKey = objectSpace.GetObjectKey(curveWidening.CorridorRule.TargetCorridor);            
             if (baseObjectKey != null)
             {

@@ -102,7 +102,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // Returns null when the reference surface is unset; throws if the element's rule is
             // not a ParametricConstraintRule, because the cast result is dereferenced without a
             // check.
-            get { return ((this.BaseCorridorElementRule as ParametricConstraintRule).ReferenceSurfaceEntity) as SurfaceEntity; }
+            get { return (this.BaseCorridorElementRule as ParametricConstraintRule).ReferenceSurfaceEntity; }
             set { (this.BaseCorridorElementRule as ParametricConstraintRule).SetReferenceSurfaceEntity(value); }
         }
 

@@ -1385,7 +1385,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                         // and controlParentName pair, when present.
                         if (Cant != null && Cant.Alignment != null)
                         {
-                            objectKey = objectSpace.GetObjectKey(Cant.Alignment as Entity);
+                            objectKey = objectSpace.GetObjectKey(Cant.Alignment);
                             if (objectKey != null)
                             {
                                 xmlEleHVControl.SetAttribute("oidControlParent", objectSpace.GetDynamicInstanceId(objectKey));

@@ -341,7 +341,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
                 GeometricEntity geometricEntity = changeInfo.CLRObject as GeometricEntity;
                 // Ignore changes to entities embedded in the corridor unless they are one of the referenced entities.
                 hasImpact = (geometricEntity == null
-                    || ((Bentley.RalmeNo.Model.Entity)geometricEntity).EmbeddingComponent != ReferenceCorridor
+                    || geometricEntity.EmbeddingComponent != ReferenceCorridor
                     || geometricEntity == ReferenceFeature
                     || geometricEntity == ReferencePartialHorizontal
                     || geometricEntity == ReferencePlanEntity

@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
         {
             // Adding an entity that is already present does nothing, so Add never leaves two
             // copies. InsertAt and Replace make no such check.
-            if (!((IList)m_aliasList).Contains(alias))
+            if (!m_aliasList.Contains(alias))
 
             {
                 m_aliasList.Add(alias);

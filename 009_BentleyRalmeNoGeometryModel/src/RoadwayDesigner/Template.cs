@@ -47,7 +47,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // Value must be set first because ID is read from it, and the library must be set
             // before the path lookup below. The fragment is upgraded before it is stored, so Value
             // may differ from the text passed in.
-            Value = ((Civil.RoadwayDesigner.RoadwayDesigner)Civil.RoadwayDesigner.RDManager.Instance).UpgradeTemplate(templateXMLFragment, isImperialUnits, false, bTemplateIsOHLStructure);
+            Value = Civil.RoadwayDesigner.RDManager.Instance.UpgradeTemplate(templateXMLFragment, isImperialUnits, false, bTemplateIsOHLStructure);
             if (bTemplateIsOHLStructure)
                 m_templateLibrary = TemplateHelpers.GetDefaultOHLStructureLibraryPath();
             else
@@ -85,7 +85,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
             // The existing template's XML is upgraded again, with imperial units off and the
             // caller's display-point choice. The library and path are copied from it rather than
             // looked up.
-            Value = ((Civil.RoadwayDesigner.RoadwayDesigner)Civil.RoadwayDesigner.RDManager.Instance).UpgradeTemplate(existingTemplate.Value, false, bUseDisplayPoints, bTemplateIsOHLStructure);
+            Value = Civil.RoadwayDesigner.RDManager.Instance.UpgradeTemplate(existingTemplate.Value, false, bUseDisplayPoints, bTemplateIsOHLStructure);
             //It is not supported to export templates outside of the current Template library so the LibraryPath is the same as the existing template
             m_templateLibrary = existingTemplate.LibraryPath;
             m_templatePath = existingTemplate.Path;

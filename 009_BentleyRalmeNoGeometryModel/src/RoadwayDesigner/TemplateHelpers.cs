@@ -46,12 +46,12 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 		/// </summary>
 		private static string ValidateTemplateLibraryPath(string libPath)
         {
-			libPath = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetDmsPath(libPath);
+			libPath = RDManager.Instance.GetDmsPath(libPath);
 
 			if (!File.Exists(libPath))
             {
 				libPath = GetDefaultTemplateLibraryPath();                
-				libPath = ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetDmsPath(libPath);
+				libPath = RDManager.Instance.GetDmsPath(libPath);
 			}
 
             return libPath;
@@ -119,7 +119,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
         public static string GetActiveTemplate(string libaryPath)
         {
-            return ((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).GetActiveTemplate(libaryPath);          
+            return RDManager.Instance.GetActiveTemplate(libaryPath);          
         }
 
         /// <summary>

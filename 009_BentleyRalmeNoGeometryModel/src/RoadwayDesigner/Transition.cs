@@ -186,7 +186,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner
 
                 // The seed XML goes through the RoadwayDesigner singleton, and only its returned
                 // string is stored. This depends on RDManager.Instance being that concrete type.
-                XmlFragmentHolder.ObjectReference = new XMLFragment(((Bentley.Civil.RoadwayDesigner.RoadwayDesigner)RDManager.Instance).InitializeTransition(xmlDoc.InnerXml));
+                XmlFragmentHolder.ObjectReference = new XMLFragment(RDManager.Instance.InitializeTransition(xmlDoc.InnerXml));
             }
         }
 

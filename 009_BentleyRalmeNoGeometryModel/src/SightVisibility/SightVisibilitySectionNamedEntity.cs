@@ -27,12 +27,12 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
     /// </summary>
     private const double ELEVATION_NOT_FOUND = double.MinValue;
 
-    private IObjectHolder m_threeDspace = (IObjectHolder)new ObjectHolder();
-    private IObjectHolder m_centerlineRefAlignmentHolder = (IObjectHolder)new ObjectHolder();
-    private IObjectHolder m_eyeRefAlignmentHolder = (IObjectHolder)new ObjectHolder();
-    private IObjectHolder m_objectRefAlignmentHolder = (IObjectHolder)new ObjectHolder();
-    private IObjectHolder m_surfaceHolder = (IObjectHolder)new ObjectHolder();
-    private IObjectHolder m_designSurfaceHolder = (IObjectHolder)new ObjectHolder();
+    private IObjectHolder m_threeDspace = new ObjectHolder();
+    private IObjectHolder m_centerlineRefAlignmentHolder = new ObjectHolder();
+    private IObjectHolder m_eyeRefAlignmentHolder = new ObjectHolder();
+    private IObjectHolder m_objectRefAlignmentHolder = new ObjectHolder();
+    private IObjectHolder m_surfaceHolder = new ObjectHolder();
+    private IObjectHolder m_designSurfaceHolder = new ObjectHolder();
     private string m_xmlFragment = string.Empty;
 
     // sight line storage locations/counters
@@ -259,7 +259,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
       get { return this.m_surfaceHolder.ObjectReference as SurfaceEntity; }
       internal set
       {
-        m_surfaceHolder.ObjectReference = value as SurfaceEntity;
+        m_surfaceHolder.ObjectReference = value;
       }
     }
     /// <summary>
@@ -270,7 +270,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
       get { return this.m_designSurfaceHolder.ObjectReference as SurfaceEntity; }
       internal set
       {
-        m_designSurfaceHolder.ObjectReference = value as SurfaceEntity;
+        m_designSurfaceHolder.ObjectReference = value;
       }
     }
 
@@ -282,7 +282,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
       get { return this.CenterlineLinearEntityHolder.ObjectReference as LinearEntity2dInPlan; }
       internal set
       {
-        CenterlineLinearEntityHolder.ObjectReference = value as LinearEntity2dInPlan;
+        CenterlineLinearEntityHolder.ObjectReference = value;
       }
     }
 
@@ -294,7 +294,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
       get { return this.EyePositionLinearEntityHolder.ObjectReference as LinearEntity2dInPlan; }
       internal set
       {
-        EyePositionLinearEntityHolder.ObjectReference = value as LinearEntity2dInPlan;
+        EyePositionLinearEntityHolder.ObjectReference = value;
       }
     }
 
@@ -306,7 +306,7 @@ namespace Bentley.RalmeNo.GeometryModel.SightVisibility
       get { return this.ObjectPositionLinearEntityHolder.ObjectReference as LinearEntity2dInPlan; }
       internal set
       {
-        ObjectPositionLinearEntityHolder.ObjectReference = value as LinearEntity2dInPlan;
+        ObjectPositionLinearEntityHolder.ObjectReference = value;
       }
     }
     /// <summary>

@@ -963,7 +963,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 			IFormattingProvider formattingProvider = FormattingProvidersManager.Instance["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"];
 			Stationing stationing = ( baseline.StationingEntity != null ) ? baseline.StationingEntity.Stationing : null;
 		
-			return ( string ) formattingProvider.FormatValue ( chainage, stationing );
+			return formattingProvider.FormatValue ( chainage, stationing );
 		}
 		
 		//******************************************************************************
@@ -1382,7 +1382,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 			{
 				// The distance is rounded to a whole unit before formatting, and any text after a
 				// '.' is dropped. This lets names match even when distances differ by a fraction.
-				stationString = FormattingProvidersManager.Instance["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"].FormatValue ( Math.Round ( distanceEntry.Value ), horizontal != null && horizontal.StationingEntity != null ? horizontal.StationingEntity.Stationing : null ) as string;
+				stationString = FormattingProvidersManager.Instance["{8DF6E6DF-7CFF-4c3a-B34C-EB36DA62B4A1}"].FormatValue ( Math.Round ( distanceEntry.Value ), horizontal != null && horizontal.StationingEntity != null ? horizontal.StationingEntity.Stationing : null );
 				
 				if ( stationString.Contains ( "." ) )
 					return stationString.Substring ( 0, stationString.IndexOf ( "." ) );
@@ -1415,7 +1415,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 	
 			if ( transitionNC != null )
 			{
-				name= ((NamedEntity)super).Name;
+				name= super.Name;
 				name		+= " - " + GetStationForPointName ( super.BaseHorizontal, transitionNC.DistanceEntry );
 				// Transitions on other lanes are found by name, built as lane name, " - ", and the
 				// whole station. This relies on transitions being named this way when they were
@@ -1426,21 +1426,21 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 						
 			if ( transitionSR != null )
 			{
-				name= ((NamedEntity)super).Name;
+				name= super.Name;
 				name		+= " - " + GetStationForPointName ( super.BaseHorizontal, transitionSR.DistanceEntry );
 				super.GetTransitionByName ( name, ref lowSr );
 			}
 
 			if ( transitionRC != null )
 			{
-				name= ((NamedEntity)super).Name;
+				name= super.Name;
 				name		+= " - " + GetStationForPointName ( super.BaseHorizontal, transitionRC.DistanceEntry );
 				super.GetTransitionByName ( name, ref lowRc );
 			}
 						
 			if ( transitionFS != null )
 			{
-				name= ((NamedEntity)super).Name;
+				name= super.Name;
 				name		+= " - " + GetStationForPointName ( super.BaseHorizontal, transitionFS.DistanceEntry );
 				super.GetTransitionByName ( name, ref lowFs );
 			}
@@ -2524,7 +2524,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 		{
 			if ( super != null && corridorRule != null && objectSpace != null )
 			{
-				List<PointControl> pointControls = super.GetRelatedPointControls ( (IObjectTracker)objectSpace, corridorRule );
+				List<PointControl> pointControls = super.GetRelatedPointControls ( objectSpace, corridorRule );
 				
 				if ( pointControls != null && pointControls.Count > 0 )
 					return true;
@@ -3094,7 +3094,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 		{
 			if ( super != null && corridorRule != null && objectSpace != null )
 			{
-				List<PointControl> pointControls = super.GetRelatedPointControls ( (IObjectTracker)objectSpace, corridorRule );
+				List<PointControl> pointControls = super.GetRelatedPointControls ( objectSpace, corridorRule );
 				
 				foreach ( PointControl pc in pointControls )
 				{
@@ -3250,7 +3250,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 												
 												if ( addedPoint != null )
 												{
-													((IObjectTracker)objectSpace).PersistChanges ( addedPoint );
+													objectSpace.PersistChanges ( addedPoint );
 													addedPoints.Add ( addedPoint );
 												}											
 											}
@@ -3262,7 +3262,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 					}
 				}
 			
-				((IObjectTracker)objectSpace).PersistChanges ( corridorRule );
+				objectSpace.PersistChanges ( corridorRule );
 			}
 		}
 		

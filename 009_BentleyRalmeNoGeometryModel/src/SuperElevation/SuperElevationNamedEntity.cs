@@ -119,7 +119,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 if (ParentSuperElevationSectionRule == null)
                     return null;
 
-                return ParentSuperElevationSectionRule.BaseHorizontal as LinearEntity2d;
+                return ParentSuperElevationSectionRule.BaseHorizontal;
             }
         }
 

@@ -44,12 +44,12 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
         public SuperElevationControlLineNamedEntity Add(string name, SuperElevationControlLineNamedEntity super)
             {
-            return base.Add(name, (NamedEntity)super) as SuperElevationControlLineNamedEntity;
+            return base.Add(name, super) as SuperElevationControlLineNamedEntity;
             }
 
         public SuperElevationShoulderNamedEntity Add(string name, SuperElevationShoulderNamedEntity super)
             {
-            return base.Add(name, (NamedEntity)super) as SuperElevationShoulderNamedEntity;
+            return base.Add(name, super) as SuperElevationShoulderNamedEntity;
             }
 
         ///<summary>

@@ -104,7 +104,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     return null;
                 }
 
-                return Rule.BaseHorizontal as LinearEntity2d;
+                return Rule.BaseHorizontal;
             }
         }
 

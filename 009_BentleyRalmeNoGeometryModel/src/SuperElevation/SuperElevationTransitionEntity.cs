@@ -582,7 +582,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
                     // A parent named A with a point named B gives "A - B". Without a parent the
                     // result is empty, not null.
-                    return ((NamedEntity)ParentSuperElevation).Name + " - " + InternalName;
+                    return ParentSuperElevation.Name + " - " + InternalName;
                 }
 
                 return string.Empty;

@@ -1002,7 +1002,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
             if (null != converter && null != DistanceConstraintTypeEntry)
             {
-                return ((TypeConverter)converter).ConvertToString(DistanceConstraintTypeEntry.Value);
+                return converter.ConvertToString(DistanceConstraintTypeEntry.Value);
             }
             return string.Empty;
         }
@@ -1017,7 +1017,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 
             if (null != converter && null != SlopeConstraintTypeEntry)
             {
-                return ((TypeConverter)converter).ConvertToString(SlopeConstraintTypeEntry.Value);
+                return converter.ConvertToString(SlopeConstraintTypeEntry.Value);
             }
             return string.Empty;
         }
@@ -1174,7 +1174,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 // Converts the localized text back to an enum value. A null result sets the type
                 // to None.
-                object convertedvalue = ((TypeConverter)converter).ConvertFromString(value);
+                object convertedvalue = converter.ConvertFromString(value);
                 if (null != convertedvalue)
                 {
                     // Creates the option entry if it is missing; otherwise the existing entry is
@@ -1209,7 +1209,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             {
                 // Converts the localized text back to an enum value. A null result sets the type
                 // to None.
-                object convertedvalue = ((TypeConverter)converter).ConvertFromString(value);
+                object convertedvalue = converter.ConvertFromString(value);
                 if (null != convertedvalue)
                 {
                     if (null == SlopeConstraintTypeEntry)

@@ -685,7 +685,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             m_logWriter = new SuperElevationHelpers.LogFileWriter();
 
             m_logWriter.CurrentElement = m_logWriter.RootElement;
-            m_logWriter.AddAttributeToCurrent("sectionName", ((NamedEntity)m_rule.TargetSuperElevationSection).Name);
+            m_logWriter.AddAttributeToCurrent("sectionName", m_rule.TargetSuperElevationSection.Name);
 
             string calculationUnits = "";
             if (Units.LengthUnit == UnitType.Foot)
@@ -924,9 +924,9 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     // CreateSuperelevationTransitions then fails on this curve set.
                     SuperElevationNamedEntity superelevationNamedEntity = null;
 
-                    if (((NamedEntitySet)Rule.SuperElevationNameSet).ExistName(outsideLane.Name))
+                    if (Rule.SuperElevationNameSet.ExistName(outsideLane.Name))
                     {
-                        superelevationNamedEntity = ((NamedEntitySet)Rule.SuperElevationNameSet).Get(outsideLane.Name) as SuperElevationNamedEntity;
+                        superelevationNamedEntity = Rule.SuperElevationNameSet.Get(outsideLane.Name) as SuperElevationNamedEntity;
                     }
                     OutsideLaneResult.superelevation = superelevationNamedEntity;
 
@@ -1621,7 +1621,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                         SuperElevationHelpers.LaneInfo lane = parentLaneSet.LaneSet[i];
                         // Assumes every lane has a superelevation entity with its name. A missing
                         // one throws here.
-                        SuperElevationNamedEntity name = ((NamedEntitySet)Rule.SuperElevationNameSet).Get(lane.Name) as SuperElevationNamedEntity;
+                        SuperElevationNamedEntity name = Rule.SuperElevationNameSet.Get(lane.Name) as SuperElevationNamedEntity;
                         name.CopyTransitions2(outsideTransitions, startOfSection, endOfSection, outsideLaneCurveSet.superCurveInfo.m_bUseRunoutLength, lane, curveID, transitionType, nonLinearLength, TransitionOptions.StartInsideLaneRotationWithOutside, outsideLaneCurveSet.dNormalCrown);
                     }
                 }
@@ -1630,7 +1630,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                     for (int i = parentLaneSet.LaneSet.Count - 2; i >= 0; i--)
                     {
                         SuperElevationHelpers.LaneInfo lane = parentLaneSet.LaneSet[i];
-                        SuperElevationNamedEntity name = ((NamedEntitySet)Rule.SuperElevationNameSet).Get(lane.Name) as SuperElevationNamedEntity;
+                        SuperElevationNamedEntity name = Rule.SuperElevationNameSet.Get(lane.Name) as SuperElevationNamedEntity;
                         name.CopyTransitions2(outsideTransitions, startOfSection, endOfSection, outsideLaneCurveSet.superCurveInfo.m_bUseRunoutLength, lane, curveID, transitionType, nonLinearLength, TransitionOptions.StartInsideLaneRotationWithOutside, outsideLaneCurveSet.dNormalCrown);
                     }
                 }

@@ -109,7 +109,7 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
             Dictionary<double, double> map = null;
             // The map goes from an arc start station to a design speed. Key −1 holds the default
             // speed.
-            map = GeometricModel.GetDesignSpeeds.Invoke(parent.Rule.BaseHorizontal as LinearEntity2d);
+            map = GeometricModel.GetDesignSpeeds.Invoke(parent.Rule.BaseHorizontal);
             foreach (ArcInfo nextArc in curveInfo.Arcs)
             {
                 parent.LogWriter.CurrentElement = xmlGlobalVariables;

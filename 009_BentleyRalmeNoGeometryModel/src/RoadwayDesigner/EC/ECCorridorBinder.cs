@@ -213,7 +213,7 @@ namespace Bentley.RalmeNo.GeometryModel.RoadwayDesigner.EC
                 relation.RelatedDirection == RelatedInstanceDirection.Backward)
             {
                 Corridor element = (Corridor)instance;
-                return (IList)element.DTMPropertiesLink;
+                return element.DTMPropertiesLink;
             }
             return null;
         }
