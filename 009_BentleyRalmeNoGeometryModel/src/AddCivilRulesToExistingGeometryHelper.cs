@@ -1386,7 +1386,7 @@ namespace Bentley.RalmeNo.GeometryModel
             List<ProfileElement> outputCplxComponents = new List<ProfileElement>();
             foreach (var element in newCplxComponents)
                 {
-                Bentley.RalmeNo.LinearGeometry.ProfileElement pElement = element as Bentley.RalmeNo.LinearGeometry.ProfileElement;
+                Bentley.RalmeNo.LinearGeometry.ProfileElement pElement = element;
                 if (pElement != null)
                     {
                     if (pElement.StartPoint.Coordinates.X > pElement.EndPoint.Coordinates.X)
@@ -2585,7 +2585,7 @@ namespace Bentley.RalmeNo.GeometryModel
             OptionEntry<ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection> type = new OptionEntry<ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection>(parabola != null ? ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection.Parabola : ProfileCurveBetweenElementsRule.VerticalCurveTypeSelection.Circular);
             ProfileCurveBetweenElementsRule firstProfileBetweenCurve = new ProfileCurveBetweenElementsRule(context.CivilModel, backElement, DeltaZEntry.CreateForUI(0), aheadElement, DeltaZEntry.CreateForUI(0), null, null, kValue, crestSag, type, extendOrTrim, context.ProfileEntityFactory, context.GetConstrainedPointEntity2dFactory());
             Bentley.RalmeNo.LinearGeometry.ProfileElement calCurve = firstProfileBetweenCurve.TargetLinearEntity.BaseGeometry as Bentley.RalmeNo.LinearGeometry.ProfileElement;
-            if (DoElementsMatch(curveCopy, calCurve as Bentley.RalmeNo.LinearGeometry.ProfileElement))
+            if (DoElementsMatch(curveCopy, calCurve))
                 {
                 context.ObjectSpace.PersistChanges(firstProfileBetweenCurve);
                 var backEtePoints = firstProfileBetweenCurve.SetBackElementExtendOrTrimRule();

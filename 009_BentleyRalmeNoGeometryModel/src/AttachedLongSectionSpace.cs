@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.GeometryModel
             {
                 // Scratch list required by CreateShadow; its contents are discarded.
                 List<GeometricEntity> theirShadows = new List<GeometricEntity>();
-                shadow = (LinearEntity2dInPlan)linear.CreateShadow(theirShadows);
+                shadow = linear.CreateShadow(theirShadows);
             }
             return shadow as LinearEntity2dInPlanShadow;
         }

@@ -105,7 +105,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 IEnumerator<GeometricEntity> IEnumerable<GeometricEntity>.GetEnumerator()
                     {
-                    return m_innerList.GetEnumerator() as IEnumerator<GeometricEntity>;
+                    return m_innerList.GetEnumerator();
                     }
 
                 #endregion
@@ -1319,7 +1319,7 @@ namespace Bentley.RalmeNo.GeometryModel
             foreach (GeometricEntity selfEntity in this.GetInternalEntities())
                 {
                 yield return selfEntity;
-                foreach (Entity dependentOfEntity in ((Entity)selfEntity).GetEntitiesThatWillBeDeletedWithMe())
+                foreach (Entity dependentOfEntity in selfEntity.GetEntitiesThatWillBeDeletedWithMe())
                     {
                     yield return dependentOfEntity;
                     }
@@ -1511,7 +1511,7 @@ namespace Bentley.RalmeNo.GeometryModel
             Logger.Log.debug(message + "==>");
             foreach (T ent in list)
                 {
-                Entity e = (Entity)ent;
+                Entity e = ent;
                 Logger.Log.debug("    {0} : [{1}] {2}", index++, e.DebugID, e.GetType());
                 }
             Logger.Log.debug("=====================================================================");
@@ -1802,7 +1802,7 @@ namespace Bentley.RalmeNo.GeometryModel
                             AddEmbeddedElement(geometricEntity, CivilCellTags.TAG_InternalEntity);
                             if (!geometricEntity.IsNamedByInheritence)
                                 {
-                                string entityName = ((Bentley.RalmeNo.Model.NamedEntity)geometricEntity).Name;
+                                string entityName = geometricEntity.Name;
                                 if (!string.IsNullOrEmpty(entityName))
                                     {
                                     if (linearEntity2D != null)
@@ -2194,7 +2194,7 @@ namespace Bentley.RalmeNo.GeometryModel
             Dictionary<GeometricEntity, GeometricEntity> shadowOfMap = new Dictionary<GeometricEntity, GeometricEntity>();
             foreach (LinearEntity2dInPlanShadow entity in GetShadowEntities())
                 {
-                LinearEntity2dInPlanShadow shadow = entity as LinearEntity2dInPlanShadow;
+                LinearEntity2dInPlanShadow shadow = entity;
                 if (shadow == null)
                     {
                     errorMessage = "Invalid shadow entity.";

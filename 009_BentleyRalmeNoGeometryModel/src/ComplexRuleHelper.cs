@@ -1082,7 +1082,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (intervalDefinition != null && intervalDefinition.BaseElement != null)
             {
                 ComplexRuleEntry replacedAtBackEntry = null;
-                LinearEntity2d originalBackElement = intervalDefinition.BaseElement as LinearEntity2d;
+                LinearEntity2d originalBackElement = intervalDefinition.BaseElement;
                 LinearEntity2d backOut = null;
                 LinearEntity2d backIn = null;
                 replacedAtBackEntry = originalBackElement.GetSplitIntervals(this.m_parentRule, intervalDefinition, out backOut, out backIn);

@@ -289,7 +289,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                 // Last element of the nested list; for a single-entry list this is the same entry
                 // that StartEntity returns.
-                return linearEntityList[linearEntityList.Count - 1] as ComplexRuleEntry;
+                return linearEntityList[linearEntityList.Count - 1];
             }
         }
 

@@ -99,7 +99,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             if (Rule != null)
             {
-                Rule.RemoveBySourceUserTag(this.UserTag, objectSpace as IObjectTracker);
+                Rule.RemoveBySourceUserTag(this.UserTag, objectSpace);
                 // save the changes in the rule so that refreshes of the DTM will not cause the elements to get re-included
                 if (objectSpace != null)
                     objectSpace.PersistChanges(Rule);
@@ -166,7 +166,7 @@ namespace Bentley.RalmeNo.GeometryModel
             DTMEntityByElementsRule   rule             = Rule;
             // clear any status associated with the target dtm entity and this source
             if (rule != null)
-                rule.RemoveBySourceUserTag(this.UserTag, objectSpace as IObjectTracker);
+                rule.RemoveBySourceUserTag(this.UserTag, objectSpace);
 
             DTM                       dtm              = TargetDTMEntity.DTM;
             // The extents are taken before the surface may be replaced, so that an empty result

@@ -276,7 +276,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     // Collects the first vertex of each point feature into pointArray.
                     // LinearFeatureCallback then uses this list and removes points from it as they
                     // are matched.
-                    filterDTM.BrowsePointFeatures(criteria, PointFeatureCallback, (Object)pointArray);
+                    filterDTM.BrowsePointFeatures(criteria, PointFeatureCallback, pointArray);
 
 
                     if (numElemsScanned > 0)

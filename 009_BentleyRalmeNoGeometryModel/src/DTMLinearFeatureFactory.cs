@@ -61,7 +61,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public DTMLinearFeatureFactory(IObjectSpace objectSpace, BaseGCS targetGCS)
         {
-            m_objectSpace = (IObjectSpace)objectSpace.GetIsolated();
+            m_objectSpace = objectSpace.GetIsolated();
             m_targetGCS = targetGCS;
 
             m_featureFactory = new DefaultFeatureFactory();
@@ -501,10 +501,10 @@ namespace Bentley.RalmeNo.GeometryModel
                         // The isolated space is taken before Dispose, which disposes and nulls
                         // m_objectSpace and drops the models; everything is rebuilt against the
                         // new space, so no entity from an earlier pack may be used afterwards.
-                        IObjectSpace os = (IObjectSpace)m_objectSpace.GetIsolated();
+                        IObjectSpace os = m_objectSpace.GetIsolated();
 
                         Dispose();
-                        m_objectSpace = os as IObjectSpace;
+                        m_objectSpace = os;
 
                         m_featureFactory = new DefaultFeatureFactory();
                         SetUpModels();
@@ -560,12 +560,12 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     m_objectSpace.PersistBulk();
                     m_objectSpace.PersistTransients();
-                    IObjectSpace tempSpace = (IObjectSpace)m_objectSpace.GetIsolated();
+                    IObjectSpace tempSpace = m_objectSpace.GetIsolated();
 
                     // Dispose clears m_objectSpace, the feature factory and the models, so all
                     // three are recreated before the next action runs.
                     Dispose();
-                    m_objectSpace = tempSpace as IObjectSpace;
+                    m_objectSpace = tempSpace;
 
                     m_featureFactory = new DefaultFeatureFactory();
                     SetUpModels();

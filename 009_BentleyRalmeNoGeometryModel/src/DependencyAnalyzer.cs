@@ -476,7 +476,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 debug(message + "==>");
                 foreach (T item in list)
                 {
-                    Entity item2 = (Entity)item;
+                    Entity item2 = item;
                     LogObject(string.Format("    {0}", i++), item2);
                 }
                 debug("=====================================================================");

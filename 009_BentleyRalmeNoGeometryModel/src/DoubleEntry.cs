@@ -175,7 +175,7 @@ namespace Bentley.RalmeNo.GeometryModel
             if (planSpace == null) return;
 
             // This rule is passed as the owner of the new point.
-            planSpace.CreateConstrainedPointEntity2d(tag, this, (LinearEntity2d)refGeom, pt3d, false, parameter);
+            planSpace.CreateConstrainedPointEntity2d(tag, this, refGeom, pt3d, false, parameter);
         }
 
         /// <summary>

@@ -203,7 +203,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (WillInheritNameOfEntityIRepresent && RepresentationOf != null)
             {
-                return ((NamedEntity) RepresentationOf).NamedEntitySet;
+                return RepresentationOf.NamedEntitySet;
             }
             return base.GetNamedEntitySet();
         }
@@ -212,7 +212,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (WillInheritNameOfEntityIRepresent && RepresentationOf != null)
             {
-                return ((NamedEntity)RepresentationOf).Name;
+                return RepresentationOf.Name;
             }
             return base.GetName();
         }
@@ -485,7 +485,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             // Throws when the type has no registered class. Every instance made here gets a new
             // sync id, so copies never share ids with their sources.
-            TypedLightweightClass ecClass = (TypedLightweightClass) objectTracker.GetECClass(type);
+            TypedLightweightClass ecClass = objectTracker.GetECClass(type);
 
             if (ecClass == null)
             {
@@ -794,7 +794,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         }
 
 
-                        NamedEntity namedEntity = featurizedEntity as NamedEntity;
+                        NamedEntity namedEntity = featurizedEntity;
                         // A named entity whose name set is neither mapped nor being copied gets
                         // its set mapped to the target model's set of the same kind. Names then
                         // land in the target model's set.
@@ -1075,7 +1075,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearEntity2dInPlan entityToCopy2d = entityToCopy as LinearEntity2dInPlan;
                 if (entityToCopy2d != null && entityToCopy2d.IsGeneratedFrom3d == true)
                 {
-                    AddAdditionalRoots(rootEntities, (GeometricEntity)entityToCopy2d.ActiveLinearEntity3d, noRule);
+                    AddAdditionalRoots(rootEntities, entityToCopy2d.ActiveLinearEntity3d, noRule);
                 }
 
                 LinearEntity2d le2d = entityToCopy as LinearEntity2d;
@@ -1086,7 +1086,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         le2d = le2d.BaseLinearEntity2d;
                     }
 
-                    AddAdditionalRoots(rootEntities, (GeometricEntity)le2d, noRule);
+                    AddAdditionalRoots(rootEntities, le2d, noRule);
                     continue;
                 }
 

@@ -541,7 +541,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     if (null == currentCircularProfile)
                         return null;
                     if (0.0 < currentCircularProfile.Length)
-                        profiles.Add (currentCircularProfile as ProfileElement);
+                        profiles.Add (currentCircularProfile);
                     }
                 double profileSpan = pvis[i + 1].Station - pvis[i].Station;
                 double pviSpan = pvis[i].CurveLengthRight + pvis[i + 1].CurveLengthLeft;
@@ -1671,7 +1671,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         ProfileLineString profile = ProfileLineString.Create1 (newStrokes.ToArray ());
                         if (null != profile)
                             {
-                            result.Add (profile as ProfileElement);
+                            result.Add (profile);
                             }
                         }
                     } // if more than one vertex.
@@ -2974,7 +2974,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             List<CivilObject> objectList = new List<CivilObject>();
             GeometricSpace geometricSpace = entity.GeometricSpace;
-            if (((GeometricSpace) (entity.GeometricSpace)) is PlanSpace && geometricSpace.GeometricModel != null &&
+            if (entity.GeometricSpace is PlanSpace && geometricSpace.GeometricModel != null &&
                 geometricSpace.GeometricModel.GeometricComponentNameSet != null)
             {
                 foreach (GeometricComponent comp in geometricSpace.GeometricModel.GeometricComponentNameSet)
@@ -3283,7 +3283,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         LineString3d newLineString = GetCleanLineString(newPoints.GetVertices());
                         if (null != newLineString)
                             {
-                            returnList.Add (newLineString as LinearElement);
+                            returnList.Add (newLineString);
                             }
                         }
                     }
@@ -3296,13 +3296,13 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     ClosedLineString3d closeString = GetCleanClosedLineString (pts);
                     if (null != closeString)
-                        returnList.Add (closeString as LinearElement);
+                        returnList.Add (closeString);
                     }
                 else
                     {
                     LineString3d newLineString = GetCleanLineString (pts);
                     if (null != newLineString)
-                        returnList.Add (newLineString as LinearElement);
+                        returnList.Add (newLineString);
                     }
                 }
 
@@ -3923,10 +3923,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearEntity2dInPlan planEnt = ent;
                 if (null != planEnt)
                     {
-                    LinearEntity2dInPlan profileInPlan = planEnt as LinearEntity2dInPlan;
+                    LinearEntity2dInPlan profileInPlan = planEnt;
                     if (null != profileInPlan && null != profileInPlan.ActiveProfileEntity)
                         {
-                        ProfileEntity profileEnt = profileInPlan.ActiveProfileEntity as ProfileEntity;
+                        ProfileEntity profileEnt = profileInPlan.ActiveProfileEntity;
                         DTransform3d transform = DTransform3d.Identity;
                         if (GetTransformProfile (ref transform, profileEnt,
                             isScaleProfile, isTranslateProfile, scaleStation, scaleElevation, translateElevation, aboutElevation))
@@ -3944,7 +3944,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 LinearEntity2dInPlan en = ent;
                 if (null != en)
                     {
-                    LinearEntity2dInPlan linEnt2dInPlan = en as LinearEntity2dInPlan;
+                    LinearEntity2dInPlan linEnt2dInPlan = en;
 
                     List<LinearEntity2d> buildingComponents = Helpers.TransformEntities.GatherBuildingComponents (linEnt2dInPlan);
 
@@ -4143,9 +4143,9 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     LinearEntity2dInPlan linEnt2dInPlan = linEnt3d.ParentActiveLinearEntity2dInPlan;
 
-                    ProfileEntity inPlanProfile = linEnt3d.ParentActiveProfile as ProfileEntity;
+                    ProfileEntity inPlanProfile = linEnt3d.ParentActiveProfile;
 
-                    BaseGeometricRule graphRule = linEnt3d.GeometricRule as BaseGeometricRule;
+                    BaseGeometricRule graphRule = linEnt3d.GeometricRule;
                     if (null != graphRule)
                         {
                         GeometricModel geomModel = linEnt3d.GeometricSpace.GeometricModel;

@@ -317,7 +317,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
                 // A deep copy is used so the target gets its own entry and does not share the
                 // source's.
-                DistanceAlongEntry sourceDistanceAlongEntry = (((Entry)sourceStationEquation.DistanceAlongEntryReference).DeepCopy() as DistanceAlongEntry);
+                DistanceAlongEntry sourceDistanceAlongEntry = (sourceStationEquation.DistanceAlongEntryReference.DeepCopy() as DistanceAlongEntry);
                 targetStationingEntity.AddStationEquation(sourceDistanceAlongEntry, sourceStationEquation.EquivalentStation, sourceStationEquation.Name);
             }
             objectSpace.PersistChanges(targetStationingEntity);

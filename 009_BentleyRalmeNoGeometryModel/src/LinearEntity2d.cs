@@ -2133,7 +2133,7 @@ namespace Bentley.RalmeNo.GeometryModel
                     linearElt = Geometry;
                     if (longSection != null && linearElt != null)
                     {
-                        ObjectSettings featureDefinition = (tagOn < 0 && tagOff < 0) ? null : (ObjectSettings)(this.ObjectSettings);
+                        ObjectSettings featureDefinition = (tagOn < 0 && tagOff < 0) ? null : this.ObjectSettings;
                         ProfileEntity pEntity = longSection.GetFeaturizedProfileEntityFactory(Name, new TempIntervalFactory(featureDefinition)).CreateProfileEntity(linearElt as ProfileElement);
                         pEntity.ObjectSettings = featureDefinition;
                         newInstance = pEntity;
@@ -2764,7 +2764,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 IntervalDefinitionRule rule = BaseLinearEntity2d.IntervalDefinitionRule;
                 if (rule != null)
                 {
-                    addEntity((Entity)rule.ElementToTrim, rule);
+                    addEntity(rule.ElementToTrim, rule);
                     Entity intervalStart = rule.GetStartEntityForInterval(this);
                     if (intervalStart != null)
                     {
@@ -3143,7 +3143,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                     if (linearComplex != null)
                     {
-                        if ((linearComplex as LinearComplex).GetSubLinearElements()[0] is Spiral)
+                        if (linearComplex.GetSubLinearElements()[0] is Spiral)
                         {
                             extendTypeReal = ExtendType.Reserved;
                         }
@@ -3199,7 +3199,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
                     if (linearComplex != null)
                     {
-                        LinearElement[] les = (linearComplex as LinearComplex).GetSubLinearElements();
+                        LinearElement[] les = linearComplex.GetSubLinearElements();
 
                         if (les[les.Length - 1] is Spiral)
                         {

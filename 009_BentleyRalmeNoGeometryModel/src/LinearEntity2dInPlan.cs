@@ -810,8 +810,8 @@ namespace Bentley.RalmeNo.GeometryModel {
             LinearElement geometry = linearEntity.BaseGeometry.Clone();
             AssignGeometryNoClone(geometry);
             if(ActiveProfileEntity != null && linearEntity.ActiveProfileEntity != null) {
-                geometry = ((LinearElement)linearEntity.ActiveProfileEntity.ProfileGeometry).Clone();
-                ((LinearEntity2d)ActiveProfileEntity).AssignGeometryNoClone(geometry);
+                geometry = linearEntity.ActiveProfileEntity.ProfileGeometry.Clone();
+                ActiveProfileEntity.AssignGeometryNoClone(geometry);
             }
             if(ActiveLinearEntity3d != null && linearEntity.ActiveLinearEntity3d != null) {
                 geometry = linearEntity.ActiveLinearEntity3d.BaseGeometry.Clone();

@@ -325,7 +325,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 // Master is not null-checked here, unlike most other members.
                 if (!m_isReversed)
                     return Master.ActiveCompoundElement;
-                LinearElement linear = Master.ActiveCompoundElement.Clone() as LinearElement;
+                LinearElement linear = Master.ActiveCompoundElement.Clone();
                 IReversible reversible = linear as IReversible;
                 reversible?.Reverse();
                 return linear as CompoundElement;

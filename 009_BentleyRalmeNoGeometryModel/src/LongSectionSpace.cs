@@ -462,7 +462,7 @@ namespace Bentley.RalmeNo.GeometryModel
                         }
 
                         // Note: NamedEntity and NamedEntitySet are currently probably always null/empty for this copying.
-                        NamedEntity sourceNamedEntity = sourceFeaturizedEntity as NamedEntity;
+                        NamedEntity sourceNamedEntity = sourceFeaturizedEntity;
                         // A named entity's name set is mapped to the matching destination set only
                         // when that set is not being copied itself and has not been mapped yet. A
                         // set that is neither linear, point nor surface stays unmapped.

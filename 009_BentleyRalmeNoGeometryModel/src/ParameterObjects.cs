@@ -275,7 +275,7 @@ namespace Bentley.RalmeNo.GeometryModel
             TargetVolumeParameter.Volume = volume;
             // The target is persisted after the change so that the object tracker records the new
             // volume.
-            objectSpace.PersistChanges ((object) TargetVolumeParameter);
+            objectSpace.PersistChanges (TargetVolumeParameter);
             }
 
         //Protected override function to do a integrity check of the Rule so that all necessary value are present and initalised else invalid returned
@@ -441,7 +441,7 @@ namespace Bentley.RalmeNo.GeometryModel
             DTMEntity assEntity = AssociatedEntity as DTMEntity;
             // A null VolumeCriteria is passed, so the volumes cover the whole overlap of the two
             // surfaces.
-            Bentley.TerrainModelNET.CutFillResult cutFillResult = refEntity.DTM.CalculateCutFillVolume (assEntity.DTM, (Bentley.TerrainModelNET.VolumeCriteria) null);
+            Bentley.TerrainModelNET.CutFillResult cutFillResult = refEntity.DTM.CalculateCutFillVolume (assEntity.DTM, null);
             this.CutVolume.Value = cutFillResult.CutVolume;
             this.FillVolume.Value = cutFillResult.FillVolume;
             // The low Z of the delta surface is stored as the maximum cut height and the high Z as

@@ -144,10 +144,10 @@ namespace Bentley.RalmeNo.GeometryModel
             // Bottom, TopInner and TopOuter become breaklines and BottomOuter becomes an island of
             // the terrain surface.
             DTMEntityByElementsRule rule = new DTMEntityByElementsRule(geomSpace.GeometricModel.CivilModel, geomSpace.GeometricModel.ThreeDSpace.GetDTMEntityFactory(), DTMEntityByElementsRuleParams.DefaultParameters);
-            rule.Add((Bentley.RalmeNo.GeometryModel.LinearEntity)this.GetLinear(PondObjectTagType.Bottom), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
-            rule.Add((Bentley.RalmeNo.GeometryModel.LinearEntity)this.GetLinear(PondObjectTagType.TopInner), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
-            rule.Add((Bentley.RalmeNo.GeometryModel.LinearEntity)this.GetLinear(PondObjectTagType.TopOuter), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
-            rule.Add((Bentley.RalmeNo.GeometryModel.LinearEntity)this.GetLinear(PondObjectTagType.BottomOuter), Bentley.TerrainModelNET.DTMFeatureType.Island);
+            rule.Add(this.GetLinear(PondObjectTagType.Bottom), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
+            rule.Add(this.GetLinear(PondObjectTagType.TopInner), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
+            rule.Add(this.GetLinear(PondObjectTagType.TopOuter), Bentley.TerrainModelNET.DTMFeatureType.Breakline);
+            rule.Add(this.GetLinear(PondObjectTagType.BottomOuter), Bentley.TerrainModelNET.DTMFeatureType.Island);
             base.AddRule(rule);
             // The rule is added and persisted before its TargetDTMEntity is embedded as the
             // surface.

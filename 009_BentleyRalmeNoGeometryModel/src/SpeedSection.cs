@@ -310,7 +310,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         public SpeedSection GetNextSection()
           {
-          var table = this.SpeedTable as SpeedTable;
+          var table = this.SpeedTable;
           if (null != table)
             {
             var station = Station;
@@ -330,7 +330,7 @@ namespace Bentley.RalmeNo.GeometryModel
           {
           SpeedSection prevSection = null;
 
-          var table = this.SpeedTable as SpeedTable;
+          var table = this.SpeedTable;
           if (null != table)
           {
             var station = Station;

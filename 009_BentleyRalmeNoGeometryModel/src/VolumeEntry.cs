@@ -160,7 +160,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             if (!preserveParameter)
             {
-                return new VolumeEntry((this.Parameter as VolumeParameter).Volume, Format);
+                return new VolumeEntry(this.Parameter.Volume, Format);
             }
 
             return new VolumeEntry(Parameter, base.IsEntityHeld, Format);
