@@ -68,7 +68,7 @@ namespace PlaceBlockGroup
 			ImageSource lImageSource = null;
 			try
 			{
-				lImageSource = BitmapFrame.Create(new Uri($"pack://application:,,,/PlaceCellGroupORD;component/Properties/images/{psResourceName}", UriKind.RelativeOrAbsolute)) as ImageSource;
+				lImageSource = BitmapFrame.Create(new Uri($"pack://application:,,,/PlaceCellGroupORD;component/Properties/images/{psResourceName}", UriKind.RelativeOrAbsolute));
 			}
 			catch (Exception loEx)
 			{
@@ -1512,7 +1512,7 @@ namespace PlaceBlockGroup
 			PlaceBlockGroupPayItemDatabaseWindow childWindow = new PlaceBlockGroupPayItemDatabaseWindow(pid);
 			childWindow.ShowDialog();
 
-			if ((bool)(childWindow.DialogResult ?? false))
+			if (childWindow.DialogResult ?? false)
 				return childWindow;
 
 			return null;
