@@ -617,7 +617,7 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel
                         FeaturizedEntity featuredEntity = (userArg as IObjectTracker).GetObject(objKey) as FeaturizedEntity;
                         if (featuredEntity != null && featuredEntity.ObjectSettings != null)
                         {
-                            String featureStyleName = (featuredEntity.ObjectSettings as NamedEntity).Name;
+                            String featureStyleName = featuredEntity.ObjectSettings.Name;
                             String featureStyleNameWithoutRelations = featureStyleName;
                             // Both the full name and the part before ">~" are tested, so a feature
                             // definition name matches even when graphic relations are appended to

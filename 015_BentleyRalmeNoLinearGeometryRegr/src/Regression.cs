@@ -19,7 +19,7 @@ namespace Bentley.RalmeNo.LinearGeometry.Regression
             if (null != ptrToDispose)
                 {
                 Bentley.Cif.LinearGeometry.Regression.Algorithm * tmpPtr = ptrToDispose;
-                global::Module1.delete((void *)tmpPtr, 72ul);
+                global::Module1.delete(tmpPtr, 72ul);
                 m_native = null;
                 }
             // Keeps this wrapper reachable until the native delete has returned, so the collector

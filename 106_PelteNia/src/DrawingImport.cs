@@ -122,7 +122,7 @@ namespace PelteNia
                     }
 
                     //Update Progress
-                    backgroundWorker.ReportProgress((int)(10 + 80 * ((double)i / (double)count)), "Parsing Drainage Info (" + i + "/" + count + "): \n" + file);
+                    backgroundWorker.ReportProgress((int)(10 + 80 * (i / (double)count)), "Parsing Drainage Info (" + i + "/" + count + "): \n" + file);
                     string filePath = file.Replace("\\", "\\\\");
                     string dataFilePath = xmlPath.Replace("\\", "\\\\");
                     // The custom command opens the given drawing and writes its structures and

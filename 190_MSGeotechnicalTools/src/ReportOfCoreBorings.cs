@@ -836,7 +836,7 @@ namespace MSGeotechnicalTools
             // ±999999, so the first element always replaces them.
             foreach (Element p in boreHoleElementIds)
             {
-                ((DisplayableElement)(p as DisplayableElement))?.CalcElementRange(out rng);
+                (p as DisplayableElement)?.CalcElementRange(out rng);
 
                 if (rng.Low.X < minimum)
                     minimum = rng.Low.X;

@@ -758,7 +758,7 @@ namespace ProjectValidator
                             lastNode = lastNode.Nodes.Add(lsubPathAgg, file.Key.Split(pathSeparator)[i]);
                             if (Path.GetExtension(lastNode.Text) != "")
                             {
-                                lastNode.Tag = (PVFile)file.Value;
+                                lastNode.Tag = file.Value;
                                 // Colour is set only when a file node is first created. The branch
                                 // below that reuses an existing node updates Tag only.
                                 lastNode.ForeColor = DetermineFileColor(file.Value);
@@ -770,7 +770,7 @@ namespace ProjectValidator
                         lastNode = nodes[0];
                         if (Path.GetExtension(lastNode.Text) != "")
                         {
-                            lastNode.Tag = (PVFile)file.Value;
+                            lastNode.Tag = file.Value;
                         }
                     }
                 }

@@ -182,7 +182,7 @@ namespace CreateFileC3D
                 fcf = (FormCreateFile)sender;
                 // Only the form's direct child controls are visited, so these names must belong to
                 // direct children.
-                foreach (Control c in ((System.Windows.Forms.Form)fcf).Controls)
+                foreach (Control c in fcf.Controls)
                 {
                     switch (c.Name)
                     {

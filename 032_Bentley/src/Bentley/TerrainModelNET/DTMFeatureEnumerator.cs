@@ -67,7 +67,7 @@ unsafe public partial class DTMFeatureEnumerator: IEnumerable<DTMFeatureInfo>, I
         /// released on every call.
         /// </summary>
         void FinalizeNative() {if (m_impl != null) {Module1.delete (m_impl, 32); m_impl = null;} Module1.release (m_marshaller, (IRefCounted*)m_native); GC.KeepAlive(this);}
-        object IEnumerator.Current { get { return (Bentley.TerrainModelNET.DTMFeatureInfo)Current;} }
+        object IEnumerator.Current { get { return Current;} }
         [HandleProcessCorruptedStateExceptions]
         protected virtual void Dispose ([MarshalAs(UnmanagedType.U1)] bool disposing)
             {

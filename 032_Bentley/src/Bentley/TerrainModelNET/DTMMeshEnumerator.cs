@@ -42,7 +42,7 @@ unsafe public partial class DTMMeshEnumerator: IEnumerable<PolyfaceHeader>, IDis
         DTMMeshEnumeratorImpl* m_impl;
         ReleaseMarshaller* m_marshaller;
         Bentley.TerrainModel.DTMMeshEnumerator* m_native;
-        object IEnumerator.Current { get { return (Bentley.GeometryNET.PolyfaceHeader)Current;} }
+        object IEnumerator.Current { get { return Current;} }
         [HandleProcessCorruptedStateExceptions]
         protected virtual void Dispose ([MarshalAs(UnmanagedType.U1)] bool disposing)
             {
