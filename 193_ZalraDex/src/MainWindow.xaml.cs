@@ -756,7 +756,7 @@ namespace ZalraDex
                                 return false;
                             StringBuilder sbProjectName = new StringBuilder(1024);
                             bool sPath = ODOTPWWrappers.PWWrappers.aaApi_GetProjectNamePath2(
-                                (int)Globals.PIDFolderID, false, '\\', sbProjectName, 1024);                  
+                                Globals.PIDFolderID, false, '\\', sbProjectName, 1024);                  
                             if (sPath != true)
                                 return false;
                             // A trailing backslash is added so the report code can append

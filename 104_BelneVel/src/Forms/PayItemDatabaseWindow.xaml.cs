@@ -120,7 +120,7 @@ namespace BelneVel.Forms
                 if (cat.Description.ToLower().Contains(SelectionType))
                 {
                     TreeViewItem node = new TreeViewItem();
-                    node.Header = (string)cat.Title;
+                    node.Header = cat.Title;
                     TreeViewPayItem.Items.Add(node);
                     // Top-level nodes are added even when the filter leaves them with no children,
                     // unlike nested ones in getCategories.
@@ -141,7 +141,7 @@ namespace BelneVel.Forms
             foreach (Common.Category cat in cats)
             {
                 TreeViewItem node = new TreeViewItem();
-                node.Header = (string)cat.Title;
+                node.Header = cat.Title;
                 getCategories(node, cat.Categories);
                 getPayItems(node, cat);
 
