@@ -396,8 +396,8 @@ public class SubPanelForm : Form
         // dataGridViewPanelButtons
         // 
         this.dataGridViewPanelButtons.AllowUserToAddRows = false;
-        this.dataGridViewPanelButtons.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+        this.dataGridViewPanelButtons.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
         this.dataGridViewPanelButtons.AutoGenerateColumns = false;
         this.dataGridViewPanelButtons.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize;
         this.dataGridViewPanelButtons.Columns.AddRange(new System.Windows.Forms.DataGridViewColumn[] {
@@ -417,7 +417,7 @@ public class SubPanelForm : Form
         // dataGridViewMainPanelButtons
         // 
         this.dataGridViewMainPanelButtons.AllowUserToAddRows = false;
-        this.dataGridViewMainPanelButtons.Anchor = (System.Windows.Forms.AnchorStyles.Left | System.Windows.Forms.AnchorStyles.Right);
+        this.dataGridViewMainPanelButtons.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Left | System.Windows.Forms.AnchorStyles.Right)));
         this.dataGridViewMainPanelButtons.AutoGenerateColumns = false;
         this.dataGridViewMainPanelButtons.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize;
         this.dataGridViewMainPanelButtons.Columns.AddRange(new System.Windows.Forms.DataGridViewColumn[] {
@@ -437,7 +437,7 @@ public class SubPanelForm : Form
         // label2
         // 
         this.label2.AutoSize = true;
-        this.label2.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, 0);
+        this.label2.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
         this.label2.Location = new System.Drawing.Point(12, 216);
         this.label2.Name = "label2";
         this.label2.Size = new System.Drawing.Size(135, 16);
@@ -447,8 +447,8 @@ public class SubPanelForm : Form
         // dataGridViewSlideOutPanelButtons
         // 
         this.dataGridViewSlideOutPanelButtons.AllowUserToAddRows = false;
-        this.dataGridViewSlideOutPanelButtons.Anchor = ((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+        this.dataGridViewSlideOutPanelButtons.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
         this.dataGridViewSlideOutPanelButtons.AutoGenerateColumns = false;
         this.dataGridViewSlideOutPanelButtons.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize;
         this.dataGridViewSlideOutPanelButtons.Columns.AddRange(new System.Windows.Forms.DataGridViewColumn[] {
@@ -468,7 +468,7 @@ public class SubPanelForm : Form
         // label3
         // 
         this.label3.AutoSize = true;
-        this.label3.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, 0);
+        this.label3.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
         this.label3.Location = new System.Drawing.Point(12, 451);
         this.label3.Name = "label3";
         this.label3.Size = new System.Drawing.Size(171, 16);
@@ -477,7 +477,7 @@ public class SubPanelForm : Form
         // 
         // btnOk
         // 
-        this.btnOk.Anchor = (System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right);
+        this.btnOk.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right)));
         this.btnOk.Location = new System.Drawing.Point(1080, 678);
         this.btnOk.Name = "btnOk";
         this.btnOk.Size = new System.Drawing.Size(75, 23);
@@ -498,7 +498,7 @@ public class SubPanelForm : Form
         // 
         // btnAddPanelButton
         // 
-        this.btnAddPanelButton.Anchor = System.Windows.Forms.AnchorStyles.Left;
+        this.btnAddPanelButton.Anchor = ((System.Windows.Forms.AnchorStyles)(System.Windows.Forms.AnchorStyles.Left));
         this.btnAddPanelButton.Location = new System.Drawing.Point(586, 442);
         this.btnAddPanelButton.Name = "btnAddPanelButton";
         this.btnAddPanelButton.Size = new System.Drawing.Size(75, 23);
@@ -509,7 +509,7 @@ public class SubPanelForm : Form
         // 
         // btnAddSlideOutButton
         // 
-        this.btnAddSlideOutButton.Anchor = (System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left);
+        this.btnAddSlideOutButton.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left)));
         this.btnAddSlideOutButton.Location = new System.Drawing.Point(586, 678);
         this.btnAddSlideOutButton.Name = "btnAddSlideOutButton";
         this.btnAddSlideOutButton.Size = new System.Drawing.Size(75, 23);
@@ -530,7 +530,7 @@ public class SubPanelForm : Form
         // 
         // btnEditPanelButton
         // 
-        this.btnEditPanelButton.Anchor = System.Windows.Forms.AnchorStyles.Left;
+        this.btnEditPanelButton.Anchor = ((System.Windows.Forms.AnchorStyles)(System.Windows.Forms.AnchorStyles.Left));
         this.btnEditPanelButton.Location = new System.Drawing.Point(505, 442);
         this.btnEditPanelButton.Name = "btnEditPanelButton";
         this.btnEditPanelButton.Size = new System.Drawing.Size(75, 23);
@@ -541,7 +541,7 @@ public class SubPanelForm : Form
         // 
         // btnEditSlideOutButton
         // 
-        this.btnEditSlideOutButton.Anchor = (System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left);
+        this.btnEditSlideOutButton.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left)));
         this.btnEditSlideOutButton.Location = new System.Drawing.Point(505, 678);
         this.btnEditSlideOutButton.Name = "btnEditSlideOutButton";
         this.btnEditSlideOutButton.Size = new System.Drawing.Size(75, 23);
@@ -553,7 +553,7 @@ public class SubPanelForm : Form
         // label1
         // 
         this.label1.AutoSize = true;
-        this.label1.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, 0);
+        this.label1.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
         this.label1.Location = new System.Drawing.Point(12, 56);
         this.label1.Name = "label1";
         this.label1.Size = new System.Drawing.Size(103, 16);
@@ -720,7 +720,7 @@ public class SubPanelForm : Form
         // label4
         // 
         this.label4.AutoSize = true;
-        this.label4.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, 0);
+        this.label4.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
         this.label4.Location = new System.Drawing.Point(12, 13);
         this.label4.Name = "label4";
         this.label4.Size = new System.Drawing.Size(39, 16);
@@ -730,7 +730,7 @@ public class SubPanelForm : Form
         // label5
         // 
         this.label5.AutoSize = true;
-        this.label5.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, 0);
+        this.label5.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.5F, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
         this.label5.Location = new System.Drawing.Point(313, 13);
         this.label5.Name = "label5";
         this.label5.Size = new System.Drawing.Size(87, 16);

@@ -451,7 +451,7 @@ namespace SheetSetOrganizer
             // 
             // txtValue
             // 
-            this.txtValue.Anchor = (AnchorStyles.Top | AnchorStyles.Right);
+            this.txtValue.Anchor = ((AnchorStyles)((AnchorStyles.Top | AnchorStyles.Right)));
             this.txtValue.Location = new System.Drawing.Point(12, 31);
             this.txtValue.Name = "txtValue";
             this.txtValue.Size = new System.Drawing.Size(320, 20);

@@ -104,7 +104,7 @@ public class ReprojectionSettingsForm : System.Windows.Forms.Form {
 		// okButton
 		m_okButton = new System.Windows.Forms.Button();
 		resources.ApplyResources(m_okButton, "OkButton");
-        m_okButton.Anchor = System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right;
+        m_okButton.Anchor = ((System.Windows.Forms.AnchorStyles)(System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right));
         m_okButton.DialogResult = System.Windows.Forms.DialogResult.OK;
         m_okButton.TabIndex = 10;
         m_okButton.Text = GeoCoordinateLocalization.GetLocalizedString("Ok");
@@ -112,7 +112,7 @@ public class ReprojectionSettingsForm : System.Windows.Forms.Form {
 		// cancelButton
 		m_cancelButton = new System.Windows.Forms.Button();
 		resources.ApplyResources(m_cancelButton, "CancelButton");
-        m_cancelButton.Anchor = System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right;
+        m_cancelButton.Anchor = ((System.Windows.Forms.AnchorStyles)(System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right));
         m_cancelButton.DialogResult = System.Windows.Forms.DialogResult.Cancel;
         m_cancelButton.TabIndex = 11;
         m_cancelButton.Text = GeoCoordinateLocalization.GetLocalizedString("Cancel");

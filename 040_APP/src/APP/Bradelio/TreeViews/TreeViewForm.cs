@@ -327,9 +327,9 @@ namespace APP.Bradelio.TreeViews
             // 
             // panMain
             // 
-            this.panMain.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+            this.panMain.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panMain.BackColor = System.Drawing.Color.LightSteelBlue;
             this.panMain.Location = new System.Drawing.Point(1, 30);
             this.panMain.Name = "panMain";
@@ -338,8 +338,8 @@ namespace APP.Bradelio.TreeViews
             // 
             // TreeViewTabs
             // 
-            this.TreeViewTabs.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.TreeViewTabs.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.TreeViewTabs.AutoSelectAttachedControl = true;
             this.TreeViewTabs.CanReorderTabs = false;
             this.TreeViewTabs.CloseButtonOnTabsAlwaysDisplayed = false;

@@ -141,8 +141,8 @@ namespace BRIVABEX.SheetInfo.Views
 			// 
 			// panRenumButtons
 			// 
-			this.panRenumButtons.Anchor = ((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right);
+			this.panRenumButtons.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
+				| System.Windows.Forms.AnchorStyles.Right)));
 			this.panRenumButtons.BackColor = System.Drawing.Color.LightSteelBlue;
 			this.panRenumButtons.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D;
 			this.panRenumButtons.Controls.AddRange(new System.Windows.Forms.Control[] {
@@ -279,8 +279,8 @@ namespace BRIVABEX.SheetInfo.Views
 			// 
 			// panel5
 			// 
-			this.panel5.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right);
+			this.panel5.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+				| System.Windows.Forms.AnchorStyles.Right)));
 			this.panel5.BackColor = System.Drawing.Color.LightSteelBlue;
 			this.panel5.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D;
 			this.panel5.Controls.AddRange(new System.Windows.Forms.Control[] {
@@ -357,9 +357,9 @@ namespace BRIVABEX.SheetInfo.Views
 			// 
 			// dataGrid1
 			// 
-			this.dataGrid1.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+			this.dataGrid1.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
 				| System.Windows.Forms.AnchorStyles.Left) 
-				| System.Windows.Forms.AnchorStyles.Right);
+				| System.Windows.Forms.AnchorStyles.Right)));
 			this.dataGrid1.CaptionText = "Sheets";
 			this.dataGrid1.DataMember = "";
 			this.dataGrid1.HeaderForeColor = System.Drawing.SystemColors.ControlText;

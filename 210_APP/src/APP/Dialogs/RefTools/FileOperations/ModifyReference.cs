@@ -215,8 +215,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtModifyModel
             // 
-            this.txtModifyModel.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtModifyModel.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtModifyModel.Location = new System.Drawing.Point(128, 120);
             this.txtModifyModel.Name = "txtModifyModel";
             this.txtModifyModel.ReadOnly = true;
@@ -226,8 +226,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtModifyFileName
             // 
-            this.txtModifyFileName.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtModifyFileName.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtModifyFileName.Location = new System.Drawing.Point(128, 96);
             this.txtModifyFileName.Name = "txtModifyFileName";
             this.txtModifyFileName.ReadOnly = true;
@@ -237,8 +237,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtModifyDescription
             // 
-            this.txtModifyDescription.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtModifyDescription.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtModifyDescription.Location = new System.Drawing.Point(128, 72);
             this.txtModifyDescription.Name = "txtModifyDescription";
             this.txtModifyDescription.ReadOnly = true;
@@ -248,8 +248,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtModifyLogical
             // 
-            this.txtModifyLogical.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtModifyLogical.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtModifyLogical.Location = new System.Drawing.Point(128, 48);
             this.txtModifyLogical.Name = "txtModifyLogical";
             this.txtModifyLogical.ReadOnly = true;
@@ -326,8 +326,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtSearchModel
             // 
-            this.txtSearchModel.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtSearchModel.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtSearchModel.Location = new System.Drawing.Point(128, 116);
             this.txtSearchModel.Name = "txtSearchModel";
             this.txtSearchModel.ReadOnly = true;
@@ -337,8 +337,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtSearchFileName
             // 
-            this.txtSearchFileName.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtSearchFileName.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtSearchFileName.Location = new System.Drawing.Point(128, 92);
             this.txtSearchFileName.Name = "txtSearchFileName";
             this.txtSearchFileName.ReadOnly = true;
@@ -348,8 +348,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtSearchDescription
             // 
-            this.txtSearchDescription.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtSearchDescription.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtSearchDescription.Location = new System.Drawing.Point(128, 68);
             this.txtSearchDescription.Name = "txtSearchDescription";
             this.txtSearchDescription.ReadOnly = true;
@@ -359,8 +359,8 @@ namespace APP.Dialogs.RefTools.FileOperations
             // 
             // txtSearchLogical
             // 
-            this.txtSearchLogical.Anchor = (System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right;
+            this.txtSearchLogical.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right));
             this.txtSearchLogical.Location = new System.Drawing.Point(128, 44);
             this.txtSearchLogical.Name = "txtSearchLogical";
             this.txtSearchLogical.ReadOnly = true;

@@ -1038,8 +1038,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtAcadCommand
             // 
-            this.txtAcadCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtAcadCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtAcadCommand.Location = new System.Drawing.Point(10, 95);
             this.txtAcadCommand.Name = "txtAcadCommand";
             this.txtAcadCommand.Size = new System.Drawing.Size(484, 20);
@@ -1256,8 +1256,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtUstnCommand
             // 
-            this.txtUstnCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtUstnCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtUstnCommand.Location = new System.Drawing.Point(10, 52);
             this.txtUstnCommand.Name = "txtUstnCommand";
             this.txtUstnCommand.Size = new System.Drawing.Size(484, 20);
@@ -1274,8 +1274,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtUstnImageCommand
             // 
-            this.txtUstnImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtUstnImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtUstnImageCommand.Location = new System.Drawing.Point(10, 52);
             this.txtUstnImageCommand.Name = "txtUstnImageCommand";
             this.txtUstnImageCommand.Size = new System.Drawing.Size(484, 20);
@@ -1310,8 +1310,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panel1
             // 
-            this.panel1.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.panel1.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panel1.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(220)), ((System.Byte)(220)), ((System.Byte)(250)));
             this.panel1.Controls.Add(this.panel3);
             this.panel1.Controls.Add(this.txtUstnImageCommand);
@@ -1336,8 +1336,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtAcadImageCommand
             // 
-            this.txtAcadImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtAcadImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtAcadImageCommand.Location = new System.Drawing.Point(10, 95);
             this.txtAcadImageCommand.Name = "txtAcadImageCommand";
             this.txtAcadImageCommand.Size = new System.Drawing.Size(484, 20);
@@ -1354,8 +1354,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panMicroStation
             // 
-            this.panMicroStation.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.panMicroStation.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panMicroStation.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(220)), ((System.Byte)(220)), ((System.Byte)(250)));
             this.panMicroStation.Controls.Add(this.panel4);
             this.panMicroStation.Controls.Add(this.txtUstnCommand);
@@ -1485,9 +1485,9 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panMain
             // 
-            this.panMain.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+            this.panMain.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panMain.BackColor = System.Drawing.Color.LightSteelBlue;
             this.panMain.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D;
             this.panMain.Controls.Add(this.panMainHeader);
@@ -1499,8 +1499,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panMainHeader
             // 
-            this.panMainHeader.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.panMainHeader.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panMainHeader.BackColor = System.Drawing.Color.SteelBlue;
             this.panMainHeader.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D;
             this.panMainHeader.Controls.Add(this.bar2);
@@ -1551,9 +1551,9 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // tabControl1
             // 
-            this.tabControl1.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+            this.tabControl1.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.tabControl1.Appearance = System.Windows.Forms.TabAppearance.FlatButtons;
             this.tabControl1.Controls.Add(this.tabPage1);
             this.tabControl1.Controls.Add(this.tabPage2);
@@ -1633,8 +1633,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panel5
             // 
-            this.panel5.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.panel5.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panel5.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(220)), ((System.Byte)(220)), ((System.Byte)(250)));
             this.panel5.Controls.Add(this.panel6);
             this.panel5.Controls.Add(this.txtSubMenuUstnImageCommand);
@@ -1669,8 +1669,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtSubMenuUstnImageCommand
             // 
-            this.txtSubMenuUstnImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtSubMenuUstnImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtSubMenuUstnImageCommand.Location = new System.Drawing.Point(10, 52);
             this.txtSubMenuUstnImageCommand.Name = "txtSubMenuUstnImageCommand";
             this.txtSubMenuUstnImageCommand.Size = new System.Drawing.Size(484, 20);
@@ -1679,8 +1679,8 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // txtSubMenuAcadImageCommand
             // 
-            this.txtSubMenuAcadImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            this.txtSubMenuAcadImageCommand.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.txtSubMenuAcadImageCommand.Location = new System.Drawing.Point(10, 95);
             this.txtSubMenuAcadImageCommand.Name = "txtSubMenuAcadImageCommand";
             this.txtSubMenuAcadImageCommand.Size = new System.Drawing.Size(484, 20);
@@ -1823,9 +1823,9 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
             // 
             // panTreeView
             // 
-            this.panTreeView.Anchor = (((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
+            this.panTreeView.Anchor = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
-            | System.Windows.Forms.AnchorStyles.Right);
+            | System.Windows.Forms.AnchorStyles.Right)));
             this.panTreeView.BackColor = System.Drawing.Color.White;
             this.panTreeView.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D;
             this.panTreeView.Controls.Add(this.treeView1);
