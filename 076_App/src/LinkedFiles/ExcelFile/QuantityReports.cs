@@ -830,7 +830,7 @@ namespace App.LinkedFiles.ExcelFile {
 
             List<PayItem> payItems = GetPayItems(accessPath, xmlSettings, payItemNames, uppercase);
 
-            foreach(d<PayItem, XmlPayItem> res in payItems.SingleJoin(xmlPayItems, a => a.Name, a => a.Name, (pay, xml) => new d<PayItem, XmlPayItem>(pay, xml))) {
+            foreach(JoinedPayItem<PayItem, XmlPayItem> res in payItems.SingleJoin(xmlPayItems, a => a.Name, a => a.Name, (pay, xml) => new JoinedPayItem<PayItem, XmlPayItem>(pay, xml))) {
                 payItemIDdCol[res.Pay.ID] = res.Xml.Col;
                 FilterByAdhoc(res.Pay, res.Xml.AdhocFilter);
             }

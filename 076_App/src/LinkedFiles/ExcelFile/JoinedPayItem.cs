@@ -3,9 +3,9 @@ namespace App.LinkedFiles.ExcelFile
     /// <summary>
     /// One pay item of the quantity database joined with its column settings from the report XML.
     /// </summary>
-    internal class d<TPay, TXml>
+    internal class JoinedPayItem<TPay, TXml>
     {
-        internal d(TPay pay, TXml xml)
+        internal JoinedPayItem(TPay pay, TXml xml)
         {
             Pay = pay;
             Xml = xml;
