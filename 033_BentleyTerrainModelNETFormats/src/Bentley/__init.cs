@@ -156,7 +156,7 @@ namespace Bentley.GeoCoordinates {
   }
 }
 
-namespace b {
+namespace CrtImplementationDetails {
   /// <summary>
   /// Raised when the mixed-mode module fails to load.
   /// </summary>

@@ -5,7 +5,7 @@ using System.Security;
 
 #pragma warning disable 1591  // doc comments
 
-namespace b
+namespace CrtImplementationDetails
 {
    /// <summary>
    /// Thrown when a C++ module fails to load. Nested is message text for a failure that happens
@@ -180,4 +180,4 @@ namespace b
             }
          }
       }
-   } // namespace b
+   } // namespace CrtImplementationDetails
