@@ -9,7 +9,6 @@ using Bentley.RalmeNo.Formatting;
 using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.GeometryModel.RoadwayDesigner;
 using Bentley.RalmeNo.LinearGeometry;
-using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
 using Bentley.RalmeNo.Objects.Data;
 using Bentley.RalmeNo.Objects.RuleManagement;
