@@ -104,10 +104,12 @@ Module moduleMain
                     item.SubItems.Add(targetName.FDOTSS3TargetName)
                 End If
 
-                ' Runs for matched and unmatched alignments alike, so an alignment without a rule
-                ' gets the StyleNotFound text as its style. Nothing reaches disk until
+                ' Runs only for matched alignments, so an alignment without a rule keeps its
+                ' original style. Nothing reaches disk until
                 ' SaveProjectMISAVAN.
-                hAlign.Style = item.SubItems(siTarget.FDOTSS3TargetName).Text
+                If (Not targetName Is Nothing) Then
+                    hAlign.Style = item.SubItems(siTarget.FDOTSS3TargetName).Text
+                End If
 
                 ' Tag keeps the alignment object, so later edits through the row reach the
                 ' project.
