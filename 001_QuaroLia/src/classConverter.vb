@@ -88,9 +88,13 @@ Public Class classConverter
                 ' Caught ahead of the general handler so the missing file's name is added to the
                 ' message.
                 SendMessage("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message & " " & ex.FileName)
+                AppProperties.Dispose()
+                AppProperties = Nothing
                 Exit Sub
             Catch ex As Exception
                 SendMessage("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+                AppProperties.Dispose()
+                AppProperties = Nothing
                 Exit Sub
             End Try
 
