@@ -765,10 +765,9 @@ Partial Public Class formMain
                     FieldValue = .SubItems(1).Text
                     idx = RuleOriginalCombo.Items.IndexOf(FieldValue)
 
-                    ' An index of 0 is treated the same as no match (-1), so the first entry stays
-                    ' selected. The converted combo is matched only when the original value
-                    ' matched at an index above 0.
-                    If idx > 0 Then
+                    ' With no match (-1), the first entry stays selected. The converted combo is
+                    ' matched only when the original value matched.
+                    If idx >= 0 Then
                         RuleOriginalCombo.SelectedIndex = idx
                         FieldValue = .SubItems(2).Text
                         idx = RuleConvertedCombo.Items.IndexOf(FieldValue)
