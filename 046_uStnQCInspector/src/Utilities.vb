@@ -14,7 +14,9 @@ Public Class Utilities
         Try
             'remove any extensions for this strip
             Dim fInfo As New FileInfo(filename)
-            filename = fInfo.FullName.Replace(fInfo.Extension, "")
+            If Not fInfo.Extension Is Nothing AndAlso fInfo.Extension <> "" Then
+                filename = fInfo.FullName.Replace(fInfo.Extension, "")
+            End If
             Dim fileparts() As String = filename.Split("\"c)
             filename = fileparts(fileparts.Length - 1)
 
