@@ -80,13 +80,10 @@ Public Class uStnQCInspector
         Try
             Cursor.Current = Cursors.WaitCursor
             If e.WhenCode = NewDesignFileEventArgs.When.AfterDesignFileOpen Then
-                Dim srcFile As String = Reflection.Assembly.GetExecutingAssembly.Location
-                ' These locals hide the shared path fields, so this check always looks in the
-                ' install folder and ignores the configuration-variable override. Replace here
-                ' is case-sensitive, so the folder is stripped only when the assembly path has
-                ' exactly this casing.
-                Dim standardsXmlFilePath As String = srcFile.Replace("apps\ustnQCInspector\CONNECTQCInspector.dll", String.Empty) & "standardsData\CADDStandards.xml"
-                Dim standardsLookupXmlFilePath As String = srcFile.Replace("apps\ustnQCInspector\CONNECTQCInspector.dll", String.Empty) & "standardsData\CADDStandardsLookup.xml"
+                ' These locals copy the shared path fields set at startup, so this check looks
+                ' in the same folder, including any configuration-variable override.
+                Dim standardsXmlFilePath As String = uStnQCInspector.standardsXmlFilePath
+                Dim standardsLookupXmlFilePath As String = uStnQCInspector.standardsLookupXmlFilePath
                 Dim standardsXMLDataFile As FileInfo
                 Dim standardsLookupXMLDataFile As FileInfo
                 Try
