@@ -78,11 +78,11 @@ Public Class ControlFile
             End If
             Dim colvalues(12) As String
             For i = 0 To 12
-                ' Cells are taken by position among the row's stored cells, not by column letter,
-                ' so a cell left out of the file shifts later values one column left.
-                Dim cell As Cell = _row.ElementAtOrDefault(i)
+                ' Cells are taken by their column, so a blank cell left out of the file
+                ' leaves only its own value empty.
+                Dim cell As Cell = GetCellAtColumn(_row, i)
                 ' Leaves colvalues(0) Nothing, so the row is skipped below.
-                If i = 0 AndAlso cell Is Nothing Then
+                If i = 0 AndAlso _row.ElementAtOrDefault(0) Is Nothing Then
                     emptycount += 1
                     Exit For
                 Else
@@ -143,6 +143,24 @@ Public Class ControlFile
         Next
 
         Return disciplineList
+    End Function
+
+    Private Function GetCellAtColumn(r As Row, col As Integer) As Cell
+        Dim current As Integer = -1
+        For Each c As Cell In r.Elements(Of Cell)()
+            If c.CellReference IsNot Nothing AndAlso c.CellReference.Value IsNot Nothing Then
+                current = 0
+                For Each ch As Char In c.CellReference.Value
+                    If Char.IsLetter(ch) Then current = current * 26 + (AscW(Char.ToUpper(ch)) - AscW("A"c) + 1)
+                Next
+                current -= 1
+            Else
+                current += 1
+            End If
+            If current = col Then Return c
+            If current > col Then Return Nothing
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>
