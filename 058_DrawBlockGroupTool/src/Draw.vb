@@ -99,12 +99,12 @@ Public Class Draw
         ' The direction must be set before the start and end points are resolved, because the
         ' buffers read it.
         _direction = GetDirectionToMoveAlongSelectedObject()
-        ' If the points cannot be resolved, the method returns silently, and nothing is drawn or
-        ' grouped.
+        ' If the points cannot be resolved, the error is passed to the caller, and nothing is drawn
+        ' or grouped.
         Try
             GetActualStartingAndEndingPoints()
         Catch ex As Exception
-            Return
+            Throw
         End Try
 
         ' An unrecognized SpacingType draws nothing, but grouping below still runs on the empty
@@ -201,11 +201,13 @@ Public Class Draw
                 ' This must follow the projections above, because the justification reads the
                 ' actual offset start points set there.
                 centerDistance = GetCenterBlockDistanceByBlockJustification()
-                ' The property itself is overwritten with its negative, so it holds a signed step
-                ' afterwards. Calling DrawBlocks again on the same instance starts from that
-                ' signed value.
+                ' The property itself is overwritten with a signed step, negative in reverse
+                ' travel. Only its magnitude is read, so a later call on the same instance still
+                ' steps the right way.
                 If _direction = "-" Then
-                    SpacingAmount = SpacingAmount * -1
+                    SpacingAmount = -Abs(SpacingAmount)
+                Else
+                    SpacingAmount = Abs(SpacingAmount)
                 End If
 
                 'Determine which curve is supposed to follow.  The offset or the original line.
@@ -386,9 +388,9 @@ Public Class Draw
                     evenCenterEndPoint = _actualEndingPoint
                 End If
 
-                ' The length is the end point's distance from the curve's own start. The first
-                ' block is then offset from evenCenterStartPoint.
-                Dim distanceBetweenPoints As Double = blockCurve.GetDistAtPoint(evenCenterEndPoint)
+                ' The length is the span between the start and end points along the curve. The
+                ' first block is then offset from evenCenterStartPoint.
+                Dim distanceBetweenPoints As Double = Abs(blockCurve.GetDistAtPoint(evenCenterEndPoint) - blockCurve.GetDistAtPoint(evenCenterStartPoint))
                 ' Fix truncates toward zero. A zero SpacingAmount makes the quotient infinite, and
                 ' CInt then throws an OverflowException.
                 Dim numberOfBlocks As Int32 = CInt(Fix(distanceBetweenPoints / SpacingAmount))
@@ -451,13 +453,12 @@ Public Class Draw
 
                 'Begin calculating and placement of blocks by even spacing.
                 If _direction = "-" Then
-                    ' Reverse travel divides the start point's distance and forward travel divides
-                    ' the end point's. Both are measured from the curve's own start. SpacingAmount
-                    ' is replaced by the computed spacing.
-                    SpacingAmount = GetEvenSpaceBetweenBlocks(blockCurve.GetDistAtPoint(centerBlockStartPoint))
+                    ' Both directions divide the span between the start and end points.
+                    ' SpacingAmount is replaced by the computed spacing.
+                    SpacingAmount = GetEvenSpaceBetweenBlocks(Abs(blockCurve.GetDistAtPoint(centerBlockEndPoint) - blockCurve.GetDistAtPoint(centerBlockStartPoint)))
                     SpacingAmount = SpacingAmount * -1
                 Else
-                    SpacingAmount = GetEvenSpaceBetweenBlocks(blockCurve.GetDistAtPoint(centerBlockEndPoint))
+                    SpacingAmount = GetEvenSpaceBetweenBlocks(Abs(blockCurve.GetDistAtPoint(centerBlockEndPoint) - blockCurve.GetDistAtPoint(centerBlockStartPoint)))
                 End If
 
                 'Iterate through each of the points and draw them.
@@ -519,8 +520,8 @@ Public Class Draw
     End Sub
     ''' <summary>
     ''' Places at most one downstream, one center and one upstream block, using the same offsets as
-    ''' one pass of Increment. A block is skipped when its distance is negative or not strictly less
-    ''' than the end distance, so a block exactly on the end is not drawn.
+    ''' one pass of Increment. A block is skipped when its distance is negative or not strictly before
+    ''' the end distance in the travel direction, so a block exactly on the end is not drawn.
     ''' </summary>
     Private Sub DrawBlocksOnce()
         Dim upstreamPoint As Point3d = New Point3d
@@ -560,13 +561,13 @@ Public Class Draw
 
                     If downstreamDistance >= 0.0 Then
                         If Not DownstreamBlockOffsetCurve Is Nothing Then
-                            If downstreamDistance < DownstreamBlockOffsetCurve.GetDistAtPoint(_actualDownstreamOffsetEndPoint) Then
+                            If IsBeforeEnd(downstreamDistance, DownstreamBlockOffsetCurve.GetDistAtPoint(_actualDownstreamOffsetEndPoint)) Then
                                 downstreamPoint = DownstreamBlockOffsetCurve.GetPointAtDist(downstreamDistance)
                                 firstDerivative = DownstreamBlockOffsetCurve.GetFirstDerivative(downstreamPoint)
                                 DrawDownstreamBlock(downstreamPoint, firstDerivative)
                             End If
                         Else
-                            If downstreamDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                            If IsBeforeEnd(downstreamDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                                 downstreamPoint = CurveEntity.GetPointAtDist(downstreamDistance)
                                 firstDerivative = CurveEntity.GetFirstDerivative(downstreamPoint)
                                 DrawDownstreamBlock(downstreamPoint, firstDerivative)
@@ -577,13 +578,13 @@ Public Class Draw
 
                 If centerDistance >= 0.0 Then
                     If Not CenterBlockOffsetCurve Is Nothing Then
-                        If centerDistance < CenterBlockOffsetCurve.GetDistAtPoint(_actualCenterOffsetEndPoint) Then
+                        If IsBeforeEnd(centerDistance, CenterBlockOffsetCurve.GetDistAtPoint(_actualCenterOffsetEndPoint)) Then
                             centerPoint = CenterBlockOffsetCurve.GetPointAtDist(centerDistance)
                             firstDerivative = CenterBlockOffsetCurve.GetFirstDerivative(centerPoint)
                             DrawCenterBlock(centerPoint, firstDerivative)
                         End If
                     Else
-                        If centerDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                        If IsBeforeEnd(centerDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                             centerPoint = CurveEntity.GetPointAtDist(centerDistance)
                             firstDerivative = CurveEntity.GetFirstDerivative(centerPoint)
                             DrawCenterBlock(centerPoint, firstDerivative)
@@ -601,13 +602,13 @@ Public Class Draw
 
                     If upstreamBlockDistance >= 0.0 Then
                         If Not UpstreamBlockOffsetCurve Is Nothing Then
-                            If upstreamBlockDistance < UpstreamBlockOffsetCurve.GetDistAtPoint(_actualUpstreamOffsetEndPoint) Then
+                            If IsBeforeEnd(upstreamBlockDistance, UpstreamBlockOffsetCurve.GetDistAtPoint(_actualUpstreamOffsetEndPoint)) Then
                                 upstreamPoint = UpstreamBlockOffsetCurve.GetPointAtDist(upstreamBlockDistance)
                                 firstDerivative = UpstreamBlockOffsetCurve.GetFirstDerivative(upstreamPoint)
                                 DrawUpstreamBlock(upstreamPoint, firstDerivative)
                             End If
                         Else
-                            If upstreamBlockDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                            If IsBeforeEnd(upstreamBlockDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                                 upstreamPoint = CurveEntity.GetPointAtDist(upstreamBlockDistance)
                                 firstDerivative = CurveEntity.GetFirstDerivative(upstreamPoint)
                                 DrawUpstreamBlock(upstreamPoint, firstDerivative)
@@ -830,9 +831,19 @@ Public Class Draw
         Return evenDistance
     End Function
     ''' <summary>
+    ''' True when distance has not reached endDistance in the travel direction.
+    ''' </summary>
+    Private Function IsBeforeEnd(ByVal distance As Double, ByVal endDistance As Double) As Boolean
+        If _direction = "-" Then
+            Return distance > endDistance
+        End If
+        Return distance < endDistance
+    End Function
+    ''' <summary>
     ''' Returns the center block's distance along its curve. The downstream and upstream blocks are
     ''' then placed relative to it. Justifying by the downstream block adds DownstreamSpacing to
-    ''' that block's reference distance; justifying by the upstream block subtracts UpstreamSpacing.
+    ''' that block's reference distance in forward travel and subtracts it in reverse; justifying by
+    ''' the upstream block subtracts UpstreamSpacing.
     ''' Example: start at 10, DownstreamSpacing 3 and no edge give a center of 13, which in forward
     ''' travel puts the downstream block back at 10.
     ''' </summary>
@@ -896,6 +907,11 @@ Public Class Draw
                             centerJustificationDistance = CurveEntity.GetDistAtPoint(downstreamJustificationPoint) + DownstreamSpacing
                         End If
                 End Select
+                ' In reverse travel the downstream block trails at the larger distance, so the
+                ' center sits DownstreamSpacing below the reference rather than above it.
+                If _direction = "-" Then
+                    centerJustificationDistance = centerJustificationDistance - 2 * DownstreamSpacing
+                End If
             Case "upstream block"
                 Select Case JustificationPlacement.ToLower
                     Case "upstream edge"
@@ -999,6 +1015,7 @@ Public Class Draw
         If eachBlockID <> New ObjectId Then objIdCollection.Add(eachBlockID)
     End Sub
     Private Sub DrawCenterBlock(ByVal point As Point3d, ByVal firstDerivative As Vector3d)
+        If CenterBlock Is Nothing Then Return
         Dim blockAngle As Double = 0.0
         Dim radAngle As Double = Math.Atan2(firstDerivative.Y, firstDerivative.X)
         Dim eachBlockID As ObjectId = New ObjectId
