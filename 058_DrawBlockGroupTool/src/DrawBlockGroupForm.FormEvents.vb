@@ -92,6 +92,7 @@ Partial Public Class DrawBlockGroupForm
                 MessageBox.Show("An error occurred looking for blocks: " & ex.Message, "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Finally
                 fBlock.Dispose()
+                payItemDatabase.Dispose()
             End Try
         End If
     End Sub
