@@ -332,8 +332,8 @@ Partial Public Class DrawBlockGroupForm
             Dim noPlus As String = Me.TextBoxBeginPoint.Text.Replace("+", "")
             ' Station text such as "12+50.00" loses its plus sign to become 1250.00, then the
             ' alignment's starting station is subtracted to get a distance along it. With a
-            ' starting station of 1000 the point is 250 units along. Any parse or range failure is
-            ' swallowed, and the Tag keeps whatever point it held before.
+            ' starting station of 1000 the point is 250 units along. Any parse or range failure
+            ' clears the Tag, so no earlier point is kept.
             Dim NS As Double = CDbl(noPlus) - selAlignment.StartingStation
             Dim TempP As Point3d = selAlignment.GetPointAtDist(NS)
             ' For the begin and end boxes the Tag holds the resolved Point3d. It is not an error
@@ -341,6 +341,7 @@ Partial Public Class DrawBlockGroupForm
             ' DirectCast.
             Me.TextBoxBeginPoint.Tag = TempP
         Catch ex As System.Exception
+            Me.TextBoxBeginPoint.Tag = Nothing
         End Try
     End Sub
 
@@ -348,12 +349,13 @@ Partial Public Class DrawBlockGroupForm
         Try
             Dim noPlus As String = Me.TextBoxEndPoint.Text.Replace("+", "")
             ' Same station-to-distance conversion as the begin box. For example, "15+00" on an
-            ' alignment starting at 1000 gives a distance of 500. On failure the previous Tag is
-            ' left in place.
+            ' alignment starting at 1000 gives a distance of 500. On failure the Tag is
+            ' cleared.
             Dim NS As Double = CDbl(noPlus) - selAlignment.StartingStation
             Dim TempP As Point3d = selAlignment.GetPointAtDist(NS)
             Me.TextBoxEndPoint.Tag = TempP
         Catch ex As System.Exception
+            Me.TextBoxEndPoint.Tag = Nothing
         End Try
     End Sub
 
@@ -415,10 +417,12 @@ Partial Public Class DrawBlockGroupForm
 
     Private Sub ResetLocation()
         Me.LabelEntitySelected.Text = ""
-        ' Clearing these boxes fires TextChanged, and the empty text fails to parse there. As a
-        ' result the stored Tag points are not cleared by this call.
+        ' Clearing these boxes fires TextChanged, and the empty text fails to parse there. The
+        ' stored Tag points are cleared by this call.
         Me.TextBoxBeginPoint.Text = ""
         Me.TextBoxEndPoint.Text = ""
+        Me.TextBoxBeginPoint.Tag = Nothing
+        Me.TextBoxEndPoint.Tag = Nothing
         Me.TextBoxBeginPointBufferDistance.Text = "0.00"
         Me.TextBoxEndPointBufferDistance.Text = "0.00"
     End Sub
@@ -448,7 +452,6 @@ Partial Public Class DrawBlockGroupForm
                                 ' the collection's own instance, looked up by name.
                                 Me.DropDownUpstreamBlock.SelectedItem = tempBlock
                                 SelectedBlock = UpstreamBlockCollection.GetBlockByBlockName(tempBlock.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
