@@ -83,10 +83,10 @@ Partial Public Class DrawBlockGroupForm
                 DetermineOffsetToUse = Nothing
             Else
                 ' try getting the one curve in each of the positive and negitive collections
-                positiveCurve = TryCast(positiveOffset(0), AcadDB.Curve)
+                If positiveOffset.Count > 0 Then positiveCurve = TryCast(positiveOffset(0), AcadDB.Curve)
                 ' TryCast gives Nothing for any piece that is not a Curve. That side is then
                 ' skipped and its distance stays 0.0.
-                negitiveCurve = TryCast(negitiveOffset(0), AcadDB.Curve)
+                If negitiveOffset.Count > 0 Then negitiveCurve = TryCast(negitiveOffset(0), AcadDB.Curve)
 
 
                 ' find the closest point on hte curve to the cursor location and get the distance betewwen that point 
@@ -314,7 +314,7 @@ Partial Public Class DrawBlockGroupForm
                         txt.Position = cursorLocation + New AcadGeo.Vector3d(xOffset, yOffset, 0)
 
                         txt.TextString = labelText
-                        txt.Height = yOffset + 1
+                        txt.Height = yOffset
                         ' draw the text on the screen 
                         e.Context.DrawContext.Geometry.Draw(txt)
                         ' The text is only drawn as transient graphics and never added to the
@@ -370,13 +370,14 @@ Partial Public Class DrawBlockGroupForm
     End Sub
 
     ''' <summary>
-    ''' Double.Parse uses the current culture and throws on empty or non-numeric text. Nothing
-    ''' catches that here, so Save is then never reached.
+    ''' Double.Parse uses the current culture. Empty or non-numeric text is skipped by the
+    ''' TryParse checks, leaving that field at its default.
     ''' </summary>
     Private Sub btnSavePattern_Click(Sender As Object, e As EventArgs) Handles btnSavePattern.Click
 
         ' get anytypoe of block info
         Dim pattern As New Pattern
+        Dim parsedValue As Double
 
         ' if the upstream is checked then the drop down and text of textboxes will redflect the settings
         ' for the upstream and downstream
@@ -391,11 +392,11 @@ Partial Public Class DrawBlockGroupForm
                 ' get the placment type
                 pattern.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
                 ' get the offset value
-                If Me.TextBoxUpstreamBlockOffset.Text IsNot Nothing Then
+                If Double.TryParse(Me.TextBoxUpstreamBlockOffset.Text, parsedValue) Then
                     pattern.UpstreamOffset = Double.Parse(Me.TextBoxUpstreamBlockOffset.Text)
                 End If
                 ' get the spacing
-                If Me.TextBoxUpstreamBlockSpacing.Text IsNot Nothing Then
+                If Double.TryParse(Me.TextBoxUpstreamBlockSpacing.Text, parsedValue) Then
                     pattern.UpstreamSpacing = Double.Parse(Me.TextBoxUpstreamBlockSpacing.Text)
                 End If
 
@@ -411,7 +412,7 @@ Partial Public Class DrawBlockGroupForm
             Dim cBlock As DataObject.Block = Me.CenterBlockCollection.GetBlockByBlockName(BlockName)
             pattern.CenterBlock = cBlock
 
-            If Me.TextBoxCenterBlockOffset.Text IsNot Nothing Then
+            If Double.TryParse(Me.TextBoxCenterBlockOffset.Text, parsedValue) Then
                 pattern.CenterOffset = Double.Parse(Me.TextBoxCenterBlockOffset.Text)
             End If
 
@@ -431,11 +432,11 @@ Partial Public Class DrawBlockGroupForm
                 ' get the placemnt type
                 pattern.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
                 ' get the offset value
-                If Me.TextBoxDownStreamBlockOffset.Text IsNot Nothing Then
+                If Double.TryParse(Me.TextBoxDownStreamBlockOffset.Text, parsedValue) Then
                     pattern.DownstreamOffset = Double.Parse(Me.TextBoxDownStreamBlockOffset.Text)
                 End If
                 ' get the spacing
-                If Me.TextBoxDownstreamBlockSpacing.Text IsNot Nothing Then
+                If Double.TryParse(Me.TextBoxDownstreamBlockSpacing.Text, parsedValue) Then
                     pattern.DownstreamSpacing = Double.Parse(Me.TextBoxDownstreamBlockSpacing.Text)
                 End If
 
@@ -487,6 +488,8 @@ Partial Public Class DrawBlockGroupForm
                     End If
                 Next
 
+            Else
+                CheckboxEnableUpstreamBlock.Checked = pattern.UpstreamChecked
             End If
 
             ' centerblock
@@ -537,6 +540,8 @@ Partial Public Class DrawBlockGroupForm
                         Exit For
                     End If
                 Next
+            Else
+                CheckboxEnableDownstreamBlock.Checked = pattern.DownstreamChecked
             End If
         End If
     End Sub
