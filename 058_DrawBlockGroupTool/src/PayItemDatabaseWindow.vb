@@ -48,6 +48,7 @@ Public Class PayItemDatabaseWindow
             Dim Database As String = String.Empty
             If (PELTELINEntityKey IsNot Nothing) Then
                 Database = CType(PELTELINEntityKey.GetValue("Custom"), String)
+                PELTELINEntityKey.Close()
             End If
 
             ' A missing key, a missing value or a moved file all lead to asking the user for the
@@ -75,6 +76,7 @@ Public Class PayItemDatabaseWindow
 
                         'write new custom subkey/value
                         PELTELINEntityKey.SetValue("Custom", dlg.FileName)
+                        PELTELINEntityKey.Close()
                     Else
                         MessageBox.Show("No project payitem database found.  Please run Entity Manager to create and save the project payitem database", "No project payitem database found", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
@@ -204,7 +206,13 @@ Public Class PayItemDatabaseWindow
     Private Sub GetBlocks(ByVal tn As TreeNode)
         Dim subExit As Boolean = False
         For Each t As TreeNode In tn.Nodes
-            If t.Tag IsNot Nothing Then
+            If TypeOf t.Tag Is String Then
+                Dim s As String = CStr(t.Tag)
+                Dim sep As Integer = s.LastIndexOf(";"c)
+                Dim ublk As New DrawBlockGroupTool.DataObject.Block
+                ublk.GetBlockByFilePathAndName(s.Substring(0, sep), s.Substring(sep + 1))
+                Me._blockCollection.Add(ublk)
+            ElseIf t.Tag IsNot Nothing Then
                 Dim pi = CType(t.Tag, Payitem)
                 Dim blk As New DrawBlockGroupTool.DataObject.Block
                 blk.GetBlockByFilePathAndName(GetBlockLibraryPath(pi), pi.Attributes.Block)
@@ -234,7 +242,11 @@ Public Class PayItemDatabaseWindow
             tr = TreeViewPayItems.SelectedNode
 
             If tr IsNot Nothing Then
-                If tr.Tag IsNot Nothing Then
+                If TypeOf tr.Tag Is String Then
+                    Dim st As String = CStr(tr.Tag)
+                    blkname = st.Substring(st.LastIndexOf(";"c) + 1)
+                    tr = tr.Parent
+                ElseIf tr.Tag IsNot Nothing Then
                     Dim sp = CType(tr.Tag, Payitem)
                     blkname = sp.Attributes.Block
                     ' A selected pay item stands for its whole group: blocks are built for every
