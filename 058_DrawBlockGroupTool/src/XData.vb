@@ -18,6 +18,7 @@ Public Class XData
                                                    Optional ByVal doc As Document = Nothing) As Boolean
 
         CopyResultBufferToXData = False
+        If doc Is Nothing Then doc = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         Using AcDoc As DocumentLock = doc.LockDocument()
             Using AcTran As Transaction = doc.TransactionManager.StartTransaction()
 
@@ -37,9 +38,9 @@ Public Class XData
                         AcEntity.XData = rb
                     Next
                     CopyResultBufferToXData = True
+                    AcTran.Commit()
 
                 Finally
-                    AcTran.Commit()
 
                 End Try
             End Using
