@@ -153,7 +153,7 @@ Namespace DataObject
         ''' the 32-bit and 64-bit builds of acad.exe. CreateBlockIcon picks one through
         ''' Utilities.Is64Bit, and calling the wrong one fails with an entry point error.
         ''' </summary>
-        <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
+        <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHPB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function acedPostCommand(ByVal strExpr As String) As Integer
         End Function
 
@@ -257,9 +257,11 @@ Namespace DataObject
                     acedPostCommand($"_BLOCKICON {Me.BlockName}{vbCr}")
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                Exit Sub
+                DeleteBlockFromFile()
+                Throw
             Catch ex As Exception
-                Exit Sub
+                DeleteBlockFromFile()
+                Throw
             End Try
 
             Dim Doc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
@@ -325,7 +327,7 @@ Namespace DataObject
 
                 ' The database has no default objects and no document, so it holds only what
                 ' ReadDwgFile loads. ReadDwgFile throws if the path is missing or unreadable.
-                Dim sourceDb As Autodesk.AutoCAD.DatabaseServices.Database = New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
+                Using sourceDb As Autodesk.AutoCAD.DatabaseServices.Database = New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
                 sourceDb.ReadDwgFile(Me.BlockLibraryFilePath, IO.FileShare.Read, allowCPConversion:=True, password:="")
 
                 Using Doc.LockDocument
@@ -383,6 +385,8 @@ Namespace DataObject
 
 
                     End Using
+
+                End Using
 
                 End Using
 
@@ -470,7 +474,7 @@ Namespace DataObject
             ' when name is Nothing or not in the drawing.
             If IO.File.Exists(filePath) Then
 
-                Dim sourceBlockDb As Autodesk.AutoCAD.DatabaseServices.Database = _
+                Using sourceBlockDb As Autodesk.AutoCAD.DatabaseServices.Database = _
                     New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
 
                 sourceBlockDb.ReadDwgFile(filePath, IO.FileShare.Read, allowCPConversion:=True, password:="")
@@ -553,13 +557,15 @@ Namespace DataObject
 
                 End Using
 
+                End Using
+
             End If
 
         End Sub
 
         Public Sub GetBlockPreviewIcon()
 
-            Dim db As Autodesk.AutoCAD.DatabaseServices.Database = _
+            Using db As Autodesk.AutoCAD.DatabaseServices.Database = _
                 New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
 
             ' ReadDwgFile throws when BlockLibraryFilePath is missing. A missing BlockName leaves
@@ -594,6 +600,8 @@ Namespace DataObject
                 Catch ex As Exception
                     Throw
                 End Try
+
+            End Using
 
             End Using
 
@@ -719,17 +727,19 @@ Namespace DataObject
                             ' Nothing or an empty list leaves the reference without attribute
                             ' references.
                             If Me.Attributes.Count > 0 Then
+                                ' The values are in the order of the definition's attributes, one
+                                ' each.
+                                Dim attIndex As Integer = 0
                                 For Each id As Autodesk.AutoCAD.DatabaseServices.ObjectId In blockRecord
                                     Dim definitionEntity As Autodesk.AutoCAD.DatabaseServices.Entity = id.GetObject(OpenMode.ForRead)
-                                    If TypeOf definitionEntity Is Autodesk.AutoCAD.DatabaseServices.AttributeDefinition Then
+                                    If TypeOf definitionEntity Is Autodesk.AutoCAD.DatabaseServices.AttributeDefinition AndAlso attIndex < Me.Attributes.Count Then
                                         definitionEntity.UpgradeOpen()
                                         Dim attDef As Autodesk.AutoCAD.DatabaseServices.AttributeDefinition = DirectCast(definitionEntity, Autodesk.AutoCAD.DatabaseServices.AttributeDefinition)
                                         Dim attRef As New Autodesk.AutoCAD.DatabaseServices.AttributeReference
-                                        For Each att As String In Me.Attributes
-                                            attRef.SetAttributeFromBlock(attDef, blkRef.BlockTransform)
-                                            attRef.TextString = att.Trim
-                                            blkRef.AttributeCollection.AppendAttribute(attRef)
-                                        Next
+                                        attRef.SetAttributeFromBlock(attDef, blkRef.BlockTransform)
+                                        attRef.TextString = Me.Attributes(attIndex).Trim
+                                        attIndex += 1
+                                        blkRef.AttributeCollection.AppendAttribute(attRef)
                                         aTrans.AddNewlyCreatedDBObject(attRef, True)
                                     End If
                                 Next
