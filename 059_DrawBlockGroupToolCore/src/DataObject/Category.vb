@@ -75,7 +75,7 @@ Namespace DataObject
             Try
                 ' The database has no default contents and no document, so a drawing can be read
                 ' without opening it in the editor.
-                Dim objDb As Autodesk.AutoCAD.DatabaseServices.Database = New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
+                Using objDb As Autodesk.AutoCAD.DatabaseServices.Database = New Autodesk.AutoCAD.DatabaseServices.Database(False, True)
                 Dim objTm As Autodesk.AutoCAD.DatabaseServices.TransactionManager = Nothing
 
                 '2. Read DWG and Block Table (if drawing not open in AutoCAD)
@@ -116,6 +116,7 @@ Namespace DataObject
                             End Using
                         End Using
                     Next
+                End Using
                 End Using
 
                 Return CType(List, Blocks)
