@@ -150,6 +150,7 @@ Partial Public Class DrawBlockGroupForm
     ''' offset pick.
     ''' </summary>
     Private Sub ButtonDrawBlockGroup_Click(sender As Object, e As EventArgs) Handles ButtonDrawBlockGroup.Click
+        Dim curAlign As Autodesk.Civil.DatabaseServices.Alignment = Nothing
         Try
             If CurveEntity Is Nothing Then
                 ' Tab 1 holds the entity and location settings and tab 0 holds the block settings.
@@ -162,7 +163,7 @@ Partial Public Class DrawBlockGroupForm
 
             Dim blocks As New Draw
 
-            Dim curAlign As Autodesk.Civil.DatabaseServices.Alignment = GetAlignmentByName(ComboBoxAssociateAlignment.SelectedValue)
+            curAlign = GetAlignmentByName(ComboBoxAssociateAlignment.SelectedValue)
 
             Dim acDatabase = HostApplicationServices.WorkingDatabase
             Dim acEd = Application.DocumentManager.MdiActiveDocument.Editor
@@ -412,6 +413,8 @@ Partial Public Class DrawBlockGroupForm
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
         Finally
+            ' The associated alignment was opened outside a transaction; disposing closes it.
+            If curAlign IsNot Nothing Then curAlign.Dispose()
             Me.Show()
         End Try
     End Sub

@@ -240,13 +240,15 @@ Partial Public Class DrawBlockGroupForm
 
     ''' <summary>
     ''' Returns the first alignment whose name matches ignoring case, or Nothing when none does. A
-    ''' name of Nothing throws on ToLower. ToLower uses the current culture.
+    ''' name of Nothing throws on ToLower. ToLower uses the current culture. The alignment is
+    ''' opened for read outside any transaction, so the caller disposes it to close it.
     ''' </summary>
     Public Shared Function GetAlignmentByName(name As String) As Alignment
         Dim doc As Document = DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
 
         Dim retAlignment As Alignment = Nothing
+        Dim retId As ObjectId = ObjectId.Null
 
         Using t As Transaction = db.TransactionManager.StartTransaction()
             Dim civDoc As Autodesk.Civil.ApplicationServices.CivilDocument = Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument
@@ -254,12 +256,16 @@ Partial Public Class DrawBlockGroupForm
             For Each oId As ObjectId In alIds
                 Dim al As Alignment = t.GetObject(oId, OpenMode.ForRead)
                 If name.ToLower = al.Name.ToLower Then
-                    retAlignment = al
+                    retId = oId
                     Exit For
                 End If
             Next
             t.Commit()
         End Using
+
+        If Not retId.IsNull Then
+            retAlignment = CType(retId.Open(OpenMode.ForRead), Alignment)
+        End If
 
         Return retAlignment
     End Function
