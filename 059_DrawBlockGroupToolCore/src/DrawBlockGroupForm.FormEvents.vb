@@ -77,7 +77,7 @@ Partial Public Class DrawBlockGroupForm
     Private Sub BrowseForBlock_Event(sender As Object, e As EventArgs) Handles ButtonBrowseForDownstreamBlock.Click, ButtonBrowseForCenterBlock.Click, ButtonBrowseForUpstreamBlock.Click
 
         Dim clickedBrowseButton As Forms.Button = TryCast(sender, Forms.Button)
-        Dim payItemDatabaseDialog As New PayItemDatabaseWindow
+        Using payItemDatabaseDialog As New PayItemDatabaseWindow
         If clickedBrowseButton IsNot Nothing Then
             Dim selectedBlockCollection As New Blocks
             Dim selectedBlockName As String = String.Empty
@@ -122,6 +122,7 @@ Partial Public Class DrawBlockGroupForm
                 End Try
             End Using
         End If
+        End Using
     End Sub
 
     ''' <summary>
@@ -186,6 +187,9 @@ Partial Public Class DrawBlockGroupForm
                             'PROBLEM Loading DOWNSTREAM IMAGE
                         End Try
                 End Select
+                If noPreviewAvailableBitmap IsNot Nothing AndAlso (tempBlock Is Nothing OrElse tempBlock.BlockPreviewIcon IsNot noPreviewAvailableBitmap) Then
+                    noPreviewAvailableBitmap.Dispose()
+                End If
             End If
 
         Catch ex As Autodesk.Civil.CivilException
