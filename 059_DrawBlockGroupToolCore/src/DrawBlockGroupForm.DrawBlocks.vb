@@ -435,11 +435,12 @@ Partial Public Class DrawBlockGroupForm
             numericVal = CDbl(TextBoxBeginPoint.Text.Replace("+", "")) - selAlignment.StartingStation
 
             Dim ptOnAlignment As Point3d = selAlignment.GetPointAtDist(numericVal)
-            ' The Tag keeps the resolved point for ButtonDrawBlockGroup. Any failure leaves the
-            ' previous point in place because the exception is swallowed. That includes unparsable
+            ' The Tag keeps the resolved point for ButtonDrawBlockGroup. Any failure clears the
+            ' point so an earlier one is not reused. That includes unparsable
             ' text, a station off the alignment, or no alignment.
             TextBoxBeginPoint.Tag = ptOnAlignment
         Catch ex As Exception
+            TextBoxBeginPoint.Tag = Nothing
 
         End Try
     End Sub
@@ -452,9 +453,10 @@ Partial Public Class DrawBlockGroupForm
             numericVal = CDbl(TextBoxEndPoint.Text.Replace("+", "")) - selAlignment.StartingStation
 
             Dim ptOnAlignment As Point3d = selAlignment.GetPointAtDist(numericVal)
-            ' The Tag is left unchanged when parsing or the lookup fails.
+            ' The Tag is cleared when parsing or the lookup fails.
             TextBoxEndPoint.Tag = ptOnAlignment
         Catch ex As Exception
+            TextBoxEndPoint.Tag = Nothing
 
         End Try
     End Sub
@@ -526,12 +528,14 @@ Partial Public Class DrawBlockGroupForm
 
     ''' <summary>
     ''' Resets only the location fields. Setting the station boxes to empty text fails the parse in
-    ''' their TextChanged handlers, so their Tags keep any earlier point.
+    ''' their TextChanged handlers, and their Tags are cleared so no earlier point is kept.
     ''' </summary>
     Private Sub ResetLocation()
         LabelEntitySelected.Text = ""
         TextBoxBeginPoint.Text = ""
         TextBoxEndPoint.Text = ""
+        TextBoxBeginPoint.Tag = Nothing
+        TextBoxEndPoint.Tag = Nothing
         TextBoxBeginPointBufferDistance.Text = "0.00"
         TextBoxEndPointBufferDistance.Text = "0.00"
     End Sub
