@@ -65,6 +65,7 @@ Public Class PayItemDatabaseWindow
             Dim DatabasePath As String = String.Empty
             If key IsNot Nothing Then
                 DatabasePath = CStr(key.GetValue("Custom"))
+                key.Close()
             End If
 
             If (File.Exists(DatabasePath)) Then
@@ -91,6 +92,7 @@ Public Class PayItemDatabaseWindow
                         End If
 
                         key.SetValue("Custom", fd.FileName)
+                        key.Close()
                     Else
                         MessageBox.Show("No project payitem database found.  Please run Entity Manager to create and save the project payitem database", "No project payitem database found", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If
@@ -201,7 +203,13 @@ Public Class PayItemDatabaseWindow
     ''' </summary>
     Private Sub GetBlocks(tn As TreeNode)
         For Each cn As TreeNode In tn.Nodes
-            If (Not cn.Tag Is Nothing) Then
+            If (TypeOf cn.Tag Is String) Then
+                Dim tag As String = CStr(cn.Tag)
+                Dim sep As Integer = tag.LastIndexOf(";"c)
+                Dim ub As Block = New Block()
+                ub.GetBlockByFilePathAndName(tag.Substring(0, sep), tag.Substring(sep + 1))
+                _blockCollection.Add(ub)
+            ElseIf (Not cn.Tag Is Nothing) Then
 
                 Dim pi As Payitem = CType(cn.Tag, Payitem)
                 Dim Block As Block = New Block()
@@ -232,7 +240,11 @@ Public Class PayItemDatabaseWindow
             tn = TreeViewPayItems.SelectedNode
             If (tn IsNot Nothing) Then
                 If (tn.Tag IsNot Nothing) Then
-                    selectedBlockName = CType(tn.Tag, Payitem).Attributes.Block
+                    If (TypeOf tn.Tag Is String) Then
+                        selectedBlockName = CStr(tn.Tag).Substring(CStr(tn.Tag).LastIndexOf(";"c) + 1)
+                    Else
+                        selectedBlockName = CType(tn.Tag, Payitem).Attributes.Block
+                    End If
                     ' When a block leaf is picked, its parent is walked instead, so all its
                     ' sibling blocks are collected. When a category is picked, selectedBlockName
                     ' stays empty and every block beneath it is collected.
