@@ -139,6 +139,7 @@ Public Class PromptForEntityEndingEventHandler
                                             Dim tmpPolyline3d As Polyline3d = TryCast(baseCurve, Polyline3d)
                                             If Not tmpPolyline3d Is Nothing Then
                                                 baseCurve = Pline.CreatePolylineFromPolyline3d(tmpPolyline3d)
+                                                tmpPolyline3d.Dispose()
                                             End If
                                         End If
 
@@ -174,6 +175,8 @@ Public Class PromptForEntityEndingEventHandler
 
                                 Catch ex1 As System.Exception
                                     'blank section to capture possible issue with displaying the dragged polyline
+                                Finally
+                                    HostApplicationServices.WorkingDatabase = db
                                 End Try
                             End If
                         End If
