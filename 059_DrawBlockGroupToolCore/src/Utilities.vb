@@ -102,6 +102,8 @@ Public Class Utilities
             End If
         End If
 
+        If regKey IsNot Nothing Then regKey.Close()
+
         Return blnIs64Bit
 
     End Function
