@@ -41,9 +41,9 @@ Namespace MilaFen
                 ' prompt only delays the shutdown until the user dismisses it.
                 If MsgBox("You should not be attempting to open files in the 0_WORKSET_TEMPLATE Folder. 
                                 Please create a new Workset and open the _BlankFile.dgn to begin.") = MsgBoxResult.Ok Then
-                    ' ExitProcess ends every running process with the listed product names, not
-                    ' only this session. If the host itself carries one of those names, it is
-                    ' killed with the others and Exit Function is never reached.
+                    ' ExitProcess ends only this session's process among the listed product names.
+                    ' If the host carries one of those names, it is killed and Exit Function is
+                    ' never reached.
                     Call ExitProcess()
                     Exit Function
                 End If
@@ -769,7 +769,7 @@ Namespace MilaFen
             GetTitle()
         End Sub
         ''' <summary>
-        ''' Terminates every running process with each listed name, whichever session started it.
+        ''' Terminates the current session's process if it carries one of the listed names.
         ''' Each product has its own Try, so a failure on one product still lets the later products
         ''' be tried. Within one product, an exception stops the remaining processes of that name.
         ''' The function assigns no return value.
@@ -786,6 +786,7 @@ Namespace MilaFen
             Try
                 ' Try To end all instances of the specified Application.
                 For Each proc As Process In MELTARA
+                    If proc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     ' WaitForExit after Kill blocks until that process has ended, so each process
                     ' is gone before the next one is killed. If the current host appears in a
                     ' list, nothing after its own Kill runs.
@@ -799,6 +800,7 @@ Namespace MilaFen
             End Try
             Try
                 For Each proc As Process In OBD
+                    If proc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     proc.Kill()
                     proc.WaitForExit()
                 Next
@@ -808,6 +810,7 @@ Namespace MilaFen
             End Try
             Try
                 For Each proc As Process In ORD
+                    If proc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     proc.Kill()
                     proc.WaitForExit()
                 Next
@@ -817,6 +820,7 @@ Namespace MilaFen
             End Try
             Try
                 For Each proc As Process In MSTN
+                    If proc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     proc.Kill()
                     proc.WaitForExit()
                 Next
@@ -826,6 +830,7 @@ Namespace MilaFen
             End Try
             Try
                 For Each proc As Process In PRO
+                    If proc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     proc.Kill()
                     proc.WaitForExit()
                 Next
@@ -836,8 +841,8 @@ Namespace MilaFen
         End Function
         ''' <summary>
         ''' These fields carry state between SetupLevelFilter, GetFilter and GetTitle and persist
-        ''' from one file to the next. oFileName is overwritten on every open, oLastPiece only when
-        ''' a prefix matches, and cFilename on every GetTitle call.
+        ''' from one file to the next. oFileName is overwritten on every open, oLastPiece on every
+        ''' GetFilter call, and cFilename on every GetTitle call.
         ''' </summary>
         Public oFileName As String
         Public cFilename As String
@@ -855,13 +860,12 @@ Namespace MilaFen
             ' "PLANRD01.dgn" select the same filter.
             oFileName = oFileName.ToUpper()
 
-            ' A prefix with no matching Case leaves oLastPiece holding whatever an earlier file
-            ' set, so that file's filter is applied again. Before any match it is Nothing and adds
-            ' no text to the key-in. Only the first matching Case runs, so each label should
+            ' A prefix with no matching Case sets oLastPiece to all levels. Only the first
+            ' matching Case runs, so each label should
             ' appear once; apart from that their order has no effect.
             Select Case oFileName
                 Case "ABORRD"
-                    oLastPiece = "Standards.geotch"
+                    oLastPiece = "Standards.geotech"
                 Case "ALGNBR"
                     'Bridge Approaches
                     oLastPiece = "Standards.algnrd"
@@ -1525,6 +1529,8 @@ Namespace MilaFen
                     oLastPiece = "Standards.planrd"
                 Case "WETLRD"
                     oLastPiece = "Standards.planrd"
+                Case Else
+                    oLastPiece = "all levels"
             End Select
         End Function
         Private Sub MilaFen_ReloadEvent(ByVal sender As Bentley.MstnPlatformNET.AddIn, ByVal eventArgs As Bentley.MstnPlatformNET.AddIn.ReloadEventArgs) Handles MyBase.ReloadEvent
