@@ -73,14 +73,14 @@ Public Class WorksetTests
     End Sub
 
     <Fact>
-    Public Sub OpeningAFile_WithLevelFiltersOff_ShowsAllLevels_AndAnUnknownPrefixKeepsTheLastFilter()
+    Public Sub OpeningAFile_WithLevelFiltersOff_ShowsAllLevels_AndAnUnknownPrefixShowsAllLevels()
         Ustation.Ustation.Run("mdl load PELTELIN.OnFileOpen", "define PELTELIN_LEVELFILTERS 0", "active level filter Standards.x")
         Ustation.Ustation.Run("file open """ & dgns & "Roadway/PLANRD01.dgn""")
         Assert.Equal("all levels", ActiveSettings.LevelFilter)
 
         Ustation.Ustation.Run("define PELTELIN_LEVELFILTERS 1", "file open """ & dgns & "Roadway/PLANRD01.dgn""")
         Ustation.Ustation.Run("file open """ & dgns & "Roadway/NOTES001.dgn""")
-        Assert.Equal("Standards.planrd", ActiveSettings.LevelFilter)
+        Assert.Equal("all levels", ActiveSettings.LevelFilter)
     End Sub
     <Fact>
     Public Sub ClosingACellLibrary_CleansItsFontsAndStartsTheTimedForm()

@@ -25,9 +25,8 @@ Friend NotInheritable Class Program
     ''' </summary>
     Public cFilename As String
     ''' <summary>
-    ''' Holds the level filter name that GetFilter picked and keeps it across file opens. A file
-    ''' whose prefix has no match therefore reuses the previous file's filter. Before the first
-    ''' match it is Nothing.
+    ''' Holds the level filter name that GetFilter picked. It is cleared before each lookup, so
+    ''' it is Nothing when the file's prefix has no match.
     ''' </summary>
     Public oLastPiece As String    'Used to store the last of the file name before open.
     '''<summary>Singleton Addin instance</summary>
@@ -972,9 +971,9 @@ Friend NotInheritable Class Program
         Dim TkStdFilefull As String = oApp.ConfigurationVariableValue("CIVIL_ORGANIZATION_STANDARDS") & "mdlapps\TimedForm.exe"
         If e.WhenCode = 0 Then
             Dim FileName As String = MstnPlatformNET.InteropServices.Utilities.ComApp.ActiveDesignFile.FullName
-            ' GetExtension keeps the dot and the original case, and the checks below are
-            ' case-sensitive. ".DGN" or ".Dgn" match none of them.
-            Dim FileExt As String = IO.Path.GetExtension(FileName)
+            ' GetExtension keeps the dot. The extension is lower-cased, so ".DGN" or ".Dgn"
+            ' match ".dgn" in the checks below.
+            Dim FileExt As String = IO.Path.GetExtension(FileName).ToLowerInvariant()
             If FileExt = ".dgn" Then
 
                 '''Cleanup unused Fonts
@@ -1037,10 +1036,15 @@ Friend NotInheritable Class Program
                 ' GetFilter ignores its arguments. It reads the oFileName field and writes
                 ' oLastPiece directly, so oFileName must be set before this call. Its return value
                 ' is not used.
+                oLastPiece = Nothing
                 GetFilter(oFileName, oLastPiece)
-                ' The filter name is appended verbatim, with its case. If no prefix has matched
-                ' since load, oLastPiece is Nothing and the key-in is sent with no filter name.
-                MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter " + oLastPiece)
+                ' The filter name is appended verbatim, with its case. If the prefix matched no
+                ' label, oLastPiece is Nothing and all levels are shown.
+                If oLastPiece Is Nothing Then
+                    MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter all levels")
+                Else
+                    MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter " + oLastPiece)
+                End If
             Else
                 ' Resets to all levels so a filter left by an earlier file does not stay active.
                 MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter all levels")
@@ -1139,7 +1143,7 @@ Friend NotInheritable Class Program
         ' The order of distinct labels has no effect.
         Select Case oFileName
             Case Is = "ABORRD"
-                oLastPiece = "Standards.geotch"
+                oLastPiece = "Standards.geotech"
 
             Case Is = "ALGNBR"
                 oLastPiece = "Standards.algnrd"
