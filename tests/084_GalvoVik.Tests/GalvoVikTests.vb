@@ -169,7 +169,7 @@ Public Class GalvoVikTests
     Public Sub ResetRoadwayScales_InTheHostProgram_ReadsTheScalesFileBesideTheDll()
         File.Copy(scalesData, scalesFile, True)
         Dim output = HostProgram.Run("acad", "ResetRoadwayScales" & vbLf & "QUIT" & vbLf, Nothing, "NEW", "NETLOAD " & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GalvoVik.dll"))
-        Assert.Contains("4 annotation scales added", output)
+        Assert.Contains("5 annotation scales added", output)
     End Sub
 
     <Fact>

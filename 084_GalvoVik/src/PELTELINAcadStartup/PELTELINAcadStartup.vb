@@ -48,7 +48,7 @@ Public Class PELTELINAcadStartup
                     found = True
                 End If
             Next
-            If found = False Then
+            If found = False AndAlso doc IsNot Nothing Then
                 doc.SendStringToExecute("fdotribbon ", False, False, False)
             End If
         End If
@@ -84,14 +84,14 @@ Public Class PELTELINAcadStartup
             Try
                 'plot style
                 Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("CPLOTSTYLE", "ByLayer")
-            Catch ex2 As System.SystemException
+            Catch ex2 As System.Exception
                 OutputError("PELTELINAcadStartup can not set PlotStyle to ByLayer" & vbLf)
             End Try
 
             Try
                 'transparency
-                Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("CETRANSPARENCY", Convert.ToInt16(-1))
-            Catch ex2 As System.SystemException
+                Autodesk.AutoCAD.ApplicationServices.Core.Application.SetSystemVariable("CETRANSPARENCY", "ByLayer")
+            Catch ex2 As System.Exception
                 OutputError("PELTELINAcadStartup can not set Transparency to ByLayer" & vbLf)
             End Try
 
@@ -183,6 +183,7 @@ Public Class PELTELINAcadStartup
             regKey = Registry.CurrentUser.OpenSubKey(dialogKey, True)
             If Not regKey Is Nothing Then
                 regKey.SetValue("PathType", 0, RegistryValueKind.DWord)
+                regKey.Close()
             End If
         Catch ex As System.Exception
         End Try
@@ -192,6 +193,7 @@ Public Class PELTELINAcadStartup
             regKey = Registry.CurrentUser.OpenSubKey(ismKey, True)
             If Not regKey Is Nothing Then
                 regKey.SetValue("ImagePathType", 0, RegistryValueKind.DWord)
+                regKey.Close()
             End If
 
         Catch ex As System.Exception
@@ -363,6 +365,7 @@ Public Class PELTELINAcadStartup
                                 ' An existing scale with the same name keeps its own units.
                                 If ocColl.HasContext(acs.Name) = False Then
                                     ocColl.AddContext(acs)
+                                    scaleCount.Add(acs)
                                 End If
                             Next i
                         End With
@@ -376,12 +379,13 @@ Public Class PELTELINAcadStartup
                                 acs.DrawingUnits = .scl(i).DrawingUnits
                                 If ocColl.HasContext(acs.Name) = False Then
                                     ocColl.AddContext(acs)
+                                    scaleCount.Add(acs)
                                 End If
                             Next i
                         End With
                     End If
                 End If
-                ed.WriteMessage(vbLf & " {0} annotation scales added", i - 1)
+                ed.WriteMessage(vbLf & " {0} annotation scales added", scaleCount.Count)
             End If
         Catch ex As System.Exception
             ed.WriteMessage("Error in addScale routine: " & vbLf & ex.ToString)
@@ -398,7 +402,7 @@ Public Class PELTELINAcadStartup
                 Dim args As TypedValue() = rb.AsArray()
                 If args.Length > 0 Then
                     If LayerFilterExists(args(0).Value) Then
-                        Dim layerFilterStr As String = "_-layer _filter set " & args(0).Value & vbCrLf
+                        Dim layerFilterStr As String = "_-layer _filter set """ & args(0).Value & """" & vbCrLf
                         GetObject(Nothing, "Autocad.Application").ActiveDocument.SendCommand(layerFilterStr)
                     End If
                 End If
