@@ -27,7 +27,7 @@ Public Class MineLor
     ''' </summary>
     Private Const WallHeightDefault As Double = 8.0
     Private Const WallThicknessDefault As Double = 0.5
-    Private Const WallBackSlopeDefault As Double = 16.666666666666668
+    Private Const WallBackSlopeDefault As Double = 1.0 / 16.666666666666668
     Private Const BackFillClearanceDefault As Double = 0.33
     Private Const FootingCoverDefault As Double = 2.0
     Private Const FootingDepthDefault As Double = 0.67

@@ -30,7 +30,7 @@ Public Class MineLorTests
         Assert.Equal(-2.67, s.Points(6).Elevation, 4)
         Assert.Equal(-3.17, s.Points(8).Elevation, 4)
         Assert.Equal("Top,RWTop", s.Links(0).Codes)
-        Assert.Equal(16.6667, s.Output("WallBackSlope"), 4)
+        Assert.Equal(0.06, s.Output("WallBackSlope"), 4)
     End Sub
 
     <Fact>
