@@ -36,7 +36,7 @@ Public Class FDOTCIPCoping
         doubleCollection.Add("CopingWidth", CopingWidthDefault)
         doubleCollection.Add("WallThickness", WallThicknessDefault)
         doubleCollection.Add("WallGap", WallGapDefault)
-        doubleCollection.Add("KeyCover", 1.25)
+        doubleCollection.Add("KeyCover", KeyCoverDefault)
         Dim longCollection As ParamLongCollection = corridorState.ParamsLong
         longCollection.Add("Side", SideDefault)
         longCollection.Add("InsertionLocation", InsertionLocationDefault)
@@ -197,10 +197,10 @@ Public Class FDOTCIPCoping
             Dim alignmentId As Autodesk.AutoCAD.DatabaseServices.ObjectId
 
             Dim TopElevation As Double = 0
-            ' In calculation mode no elevation is read and the shape sits at the origin elevation.
-            If corridorState.Mode <> CorridorMode.Calculation Then
+            ' In layout mode no elevation is read and the shape sits at the origin elevation.
+            If corridorState.Mode <> CorridorMode.Layout Then
 
-                'Get the current elevations and alignment id. (Will fail in calc mode.)
+                'Get the current elevations and alignment id.
                 ElsaNo.FDOTSAUtilities.GetAlignmentAndOrigin(corridorState, alignmentId, pim)
 
                 'Get top of coping elevation target.
