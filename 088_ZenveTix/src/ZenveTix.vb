@@ -252,7 +252,7 @@ Public Class ZenveTix
                         ' barrier top.
                         slabPoints(13) = points.Add(slabPoints(12).Offset, slabPoints(1).Elevation + barrier33Dimension, FormatCodes(barrierPointCode, ","))
                         slabPoints(14) = points.Add(slabPoints(13).Offset - (slabHeight * sideMultiplier), slabPoints(13).Elevation, FormatCodes(barrierPointCode, ","))
-                        slabPoints(15) = points.Add(slabPoints(1).Offset + ((5 / 12) * sideMultiplier), slabPoints(1).Elevation + (7 / 12), FormatCodes(barrierPointCode, ","))
+                        slabPoints(15) = points.Add(slabPoints(1).Offset + ((5 / 12) * sideMultiplier), slabPoints(1).Elevation + 0.25 + (7 / 12), FormatCodes(barrierPointCode, ","))
                         slabPoints(16) = points.Add(slabPoints(1).Offset, slabPoints(1).Elevation + 0.25, FormatCodes(barrierPointCode & "," & copingPointCode, ","))
                         points.Add(slabPoints(6).Offset - (wallCopingClearance * sideMultiplier), slabPoints(6).Elevation - wallCopingClearance, String.Empty)
                         ' Each loop must start and end on the same point, so the last link
