@@ -247,7 +247,7 @@ Public Class BelteVexSlab1
                     drivewaySlab1Thickness = 0.5
                     drivewaySlab1Grade = 0.099
                 Case 27
-                    drivewaySlab1Width = 6.0
+                    drivewaySlab1Width = 5.0
                     drivewaySlab1Slope = 0.495
                     drivewaySlab1Thickness = 0.5
                     drivewaySlab1Grade = 0.099
