@@ -19,7 +19,7 @@ Public Class BelteVexSlab2
     Private Const DrivewayThicknessDefault As Double = 0.5
     Private Const DrivewayPad2OffsetDefault As Double = 5.0
     ''' <summary>
-    ''' In target mode this constant sets the rise per unit of width.
+    ''' Default rise per unit of width, used when the slope input cannot be read.
     ''' </summary>
     Private Const DrivewayPad2SlopeDefault As Double = 0.02
 
@@ -157,12 +157,12 @@ Public Class BelteVexSlab2
                             points1(0) = points.Add(0.0, 0.0, ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkTopDefault, ","))
 
                             'target points
-                            points1(1) = points.Add(drivewayPad2Offset, drivewaySlab2Elevation + DrivewayPad2SlopeDefault * drivewayPad2Offset, ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkTopDefault, ","))
-                            ' Both back corners take a rise of DrivewayPad2SlopeDefault times the
+                            points1(1) = points.Add(drivewayPad2Offset, drivewaySlab2Elevation + drivewaySlab2Slope * drivewayPad2Offset, ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkTopDefault, ","))
+                            ' Both back corners take a rise of drivewaySlab2Slope times the
                             ' width, added to drivewaySlab2Elevation, which holds 0 here. A width
-                            ' of 5.0 gives a top at 0.1 and, with the default thickness, a bottom
+                            ' of 5.0 with the default slope gives a top at 0.1 and, with the default thickness, a bottom
                             ' at 0.1 - 0.5 = -0.4.
-                            points1(2) = points.Add(drivewayPad2Offset, drivewaySlab2Elevation + (DrivewayPad2SlopeDefault * drivewayPad2Offset - drivewaySlab2Thickness), ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkDatumDefault, ","))
+                            points1(2) = points.Add(drivewayPad2Offset, drivewaySlab2Elevation + (drivewaySlab2Slope * drivewayPad2Offset - drivewaySlab2Thickness), ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkDatumDefault, ","))
                             points1(3) = points.Add(0.0, 0.0 - drivewaySlab2Thickness, ElsaNo.FDOTSAUtilities.FormatCodes(CodeLinkDatumDefault, ","))
 
                             '--2. add links
