@@ -128,7 +128,7 @@ Public Class BelteVexSlab3
             GetAlignmentAndOrigin(corridorState, alignmentId, origin)
 
             Dim shapepts(0 To 4) As Point
-            Dim shapelinks(0 To 4) As Link
+            Dim shapelinks(0 To 3) As Link
             Dim shape As Autodesk.Civil.DatabaseServices.Shape
 
             ' Fixed layout preview. The drop of -0.24 over 6 equals 6 × -0.04, the default
@@ -205,6 +205,7 @@ Public Class BelteVexSlab3
                     End If
 
                 Catch ex As Exception
+                    Throw
                 End Try
 
             End If
