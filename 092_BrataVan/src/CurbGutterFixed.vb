@@ -319,7 +319,7 @@ Public Class CurbGutterFixed
         Dim pPoints(5) As Point
         Dim pLinks(5) As Link
         Dim pPointsBase(4) As Point
-        Dim pLinksBase(4) As Link
+        Dim pLinksBase(3) As Link
 
         Dim pCurbObjects As CurbDimensions
 
