@@ -360,7 +360,7 @@ Public Class PELTELINSidewalk
                 If Not pi Is Nothing Then
                     Try
                         sideWalkElev = pi.GetElevation(myAlignmentObjectID, myAlignment.Station, Side) - myAlignment.Elevation
-                        SidewalkSlope = sideWalkElev / SidewalkWidth
+                        SidewalkSlope = (sideWalkElev - InsideWidth * InsideSlope) / SidewalkWidth
                     Catch ex As Exception
                         FDOTSAUtilities.RecordError(corridorState, CType(&H80040010, CorridorError), "Unable to Compute Elevation Target (BSWKProfileTarget).", "PELTELIN Sidewalk Subassembly")
                         Exit Sub
