@@ -100,7 +100,7 @@ Public Class classDrawableOverrule
                         isBlockEntity = True
                     End If
 
-                    Dim entXData As ResultBuffer = ent.GetXDataForApplication("ZalroRa")
+                    Using entXData As ResultBuffer = ent.GetXDataForApplication("ZalroRa")
 
                     If entXData IsNot Nothing Then
 
@@ -130,6 +130,7 @@ Public Class classDrawableOverrule
                         Next
 
                     End If
+                    End Using
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
                 Catch ex As Exception
