@@ -348,17 +348,21 @@ Public Class ClassLabelSettings
     Private Sub GetSettings()
 
         Try
-            TextHeight = Val(GetSetting(AppName, "LabelSettings", "Height", "1.0"))
+            TextHeight = ReadDouble(GetSetting(AppName, "LabelSettings", "Height", "1.0"))
             TextLayer = GetSetting(AppName, "LabelSettings", "Layer", "TextLabel")
             LeaderStyle = GetSetting(AppName, "LabelSettings", "LeaderStyle", "PELTELINLabel-2Line")
             TextStyle = GetSetting(AppName, "LabelSettings", "TextStyle", "PELTELIN")
-            TextRotation = Val(GetSetting(AppName, "LabelSettings", "Rotation", "0.0"))
+            TextRotation = ReadDouble(GetSetting(AppName, "LabelSettings", "Rotation", "0.0"))
             Me.Readout = Val(GetSetting(AppName, "LabelSettings", "Readout", 93))
             ' The default comes from the active drawing's ambient area precision. With no Civil
-            ' document this throws, and IDPrefix onward stay unread, leaving IDPrefix as Nothing.
-            Precision = Val(GetSetting(AppName, "LabelSettings", "Precision", _
-                CType(Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.Settings. _
-            DrawingSettings.AmbientSettings.Area.Precision.Value, String)))
+            ' document the current Precision value is the default.
+            Dim precisionDefault As String = Precision.ToString
+            Try
+                precisionDefault = CType(Autodesk.Civil.ApplicationServices.CivilApplication.ActiveDocument.Settings. _
+            DrawingSettings.AmbientSettings.Area.Precision.Value, String)
+            Catch
+            End Try
+            Precision = Val(GetSetting(AppName, "LabelSettings", "Precision", precisionDefault))
             IDPrefix = GetSetting(AppName, "LabelSettings", "IDPrefix", "ID ")
             AreaPrefix = GetSetting(AppName, "LabelSettings", "AreaPrefix", "")
             ' CType accepts "True", "False" or numeric text. Anything else throws, and AutoLayer
@@ -374,6 +378,15 @@ Public Class ClassLabelSettings
         End Try
 
     End Sub
+
+    Private Shared Function ReadDouble(ByVal text As String) As Double
+        Dim result As Double
+        If Double.TryParse(text, System.Globalization.NumberStyles.Float, _
+            System.Globalization.CultureInfo.CurrentCulture, result) Then
+            Return result
+        End If
+        Return Val(text)
+    End Function
 
     ''' <summary>
     ''' Writes under the same keys GetSettings reads. Readout is saved as its number and the
