@@ -506,8 +506,9 @@ Namespace EntityManager
                         _blockScale = value
                     End If
                     ' The exception table, keyed by the lower-case block name, overrides any scale
-                    ' passed in. Block must be set before BlockScale because this line reads it.
-                    If slBlockScaleExceptions.Contains(Me.Block.ToLower) Then
+                    ' passed in. Block must be set before BlockScale for the table to apply; with
+                    ' no block name the scale is kept as given.
+                    If Me.Block IsNot Nothing AndAlso slBlockScaleExceptions.Contains(Me.Block.ToLower) Then
                         _blockScale = slBlockScaleExceptions(Me.Block.ToLower)
                     End If
 
@@ -668,7 +669,7 @@ Namespace EntityManager
                         _computeMethodType = moduleDatabase.ComputeMethodEnum.Standard
                 End Select
 
-                Attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, value)
+                Attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, Me.ComputeMethodType)
             End Set
         End Property
         Public Property Design() As String
