@@ -134,13 +134,13 @@ Public Class GroupCodes
         ''' <summary>
         ''' An incoming value wins when it is non-blank or when this item's value is blank, so a
         ''' blank incoming value never clears a filled one. Or does not short-circuit, so a Nothing
-        ''' code or Description on either item throws. The catch then returns this item with only
+        ''' code on either item throws. The catch then returns this item with only
         ''' the earlier fields merged.
         ''' </summary>
         Public Function Merge(ByVal gc As GroupItem) As GroupItem
             Try
                 If Me.GroupCode.Code.Trim = "" Or gc.GroupCode.Code.Trim <> "" Then Me.GroupCode = gc.GroupCode
-                If Me.Description.Trim = "" Or gc.Description.Trim <> "" Then Me.Description = gc.Description
+                If String.IsNullOrWhiteSpace(Me.Description) Or Not String.IsNullOrWhiteSpace(gc.Description) Then Me.Description = gc.Description
 
                 If Me.Comments.C1.Trim = "" Or gc.Comments.C1.Trim <> "" Then Me.Comments.C1 = gc.Comments.C1
                 If Me.Comments.C2.Trim = "" Or gc.Comments.C2.Trim <> "" Then Me.Comments.C2 = gc.Comments.C2
