@@ -138,9 +138,9 @@ Public Class MyDrawOverrule
     ' This command resets any blocks we changed to the 
     ' original parameters.
     Public Sub ResetBlocks()
-        Overruling = mOldOverruleValue
         ' Removal and regen run only while registered, so repeated resets are harmless.
         If mRegistered Then
+            Overruling = mOldOverruleValue
             RemoveOverrule(GetClass(GetType(Autodesk.AutoCAD.DatabaseServices.BlockReference)), Me)
             mRegistered = False
             ed.Regen()
@@ -154,7 +154,7 @@ Public Class MyDrawOverrule
         ' a DrawableOverrule for Block references.
         Dim br As Autodesk.AutoCAD.DatabaseServices.BlockReference = TryCast(drawable, Autodesk.AutoCAD.DatabaseServices.BlockReference)
 
-        If br IsNot Nothing Then
+        If br IsNot Nothing AndAlso br.Bounds.HasValue Then
 
             ' Show the extents of the block if it meets our 
             ' search criteria.
