@@ -55,7 +55,7 @@ Public Class Selected
         Public ReadOnly Property Value
 
             Get
-                Return _sl(0)
+                Return _sl.GetByIndex(0)
             End Get
 
         End Property
@@ -85,7 +85,7 @@ Public Class Selected
         Public ReadOnly Property Value
 
             Get
-                Return _sl(_sl.Count - 1)
+                Return _sl.GetByIndex(_sl.Count - 1)
             End Get
 
         End Property
