@@ -107,7 +107,8 @@ Partial Public Class UCEntityManager
         If e.Button = MouseButtons.Left Then
 
             Try
-                Dim itm As ListViewItem = (TryCast(ListViewSelectedPayitems.GetItemAt(e.X, e.Y).Tag, EntityAttributes)).TextFilterListViewItem
+                Dim clickedData As EntityAttributes = TryCast(ListViewSelectedPayitems.GetItemAt(e.X, e.Y).Tag, EntityAttributes)
+                Dim itm As ListViewItem = If(clickedData Is Nothing, Nothing, clickedData.TextFilterListViewItem)
 
                 If Not itm Is Nothing Then
                     ' The full list is shown and the filtered list hidden, so that the item
@@ -279,7 +280,7 @@ Partial Public Class UCEntityManager
         Try
             ListViewPayitems.SelectedItems.Clear()
 
-            For Each item As ListViewItem In ListViewSelectedPayitems.Items
+            For Each item As ListViewItem In ListViewSelectedPayitems.CheckedItems
                 If Not item.Tag Is Nothing Then
                     CType(item.Tag, EntityAttributes).ListViewItemOriginal.Selected = True
                 End If
@@ -297,6 +298,7 @@ Partial Public Class UCEntityManager
 
         ' An empty list shows no menu at all.
         If ListViewSelectedPayitems.Items.Count < 1 Then
+            UndockedKeepFocus(False)
             e.Cancel = True
             Exit Sub
         End If
@@ -352,6 +354,7 @@ Partial Public Class UCEntityManager
         UndockedKeepFocus(True)
 
         If ListViewProperties.Items.Count < 1 Then
+            UndockedKeepFocus(False)
             e.Cancel = True
         End If
     End Sub
