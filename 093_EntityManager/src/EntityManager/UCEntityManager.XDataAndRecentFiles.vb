@@ -32,7 +32,7 @@ Partial Public Class UCEntityManager
         Static isRunning As Boolean = False
         Try
             If isRunning Then
-                Exit Try
+                Return PayItems
             Else
                 isRunning = True
             End If
