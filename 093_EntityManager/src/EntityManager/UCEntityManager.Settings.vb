@@ -298,11 +298,11 @@ Partial Public Class UCEntityManager
                                 End If
                             Next
                         End If
-                        ' After pruning, item 1 is the first ListViewItem left. With Previous set
-                        ' to True, the row above it becomes the top row.
+                        ' After pruning, item 1 is the first ListViewItem left. Unless it is the
+                        ' first row, Previous is set to True and the row above it becomes the top row.
                         Dim SelectedLVI As ListViewItem = DirectCast(DirectCast(selectedTV.Tag, Microsoft.VisualBasic.Collection)(1), ListViewItem)
                         If SelectedLVI.ListView IsNot Nothing Then
-                            SetListViewItem(SelectedLVI, True)
+                            SetListViewItem(SelectedLVI, SelectedLVI.Index > 0)
                         End If
                     Else
                         ' For nodes without a tagged collection, the list item is found by its
