@@ -221,7 +221,7 @@ Partial Public Class UCEntityManager
             If ListViewFilteredPayitems.Visible Then
                 ' Export is offered only for a non-empty filtered list. Insert, delete and
                 ' alternate apply only to the main list.
-                If ListViewFilteredPayitems.Items.Count > 0 Then ToolStripMenuItemExport.Visible = True
+                ToolStripMenuItemExport.Visible = ListViewFilteredPayitems.Items.Count > 0
                 ToolStripMenuItemDelete.Visible = False
                 ToolStripMenuItemInsert.Visible = False
                 ToolStripMenuItemAlternate.Visible = False
