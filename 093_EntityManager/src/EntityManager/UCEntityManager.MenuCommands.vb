@@ -242,6 +242,7 @@ Partial Public Class UCEntityManager
             LoadFavoritesMenu() 'ImportFavorites not needed path handles cases ' 7/22/2014
             ed_WriteMessage("Loading finished.")
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
         End Try
         frmMain.Cursor = Cursors.Default
     End Sub
@@ -259,6 +260,7 @@ Partial Public Class UCEntityManager
                 LoadFavoritesMenu()
                 ed_WriteMessage("Loading finished.")
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
             End Try
             ' With SaveCurrentPath True, the path held before opening is put back, so loading does
             ' not change the project's database path. With False, whatever OpenPayitemDatabase set
@@ -465,8 +467,10 @@ Partial Public Class UCEntityManager
                     End If
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+                    Exit Sub
                 Catch ex As System.Exception
                     Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+                    Exit Sub
                 Finally
                     ' Committing in Finally closes the read-only transaction on every path,
                     ' including early exit and exceptions.
