@@ -198,7 +198,7 @@ Partial Public Class UCEntityManager
                                 If acSSPrompt.Status = PromptStatus.OK Then
                                     Dim acIDs() As ObjectId = acSSPrompt.Value.GetObjectIds
                                     For Each id As ObjectId In acIDs
-                                        Using acobj As DBObject = acTrans.GetObject(id, OpenMode.ForWrite)
+                                        Using acobj As DBObject = acTrans.GetObject(id, OpenMode.ForRead)
                                             Dim acTextContents As String = ""
                                             Try
                                                 Select Case id.ObjectClass.DxfName
@@ -222,6 +222,7 @@ Partial Public Class UCEntityManager
                                                     ' case-insensitive, so "1a2b" in a label matches a
                                                     ' hatch handle of "1A2B".
                                                     If sID = acText Then
+                                                        acobj.UpgradeOpen()
                                                         acobj.Erase()
                                                     End If
                                                 End If
