@@ -385,8 +385,12 @@ Partial Public Class UCEntityManager
 
         ToolStripTextBoxFilter.Text = ""
         ' With the text empty, the lost-focus handler restores the prompt and shows the main list
-        ' again.
+        ' again; the lines after it do the same when that handler returns early on left docking.
         ToolStripTextBoxFilter_LostFocus(sender, e)
+        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
+        ToolStripTextBoxFilter.Text = FilterTextPrompt
+        ListViewFilteredPayitems.Visible = False
+        ListViewPayitems.Visible = True
 
     End Sub ' ClearToolStripMenuItem_Click
 
@@ -411,7 +415,7 @@ Partial Public Class UCEntityManager
 
         ' SaveLast records only real filter text, never the prompt, so Reapply restores the user's
         ' last filter.
-        If ToolStripTextBoxFilter.Text = "" Then Exit Sub
+        If ToolStripTextBoxFilter.Text = "" OrElse ToolStripTextBoxFilter.Text = FilterTextPrompt Then Exit Sub
 
         If ToolStripTextBoxFilter.Text <> FilterTextPrompt Then
             SaveLast = ToolStripTextBoxFilter.Text
