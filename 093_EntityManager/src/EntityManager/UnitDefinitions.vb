@@ -243,9 +243,9 @@ Public Class UnitDefinitions
             End If
 
             Try
-                ' The body runs before Peek is tested, so even an empty stream adds one
+                ' Peek is tested before each line is read, so an empty stream adds no
                 ' definition. Every line is added, a header line included if present.
-                Do
+                Do Until s.Peek = -1
                     StrLine = s.ReadLine
                     Data = mySplit(StrLine)
                     Dim UD As New UnitDefinition
@@ -263,7 +263,7 @@ Public Class UnitDefinitions
                         'skipped line in file
                     End Try
                     Add(UD)
-                Loop Until s.Peek = -1
+                Loop
             Catch ex As Exception
                 Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
             End Try
@@ -276,8 +276,8 @@ Public Class UnitDefinitions
 
     ''' <summary>
     ''' Splits one CSV line on commas but keeps commas inside double quotes. Quoted commas are
-    ''' swapped for "?" during the split and swapped back afterwards, so any "?" in the line comes
-    ''' back as a comma. All quotes are then removed: a,"b,c",d gives a | b,c | d.
+    ''' swapped for a null character during the split and swapped back afterwards. All quotes are
+    ''' then removed: a,"b,c",d gives a | b,c | d.
     ''' </summary>
     Private Function mySplit(value As String) As String()
         Dim QuoteFlag As Boolean = False
@@ -287,13 +287,13 @@ Public Class UnitDefinitions
                 If ch = ControlChars.Quote Then
                     QuoteFlag = Not QuoteFlag
                 ElseIf QuoteFlag AndAlso ch = "," Then
-                    ch = "?"
+                    ch = ControlChars.NullChar
                 End If
                 mString &= ch
             Next
             Dim vp = Split(mString, ",")
             For vpi = 0 To vp.Count - 1
-                vp(vpi) = vp(vpi).Replace("?", ",").Replace("""", "")
+                vp(vpi) = vp(vpi).Replace(ControlChars.NullChar, ","c).Replace("""", "")
             Next
             Return vp
         Catch ex As Exception
