@@ -44,11 +44,15 @@ Public Class formFavorites
             frmMain.UploadFavorites()
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Main.Log.Error(String.Concat("Exception in: ", MethodInfo.GetCurrentMethod.Name, " Reason: ", ex.Message))
+            Me.Status.Text = "Saving failed due to " & ex.Message
+            Exit Sub
         Catch ex As System.Exception
             Main.Log.Error(String.Concat("Exception in: ", MethodInfo.GetCurrentMethod.Name, " Reason: ", ex.Message))
+            Me.Status.Text = "Saving failed due to " & ex.Message
+            Exit Sub
         End Try
 
-        ' The form closes even if saving failed. The error goes only to the log.
+        ' The form closes only when saving succeeded. A failure is shown in the status bar and logged.
         Me.Close()
     End Sub
 
@@ -180,12 +184,14 @@ Public Class formFavorites
             End If
 
             For Each row As DataGridViewRow In CopyRows
-                ' Only the Path, Description and Icon cells are carried over, so pasted rows have
-                ' no Layer or Block. A copied cell with no value throws here, and the paste stops
+                ' The Path, Description, Icon, Layer and Block cells are carried over. A copied
+                ' Path, Description or Icon cell with no value throws here, and the paste stops
                 ' with only the log entry.
                 Dim cell() As String = {row.Cells(0).Value.ToString _
                     , row.Cells(1).Value.ToString _
-                     , row.Cells(2).Value.ToString
+                     , row.Cells(2).Value.ToString _
+                     , CStr(row.Cells(3).Value) _
+                     , CStr(row.Cells(4).Value)
                      }
                 g.Rows.Insert(g.SelectedRows(0).Index, cell)
             Next
