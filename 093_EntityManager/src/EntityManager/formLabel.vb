@@ -262,9 +262,11 @@ Public Class formLabel
     End Sub
 
     Private Sub textHeightTextBox_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TextBoxTextHeight.Validating
-        ' Rewriting Text here fires TextChanged again, so Tag ends up holding the value parsed
-        ' from the formatted string.
-        TextBoxTextHeight.Text = AcadUtils.FormatDistanceValue(TextHeight)
+        ' Rewriting Text here fires TextChanged again, so Tag is set back to the unformatted
+        ' height afterwards.
+        Dim height As Double = TextHeight
+        TextBoxTextHeight.Text = AcadUtils.FormatDistanceValue(height)
+        TextBoxTextHeight.Tag = height
     End Sub
 
     ' Get text rotation using drawing.
