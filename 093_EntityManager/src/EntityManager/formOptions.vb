@@ -12,6 +12,9 @@ Public Class formOptions
     Dim ShowDrawingToolsOriginal As Boolean
     Dim ShowObjectPropertiesOriginal As Boolean
     Dim ShowToolstripsTooltipsOriginal As Boolean
+    Dim HideCategoriesOriginal As Boolean
+    Dim ShowCategoriesOriginal As Boolean
+    Dim HorizontalViewOriginal As Boolean
     Private Enum SelOpt
         OK
         Cancel
@@ -43,6 +46,9 @@ Public Class formOptions
         ShowDrawingToolsOriginal = frmMain.ToolStripMenuItemShowDrawingTools.Checked
         ShowToolstripsTooltipsOriginal = frmMain.ToolStripMenuItemShowToolstripsTooltips.Checked
         ShowObjectPropertiesOriginal = frmMain.ToolStripMenuItemShowObjectProperties.Checked
+        HideCategoriesOriginal = frmMain.HideCategoriesToolStripMenuItem.Checked
+        ShowCategoriesOriginal = frmMain.ShowCategoriesToolStripMenuItem.Checked
+        HorizontalViewOriginal = frmMain.HorizontalViewToolStripMenuItem.Checked
 
         My.Settings.ShowLayerWarning = ShowLayerWarningOriginal
         My.Settings.ShowDrawingTools = ShowDrawingToolsOriginal
@@ -377,6 +383,9 @@ Public Class formOptions
                 frmMain.ToolStripDraw.Visible = ShowDrawingToolsOriginal
                 frmMain.ToolStripMenuItemShowToolstripsTooltips.Checked = ShowToolstripsTooltipsOriginal
                 frmMain.ToolStripMenuItemShowObjectProperties.Checked = ShowObjectPropertiesOriginal
+                frmMain.HideCategoriesToolStripMenuItem.Checked = HideCategoriesOriginal
+                frmMain.ShowCategoriesToolStripMenuItem.Checked = ShowCategoriesOriginal
+                frmMain.HorizontalViewToolStripMenuItem.Checked = HorizontalViewOriginal
                 ed_WriteMessage("Options changes cancelled.")
         End Select
         Me.Cursor = Cursors.Default
@@ -407,6 +416,7 @@ Public Class formOptions
         Next
     End Function
     Private Sub RemoveRecurseNodes(ByVal tn As TreeNode)
+        tn.Checked = False
         For Each sn As TreeNode In tn.Nodes
             RemoveRecurseNodes(sn)
         Next
