@@ -310,7 +310,7 @@ Module moduleBlocks
                                 ' missing or logged, even when its old block does not match or the
                                 ' replacement is in no library.
                                 If slBlockExceptions.Contains(Trim(ea.PayItem)) Then
-                                    Dim sp As myStringPair = CType(slBlockExceptions.Item(ea.PayItem), myStringPair)
+                                    Dim sp As myStringPair = CType(slBlockExceptions.Item(Trim(ea.PayItem)), myStringPair)
                                     Dim oldBlock As String = sp.String1
                                     If oldBlock.ToLower = Trim(ea.Block).ToLower Then
                                         Dim newBlock As String = sp.String2
