@@ -99,7 +99,6 @@ Module moduleDatabase
             ImportAECPayitems(userSelected)
             frmMain.ToolStripTextBoxSearch.AutoCompleteCustomSource = PayitemsAutoComplete
             frmMain.ToolStripTextBoxFilter.AutoCompleteCustomSource = TextFilterAutoComplete
-            If userSelected Then frmMain.ListViewPayitems.ResumeLayout(False)
             Log.Info("Finished reading pay items from " & FileName & ".")
             OpenPayitemDatabase = True
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -107,6 +106,7 @@ Module moduleDatabase
         Catch ex2 As Exception
             Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod.Name & " Reason: " & ex2.Message)
         End Try
+        frmMain.ListViewPayitems.ResumeLayout(False)
 
 
         ' Runs after any caught exception too, so a failed read ends with the warning.
@@ -611,6 +611,9 @@ Module moduleDatabase
                 Else
                     'yes just add with a suffix to make unique
                     suffix = suffix + 1
+                    Do While slpitems.Contains(pitem.PayItemID.ID + suffix.ToString)
+                        suffix = suffix + 1
+                    Loop
                     slpitems.Add(pitem.PayItemID.ID + suffix.ToString, pitem)
                 End If
             Next
@@ -674,7 +677,7 @@ Module moduleDatabase
             Using sr As New StreamReader(FileName)
                 Dim tnChild As New TreeNode
                 Dim tnLevels(0) As TreeNode
-                Dim sLine As String
+                Dim sLine As String = ""
                 Dim sParts() As String
                 Dim level As Integer = 1
                 Dim sValue, sKey As String
@@ -689,7 +692,7 @@ Module moduleDatabase
                 TextFilterAutoComplete = New System.Windows.Forms.AutoCompleteStringCollection
                 colPayItems = New Collection
                 sufPayItems = New Collection
-                While sr.Peek() <> -1
+                While sr.Peek() <> -1 OrElse sLine = "#EOD#"
                     sLine = ReadLine(sr)
                     ' Only lines with a one-character level prefix followed by ":" are handled
                     ' here, e.g. "2:Drainage" or "3:item=0425 1". This limits nesting to levels
@@ -1477,7 +1480,7 @@ Module moduleDatabase
             tnGroup = tn.Nodes.Add(catSub.title)
             tnGroup.ImageIndex = 0
 
-            tnGroup.Name = cat.description
+            tnGroup.Name = catSub.description
             tnGroup.Tag = New Collection
 
             lvChild = New ListViewItem(tnGroup.Text, tnGroup.ImageIndex)
