@@ -14,7 +14,7 @@ Module moduleEditEntity
     Public Function CopyEntityPayItems(ByVal _objectId As ObjectId) As Boolean
         Try
             If _objectId = Nothing Then
-                frmEditEntity.Close()
+                If frmEditEntity IsNot Nothing Then frmEditEntity.Close()
                 Return False
             End If
 
@@ -91,7 +91,7 @@ Module moduleEditEntity
     Public Function EditEntity(ByVal _objectId As ObjectId, Optional ByVal _payItem As String = "") As Boolean
         Try
             If _objectId = Nothing Then
-                frmEditEntity.Close()
+                If frmEditEntity IsNot Nothing Then frmEditEntity.Close()
                 Return False
             End If
 
