@@ -143,7 +143,8 @@ Module moduleHighlight
                         ' If payitem all items, else compare
                         If PayItemName <> "" Then
 
-                            If New EntityAttributes(True).LoadAttributesFromXData(xDataFromAutoCAD, "").PayItem.ToUpper = PayItemName.ToUpper Then
+                            ' PayItem stays Nothing when no pay item of the entity matches.
+                            If String.Equals(New EntityAttributes(True).LoadAttributesFromXData(xDataFromAutoCAD, PayItemName).PayItem, PayItemName, StringComparison.OrdinalIgnoreCase) Then
                                 Return True
                             Else
                                 Return False
