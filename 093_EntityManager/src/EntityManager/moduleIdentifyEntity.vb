@@ -370,9 +370,9 @@ Module moduleIdentifyEntity
         ' 2, then 2 and match 3. At 3 it fails with "End of pay items." Count then goes to -1, so
         ' the following next gives 0 and wraps to match 1.
         If Not FindByItemID(Trim(textitem), True, Count) Then
-            ' "End of pay items." is shown only when at least two matches were passed over. A miss
-            ' at Count 0 or 1 reports "No match found."
-            If Count > 1 Then
+            ' "End of pay items." is shown only when at least one match was passed over. A miss
+            ' at Count 0 reports "No match found."
+            If Count > 0 Then
                 moduleUtilities.ed_WriteMessage("End of pay items.")
             Else
                 moduleUtilities.ed_WriteMessage("No match found.")
@@ -536,6 +536,7 @@ Module moduleIdentifyEntity
             If miObjReplaceEntityXDataInfo IsNot Nothing Then RemoveHandler miObjReplaceEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miObjRemoveEntityXDataInfo IsNot Nothing Then RemoveHandler miObjRemoveEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miObjEditEntityXDataInfo IsNot Nothing Then RemoveHandler miObjEditEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
+            If miObjMatchProperties IsNot Nothing Then RemoveHandler miObjMatchProperties.Click, AddressOf eventHandlerPayItemsMenuItemClick
 
             'Remove the context menu
             If Not idObjContextMenu Is Nothing Then
@@ -553,6 +554,7 @@ Module moduleIdentifyEntity
             If miARegionEntityXDataInfo IsNot Nothing Then RemoveHandler miARegionEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miRemoveEntityXDataInfo IsNot Nothing Then RemoveHandler miRemoveEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miEditEntityXDataInfo IsNot Nothing Then RemoveHandler miEditEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
+            If miMatchProperties IsNot Nothing Then RemoveHandler miMatchProperties.Click, AddressOf eventHandlerPayItemsMenuItemClick
 
 
             'Remove the context menu
