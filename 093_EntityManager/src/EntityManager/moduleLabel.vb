@@ -243,7 +243,7 @@ Module moduleLabel
             mtext.SetDatabaseDefaults()
             With mtext
                 .Rotation = LabelSettings.TextRotation
-                If LabelSettings.TextAnnotationState = AnnotativeStates.NotApplicable Then
+                If LabelSettings.TextAnnotationState = AnnotativeStates.True Then
                     .Annotative = LabelSettings.TextAnnotationState
                 Else
                     .TextHeight = LabelSettings.TextHeight
