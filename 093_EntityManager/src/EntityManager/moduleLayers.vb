@@ -531,7 +531,7 @@ Module moduleLayers
                            (Not lsKnownLayers.Contains(tmpLayer) And Not slUnknownLayers.Contains(Trim(pi.PayItem))) Then
 
                         If slLayerExceptions.Contains(Trim(pi.PayItem)) Then
-                            Dim slrs As myStringPair = slLayerExceptions.Item(pi.PayItem)
+                            Dim slrs As myStringPair = slLayerExceptions.Item(Trim(pi.PayItem))
                             ' The exception rename applies only while the layer still equals the
                             ' exception's source name, so a second run does not rename again.
                             If slrs.String1.ToLower = tmpLayer Then 'convert only if not already converted
