@@ -110,6 +110,7 @@ Module moduleLoadSinglePayitemData
                                         Dim varNames As List(Of String) = getComputeMethodVariables(moduleMain.udefs.getComputeMethod(values(0)))
                                         Dim i As Integer = 1
                                         For Each varName As String In varNames
+                                            If i >= values.Length Then Exit For
                                             CType(Parms.Item(de.Key), List(Of NameValuePair)).Add(New NameValuePair(varName, values(i)))
                                             ' correct the increment for values to aling up correctly with new vairibles name
                                             i = i + 1
