@@ -94,7 +94,7 @@ Module modulePayItemExceptions
 
                     For Each objectID As ObjectId In acBlkTblRec
                         ' XData is Nothing for objects without any, and those objects are skipped.
-                        Dim rb As ResultBuffer = myTransaction.GetObject(objectID, OpenMode.ForRead).XData
+                        Using rb As ResultBuffer = myTransaction.GetObject(objectID, OpenMode.ForRead).XData
                         If Not rb Is Nothing Then
                             Dim PayItems = getPayItems(rb)
                             Dim count = 0
@@ -134,6 +134,7 @@ Module modulePayItemExceptions
                                 End If
                             Next
                         End If
+                        End Using
                     Next
                     LoadAndProcessEntities = True
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -172,7 +173,7 @@ Module modulePayItemExceptions
         Try
             Dim o As ObjectIDEntityAttributes = lvi.Tag
             Dim ea As EntityAttributes = o.ea
-            Dim rb As ResultBuffer = New ResultBuffer
+            Dim rb As ResultBuffer
             Dim sp = LoadSinglePayitemDataX(ea)
             ' When the returned buffer is already disposed, the three pay-item applications' xdata
             ' are stripped from the entity directly.
@@ -184,9 +185,14 @@ Module modulePayItemExceptions
                 Else
                     ed_WriteMessage("Failed to remove pay item data from entity.")
                 End If
+                Using myTransaction As Transaction = doc.TransactionManager.StartOpenCloseTransaction()
+                    rb = If(myTransaction.GetObject(o.ObjectId, OpenMode.ForRead).XData, New ResultBuffer)
+                    myTransaction.Commit()
+                End Using
             End If
 
             ea = New EntityAttributes(True).LoadAttributesFromXData(rb, "")
+            rb.Dispose()
             ' The entity is moved only when a non-blank layer name is found and that layer can be
             ' made current.
             If Trim(ea.Layer) <> "" Then
