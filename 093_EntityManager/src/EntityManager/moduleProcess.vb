@@ -71,7 +71,7 @@ Module moduleProcess
         ' Without an argument the item from the previous call is used again.
         If _lvi IsNot Nothing Then lvi = _lvi
 
-        If Not isPayItem(lvi) Then
+        If lvi Is Nothing OrElse Not isPayItem(lvi) Then
             ed_WriteMessage("Not a pay item.")
             LoopBlockCommand = False
             Return False
@@ -159,7 +159,8 @@ Module moduleProcess
             ' Runs on every exit, including the early returns, so the guard never stays set.
             bCmdInProcess = False
         End Try
-        Return True
+        LoopBlockCommand = False
+        Return False
 
     End Function
     ''' <summary>
