@@ -43,8 +43,8 @@ Module moduleSearchPayitems
                 subkey = Trim(Mid$(mypath, loc + 1)).ToLower
             End If
 
-            ' FindTreeViewNode returns the deepest node it could match, not Nothing, when part of
-            ' the path is unknown. The last segment is then looked for under that shallower node.
+            ' FindTreeViewNode returns Nothing when part of the path is unknown, so the last
+            ' segment is only looked for under the full tree path.
             Dim node As System.Windows.Forms.TreeNode = FindTreeViewNode(lookfor)
             If node IsNot Nothing Then
                 If subkey <> "" Then
@@ -123,12 +123,12 @@ Module moduleSearchPayitems
     ''' <returns>The deepest tree node that matches the path.</returns>
     Public Function FindTreeViewNode(ByVal path) As System.Windows.Forms.TreeNode
         ' The path is lowered here, but its segments are not trimmed, so spaces around a backslash
-        ' prevent a match. If no root node matches the first segment, the first root is returned.
-        ' An empty tree makes Nodes(0) throw.
+        ' prevent a match. If no root node matches the first segment, Nothing is returned.
+        ' An empty tree also returns Nothing.
         Dim mypath As String = path.tolower
         Dim paths As String = mypath
         Dim lookfor As String = mypath
-        Dim node As TreeNode = tvPayitems.Nodes(0)
+        Dim node As TreeNode = Nothing
         Dim loc As Integer = InStr(mypath, "\")
         If loc > 0 Then
             lookfor = Mid$(mypath, 1, loc - 1)
@@ -154,8 +154,8 @@ Module moduleSearchPayitems
     ''' <param name="Node">The tree node to start at.</param>
     ''' <returns>The deepest tree node that matches the path.</returns>
     Public Function FindTreeViewNodeRecusive(ByVal Pathname As String, ByVal Node As System.Windows.Forms.TreeNode) As System.Windows.Forms.TreeNode
-        ' Consumes one segment per level. When a segment matches no child, the node reached so far
-        ' is returned, so a partial match looks like success. Pathname must already be lower case;
+        ' Consumes one segment per level. When a segment matches no child, Nothing is returned,
+        ' so a partial match is not taken as success. Pathname must already be lower case;
         ' among children with the same text the first one wins.
         If Pathname = "" Then Return Node
         Dim sPath As String = Pathname
@@ -172,7 +172,7 @@ Module moduleSearchPayitems
                 Return FindTreeViewNodeRecusive(sPath, tn)
             End If
         Next
-        Return Node
+        Return Nothing
     End Function
 End Module
 End Namespace
