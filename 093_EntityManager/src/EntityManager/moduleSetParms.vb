@@ -78,6 +78,7 @@ Module moduleSetParms
                 frmParms = New formSetAllParms(ea)
                 ' Modal, so the entities are handled one dialog at a time.
                 Application.ShowModalDialog(frmMain, frmParms)
+                frmParms.Dispose()
             End If
         Next
     End Sub
