@@ -249,7 +249,7 @@ Module moduleUtilities
         Dim CodeLetters As String = ""
         If inText = "" Then Return CodeLetters
         ' Returns "" unless the second character is a digit.
-        If Char.IsDigit(inText.Chars(1)) = False Then Return CodeLetters
+        If inText.Length < 2 OrElse Char.IsDigit(inText.Chars(1)) = False Then Return CodeLetters
         For Each t In inText
             If t = "-" OrElse t = " " OrElse ((t >= "0") And (t <= "9")) OrElse ((t >= "a") And (t <= "d")) OrElse ((t >= "A") And (t <= "D")) Then
                 CodeLetters &= t
@@ -295,7 +295,7 @@ Module moduleUtilities
             Using dl As DocumentLock = doc.LockDocument()
                 Using tr As Transaction = doc.TransactionManager.StartOpenCloseTransaction
                     Dim acEnt As Entity
-                    If old_id <> Nothing Then
+                    If old_id <> Nothing AndAlso Not old_id.IsErased Then
                         acEnt = tr.GetObject(old_id, OpenMode.ForWrite)
                         acEnt.Unhighlight()
                     End If
@@ -330,7 +330,7 @@ Module moduleUtilities
             For Each regAppName As String In regAppNames
                 If Not acRegAppTbl.Has(regAppName) Then
                     ' The table is opened for read and upgraded only when a name is missing.
-                    acRegAppTbl.UpgradeOpen()
+                    If Not acRegAppTbl.IsWriteEnabled Then acRegAppTbl.UpgradeOpen()
                     Dim acRegAppTblRec As New RegAppTableRecord
                     acRegAppTblRec.Name = regAppName
                     acRegAppTbl.Add(acRegAppTblRec)
