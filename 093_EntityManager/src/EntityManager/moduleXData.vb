@@ -334,6 +334,7 @@ Module moduleXData
                 ' Erased ids are skipped without a message, and the caller is not told.
                 If objectId.IsErased = False Then
                     CurrentObjectID = objectId
+                    rb = New acDatabaseServices.ResultBuffer
 
                     Dim sPsOld As New StringPairs
                     ' Replacing strips all three application blocks first. sPsOld then stays
