@@ -164,12 +164,8 @@ Public Class EntityAttributes
                         If FoundQTOItem Then
                             xd.Add(New myStringPair(_tv.TypeCode.ToString, _tv.Value.ToString))
                         Else
-                            Dim nvpd As String() = Split(_tv.Value, "=")
-                            ' Only one extra "=" is kept: "A=B=C=D" gives value "B=C" and drops
-                            ' "D".
-                            If nvpd.Count > 2 Then
-                                nvpd(1) &= "=" & nvpd(2)
-                            End If
+                            Dim nvpd As String() = Split(_tv.Value, "=", 2)
+                            ' Only the first "=" splits: "A=B=C=D" gives value "B=C=D".
                             If FoundPayItem Then
                                 If Trim(nvpd(0)) = PayitemCol.PayItem.ToString Then
                                     ' With Option Compare Text this test and the one below ignore
