@@ -86,8 +86,6 @@ Public Class SubdueEntityDisplay : Implements IDisposable
         Overrule.Overruling = True
         ' To see the affect you'll need to do a regen.
         Core.Application.DocumentManager.MdiActiveDocument.Editor.Regen()
-        RemoveOverrules()
-        Overrule.Overruling = False
     End Sub
     Public Sub OverruleOff()
         RemoveOverrules()
