@@ -65,7 +65,7 @@ Namespace EntityManagerCore
                         Dim pathfile As String = GetSettingVariablePath(My.Settings.AlternateLogFile)
                         ' The alternate log file is used only when its folder already exists;
                         ' otherwise the log is named after AppName.
-                        If pathfile <> "" AndAlso (New IO.DirectoryInfo(IO.Path.GetDirectoryName(pathfile))).Exists Then
+                        If pathfile <> "" AndAlso IO.Path.GetDirectoryName(pathfile) <> "" AndAlso (New IO.DirectoryInfo(IO.Path.GetDirectoryName(pathfile))).Exists Then
                             Log = New ILog(pathfile)
                         Else
                             Log = New ILog(AppName & ".Log")
@@ -165,10 +165,10 @@ Namespace EntityManagerCore
                                     Log.Warn(vbLf & "Ignoring Custom Override database, " & OverrideDatabaseFile & ".")
                                     ed_WriteMessage("Ignoring custom override database, " & OverrideDatabaseFile & ".")
                                 Else
-                                    ' An existing override database ends the loop at once,
-                                    ' skipping the rule standards, block library, pay item, AEC,
-                                    ' categories and IntellAssembly targets checks.
-                                    Exit Do
+                                    ' An existing override database is logged; the rule standards,
+                                    ' block library, pay item, AEC, categories and IntellAssembly
+                                    ' targets checks still run.
+                                    Log.Info("Using Custom Override database, " & OverrideDatabaseFile & ".")
                                 End If
                             End If
                             If Trim(PELTELINRuleStandardsFile) = "" OrElse Not (New FileInfo(PELTELINRuleStandardsFile)).Exists Then
