@@ -347,6 +347,7 @@ Module moduleXData
     Public Function AppendDataToObjects(_doc As ACAD.Document, ByRef ea As EntityAttributes, _sPsNew As StringPairs, _objectIds() As ObjectId, _remove As Boolean, _primary As Boolean, _replace As Boolean) As ResultBuffer
         Dim _oldPayitem As String = ea.PayItem
         AppendDataToObjects = New Autodesk.AutoCAD.DatabaseServices.ResultBuffer
+        Dim _primaryArg As Boolean = _primary
         Try
 
             For Each _objectId As ObjectId In _objectIds
@@ -367,7 +368,8 @@ Module moduleXData
                 End If
                 ' An object with no data becomes primary, which brings the layer move and xrecord
                 ' step below.
-                If _sPs.Count = 0 Then : _primary = True : End If
+                _primary = _primaryArg OrElse _sPs.Count = 0
+                AppendDataToObjects = New Autodesk.AutoCAD.DatabaseServices.ResultBuffer()
 
                 Dim _currentpayitem As String = ""
                 ' A pay item name reaches the merge only when removing; appending passes an empty
