@@ -183,7 +183,7 @@ Partial Public Class UCEntityManager
     ''' three or more, the order is: the name saved for this drawing, then the first name containing
     ''' "base" or "bsl" in any case, then index 1.
     ''' </summary>
-    Private Function getDefaultAlignment() As IndexCreation
+    Private Function getDefaultAlignment() As Integer
         Dim c As Integer = ComboBoxAlignmentSelection.Items.Count
         If c <= 1 Then
             Return 0
@@ -248,7 +248,7 @@ Partial Public Class UCEntityManager
         Dim cb As ComboBox = sender
         ' Index 0 is never remembered, so a saved name always points at a real choice.
         If cb.SelectedIndex <> 0 Then
-            setSavedAlignmentName(cb.SelectedItem.name)
+            setSavedAlignmentName(cb.GetItemText(cb.SelectedItem))
         End If
     End Sub
 
