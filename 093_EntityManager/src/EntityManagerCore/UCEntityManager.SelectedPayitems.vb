@@ -13,9 +13,8 @@ Partial Public Class UCEntityManager
     Private Sub ListViewSelectedPayitems_MouseClick(sender As Object, e As MouseEventArgs) Handles ListViewSelectedPayitems.MouseClick
         If e.Button <> MouseButtons.Left Then Exit Sub
         Try
-            ' A click on empty space, or on an item whose Tag is not EntityAttributes, ends in the
-            ' catch below.
-            Dim ls1 As ListViewItem = TryCast(ListViewSelectedPayitems.GetItemAt(e.X, e.Y).Tag, EntityAttributes).TextFilterListViewItem
+            ' A click on empty space ends in the catch below.
+            Dim ls1 As ListViewItem = TryCast(ListViewSelectedPayitems.GetItemAt(e.X, e.Y).Tag, EntityAttributes)?.TextFilterListViewItem
             If ls1 IsNot Nothing Then
                 ' The linked item lives in the full list, so the full list is shown in place of
                 ' the filtered one before selecting it.
@@ -169,7 +168,7 @@ Partial Public Class UCEntityManager
         Try
             ListViewPayitems.SelectedItems.Clear()
             Dim ea As EntityAttributes = Nothing
-            For Each lvi As ListViewItem In ListViewSelectedPayitems.Items
+            For Each lvi As ListViewItem In ListViewSelectedPayitems.CheckedItems
                 If lvi.Tag IsNot Nothing Then
                     ' Every tagged item here is expected to hold EntityAttributes.
                     ea = lvi.Tag
@@ -189,6 +188,7 @@ Partial Public Class UCEntityManager
         ' An empty list shows no menu at all.
         If ListViewSelectedPayitems.Items.Count < 1 Then
             e.Cancel = True
+            UndockedKeepFocus(False)
         Else
             ' Append and Replace act on checked items, so they need at least one.
             If ListViewSelectedPayitems.CheckedItems.Count = 0 Then
@@ -236,7 +236,10 @@ Partial Public Class UCEntityManager
 
     Private Sub ContextMenuStripEntityPayItems_Opening(sender As Object, e As CancelEventArgs) Handles ContextMenuStripEntityPayItems.Opening
         UndockedKeepFocus(True)
-        If ListViewProperties.Items.Count < 1 Then e.Cancel = True
+        If ListViewProperties.Items.Count < 1 Then
+            e.Cancel = True
+            UndockedKeepFocus(False)
+        End If
     End Sub
 
     Private Sub ContextMenuStripEntityPayItems_Closing(sender As Object, e As ToolStripDropDownClosingEventArgs) Handles ContextMenuStripEntityPayItems.Closing
