@@ -115,6 +115,9 @@ Partial Public Class UCEntityManager
             Exit Sub
         End If
         Dim listview As ListView = sender
+        If listview.SelectedItems.Count = 0 Then
+            Exit Sub
+        End If
         ' The history takes the first selected row while placement below uses the focused row.
         ' With several rows selected these can differ.
         AddSelectedLVI(listview.SelectedItems(0))
