@@ -585,6 +585,7 @@ Partial Public Class UCEntityManager
                                 End If
                             End If
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                        Catch ex As Exception
                         End Try
                     Next
                 End If
@@ -673,6 +674,8 @@ Partial Public Class UCEntityManager
             LoadFavoritesMenu()
             ed_WriteMessage("Loading finished.")
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Main.Log.Error("Exception in: " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " Reason: " + ex.Message)
+            ed_WriteMessage("Initializing pay items categories failed: " + ex.Message)
         End Try
         ' The menu item and the path box pass False, so after an interactive open the path set
         ' during the open is kept.
