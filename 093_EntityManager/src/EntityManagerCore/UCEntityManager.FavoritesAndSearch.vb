@@ -102,8 +102,9 @@ Partial Public Class UCEntityManager
 
     Private Sub OrganizeFavoritesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles _
         OrganizeFavoritesToolStripMenuItem.Click
-        Dim frm As New formFavorites
-        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, frm)
+        Using frm As New formFavorites
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, frm)
+        End Using
     End Sub
 
 #End Region
@@ -166,8 +167,12 @@ Partial Public Class UCEntityManager
 
     Private Sub ClearToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ClearToolStripMenuItem.Click
         ToolStripTextBoxFilter.Text = ""
-        ' Reuses the focus-loss logic to restore the prompt and the full list.
-        ToolStripTextBoxFilter_LostFocus(sender, e)
+        ' Restores the prompt and the full list.
+        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
+        ToolStripTextBoxFilter.Text = FilterTextPrompt
+        ListViewFilteredPayitems.Visible = False
+        ListViewPayitems.Visible = True
+        ps.KeepFocus = False
     End Sub
 
     Private Sub ReapplyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReapplyToolStripMenuItem.Click
@@ -181,7 +186,7 @@ Partial Public Class UCEntityManager
     End Sub
 
     Private Sub PayitemFilterSearch()
-        If ToolStripTextBoxFilter.Text = "" Then Exit Sub
+        If ToolStripTextBoxFilter.Text = "" OrElse ToolStripTextBoxFilter.Text = FilterTextPrompt Then Exit Sub
         ' Only real typed text is kept for Reapply; the prompt text is never stored.
         If ToolStripTextBoxFilter.Text <> FilterTextPrompt Then SaveLast = ToolStripTextBoxFilter.Text
         Dim tn As TreeNode
