@@ -249,7 +249,7 @@ Public Class formEditEntity
                 ' A blank pay item ID stops Apply before anything is written to the object.
                 If TextBoxItemID.Text.Trim = "" Then
                     Beep()
-                    TextBoxItemID.Text = _NewEntity.PayItem
+                    TextBoxItemID.Text = PayItem
                     ed_WriteMessage("Missing pay item name, reset to original.")
                     ToolStripStatusLabel1.Text = "Missing pay item name, reset to original."
                     Exit Sub
@@ -332,7 +332,7 @@ Public Class formEditEntity
                 End If
 
                 ' Reload properties
-                Dim PayItems As Collection = frmMain.RefreshProperties(Nothing, True)
+                PayItems = frmMain.RefreshProperties(Nothing, True)
                 ' Update combobox and selectindex to zero with primary
                 If RemoveItem = True Or SetAsPrimary = True Then
                     ' The combo is rebuilt with only the first non-blank refreshed item, which is
