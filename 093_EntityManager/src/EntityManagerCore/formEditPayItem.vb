@@ -243,6 +243,7 @@ Public Class formEditPayItem
 
                 lvi.SubItems.Clear()
                 lvi.Name = _lvi.Name
+                lvi.ImageIndex = _lvi.ImageIndex
 
                 For x As Integer = 0 To 4
                     If x = 0 Then
