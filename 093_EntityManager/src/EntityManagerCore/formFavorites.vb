@@ -33,13 +33,15 @@ Public Class formFavorites
             SynchronizeFavorites()
             'Move local settings to Favorites
             frmMain.UploadFavorites()
+            Me.Close()
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Log.Error("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message)
+            MsgBox("Favorites could not be saved: " & ex.Message, vbExclamation, AppTitle)
         Catch ex As System.Exception
             Log.Error("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message)
+            MsgBox("Favorites could not be saved: " & ex.Message, vbExclamation, AppTitle)
         End Try
-        ' Closes even when saving failed, since errors are only logged.
-        Me.Close()
+        ' Stays open when saving failed, so the edits are kept.
     End Sub
 
     ''' <summary>
@@ -165,10 +167,12 @@ Public Class formFavorites
                 For Each r As DataGridViewRow In CopyRows
                     Dim r1() As String = New String() {r.Cells(0).Value.ToString,
                                                    r.Cells(1).Value.ToString,
-                                                   r.Cells(2).Value.ToString}
+                                                   r.Cells(2).Value.ToString,
+                                                   Convert.ToString(r.Cells(3).Value),
+                                                   Convert.ToString(r.Cells(4).Value)}
                     ' Inserting at the anchor's current index pushes the anchor down each time, so
-                    ' the copied rows keep their order. Only the first three cells are carried, so
-                    ' Layer and Block stay empty, and a null cell throws and ends the paste.
+                    ' the copied rows keep their order. All five cells are carried, and a null cell
+                    ' among the first three throws and ends the paste.
                     .Rows.Insert(.SelectedRows(0).Index, r1)
                 Next
                 Dim i As Integer = .SelectedRows(0).Index
