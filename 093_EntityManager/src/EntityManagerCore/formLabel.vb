@@ -224,7 +224,7 @@ Partial Public Class formLabel
             ' Val reads only the leading number, so "2.5x" gives 2.5 and "abc" or empty text gives
             ' 0.
             Dim mydouble As Double = Val(TextBoxTextHeight.Text)
-            TextBoxTextHeight.Tag = mydouble
+            TextBoxTextHeight.Tag = If(mydouble = 0, Nothing, CObj(mydouble))
         Catch ex As Exception
             ' bad input
         End Try
