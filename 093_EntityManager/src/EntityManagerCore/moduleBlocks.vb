@@ -287,7 +287,7 @@ Module moduleBlocks
                                 If slBlockExceptions.Contains(Trim(r.PayItem)) Then
                                     ' An exception entry applies only when its first name matches
                                     ' the current block, ignoring case.
-                                    Dim sp As myStringPair = CType(slBlockExceptions.Item(r.PayItem), myStringPair)
+                                    Dim sp As myStringPair = CType(slBlockExceptions.Item(Trim(r.PayItem)), myStringPair)
                                     If sp.String1.ToLower = Trim(r.Block).ToLower Then
                                         Dim newBlock As String = sp.String2
                                         If newBlock <> "" Then
