@@ -52,7 +52,7 @@ Module moduleDatabase
             ed_WriteMessage("Loading pay items database...")
 
             ' FileSpecified is True only when the user picks the file. Only then are the slow
-            ' repaints done, the tree removed node by node, and the list layout resumed.
+            ' repaints done and the tree removed node by node.
             If FileName Is Nothing OrElse Not New FileInfo(FileName).Exists Then
 
                 FileName = "PayitemDB.xml"
@@ -151,11 +151,6 @@ Module moduleDatabase
             frmMain.ToolStripTextBoxSearch.AutoCompleteCustomSource = PayitemsAutoComplete
             frmMain.ToolStripTextBoxFilter.AutoCompleteCustomSource = TextFilterAutoComplete
 
-            If FileSpecified Then
-                frmMain.ListViewPayitems.ResumeLayout(False)
-            End If
-
-
             Main.Log.Info("Finished reading pay items from " & FileName & ".")
             OpenPayitemDatabase = True
 
@@ -165,6 +160,8 @@ Module moduleDatabase
             Main.Log.[Error]($"Exception in: {System.Reflection.MethodBase.GetCurrentMethod().Name} Reason: {ex.Message}")
         End Try
 
+
+        frmMain.ListViewPayitems.ResumeLayout(False)
 
         ' Runs even after an exception, so the user is always warned when the tree ended up empty.
         If tvPayitems.Nodes.Count <> 0 Then
@@ -782,7 +779,9 @@ Module moduleDatabase
                     x = 1000
                     sl.Add(k.PayItemID.ID, k)
                 Else
-                    x += 1
+                    Do
+                        x += 1
+                    Loop While sl.Contains(k.PayItemID.ID & x.ToString)
                     sl.Add(k.PayItemID.ID & x.ToString, k)
                 End If
             Next
@@ -1913,7 +1912,7 @@ Module moduleDatabase
             ptn = tn.Nodes.Add(subcat.title)
 
             ptn.ImageIndex = 0
-            ptn.Name = cat.description
+            ptn.Name = subcat.description
             ptn.Tag = New Collection
 
             lvItem = New ListViewItem(ptn.Text, ptn.ImageIndex)
