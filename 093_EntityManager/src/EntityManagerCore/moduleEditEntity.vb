@@ -15,7 +15,6 @@ Module moduleEditEntity
         Try
 
             If _objectId = Nothing Then
-                frmEditEntity.Close()
                 Return False
             End If
 
@@ -95,7 +94,7 @@ Module moduleEditEntity
         Try
 
             If _objectId = Nothing Then
-                frmEditEntity.Close()
+                If frmEditEntity IsNot Nothing AndAlso Not frmEditEntity.IsDisposed Then frmEditEntity.Close()
                 Return False
             End If
 
