@@ -42,13 +42,14 @@ Module moduleHighlight
                             Dim obj As DBObject
                             obj = tr.GetObject(objectId, OpenMode.ForRead)
                             Dim ent As Entity
-                            ent = tr.GetObject(objectId, OpenMode.ForWrite)
+                            ent = tr.GetObject(objectId, OpenMode.ForWrite, False, True)
                             If IsDBNull(ent) Then GoTo NextEnt
                             ' Clears any earlier highlight so only the current mode's matches stay
                             ' lit.
                             ent.Unhighlight()
                             Dim acXDRB1 As ResultBuffer
                             acXDRB1 = ent.GetXDataForApplication("ZalroRa")
+                            If acXDRB1 IsNot Nothing Then acXDRB1.Dispose()
                             If acXDRB1 Is Nothing Then
                                 If DrawableDisplayState = DrawableState.HightlightObjectsWithoutPayItems Then
                                     ent.Highlight()
@@ -120,8 +121,7 @@ NextEnt:
                 isBlockEntity = True
             End If
 
-            Dim acXDRB1 As ResultBuffer
-            acXDRB1 = ent.GetXDataForApplication("ZalroRa")
+            Using acXDRB1 As ResultBuffer = ent.GetXDataForApplication("ZalroRa")
             If Not acXDRB1 Is Nothing Then
                 Dim acXDRBE As ResultBufferEnumerator
                 acXDRBE = acXDRB1.GetEnumerator
@@ -154,6 +154,7 @@ NextEnt:
                 End While
 
             End If
+            End Using
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Main.Log.Error("Exception in: " & MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message)
         Catch ex2 As System.Exception
