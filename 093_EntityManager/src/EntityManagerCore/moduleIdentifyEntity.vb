@@ -301,9 +301,9 @@ Module moduleIdentifyEntity
             Count = 0
         End If
         If Not FindByItemID(Trim(s), True, Count) Then
-            ' A Count above 1 reports the end of the list; otherwise it reports that nothing
+            ' A Count above 0 reports the end of the list; otherwise it reports that nothing
             ' matched.
-            If Count > 1 Then
+            If Count > 0 Then
                 ed_WriteMessage("End of pay items.")
             Else
                 ed_WriteMessage("No match found.")
