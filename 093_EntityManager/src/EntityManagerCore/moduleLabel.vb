@@ -159,6 +159,8 @@ Module moduleLabel
                                     ' message is shown.
                                     bRet = True
 
+                                Else
+                                    leader.GetEntity.Dispose()
                                 End If
 
                             End If
@@ -212,7 +214,7 @@ Module moduleLabel
             With arrow
 
                 .Rotation = LabelSettings.TextRotation
-                If LabelSettings.TextAnnotationState = AnnotativeStates.NotApplicable Then
+                If LabelSettings.TextAnnotationState = AnnotativeStates.True Then
                     Dim abc As DBObject = arrow
 
                     abc.Annotative = LabelSettings.TextAnnotationState
