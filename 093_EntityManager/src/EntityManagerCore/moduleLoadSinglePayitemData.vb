@@ -2,7 +2,8 @@ Namespace EntityManagerCore
 Module moduleLoadSinglePayitemData
     ''' <summary>
     ''' Shared by every call: getAdhocParms replaces it with a new list each time and returns that
-    ''' same instance, and LoadSinglePayitemDataX later removes qf entries from its lists.
+    ''' same instance (or Nothing if building it fails), and LoadSinglePayitemDataX later removes
+    ''' qf entries from its lists.
     ''' </summary>
     Private Parms As SortedList
 
@@ -73,6 +74,7 @@ Module moduleLoadSinglePayitemData
                                         Dim myNameCollection As List(Of String) = getComputeMethodVariables(udefs.getComputeMethod(myArray(0)))
                                         Dim i As Integer = 1
                                         For Each sNameCollection As String In myNameCollection
+                                            If i >= myArray.Length Then Exit For
                                             CType(Parms(myParms.Key), List(Of NameValuePair)).Add(New NameValuePair(sNameCollection, myArray(i)))
                                             i += 1
                                         Next
@@ -100,8 +102,10 @@ Module moduleLoadSinglePayitemData
             Next
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+            Return Nothing
         Catch ex As Exception
             Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+            Return Nothing
         End Try
         Return Parms
     End Function
@@ -115,6 +119,7 @@ Module moduleLoadSinglePayitemData
         If _ea Is Nothing Then Return Nothing
 
         Dim myOtherParms As SortedList = getAdhocParms(_ea)
+        If myOtherParms Is Nothing Then Return Nothing
         Try
             Dim myQFStringPair As myStringPair = Nothing
             ' Each application's XData group starts with its 1001 name record, followed by its
@@ -130,6 +135,7 @@ Module moduleLoadSinglePayitemData
                 _ea.CategoryPath = _ea.NodeOriginal.FullPath()
                 _ea.AlignmentName = frmMain.ComboBoxAlignmentSelection.Text
             End If
+            If _ea.Attributes IsNot Nothing Then
             For Each myattr As NameValuePair In _ea.Attributes 'Basic items are prefixed with "Attribute="
                 If myattr IsNot Nothing Then
                     myEntityStringPairs.Add(New myStringPair(1000, myattr.Name & "=" & myattr.Value))
@@ -140,6 +146,7 @@ Module moduleLoadSinglePayitemData
                     End If
                 End If
             Next
+            End If
             If _ea.Adhocs IsNot Nothing Then
                 For Each myAdhoc As EntityAttributes.Adhoc In _ea.Adhocs 'Adhoc items are prefixed with "Adhoc="
                     myEntityStringPairs.Add(New myStringPair(1000, "adhoc=" & myAdhoc.Name & "," & myAdhoc.Type.ToString & "," & myAdhoc.Locked & "," & myAdhoc.Value))
@@ -229,7 +236,7 @@ Module moduleLoadSinglePayitemData
         Try
             Dim TokenArray As String()
             Dim DelimterCharacters As Char()
-            DelimterCharacters = "*/-+()[]"
+            DelimterCharacters = "*/-+()[] "
 
             TokenArray = ComputeMethod.Split("=")
             ' Only the text between the first and second "=" is read.
