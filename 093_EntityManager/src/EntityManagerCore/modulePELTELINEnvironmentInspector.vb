@@ -7,8 +7,9 @@ Module modulePELTELINEnvironmentInspector
     ''' Modal, unlike the editors: this blocks until the inspector is closed.
     ''' </summary>
     Public Sub ShowPELTELINEnvironment()
-        Dim form As New formPELTELINEnvironmentInspector()
-        form.ShowDialog()
+        Using form As New formPELTELINEnvironmentInspector()
+            form.ShowDialog()
+        End Using
     End Sub
 
 End Module
