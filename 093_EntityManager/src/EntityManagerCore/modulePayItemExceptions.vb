@@ -352,7 +352,7 @@ Module modulePayItemExceptions
                         'Not ready to handle
                 End Select
                 'check for ADHOCS dubp_30a_Adhoc0001='7-4112-3100=ADHOCSECTION'
-                If InStr(spHit.String2, "adhoc") Then
+                If InStr(1, spHit.String2, "adhoc", Microsoft.VisualBasic.CompareMethod.Text) Then
                     Group = Group.Adhocs 'this overrides any other group
                 End If
                 Dim Selected As String = getValueByIndex(spHit.String2, 1, "=")
