@@ -164,8 +164,12 @@ Module moduleProcess
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception ' Catch any AutoCAD specific errors
             Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod.Name & " Reason: " & ex.Message)
+            LoopBlockCommand = False
+            Return False
         Catch ex As System.Exception ' Catch any other exceptions
             Main.Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod.Name & " Reason: " & ex.Message)
+            LoopBlockCommand = False
+            Return False
         Finally
             ' Runs on every exit from the Try, including the early Returns, so the running flag
             ' never stays set.
@@ -189,8 +193,8 @@ Module moduleProcess
         Catch
             ed_WriteMessage("Error setting block scale, """ & BlockScale & """.")
         End Try
-        ' Only a negative result is replaced by 1.
-        If getBlockScale < 0 Then
+        ' Only a zero or negative result is replaced by 1.
+        If getBlockScale <= 0 Then
             getBlockScale = 1
             ed_WriteMessage("Error setting block scale, """ & BlockScale & """.")
         End If
