@@ -98,7 +98,12 @@ Module moduleSetParms
             If parms Then
                 frmParms = New formSetAllParms(EA)
 
-                Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, frmParms)
+                Try
+                    Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, frmParms)
+                Finally
+                    frmParms.Dispose()
+                    frmParms = Nothing
+                End Try
             End If
         Next
     End Sub
