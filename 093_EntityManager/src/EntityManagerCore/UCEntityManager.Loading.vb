@@ -37,7 +37,7 @@ Partial Public Class UCEntityManager
 
         ' The "_." prefix runs the built-in English command name even if it has been undefined or
         ' localized.
-        PostCommand("_.HIGHLIGHT 1")
+        InvokeCommand("_.HIGHLIGHT 1")
         Log.Info("Initialize Entity manager pay item column attributes.")
 
         SendCancel_Command(1)

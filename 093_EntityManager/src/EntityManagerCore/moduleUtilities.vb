@@ -99,12 +99,12 @@ Module moduleUtilities
 
     Public Function getValueByIndex(_string As String, _index As Integer, Optional _delimeter As String = "=") As String
         Try
-            ' Extra pieces are rejoined onto piece 1 with "=", so "a=b=c" gives "b=c" for index 1
+            ' Extra pieces are rejoined onto piece 1 with the delimiter, so "a=b=c" gives "b=c" for index 1
             ' and "a" for index 0. An index past the pieces returns the whole input.
             Dim _str() As String = Split(_string, _delimeter)
             If _str.Length > 2 Then
                 For i = 2 To _str.Length - 1
-                    _str(1) &= "=" & _str(i)
+                    _str(1) &= _delimeter & _str(i)
                 Next
             End If
 
@@ -318,15 +318,15 @@ Module moduleUtilities
         ' Let current hilighted control be local since we just need to unhilight the precvious object and highlight current item.
         Static oldObjectId As ObjectId = New ObjectId
 
-        ' Any failure, including the previous object no longer opening, is swallowed and skips the
-        ' new highlight.
+        ' Any failure is swallowed and skips the new highlight. An erased previous object is not
+        ' opened.
         Try
             doc.TransactionManager.FlushGraphics() ' Keeps from the view from flickering
             ' Remove any hightlights.
             Using doc.LockDocument
                 Using tr As Transaction = doc.TransactionManager.StartOpenCloseTransaction
                     ' Unhighlight current
-                    If oldObjectId <> Nothing Then
+                    If oldObjectId <> Nothing AndAlso Not oldObjectId.IsErased Then
                         Dim ActiveOD As Entity = tr.GetObject(oldObjectId, OpenMode.ForWrite)
                         ActiveOD.Unhighlight()
                     End If
@@ -409,13 +409,8 @@ Module moduleUtilities
 #Region "Commands"
 
     Public Sub PostCommand(command As String)
-        Try
-            ' Failures, including a missing entry point, are swallowed here, so callers never see
-            ' them.
-            NativeMethods.acedPostCommand64(command)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
-        Catch ex As System.Exception
-        End Try
+        ' Failures, including a missing entry point, are passed on to the caller.
+        NativeMethods.acedPostCommand64(command)
     End Sub
 
     Public Sub InvokeCommand(command As String)
