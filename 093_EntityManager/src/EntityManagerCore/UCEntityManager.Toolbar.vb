@@ -281,8 +281,10 @@ Partial Public Class UCEntityManager
 
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+                    Exit Sub
                 Catch ex As System.Exception
                     Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
+                    Exit Sub
                 Finally
                     tas.Commit()
                 End Try
