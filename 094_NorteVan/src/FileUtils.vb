@@ -14,7 +14,7 @@ Public Class FileUtils
             End If
 
             ' A missing folder leaves the dialog at its default start.
-            If FolderExists(initPath) Then
+            If initPath <> "" AndAlso FolderExists(initPath) Then
                 folderDlg.SelectedPath = initPath
             End If
 
