@@ -28,9 +28,10 @@ Namespace TorsaLia
                 ' below is multiplied by it, so a depth of 40 ft plots at 10 drawing units.
                 yscale = CDbl(frmBrowse.nudScale.Value / 100) 'dimensionless value such as .6667 = 1.5 feet/1 inch
                 ' The parsed value is written straight into the public boresPerSheet field.
-                If Integer.TryParse(frmBrowse.txtNumBoresPerSheet.Text, boresPerSheet) = False Then
+                If Integer.TryParse(frmBrowse.txtNumBoresPerSheet.Text, boresPerSheet) = False OrElse boresPerSheet <= 0 Then
                     MsgBox("Number of Bores per Sheet must be positive integer value " & _
                            " Program will default to 4 bores per sheet", MsgBoxStyle.Exclamation)
+                    boresPerSheet = 4
                 End If
                 ' Both flags are reset first so a repeated call does not keep a True from an
                 ' earlier run.
@@ -56,6 +57,7 @@ Namespace TorsaLia
                 ' An empty subsurface list gives an empty list; only an exception gives Nothing.
                 If gmlData.GMLProject.SubsurfaceEntries.Length > 0 Then
                     For Each sc As GML.Subsurface In gmlData.GMLProject.SubsurfaceEntries
+                        If sc.HoleEntries Is Nothing Then Continue For
                         For i As Integer = 0 To sc.HoleEntries.Length - 1
                             If Not sc.HoleEntries Is Nothing AndAlso Not sc.HoleEntries(i).SPT Is Nothing AndAlso sc.HoleEntries(i).SPT.Length > 0 Then
                                 ' A hole is skipped when it has no SPT record or when getBoreData
@@ -139,7 +141,7 @@ Namespace TorsaLia
                                     ' set up next stratus
                                     material = New SPTMaterial
                                     material.TopOfStrata = CDbl(hole.SPT(0).SPT_Data(i).Depth) * scale  ' start next stratum at current stratum change
-                                    If hole.SPT(0).SPT_Data(i + 1).Soil Is Nothing Or hole.SPT(0).SPT_Data(i + 1).Soil = "" Then
+                                    If i = hole.SPT(0).SPT_Data.Length - 1 OrElse hole.SPT(0).SPT_Data(i + 1).Soil Is Nothing OrElse hole.SPT(0).SPT_Data(i + 1).Soil = "" Then
                                         ' if the next one is blank, find the next one that isn't blank or stratum change
                                         For x As Integer = i + 1 To hole.SPT(0).SPT_Data.Length - 1
                                             If Not hole.SPT(0).SPT_Data(x).Soil Is Nothing AndAlso _
@@ -182,7 +184,8 @@ Namespace TorsaLia
                                         ' row is blank, the search stops at the first named row,
                                         ' or at the next stratum change, which leaves this layer
                                         ' unnamed.
-                                        If hole.SPT(0).SPT_Data(i + 1).Soil Is Nothing Or hole.SPT(0).SPT_Data(i + 1).Soil = "" Then
+                                        material.Soil = ""
+                                        If i = hole.SPT(0).SPT_Data.Length - 1 OrElse hole.SPT(0).SPT_Data(i + 1).Soil Is Nothing OrElse hole.SPT(0).SPT_Data(i + 1).Soil = "" Then
                                             ' if the next one is blank, find the next one that isn't blank or stratum change
                                             For x As Integer = i + 1 To hole.SPT(0).SPT_Data.Length - 1
                                                 If Not hole.SPT(0).SPT_Data(x).Soil Is Nothing AndAlso _
@@ -361,43 +364,47 @@ Namespace TorsaLia
                         If Not hole.Lab_Soil Is Nothing AndAlso hole.Lab_Soil.Length > 0 Then
                             For i As Integer = 0 To hole.Lab_Soil.Length - 1
                                 soilMaterial = New LabSoil
-                                If Not hole.Lab_Soil(0).Tube Is Nothing AndAlso hole.Lab_Soil(0).Tube.Length > 0 Then
-                                    For j As Integer = 0 To hole.Lab_Soil(0).Tube.Length - 1
-                                        soilMaterial.tubeName = hole.Lab_Soil(0).Tube(j).Tube_Name
-                                        If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman Is Nothing AndAlso hole.Lab_Soil(0).Tube(j).Soil_Speciman.Length > 0 Then
+                                If Not hole.Lab_Soil(i).Tube Is Nothing AndAlso hole.Lab_Soil(i).Tube.Length > 0 Then
+                                    For j As Integer = 0 To hole.Lab_Soil(i).Tube.Length - 1
+                                        If j > 0 Then
+                                            bore.LabSoilData.Add(soilMaterial)
+                                            soilMaterial = New LabSoil
+                                        End If
+                                        soilMaterial.tubeName = hole.Lab_Soil(i).Tube(j).Tube_Name
+                                        If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman Is Nothing AndAlso hole.Lab_Soil(i).Tube(j).Soil_Speciman.Length > 0 Then
                                             soilMaterial.tube = New List(Of SoilSpecimenData)
                                             Dim tempSoilDepth As Double 'temporary place holder for input elevation data
-                                            For k As Integer = 0 To hole.Lab_Soil(0).Tube(j).Soil_Speciman.Length - 1
+                                            For k As Integer = 0 To hole.Lab_Soil(i).Tube(j).Soil_Speciman.Length - 1
                                                 Dim sand As New SoilSpecimenData
                                                 Dim hasData As Boolean = False ' This boolean variable prevents empty soil specimen/sandbox elevations from showing up on the plot
-                                                If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).LL Is Nothing AndAlso hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).LL <> "" Then
-                                                    sand.LL = hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).LL
+                                                If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).LL Is Nothing AndAlso hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).LL <> "" Then
+                                                    sand.LL = hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).LL
                                                     hasData = True
                                                 End If
-                                                If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PL Is Nothing AndAlso hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PL <> "" Then
-                                                    sand.PL = hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PL
+                                                If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PL Is Nothing AndAlso hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PL <> "" Then
+                                                    sand.PL = hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PL
                                                     hasData = True
                                                 End If
-                                                If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PI Is Nothing AndAlso hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PI <> "" Then
-                                                    sand.PI = hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).PI
+                                                If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PI Is Nothing AndAlso hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PI <> "" Then
+                                                    sand.PI = hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).PI
                                                     hasData = True
                                                 End If
 
-                                                If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).StartDepth Is Nothing AndAlso Double.TryParse(hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).StartDepth, tempSoilDepth) Then
+                                                If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).StartDepth Is Nothing AndAlso Double.TryParse(hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).StartDepth, tempSoilDepth) Then
                                                     ' Here topElev and bottomElev take the depth as
                                                     ' parsed; no top-of-boring subtraction is applied as
                                                     ' it is for rock runs.
-                                                    sand.topElev = CDbl(hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).StartDepth)
+                                                    sand.topElev = CDbl(hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).StartDepth)
                                                     sand.topOfPlot = tempSoilDepth * scale  ' this is done in order to scale the soil data while keeping the
                                                     'original elevation intact
                                                 End If
-                                                If Not hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).EndDepth Is Nothing AndAlso Double.TryParse(hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).EndDepth, tempSoilDepth) Then
-                                                    sand.bottomElev = CDbl(hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).EndDepth)
+                                                If Not hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).EndDepth Is Nothing AndAlso Double.TryParse(hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).EndDepth, tempSoilDepth) Then
+                                                    sand.bottomElev = CDbl(hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).EndDepth)
                                                     sand.bottomOfPlot = tempSoilDepth * scale  ' this is done in order to scale the soil data while keeping the
                                                     'original elevation intact
                                                 End If
 
-                                                Dim Percent200 As String = GetPercent200(hole.Lab_Soil(0).Tube(j).Soil_Speciman(k).Sieve_Analysis.Percentage)
+                                                Dim Percent200 As String = GetPercent200(hole.Lab_Soil(i).Tube(j).Soil_Speciman(k).Sieve_Analysis.Percentage)
                                                 If Percent200 <> "" Then
                                                     sand.Percent200 = Percent200
                                                 End If
