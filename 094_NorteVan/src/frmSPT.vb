@@ -5,6 +5,12 @@ Public Class frmSPT
     ''' </summary>
     Public gmlData As New TorsaLia.GML
 
+    Private Sub frmSPT_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' Browse and Cancel must work while an input box still holds an invalid value.
+        btnBrowse.CausesValidation = False
+        btnCancel.CausesValidation = False
+    End Sub
+
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
         Dim fname As String = FileUtils.File.fileBrowser("", "xml files (*.xml)|*.xml|All files (*.*)|*.*")
         ' An empty result leaves the current path in place.
@@ -14,7 +20,7 @@ Public Class frmSPT
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Return
     End Sub
 
