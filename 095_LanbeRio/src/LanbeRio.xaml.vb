@@ -230,10 +230,10 @@ Public Class LanbeRio
         ' subfolder.
         Dim FDOTSS3_LocalPath As String = System.Environment.GetEnvironmentVariable("FDOTSS3_Local") & "WorkSpace\Users\"
         Dim MSAppObj As MicroStationDGN.Application
-        ' Any exception in this block ends the current discipline with no message. The click
+        ' Any exception in this block ends the current discipline with a message. The click
         ' handler then goes on to the next checked one.
         Try
-            Dim MSDesignFile As System.Diagnostics.Process = New System.Diagnostics.Process
+            Using MSDesignFile As System.Diagnostics.Process = New System.Diagnostics.Process
             With MSDesignFile
                 .StartInfo.FileName = MSPathName
                 ' The leading space in MSDesignFileName ends the USTN_USER value, so the drawing
@@ -243,6 +243,7 @@ Public Class LanbeRio
                 .StartInfo.UseShellExecute = False
                 .Start()
             End With
+            End Using
             ' There is no readiness check. This loop sleeps 12 times, about 12 seconds, before any
             ' COM call, and the second loop below adds 2 more. If the application takes longer
             ' than that to start, the keyins that follow have no open drawing to act on.
@@ -266,7 +267,7 @@ Public Class LanbeRio
             ' its own drawing.
             MSAppObj.CadInputQueue.SendCommand("quit")
         Catch ex As Exception
-
+            MsgBox("The key sheet could not be built." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
     Private Sub MSSixtyFour(ByVal MSDesignFileName As String, ByVal ActiveCell As String)
@@ -280,13 +281,14 @@ Public Class LanbeRio
         Dim FDOTSS3_LocalPath As String = System.Environment.GetEnvironmentVariable("FDOTSS3_Local") & "WorkSpace\Users\"
         Dim MSAppObj As MicroStationDGN.Application
         Try
-            Dim MSDesignFile As System.Diagnostics.Process = New System.Diagnostics.Process
+            Using MSDesignFile As System.Diagnostics.Process = New System.Diagnostics.Process
             With MSDesignFile
                 .StartInfo.FileName = MSPathName
                 .StartInfo.Arguments = " -wuFDOTSS3  -ws_USTN_USER=" & FDOTSS3_LocalPath & MSDesignFileName
                 .StartInfo.UseShellExecute = False
                 .Start()
             End With
+            End Using
             Dim WaitCount As Integer = 1
             Do
                 Thread.Sleep(1000)
@@ -303,7 +305,7 @@ Public Class LanbeRio
             MSAppObj = New MicroStationDGN.Application()
             MSAppObj.CadInputQueue.SendCommand("quit")
         Catch ex As Exception
-
+            MsgBox("The key sheet could not be built." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, Nothing)
         End Try
     End Sub
 
@@ -327,10 +329,12 @@ Public Class LanbeRio
                 For Each nm As String In nms
                     If nm.ToLower = vName.ToLower Then
                         resultsetting = vKey.GetValue(nm).ToString.Trim
+                        vKey.Close()
                         ' Leaves both loops at the first match.
                         GoTo dun
                     End If
                 Next
+                vKey.Close()
             Next
 dun:
 
@@ -343,10 +347,12 @@ dun:
     ' CreateNewDesignfile 
     Public Shared Sub CreateNewDesignfile(ByVal MSDesignFileName As String)
         Dim FDOTSS3_SERVER As String = System.Environment.GetEnvironmentVariable("FDOTSS3_SERVER")
+        System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(MSDesignFileName))
         FileCopy(FDOTSS3_SERVER & "RESOURCES\seed\PeltelinSeedKeyMap.dgn", MSDesignFileName)
     End Sub
     Public Shared Sub CreateNewStructDesignfile(ByVal MSDesignFileName As String)
         Dim FDOTSS3_SERVER As String = System.Environment.GetEnvironmentVariable("FDOTSS3_SERVER")
+        System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(MSDesignFileName))
         FileCopy(FDOTSS3_SERVER & "RESOURCES\seed\StructuresSeed.dgn", MSDesignFileName)
     End Sub
 
@@ -357,6 +363,7 @@ dun:
             MSAppObj = New MicroStationDGN.Application()
             Dim MSActiveModelRef As MicroStationDGN.Element = MSAppObj.ActiveModelReference.GetLastValidGraphicalElement
         Catch ex As Exception
+            If MSAppObj Is Nothing Then Throw
             If ActiveCell = "Sheet-Key" Then
                 ' The same CellScale feeds the active scale, Plot_Scale, ps_info.scale and
                 ' Plotscale synch. All four must stay equal.
