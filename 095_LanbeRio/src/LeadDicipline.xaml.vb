@@ -266,7 +266,7 @@ Public Class KeySheetWindow
                 ' Each prefix of the path is searched in turn, so a matching value on a shallower
                 ' key wins over the deepest one. A missing key makes OpenSubKey return Nothing,
                 ' and the exception from GetValueNames ends the search with "".
-                Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey(firstKey)
+                Using key As RegistryKey = Registry.LocalMachine.OpenSubKey(firstKey)
                 Dim names() As String = key.GetValueNames()
                 Dim name As String
                 For Each name In names
@@ -276,6 +276,7 @@ Public Class KeySheetWindow
                         Return shellValue
                     End If
                 Next
+                End Using
             Next
         Catch
         End Try
