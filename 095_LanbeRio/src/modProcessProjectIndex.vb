@@ -20,9 +20,9 @@ Module modProcessProjectIndex
         'Check for errors and/or warnings
         If Not KSD.Error.Status = ErrLevel.OK Then
             Dim s As String = ""
-            ' Each pass overwrites s, so only the last exception's text reaches the caller.
+            ' Each pass appends to s, so every exception's text reaches the caller.
             For Each exc As KeySheetIndexLib.KeysheetData.ReturnStatus.SheetExceptions In KSD.Error.Exceptions
-                s = "Error: " & exc.Exception.Message & "Reason: " & exc.Message
+                s &= "Error: " & exc.Exception.Message & "Reason: " & exc.Message & vbLf
             Next
             ' Warnings do not stop processing; only an Error status returns early with the
             ' message.
@@ -53,6 +53,8 @@ Module modProcessProjectIndex
                         indx = fPID & LanbeRio.oTextBoxFpid3 & "\Arch\KeyShtIndx.txt"
                     ElseIf .Title = "Structures Plans" Then
                         indx = fPID & LanbeRio.oTextBoxFpid3 & "\Struct\KeyShtIndx.txt"
+                    Else
+                        Continue For
                     End If
                 End With
                 Dim FileNumber As Integer = FreeFile()               ' Get unused file number.
@@ -105,6 +107,7 @@ Module modProcessProjectIndex
         Win1.Architectural.IsChecked = KSD.inContractSet("Architectural")
         Win1.Structures.IsChecked = KSD.inContractSet("Structures")
 
+        Return root
     End Function
 
     Friend Sub ExampleWriteProjectIndexData(ByVal Win1 As LanbeRio)
@@ -118,6 +121,7 @@ Module modProcessProjectIndex
                     tw.WriteLine(str)
                 Next
             Catch ex As Exception
+                Throw
             End Try
         End Using
 
