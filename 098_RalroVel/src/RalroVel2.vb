@@ -200,14 +200,18 @@ Public Class RalroVel2
         markedPointStation = markedPoint.Station
         markedPointOffset = markedPoint.Offset
 
+        Dim markedPointX As Double
+        Dim markedPointY As Double
+        alignment.PointLocation(markedPointStation, markedPointOffset, markedPointX, markedPointY)
+
         coordsPoint(1) = New Point2d(t1x, t1y)
-        coordsPoint(2) = New Point2d(markedPointStation, markedPointOffset)
+        coordsPoint(2) = New Point2d(markedPointX, markedPointY)
 
         'A is movment vector
         'B is NEW slope of mainline
         'C is normal to slope
         lA = coordsPoint(0).GetDistanceTo(coordsPoint(1)) 'this line always at 90degreen from mainline
-        ' coordsPoint(2) holds the marked point's station and offset, not plan coordinates.
+        ' coordsPoint(2) holds the marked point's plan coordinates.
         lB = coordsPoint(0).GetDistanceTo(coordsPoint(2)) 'this line changes direction from centerline of roadway to the mpp point
         ' By the law of cosines, latticeZ2 below is the cosine of the angle at coordsPoint(0)
         ' between sides A and B.
@@ -217,7 +221,7 @@ Public Class RalroVel2
         latticeZ2 = (lA * lA + lB * lB - lC * lC) /
             (2.0 * lA * lB)
 
-        alignment.StationOffset(markedPoint.Station, markedPoint.Offset, lOffsetX, lElev)
+        alignment.StationOffset(markedPointX, markedPointY, lOffsetX, lElev)
 
         If lElev > 0.0 Then
             ' Only the magnitude comes from lB and the cosine; the sign of lElev picks the side.
@@ -247,7 +251,7 @@ Public Class RalroVel2
             links(0) = linkSet.Add(points(0), points(1), FDOTSAUtilities.FormatCodes(String.Concat(linkCodes, ",Top,Datum"), ","))
             links(1) = linkSet.Add(points(1), points(2), String.Empty)
             links(2) = linkSet.Add(points(2), points(3), String.Empty)
-            links(3) = linkSet.Add(points(3), points(1), String.Empty)
+            links(3) = linkSet.Add(points(3), points(0), String.Empty)
 
             shape = shapes.Add(links, String.Empty) 'PELTELIN MOD
         End If

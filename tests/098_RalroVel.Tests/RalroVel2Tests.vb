@@ -6,7 +6,7 @@ Public Class RalroVel2Tests
     Private Const Cls As String = "RalroVel.RalroVel2"
     Private Shared ReadOnly Drawing As String() = {"ALIGNMENT CL 0,0 1000,0"}
 
-    ' Marked point MP1 at drawing coordinates (300, -12), elevation 105: 12 right of CL at station 300.
+    ' Marked point MP1 at station 300, offset -12 (12 left of CL), elevation 105.
     Private Shared Function Corridor(ParamArray more As String()) As String()
         Return {"mode corridor", "alignment CL", "station 300", "elevation 100", "point MP1 300 -12 105"}.Concat(more).ToArray()
     End Function
@@ -16,7 +16,7 @@ Public Class RalroVel2Tests
         Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor("param MarkedPointName mp1")).First
         Assert.Empty(s.Errors)
         Assert.Equal(4, s.Points.Count)
-        Assert.Equal(12.0, s.Points(1).Offset, 4)
+        Assert.Equal(-12.0, s.Points(1).Offset, 4)
         Assert.Equal(5.0, s.Points(1).Elevation, 4)
         Assert.Equal(4.999, s.Points(2).Elevation, 4)
         Assert.Equal("Top,Datum", s.Links(0).Codes)
@@ -24,7 +24,7 @@ Public Class RalroVel2Tests
         Assert.Single(s.Shapes)
         Assert.Equal(0.0, s.Output("Begin Offset"), 4)
         Assert.Equal(100.0, s.Output("Begin Elevation"), 4)
-        Assert.Equal(12.0, s.Output("End Offset"), 4)
+        Assert.Equal(-12.0, s.Output("End Offset"), 4)
         Assert.Equal(5.0, s.Output("End Elevation"), 4)
         Assert.Equal(0.4167, s.Output("Link Slope"), 4)
     End Sub
