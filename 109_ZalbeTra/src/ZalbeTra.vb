@@ -382,8 +382,8 @@ Public Class ZalbeTra
 
                     Blinks(0) = links.Add(CType(Bpts(0), IPoint), CType(Bpts(1), IPoint), FormatCodes(FootingLinkCode, ","))
                     Blinks(1) = links.Add(CType(Bpts(1), IPoint), CType(Bpts(2), IPoint), FormatCodes(FootingLinkCode, ","))
-                    Blinks(2) = links.Add(CType(Bpts(2), IPoint), CType(Bpts(3), IPoint), FormatCodes(FootingLinkCode & "," & Codes.Datum.Code, ","))
-                    Blinks(3) = links.Add(CType(Bpts(3), IPoint), CType(Bpts(4), IPoint), FormatCodes(FootingLinkCode, ","))
+                    Blinks(2) = links.Add(CType(Bpts(2), IPoint), CType(Bpts(3), IPoint), FormatCodes(FootingLinkCode, ","))
+                    Blinks(3) = links.Add(CType(Bpts(3), IPoint), CType(Bpts(4), IPoint), FormatCodes(FootingLinkCode & "," & Codes.Datum.Code, ","))
                     Blinks(4) = links.Add(CType(Bpts(4), IPoint), CType(Bpts(5), IPoint), FormatCodes(FootingLinkCode, ","))
                     Blinks(5) = links.Add(CType(Bpts(5), IPoint), CType(Bpts(6), IPoint), FormatCodes(FootingLinkCode, ","))
                     Blinks(6) = links.Add(CType(Bpts(6), IPoint), CType(Bpts(7), IPoint), FormatCodes(FootingLinkCode, ","))

@@ -48,7 +48,7 @@ Public Class ZalbeTraTests
         Dim lip = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param FootingType 2").First
         Assert.Equal(21, lip.Points.Count)
         Assert.Equal(-0.25, lip.Points(15).Offset, 4)
-        Assert.Equal("Footing,Datum", lip.Links(15).Codes)
+        Assert.Equal("Footing,Datum", lip.Links(16).Codes)
         Dim straight = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param FootingType 2", "param LLip 1").First
         Assert.Equal(19, straight.Points.Count)
         ' Outside: the bottom edge (link 1 of the footing) is 4 down and carries the datum code.
