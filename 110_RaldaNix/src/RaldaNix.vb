@@ -225,6 +225,8 @@ Public Class RaldaNix
                 backSLin = 1
             Case 2
                 backSLin = 0.5
+            Case 3
+                backSLin = 1 / 3
             Case 4
                 backSLin = 0.25
             Case 5
@@ -495,7 +497,7 @@ Public Class RaldaNix
             iLinks(0) = oLinks.Add(iPts(0), iPts(1), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
             iLinks(1) = oLinks.Add(iPts(1), iPts(2), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
             iLinks(2) = oLinks.Add(iPts(2), iPts(3), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
-            iLinks(3) = oLinks.Add(iPts(3), iPts(4), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
+            iLinks(3) = oLinks.Add(iPts(3), iPts(4), FDOTSAUtilities.FormatCodes(linkCodeSlope, ","))
             iLinks(4) = oLinks.Add(iPts(4), iPts(5), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
             ' The vertical far wall's outer side takes the plain ditch codes. The sloped one
             ' takes the bottom codes because that link continues the underside.
@@ -619,7 +621,7 @@ Public Class RaldaNix
                 iPts(7) = oPoints.Add(iCivilPoint6.Offset, iCivilPoint6.Elevation, FDOTSAUtilities.FormatCodes(PointCodeDefault, ","))
             End If
 
-            iLinks(0) = oLinks.Add(iPts(0), iPts(1), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
+            iLinks(0) = oLinks.Add(iPts(0), iPts(1), FDOTSAUtilities.FormatCodes(linkCodeSlope, ","))
             iLinks(1) = oLinks.Add(iPts(1), iPts(2), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
             iLinks(2) = oLinks.Add(iPts(2), iPts(3), FDOTSAUtilities.FormatCodes(linkCodeDefault, ","))
             iLinks(3) = oLinks.Add(iPts(3), iPts(4), FDOTSAUtilities.FormatCodes(linkCodeTop, ","))
