@@ -26,7 +26,7 @@ Public Class Utilities
         Try
 
             Dim fi As New IO.FileInfo(filename)
-            If fi.Extension IsNot Nothing AndAlso fi.Extension <> "" Then filename = fi.FullName.Replace(fi.Extension, "")
+            If fi.Extension IsNot Nothing AndAlso fi.Extension <> "" Then filename = fi.FullName.Substring(0, fi.FullName.Length - fi.Extension.Length)
             Dim fileparts() As String = filename.Split("\"c, "/"c)
             filename = fileparts(fileparts.Length - 1)
             ' Drops a leading b and digits in either case: "B12plan" becomes "plan".
