@@ -32,6 +32,8 @@ Public Class CreateAnnotationScaleControl
             Scales.AddAnnotationScale(TextBoxScaleName.Text, CDbl(TextBoxPaperUnits.Text), CDbl(TextBoxDrawingUnits.Text))
             Form.ActiveForm.Close()
         Catch ex As System.Exception
+            Dim host As Form = Me.FindForm()
+            If host IsNot Nothing Then host.DialogResult = DialogResult.None
             System.Windows.Forms.MessageBox.Show("Error: " & ex.Message)
         End Try
     End Sub
