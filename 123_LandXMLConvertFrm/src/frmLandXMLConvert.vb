@@ -19,6 +19,10 @@ Public Class frmLandXMLConvert
     ''' toggling a check box cannot enable an entry while no input file exists.
     ''' </summary>
     Private InputExists As Boolean = False
+    ''' <summary>
+    ''' Preview copies written to the temp folder, removed when the form closes.
+    ''' </summary>
+    Private TempFiles As New System.Collections.Generic.List(Of String)
 
 #Region "Form Events"
     ''' <summary>
@@ -68,7 +72,7 @@ Public Class frmLandXMLConvert
         ' only when Order By is unchecked.
         Me.ComboBoxGroupBy.DataSource = New Object() {GroupBy.FEATURECODE, GroupBy.POINTGROUP, _
                                                       GroupBy.DESCCODE, GroupBy.FEATUREPOINTGROUP}
-        Me.ComboBoxGroupBy.DisplayMember = GroupBy.FEATURECODE
+        Me.ComboBoxGroupBy.DisplayMember = ""
         Me.ComboBoxGroupBy.SelectedIndex = 0
 
     End Sub
@@ -484,6 +488,7 @@ Public Class frmLandXMLConvert
                         ' itself.
                         Dim tmpfile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetTempFileName) & ".txt"
                         FileCopy(Me.TextBoxOutSRV.Text, tmpfile)
+                        TrackTempFile(tmpfile, ".txt")
                         Me.WebBrowserSRVOutput.Navigate("file:///" & tmpfile)
                     End If
 
@@ -491,6 +496,7 @@ Public Class frmLandXMLConvert
                     If New IO.FileInfo(Me.TextBoxOutKCP.Text).Exists Then
                         Dim tmpfile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetTempFileName) & ".txt"
                         FileCopy(Me.TextBoxOutKCP.Text, tmpfile)
+                        TrackTempFile(tmpfile, ".txt")
                         Me.WebBrowserKCPOutput.Navigate("file:///" & tmpfile)
                     End If
 
@@ -498,6 +504,7 @@ Public Class frmLandXMLConvert
                     If New IO.FileInfo(Me.TextBoxOutINP.Text).Exists Then
                         Dim tmpfile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetTempFileName) & ".txt"
                         FileCopy(Me.TextBoxOutINP.Text, tmpfile)
+                        TrackTempFile(tmpfile, ".txt")
                         Me.WebBrowserINPOutput.Navigate("file:///" & tmpfile)
                     End If
 
@@ -506,6 +513,7 @@ Public Class frmLandXMLConvert
                         ' The ".xml" ending is kept so the browser renders the copy as XML.
                         Dim tmpfile As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, System.IO.Path.GetTempFileName) & "_Grouped.xml"
                         FileCopy(Me.TextBoxOutXML.Text, tmpfile)
+                        TrackTempFile(tmpfile, "_Grouped.xml")
                         Me.WebBrowserGroupedOutput.Navigate("file:///" & tmpfile)
                     End If
 
@@ -691,6 +699,28 @@ Public Class frmLandXMLConvert
         End If
     End Sub
 
+
+    Private Sub frmLandXMLConvert_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        ' Remove preview copies left in the temp folder
+        For Each f As String In Me.TempFiles
+            Try
+                IO.File.Delete(f)
+            Catch
+            End Try
+        Next
+        Me.TempFiles.Clear()
+    End Sub
+
+    ''' <summary>
+    ''' Removes the empty placeholder made by GetTempFileName and remembers the preview copy.
+    ''' </summary>
+    Private Sub TrackTempFile(ByVal tmpfile As String, ByVal suffix As String)
+        Try
+            IO.File.Delete(tmpfile.Substring(0, tmpfile.Length - suffix.Length))
+        Catch
+        End Try
+        Me.TempFiles.Add(tmpfile)
+    End Sub
 
 #End Region
     'End of form events ********************************************************
