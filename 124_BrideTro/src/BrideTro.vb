@@ -144,7 +144,7 @@ Public Class BrideTro
         Dim myShapeCode As String
         Try
             ' Without the string parameter, only the base barrier code is used.
-            myShapeCode = paramString.Value("ShapeCodeTrafficRailing") + "," + ShapeCodeTrafficRailing
+            myShapeCode = paramString.Value("ShapeCodeHandrail") + "," + ShapeCodeTrafficRailing
         Catch ex As System.Exception
             myShapeCode = ShapeCodeTrafficRailing
         End Try
@@ -159,7 +159,7 @@ Public Class BrideTro
         Dim myLinks As LinkCollection = corridorState.Links()
         Dim myShapes As ShapeCollection = corridorState.Shapes()
         Dim apoints(0 To 9) As Point
-        Dim links(0 To 9) As Link
+        Dim links(0 To 8) As Link
 
         ' Calculate Offsets
         Dim slopeoffset = Slope * (Units.Inch1 + Units.HalfInch) * -1
@@ -192,7 +192,7 @@ Public Class BrideTro
         links(7) = myLinks.Add(apoints(8), apoints(9), Codes.Barrier.Code)
         links(8) = myLinks.Add(apoints(9), apoints(1), Codes.Barrier.Code)
 
-        myShapes.Add(links, Codes.Barrier.Code)
+        myShapes.Add(links, FDOTSAUtilities.FormatCodes(myShapeCode, ","))
 
 
     End Sub
