@@ -22,7 +22,7 @@ Public Class CreateAnnotationScaleControl
     End Sub
 
     Private Sub NewAnnotationScaleControl_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ButtonOK.DialogResult = DialogResult.OK
+        ButtonOK.DialogResult = DialogResult.None
         ButtonCancel.DialogResult = DialogResult.Cancel
 
         ' Defaults to a 1:1 scale.
@@ -35,6 +35,7 @@ Public Class CreateAnnotationScaleControl
             ' CDbl uses the current culture; empty or non-numeric text throws before the scale is
             ' added, and the error is shown.
             Scales.AddAnnotationScale(TextBoxScaleName.Text, CDbl(TextBoxPaperUnits.Text), CDbl(TextBoxDrawingUnits.Text))
+            If FindForm() IsNot Nothing Then FindForm().DialogResult = DialogResult.OK
             ' Closes whichever form is active; ActiveForm is Nothing when the application lacks
             ' focus.
             Form.ActiveForm.Close()
