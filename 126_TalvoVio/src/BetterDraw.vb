@@ -167,6 +167,7 @@ Public Class Draw
 
     Public Sub New(ByVal offset As Double)
         _direction = "+"
+        _offset = offset
     End Sub
 
 #End Region
@@ -189,7 +190,7 @@ Public Class Draw
                 If CurveEntity IsNot Nothing Then
 
                     'Get Starting Point
-                    If CurveEntity.GetDistAtPoint(StartPoint) >= 0 Then
+                    If CurveEntity.GetClosestPointTo(StartPoint, False).IsEqualTo(StartPoint) Then
                         'Entity was chosen
                         _actualStartingPoint = StartPoint
                     Else
@@ -217,7 +218,7 @@ Public Class Draw
                     End If
 
                     'Get Ending Point
-                    If CurveEntity.GetDistAtPoint(EndPoint) >= 0 Then
+                    If CurveEntity.GetClosestPointTo(EndPoint, False).IsEqualTo(EndPoint) Then
                         'Entity was chosen
                         _actualEndingPoint = EndPoint
                     Else
@@ -440,6 +441,7 @@ Public Class PromptForEntityEndingEventHandler
                                     pline3d = TryCast(selectedCurve, Polyline3d)
                                     If pline3d IsNot Nothing Then
                                         selectedCurve = Pline.CreatePolylineFromPolyline3d(pline3d)
+                                        If Not ReferenceEquals(selectedCurve, pline3d) Then pline3d.Dispose()
                                     End If
                                 End If
 
@@ -472,7 +474,10 @@ Public Class PromptForEntityEndingEventHandler
                                 selEnt.Message = String.Empty
                                 Exit Sub
                             End If
-                        Catch
+                        Catch ex As System.Exception
+                            ed.WriteMessage(vbCrLf & "Cannot use the selected xref object. Error Message: " & ex.Message)
+                        Finally
+                            HostApplicationServices.WorkingDatabase = db
                         End Try
                     End If
                 End If
