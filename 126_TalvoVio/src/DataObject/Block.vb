@@ -29,7 +29,7 @@ Namespace DataObject
         ''' EntryPoint must match the symbol exported by acad.exe exactly. The two entry points
         ''' differ by platform, and CreateBlockIcon picks one through Utilities.Is64Bit.
         ''' </summary>
-        <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
+        <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHPB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function acedPostCommand(strExpr As String) As Integer
         End Function
         <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHPEB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
@@ -156,23 +156,27 @@ Namespace DataObject
             Me.BlockExtents = extents
         End Sub
         ''' <summary>
-        ''' The definition is copied into the active drawing first so that BLOCKICON can find it by
-        ''' name. The preview is then read, and the copy is removed again in the Finally block.
+        ''' The definition is copied into the active drawing first, unless it is already defined
+        ''' there, so that BLOCKICON can find it by name. The preview is then read, and a copy made
+        ''' here is removed again in the Finally block.
         ''' </summary>
         Public Sub CreateBlockIcon()
-            CopyBlockToLocal()
+            Dim wasLocal As Boolean = IsBlockLocal()
+            If Not wasLocal Then CopyBlockToLocal()
             Try
                 If Utilities.Is64Bit() Then
-                    ' vbCr ends the command input as Enter would. If posting throws, the method
-                    ' returns without reading the icon and without removing the copied block.
+                    ' vbCr ends the command input as Enter would. If posting throws, a block copied
+                    ' here is removed and the exception is passed on to the caller.
                     acedPostCommand_64(String.Format("_BLOCKICON {0}{1}", BlockName, vbCr))
                 Else
                     acedPostCommand(String.Format("_BLOCKICON {0}{1}", BlockName, vbCr))
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                Return
+                If Not wasLocal Then DeleteBlockFromFile()
+                Throw
             Catch ex As System.Exception
-                Return
+                If Not wasLocal Then DeleteBlockFromFile()
+                Throw
             End Try
 
             Dim acadDwg As Document = Application.DocumentManager.MdiActiveDocument
@@ -204,8 +208,8 @@ Namespace DataObject
                 Throw ex
             Finally
                 ' Runs whether reading the icon succeeded or threw, so the active drawing is left
-                ' without the copied definition.
-                DeleteBlockFromFile()
+                ' without a definition copied here.
+                If Not wasLocal Then DeleteBlockFromFile()
             End Try
         End Sub
         ''' <summary>
@@ -213,7 +217,7 @@ Namespace DataObject
         ''' icon is left unchanged when the name is Nothing or is not in the library.
         ''' </summary>
         Public Sub GetBlockPreviewIcon()
-            Dim db As New Database(False, True)
+            Using db As New Database(False, True)
             db.ReadDwgFile(Me.BlockLibraryFilePath, FileShare.Read, True, "")
             Using tr As Transaction = db.TransactionManager.StartTransaction
                 Try
@@ -230,6 +234,7 @@ Namespace DataObject
                     Throw ex
                 End Try
             End Using
+            End Using
         End Sub
         ''' <summary>
         ''' Clones the named definition from the library into the active drawing. Returns True only
@@ -240,7 +245,7 @@ Namespace DataObject
             Try
                 Dim returnValue As Boolean = False
                 Dim acadDwg As Document = Application.DocumentManager.MdiActiveDocument
-                Dim libdb As New Database(False, True)
+                Using libdb As New Database(False, True)
                 libdb.ReadDwgFile(Me.BlockLibraryFilePath, FileShare.Read, True, "")
                 ' The clone writes into the active drawing, which has to be locked for the call.
                 Using acadDwg.LockDocument()
@@ -274,6 +279,7 @@ Namespace DataObject
                             extTr.Commit()
                         End Try
                     End Using
+                End Using
                 End Using
                 Return returnValue
             Catch ex As System.Exception
