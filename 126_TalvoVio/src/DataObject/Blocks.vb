@@ -77,6 +77,8 @@ Namespace DataObject
                 Return Me
             Catch ex As System.Exception
                 Throw New System.Exception("Error retrieving blocks.")
+            Finally
+                libDb.Dispose()
             End Try
 
         End Function
