@@ -233,7 +233,9 @@ Public Class DrawPavementMarkingChevrons
     ''' </summary>
     Public Function GetEntitySelectionSet(civilTran As Transaction, civilEd As Editor, message As String) As SelectionSet
         Dim selection As SelectionSet = Nothing
-        Dim selRes = civilEd.GetSelection()
+        Dim selOpts As New PromptSelectionOptions()
+        selOpts.MessageForAdding = vbCrLf + message
+        Dim selRes = civilEd.GetSelection(selOpts)
         If selRes.Status = PromptStatus.OK Then
             selection = selRes.Value
 
@@ -916,7 +918,7 @@ Public Class DrawPavementMarkingChevrons
                                 If s1p1_distance < s1n1_distance Then
                                     side1Angle = 45.0
                                 Else
-                                    side2Angle = 135.0
+                                    side1Angle = 135.0
                                 End If
                                 If s2p1_distance < s2n1_distance Then
                                     side2Angle = 45.0
