@@ -410,6 +410,7 @@ Public Class DrawPavementMarkingSeparation
                                                 ' lies at 1.87.
                                                 Dim rLine As Line = RotateLine(tempPoint, tempTempPoint, difAngle)
                                                 Dim secondIntersect As Point3d = GetIntersectPoint(Side2, rLine)
+                                                rLine.Dispose()
                                                 Dim newIntersectPointCollection As Point3dCollection = New Point3dCollection()
 
                                                 If secondIntersect <> (New Point3d()) Then
@@ -764,7 +765,10 @@ skip:
     Function GetEntity(civilTran As Transaction, civilEd As Editor, message As String) As DBObject
         Dim entityLinetypeOptions As New PromptEntityOptions(vbCrLf & message)
         Dim entityLinetypeResult As PromptEntityResult = civilEd.GetEntity(entityLinetypeOptions)
-        Dim entityLinetype As DBObject = civilTran.GetObject(entityLinetypeResult.ObjectId, OpenMode.ForRead)
+        Dim entityLinetype As DBObject = Nothing
+        If entityLinetypeResult.Status = PromptStatus.OK Then
+            entityLinetype = civilTran.GetObject(entityLinetypeResult.ObjectId, OpenMode.ForRead)
+        End If
 
         Return entityLinetype
     End Function
