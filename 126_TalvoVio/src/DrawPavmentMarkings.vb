@@ -588,11 +588,11 @@ Public Class DrawPavmentMarkings
 
         'checks if stripe or markings is solid
         If isInside Then
-            If Not InsideSolid Then
+            If Not InsideSolid And (InsideStripe1 + InsideStripe2 + InsideSkip) > 0 Then
                 ' Rounds the run down to whole pattern cycles of stripe, second stripe and skip.
                 ' Example: stripe 10, skip 30 and no second stripe give a 40 cycle, so a 95 run
-                ' gives endDist 80. When the marking is not solid, the three lengths must sum to
-                ' more than zero.
+                ' gives endDist 80. When the three lengths sum to zero, the projected end point
+                ' is kept.
                 endDist = Math.Floor(totalDist / (InsideStripe1 + InsideStripe2 + InsideSkip)) * (InsideStripe1 + InsideStripe2 + InsideSkip)
                 ' With a starting skip, the end stays on the cycle boundary found above.
                 If Not InsideStartSkip Then
@@ -602,8 +602,10 @@ Public Class DrawPavmentMarkings
                     ' steps back over the skip to 50, the end of the previous stripe.
                     If totalDist - endDist >= (InsideStripe1 + InsideStripe2) Then
                         endDist = endDist + (InsideStripe1 + InsideStripe2)
-                    Else
+                    ElseIf endDist >= InsideSkip Then
                         endDist = endDist - InsideSkip
+                    Else
+                        endDist = totalDist
                     End If
                 End If
                 ' Solid markings skip this and keep the projected end point.
@@ -611,18 +613,23 @@ Public Class DrawPavmentMarkings
             End If
         Else
             ' Same rule as the inside branch, using the outside lengths.
-            If Not OutsideSolid Then
+            If Not OutsideSolid And (OutsideStripe1 + OutsideStripe2 + OutsideSkip) > 0 Then
                 endDist = Math.Floor(totalDist / (OutsideStripe1 + OutsideStripe2 + OutsideSkip)) * (OutsideStripe1 + OutsideStripe2 + OutsideSkip)
                 If Not OutsideStartSkip Then
                     If totalDist - endDist >= (OutsideStripe1 + OutsideStripe2) Then
                         endDist = endDist + (OutsideStripe1 + OutsideStripe2)
-                    Else
+                    ElseIf endDist >= OutsideSkip Then
                         endDist = endDist - OutsideSkip
+                    Else
+                        endDist = totalDist
                     End If
                 End If
                 ePoint = p.GetPointAtDist(endDist)
             End If
         End If
+        For Each piece As DBObject In c
+            piece.Dispose()
+        Next
         Return ePoint
     End Function
 
@@ -658,6 +665,9 @@ Public Class DrawPavmentMarkings
         Dim timesEnumerated As Integer = collCurves.Count + 1
         'Determine as point to extend the next curve from (the end point of the current curve)
         Dim connectPt As Point3d = cc.EndPoint
+        If cc IsNot c Then
+            cc.Dispose()
+        End If
         'Loop through all of the segments following the first one and create new line segments
         While collCurves.Count > 0 And collCurves.Count < timesEnumerated
             timesEnumerated = collCurves.Count
@@ -681,6 +691,7 @@ Public Class DrawPavmentMarkings
                     ' The collection changes here, which is why the For loop exits at once and the
                     ' While loop starts a new scan.
                     collCurves.Remove(element)
+                    If element IsNot c Then element.Dispose()
                     Exit For
                 End If
 
@@ -711,6 +722,7 @@ Public Class DrawPavmentMarkings
         ' Requires a Curve object to be passed in
         Dim curves As DBObjectCollection = plintToReturn.GetSplitCurves(pts)
 
+        Dim fullPline As Polyline = plintToReturn
         ' Same choice of the span as in CalcFormula.
         If curves.Count = 3 Then
             plintToReturn = CType(curves.Item(1), Polyline)
@@ -727,6 +739,17 @@ Public Class DrawPavmentMarkings
             plintToReturn = CType(curves.Item(0), Polyline)
         End If
 
+        For Each piece As DBObject In curves
+            If piece IsNot plintToReturn Then
+                piece.Dispose()
+            End If
+        Next
+        For Each leftover As DBObject In collCurves
+            If leftover IsNot c Then
+                leftover.Dispose()
+            End If
+        Next
+        fullPline.Dispose()
         Return plintToReturn
     End Function
 
@@ -831,6 +854,8 @@ Public Class DrawPavmentMarkings
         ' Extending the offset curves lets an end be found even beyond their ends.
         Dim pt1 As Point3d = offsetPline1.GetClosestPointTo(startPoint, True)
         Dim pt2 As Point3d = offsetPline2.GetClosestPointTo(startPoint, True)
+        offsetPline1.Dispose()
+        offsetPline2.Dispose()
 
         Dim myLine As Line = New Line(pt1, pt2)
 
@@ -933,12 +958,18 @@ Public Class DrawPavmentMarkings
                     offset = offset
                     side = "+"
                     offsetPline = tryCurvePos
+                    If tryCurveNeg IsNot Nothing Then
+                        tryCurveNeg.Dispose()
+                    End If
                 Else
                     ' offset is ByRef, so choosing the negative side flips the sign in the
                     ' caller's variable as well.
                     offset = -offset
                     side = "-"
                     offsetPline = tryCurveNeg
+                    If tryCurvePos IsNot Nothing Then
+                        tryCurvePos.Dispose()
+                    End If
                 End If
             Else
                 'Normal Situation
