@@ -83,6 +83,7 @@ Public Class DrawShape
 
         Dim ppr As PromptPointResult = ed.GetPoint(vbCrLf & "Select a point in a shape: ")
         ed.WriteMessage(vbCrLf)
+        If ppr.Status <> PromptStatus.OK Then Return
 
         Using Core.Application.DocumentManager.MdiActiveDocument.LockDocument
             Dim CurveCollection As DBObjectCollection = Nothing
