@@ -49,12 +49,12 @@ Public Class PavementMarking
     End Sub
 
     ''' <summary>
-    ''' A description containing "solid" in any case forces both lengths to zero.
+    ''' A description containing "solid" in any case, without "broken", forces both lengths to zero.
     ''' </summary>
     Private Sub ParsePayItem(ByVal payItem As PayItemDataBase.Payitem)
         Me._pavementPayItem = payItem
-        'if the description contains "solid" then don't set the stripe and skip length
-        If Not payItem.Attributes.Description.ToLower.Contains("solid") Then
+        'if the description contains "solid" but not "broken" then don't set the stripe and skip length
+        If Not payItem.Attributes.Description.ToLower.Contains("solid") OrElse payItem.Attributes.Description.ToLower.Contains("broken") Then
             If Not payItem.Attributes.Adhocs Is Nothing Then
                 If payItem.Attributes.Adhocs.Count > 0 Then
                     For Each adhoc As PayItemDataBase.Adhoc In payItem.Attributes.Adhocs
