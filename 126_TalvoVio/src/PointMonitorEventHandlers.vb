@@ -162,8 +162,11 @@ Public Class PointMonitorEventHandlers
                             ' each one is disposed right after it is drawn.
                             dbText.Dispose()
                         End If
+                    Catch
+                        'no station here, still draw the marker
+                    End Try
 
-
+                    Try
                         Dim line As Line = New Line(mousePoint, Me.PointOnCurve)
                         line.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red)
                         'Draw the line
