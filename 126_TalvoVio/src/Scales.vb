@@ -109,9 +109,10 @@ Public Class Scales
                         Return ScaleCollection.IndexOf(newScaleCreated)
                     Else
                         newScale = New Scale(AnnoScaleObject.Name, AnnoScaleObject.Scale)
-                        ' Contains and IndexOf depend on how Scale compares for equality.
-                        If ScaleCollection.Contains(newScale) Then
-                            Return ScaleCollection.IndexOf(newScale)
+                        ' An existing entry is matched by its scale name.
+                        Dim existingIndex As Integer = ScaleCollection.FindIndex(Function(s) s.ScaleName = newScale.ScaleName)
+                        If existingIndex >= 0 Then
+                            Return existingIndex
 
                         Else
                             ScaleCollection.Add(newScale)
