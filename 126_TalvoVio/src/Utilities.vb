@@ -111,6 +111,9 @@ Public Class Utilities
             End If
 
         End If
+        If software_key IsNot Nothing Then
+            software_key.Close()
+        End If
         Return bBitSystem
     End Function
 
