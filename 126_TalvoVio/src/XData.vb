@@ -39,9 +39,9 @@ Public Class XData
 
                     bRet = True
                 Finally
-                    ' The commit runs in Finally, so objects written before a failure keep their
-                    ' new xdata when the exception propagates.
-                    trans.Commit()
+                    ' The commit runs only when every object was written; otherwise the
+                    ' transaction is aborted on dispose and no object keeps new xdata.
+                    If bRet Then trans.Commit()
                 End Try
             End Using
         End Using
