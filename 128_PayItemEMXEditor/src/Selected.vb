@@ -55,7 +55,7 @@ Public Class Selected
 
         Public ReadOnly Property Value() As Object
             Get
-                Return _sl.Item(0)
+                Return _sl.GetByIndex(0)
             End Get
         End Property
 
@@ -81,7 +81,7 @@ Public Class Selected
 
         Public ReadOnly Property Value() As Object
             Get
-                Return _sl.Item(_sl.Count - 1)
+                Return _sl.GetByIndex(_sl.Count - 1)
             End Get
         End Property
 
