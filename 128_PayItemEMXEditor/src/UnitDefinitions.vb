@@ -254,7 +254,8 @@ Public Class UnitDefinitions
                     Add(ud)
                 Loop While sr.Peek <> -1
             Catch ex As Exception
-
+                sr.Close()
+                Throw
 
             End Try
 
@@ -263,7 +264,7 @@ Public Class UnitDefinitions
 
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
