@@ -288,9 +288,9 @@ Public Class formEditAdd
 
                 ' Insert Row
                 For Each r As DataGridViewRow In CopyRows
-                    ' A cell holding Nothing throws here, and the outer Try silently ends the rest
-                    ' of the paste.
-                    Dim newId As String() = New String() {r.Cells(0).Value.ToString, r.Cells(1).Value.ToString, r.Cells(2).Value.ToString, r.Cells(3).Value.ToString}
+                    ' A cell holding Nothing is pasted as an empty string, so every copied row is
+                    ' inserted.
+                    Dim newId As String() = New String() {Convert.ToString(r.Cells(0).Value), Convert.ToString(r.Cells(1).Value), Convert.ToString(r.Cells(2).Value), Convert.ToString(r.Cells(3).Value)}
                     ' Paste overwrites rows starting at the selected one. Each insert pushes the
                     ' selected row down, so the copies land in order above it. The loop below then
                     ' removes the selected row and the rows after it, one per copied row. Example:
