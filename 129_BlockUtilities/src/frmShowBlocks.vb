@@ -613,6 +613,13 @@ Public Class frmShowBlocks
         Dim iconDraw As System.Drawing.Bitmap = Nothing
         Static BlockNameSaved As String = ""
 
+        ' A comma list of names is passed to BLOCKICON as a whole, and no bitmap is returned.
+        If BlockName.Contains(",") Then
+            InvokeCommand("_.BLOCKICON " & BlockName & vbLf)
+            BlockNameSaved = BlockName
+            Return iconDraw
+        End If
+
 
         ' Use the BlocKTableRecord IconPreview property
         Using blktr As Transaction = doc.TransactionManager.StartOpenCloseTransaction
@@ -926,9 +933,17 @@ Public Class frmShowBlocks
         Dim rli As ListViewItem
 
         For Each rli In Me.ListViewBlockLibrary.CheckedItems
-            rli.Remove()
+            If Not BlockDefinitionExists(CType(rli.Tag, String)) Then rli.Remove()
         Next
     End Sub
+
+    Private Function BlockDefinitionExists(ByVal BlockName As String) As Boolean
+        Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
+            Dim BlkTbl As BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
+            BlockDefinitionExists = BlkTbl.Has(BlockName) AndAlso Not BlkTbl(BlockName).IsErased
+            tr.Commit()
+        End Using
+    End Function
 
     Private Sub ToolStripMenuItemConvert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItemConvertSelected.Click
         If Me.ListViewBlockLibrary.CheckedItems.Count = 0 Then
