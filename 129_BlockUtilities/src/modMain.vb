@@ -34,9 +34,9 @@ Module modMain
         Try
             NativeMethods.acedPostCommand64(command)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            Exit Sub
+            Throw
         Catch ex As System.Exception
-            Exit Sub
+            Throw
         End Try
     End Sub
     Public Sub InvokeCommand(ByVal command As String)
