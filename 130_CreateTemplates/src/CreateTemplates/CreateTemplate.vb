@@ -228,6 +228,7 @@ Public Class CreateTemplate
                                                 ' the audit having happened.
                                                 idoc.SendStringToExecute("audit y ", True, False, False)
                                                 Dim DocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = idoc.LockDocument(DocumentLockMode.ProtectedAutoWrite, Nothing, Nothing, True)
+                                                Try
                                                 Dim activeDatabase As Database = idoc.Database
 
                                                 ' Purging runs for every per-rule file, but for the
@@ -324,10 +325,11 @@ Public Class CreateTemplate
 
                                                         ' This commits the outer transaction, including the
                                                         ' changes made by every nested CreateLayer call. An
-                                                        ' AutoCAD error before this point drops the whole
-                                                        ' layer update for this file.
+                                                        ' AutoCAD error before this point is passed on, and
+                                                        ' the file is closed unsaved.
                                                         t.Commit()
                                                     Catch ex As Exception
+                                                        Throw
                                                     End Try
                                                 End Using
 
@@ -372,7 +374,7 @@ Public Class CreateTemplate
                                                             Dim strText As String = ""
 
                                                             Try
-                                                                plotList.Add(CreateLayer(level.LevelName, "a", level.C3DLayer.Color.Red, level.C3DLayer.Color.Green, level.C3DLayer.Color.Blue, level.MsLevel.Color.ColorIndex, level.MsLevel.Weight.MsIndex, level.C3DLayer.LineType.LineTypeName, level.Plot, level.Description, level.C3DLayer.Weight.C3DThickness, level.C3DLayer.PlotStyle, activeDatabase.Filename, True))
+                                                                plotList.Add(CreateLayer(level.LevelName, "a", level.C3DLayer.Color.Red, level.C3DLayer.Color.Green, level.C3DLayer.Color.Blue, level.MsLevel.Color.ColorIndex, level.MsLevel.Weight.MsIndex, level.C3DLayer.LineType.LineTypeName, level.Plot, level.Description, level.C3DLayer.Weight.C3DThickness, xPlotStyle, activeDatabase.Filename, True))
 
                                                             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                                                                 ' An AutoCAD error on one level is shown, and the
@@ -442,6 +444,11 @@ Public Class CreateTemplate
                                                 ' into the template and, through the copy below,
                                                 ' into the standards file.
                                                 activeDatabase.SummaryInfo = DBSummaryInfo
+                                                Catch ex As System.Exception
+                                                    DocLock.Dispose()
+                                                    idoc.CloseAndDiscard()
+                                                    Throw
+                                                End Try
 
                                                 ' The lock is released after the last database edit
                                                 ' and before the document is closed.
@@ -476,7 +483,7 @@ Public Class CreateTemplate
                                                         ' same name.
                                                         File.Copy(templateFile.FullName, dwsFilename, True)
 
-                                                    Catch ex As Exception
+                                                    Catch ex As System.Exception
                                                         MsgBox("Failed to write dws files to" & frmMain.txtBoxDWSDestinationFolder.Text & """Check folder permissions", MsgBoxStyle.Critical)
                                                     End Try
 
@@ -733,6 +740,7 @@ Public Class CreateTemplate
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
         Dim i As Integer
+        Dim added As Integer = 0
         Dim scaleList As New List(Of AnnotationScale)
 
         Try
@@ -771,6 +779,7 @@ Public Class CreateTemplate
                             If Not occ.HasContext(rwyscale.Name) Then
 
                                 occ.AddContext(rwyscale)
+                                added += 1
                             End If
                         Next
                     End If
@@ -786,13 +795,14 @@ Public Class CreateTemplate
                             If Not occ.HasContext(strScale.Name) Then
 
                                 occ.AddContext(strScale)
+                                added += 1
 
                             End If
                         Next
                     End If
 
                 End If
-                ed.WriteMessage(vbLf & " {0} annotation scales added", i - 1)
+                ed.WriteMessage(vbLf & " {0} annotation scales added", added)
             End If
 
         Catch ex As System.Exception
@@ -1307,10 +1317,10 @@ Public Class CreateTemplate
 
                         End Try
                     Else
-                        If layerTable.IsErased Then
+                        If layerTable.Item(LName).IsErased Then
                             layerTable.UpgradeOpen()
-                            layerTable.Erase(False)
-                            layLRec = transGroup.GetObject(layerTable.Item(LName), OpenMode.ForWrite)
+                            layLRec = transGroup.GetObject(layerTable.Item(LName), OpenMode.ForWrite, True)
+                            layLRec.Erase(False)
                         Else
                             layerTable.UpgradeOpen()
                             layLRec = transGroup.GetObject(layerTable.Item(LName), OpenMode.ForWrite)
@@ -1610,8 +1620,8 @@ Public Class CreateTemplate
     End Sub
 
     ''' <summary>
-    ''' Erases every block definition that is not a layout and has no references listed by
-    ''' GetBlockReferenceIds. Model space and paper space are never erased.
+    ''' Erases every block definition that is not a layout and that Purge reports as unused.
+    ''' Model space and paper space are never erased.
     ''' </summary>
     Public Sub PurgeBlocks(ByVal filename As String, Optional ByVal deletedList As List(Of String) = Nothing)
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
@@ -1626,8 +1636,11 @@ Public Class CreateTemplate
             For Each btrId As ObjectId In bt
                 Dim btr As BlockTableRecord = _
                     TryCast(tr.GetObject(btrId, OpenMode.ForWrite), BlockTableRecord)
-                ' Only erase non-Layout blocks with no references
-                If btr.GetBlockReferenceIds(False, False).Count = 0 Then
+                ' Only erase non-Layout blocks that Purge reports as unused
+                Dim purgeIds As New ObjectIdCollection
+                purgeIds.Add(btrId)
+                db.Purge(purgeIds)
+                If purgeIds.Count = 1 Then
                     If (Not btr.IsLayout) Then
                         btr.Erase()
                     End If
@@ -2048,7 +2061,7 @@ Public Class CreateTemplate
             Dim subLayerGroup As New LayerGroup
 
             ' Get the layer table 
-            Dim tr As Transaction = db.TransactionManager.StartTransaction()
+            Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim lt As LayerTable = tr.GetObject(db.LayerTableId, OpenMode.ForWrite)
             Dim layerRecord As LayerTableRecord
 
@@ -2130,6 +2143,7 @@ Public Class CreateTemplate
 
                 tr.Commit()
             End If
+            End Using
 
         Catch ex As System.Exception
             Debug.Print(ex.Message)
@@ -2149,7 +2163,8 @@ Public Class CreateTemplate
         Try
             layerTable = db.LayerFilters
             layerFilters = layerTable.Root.NestedFilters
-            For Each x As LayerFilter In layerFilters
+            For i As Integer = layerFilters.Count - 1 To 0 Step -1
+                Dim x As LayerFilter = layerFilters(i)
                 If x.AllowDelete Then
                     layerFilters.Remove(x)
 
