@@ -172,9 +172,11 @@ End Class
 
     ''' <summary>
     ''' Returns Nothing on any failure: a missing file, bad XML, a root with no Category element, or
-    ''' a pay item without Attributes. Items indexed before the failure stay in the shared lists.
+    ''' a pay item without Attributes. Items indexed before the failure are removed from the shared lists.
     ''' </summary>
     Shared Function Read(ByVal InputName As String) As PayitemCategory
+        Dim nameCount As Integer = _PayItemNames.Count
+        Dim itemCount As Integer = _PayItemsList.Count
         Try
             Using sr As New FileStream(InputName, FileMode.Open, FileAccess.Read)
 
@@ -191,10 +193,17 @@ End Class
             End Using
 
         Catch enf As FileNotFoundException
-
+            System.Diagnostics.Debug.WriteLine(enf.Message)
         Catch ex As System.Exception
-
+            System.Diagnostics.Debug.WriteLine(ex.ToString())
         End Try
+
+        If _PayItemNames.Count > nameCount Then
+            _PayItemNames.RemoveRange(nameCount, _PayItemNames.Count - nameCount)
+        End If
+        If _PayItemsList.Count > itemCount Then
+            _PayItemsList.RemoveRange(itemCount, _PayItemsList.Count - itemCount)
+        End If
 
         Return Nothing
 
