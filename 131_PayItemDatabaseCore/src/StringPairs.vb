@@ -367,8 +367,8 @@ Public Class UnitDefinitions
 
     End Sub
     ''' <summary>
-    ''' Commas inside double quotes are swapped for '?' before splitting, then turned back. A
-    ''' literal '?' anywhere in the line also comes back as a comma. Quotes are dropped, so
+    ''' Commas inside double quotes are swapped for a null character before splitting, then
+    ''' turned back. Quotes are dropped, so
     ''' CY,"a,b",x gives CY | a,b | x.
     ''' </summary>
     Private Function mySplit(value As String) As String()
@@ -380,7 +380,7 @@ Public Class UnitDefinitions
                     balance = Not balance
                 Else
                     If balance Then
-                        If CStr(c) = "," Then c = "?"
+                        If CStr(c) = "," Then c = ControlChars.NullChar
                     End If
                 End If
                 outString += c
@@ -389,7 +389,7 @@ Public Class UnitDefinitions
             Dim parts() As String = Split(outString, ",")
 
             For i As Integer = 0 To parts.Count - 1
-                parts(i) = parts(i).Replace("?", ",").Replace("""", "")
+                parts(i) = parts(i).Replace(ControlChars.NullChar, ","c).Replace("""", "")
             Next
             Return parts
         Catch ex As Exception
