@@ -216,7 +216,7 @@ Public Class SybeRel
         'We recalculate the wall height so the sheet pile wall doesn't sit above the top of wall profile
         'That means we have to check if there is an elevation target.  If the user doesn't code the superelevation transition sub
         'Then the target won't be there so we can't see the data brush
-        baseBarrierHeight = 1.0 / 3.0 * 8
+        baseBarrierHeight = 1.0 / 3.0 * 7
         origin = New PointInMem
         wallTopControlElevation = 0
         ' In Layout mode no alignment or origin is fetched, so the profile clamp is skipped
@@ -263,7 +263,7 @@ Public Class SybeRel
                             ' The tiny margin keeps wallHeight - baseBarrierHeight above zero,
                             ' so pt(4) stays strictly above pt(3) and link ln(3) never
                             ' collapses to zero length. Example: a profile only 2.0 above the
-                            ' origin gives 2.6667 + 0.0001.
+                            ' origin gives 2.3333 + 0.0001.
                             wallHeight = baseBarrierHeight + 0.0001
                         End If
                     End If

@@ -7,7 +7,7 @@ Public Class SybeRelTests
     Private Shared ReadOnly NoDrawing As String() = {}
     ' Front face up to the footing depth: 0.25 + 7/12 + 1.5.
     Private Const FaceTop As Double = 0.25 + 7.0 / 12.0 + 1.5
-    Private Const BaseBarrier As Double = 8.0 / 3.0
+    Private Const BaseBarrier As Double = 7.0 / 3.0
 
     ' Corridor along CL (east), top-of-wall profile: a 3D line on layer WALLTOP at elevation topZ, 5 right of CL.
     Private Shared Function Corridor(ByVal topZ As Double) As String()
