@@ -227,6 +227,8 @@ Public Class CurbGutterFixed
 			End If
 		End If
 
+		corridorParametersDouble.Add("Slope", slope)
+
 		' Side 1 mirrors every horizontal offset by -1. Elevation changes use slope times distance
 		' directly and are not mirrored.
 		If Side = 1 Then
@@ -325,7 +327,7 @@ Public Class CurbGutterFixed
 		Dim CurbPoints(5) As Point
 		Dim CurbLinks(5) As Link
 		Dim BasePoints(4) As Point
-		Dim BaseLinks(4) As Link
+		Dim BaseLinks(3) As Link
 
 		Dim curb As CurbDimensions
 
