@@ -50,9 +50,13 @@ Public Class ForceRebuildContextMenu
                 Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
                     For Each corrId As ObjectId In selRes.Value.GetObjectIds
 
-                        ' Each selected object is cast to Corridor, and only the first region of
-                        ' its first baseline is touched.
-                        Dim bas As BaselineRegionCollection = CType(tr.GetObject(corrId, OpenMode.ForWrite), Corridor).Baselines(0).BaselineRegions
+                        ' Selected objects that are not corridors, or that have no baseline region,
+                        ' are skipped; only the first region of the first baseline is touched.
+                        If Not corrId.ObjectClass.IsDerivedFrom(RXClass.GetClass(GetType(Corridor))) Then Continue For
+                        Dim selCorr As Corridor = CType(tr.GetObject(corrId, OpenMode.ForWrite), Corridor)
+                        If selCorr.Baselines.Count = 0 Then Continue For
+                        Dim bas As BaselineRegionCollection = selCorr.Baselines(0).BaselineRegions
+                        If bas.Count = 0 Then Continue For
 
                         Dim stStation As Double = bas.Item(0).StartStation
                         Dim corr As Corridor = DirectCast(tr.GetObject(corrId, OpenMode.ForWrite), Corridor)
