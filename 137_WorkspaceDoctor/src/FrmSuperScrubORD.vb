@@ -161,10 +161,11 @@ Public Class FrmSuperScrubORD
                 For Each Proc In MELTARA
                     ' CloseMainWindow only asks the application to close, so it may show its own
                     ' save prompt. WaitForExit has no timeout and runs on the UI thread. This form
-                    ' stays frozen until the process exits, and indefinitely if the process has no
-                    ' main window to receive the request.
-                    Proc.CloseMainWindow()
-                    Proc.WaitForExit()
+                    ' stays frozen until the process exits. A process with no main window to
+                    ' receive the request is not waited for.
+                    If Proc.CloseMainWindow() Then
+                        Proc.WaitForExit()
+                    End If
                 Next
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
@@ -203,8 +204,9 @@ Public Class FrmSuperScrubORD
             Try
                 ' Close ORD
                 For Each Proc In ORD
-                    Proc.CloseMainWindow()
-                    Proc.WaitForExit()
+                    If Proc.CloseMainWindow() Then
+                        Proc.WaitForExit()
+                    End If
                 Next
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
@@ -215,8 +217,9 @@ Public Class FrmSuperScrubORD
             Try
                 ' Close Microstation
                 For Each Proc In Micro
-                    Proc.CloseMainWindow()
-                    Proc.WaitForExit()
+                    If Proc.CloseMainWindow() Then
+                        Proc.WaitForExit()
+                    End If
                 Next
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
@@ -227,8 +230,9 @@ Public Class FrmSuperScrubORD
             Try
                 ' Close ProStructures
                 For Each Proc In ProStructures
-                    Proc.CloseMainWindow()
-                    Proc.WaitForExit()
+                    If Proc.CloseMainWindow() Then
+                        Proc.WaitForExit()
+                    End If
                 Next
             Catch ex As Exception
                 Console.WriteLine(ex.ToString)
@@ -251,7 +255,7 @@ Public Class FrmSuperScrubORD
             Dim uCFFileORDPath24 As String = LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\prefs\Personal.ucf"
             Dim uCFFileMELTARAPath24 As String = LocalAppPath & "\Bentley\OpenBridgeModeler\24.0.0\prefs\Personal.ucf"
             Dim uCFFileMicroPath24 As String = LocalAppPath & "\Bentley\Microstation\24.0.0\prefs\Personal.ucf"
-            Dim uCFFileProStructuresPath24 As String = LocalAppPath & "\Bentley\ProStructures\10.0.0\prefs\Personal.ucf"
+            Dim uCFFileProStructuresPath24 As String = LocalAppPath & "\Bentley\ProStructures\24.0.0\prefs\Personal.ucf"
             ';Delete UCF Personal
 
             Try
@@ -579,14 +583,13 @@ Public Class FrmSuperScrubORD
                 ProgressBar1.PerformStep()
             End Try
 
-            End
             MsgBox("Operation Complete", MsgBoxStyle.Information)
         End If
 
         If File.Exists(LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\OpenRoads_Imperial.explorer-settings.xml") Then
 
             ' Move the origional Explorer Setting File to clear out ORD from taking over all browser connections set using ORD
-            My.Computer.FileSystem.MoveFile(LocalAppPath & "\Bentley\OpenRoadsDesigner\10.0.0\OpenRoads_Imperial.explorer-settings.xml", LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\prefs\OpenRoads_Imperial.explorer-settings.xml", UIOption.AllDialogs, UICancelOption.ThrowException)
+            My.Computer.FileSystem.MoveFile(LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\OpenRoads_Imperial.explorer-settings.xml", LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\prefs\OpenRoads_Imperial.explorer-settings.xml", UIOption.AllDialogs, UICancelOption.ThrowException)
 
         End If
 

@@ -52,7 +52,7 @@ Public Class FrmSuperScrubORDTests
     End Sub
 
     ' Every step checked: preference files and per-user folders go, other files stay, and the
-    ' program ends after the last step.
+    ' program reports the end of the run and closes.
     <Fact>
     Public Sub Run_AllSteps_ClearsPreferencesTempAndUserFoldersThenEnds()
         SyncLock GetType(ProgramDriver)
@@ -67,8 +67,8 @@ Public Class FrmSuperScrubORDTests
             Dim logs = Touch(app, "Phocaz", "Logs", "log.txt")
             Dim keep = Touch(local, "Bentley", "OpenRoadsDesigner", "10.0.0", "keep.cfg")
             Dim r = ProgramDriver.Run(ProgramDriver.PartExe(Exe), e, 60000, "click:cmdSelectAll", "click:cmdCleanAll")
-            Assert.True(r.ExitCode = 0, r.Output)
-            Assert.DoesNotContain("DRIVER DONE", r.Output)
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.Contains("DIALOG WorkspaceDoctor | Operation Complete", r.Output)
             For Each gone In {ucf, upf, suda, temp, libs, msFolder, logs}
                 Assert.False(File.Exists(gone), gone)
             Next
