@@ -15,7 +15,7 @@ Public Class Utilities
             'remove any extensions for this strip
             Dim fInfo As New FileInfo(filename)
             If Not fInfo.Extension Is Nothing AndAlso fInfo.Extension <> "" Then
-                filename = fInfo.FullName.Replace(fInfo.Extension, "")
+                filename = fInfo.FullName.Substring(0, fInfo.FullName.Length - fInfo.Extension.Length)
             End If
             Dim fileparts() As String = filename.Split("\"c)
             filename = fileparts(fileparts.Length - 1)
@@ -45,10 +45,9 @@ Public Class Utilities
         Try
             'remove any extensions for this strip
             Dim fInfo As New FileInfo(filename)
-            ' String.Replace throws on an empty search string, so names with no extension skip
-            ' this.
+            ' Only the final extension is cut; names with no extension skip this.
             If Not fInfo.Extension Is Nothing AndAlso fInfo.Extension <> "" Then
-                filename = fInfo.FullName.Replace(fInfo.Extension, "")
+                filename = fInfo.FullName.Substring(0, fInfo.FullName.Length - fInfo.Extension.Length)
             End If
 
             Dim fileparts() As String = filename.Split("\"c)
