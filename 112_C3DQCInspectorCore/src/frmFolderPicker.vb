@@ -421,12 +421,12 @@ Public Class frmFolderPicker
     End Sub
 
     Private Sub txtFolder_MouseHover(sender As Object, e As EventArgs)
-        Dim tip4 = New ToolTip()
+        Static tip4 As New ToolTip()
         tip4.SetToolTip(Me.txtFolder, txtFolder.Text)
     End Sub
 
     Private Sub txtReportName_MouseHover(sender As Object, e As EventArgs) Handles txtReportName.MouseHover
-        Dim tip5 = New ToolTip()
+        Static tip5 As New ToolTip()
         tip5.SetToolTip(Me.txtReportName, txtReportName.Text)
     End Sub
 
