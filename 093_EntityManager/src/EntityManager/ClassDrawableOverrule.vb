@@ -115,7 +115,7 @@ Public Class classDrawableOverrule
 
                                     ' The whole buffer is parsed here, not just the part from this
                                     ' entry on.
-                                    If _tmpAttributes.LoadAttributesFromXData(entXData, "").PayItem.ToUpper = PayItemName.ToUpper Then
+                                    If String.Equals(_tmpAttributes.LoadAttributesFromXData(entXData, PayItemName).PayItem, PayItemName, StringComparison.OrdinalIgnoreCase) Then
                                         Return True
                                     End If
 
