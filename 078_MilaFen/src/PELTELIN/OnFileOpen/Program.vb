@@ -61,8 +61,8 @@ Friend NotInheritable Class Program
             ' line break and leading spaces are part of the text shown.
             If MsgBox("You should not be attempting to open files in the 0_WORKSET_TEMPLATE Folder. 
                                 Please create a new Workset and open the _BlankFile.dgn to begin.") = MsgBoxResult.Ok Then
-                ' ExitProcess ends every process with the listed names, and that can include the
-                ' host. Exit Function is reached only if the host survives.
+                ' ExitProcess ends only this session's process among the listed names. If the
+                ' host carries one of them, it is killed and Exit Function is never reached.
                 ExitProcess()
                 Exit Function
             End If
@@ -1054,9 +1054,8 @@ Friend NotInheritable Class Program
     End Sub
 
     ''' <summary>
-    ''' Ends every running process with each listed name, one name after another. Each name has its
-    ''' own Try, so a failure for one name does not stop the next. Within one name, though, a
-    ''' failure on one instance skips the remaining instances of that name.
+    ''' Ends the current session's process if it carries one of the listed names, trying one name
+    ''' after another. Each name has its own Try, so a failure for one name does not stop the next.
     ''' </summary>
     Private Function ExitProcess()
         Try
@@ -1065,6 +1064,7 @@ Friend NotInheritable Class Program
                 ' process on the machine. It returns an empty array when none is running.
                 Dim MELTARAProcess As Process() = Process.GetProcessesByName("OpenBridgeModeler")
                 For Each bridgeModelerProc In MELTARAProcess
+                    If bridgeModelerProc.Id <> Process.GetCurrentProcess().Id Then Continue For
                     bridgeModelerProc.Kill()
                     ' WaitForExit has no timeout, so this blocks until the killed process has
                     ' ended.
@@ -1079,6 +1079,7 @@ Friend NotInheritable Class Program
         Try
             Dim OBDProcess As Process() = Process.GetProcessesByName("OpenBridgeDesigner")
             For Each bridgeDesignerProc In OBDProcess
+                If bridgeDesignerProc.Id <> Process.GetCurrentProcess().Id Then Continue For
                 bridgeDesignerProc.Kill()
                 bridgeDesignerProc.WaitForExit()
             Next
@@ -1091,6 +1092,7 @@ Friend NotInheritable Class Program
         Try
             Dim OpenRoadsDesignerProcess As Process() = Process.GetProcessesByName("OpenRoadsDesigner")
             For Each OpenProcessProcess In OpenRoadsDesignerProcess
+                If OpenProcessProcess.Id <> Process.GetCurrentProcess().Id Then Continue For
                 OpenProcessProcess.Kill()
                 OpenProcessProcess.WaitForExit()
             Next
@@ -1104,6 +1106,7 @@ Friend NotInheritable Class Program
             ' ProStructures step below does not run.
             Dim MicrostationProcess As Process() = Process.GetProcessesByName("microstation")
             For Each Processid In MicrostationProcess
+                If Processid.Id <> Process.GetCurrentProcess().Id Then Continue For
                 Processid.Kill()
                 Processid.WaitForExit()
             Next
@@ -1116,6 +1119,7 @@ Friend NotInheritable Class Program
         Try
             Dim ProStructuresProcess As Process() = Process.GetProcessesByName("ProStructures")
             For Each ProSprocess In ProStructuresProcess
+                If ProSprocess.Id <> Process.GetCurrentProcess().Id Then Continue For
                 ProSprocess.Kill()
                 ProSprocess.WaitForExit()
             Next
