@@ -696,9 +696,8 @@ Namespace MilaFen
             Dim ReloadFiles As String = Utilities.ComApp.ActiveWorkspace.ConfigurationVariableValue("CIVIL_ORGANIZATION_STANDARDS") & "mdlapps\TimedForm.exe"
             If e.WhenCode = NewDesignFileEventArgs.When.BeforeDesignFileClose Then
                 ' GetExtension returns the extension with its leading dot, for example ".dgnlib"
-                ' for "Levels.dgnlib". The comparisons below are case-sensitive, so "Plan.DGN"
-                ' takes none of the branches, though "active cell clear" is still sent.
-                Dim fileExtension As String = Path.GetExtension(Utilities.ComApp.ActiveDesignFile.FullName)
+                ' for "Levels.dgnlib". It is lower-cased, so "Plan.DGN" takes the ".dgn" branch.
+                Dim fileExtension As String = Path.GetExtension(Utilities.ComApp.ActiveDesignFile.FullName).ToLowerInvariant()
                 If fileExtension = ".dgn" Then
                     ' The loop variable is not used by the key-in. The command is sent once per
                     ' model, so a file with three models sends "delete unused fonts" three times.
