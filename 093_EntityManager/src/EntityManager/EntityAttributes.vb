@@ -184,13 +184,9 @@ Namespace EntityManager
                             lst.Add(New myStringPair(typedValue.TypeCode.ToString, typedValue.Value.ToString))
                         Else
                             '---------------add attribute pair-----------------------
-                            Dim line_values() As String = Strings.Split(typedValue.Value, "=")
-                            ' Only one extra "=" is rejoined. "ComputeMethod=LF=1*QF" splits into
-                            ' three parts and gives the value "LF=1*QF", while a fourth part would
-                            ' be dropped.
-                            If line_values.Count > 2 Then
-                                line_values(1) &= "=" & line_values(2)
-                            End If
+                            Dim line_values() As String = Strings.Split(typedValue.Value, "=", 2)
+                            ' Only the first "=" splits: "ComputeMethod=LF=1*QF=2" gives the value
+                            ' "LF=1*QF=2".
                             If add Then
                                 '----- must check for overflow into another payitem----------------
                                 If Trim(line_values(0)) = PayitemCol.PayItem.ToString Then
