@@ -303,8 +303,9 @@ Partial Public Class UCEntityManager
 
     Private Sub OrganizeFavoritesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OrganizeFavoritesToolStripMenuItem.Click
 
-        Dim frmFavorites As New formFavorites
-        Application.ShowModalDialog(frmMain, frmFavorites)
+        Using frmFavorites As New formFavorites
+            Application.ShowModalDialog(frmMain, frmFavorites)
+        End Using
 
     End Sub ' OrganizeFavoritesToolStripMenuItem_Click
 
