@@ -255,7 +255,7 @@ Public Class formLabel
     Private Sub TextBoxTextHeight_TextChanged(sender As Object, e As EventArgs) Handles TextBoxTextHeight.TextChanged
         Try
             Dim value As Double = Val(TextBoxTextHeight.Text)
-            TextBoxTextHeight.Tag = value
+            TextBoxTextHeight.Tag = If(value = 0, Nothing, CObj(value))
         Catch ex As Exception
 
         End Try
