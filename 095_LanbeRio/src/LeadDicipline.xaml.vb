@@ -172,13 +172,13 @@ Public Class KeySheetWindow
     Private Sub MSKeyThirtyTwo(ByVal MSDesignFileName As String, ByVal ActiveCell As String)
         Dim Aplcnpath As String = GetHKEY_HARDWARESoftwareSetting("\Bentley\MicroStation\08.11.07\", "PathName")
         ' An empty result falls back to the PowerGeopak key. If both are empty, Start throws, the
-        ' Catch swallows it, and MicroStation is never opened.
+        ' Catch shows it, and MicroStation is never opened.
         If Aplcnpath = "" Then
             Aplcnpath = GetHKEY_HARDWARESoftwareSetting("\Bentley\PowerGeopak\08.11.07\", "PathName")
         End If
         Dim MstationWorkspacePath As String = System.Environment.GetEnvironmentVariable("FDOTSS3_Local") & "WorkSpace\Users\"
         Try
-            Dim MstnProcess As New Process
+            Using MstnProcess As New Process
             With MstnProcess
                 .StartInfo.FileName = Aplcnpath
                 ' Example: " -wuFDOTSS3  -ws_USTN_USER=C:\Local\WorkSpace\Users\
@@ -188,10 +188,11 @@ Public Class KeySheetWindow
                 .StartInfo.UseShellExecute = False
                 .Start()
             End With
+            End Using
             Dim J As Integer
             For J = 1 To 10
                 ' Ten 1000 ms sleeps give a fixed 10 s wait before COM commands are sent. If
-                ' MicroStation is not ready by then, the failure is swallowed below.
+                ' MicroStation is not ready by then, the failure is shown below.
                 Thread.Sleep(1000)
             Next 'Opening MicroStation is Not Synchronous
             Dim MstnApp = New MicroStationDGN.Application
@@ -202,7 +203,7 @@ Public Class KeySheetWindow
             Thread.Sleep(1000)
 
         Catch ex As Exception
-
+            MsgBox("The key sheet could not be built." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, Nothing)
         End Try
 
     End Sub
@@ -218,13 +219,14 @@ Public Class KeySheetWindow
 
         Dim MstationWorkspacePath As String = System.Environment.GetEnvironmentVariable("FDOTSS3_Local") & "WorkSpace\Users\"
         Try
-            Dim MstnProcess As New Process
+            Using MstnProcess As New Process
             With MstnProcess
                 .StartInfo.FileName = Aplcnpath
                 .StartInfo.Arguments = " -wuFDOTSS3 " & " -ws_USTN_USER=" & MstationWorkspacePath & MSDesignFileName
                 .StartInfo.UseShellExecute = False
                 .Start()
             End With
+            End Using
             Dim J As Integer
             For J = 1 To 10
                 Thread.Sleep(1000)
@@ -241,7 +243,7 @@ Public Class KeySheetWindow
             Thread.Sleep(1000)
 
         Catch ex As Exception
-
+            MsgBox("The key sheet could not be built." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, Nothing)
         End Try
 
     End Sub
