@@ -125,6 +125,8 @@ Module moduleLabel
                                         ' area's leader.
                                         tr1.Commit()
                                         wasLabelProcessed = True
+                                    Else
+                                        ml.GetEntity().Dispose()
                                     End If
                                 End If
                             End If
