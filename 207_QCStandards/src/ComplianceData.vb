@@ -400,10 +400,14 @@ Public Class ComplianceData
             For Each dataRow As Row In rows
                 ReDim cellText(8)
                 For cellcount As Integer = 0 To 8
-                    ' Cells are taken by their position among the row's children, not by column
-                    ' letter. A row whose blank cells are left out of the file shifts later values
-                    ' left. Cells without a DataType stay "".
-                    currentCell = dataRow.ElementAtOrDefault(cellcount)
+                    ' Cells are taken by their column letter (A to I), so a blank cell left out of
+                    ' the file leaves only its own value empty; cells stored without a reference go
+                    ' by position. Cells without a DataType stay "".
+                    If dataRow.Elements(Of Cell)().Any(Function(c) c.CellReference IsNot Nothing) Then
+                        currentCell = dataRow.Elements(Of Cell)().FirstOrDefault(Function(c) c.CellReference IsNot Nothing AndAlso c.CellReference.Value.TrimEnd("0123456789".ToCharArray()) = ChrW(65 + cellcount))
+                    Else
+                        currentCell = dataRow.ElementAtOrDefault(cellcount)
+                    End If
                     cellText(cellcount) = ""
                     If currentCell IsNot Nothing Then
                         If currentCell.DataType IsNot Nothing Then
