@@ -166,7 +166,7 @@ Module moduleProcess
     ''' <summary>
     ''' Any mention of annotative, in any case, takes the drawing's current annotation scale.
     ''' Otherwise Val reads only the leading number: "2.5 m" gives 2.5, and text with no leading
-    ''' number gives 0. Negative results fall back to 1.
+    ''' number gives 0. Zero or negative results fall back to 1.
     ''' </summary>
     Function getBlockScale(BlockScale As String) As Double
         Dim retValue As Double = 1.0
@@ -179,7 +179,7 @@ Module moduleProcess
         Catch ex As Exception
             ed_WriteMessage("Error setting block scale, """ & BlockScale & """.")
         End Try
-        If retValue < 0 Then
+        If retValue <= 0 Then
             retValue = 1.0
             ed_WriteMessage("Error setting block scale, """ & BlockScale & """.")
         End If
