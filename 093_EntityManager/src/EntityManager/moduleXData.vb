@@ -329,6 +329,7 @@ Module moduleXData
                                 ByVal _replace As Boolean) As Autodesk.AutoCAD.DatabaseServices.ResultBuffer
         Dim _sc As String = ea.PayItem
         Dim rb As New acDatabaseServices.ResultBuffer
+        Dim _primaryArg As Boolean = _primary
         Try
             For Each objectId As acDatabaseServices.ObjectId In _objectIds
                 ' Erased ids are skipped without a message, and the caller is not told.
@@ -345,11 +346,9 @@ Module moduleXData
                     Else
                         sPsOld = XDataToStringPairs(GetXDataFromObject(objectId))
                     End If
-                    ' _primary is a ByVal copy. Once set True here, it stays True for the
-                    ' remaining objects in this loop.
-                    If sPsOld.Count = 0 Then  'if there is no data assume it is the primary object to avoid entities not belonging to it
-                        _primary = True
-                    End If
+                    ' Each object starts from the caller's _primary; only an object without data
+                    ' is made primary.
+                    _primary = _primaryArg OrElse sPsOld.Count = 0 'if there is no data assume it is the primary object to avoid entities not belonging to it
 
                     Dim remove As String = ""
                     ' Only in remove mode is the current pay item name passed to MergePayitemData
