@@ -89,11 +89,11 @@ Public Class Draw
         ' distances move the points opposite ways for "+" and "-".
         _direction = GetDirectionToMoveAlongSelectedObject()
         Try
-            ' If the buffered points cannot be found, DrawBlocks returns without placing anything
-            ' and without grouping.
+            ' If the buffered points cannot be found, the error is passed to the caller, and
+            ' nothing is placed or grouped.
             GetActualStartingAndEndingPoints()
         Catch ex As Exception
-            Exit Sub
+            Throw
         End Try
 
         ' Matching is exact and case-sensitive. Any other SpacingType places nothing, though
@@ -177,9 +177,12 @@ Public Class Draw
                 centerBlockCurrentDistance = Me.GetCenterBlockDistanceByBlockJustification
 
                 If _direction = "-" Then
-                    ' SpacingAmount is negated in place so the additions further down step
-                    ' backwards along the curve. From here on it is a signed step, not a length.
-                    SpacingAmount = SpacingAmount * -1
+                    ' SpacingAmount is set in place to a signed step, so the additions further
+                    ' down step backwards along the curve. Only its magnitude is read, so a later
+                    ' call on the same instance still steps the right way.
+                    SpacingAmount = -Math.Abs(SpacingAmount)
+                Else
+                    SpacingAmount = Math.Abs(SpacingAmount)
                 End If
 
                 ' Set the variables that will be used during the blocking placements.
@@ -438,13 +441,12 @@ Public Class Draw
 
                 'If looking downstream...
                 If _direction = "-" Then
-                    ' The spacing is shrunk to an even spacing no larger than SpacingAmount. It is
-                    ' based on the distance from the curve's start to the actual start for "-", or
-                    ' to the actual end for "+".
-                    SpacingAmount = GetEvenSpaceBetweenBlocks(placementCurve.GetDistAtPoint(actualStartPoint))
+                    ' The spacing is shrunk to an even spacing no larger than SpacingAmount. Both
+                    ' directions divide the span between the actual start and end.
+                    SpacingAmount = GetEvenSpaceBetweenBlocks(Math.Abs(placementCurve.GetDistAtPoint(actualEndPoint) - placementCurve.GetDistAtPoint(actualStartPoint)))
                     SpacingAmount = SpacingAmount * -1
                 Else
-                    SpacingAmount = GetEvenSpaceBetweenBlocks(placementCurve.GetDistAtPoint(actualEndPoint))
+                    SpacingAmount = GetEvenSpaceBetweenBlocks(Math.Abs(placementCurve.GetDistAtPoint(actualEndPoint) - placementCurve.GetDistAtPoint(actualStartPoint)))
                 End If
 
                 ' nextDistance holds the distance used on the previous pass. Blocks are placed
@@ -541,9 +543,9 @@ Public Class Draw
                     Else
                         downstreamBlockCurrentDistance = centerBlockCurrentDistance - DownstreamSpacing
                     End If
-                    ' Each block is placed only when its distance lies from 0 up to, but not
-                    ' including, the end distance on its own curve. This mode does not loop, so a
-                    ' block out of range is simply skipped.
+                    ' Each block is placed only when its distance is not negative and has not
+                    ' reached the end distance on its own curve in the travel direction. This mode
+                    ' does not loop, so a block out of range is simply skipped.
                     If downstreamBlockCurrentDistance >= 0 Then
                         'note: AutoCAD will thrown and error when trying to get a distance and point at that given distance and that distance was not on the road.
                         'Therefore we check if the center block will be on the object prior to trying to place the block.
@@ -552,13 +554,13 @@ Public Class Draw
                         'by using the distance on the original object, the downstream block might be outside 
                         'of the offset and throw an error.
                         If DownstreamBlockOffsetCurve IsNot Nothing Then
-                            If downstreamBlockCurrentDistance < DownstreamBlockOffsetCurve.GetDistAtPoint(_actualDownstreamOffsetEndPoint) Then
+                            If IsBeforeEnd(downstreamBlockCurrentDistance, DownstreamBlockOffsetCurve.GetDistAtPoint(_actualDownstreamOffsetEndPoint)) Then
                                 downstreamBlockCurrentPoint = DownstreamBlockOffsetCurve.GetPointAtDist(downstreamBlockCurrentDistance)
                                 derivative = DownstreamBlockOffsetCurve.GetFirstDerivative(downstreamBlockCurrentPoint)
                                 DrawDownstreamBlock(downstreamBlockCurrentPoint, derivative)
                             End If
                         Else
-                            If downstreamBlockCurrentDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                            If IsBeforeEnd(downstreamBlockCurrentDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                                 downstreamBlockCurrentPoint = CurveEntity.GetPointAtDist(downstreamBlockCurrentDistance)
                                 derivative = CurveEntity.GetFirstDerivative(downstreamBlockCurrentPoint)
                                 DrawDownstreamBlock(downstreamBlockCurrentPoint, derivative)
@@ -572,13 +574,13 @@ Public Class Draw
                     'note: AutoCAD will thrown and error when trying to get a distance and point at that given distance and that distance was not on the road.
                     'Therefore we check if the center block will be on the object prior to trying to place the block.
                     If CenterBlockOffsetCurve IsNot Nothing Then
-                        If centerBlockCurrentDistance < CenterBlockOffsetCurve.GetDistAtPoint(_actualCenterOffsetEndPoint) Then
+                        If IsBeforeEnd(centerBlockCurrentDistance, CenterBlockOffsetCurve.GetDistAtPoint(_actualCenterOffsetEndPoint)) Then
                             centerBlockCurrentPoint = CenterBlockOffsetCurve.GetPointAtDist(centerBlockCurrentDistance)
                             derivative = CenterBlockOffsetCurve.GetFirstDerivative(centerBlockCurrentPoint)
                             DrawCenterBlock(centerBlockCurrentPoint, derivative)
                         End If
                     Else
-                        If centerBlockCurrentDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                        If IsBeforeEnd(centerBlockCurrentDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                             centerBlockCurrentPoint = CurveEntity.GetPointAtDist(centerBlockCurrentDistance)
                             derivative = CurveEntity.GetFirstDerivative(centerBlockCurrentPoint)
                             DrawCenterBlock(centerBlockCurrentPoint, derivative)
@@ -597,13 +599,13 @@ Public Class Draw
                         'Therefore we check if the center block will be on the object prior to trying to place the block.
                         If UpstreamBlockOffsetCurve IsNot Nothing Then
 
-                            If upstreamBlockCurrentDistance < UpstreamBlockOffsetCurve.GetDistAtPoint(_actualUpstreamOffsetEndPoint) Then
+                            If IsBeforeEnd(upstreamBlockCurrentDistance, UpstreamBlockOffsetCurve.GetDistAtPoint(_actualUpstreamOffsetEndPoint)) Then
                                 upstreamBlockCurrentPoint = UpstreamBlockOffsetCurve.GetPointAtDist(upstreamBlockCurrentDistance)
                                 derivative = UpstreamBlockOffsetCurve.GetFirstDerivative(upstreamBlockCurrentPoint)
                                 DrawUpstreamBlock(upstreamBlockCurrentPoint, derivative)
                             End If
                         Else
-                            If upstreamBlockCurrentDistance < CurveEntity.GetDistAtPoint(_actualEndingPoint) Then
+                            If IsBeforeEnd(upstreamBlockCurrentDistance, CurveEntity.GetDistAtPoint(_actualEndingPoint)) Then
                                 upstreamBlockCurrentPoint = CurveEntity.GetPointAtDist(upstreamBlockCurrentDistance)
                                 derivative = CurveEntity.GetFirstDerivative(upstreamBlockCurrentPoint)
                                 DrawUpstreamBlock(upstreamBlockCurrentPoint, derivative)
@@ -818,8 +820,17 @@ Public Class Draw
         Return evenSpace
     End Function
     ''' <summary>
+    ''' True when distance has not reached endDistance in the travel direction.
+    ''' </summary>
+    Private Function IsBeforeEnd(distance As Double, endDistance As Double) As Boolean
+        If _direction = "-" Then
+            Return distance > endDistance
+        End If
+        Return distance < endDistance
+    End Function
+    ''' <summary>
     ''' Returns the along-curve distance of the first center block. When the downstream block is
-    ''' justified, the center goes DownstreamSpacing past it. When the upstream block is justified,
+    ''' justified, the center goes DownstreamSpacing past it in the travel direction. When the upstream block is justified,
     ''' the center goes UpstreamSpacing before it. "upstream edge" pulls the position back by the
     ''' block's extent to its max point, and "downstream edge" pushes it forward by the extent to
     ''' its min point. Any other placement uses the actual start point.
@@ -873,6 +884,11 @@ Public Class Draw
                             blockDistance = CurveEntity.GetDistAtPoint(blockPoint) + DownstreamSpacing
                         End If
                 End Select
+                ' In reverse travel the downstream block trails at the larger distance, so the
+                ' center sits DownstreamSpacing below the reference rather than above it.
+                If _direction = "-" Then
+                    blockDistance = blockDistance - 2 * DownstreamSpacing
+                End If
             Case "upstream block"
                 'Move the point upstream of the object by the distance of the upstream block.
 
@@ -973,6 +989,7 @@ Public Class Draw
         End If
     End Sub
     Private Sub DrawCenterBlock(point As Point3d, firstDerivative As Vector3d)
+        If CenterBlock Is Nothing Then Return
         Dim curveAngle As Double = Math.Atan2(firstDerivative.Y, firstDerivative.X)
         ' Negating the heading lets GetNormalAngle return the heading plus or minus 90 degrees.
         curveAngle = curveAngle * (-1)
