@@ -235,6 +235,26 @@ Public Class DrawBlockGroupTests
     End Sub
 
     <Fact>
+    Public Sub Once_AgainstTheLinesDirectionPlacesTheGroupJustifiedOnTheDownstreamBlock()
+        Dim form = Open()
+        Browse(form)
+        Browse(form, "Downstream", "BLOCK - 700-2 - YIELD SIGN")
+        SelectLine(form)
+        ' Begin at 80 and end at 20: placement runs against the line's own direction.
+        Input.Enqueue("80,3")
+        ModalDriver.Call(form, "ButtonSelectBeginPoint_Click", Nothing, EventArgs.Empty)
+        Input.Enqueue("20,-2")
+        ModalDriver.Call(form, "ButtonSelectEndPoint_Click", Nothing, EventArgs.Empty)
+        Fld(Of ComboBox)(form, "DropDownSpacing").SelectedItem = "Once"
+        Fld(Of ComboBox)(form, "DropDownBlockToJustify").SelectedItem = "Downstream Block"
+        Fld(Of TextBox)(form, "TextBoxDownstreamBlockSpacing").Text = "5"
+        Assert.Empty(Draw(form))
+        ' The downstream block sits on the begin point and the center block 5 further along the travel.
+        Assert.Equal({"STOP@75", "YIELD@80"},
+                     References().OrderBy(Function(r) r.Position.X).Select(Function(r) r.Name & "@" & r.Position.X.ToString()).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Draw_ReportsWhatIsMissingAndPlacesNothing()
         Dim form = Open()
         Assert.Contains("There is no object \ alignment selected.", Draw(form).Single())
