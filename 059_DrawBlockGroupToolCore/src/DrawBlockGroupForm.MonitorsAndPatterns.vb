@@ -29,7 +29,7 @@ Partial Public Class DrawBlockGroupForm
     ''' Binds the given collection and returns the block matching UpstreamSelectedBlock, taken from
     ''' the collection by name. Returns Nothing when nothing is selected, nothing matches, or
     ''' loading fails, after showing a message in that last case. Widths are measured only when a
-    ''' selection exists, and measuring stops at the matching item.
+    ''' selection exists, and every item is measured.
     ''' </summary>
     Private Function FillUpstreamBlockDropDown(ByVal blockCollection As Blocks) As Block
         Try
@@ -51,7 +51,6 @@ Partial Public Class DrawBlockGroupForm
                             If item.Equals(UpstreamSelectedBlock) Then
                                 DropDownUpstreamBlock.SelectedItem = item
                                 selectedBlock = UpstreamBlockCollection.GetBlockByBlockName(item.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
@@ -91,7 +90,6 @@ Partial Public Class DrawBlockGroupForm
                             If item.Equals(CenterSelectedBlock) Then
                                 DropDownCenterBlock.SelectedItem = item
                                 selectedBlock = CenterBlockCollection.GetBlockByBlockName(item.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
@@ -132,7 +130,6 @@ Partial Public Class DrawBlockGroupForm
                             If item.Equals(DownstreamSelectedBlock) Then
                                 DropDownDownstreamBlock.SelectedItem = item
                                 selectedBlock = DownstreamBlockCollection.GetBlockByBlockName(item.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
