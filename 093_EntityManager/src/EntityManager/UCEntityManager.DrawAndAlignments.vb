@@ -330,7 +330,7 @@ Partial Public Class UCEntityManager
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function getDefaultAlignment() As IndexCreation
+    Private Function getDefaultAlignment() As Integer
         Dim cnt As Integer = ComboBoxAlignmentSelection.Items.Count
 
         If cnt <= 1 Then
@@ -347,7 +347,7 @@ Partial Public Class UCEntityManager
         If savedName <> "" Then
             Dim i As Integer = ComboBoxAlignmentSelection.FindStringExact(savedName)
             If i <> -1 Then
-                getDefaultAlignment = CType(i, IndexCreation)
+                getDefaultAlignment = i
                 Exit Function
             End If
         End If
@@ -355,13 +355,13 @@ Partial Public Class UCEntityManager
         For i As Integer = 0 To ComboBoxAlignmentSelection.Items.Count - 1
             If InStr(ComboBoxAlignmentSelection.Items.Item(i).name, "base", CompareMethod.Text) > 0 Or
                 InStr(ComboBoxAlignmentSelection.Items.Item(i).name, "bsl", CompareMethod.Text) > 0 Then
-                getDefaultAlignment = CType(i, IndexCreation)
+                getDefaultAlignment = i
                 Exit Function
             End If
         Next
 
         ' If you can't find an alignment that sounds like the baseline just select the first one
-        getDefaultAlignment = CType(1, IndexCreation)
+        getDefaultAlignment = 1
     End Function
 
     ''' <summary>
@@ -431,7 +431,7 @@ Partial Public Class UCEntityManager
     Private Sub ComboBoxAlignmentSelection_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBoxAlignmentSelection.SelectedIndexChanged
 
         Dim ctrl As ComboBox = CType(sender, ComboBox)
-        If ctrl.SelectedIndex <> 0 Then setSavedAlignmentName(ctrl.SelectedItem.name) ' Don't write off "<none>" state
+        If ctrl.SelectedIndex <> 0 Then setSavedAlignmentName(ctrl.GetItemText(ctrl.SelectedItem)) ' Don't write off "<none>" state
 
     End Sub
 
