@@ -404,9 +404,10 @@ Partial Public Class UCEntityManager
     Private Sub ListViewPayitems_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListViewPayitems.MouseDoubleClick, ListViewFilteredPayitems.MouseDoubleClick
         If e.Button = Windows.Forms.MouseButtons.Left Then
             Dim lstView As ListView = CType(sender, ListView)
-            ' Assumes the double-click left a selected item. When drawing with checked items is
-            ' on, placement goes through the Selected tab instead of starting from the focused
-            ' item.
+            ' A double-click that left no item selected does nothing. When drawing with checked
+            ' items is on, placement goes through the Selected tab instead of starting from the
+            ' focused item.
+            If lstView.SelectedItems.Count = 0 Then Exit Sub
             AddSelectedLVI(lstView.SelectedItems(0))
             If CheckBoxDrawWithCheckedPayItems.Checked Then
                 Beep()
