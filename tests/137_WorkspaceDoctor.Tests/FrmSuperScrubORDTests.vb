@@ -94,6 +94,20 @@ Public Class FrmSuperScrubORDTests
         End SyncLock
     End Sub
 
+    ' Run moves the road product's explorer settings file into its prefs folder.
+    <Fact>
+    Public Sub Run_MovesTheExplorerSettingsIntoPrefs()
+        SyncLock GetType(ProgramDriver)
+            Dim e = Env()
+            Dim local = e("XDG_DATA_HOME")
+            Dim settings = Touch(local, "Bentley", "OpenRoadsDesigner", "24.0.0", "OpenRoads_Imperial.explorer-settings.xml")
+            Dim r = ProgramDriver.Run(ProgramDriver.PartExe(Exe), e, 60000, "check:CheckBox2", "click:cmdCleanAll")
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.False(File.Exists(settings))
+            Assert.True(File.Exists(Path.Combine(local, "Bentley", "OpenRoadsDesigner", "24.0.0", "prefs", "OpenRoads_Imperial.explorer-settings.xml")))
+        End SyncLock
+    End Sub
+
     ' Configure Workspace: the per-user product folders go and each product's
     ' ConfigurationSetup.cfg (folder from the registry) points at the organization's parent.
     <Fact>
