@@ -264,9 +264,9 @@ Module modulePayItemExceptions
                         g = Group.QTO
                     Case Else
                 End Select
-                ' Any entry containing "adhoc" moves the group to Adhocs, even after an
+                ' Any entry containing "adhoc", in any case, moves the group to Adhocs, even after an
                 ' application-name match.
-                If InStr(pair.String2, "adhoc") <> 0 Then
+                If InStr(pair.String2, "adhoc", CompareMethod.Text) <> 0 Then
                     g = Group.Adhocs
                 End If
                 Dim v As String = getValueByIndex(pair.String2, 1, "=")
