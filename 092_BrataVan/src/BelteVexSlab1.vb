@@ -344,10 +344,10 @@ Public Class BelteVexSlab1
                     drivewaySlab1Grade = 0.079
             End Select
 
-            ' With an upper bound of 4 each array has slots 0 to 4; points and links fill slots 0
-            ' to 3 in ring order.
+            ' The point array has slots 0 to 4 and the link array 0 to 3; points and links fill
+            ' slots 0 to 3 in ring order, so every link slot reaches the shape.
             Dim points1(4) As Autodesk.Civil.DatabaseServices.Point
-            Dim links1(4) As Autodesk.Civil.DatabaseServices.Link
+            Dim links1(3) As Autodesk.Civil.DatabaseServices.Link
             Dim shape1 As Autodesk.Civil.DatabaseServices.Shape
 
             ' Layout uses the type table only, so the preview shows a slab before any target is
