@@ -101,7 +101,7 @@ Public Class BelteVexSlab2
             End Try
 
             Dim points1(4) As Autodesk.Civil.DatabaseServices.Point
-            Dim links1(4) As Autodesk.Civil.DatabaseServices.Link
+            Dim links1(3) As Autodesk.Civil.DatabaseServices.Link
             Dim shape1 As Autodesk.Civil.DatabaseServices.Shape
 
             ' Layout draws a fixed slab 6.0 wide that rises 1.2 / 10 = 0.12 at the back, mirrored
