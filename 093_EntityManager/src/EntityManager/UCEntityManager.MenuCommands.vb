@@ -141,8 +141,8 @@ Partial Public Class UCEntityManager
 
     ''' <summary>
     ''' Rebuilds each given node's Tag Collection from the rows of ListViewPayitems, so every node's
-    ''' Tag must hold a Collection. Nothing entries in the list are skipped. Only AutoCAD runtime
-    ''' exceptions are swallowed here; any other exception reaches the caller.
+    ''' Tag must hold a Collection. A row whose check fails (e.g. its Tag is Nothing) is skipped;
+    ''' outside the row checks only AutoCAD runtime exceptions are swallowed.
     ''' </summary>
     Public Sub UpdateTreeNodes(ByVal nodes As List(Of System.Windows.Forms.TreeNode))
         Dim nodeHasItem As Boolean
@@ -179,6 +179,7 @@ Partial Public Class UCEntityManager
                                 End If
                             End If
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                        Catch ex As System.Exception
                         End Try
                     Next
                 End If
