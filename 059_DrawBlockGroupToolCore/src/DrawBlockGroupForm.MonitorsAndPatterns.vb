@@ -415,7 +415,7 @@ Partial Public Class DrawBlockGroupForm
                             txt.Color = Color.FromColor(System.Drawing.Color.White)
                             txt.Position = curPoint + New Vector3d(dx, dy, 0)
                             txt.TextString = s
-                            txt.Height = dy + 1
+                            txt.Height = dy
                             ' These entities are only drawn into the point monitor's transient
                             ' geometry and are never added to the database. They are disposed
                             ' straight after drawing, so they last for this cursor move only.
@@ -460,10 +460,11 @@ Partial Public Class DrawBlockGroupForm
     ''' <summary>
     ''' The center block is saved whenever its list has items. Upstream and downstream blocks are
     ''' saved only when their checkbox is ticked, and otherwise their Checked flags stay False.
-    ''' Blank text boxes leave the pattern's default values in place.
+    ''' Blank or non-numeric text boxes leave the pattern's default values in place.
     ''' </summary>
     Private Sub btnSavePattern_Click(sender As System.Object, e As System.EventArgs) Handles btnSavePattern.Click
         Dim savedPattern As New Pattern
+        Dim parsedValue As Double
         If CheckboxEnableUpstreamBlock.Checked = True AndAlso DropDownUpstreamBlock.Items.Count > 0 Then
 
             savedPattern.UpstreamChecked = True
@@ -472,12 +473,11 @@ Partial Public Class DrawBlockGroupForm
             copiedBlock = item
             savedPattern.UpstreamBlock = copiedBlock
             savedPattern.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
-            If Not String.IsNullOrWhiteSpace(TextBoxUpstreamBlockOffset.Text) Then
-                ' Double.Parse uses the current culture. Non-numeric text throws here, before
-                ' Save, so no pattern is written.
+            If Double.TryParse(TextBoxUpstreamBlockOffset.Text, parsedValue) Then
+                ' Double.Parse uses the current culture, as TryParse does.
                 savedPattern.UpstreamOffset = Double.Parse(TextBoxUpstreamBlockOffset.Text)
             End If
-            If Not String.IsNullOrWhiteSpace(TextBoxUpstreamBlockSpacing.Text) Then
+            If Double.TryParse(TextBoxUpstreamBlockSpacing.Text, parsedValue) Then
                 savedPattern.UpstreamSpacing = Double.Parse(TextBoxUpstreamBlockSpacing.Text)
             End If
         End If
@@ -486,7 +486,7 @@ Partial Public Class DrawBlockGroupForm
             Dim item As Block = CenterBlockCollection.GetBlockByBlockName(CType(DropDownCenterBlock.SelectedItem, Block).BlockName)
             copiedBlock = item
             savedPattern.CenterBlock = copiedBlock
-            If Not String.IsNullOrWhiteSpace(TextBoxCenterBlockOffset.Text) Then
+            If Double.TryParse(TextBoxCenterBlockOffset.Text, parsedValue) Then
                 savedPattern.CenterOffset = Double.Parse(TextBoxCenterBlockOffset.Text)
             End If
         End If
@@ -497,10 +497,10 @@ Partial Public Class DrawBlockGroupForm
             copiedBlock = item
             savedPattern.DownstreamBlock = copiedBlock
             savedPattern.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
-            If Not String.IsNullOrWhiteSpace(TextBoxDownStreamBlockOffset.Text) Then
+            If Double.TryParse(TextBoxDownStreamBlockOffset.Text, parsedValue) Then
                 savedPattern.DownstreamOffset = Double.Parse(TextBoxDownStreamBlockOffset.Text)
             End If
-            If Not String.IsNullOrWhiteSpace(TextBoxDownstreamBlockSpacing.Text) Then
+            If Double.TryParse(TextBoxDownstreamBlockSpacing.Text, parsedValue) Then
                 savedPattern.DownstreamSpacing = Double.Parse(TextBoxDownstreamBlockSpacing.Text)
             End If
         End If
@@ -542,6 +542,8 @@ Partial Public Class DrawBlockGroupForm
                     End If
                 Next
 
+            Else
+                CheckboxEnableUpstreamBlock.Checked = loadedPattern.UpstreamChecked
             End If
 
             If loadedPattern.CenterBlock IsNot Nothing Then
@@ -570,6 +572,8 @@ Partial Public Class DrawBlockGroupForm
                         Exit For
                     End If
                 Next
+            Else
+                CheckboxEnableDownstreamBlock.Checked = loadedPattern.DownstreamChecked
             End If
         End If
     End Sub
