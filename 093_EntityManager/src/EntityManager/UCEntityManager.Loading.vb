@@ -58,7 +58,7 @@ Partial Public Class UCEntityManager
         InitializeDefaultAnnotationScale()
 
         ' Sets the HIGHLIGHT system variable to 1 so selected entities are shown highlighted.
-        PostCommand("_.HIGHLIGHT 1")
+        InvokeCommand("_.HIGHLIGHT 1")
 
         Log.Info("Initialize Entity manager pay item column attributes.")
         SendCancel_Command(1)

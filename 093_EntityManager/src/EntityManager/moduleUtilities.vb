@@ -398,13 +398,8 @@ Module moduleUtilities
     End Class
 
     Public Sub PostCommand(ByVal command As String)
-        Try
-            ' Every exception is swallowed here, so the handlers in InvokeCommand never receive
-            ' one from this call.
-            NativeMethods.acedPostCommand64(command)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
-        Catch ex As Exception
-        End Try
+        ' Failures, including a missing entry point, are passed on to the caller.
+        NativeMethods.acedPostCommand64(command)
     End Sub
 
     Public Sub InvokeCommand(ByVal command As String)
