@@ -494,7 +494,6 @@ Partial Public Class DrawBlockGroupForm
                             If test Then
                                 Me.DropDownCenterBlock.SelectedItem = tempBlock
                                 SelectedBlock = CenterBlockCollection.GetBlockByBlockName(tempBlock.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
@@ -535,7 +534,6 @@ Partial Public Class DrawBlockGroupForm
                             If test Then
                                 Me.DropDownDownstreamBlock.SelectedItem = tempBlock
                                 SelectedBlock = DownstreamBlockCollection.GetBlockByBlockName(tempBlock.BlockName)
-                                Exit For
                             End If
                         End If
                     Next
