@@ -121,6 +121,27 @@ Public Class CreateFileTests
     End Sub
 
     <Fact>
+    Public Sub CreateFile_ReadsTheWorkbookByColumn_WhenBlankCellsAreLeftOutAsExcelSavesThem()
+        ' As Excel saves a workbook: each cell names its column, and blank cells are not stored.
+        Using document As SpreadsheetDocument = SpreadsheetDocument.Open(workbook, True)
+            Dim strings As List(Of SharedStringItem) = document.WorkbookPart.SharedStringTablePart.SharedStringTable.Elements(Of SharedStringItem)().ToList()
+            Dim rowNumber As Integer = 0
+            For Each row As Row In document.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of Row)()
+                rowNumber += 1
+                Dim cells As List(Of Cell) = row.Elements(Of Cell)().ToList()
+                For i As Integer = 0 To cells.Count - 1
+                    cells(i).CellReference = ChrW(AscW("A"c) + i) & rowNumber
+                    If strings(Integer.Parse(cells(i).CellValue.Text)).InnerText = "" Then cells(i).Remove()
+                Next
+            Next
+        End Using
+
+        CreateFile("Plans")
+
+        Assert.True(File.Exists(Path.Combine(project, "roadway", "PLANRD.dwg")))
+    End Sub
+
+    <Fact>
     Public Sub ControlFile_GroupsTheKeptRowsByDisciplineAndFileGroupIgnoringCase()
         Dim control As New ControlFile(workbook)
 
