@@ -155,6 +155,9 @@ Partial Public Class DrawBlockGroupForm
 
                         End Try
                 End Select
+                If blockCollectionIcon IsNot Nothing AndAlso (getIconBlock Is Nothing OrElse getIconBlock.BlockPreviewIcon IsNot blockCollectionIcon) Then
+                    blockCollectionIcon.Dispose()
+                End If
             End If
         Catch ex As CivilException
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
