@@ -340,8 +340,8 @@ Partial Public Class UCEntityManager
 
     Public Function RefreshProperties(Optional _rb As ResultBuffer = Nothing, Optional LoadRegAppNames As Boolean = True) As Collection
         ' Guards against re-entry: setting the combo's SelectedIndex in FilterXDataAppsItems
-        ' raises SelectedIndexChanged, which calls back into this function. A nested call jumps
-        ' straight to LetsQuit without touching the lists.
+        ' raises SelectedIndexChanged, which calls back into this function. A nested call returns
+        ' at once, without touching the lists or the guard.
         Static InProcess As Boolean = False
 
         Dim Category As Group = Group.QTO
@@ -350,7 +350,7 @@ Partial Public Class UCEntityManager
         Dim lvisQTOParms As New List(Of ListViewItem)
         Dim lvisAdHocs As New List(Of ListViewItem)
         Try
-            If InProcess = True Then GoTo LetsQuit
+            If InProcess = True Then Return PayItems
             InProcess = True
 
             ' Cleared first so the returned collection lists only the pay items of the object now
@@ -473,7 +473,7 @@ Partial Public Class UCEntityManager
         Catch ex As System.Exception
             Main.Log.Error("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message)
         End Try
-' Reached by every path, including the early exits, so the guard is always released.
+' Reached by every path but the nested return, so the outer call always releases the guard.
 LetsQuit:
         InProcess = False
         Return PayItems
