@@ -451,7 +451,7 @@ Partial Public Class UCEntityManager
 
             'Export
             If ListViewFilteredPayitems.Visible Then
-                If ListViewFilteredPayitems.Items.Count > 0 Then ToolStripMenuItemExport.Visible = True
+                ToolStripMenuItemExport.Visible = ListViewFilteredPayitems.Items.Count > 0
                 'Export is only allow for all items. Not selected items, as the text filter panel is not there
                 ToolStripMenuItemDelete.Visible = False
                 ToolStripMenuItemInsert.Visible = False
