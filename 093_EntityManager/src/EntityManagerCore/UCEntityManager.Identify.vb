@@ -77,7 +77,7 @@ Partial Public Class UCEntityManager
                                     Dim ss As SelectionSet = promptSelectionResult.Value
                                     Dim ssids As ObjectId() = ss.GetObjectIds()
                                     For Each selectedid As ObjectId In ssids
-                                        Using entity As DBObject = tr.GetObject(selectedid, OpenMode.ForWrite)
+                                        Using entity As DBObject = tr.GetObject(selectedid, OpenMode.ForRead)
                                             Try
                                                 Dim LabelHandle As String = ""
                                                 If selectedid.ObjectClass.DxfName = "MTEXT" Then
@@ -107,6 +107,7 @@ Partial Public Class UCEntityManager
                                                     Dim UserInput As String = splitLabelHandle(0).Substring(pos2)
                                                     'determine if label is the same as the one in the line we are erasing, if so erase it
                                                     If UserInput = LabelwithArea Then
+                                                        entity.UpgradeOpen()
                                                         entity.Erase()
                                                     End If
                                                 End If
