@@ -9,6 +9,9 @@ Public Class formOptions
     Private ShowDrawingToolsOriginal As Boolean
     Private ShowObjectPropertiesOriginal As Boolean
     Private ShowToolstripsTooltipsOriginal As Boolean
+    Private HideCategoriesOriginal As Boolean
+    Private ShowCategoriesOriginal As Boolean
+    Private HorizontalViewOriginal As Boolean
     ''' <summary>
     ''' Defaults to Cancel, so closing by any route other than OK, such as the title-bar X, reverts
     ''' the changes.
@@ -32,6 +35,9 @@ Public Class formOptions
         ShowDrawingToolsOriginal = frmMain.ToolStripMenuItemShowDrawingTools.Checked
         ShowToolstripsTooltipsOriginal = frmMain.ToolStripMenuItemShowToolstripsTooltips.Checked
         ShowObjectPropertiesOriginal = frmMain.ToolStripMenuItemShowObjectProperties.Checked
+        HideCategoriesOriginal = frmMain.HideCategoriesToolStripMenuItem.Checked
+        ShowCategoriesOriginal = frmMain.ShowCategoriesToolStripMenuItem.Checked
+        HorizontalViewOriginal = frmMain.HorizontalViewToolStripMenuItem.Checked
 
         'set state of values to default without the need to save 
         My.Settings.ShowLayerWarning = ShowLayerWarningOriginal
@@ -390,6 +396,9 @@ Public Class formOptions
                 frmMain.ToolStripMenuItemShowToolstripsTooltips.Checked = ShowToolstripsTooltipsOriginal
 
                 frmMain.ToolStripMenuItemShowObjectProperties.Checked = ShowObjectPropertiesOriginal
+                frmMain.HideCategoriesToolStripMenuItem.Checked = HideCategoriesOriginal
+                frmMain.ShowCategoriesToolStripMenuItem.Checked = ShowCategoriesOriginal
+                frmMain.HorizontalViewToolStripMenuItem.Checked = HorizontalViewOriginal
 
                 ed_WriteMessage("Options changes cancelled.")
 
@@ -425,7 +434,7 @@ Public Class formOptions
     End Function
 
     Private Sub RemoveRecurseNodes(ByVal tn As TreeNode)
-
+        tn.Checked = False
         For Each tn1 As TreeNode In tn.Nodes
             RemoveRecurseNodes(tn1)
         Next
