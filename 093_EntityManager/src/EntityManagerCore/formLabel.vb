@@ -231,8 +231,11 @@ Partial Public Class formLabel
     End Sub
 
     Private Sub textHeightTextBox_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles TextBoxTextHeight.Validating
-        ' Rewrites the box from Tag, so the display always matches the height that will be used.
-        TextBoxTextHeight.Text = AcadUtils.FormatDistanceValue(TextHeight)
+        ' Rewrites the box from Tag. Setting Text fires TextChanged, so Tag is set back to the
+        ' unformatted height afterwards.
+        Dim height As Double = TextHeight
+        TextBoxTextHeight.Text = AcadUtils.FormatDistanceValue(height)
+        TextBoxTextHeight.Tag = height
     End Sub
 
 
