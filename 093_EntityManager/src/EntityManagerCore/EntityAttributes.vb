@@ -504,9 +504,8 @@ Public Class EntityAttributes
                         _blockScale = value
                     End If
                     ' The exception list is keyed by the lower-cased Block, so Block must be set
-                    ' before BlockScale. If Block is still Nothing, ToLower throws after the field
-                    ' is set but before the Attributes slot is updated.
-                    If slBlockScaleExceptions.Contains(Block.ToLower) Then
+                    ' before BlockScale for it to apply; with no block the scale is kept as given.
+                    If Block IsNot Nothing AndAlso slBlockScaleExceptions.Contains(Block.ToLower) Then
                         _blockScale = slBlockScaleExceptions(Block.ToLower)
                     End If
                 Else
@@ -654,7 +653,7 @@ Public Class EntityAttributes
                 Case Else
                     _computeMethodType = ComputeMethodEnum.Standard
             End Select
-            Attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, value)
+            Attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, Me.ComputeMethodType)
         End Set
     End Property
 
