@@ -199,7 +199,7 @@ Public Class classDrawableOverrule : Inherits DrawableOverrule
                         isBlockEntity = True
                     End If
 
-                    Dim entbuffer As ResultBuffer = ent.GetXDataForApplication("ZalroRa")
+                    Using entbuffer As ResultBuffer = ent.GetXDataForApplication("ZalroRa")
                     If entbuffer Is Nothing Then
                         Return False
                     Else
@@ -223,6 +223,7 @@ Public Class classDrawableOverrule : Inherits DrawableOverrule
                             End If
                         End While
                     End If
+                    End Using
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     Log.Error("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod.Name & " Reason: " & ex.Message)
                 Catch ex As System.Exception
