@@ -953,9 +953,10 @@ Module moduleDatabase
                 colPayItems = New Collection
                 sufPayItems = New Collection
 
-                While sr.Peek() <> -1
+                Dim line As String = ""
+                While sr.Peek() <> -1 OrElse line = "#EOD#"
 
-                    Dim line As String = ReadLine(sr)
+                    line = ReadLine(sr)
                     ' A level line has its single digit at position 1 and ":" at position 2, e.g.
                     ' "2:Earthwork", so nesting levels run from 1 to 9. Lines of any other shape
                     ' are ignored here.
