@@ -100,6 +100,23 @@ Public Class DrawingJobsTests
     End Sub
 
     <Fact>
+    Public Sub DrawStripes_OnARunShorterThanOneStripe_DrawsTheRun()
+        Dim element As Line = AddLine(0, 0, 100, 0, "STRIPE (10-30)")
+        Dim inside As PavementMarking = Marking("0711 11 125", "Painted, Skip, White", "STRIPE (10-30)")
+        inside.PavementPayItem.Attributes.AlignmentName = ""
+        Dim stripes As New DrawPavmentMarkings(element, 6.0) With {
+            .ActualStartingPoint = New Point3d(10, 0, 0), .ActualEndingPoint = New Point3d(15, 0, 0),
+            .StartingPointBufferDistance = 0, .EndingPointBufferDistance = 0,
+            .InsidePavementMarking = inside, .OutsidePavementMarking = Nothing, .Justification = 1,
+            .Offset = 6.0, .DrawPerpendicular = False, .EndingOffset = 0}
+        stripes.PlaceStriping()
+
+        Dim stripe As Polyline = Assert.Single(DrawnWithXData(Of Polyline)())
+        Assert.Equal(New Point3d(10, 6, 0), stripe.StartPoint)
+        Assert.Equal(New Point3d(15, 6, 0), stripe.EndPoint)
+    End Sub
+
+    <Fact>
     Public Sub DrawSeparation_SlashesFromTheReferencePointAtTheFixedSpacing_BetweenBeginAndEnd()
         Dim side1 As Line = AddLine(0, 0, 100, 0, "SEPARATION")
         Dim side2 As Line = AddLine(0, 12, 100, 12)
