@@ -63,6 +63,28 @@ Public Class NorteVanTests
     End Sub
 
     <Fact>
+    Public Sub GetProjectData_KeepsABoringEndingAtAStratumChangeAndEveryLabTube()
+        Dim ended As String = Path.Combine(Path.GetTempPath(), "gml-" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(ended, File.ReadAllText(gmlFile) _
+            .Replace("<SPT_Data Depth=""8"" reportedTestResult=""10"" />", "<SPT_Data Depth=""8"" Soil=""Stratum Change"" reportedTestResult=""10"" />") _
+            .Replace("</Tube>", "</Tube><Tube Tube_Name=""T-2""><Soil_Specimen LL=""30"" StartDepth=""17"" EndDepth=""18""><Sieve_Analysis><Percentage /></Sieve_Analysis></Soil_Specimen></Tube>"))
+        Dim bores As List(Of SPTBore)
+        Using driver As New ModalDriver()
+            driver.On(Of frmSPT)(Sub(f)
+                                     Ctl(Of TextBox)(f, "txtFilename").Text = ended
+                                     ModalDriver.Call(f, "Button1_Click", Nothing, EventArgs.Empty)
+                                 End Sub)
+            bores = New GeotechClass().getProjectData()
+            Assert.Empty(driver.Messages)
+        End Using
+        File.Delete(ended)
+
+        Assert.Equal({"B-1", "B-2"}, bores.Select(Function(b) b.BoreNum))
+        Assert.Equal({"T-1", "T-2"}, bores(0).LabSoilData.Select(Function(t) t.tubeName))
+        Assert.Equal("30", bores(0).LabSoilData(1).tube.Single().LL)
+    End Sub
+
+    <Fact>
     Public Sub GetProjectData_CancelGivesNothingAfterWarningOfABadBoreCount()
         Dim geotech As New GeotechClass
         Using driver As New ModalDriver()
