@@ -19,7 +19,8 @@ Public Class XData
     ''' <returns type="boolean">True if added entity xdata completed</returns>
     Public Function CopyResultBufferToXData(ByVal rb As ResultBuffer, ByVal ObjectIDs As ObjectId(), Optional ByVal doc As Document = Nothing) As Boolean
         Dim bSuccess As Boolean = False
-        ' doc is used without a null check, so callers must pass it despite being optional.
+        ' Without doc, the active document is used.
+        If doc Is Nothing Then doc = Application.DocumentManager.MdiActiveDocument
         Using docLock As DocumentLock = doc.LockDocument()
             Using tr As Transaction = doc.TransactionManager.StartTransaction()
                 Try
@@ -34,10 +35,10 @@ Public Class XData
                         dObj.XData = rb
                     Next
                     bSuccess = True
-                Finally
-                    ' Commits even when a step throws, so objects written before the failure keep
-                    ' their XData.
+                    ' Commits only when every object was written; after a failure no object keeps
+                    ' its new XData.
                     tr.Commit()
+                Finally
                 End Try
             End Using
         End Using
