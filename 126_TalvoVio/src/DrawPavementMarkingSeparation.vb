@@ -775,7 +775,9 @@ skip:
 
     Function GetEntitySelectionSet(civilTran As Transaction, civilEd As Editor, message As String) As SelectionSet
         Dim sSet As SelectionSet = Nothing
-        Dim selRes As PromptSelectionResult = civilEd.GetSelection()
+        Dim selOpts As New PromptSelectionOptions()
+        selOpts.MessageForAdding = vbCrLf & message
+        Dim selRes As PromptSelectionResult = civilEd.GetSelection(selOpts)
 
         ' Returns Nothing on cancel or any other status than OK.
         If selRes.Status = PromptStatus.OK Then
