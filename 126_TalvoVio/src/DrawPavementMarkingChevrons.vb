@@ -223,6 +223,7 @@ Public Class DrawPavementMarkingChevrons
     Public Function GetEntity(civilTran As Transaction, civilEd As Editor, message As String) As DBObject
         Dim opt As New PromptEntityOptions(vbCrLf + message)
         Dim res As PromptEntityResult = civilEd.GetEntity(opt)
+        If res.Status <> PromptStatus.OK Then Return Nothing
 
         Return civilTran.GetObject(res.ObjectId, OpenMode.ForRead)
     End Function 'Allows users to pick a curve.
