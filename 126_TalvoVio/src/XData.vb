@@ -83,7 +83,7 @@ Public Class XData
                     bRet = True
 
                 Finally
-                    trans.Commit()
+                    If bRet Then trans.Commit()
                 End Try
             End Using
         End Using
