@@ -45,6 +45,9 @@ Public Class PELTELINSidewalkTests
         Dim profile = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor(200, "elevationtarget FSWKProfileTarget FSWK")).First
         ' 0.3 above the origin over the 5 ft sidewalk.
         AssertPoint(profile, 2, 8, 0.06 + 0.3)
+        ' The back profile target (0.3 above the origin) is met by the back of the sidewalk.
+        Dim backProfile = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor(200, "elevationtarget BSWKProfileTarget FSWK")).First
+        AssertPoint(backProfile, 2, 8, 0.3)
     End Sub
 
     <Fact>
