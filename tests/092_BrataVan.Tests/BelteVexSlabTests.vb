@@ -34,6 +34,8 @@ Public Class BelteVexSlabTests
         Dim s = SubassemblyRun.Run(Dll, "BrataVan.BelteVexSlab2", Drawing, Corridor(300, "offsettarget Slab2OffsetTarget SLAB")).First
         AssertPoint(s, 1, 12, 0.24)
         AssertPoint(s, 2, 12, -0.26)
+        Dim steeper = SubassemblyRun.Run(Dll, "BrataVan.BelteVexSlab2", Drawing, Corridor(300, "param DrivewayPad2Slope 0.05", "offsettarget Slab2OffsetTarget SLAB")).First
+        AssertPoint(steeper, 1, 12, 0.6)
         Dim wrongSide = SubassemblyRun.Run(Dll, "BrataVan.BelteVexSlab2", Drawing, Corridor(300, "param Side 1", "offsettarget Slab2OffsetTarget SLAB")).First
         Assert.Empty(wrongSide.Points)
     End Sub
