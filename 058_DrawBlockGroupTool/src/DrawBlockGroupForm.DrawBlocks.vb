@@ -16,6 +16,7 @@ Partial Public Class DrawBlockGroupForm
         ' Every validation failure below focuses the offending control on its tab and throws. The
         ' catch at the end shows the message, and Finally re-shows the form. Tab 0 holds the block
         ' settings and tab 1 holds the location settings.
+        Dim selectedAlignment As Alignment = Nothing
         Try
             'Need to make sure and entity is selected - if not give focus to the tab selection portion
             If CurveEntity Is Nothing Then
@@ -31,7 +32,7 @@ Partial Public Class DrawBlockGroupForm
             'Update Xdata for controls which have chosen to associate with an alignment
             ' - After adding new xdata value to Autocad – it will be set when the AutoCAD object data
             'needs to be set for that controls value – if the associate with alignment check box is checked – then set the xdata otherwise leave it alone
-            Dim selectedAlignment As Alignment = GetAlignmentByName(ComboBoxAssociateAlignment.SelectedValue)
+            selectedAlignment = GetAlignmentByName(ComboBoxAssociateAlignment.SelectedValue)
 
 
             '***** UPSTREAM PROPERTIES *****
@@ -313,6 +314,7 @@ Partial Public Class DrawBlockGroupForm
                                                    "Unable to draw blocks.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
         Finally
+            If selectedAlignment IsNot Nothing Then selectedAlignment.Dispose()
             Me.Show()
         End Try
     End Sub

@@ -342,6 +342,7 @@ Partial Public Class DrawBlockGroupForm
         Dim acDb As Database = Application.DocumentManager.MdiActiveDocument.Database
 
         Dim foundAlignment As Alignment = Nothing
+        Dim foundId As ObjectId = ObjectId.Null
         ' Start a transaction
         Using acTrans As Transaction = acDb.TransactionManager.StartTransaction
 
@@ -355,7 +356,7 @@ Partial Public Class DrawBlockGroupForm
                 ' Case is ignored through ToLower. The first alignment that matches is returned,
                 ' and "None" gives Nothing unless an alignment really has that name.
                 If name.ToLower = alignInst.Name.ToLower Then
-                    foundAlignment = alignInst
+                    foundId = alignId
                     Exit For
                 End If
             Next
@@ -363,6 +364,12 @@ Partial Public Class DrawBlockGroupForm
             ' The transaction is committed even when no alignment was found.
             acTrans.Commit()
         End Using
+
+        ' Objects of the committed transaction are closed, so the alignment is opened again for
+        ' read outside it; the caller disposes it to close it.
+        If Not foundId.IsNull Then
+            foundAlignment = CType(foundId.Open(OpenMode.ForRead), Alignment)
+        End If
 
         GetAlignmentByName = foundAlignment
     End Function
