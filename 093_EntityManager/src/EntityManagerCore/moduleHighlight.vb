@@ -138,8 +138,9 @@ NextEnt:
                         If PayItemName <> "" Then
                             ' Attributes are read from the whole buffer, not just from the current
                             ' entry.
-                            Dim CurrentEntityAttributes As EntityAttributes = New EntityAttributes(True).LoadAttributesFromXData(acXDRB1, "")
-                            If CurrentEntityAttributes.PayItem.ToUpper = PayItemName.ToUpper Then
+                            Dim CurrentEntityAttributes As EntityAttributes = New EntityAttributes(True).LoadAttributesFromXData(acXDRB1, PayItemName)
+                            ' PayItem stays Nothing when no pay item of the entity matches.
+                            If String.Equals(CurrentEntityAttributes.PayItem, PayItemName, StringComparison.OrdinalIgnoreCase) Then
                                 Return True
                             Else
                                 Return False
