@@ -210,8 +210,9 @@ Public Class classDrawableOverrule : Inherits DrawableOverrule
                             If rbIterator.Current.TypeCode = 1001 Then
                                 If PayItemName <> "" Then
                                     Dim attribs As New EntityAttributes(True)
-                                    attribs = attribs.LoadAttributesFromXData(entbuffer, "")
-                                    If attribs.PayItem.ToUpper = PayItemName.ToUpper Then
+                                    attribs = attribs.LoadAttributesFromXData(entbuffer, PayItemName)
+                                    ' PayItem stays Nothing when no pay item of the entity matches.
+                                    If String.Equals(attribs.PayItem, PayItemName, StringComparison.OrdinalIgnoreCase) Then
                                         Return True
                                     Else
                                         Return False
