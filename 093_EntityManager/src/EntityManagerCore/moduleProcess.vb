@@ -89,7 +89,7 @@ Module moduleProcess
         If _lvi IsNot Nothing Then
             lvi = _lvi
         End If
-        If Not isPayItem(lvi) Then
+        If lvi Is Nothing OrElse Not isPayItem(lvi) Then
             ed_WriteMessage("Not a pay item.")
             LoopBlockCommand = False
             Return False
