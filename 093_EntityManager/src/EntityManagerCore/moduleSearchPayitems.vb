@@ -160,9 +160,8 @@ Module moduleSearchPayitems
 
         p = path.tolower
         v = p
-        ' If the first segment matches no root node, the first root node is returned instead of
-        ' Nothing, so an unknown root still yields a node.
-        node = tvPayitems.Nodes(0)
+        ' If the first segment matches no root node, Nothing is returned.
+        node = Nothing
 
         slashpos = InStr(p, "\")
 
@@ -217,9 +216,9 @@ Module moduleSearchPayitems
 
         Next n
 
-        ' No child matched this segment, so the deepest node matched so far is returned, not
-        ' Nothing. For example, "a\b\zz" resolves to node b.
-        Return Node
+        ' No child matched this segment, so Nothing is returned. For example, "a\b\zz" finds no
+        ' node.
+        Return Nothing
 
     End Function
 
