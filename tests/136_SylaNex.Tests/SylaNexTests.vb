@@ -108,6 +108,27 @@ Public Class SylaNexTests
     End Sub
 
     <Fact>
+    Public Sub MarkCorridorForRebuild_PassesOverObjectsThatAreNotCorridors()
+        Dim db As Database = session.ActiveDocument.Database
+        Dim lineId, corridorId As ObjectId
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+            lineId = ms.AppendEntity(New Line(New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0), New Autodesk.AutoCAD.Geometry.Point3d(1, 0, 0)))
+            corridorId = ms.AppendEntity(New Corridor With {.Name = "C1", .Regions = "100:500"})
+            tr.Commit()
+        End Using
+
+        Dim entry = Autodesk.AutoCAD.ApplicationServices.Application.ObjectContextMenus.Single(
+            Function(m) m.rxClass = Autodesk.AutoCAD.Runtime.RXClass.GetClass(GetType(Corridor)))
+        input.Enqueue(lineId.Handle.ToString())
+        input.Enqueue(corridorId.Handle.ToString())
+        input.Enqueue("")
+        entry.menu.MenuItems.Single().PerformClick()
+
+        Assert.True(CType(corridorId.GetObject(OpenMode.ForRead), Corridor).IsOutOfDate)
+    End Sub
+
+    <Fact>
     Public Sub Terminate_RemovesTheCorridorMenu()
         Dim app As New Global.SylaNex.SylaNex.SylaNex()
         app.Terminate()
