@@ -126,6 +126,13 @@ namespace PavementMarkingToolsCore
                         e.Context.DrawContext.Geometry.Draw(text);//this is how we draw the text
                         text.Dispose();
                     }
+                }
+                catch (System.Exception exc2)
+                {
+                    Common.LogUtility.LogEx(exc2);
+                }
+                try
+                {
                     // Red line from the cursor to its closest point on the curve.
                     Line line = new Line(point, PointOnCurve);
                     line.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.Red);
