@@ -162,7 +162,14 @@ namespace PlaceBlockGroupCore.Drawing
                         // added to the database, so each is disposed straight after drawing.
                         myText.Dispose();
                     }
+                }
+                catch (System.Exception ex)
+                {
+                    LogUtility.LogEx(ex);
+                }
 
+                try
+                {
                     var myLine = new Line(point, PointOnCurve);
                     myLine.Color = Color.FromColor(System.Drawing.Color.Red);
                     e.Context.DrawContext.Geometry.Draw(myLine);
