@@ -36,9 +36,9 @@ Public Class classXData
 
                     updateSuccess = True
                 Finally
-                    ' The commit runs even after an exception, so objects written before the
-                    ' failure stay changed. The exception still propagates.
-                    ctx.Commit()
+                    ' The commit runs only when every object was written; otherwise the
+                    ' transaction is aborted on dispose and no object keeps new xdata.
+                    If updateSuccess Then ctx.Commit()
                 End Try
             End Using
         End Using
@@ -71,7 +71,7 @@ Public Class classXData
                     ' Reports True even when none of the apps had data.
                     removeSuccess = True
                 Finally
-                    ctx.Commit()
+                    If removeSuccess Then ctx.Commit()
                 End Try
             End Using
         End Using

@@ -10,8 +10,8 @@ Public Class classXData
     Dim CurrentObjectID As ObjectId = New ObjectId
     ''' <summary>
     ''' Assigns the same buffer to every object. The buffer's first value must be the registered
-    ''' application name. Returns True only when all objects were written. The commit in Finally
-    ''' keeps writes made before a failure, and the exception still propagates.
+    ''' application name. Returns True only when all objects were written. After a failure nothing
+    ''' is committed, and the exception still propagates.
     ''' </summary>
     Public Function CopyResultBufferToXData(ByVal rb As ResultBuffer, ByVal ObjectIDs() As ObjectId,
                                             Optional ByVal doc As Autodesk.AutoCAD.ApplicationServices.Document = Nothing) As Boolean
@@ -32,7 +32,7 @@ Public Class classXData
                     CopyResultBufferToXData = True
 
                 Finally
-                    CurDocumentTransaction.Commit()
+                    If CopyResultBufferToXData Then CurDocumentTransaction.Commit()
                 End Try
             End Using
         End Using
@@ -62,7 +62,7 @@ Public Class classXData
                     Next
                     bRemoveXDataStatus = True
                 Finally
-                    CurDocumentTransaction.Commit()
+                    If bRemoveXDataStatus Then CurDocumentTransaction.Commit()
                 End Try
             End Using
         End Using
