@@ -139,8 +139,8 @@ namespace DalvoLor
             //iterate through parameters
             StripeLength = 0;
             SkipLength = 0;
-            // Solid descriptions keep both lengths at 0.
-            if (payitem.attributes.Description.ToLower().Contains("solid")) return;
+            // Solid descriptions, unless also broken, keep both lengths at 0.
+            if (payitem.attributes.Description.ToLower().Contains("solid") && !payitem.attributes.Description.ToLower().Contains("broken")) return;
             StripeLength = GatLengthFromAdhocs("stripe", payitem);
             SkipLength = GatLengthFromAdhocs("skip", payitem);
             // Adhoc values win. The description is read only when both adhoc lengths are below

@@ -63,7 +63,7 @@ namespace PlaceBlockGroup
         }
 
         /// <summary>
-        /// Any "solid" in the description leaves both lengths 0. The description is read only when
+        /// Any "solid" in the description, without "broken", leaves both lengths 0. The description is read only when
         /// the adhocs give both values under 0.00001, so a single adhoc value prevents the
         /// description lookup.
         /// </summary>
@@ -72,7 +72,7 @@ namespace PlaceBlockGroup
             StripeLength = 0;
             SkipLength = 0;
 
-            if (payitem.attributes.Description.ToLower().Contains("solid"))
+            if (payitem.attributes.Description.ToLower().Contains("solid") && !payitem.attributes.Description.ToLower().Contains("broken"))
                 return;
 
             StripeLength = GatLengthFromAdhocs("stripe", payitem);

@@ -73,8 +73,8 @@ namespace PlaceBlockGroup
         {
             StripeLength = 0;
             SkipLength = 0;
-            // A solid marking has no gaps, so both lengths stay zero.
-            if (payitem.attributes.Description.ToLower().Contains("solid")) return;
+            // A solid marking has no gaps, so both lengths stay zero; one also broken has them.
+            if (payitem.attributes.Description.ToLower().Contains("solid") && !payitem.attributes.Description.ToLower().Contains("broken")) return;
             StripeLength = GatLengthFromAdhocs("stripe",payitem);
             SkipLength = GatLengthFromAdhocs("skip",payitem);
             // The description is parsed only when both adhoc values are near zero; one set adhoc
