@@ -41,7 +41,7 @@ Module moduleHighlight
                         For Each item In modelSpaceRecord
                             Dim acEnt As Entity
                             acTrans.GetObject(item, OpenMode.ForRead) ' Get current entity item before Write
-                            acEnt = acTrans.GetObject(item, OpenMode.ForWrite) ' Retrieve objectid in writable mode
+                            acEnt = acTrans.GetObject(item, OpenMode.ForWrite, False, True) ' Retrieve objectid in writable mode
 
                             If Not IsDBNull(acEnt) Then
 
@@ -49,7 +49,9 @@ Module moduleHighlight
                                 ' previous display state are removed.
                                 acEnt.Unhighlight()
 
-                                If acEnt.GetXDataForApplication("ZalroRa") Is Nothing Then
+                                Dim acXDRB1 As ResultBuffer = acEnt.GetXDataForApplication("ZalroRa")
+                                If acXDRB1 IsNot Nothing Then acXDRB1.Dispose()
+                                If acXDRB1 Is Nothing Then
                                     If DrawableDisplayState = DrawableState.HightlightObjectsWithoutPayItems Then
                                         acEnt.Highlight()
                                         colBlocksObjectId.Add(item)
@@ -122,9 +124,7 @@ Module moduleHighlight
             'This line determines if an object is loaded as a block entity
             If Not acEnt.BlockName.ToUpper.Contains("*MODEL_SPACE") Then isBlockEntity = True
 
-            Dim xDataFromAutoCAD As ResultBuffer
-
-            xDataFromAutoCAD = acEnt.GetXDataForApplication("ZalroRa")
+            Using xDataFromAutoCAD As ResultBuffer = acEnt.GetXDataForApplication("ZalroRa")
 
             If xDataFromAutoCAD IsNot Nothing Then
 
@@ -158,6 +158,7 @@ Module moduleHighlight
 
                 End While
             End If
+            End Using
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Log.Error("Exception in: " & MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
