@@ -270,9 +270,8 @@ Public Class UnitDefinitions
     End Sub
 
     ''' <summary>
-    ''' Commas inside double quotes become '?' so that Split keeps them in one field, then they are
-    ''' turned back and the quotes dropped. a,"b,c",d gives a | b,c | d. Any '?' already in the line
-    ''' also comes back as a comma.
+    ''' Commas inside double quotes become a null character so that Split keeps them in one field,
+    ''' then they are turned back and the quotes dropped. a,"b,c",d gives a | b,c | d.
     ''' </summary>
     Private Function mySplit(ByVal value As String) As String()
         Dim x As Boolean = False
@@ -282,12 +281,12 @@ Public Class UnitDefinitions
                 If ch = """"c Then
                     x = Not x
                 ElseIf x AndAlso ch = "," Then
-                    ch = "?"
+                    ch = ControlChars.NullChar
                 End If : tmp = tmp & ch
             Next
             Dim Values() As String = Split(tmp, ",")
             For i As Integer = 0 To Values.Count - 1
-                Values(i) = Values(i).Replace("?", ",")
+                Values(i) = Values(i).Replace(ControlChars.NullChar, ","c)
                 Values(i) = Values(i).Replace("""", "")
             Next
             Return Values
