@@ -481,8 +481,8 @@ Public Class UnitDefinitions
         End Try
     End Sub
     ''' <summary>
-    ''' Commas inside double quotes are swapped for "?" before splitting, then restored, and the
-    ''' quotes are dropped. For example, a,"b,c",d gives a | b,c | d.
+    ''' Commas inside double quotes are swapped for a null character before splitting, then
+    ''' restored, and the quotes are dropped. For example, a,"b,c",d gives a | b,c | d.
     ''' </summary>
     Private Function mySplit(value As String) As String()
         Try
@@ -493,7 +493,7 @@ Public Class UnitDefinitions
                     qoute = Not qoute
                 Else
                     If qoute Then
-                        If c = "," Then c = "?"c
+                        If c = "," Then c = ControlChars.NullChar
                     End If
                 End If
                 s &= c
@@ -504,7 +504,7 @@ Public Class UnitDefinitions
             Dim oldvalue() As String = Split(s, ",")
 
             For i As Integer = 0 To oldvalue.Count - 1
-                oldvalue(i) = oldvalue(i).Replace("?", ",").Replace("""", "")
+                oldvalue(i) = oldvalue(i).Replace(ControlChars.NullChar, ","c).Replace("""", "")
             Next
             Return oldvalue
         Catch
