@@ -900,9 +900,8 @@ Public Class UnitDefinitions
         End Try
     End Sub
     ''' <summary>
-    ''' Commas inside double quotes are swapped for "?" before splitting and restored after.
-    ''' a,"b,c",d gives "a", "b,c", "d". A literal "?" in the file therefore comes back as ",",
-    ''' and all quote characters are removed.
+    ''' Commas inside double quotes are swapped for a null character before splitting and restored
+    ''' after. a,"b,c",d gives "a", "b,c", "d", and all quote characters are removed.
     ''' </summary>
     Private Function mySplit(value As String) As String()
         Dim inQuotes As Boolean = False
@@ -912,13 +911,13 @@ Public Class UnitDefinitions
                 If ch = """"c Then
                     inQuotes = Not inQuotes
                 ElseIf inQuotes AndAlso ch = "," Then
-                    ch = "?"c
+                    ch = ControlChars.NullChar
                 End If
                 ns += ch
             Next
             Dim a() As String = Split(ns, ",")
             For ii = 0 To a.Count - 1
-                a(ii) = a(ii).Replace("?", ",").Replace("""", "")
+                a(ii) = a(ii).Replace(ControlChars.NullChar, ","c).Replace("""", "")
             Next
             Return a
         Catch ex As Exception
