@@ -233,10 +233,10 @@ Public Class UnitDefinitions
                 sr = New StreamReader(reflection.Assembly.GetAssembly(Me.GetType()).GetManifestResourceStream("PayItemEMXEditor.UnitDefinitions.csv"))
             End If
             Try
-                ' Every line becomes a definition, a header row included. A row with fewer than
-                ' seven fields keeps the fields read before the missing one, leaves the rest
-                ' Nothing, and is still added.
-                Do
+                ' Every line becomes a definition, a header row included; an empty file adds
+                ' none. A row with fewer than seven fields keeps the fields read before the
+                ' missing one, leaves the rest Nothing, and is still added.
+                Do While sr.Peek <> -1
                     STR = sr.ReadLine()
                     Values = mySplit(STR)
                     ud = New UnitDefinition
@@ -252,7 +252,7 @@ Public Class UnitDefinitions
                         'unit definition is optional
                     End Try
                     Add(ud)
-                Loop While sr.Peek <> -1
+                Loop
             Catch ex As Exception
                 sr.Close()
                 Throw
