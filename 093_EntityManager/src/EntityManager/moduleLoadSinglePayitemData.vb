@@ -145,8 +145,10 @@ Module moduleLoadSinglePayitemData
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Log.Error("Exception in: " + MethodBase.GetCurrentMethod.Name + " " + "Reason: " + ex.Message)
+            Return Nothing
         Catch ex As System.Exception
             Log.Error("Exception in: " + MethodBase.GetCurrentMethod.Name + " " + "Reason: " + ex.Message)
+            Return Nothing
         End Try
         Return Parms
     End Function
@@ -156,8 +158,9 @@ Module moduleLoadSinglePayitemData
         Dim pData As New StringPairs
         If _ea Is Nothing Then Return Nothing
 
-        ' Errors inside are only logged, so a partially filled list can come back.
+        ' Errors inside are logged and give Nothing, so no partial list is written.
         Dim Parms As SortedList = getAdhocParms(_ea)
+        If Parms Is Nothing Then Return Nothing
 
 
         Try
@@ -305,7 +308,7 @@ Module moduleLoadSinglePayitemData
     Private Function getComputeMethodVariables(ComputeMethod As String) As List(Of String)
         Dim result As New List(Of String)
         Try
-            Dim Parms As Char() = CType("*/-+()[]", Char())
+            Dim Parms As Char() = CType("*/-+()[] ", Char())
 
             ' Only the text after the first "=" is scanned. Without an "=", indexing throws and an
             ' empty list is returned. For example, "a=L*W+2" gives l and w, because numbers and
