@@ -106,6 +106,8 @@ Public Class PayitemCategory
         'system.xml.serialize requires the enumerated names of the members be upper case, ie. Structure, Pipe, etc...
 
         Dim rc As PayitemCategory
+        Dim nameCount As Integer = _PayItemNames.Count
+        Dim itemCount As Integer = _PayItemsList.Count
         Try
 
             ' Any failure, such as a missing file or malformed XML, ends in Return Nothing, so
@@ -129,6 +131,9 @@ Public Class PayitemCategory
             ' non fatal
         End Try
 
+        ' Items indexed before the failure are taken off the shared lists again.
+        _PayItemNames.RemoveRange(nameCount, _PayItemNames.Count - nameCount)
+        _PayItemsList.RemoveRange(itemCount, _PayItemsList.Count - itemCount)
         Return Nothing
     End Function
 
