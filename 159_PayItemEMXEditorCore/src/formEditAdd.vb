@@ -191,12 +191,12 @@ Public Class formEditAdd
                     Exit Sub
                 End If
                 For Each row As DataGridViewRow In CopyRows
-                    ' Cells are read by position in cols order; an empty cell throws and the outer
-                    ' Catch ends the paste.
-                    Dim values As String() = {row.Cells(0).Value.ToString(),
-             row.Cells(1).Value.ToString(),
-             row.Cells(2).Value.ToString(),
-         row.Cells(3).Value.ToString()}
+                    ' Cells are read by position in cols order; an empty cell is pasted as an
+                    ' empty string.
+                    Dim values As String() = {Convert.ToString(row.Cells(0).Value),
+             Convert.ToString(row.Cells(1).Value),
+             Convert.ToString(row.Cells(2).Value),
+         Convert.ToString(row.Cells(3).Value)}
 
                     .Rows.Insert(.SelectedRows(0).Index, values)
                 Next
