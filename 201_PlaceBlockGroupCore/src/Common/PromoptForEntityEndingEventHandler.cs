@@ -205,12 +205,11 @@ namespace Common
                                 if (poly3d != null)
                                 {
                                     curveToClone = CreatePolylineFromPolyline3d(poly3d);
+                                    poly3d.Dispose();
                                 }
                             }
                             xDocTransaction.Commit();
                         }
-                        // Skipped if an exception is thrown above, which leaves the xref database
-                        // as the working database.
                         AcDs.HostApplicationServices.WorkingDatabase = db;
 
                         if (curveToClone != null)
@@ -239,8 +238,13 @@ namespace Common
                             return;
                         }
                     }
-                    catch
+                    catch (System.Exception ex)
                     {
+                        ed.WriteMessage("\nCannot use the selected xref object. Error Message: " + ex.Message);
+                    }
+                    finally
+                    {
+                        AcDs.HostApplicationServices.WorkingDatabase = db;
                     }
                 }
                 else
