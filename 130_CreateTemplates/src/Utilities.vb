@@ -6,7 +6,7 @@ Public Class Utilities
     Public Shared Function StripFilename(filename As String) As String
         Try
             Dim oFileInfo As New IO.FileInfo(filename)
-            If oFileInfo.Extension IsNot Nothing AndAlso oFileInfo.Extension <> "" Then filename = oFileInfo.FullName.Replace(oFileInfo.Extension, "")
+            If oFileInfo.Extension IsNot Nothing AndAlso oFileInfo.Extension <> "" Then filename = oFileInfo.FullName.Substring(0, oFileInfo.FullName.Length - oFileInfo.Extension.Length)
             Dim temp() As String = filename.Split("\"c)
             filename = temp(temp.Length - 1)
             Dim regExVariant As String = Text.RegularExpressions.Regex.Replace(filename, "^b\d+", "B#", Text.RegularExpressions.RegexOptions.IgnoreCase)
@@ -42,7 +42,7 @@ Public Class Utilities
         filename = filename.Replace("*", "")
         Try
             Dim oFileInfo As New IO.FileInfo(filename)
-            If oFileInfo.Extension IsNot Nothing AndAlso oFileInfo.Extension <> "" Then filename = oFileInfo.FullName.Replace(oFileInfo.Extension, "")
+            If oFileInfo.Extension IsNot Nothing AndAlso oFileInfo.Extension <> "" Then filename = oFileInfo.FullName.Substring(0, oFileInfo.FullName.Length - oFileInfo.Extension.Length)
             Dim temp() As String = filename.Split("\"c)
             filename = temp(temp.Length - 1)
             ' The prefix is removed outright: "B12 Floor Plan" gives " Floor Plan", leading space
