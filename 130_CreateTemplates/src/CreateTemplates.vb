@@ -138,7 +138,7 @@ Public Class classLayerRules : Inherits ECSO_LevelRulesFileData
         filename = filename.Replace("*", "")
         Try
             Dim info As New IO.FileInfo(filename)
-            filename = info.FullName.Replace(info.Extension, "")
+            filename = info.FullName.Substring(0, info.FullName.Length - info.Extension.Length)
             Dim temp() As String = filename.Split("\")
             filename = temp(temp.Length - 1)
             'remove "b" + Num from front of file.
