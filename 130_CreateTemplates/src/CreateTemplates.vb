@@ -300,13 +300,21 @@ Public Class classLayerRules : Inherits ECSO_LevelRulesFileData
             Return rl
         End Using
     End Function
+    ''' <summary>
+    ''' The cell of column i (A is 0) by its reference letter, so a blank cell left out of the file
+    ''' leaves only its own value empty; a row whose cells hold no reference goes by position.
+    ''' </summary>
+    Private Shared Function CellAt(row As Row, i As Integer) As Cell
+        If Not row.Elements(Of Cell)().Any(Function(c) c.CellReference IsNot Nothing) Then Return row(i)
+        Return row.Elements(Of Cell)().FirstOrDefault(Function(c) c.CellReference IsNot Nothing AndAlso c.CellReference.Value.TrimEnd("0123456789".ToCharArray()) = ChrW(65 + i))
+    End Function
     Private Function LoadRuleFiles(worksheet As Worksheet, sharedStrings As SharedStringTable, levelRulesFileData As ECSO_LevelRulesFileData) As ECSO_LevelRulesFileData
         ' Row 1 is the header and is skipped.
         Dim rows As IEnumerable(Of Row) = From row In worksheet.Descendants(Of Row)() Where row.RowIndex.Value > 1 Select row
         For Each row As Row In rows
             Dim rvalues(8) As String
             For i As Integer = 0 To 8
-                Dim cell As Cell = row(i)
+                Dim cell As Cell = CellAt(row, i)
                 rvalues(i) = ""
                 If Not (cell Is Nothing) Then
                     ' Here only cells with an explicit DataType are read. Plain numeric cells come
@@ -376,7 +384,7 @@ Public Class classLayerRules : Inherits ECSO_LevelRulesFileData
         For Each row As Row In rows
             Dim rvalues(16) As String
             For i As Integer = 0 To 16
-                Dim cell As Cell = row(i)
+                Dim cell As Cell = CellAt(row, i)
                 rvalues(i) = ""
                 If Not (cell Is Nothing) Then
                     If Not (cell.DataType Is Nothing) Then
@@ -444,7 +452,7 @@ Public Class classLayerRules : Inherits ECSO_LevelRulesFileData
         For Each row As Row In rows
             Dim rvalues(6) As String
             For i As Integer = 0 To 6
-                Dim cell As Cell = row(i)
+                Dim cell As Cell = CellAt(row, i)
                 rvalues(i) = ""
                 If Not (cell Is Nothing) Then
                     If Not (cell.DataType Is Nothing) Then
