@@ -70,6 +70,23 @@ Public Class XDataTests
     End Sub
 
     <Fact>
+    Public Sub AppendsPayitems_ToSeveralEntities_EachKeepsItsOwnData()
+        Dim h = EntityHandles()
+        Using d = Driver()
+            Run("EMX")
+            PickPayItem("0110  1  1")
+            Type("PELTELIN_EMX_AppendsPayitems", h(0), "")
+            PickPayItem("0120  1")
+            Type("PELTELIN_EMX_AppendsPayitems", h(1), h(0), "", "SAVE")
+        End Using
+        Dim e = Entities(Drawing)
+        Assert.Equal({"0110  1  1", "0120  1"}, PayItems(e(0)).OrderBy(Function(x) x).ToArray())
+        Assert.Equal("PAY_ClearingGrubbing", e(0).Layer)
+        Assert.Equal({"0120  1"}, PayItems(e(1)))
+        Assert.Equal("PAY_Excavation", e(1).Layer)
+    End Sub
+
+    <Fact>
     Public Sub RemovePayItems_TakesOffTheSelectedPayItemOnly()
         Dim h = EntityHandles()
         Using d = Driver()
