@@ -108,6 +108,29 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
+    Public Sub ShowMode_StaysOnAfterARegenAndAnEmptyShowBlocks()
+        Dim h = EntityHandles()
+        Using d = Driver()
+            Run("EMX")
+            PickPayItem("0110  1  1")
+            Type("PELTELIN_EMX_AppendsPayitems", h(0), "")
+        End Using
+        Dim pick = Sub(name As String) ModalDriver.Call(moduleMain.frmMain, "HighlightToolStripMenuItems_Click", Member(Of ToolStripMenuItem)(moduleMain.frmMain, name), EventArgs.Empty)
+        Dim shown = Function() Display.Drawn.Where(Function(x) x.Value.EntityDrawn).Select(Function(x) x.Key.Handle.ToString()).ToArray()
+        ModalDriver.Call(moduleMain.frmMain, "HighlightorShowToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+        pick("ToolStripMenuItemHighlightObjectsWithPayItems")
+        ' Later regenerations, and SHOWBLOCKS answered with no text while it shows no blocks, keep the filter.
+        Session.ActiveDocument.Editor.Regen()
+        Assert.Equal({h(0)}, shown())
+        Using d = Driver()
+            Type("SHOWBLOCKS", "")
+        End Using
+        Session.ActiveDocument.Editor.Regen()
+        Assert.Equal({h(0)}, shown())
+        pick("ToolStripMenuItemClearHighlight")
+    End Sub
+
+    <Fact>
     Public Sub ContextMenu_ShowPayItemDataRunsIdentify()
         Dim h = EntityHandles()
         Using d = Driver()
