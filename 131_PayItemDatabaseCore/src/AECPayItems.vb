@@ -174,14 +174,14 @@ Public Class AECPayItems
                 ' they are. A clone keeps Nothing where the source had no group.
                 If Not AdhocGroup Is Nothing Then
                     .adhocs = New AdhocGroup
-                    For Each item In AdhocGroup.Adhocs
+                    For Each item In If(AdhocGroup.Adhocs, New GEOPayItems.PayItem.AdhocClass() {})
                         .AdhocGroup.AddAdhoc(item)
                     Next
                 End If
 
                 If Not CompositeGroup Is Nothing Then
                     .composites = New CompositeGroup
-                    For Each item In CompositeGroup.CompositePayitems
+                    For Each item In If(CompositeGroup.CompositePayitems, New CompositeGroup.CompositePayitemItem() {})
                         .CompositeGroup.AddCompositeItem(item)
                     Next
                 End If
