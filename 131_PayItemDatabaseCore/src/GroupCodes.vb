@@ -130,13 +130,13 @@ Public Class GroupCodes
         End Property
         ''' <summary>
         ''' Takes each field from gc unless gc's is blank: own "X" with gc "" keeps "X", while gc
-        ''' "Y" gives "Y". Or evaluates both sides, so a Nothing field throws and the Catch leaves
-        ''' the later fields unmerged. GroupCode becomes the same object as gc's.
+        ''' "Y" gives "Y". Or evaluates both sides, so a Nothing code or comment throws and the Catch
+        ''' leaves the later fields unmerged. GroupCode becomes the same object as gc's.
         ''' </summary>
         Public Function Merge(gc As GroupItem) As GroupItem
             Try
                 If GroupCode.Code.Trim = "" Or gc.GroupCode.Code.Trim <> "" Then GroupCode = gc.GroupCode
-                If Description.Trim = "" Or gc.Description.Trim <> "" Then Description = gc.Description
+                If String.IsNullOrWhiteSpace(Description) Or Not String.IsNullOrWhiteSpace(gc.Description) Then Description = gc.Description
                 If Comments.C1.Trim = "" Or gc.Comments.C1.Trim <> "" Then Comments.C1 = gc.Comments.C1
                 If Comments.C2.Trim = "" Or gc.Comments.C2.Trim <> "" Then Comments.C2 = gc.Comments.C2
             Catch ex As Exception
