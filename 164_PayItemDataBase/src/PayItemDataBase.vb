@@ -394,9 +394,9 @@ Public Class GroupCodes
         End Property
         ''' <summary>
         ''' For each field, the incoming value wins whenever it is not blank. The own value is
-        ''' kept only when the incoming one is blank. Fields run in the order shown, and the
-        ''' first exception, such as a Nothing Description on either side, skips the remaining
-        ''' fields. Me is returned in either case.
+        ''' kept only when the incoming one is blank; a Nothing Description counts as blank. Fields
+        ''' run in the order shown, and the first exception, such as a Nothing comment on either
+        ''' side, skips the remaining fields. Me is returned in either case.
         ''' </summary>
         Public Function Merge(gc As GroupItem) As GroupItem
             Try
@@ -406,7 +406,7 @@ Public Class GroupCodes
                 If GroupCode.Code.Trim = "" Or gc.GroupCode.Code.Trim <> "" Then
                     GroupCode = gc.GroupCode
                 End If
-                If Description.Trim = "" Or gc.Description.Trim <> "" Then
+                If String.IsNullOrWhiteSpace(Description) Or Not String.IsNullOrWhiteSpace(gc.Description) Then
                     Description = gc.Description
                 End If
                 If Comments.C1.Trim = "" Or gc.Comments.C1.Trim <> "" Then
