@@ -346,9 +346,9 @@ Public Class formEditPayItem
                     Exit Sub
                 End If
                 For Each r As DataGridViewRow In CopyRows
-                    ' Each copied cell is read through ToString. A cell with no value throws here,
-                    ' and the outer handler logs it.
-                    Dim row() As String = {r.Cells(0).Value.ToString, r.Cells(1).Value.ToString, r.Cells(2).Value.ToString, r.Cells(3).Value.ToString}
+                    ' A cell with no value is pasted as an empty string, so every copied row is
+                    ' inserted.
+                    Dim row() As String = {Convert.ToString(r.Cells(0).Value), Convert.ToString(r.Cells(1).Value), Convert.ToString(r.Cells(2).Value), Convert.ToString(r.Cells(3).Value)}
                     .Rows.Insert(.SelectedRows(0).Index, row)
                 Next
                 Dim i As Integer = .SelectedRows(0).Index
