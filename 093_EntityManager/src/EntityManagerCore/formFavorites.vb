@@ -165,14 +165,14 @@ Public Class formFavorites
                 End If
 
                 For Each r As DataGridViewRow In CopyRows
-                    Dim r1() As String = New String() {r.Cells(0).Value.ToString,
-                                                   r.Cells(1).Value.ToString,
-                                                   r.Cells(2).Value.ToString,
+                    Dim r1() As String = New String() {Convert.ToString(r.Cells(0).Value),
+                                                   Convert.ToString(r.Cells(1).Value),
+                                                   Convert.ToString(r.Cells(2).Value),
                                                    Convert.ToString(r.Cells(3).Value),
                                                    Convert.ToString(r.Cells(4).Value)}
                     ' Inserting at the anchor's current index pushes the anchor down each time, so
-                    ' the copied rows keep their order. All five cells are carried, and a null cell
-                    ' among the first three throws and ends the paste.
+                    ' the copied rows keep their order. All five cells are carried; an empty cell is
+                    ' pasted as an empty string.
                     .Rows.Insert(.SelectedRows(0).Index, r1)
                 Next
                 Dim i As Integer = .SelectedRows(0).Index
