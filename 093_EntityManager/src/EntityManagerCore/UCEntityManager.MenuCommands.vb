@@ -651,6 +651,7 @@ Partial Public Class UCEntityManager
 
             ed_WriteMessage("Loading finished.")
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Main.Log.Error("Exception in: " + System.Reflection.MethodInfo.GetCurrentMethod().Name + " Reason: " + ex.Message)
         End Try
         frmMain.Cursor = Cursors.Default
     End Sub
