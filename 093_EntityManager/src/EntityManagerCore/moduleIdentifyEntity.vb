@@ -473,6 +473,7 @@ Module moduleIdentifyEntity
             If miObjReplaceEntityXDataInfo IsNot Nothing Then RemoveHandler miObjReplaceEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miObjRemoveEntityXDataInfo IsNot Nothing Then RemoveHandler miObjRemoveEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miObjEditEntityXDataInfo IsNot Nothing Then RemoveHandler miObjEditEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
+            If miObjMatchProperties IsNot Nothing Then RemoveHandler miObjMatchProperties.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If idObjContextMenu IsNot Nothing Then
                 ' Must use the same RXClass and extension object that were used at registration,
                 ' or the menu stays attached.
@@ -485,6 +486,7 @@ Module moduleIdentifyEntity
             If miARegionEntityXDataInfo IsNot Nothing Then RemoveHandler miARegionEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miRemoveEntityXDataInfo IsNot Nothing Then RemoveHandler miRemoveEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If miEditEntityXDataInfo IsNot Nothing Then RemoveHandler miEditEntityXDataInfo.Click, AddressOf eventHandlerPayItemsMenuItemClick
+            If miMatchProperties IsNot Nothing Then RemoveHandler miMatchProperties.Click, AddressOf eventHandlerPayItemsMenuItemClick
             If idContextMenu IsNot Nothing Then
                 Autodesk.AutoCAD.ApplicationServices.Application.RemoveDefaultContextMenuExtension(idContextMenu)
                 idContextMenu = Nothing
