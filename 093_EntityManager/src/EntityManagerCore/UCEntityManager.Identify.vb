@@ -387,8 +387,9 @@ Partial Public Class UCEntityManager
 
     Private Sub ToolStripMenuItemOptions_Click(sender As Object, e As EventArgs) _
         Handles ToolStripMenuItemOptions.Click
-        Dim myFormOptions As New formOptions
-        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, myFormOptions)
+        Using myFormOptions As New formOptions
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, myFormOptions)
+        End Using
     End Sub
 
     Private Sub ToolStripMenuItemDebug_Click(sender As Object, e As EventArgs) _
@@ -400,14 +401,16 @@ Partial Public Class UCEntityManager
 
     Private Sub ReadmeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles _
         ReadmeToolStripMenuItem.Click
-        Dim myFormReadme As New formReadme
-        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(moduleMain.frmMain, myFormReadme)
+        Using myFormReadme As New formReadme
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(moduleMain.frmMain, myFormReadme)
+        End Using
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles _
         AboutToolStripMenuItem.Click
-        Dim myFormAboutBox As New formAboutBox
-        Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(moduleMain.frmMain, myFormAboutBox)
+        Using myFormAboutBox As New formAboutBox
+            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(moduleMain.frmMain, myFormAboutBox)
+        End Using
     End Sub
 
 
