@@ -42,8 +42,10 @@ Module moduleLayers
                     isValidLayerLayername = sLayerName
                     isValidLayerFilename = IO.Path.GetFileName(doc.Name)
                     ed_WriteMessage("Warning: Layer " & isValidLayerLayername & " not valid for this drawing, " & isValidLayerFilename & ".")
-                    Dim fLayerWarning As New formLayerWarning
-                    Dim rslt As DialogResult = Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, fLayerWarning)
+                    Dim rslt As DialogResult
+                    Using fLayerWarning As New formLayerWarning
+                        rslt = Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, fLayerWarning)
+                    End Using
                     If rslt = DialogResult.Cancel Then
                         Return False
                     Else
@@ -327,10 +329,11 @@ Module moduleLayers
                     isCurrentPayItemLayername = ent.Layer
 
                     '-- Show warning
-                    Dim fWarning As New formWarnSelectedPayitems
                     ' ShowSelectedPayitemsWarningFlag is cleared after the dialog, so the warning
                     ' appears at most once while the flag stays False.
-                    ACApp.ShowModalDialog(frmMain, fWarning)
+                    Using fWarning As New formWarnSelectedPayitems
+                        ACApp.ShowModalDialog(frmMain, fWarning)
+                    End Using
 
                     '-- Just do it once
                     ShowSelectedPayitemsWarningFlag = False
