@@ -559,14 +559,18 @@ Module moduleDatabase
         If ShowDatabaseDialog = ShowMe.Maybe And Warn Then
 
             If MsgBox("Do you want to see the details?", vbYesNo + vbDefaultButton2, "Creating Custom Database for Entity Manager") = vbYes Then
-                Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, New formInstall(s, True))
+                Using f As New formInstall(s, True)
+                    Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, f)
+                End Using
                 ShowDatabaseDialog = ShowMe.Yes
             Else
                 ShowDatabaseDialog = ShowMe.No
             End If
 
         ElseIf ShowDatabaseDialog = ShowMe.Yes And Warn Then
-            Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, New formInstall(s, True))
+            Using f As New formInstall(s, True)
+                Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(frmMain, f)
+            End Using
         End If
 
         ' Loops until a save succeeds, the user declines a retry after a failed write, or the user
