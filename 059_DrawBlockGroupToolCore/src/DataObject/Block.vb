@@ -813,6 +813,8 @@ Namespace DataObject
         End Function
 
         Public Sub UpdateXData(ByVal align As Autodesk.Civil.DatabaseServices.Alignment)
+            ' A block browsed from a drawing has no pay item, so no XData to update.
+            If BlockXData Is Nothing Then Return
             ' get current database and editor
             Dim curDb As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
             Dim ed As Autodesk.AutoCAD.EditorInput.Editor = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor
