@@ -340,6 +340,34 @@ Public Class DrawBlockGroupTests
     End Sub
 
     <Fact>
+    Public Sub BrowsedDrawingsBlock_IsTakenAsTheCenterBlockAndDrawn()
+        Dim form = Open()
+        Dim library = Path.Combine(Dir, "Data", "Blocks", "signs.dwg")
+        Using driver As New ModalDriver()
+            driver.OnFileDialog(Function(d) library)
+            ' Browse opens a file dialog of its own, so it runs once the pay-item window's turn is over.
+            driver.On(Of PayItemDatabaseWindow)(
+                Sub(w) w.BeginInvoke(New Action(
+                    Sub()
+                        ModalDriver.Call(w, "ButtonBrowse_Click", Nothing, EventArgs.Empty)
+                        Dim tree = Fld(Of TreeView)(w, "TreeViewPayItems")
+                        tree.SelectedNode = tree.Nodes.Cast(Of TreeNode)().Last().Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "BLOCK - YIELD")
+                        ModalDriver.Call(w, "ButtonOK_Click", Nothing, EventArgs.Empty)
+                        ' A failed OK (its message is the test's failure) leaves the window open.
+                        If w.DialogResult <> DialogResult.OK Then w.Close()
+                    End Sub)))
+            ModalDriver.Call(form, "BrowseForBlock_Event", Fld(Of Button)(form, "ButtonBrowseForCenterBlock"), EventArgs.Empty)
+            Assert.Empty(driver.Messages)
+        End Using
+        Assert.Equal("YIELD", CType(Fld(Of ComboBox)(form, "DropDownCenterBlock").SelectedItem, DataObject.Block).BlockName)
+        SelectLine(form)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "50"
+        Assert.Empty(Draw(form))
+        Assert.Equal({"YIELD@0", "YIELD@50", "YIELD@100"},
+                     References().OrderBy(Function(r) r.Position.X).Select(Function(r) r.Name & "@" & r.Position.X.ToString()).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Information_OpensTheInformationWindowOnce()
         Dim form = Open()
         ModalDriver.Call(form, "ButtonInformation_Click", Nothing, EventArgs.Empty)
