@@ -255,6 +255,49 @@ Public Class DrawBlockGroupTests
     End Sub
 
     <Fact>
+    Public Sub DrawBlockGroup_GivesABlockWithTwoAttributesEachItsLibraryValue()
+        ' A library block with attributes A and B, whose placed reference there reads ONE and TWO.
+        Using db As New Database(True, True)
+            Using tr = db.TransactionManager.StartTransaction()
+                Dim bt = CType(tr.GetObject(db.BlockTableId, OpenMode.ForWrite), BlockTable)
+                Dim btr As New BlockTableRecord With {.Name = "TAGGED"}
+                bt.Add(btr)
+                btr.AppendEntity(New Circle(Point3d.Origin, Vector3d.ZAxis, 1))
+                Dim defs = {New AttributeDefinition With {.Tag = "A"}, New AttributeDefinition With {.Tag = "B"}}
+                For Each d In defs
+                    btr.AppendEntity(d)
+                Next
+                Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                Dim placed As New BlockReference(Point3d.Origin, btr.ObjectId)
+                ms.AppendEntity(placed)
+                For Each v In {(defs(0), "ONE"), (defs(1), "TWO")}
+                    Dim a As New AttributeReference
+                    a.SetAttributeFromBlock(v.Item1, placed.BlockTransform)
+                    a.TextString = v.Item2
+                    placed.AttributeCollection.AppendAttribute(a)
+                Next
+                tr.Commit()
+            End Using
+            db.SaveAs(Path.Combine(Dir, "Data", "Blocks", "tagged.dwg"), DwgVersion.Current)
+        End Using
+        File.WriteAllText(PayItems, File.ReadAllText(PayItems).Replace("</Category></Category>",
+            "<PayItem><Attributes><Id>700-4</Id><Description>TAGGED SIGN</Description><Layer>PAY_Sign</Layer><Block>TAGGED</Block>" &
+            "<BlockLibrary>tagged.dwg</BlockLibrary></Attributes></PayItem></Category></Category>"))
+        Dim form = Open()
+        Browse(form, "Center", "BLOCK - 700-4 - TAGGED SIGN")
+        SelectLine(form)
+        Fld(Of TextBox)(form, "TextBoxSpacingAmount").Text = "100"
+        Assert.Empty(Draw(form))
+        Dim refs = References()
+        Assert.Equal(2, refs.Count)
+        Dim drawing = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = drawing.TransactionManager.StartTransaction()
+            Assert.All(refs, Sub(r) Assert.Equal({"A=ONE", "B=TWO"},
+                r.AttributeCollection.Cast(Of ObjectId)().Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), AttributeReference)).Select(Function(a) a.Tag & "=" & a.TextString).ToArray()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Draw_ReportsWhatIsMissingAndPlacesNothing()
         Dim form = Open()
         Assert.Contains("There is no object \ alignment selected.", Draw(form).Single())
