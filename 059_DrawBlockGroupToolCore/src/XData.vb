@@ -97,8 +97,8 @@ Public Class XData
                         End If
                     Next
                     bSuccess = True
-                Finally
                     tr.Commit()
+                Finally
                 End Try
             End Using
         End Using
