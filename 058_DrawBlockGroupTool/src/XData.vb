@@ -102,8 +102,8 @@ Public Class XData
                         End If
                     Next
                     RemoveXData = True
-                Finally
                     AcTran.Commit()
+                Finally
                 End Try
             End Using
         End Using
