@@ -243,7 +243,13 @@ Namespace DataObject
 
         Public Sub CreateBlockIcon()
 
-            CopyBlockToLocal()
+            ' A definition the drawing already has is neither replaced nor erased here.
+            Dim wasLocal As Boolean
+            Dim localDb As Autodesk.AutoCAD.DatabaseServices.Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
+            Using tr As Autodesk.AutoCAD.DatabaseServices.Transaction = localDb.TransactionManager.StartTransaction
+                wasLocal = DirectCast(tr.GetObject(localDb.BlockTableId, OpenMode.ForRead, False), Autodesk.AutoCAD.DatabaseServices.BlockTable).Has(Me.BlockName)
+            End Using
+            If Not wasLocal Then CopyBlockToLocal()
 
             Try
                 ' Only the import matching the running process may be called, because the other
@@ -251,16 +257,16 @@ Namespace DataObject
                 If Utilities.Is64Bit Then
                     ' The trailing carriage return submits the block name to the BLOCKICON prompt.
                     ' The block must already be in the active drawing, which is why
-                    ' CopyBlockToLocal runs first.
+                    ' a missing one is copied in first.
                     acedPostCommand_64($"_BLOCKICON {Me.BlockName}{vbCr}")
                 Else
                     acedPostCommand($"_BLOCKICON {Me.BlockName}{vbCr}")
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                DeleteBlockFromFile()
+                If Not wasLocal Then DeleteBlockFromFile()
                 Throw
             Catch ex As Exception
-                DeleteBlockFromFile()
+                If Not wasLocal Then DeleteBlockFromFile()
                 Throw
             End Try
 
@@ -307,10 +313,9 @@ Namespace DataObject
             Catch ex As Exception
                 Throw
             Finally
-                ' This runs after the icon is read or an exception is thrown. It erases whatever
-                ' definition named BlockName is in the active drawing, whether it was copied in
-                ' above or was there before.
-                DeleteBlockFromFile()
+                ' This runs after the icon is read or an exception is thrown. It erases the
+                ' definition only when it was copied in above.
+                If Not wasLocal Then DeleteBlockFromFile()
             End Try
 
         End Sub
