@@ -145,22 +145,13 @@ Public Class ControlFile
         Return disciplineList
     End Function
 
+    ''' <summary>
+    ''' The cell of column col (A is 0) by its reference letter; a row whose cells hold no
+    ''' reference goes by position.
+    ''' </summary>
     Private Function GetCellAtColumn(r As Row, col As Integer) As Cell
-        Dim current As Integer = -1
-        For Each c As Cell In r.Elements(Of Cell)()
-            If c.CellReference IsNot Nothing AndAlso c.CellReference.Value IsNot Nothing Then
-                current = 0
-                For Each ch As Char In c.CellReference.Value
-                    If Char.IsLetter(ch) Then current = current * 26 + (AscW(Char.ToUpper(ch)) - AscW("A"c) + 1)
-                Next
-                current -= 1
-            Else
-                current += 1
-            End If
-            If current = col Then Return c
-            If current > col Then Return Nothing
-        Next
-        Return Nothing
+        If Not r.Elements(Of Cell)().Any(Function(c) c.CellReference IsNot Nothing) Then Return r.ElementAtOrDefault(col)
+        Return r.Elements(Of Cell)().FirstOrDefault(Function(c) c.CellReference IsNot Nothing AndAlso c.CellReference.Value.TrimEnd("0123456789".ToCharArray()) = ChrW(65 + col))
     End Function
 
     ''' <summary>
