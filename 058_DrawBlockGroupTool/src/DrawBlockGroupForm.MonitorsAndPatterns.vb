@@ -370,7 +370,7 @@ Partial Public Class DrawBlockGroupForm
     End Sub
 
     ''' <summary>
-    ''' Double.Parse uses the current culture. Empty or non-numeric text is skipped by the
+    ''' TryParse uses the current culture. Empty or non-numeric text is skipped by the
     ''' TryParse checks, leaving that field at its default.
     ''' </summary>
     Private Sub btnSavePattern_Click(Sender As Object, e As EventArgs) Handles btnSavePattern.Click
@@ -393,11 +393,11 @@ Partial Public Class DrawBlockGroupForm
                 pattern.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
                 ' get the offset value
                 If Double.TryParse(Me.TextBoxUpstreamBlockOffset.Text, parsedValue) Then
-                    pattern.UpstreamOffset = Double.Parse(Me.TextBoxUpstreamBlockOffset.Text)
+                    pattern.UpstreamOffset = parsedValue
                 End If
                 ' get the spacing
                 If Double.TryParse(Me.TextBoxUpstreamBlockSpacing.Text, parsedValue) Then
-                    pattern.UpstreamSpacing = Double.Parse(Me.TextBoxUpstreamBlockSpacing.Text)
+                    pattern.UpstreamSpacing = parsedValue
                 End If
 
             End If
@@ -413,7 +413,7 @@ Partial Public Class DrawBlockGroupForm
             pattern.CenterBlock = cBlock
 
             If Double.TryParse(Me.TextBoxCenterBlockOffset.Text, parsedValue) Then
-                pattern.CenterOffset = Double.Parse(Me.TextBoxCenterBlockOffset.Text)
+                pattern.CenterOffset = parsedValue
             End If
 
         End If
@@ -433,11 +433,11 @@ Partial Public Class DrawBlockGroupForm
                 pattern.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
                 ' get the offset value
                 If Double.TryParse(Me.TextBoxDownStreamBlockOffset.Text, parsedValue) Then
-                    pattern.DownstreamOffset = Double.Parse(Me.TextBoxDownStreamBlockOffset.Text)
+                    pattern.DownstreamOffset = parsedValue
                 End If
                 ' get the spacing
                 If Double.TryParse(Me.TextBoxDownstreamBlockSpacing.Text, parsedValue) Then
-                    pattern.DownstreamSpacing = Double.Parse(Me.TextBoxDownstreamBlockSpacing.Text)
+                    pattern.DownstreamSpacing = parsedValue
                 End If
 
 

@@ -474,11 +474,11 @@ Partial Public Class DrawBlockGroupForm
             savedPattern.UpstreamBlock = copiedBlock
             savedPattern.UpstreamPlacement = CStr(DropDownUpstreamBlockPlacement.SelectedItem)
             If Double.TryParse(TextBoxUpstreamBlockOffset.Text, parsedValue) Then
-                ' Double.Parse uses the current culture, as TryParse does.
-                savedPattern.UpstreamOffset = Double.Parse(TextBoxUpstreamBlockOffset.Text)
+                ' TryParse uses the current culture.
+                savedPattern.UpstreamOffset = parsedValue
             End If
             If Double.TryParse(TextBoxUpstreamBlockSpacing.Text, parsedValue) Then
-                savedPattern.UpstreamSpacing = Double.Parse(TextBoxUpstreamBlockSpacing.Text)
+                savedPattern.UpstreamSpacing = parsedValue
             End If
         End If
         If DropDownCenterBlock.Items.Count > 0 Then
@@ -487,7 +487,7 @@ Partial Public Class DrawBlockGroupForm
             copiedBlock = item
             savedPattern.CenterBlock = copiedBlock
             If Double.TryParse(TextBoxCenterBlockOffset.Text, parsedValue) Then
-                savedPattern.CenterOffset = Double.Parse(TextBoxCenterBlockOffset.Text)
+                savedPattern.CenterOffset = parsedValue
             End If
         End If
         If CheckboxEnableDownstreamBlock.Checked = True AndAlso DropDownDownstreamBlock.Items.Count > 0 Then
@@ -498,10 +498,10 @@ Partial Public Class DrawBlockGroupForm
             savedPattern.DownstreamBlock = copiedBlock
             savedPattern.DownstreamPlacement = CStr(DropDownDownstreamBlockPlacement.SelectedItem)
             If Double.TryParse(TextBoxDownStreamBlockOffset.Text, parsedValue) Then
-                savedPattern.DownstreamOffset = Double.Parse(TextBoxDownStreamBlockOffset.Text)
+                savedPattern.DownstreamOffset = parsedValue
             End If
             If Double.TryParse(TextBoxDownstreamBlockSpacing.Text, parsedValue) Then
-                savedPattern.DownstreamSpacing = Double.Parse(TextBoxDownstreamBlockSpacing.Text)
+                savedPattern.DownstreamSpacing = parsedValue
             End If
         End If
 
