@@ -38,9 +38,9 @@ Public Class XData
                         AcEntity.XData = rb
                     Next
                     CopyResultBufferToXData = True
-                    AcTran.Commit()
 
                 Finally
+                    If CopyResultBufferToXData Then AcTran.Commit()
 
                 End Try
             End Using
@@ -102,8 +102,8 @@ Public Class XData
                         End If
                     Next
                     RemoveXData = True
-                    AcTran.Commit()
                 Finally
+                    If RemoveXData Then AcTran.Commit()
                 End Try
             End Using
         End Using

@@ -35,10 +35,10 @@ Public Class XData
                         dObj.XData = rb
                     Next
                     bSuccess = True
+                Finally
                     ' Commits only when every object was written; after a failure no object keeps
                     ' its new XData.
-                    tr.Commit()
-                Finally
+                    If bSuccess Then tr.Commit()
                 End Try
             End Using
         End Using
@@ -97,8 +97,8 @@ Public Class XData
                         End If
                     Next
                     bSuccess = True
-                    tr.Commit()
                 Finally
+                    If bSuccess Then tr.Commit()
                 End Try
             End Using
         End Using
