@@ -25,8 +25,8 @@ Friend NotInheritable Class Program
     ''' </summary>
     Public cFilename As String
     ''' <summary>
-    ''' Holds the level filter name that GetFilter picked. It is cleared before each lookup, so
-    ''' it is Nothing when the file's prefix has no match.
+    ''' Holds the level filter name that GetFilter picked, "all levels" when the file's prefix
+    ''' has no match. Before the first lookup it is Nothing.
     ''' </summary>
     Public oLastPiece As String    'Used to store the last of the file name before open.
     '''<summary>Singleton Addin instance</summary>
@@ -1036,15 +1036,10 @@ Friend NotInheritable Class Program
                 ' GetFilter ignores its arguments. It reads the oFileName field and writes
                 ' oLastPiece directly, so oFileName must be set before this call. Its return value
                 ' is not used.
-                oLastPiece = Nothing
                 GetFilter(oFileName, oLastPiece)
                 ' The filter name is appended verbatim, with its case. If the prefix matched no
-                ' label, oLastPiece is Nothing and all levels are shown.
-                If oLastPiece Is Nothing Then
-                    MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter all levels")
-                Else
-                    MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter " + oLastPiece)
-                End If
+                ' label, it is "all levels".
+                MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter " + oLastPiece)
             Else
                 ' Resets to all levels so a filter left by an earlier file does not stay active.
                 MstnPlatformNET.InteropServices.Utilities.ComApp.CadInputQueue.SendCommand("active level filter all levels")
@@ -1134,7 +1129,7 @@ Friend NotInheritable Class Program
     ''' <summary>
     ''' Works on the class fields, not on its parameters. It upper-cases oFileName and sets
     ''' oLastPiece from the first matching label, and never assigns a return value. An unmatched
-    ''' prefix leaves oLastPiece unchanged. Only six-character values from Left reach here, so every
+    ''' prefix sets all levels. Only six-character values from Left reach here, so every
     ''' label must be six upper-case characters. The filter names are passed verbatim into the
     ''' key-in, case included.
     ''' </summary>
@@ -2080,6 +2075,9 @@ Friend NotInheritable Class Program
 
             Case Is = "WETLRD"
                 oLastPiece = "Standards.planrd"
+
+            Case Else
+                oLastPiece = "all levels"
 
         End Select
     End Function
