@@ -356,12 +356,19 @@ Partial Public Class UCEntityManager
 
         ' Blank text puts the prompt back and returns to the unfiltered list.
         If Trim(ToolStripTextBoxFilter.Text) = "" Then
-            ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
-            ToolStripTextBoxFilter.Text = FilterTextPrompt
-            ListViewFilteredPayitems.Visible = False
-            ListViewPayitems.Visible = True
+            ShowFilterPrompt()
         End If
         ps.KeepFocus = False
+    End Sub
+
+    ''' <summary>
+    ''' Puts the filter prompt back and shows the unfiltered list.
+    ''' </summary>
+    Private Sub ShowFilterPrompt()
+        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
+        ToolStripTextBoxFilter.Text = FilterTextPrompt
+        ListViewFilteredPayitems.Visible = False
+        ListViewPayitems.Visible = True
     End Sub
 
     Private Sub ToolStripTextBoxFilter_MouseDown(sender As Object, e As MouseEventArgs) Handles ToolStripTextBoxFilter.MouseDown
@@ -386,12 +393,9 @@ Partial Public Class UCEntityManager
 
         ToolStripTextBoxFilter.Text = ""
         ' With the text empty, the lost-focus handler restores the prompt and shows the main list
-        ' again; the lines after it do the same when that handler returns early on left docking.
+        ' again; ShowFilterPrompt does the same when that handler returns early on left docking.
         ToolStripTextBoxFilter_LostFocus(sender, e)
-        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
-        ToolStripTextBoxFilter.Text = FilterTextPrompt
-        ListViewFilteredPayitems.Visible = False
-        ListViewPayitems.Visible = True
+        ShowFilterPrompt()
 
     End Sub ' ClearToolStripMenuItem_Click
 

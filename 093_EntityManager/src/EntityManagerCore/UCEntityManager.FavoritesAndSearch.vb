@@ -143,12 +143,19 @@ Partial Public Class UCEntityManager
         End If
 
         If Trim(ToolStripTextBoxFilter.Text) = "" Then
-            ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
-            ToolStripTextBoxFilter.Text = FilterTextPrompt
-            ListViewFilteredPayitems.Visible = False
-            ListViewPayitems.Visible = True
+            ShowFilterPrompt()
         End If
         ps.KeepFocus = False
+    End Sub
+
+    ''' <summary>
+    ''' Puts the filter prompt back and shows the unfiltered list.
+    ''' </summary>
+    Private Sub ShowFilterPrompt()
+        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
+        ToolStripTextBoxFilter.Text = FilterTextPrompt
+        ListViewFilteredPayitems.Visible = False
+        ListViewPayitems.Visible = True
     End Sub
 
     Private Sub ToolStripTextBoxFilter_MouseDown(sender As Object, e As MouseEventArgs) Handles ToolStripTextBoxFilter.MouseDown
@@ -168,10 +175,7 @@ Partial Public Class UCEntityManager
     Private Sub ClearToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ClearToolStripMenuItem.Click
         ToolStripTextBoxFilter.Text = ""
         ' Restores the prompt and the full list.
-        ToolStripTextBoxFilter.BackColor = FilterTextBackcolor
-        ToolStripTextBoxFilter.Text = FilterTextPrompt
-        ListViewFilteredPayitems.Visible = False
-        ListViewPayitems.Visible = True
+        ShowFilterPrompt()
         ps.KeepFocus = False
     End Sub
 
