@@ -198,12 +198,8 @@ End Class
             System.Diagnostics.Debug.WriteLine(ex.ToString())
         End Try
 
-        If _PayItemNames.Count > nameCount Then
-            _PayItemNames.RemoveRange(nameCount, _PayItemNames.Count - nameCount)
-        End If
-        If _PayItemsList.Count > itemCount Then
-            _PayItemsList.RemoveRange(itemCount, _PayItemsList.Count - itemCount)
-        End If
+        _PayItemNames.RemoveRange(nameCount, _PayItemNames.Count - nameCount)
+        _PayItemsList.RemoveRange(itemCount, _PayItemsList.Count - itemCount)
 
         Return Nothing
 
