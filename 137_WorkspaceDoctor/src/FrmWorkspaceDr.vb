@@ -16,7 +16,7 @@ Imports System.Speech.Synthesis
 ''' </summary>
 Public Class FrmWorkspaceDr
 
-  Dim WithEvents Reg As New SpeechRecognitionEngine
+  Dim WithEvents Reg As SpeechRecognitionEngine
 
   ''' <summary>
   ''' Fills the version labels and variable text before starting the one-second clock timer.
@@ -227,42 +227,70 @@ Public Class FrmWorkspaceDr
          ProgressBar1.PerformStep()
       End Try
 
-      ' These directory deletes sit outside any Try. With AllDialogs and ThrowException,
-      ' cancelling a dialog raises OperationCanceledException out of the handler, and every later
-      ' step is skipped. The bar advances only when the folder existed.
+      ' Each directory delete has its own Try. With AllDialogs and ThrowException, cancelling a
+      ' dialog raises OperationCanceledException, which is caught, and only that step is skipped.
+      ' The bar advances only when the folder existed and was deleted.
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\View\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\View\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\MicroStation\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\MicroStation\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
 
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenRoadsDesigner\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenRoadsDesigner\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
 
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenBridgeModeler\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenBridgeModeler\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenBridgeModeler\24.0.0_1\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenBridgeModeler\24.0.0_1\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenBridgeDesigner\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenBridgeDesigner\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
       End If
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
 
+      Try
       If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\ProStructures\24.0.0\") Then
            My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\ProStructures\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
            ProgressBar1.PerformStep()
 
       End If
-      ' One Try covers all the deletions below, so the first failure skips the rest of them. The
+      Catch err As Exception
+         Console.WriteLine(err.ToString())
+      End Try
+      ' Each deletion below has its own Try, so a failure skips only that deletion. The last
       ' Finally adds one more step either way.
       Try
         Dim AppData As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
@@ -270,52 +298,96 @@ Public Class FrmWorkspaceDr
           My.Computer.FileSystem.DeleteDirectory(AppData & "\Phocaz\Logs", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\View") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\View", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\MicroStation") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\MicroStation", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\OpenRoadsDesigner") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\OpenRoadsDesigner", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\OpenBridgeModeler") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\OpenBridgeModeler", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\OpenBridgeDesigner") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\OpenBridgeDesigner", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
 
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\CIFSchema") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\CIFSchema", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\SUDA") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\SUDA", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\SUE") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\SUE", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\SUDA") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\SUDA", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\SUE") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\SUE", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
         End If
+      Catch err As Exception
+        Console.WriteLine(err.ToString())
+      End Try
+      Try
         If My.Computer.FileSystem.DirectoryExists(UserPath & "\Temp\Bentley\ProStructures") Then
           My.Computer.FileSystem.DeleteDirectory(UserPath & "\Temp\Bentley\ProStructures", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
           ProgressBar1.PerformStep()
@@ -391,38 +463,66 @@ Public Class FrmWorkspaceDr
 
   ''' <summary>
   ''' Removes the per-user 24.0.0 preference folders, then points each product's
-  ''' ConfigurationSetup.cfg at the organization folder. The folder deletes have no Try. A cancelled
-  ''' delete dialog or a locked file raises out of the handler before any configuration file is
-  ''' touched.
+  ''' ConfigurationSetup.cfg at the organization folder. Each folder delete has its own Try, so a
+  ''' cancelled delete dialog or a locked file skips only that folder.
   ''' </summary>
   Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
     Dim UserPath As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\View\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\View\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\MicroStation\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\MicroStation\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenRoadsDesigner\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenRoadsDesigner\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenBridgeModeler\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenBridgeModeler\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
     Dim FilePath As String = UserPath & "\Bentley\OpenBridgeModeler\24.0.0_1\"
+    Try
     If My.Computer.FileSystem.DirectoryExists(FilePath) Then
       My.Computer.FileSystem.DeleteDirectory(FilePath, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\OpenBridgeDesigner\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\OpenBridgeDesigner\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
+    Try
     If My.Computer.FileSystem.DirectoryExists(UserPath & "\Bentley\ProStructures\24.0.0\") Then
       My.Computer.FileSystem.DeleteDirectory(UserPath & "\Bentley\ProStructures\24.0.0\", Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin, Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
     End If
+    Catch err As Exception
+      Console.WriteLine(err.ToString())
+    End Try
     Dim OrgSetup As String = Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_2024")
+    If String.IsNullOrEmpty(OrgSetup) Then Exit Sub
     ' Backslashes become slashes and the "Organization-Civil/" segment is removed. For a variable
-    ' value "C:\Work\Organization-Civil\", this yields "C:/Work/". If the variable is unset,
-    ' OrgSetup adds no text to the keys, but the files are still rewritten.
+    ' value "C:\Work\Organization-Civil\", this yields "C:/Work/". If the variable is unset or
+    ' empty, no configuration file is rewritten.
     OrgSetup = Replace(OrgSetup, "\", "/")
     OrgSetup = Replace(OrgSetup, "Organization-Civil/", "")
 
