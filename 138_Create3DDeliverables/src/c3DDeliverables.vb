@@ -160,7 +160,7 @@ Partial Public Class C3DDeliverables
         End Try
     End Function
     ''' <summary>
-    ''' Any failure while writing is swallowed. The caller is not told, and the file may be left
+    ''' Any failure while writing is passed on to the caller, and the file may be left
     ''' empty or incomplete.
     ''' </summary>
     Public Sub Write(ByVal fn As String)
@@ -172,6 +172,7 @@ Partial Public Class C3DDeliverables
             End Using
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class

@@ -76,8 +76,12 @@ Public Class formMain
         Next
 
         ' Save new command list and data path
-        Commands.Write(DataPath)
-        ToolStripStatusLabel1.Text = "Commands written to " & DataPath & "."
+        Try
+            Commands.Write(DataPath)
+            ToolStripStatusLabel1.Text = "Commands written to " & DataPath & "."
+        Catch ex As Exception
+            ToolStripStatusLabel1.Text = "Error writing settings file " & DataPath & "."
+        End Try
 
     End Sub
 

@@ -39,7 +39,11 @@ Module moduleMain
         Commands = C3DDeliverables.Read(srData)
       End Using
       LoadCommands(False)
-      Commands.Write(DataPath)
+      Try
+        Commands.Write(DataPath)
+      Catch ex As Exception
+        ' Unsaved, the same commands are read again at the next start.
+      End Try
       CType(formMain, formMain).ToolStripStatusLabel1.Text = "Commands read from pre-configured data."
     Else
       Using srData As New StreamReader(Reflection.Assembly.GetAssembly(formMain.GetType).GetManifestResourceStream("Create3DDeliverables.Create3DDeliverablesData.xml"))
@@ -47,7 +51,11 @@ Module moduleMain
       End Using
       ' Only the embedded defaults prompt for the platform.
       LoadCommands(True)
-      Commands.Write(DataPath)
+      Try
+        Commands.Write(DataPath)
+      Catch ex As Exception
+        ' Unsaved, the same commands are read again at the next start.
+      End Try
       CType(formMain, formMain).ToolStripStatusLabel1.Text = "Commands read from embedded resource."
     End If
   End Sub
