@@ -383,7 +383,8 @@ Partial Class formMain
         Me.ToolStripMenuItemAccess.Image = CType(resources.GetObject("ToolStripMenuItemAccess.Image"), System.Drawing.Image)
         Me.ToolStripMenuItemAccess.ImageTransparentColor = System.Drawing.Color.Magenta
         Me.ToolStripMenuItemAccess.Name = "ToolStripMenuItemAccess"
-        Me.ToolStripMenuItemAccess.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.O), System.Windows.Forms.Keys)
+        Me.ToolStripMenuItemAccess.ShortcutKeys = CType(((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.Shift) _
+            Or System.Windows.Forms.Keys.O), System.Windows.Forms.Keys)
         Me.ToolStripMenuItemAccess.Size = New System.Drawing.Size(162, 22)
         Me.ToolStripMenuItemAccess.Text = "&Access..."
         Me.ToolStripMenuItemAccess.ToolTipText = "Access application setting via Notepad."
