@@ -96,6 +96,7 @@ Module moduleMain
       Dim prefix As String = ""
       Dim tmpname As String = ""
       Dim source As String = ""
+      Dim ErrMsg As String = ""
 
 
       SearchFiles = New List(Of FileInfo)
@@ -225,7 +226,7 @@ Module moduleMain
                           ' pattern, prefix and suffix. With source "*Surf.xml", prefix "X_",
                           ' suffix "_v" and file "X_EGSurf_v.xml", this gives "EG", so Naming "P-"
                           ' yields "P-EG.xml".
-                          tmpname = Path.GetFileNameWithoutExtension(fi.Name).Replace(source, "").Replace(cmd.Prefix, "").Replace(cmd.Suffix, "")
+                          tmpname = Strings.Replace(Strings.Replace(Strings.Replace(Path.GetFileNameWithoutExtension(fi.Name), source, ""), cmd.Prefix, ""), cmd.Suffix, "")
                           lvi = .ListViewActions.Items.Add(fi.FullName)
                           count += 1
                           If (count Mod 2) <> 0 Then
@@ -264,14 +265,16 @@ Module moduleMain
                   End If
 
                 Catch ex As Exception
-
+                  ErrMsg = ex.Message
                 End Try
             Next
 
           End If
         End If
       Next
-      If DuplicateWarning Then
+      If ErrMsg <> "" Then
+        .ToolStripStatusLabel1.Text = "Error(s) occurred. Last error: " & ErrMsg
+      ElseIf DuplicateWarning Then
         .ToolStripStatusLabel1.Text = "Duplicate data found. Not checked for copy operation."
       Else
         .ToolStripStatusLabel1.Text = "Actions up-to-date. Ready to Process Actions."
