@@ -19,13 +19,15 @@ Partial Public Class Commands
         Try
             If Not IsWindowRunning Then
                 ' The flag is set only after the window opens, so a failure leaves it False and
-                ' the next run tries again. Both catch blocks swallow the error without a message.
+                ' the next run tries again. Both catch blocks report the error in an alert.
                 autoCADApplication.ShowModelessWindow(New PavementMarkingWindow)
                 IsWindowRunning = True
             End If
         Catch cex As Autodesk.AutoCAD.Runtime.Exception
+            autoCADApplication.ShowAlertDialog("PavMrkTool could not open: " & cex.Message)
 
         Catch ex As System.Exception
+            autoCADApplication.ShowAlertDialog("PavMrkTool could not open: " & ex.Message)
 
         End Try
     End Sub
@@ -57,6 +59,7 @@ Partial Public Class Commands
                     editor.WriteMessage("{0}TypedValue {1} - type: {2}, value: {3}", New Object() {vbCrLf, i, typedValue.TypeCode, typedValue.Value})
                     i = (i + 1)
                 Loop
+                entityXData.Dispose()
             End Using
         End If
     End Sub
