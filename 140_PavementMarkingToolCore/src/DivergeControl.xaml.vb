@@ -49,7 +49,11 @@ Public Class DivergeControl
     Private Sub DivergeControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' The pick handlers hide and show this window, so it has to be set before any pick runs.
         parentWindow = Window.GetWindow(Me)
-        LoadChevronStripingDropdown()
+        If chevrons IsNot Nothing AndAlso chevrons.PavementMarking IsNot Nothing Then
+            UpdateChevronStripingDropdown(chevrons.PavementMarking)
+        Else
+            LoadChevronStripingDropdown()
+        End If
         LoadAlignmentNamesDropdown()
     End Sub
 
@@ -59,8 +63,7 @@ Public Class DivergeControl
     End Sub
 
     ''' <summary>
-    ''' Only the side entities and the labels are reset; the points stored on chevrons are left as
-    ''' they are.
+    ''' The side entities, the labels and the points stored on chevrons are reset.
     ''' </summary>
     Public Sub DivergeControl_Clear()
         If (chevrons IsNot Nothing) Then
@@ -78,6 +81,8 @@ Public Class DivergeControl
 
             LabelDivergePoint.Content = ""
             LabelBreakLinePoint.Content = ""
+            chevrons.DivergeMergePoint = Nothing
+            chevrons.BreakingLinePoint = Nothing
         End If
 
         CleanUpDoc()
@@ -211,6 +216,8 @@ Public Class DivergeControl
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show("Could not select side. " & ex.Message,
+                                  "Error", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
         Finally
             parentWindow.Show()
         End Try
@@ -361,6 +368,7 @@ Public Class DivergeControl
         Dim pOpts As PromptPointOptions = New PromptPointOptions(vbCrLf & message)
 
         Dim pRes As PromptPointResult = civilEd.GetPoint(pOpts)
+        If pRes.Status <> PromptStatus.OK Then Throw New System.OperationCanceledException()
 
         Return pRes.Value
 
