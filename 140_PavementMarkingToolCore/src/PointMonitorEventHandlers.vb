@@ -99,9 +99,11 @@ Public Class PointMonitorEventHandlers
                 Dim pointerline As New Autodesk.AutoCAD.DatabaseServices.Line(pickedPoint, _pointOnCurve)
                 pointerline.Color = Color.FromColor(System.Drawing.Color.Red)
                 e.Context.DrawContext.Geometry.Draw(pointerline)
+                pointerline.Dispose()
                 Dim circleOnCurve As New Autodesk.AutoCAD.DatabaseServices.Circle(_pointOnCurve, Vector3d.ZAxis, gsView)
                 circleOnCurve.Color = Color.FromColor(System.Drawing.Color.Red)
                 e.Context.DrawContext.Geometry.Draw(circleOnCurve)
+                circleOnCurve.Dispose()
             End If
         End If
     End Sub
