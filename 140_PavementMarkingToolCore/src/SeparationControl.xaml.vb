@@ -70,6 +70,17 @@ Partial Public Class SeparationControl
     Public Sub SeparationControl_Clear()
 
         If Not separators Is Nothing Then
+            'Unhighlight any entities picked in multiple mode
+            Dim doc = DocumentManager.MdiActiveDocument
+            If Not doc Is Nothing Then
+                Using doclock = doc.LockDocument
+                    Using tr = doc.Database.TransactionManager.StartTransaction
+                        UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
+                        UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
+                        tr.Commit()
+                    End Using
+                End Using
+            End If
             'Unhighlight any selected lines or polylines
             If Not separators.Side1 Is Nothing Then
                 separators.Side1.Unhighlight()
@@ -145,6 +156,7 @@ Partial Public Class SeparationControl
                     Using doclock = doc.LockDocument
                         'Start transaction
                         Using tr = db.TransactionManager.StartTransaction
+                            UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
                             ' The mode is read from the item text. Any text containing "single"
                             ' picks one curve, and anything else uses a selection set.
                             If ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
@@ -190,6 +202,7 @@ Partial Public Class SeparationControl
                     Using doclock = doc.LockDocument
                         'Start transaction
                         Using tr = db.TransactionManager.StartTransaction
+                            UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
                             If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
                                 Dim ent = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 2")
                                 Dim selectedCurve = CType(ent.SelectedObject, Curve)
@@ -219,10 +232,21 @@ Partial Public Class SeparationControl
 
             End If
         Catch ex As Exception
+            MessageBox.Show("Could not select side: " & ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Finally
             parentWindow.Show()
         End Try
 
+    End Sub
+
+    Private Sub UnhighlightSelectionSet(tr As Transaction, selSet As SelectionSet)
+        If selSet Is Nothing Then Exit Sub
+        For Each item As SelectedObject In selSet
+            If Not item Is Nothing AndAlso Not item.ObjectId.IsErased Then
+                Dim selectedent As Entity = tr.GetObject(item.ObjectId, OpenMode.ForRead)
+                If Not selectedent Is Nothing Then selectedent.Unhighlight()
+            End If
+        Next
     End Sub
 
     Private Sub ButtonPickBeginPoint_Click(sender As Object, e As RoutedEventArgs) Handles ButtonPickBeginPoint.Click
@@ -296,7 +320,8 @@ Partial Public Class SeparationControl
         'Get the begin point
         Dim civilPpo As PromptPointOptions = New PromptPointOptions(vbCrLf & message)
         Dim civilPpr As PromptPointResult = civilEd.GetPoint(civilPpo)
-        ' The point's value is returned without checking the prompt status.
+        ' A prompt that does not end with a picked point raises an exception instead of returning a value.
+        If civilPpr.Status <> PromptStatus.OK Then Throw New System.OperationCanceledException("Point selection was cancelled.")
         Return civilPpr.Value
     End Function
 
@@ -304,6 +329,10 @@ Partial Public Class SeparationControl
         Try
             'Parse form data
             separators.PavementMarking = ComboBoxSeparatorStripe.SelectedValue
+            If separators.PavementMarking Is Nothing Then
+                MessageBox.Show("No payitem selected.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
+                Exit Sub
+            End If
             Dim alignmentName As String = ComboBoxAlign.SelectedValue
             ' Choosing "None" stores an empty alignment name on the pay item's attributes.
             If alignmentName.ToLower <> "none" Then
@@ -384,6 +413,7 @@ Partial Public Class SeparationControl
             End If
             separators.DrawSeparatorStripes()
         Catch ex As Exception
+            MessageBox.Show("Could not draw separators: " & ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Finally
             ' Finally also runs after every Exit Sub above, so CleanUpDoc runs whether or not
             ' stripes were drawn.
