@@ -153,6 +153,7 @@ Partial Public Class StripingControl
             curveEntity.Unhighlight()
             curveEntity.Dispose()
             curveEntity = Nothing
+            selAlignment = Nothing
         End If
 
         settings.CleanUpDoc()
@@ -233,6 +234,7 @@ Partial Public Class StripingControl
                 curveEntity.Unhighlight()
                 curveEntity.Dispose()
                 curveEntity = Nothing
+                selAlignment = Nothing
             End If
 
             ' Code run from a window event, outside a command, must lock the document before
@@ -459,9 +461,9 @@ Partial Public Class StripingControl
                     stripingDraw.OutsidePavementMarking = selectedOutsidePM
                     Dim outName As String = CType(Me.ComboBoxAlign.SelectedValue, String)
                     If outName.ToLower <> "none" Then
-                        stripingDraw.InsidePavementMarking.PavementPayItem.Attributes.AlignmentName = outName
+                        stripingDraw.OutsidePavementMarking.PavementPayItem.Attributes.AlignmentName = outName
                     Else
-                        stripingDraw.InsidePavementMarking.PavementPayItem.Attributes.AlignmentName = ""
+                        stripingDraw.OutsidePavementMarking.PavementPayItem.Attributes.AlignmentName = ""
                     End If
                 End If
             Else
