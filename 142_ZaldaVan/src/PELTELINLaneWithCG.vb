@@ -98,7 +98,7 @@ Public Class PELTELINLaneWithCG
             .Add("CodeFace", CodePointFaceDefault)
             .Add("CodeBack", CodePointBackDefault)
             .Add("CodeTop", CodeLinkTopDefault)
-            .Add("CodeCurb", CodeLinkTopDefault)
+            .Add("CodeCurb", CodeShapeCurbDefault)
         End With
     End Sub
 
