@@ -338,12 +338,12 @@ Public Class PointValue
 
         ''' <summary>
         ''' Gives "CP10-12" for a run, "CP10" for a single point, and an empty string when there
-        ''' is no prefix. Leading zeros are not kept, so "CP007" shows as "CP7".
+        ''' is neither a prefix nor a number. Leading zeros are not kept, so "CP007" shows as "CP7".
         ''' </summary>
         Public ReadOnly Property Range() As String
             Get
 
-                If Prefix <> "" Then
+                If Prefix <> "" OrElse Lo >= 0 Then
                     If Hi > Lo Then
                         Return Prefix & Lo.ToString & "-" & Hi.ToString
                     End If
@@ -375,8 +375,8 @@ Public Class PointValue
         ''' <summary>
         ''' Strips the trailing digits off s1 in place (ByRef) and returns them as a number, so
         ''' "CP105" leaves "CP" and returns 105. A name with no trailing digits, or with too
-        ''' many digits for an Integer, throws inside and returns -1. An all-digit or empty name
-        ''' leaves s1 unchanged and returns 0.
+        ''' many digits for an Integer, throws inside and returns -1. An all-digit name leaves
+        ''' s1 empty and returns its number; an empty name returns -1.
         ''' </summary>
         Private Function SplitPrefixNum(ByRef s1 As String) As Integer
             Dim s As String = s1
@@ -392,6 +392,8 @@ Public Class PointValue
                     End If
 
                 Next
+                s1 = ""
+                Return CInt(s)
 
             Catch ex As Exception
                 Return -1
