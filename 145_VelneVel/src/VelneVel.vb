@@ -176,8 +176,8 @@ Public Class VelneVel
         Dim LCElev As Double
         LCElev = 2.0
 
-        ' FLP is still 0 here, so FC equals the LaneDelta value. The target lookup below changes
-        ' D1 but not FC. FC sets the step height in the D1 <= 0.5 shapes.
+        ' FLP is still 0 here, so FC equals the LaneDelta value. The target lookup below sets FC
+        ' again from the new D1. FC sets the step height in the D1 <= 0.5 shapes.
         FC = D1 - FLP
 
         ' calculate horizontal widths
@@ -207,6 +207,7 @@ Public Class VelneVel
                 ' drawn lower comes from InsertionPoint, not from this sign. For example, target
                 ' 101.8 and origin 100.0 give D1 = 1.8 and SectionWidth 2.75.
                 D1 = Math.Abs(LCElev - PVI.Elevation)
+                FC = D1
             Catch ex As Exception
                 ' No elevation found,
             End Try
@@ -271,8 +272,8 @@ Public Class VelneVel
                 ' The back face is vertical at offset 0, from 1/4 down to the origin.
                 arP(10) = points.Add(arP(0).Offset, arP(0).Elevation + 1 / 4.0, ElsaNo.FDOTSAUtilities.FormatCodes(PointCode, ",")) ' end back of wall
 
-                arL(0) = links.Add(arP(0), arP(1), ElsaNo.FDOTSAUtilities.FormatCodes(BottomLinkCode, ",")) ' Left Vertical Slope
-                arL(1) = links.Add(arP(1), arP(2), ElsaNo.FDOTSAUtilities.FormatCodes(LinkCodeDefault, ",")) ' Top Slope
+                arL(0) = links.Add(arP(0), arP(1), ElsaNo.FDOTSAUtilities.FormatCodes(LinkCodeDefault, ",")) ' Left Vertical Slope
+                arL(1) = links.Add(arP(1), arP(2), ElsaNo.FDOTSAUtilities.FormatCodes(BottomLinkCode, ",")) ' Top Slope
                 arL(2) = links.Add(arP(2), arP(3), ElsaNo.FDOTSAUtilities.FormatCodes(LinkCodeDefault, ",")) ' Right Vertical Slope
                 arL(3) = links.Add(arP(3), arP(4), ElsaNo.FDOTSAUtilities.FormatCodes(TopLinkCode, ",")) ' Top Slope
                 arL(4) = links.Add(arP(4), arP(5), ElsaNo.FDOTSAUtilities.FormatCodes(TopLinkCode, ",")) ' Bottom Slope
@@ -400,7 +401,7 @@ Public Class VelneVel
                 ' 67/48 - 19/24 = 29/48, which is the same top-edge offset used on the origin side
                 ' in the other branch.
                 arP(10) = points.Add(arP(9).Offset - 19.0 / 24 * dirSign, arP(9).Elevation, ElsaNo.FDOTSAUtilities.FormatCodes(PointCode, ","))
-                arP(11) = points.Add(arP(0).Offset + 5.0 / 12 * dirSign, arP(0).Elevation + 7.0 / 12, ElsaNo.FDOTSAUtilities.FormatCodes(PointCode, ","))
+                arP(11) = points.Add(arP(0).Offset + 5.0 / 12 * dirSign, arP(0).Elevation + 5 / 6.0, ElsaNo.FDOTSAUtilities.FormatCodes(PointCode, ","))
                 arP(12) = points.Add(arP(0).Offset, arP(0).Elevation + 1 / 4.0, ElsaNo.FDOTSAUtilities.FormatCodes(PointCode, ",")) ' end back or wall
 
                 arL(0) = links.Add(arP(0), arP(1), ElsaNo.FDOTSAUtilities.FormatCodes(LinkCodeDefault, ",")) ' Left Vertical Slope
