@@ -32,7 +32,7 @@ Partial Public Class FrmReplaceCells
         Dim arrResults As List(Of Object) = ListBox1.SelectedItems.Cast(Of Object).ToList()
 
         For Each sResult In arrResults
-            ListBox2.Items.Add(ListBox1.SelectedItem)
+            ListBox2.Items.Add(sResult)
             ListBox1.Items.Remove(sResult)
         Next sResult
     End Sub
@@ -48,7 +48,7 @@ Partial Public Class FrmReplaceCells
         Dim arrResults As List(Of Object) = ListBox2.SelectedItems.Cast(Of Object).ToList()
 
         For Each sResult In arrResults
-            ListBox1.Items.Add(ListBox2.SelectedItem)
+            ListBox1.Items.Add(sResult)
             ListBox2.Items.Remove(sResult)
         Next sResult
     End Sub
@@ -683,6 +683,7 @@ Partial Public Class FrmReplaceCells
                 ' to it.
                 For Each dm In ComApp.ActiveDesignFile.Models
                     If dm.Type = MsdModelType.msdModelTypeSheet Then
+                        dm.Activate()
 
                         ' All deletes still come before the two placements, as in Button5.
                         Dim TitleBlockOrig As Point3d
@@ -753,6 +754,7 @@ Partial Public Class FrmReplaceCells
                 Dim dm As ModelReference
                 For Each dm In ComApp.ActiveDesignFile.Models
                     If dm.Type = MsdModelType.msdModelTypeSheet Then
+                        dm.Activate()
 
                         Dim TitleBlockOrig As Point3d
                         TitleBlockOrig.X = 0.04583311
@@ -819,6 +821,7 @@ Partial Public Class FrmReplaceCells
                 Dim dm As ModelReference
                 For Each dm In ComApp.ActiveDesignFile.Models
                     If dm.Type = MsdModelType.msdModelTypeSheet Then
+                        dm.Activate()
 
                         Dim TitleBlockOrig As Point3d
                         TitleBlockOrig.X = 0.0625
