@@ -172,6 +172,7 @@ Public Class classMLine
                         For Each subLine In Me.SubLines
                             ' The offset passed in shifts every sub line by the same amount.
                             Dim b = DetermineOffset(subLine.Offset + offset, pointMon, doc)
+                            If b Is Nothing Then Continue For
                             Dim pline = CreatePline(b, subLine)
                             Try
                                 ' A layer missing from the drawing is skipped, so the polyline
@@ -216,13 +217,14 @@ Public Class classMLine
                             End Try
                         Next
                     Catch ex As Exception
+                        Throw
                     End Try
-                    ' The transaction commits whatever was appended, even after an error.
+                    ' The transaction commits only when no error left the loop.
                     tr.Commit()
                 End Using
             End Using
 
-            Return False
+            Return True
         Catch ex As System.Exception
             Throw
         End Try
@@ -272,6 +274,7 @@ Public Class classMLine
         ' Keep track of current end point
 
         Dim pt As AcGeom.Point3d = line.EndPoint
+        If line IsNot c Then line.Dispose()
 
         ' numObjs starts one above the count so that the first pass runs. The loop stops when a
         ' pass links no segment, so pieces that do not touch the chain are dropped instead of
@@ -304,11 +307,13 @@ Public Class classMLine
                     ' Remove used line
 
                     objs.Remove(obj)
+                    obj.Dispose()
 
                     Exit For
                 End If
             Next
         Loop
+        DisposeAll(objs)
 
         Dim startPoint As AcGeom.Point3d
         Dim endPoint As AcGeom.Point3d
@@ -328,6 +333,7 @@ Public Class classMLine
         pts.Add(startPoint)
         pts.Add(endPoint)
 
+        Dim whole As AcDb.Polyline = p
         Dim col As AcDb.DBObjectCollection = p.GetSplitCurves(pts)
         ' Three pieces means both points split the polyline inside it, so the middle piece is
         ' kept. Two pieces means one point fell on an end of the polyline, and the piece next to
@@ -345,6 +351,10 @@ Public Class classMLine
         Else
             p = col(0)
         End If
+        For Each o As AcDb.DBObject In col
+            If o IsNot p Then o.Dispose()
+        Next
+        whole.Dispose()
 
         Return p
 
@@ -406,7 +416,12 @@ Public Class classMLine
         Else
             difference = difference - skip
         End If
+        If difference < 0 Then
+            DisposeAll(col)
+            Return ePoint
+        End If
         ePoint = p.GetPointAtDist(difference)
+        DisposeAll(col)
         Return ePoint
     End Function
 
@@ -482,6 +497,8 @@ Public Class classMLine
                 ' curve is returned.
                 If accOffCollection.Count > 1 Or encOffCollection.Count > 1 Then
                     ed.WriteMessage(ControlChars.CrLf & "More than one positive or negitive offset curve found.")
+                    DisposeAll(accOffCollection)
+                    DisposeAll(encOffCollection)
                     Return Nothing
                 Else
                     Dim positiveCurve As AcDb.Curve = TryCast(accOffCollection(0), AcDb.Curve)
@@ -514,10 +531,12 @@ Public Class classMLine
                     If pointFromCursorOffPositiveCurve < pointFromCursorOffNegativeCurve Then
                         offset = offset
                         side = "+"
+                        If negativeCurve IsNot Nothing Then negativeCurve.Dispose()
                         Return positiveCurve
                     Else
                         offset = -offset
                         side = "-"
+                        If positiveCurve IsNot Nothing Then positiveCurve.Dispose()
                         Return negativeCurve
                     End If
                 End If
@@ -536,6 +555,12 @@ Public Class classMLine
             Return Nothing
         End If
     End Function
+
+    Private Sub DisposeAll(ByVal col As AcDb.DBObjectCollection)
+        For Each o As AcDb.DBObject In col
+            o.Dispose()
+        Next
+    End Sub
 
     Public Sub EraseSelectedEntities()
         Try
