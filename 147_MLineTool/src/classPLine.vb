@@ -9,8 +9,9 @@ Public Class classPLine
 
         Using tx As Transaction = Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction
             ' X and Y are kept and Z is dropped, so every vertex sits at elevation zero.
-            For Each v As PolylineVertex3d In poly3d
-                newVertices.Add(New Point3d(v.Position.X, v.Position.Y, 0))
+            For i As Integer = CInt(poly3d.StartParam) To If(poly3d.Closed, CInt(poly3d.EndParam) - 1, CInt(poly3d.EndParam))
+                Dim v As Point3d = poly3d.GetPointAtParameter(i)
+                newVertices.Add(New Point3d(v.X, v.Y, 0))
             Next
 
             ' The new polyline is never added to a database; the caller must append it or dispose
