@@ -14,7 +14,7 @@ Public Class classSubLine
     ''' <summary>Sets returns the name or adjusts it.</summary>
     Public Property Name() As String
         Get
-            If _name IsNot String.Empty Then
+            If Not String.IsNullOrEmpty(_name) Then
                 Return _name
             ElseIf _layer IsNot String.Empty Then
                 Return _layer
