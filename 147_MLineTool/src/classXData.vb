@@ -15,10 +15,13 @@ Public Class classXData
 #Region "Methods"
 
     ''' <summary>
-    ''' doc is used without a null check, so callers must pass it.
+    ''' When doc is omitted, the active document is used.
     ''' </summary>
     Public Function CopyResultBufferToXData(rb As ResultBuffer, ObjectIDs() As ObjectId, Optional doc As Document = Nothing) As Boolean
         Dim updateSuccess As Boolean = False
+        If doc Is Nothing Then
+            doc = Application.DocumentManager.MdiActiveDocument
+        End If
 
         Using acAppDoc As DocumentLock = doc.LockDocument
             Using ctx As Transaction = doc.TransactionManager.StartTransaction
