@@ -173,6 +173,7 @@ Public Class eventPromptForEntityEnding
                                     If Not line3d Is Nothing Then
 
                                         tempCurve = classPLine.CreatePolylineFromPolyline3d(line3d)
+                                        If tempCurve IsNot line3d Then line3d.Dispose()
 
                                     End If
 
@@ -219,6 +220,7 @@ Public Class eventPromptForEntityEnding
                             End If
 
                         Catch ex As Exception
+                            HostApplicationServices.WorkingDatabase = db
                             Debug.WriteLine(GetType(Editor).Name & ".SelectAlignment (nested): " & ex.Message)
 
                         End Try
