@@ -201,7 +201,11 @@ Public Class formMLine
             Me.Hide()
             assAlignment = Me.comboBoxAssociateAlignment.SelectedValue
             ' The Tags carry the Point3d values set by the pick and select handlers. If nothing
-            ' was selected, they are Nothing.
+            ' was selected, or a typed station could not be read, they are Nothing.
+            If AppVars.CurveEntity IsNot Nothing AndAlso (Me.TextBoxBeginPoint.Tag Is Nothing OrElse Me.TextBoxEndPoint.Tag Is Nothing) Then
+                Windows.MessageBox.Show("The begin or end station could not be read.", "Error Drawing Pattern", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Error)
+                Exit Sub
+            End If
             MLine.ActualStartingPoint = Me.TextBoxBeginPoint.Tag
             MLine.ActualEndingPoint = Me.TextBoxEndPoint.Tag
             Dim adjustOffset As Double = 0.0
@@ -556,7 +560,7 @@ Public Class formMLine
                 If TextBoxBeginPoint.Text.Contains("+") Then
                     ' Removing "+" reverses the station format: "12+50.5" becomes 1250.5, minus
                     ' StartingStation 1000 gives a distance of 250.5. With no selected alignment,
-                    ' this throws and the Tag is left unchanged.
+                    ' this throws and the Tag is cleared.
                     Dim dist As Double = CDbl(TextBoxBeginPoint.Text.Replace("+", "")) - selAlignment.StartingStation
                     Dim pt As Point3d = selAlignment.GetPointAtDist(dist)
                     TextBoxBeginPoint.Tag = pt
@@ -569,6 +573,8 @@ Public Class formMLine
                 End If
             End If
         Catch
+            Dim failedBox As TextBox = TryCast(sender, TextBox)
+            If failedBox IsNot Nothing Then failedBox.Tag = Nothing
         End Try
     End Sub
 
