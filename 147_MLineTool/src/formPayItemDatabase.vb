@@ -35,11 +35,12 @@ Public Class formPayItemDatabase
             ' A missing key or value leaves the path empty or Nothing. File.Exists is False for
             ' both, so the file picker is shown.
             If sKey IsNot Nothing Then filename = sKey.GetValue("Custom")
+            If sKey IsNot Nothing Then sKey.Close()
             If IO.File.Exists(filename) Then
                 PayItemDataBase = PayitemCategory.Read(filename)
             Else
                 ' Try to load current payitem.xml file
-                Dim fd As New OpenFileDialog
+                Using fd As New OpenFileDialog
                 fd.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 If fd.ShowDialog = Windows.Forms.DialogResult.OK Then
                     PayItemDataBase = PayitemCategory.Read(fd.FileName)
@@ -53,6 +54,7 @@ Public Class formPayItemDatabase
                             sKey = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ZalroRa\Database")
                         End If
                         sKey.SetValue("Custom", fd.FileName)
+                        sKey.Close()
                     Else
                         MessageBox.Show("No project payitem database found.  Please run Entity Manager to create and save the project payitem database", "No project payitem database found", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
@@ -61,6 +63,7 @@ Public Class formPayItemDatabase
                     ' with an empty tree.
                     Throw New Exception("No payitem database found.")
                 End If
+                End Using
             End If
 
             If PayItemDataBase IsNot Nothing Then
@@ -126,11 +129,12 @@ Public Class formPayItemDatabase
                     ' Selected node is a payitem
                     SelectedPayItem = n.Tag
                     n = n.Parent
+                    DialogResult = DialogResult.OK
+                    Me.Close()
+                Else
+                    ' A category node keeps the dialog open, so OK is returned only with a pay item.
+                    MessageBox.Show("Please select a payitem.", "No Payitem Selected", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
-                ' OK is returned even when a category node is selected. SelectedPayItem then keeps
-                ' its earlier value, which is Nothing on a new dialog.
-                DialogResult = DialogResult.OK
-                Me.Close()
             Else
                 MessageBox.Show("Nothing selected. Please select a payitem.", "No Payitem Selected", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
