@@ -23,7 +23,10 @@ Public Class ucPayItems
             ' throws on a read-only key.
             Dim sKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ZalroRa\Database", False)
             Dim filename = String.Empty
-            If sKey IsNot Nothing Then filename = sKey.GetValue("Custom")
+            If sKey IsNot Nothing Then
+                filename = sKey.GetValue("Custom")
+                sKey.Close()
+            End If
             If IO.File.Exists(filename) Then
                 PayItemDataBase = PayitemCategory.Read(filename)
             Else
@@ -40,6 +43,7 @@ Public Class ucPayItems
                             sKey = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ZalroRa\Database")
                         End If
                         sKey.SetValue("Custom", fd.FileName)
+                        sKey.Close()
                     Else
                         MessageBox.Show("No project payitem database found.  Please run Entity Manager to create and save the project payitem database", "No project payitem database found", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
