@@ -35,7 +35,9 @@ Public Class frmSupport
             ThmnlWdth = ImageList1.ImageSize.Width
             ' The thumbnail is drawn at the ImageList size, so every picture is scaled to the same
             ' width and height.
-            im = Bitmap.FromFile(fi.FullName).GetThumbnailImage(ThmnlWdth, ThmnlHght, Nothing, IntPtr.Zero)
+            Using src As Image = Bitmap.FromFile(fi.FullName)
+                im = src.GetThumbnailImage(ThmnlWdth, ThmnlHght, Nothing, IntPtr.Zero)
+            End Using
             ' The Tag is the upper-case file name without ".JPG"; it is the key for the .info
             ' lookup.
             im.Tag = fi.Name.ToUpper.Replace(".JPG", "")
@@ -46,8 +48,10 @@ Public Class frmSupport
         Next
         Call GetVersion()
         ' Selecting the first item raises ItemSelectionChanged, which loads its notes; with no
-        ' .jpg files beside the exe, Items(0) throws.
-        Me.LstPick.Items(0).Selected = True
+        ' .jpg files beside the exe, nothing is selected.
+        If Me.LstPick.Items.Count > 0 Then
+            Me.LstPick.Items(0).Selected = True
+        End If
     End Sub
     ''' <summary>
     ''' Fills the two version boxes from fixed registry keys under HKEY_LOCAL_MACHINE.
@@ -195,7 +199,12 @@ Public Class frmSupport
     End Sub
 
     Private Sub EmailCADDSupportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EmailCADDSupportToolStripMenuItem.Click
-        Dim outlookApp As Object = CreateObject("Outlook.Application")
+        Dim outlookApp As Object = Nothing
+        Try
+            outlookApp = CreateObject("Outlook.Application")
+        Catch ex As Exception
+            outlookApp = Nothing
+        End Try
         If (outlookApp IsNot Nothing) Then
             ' Item type 0 is a mail item.
             Dim blackberryMessage As Object = outlookApp.CreateItem(0)
