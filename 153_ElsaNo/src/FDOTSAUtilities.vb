@@ -749,7 +749,7 @@ Public Class FDOTSAUtilities
         ' '' Collects the entities of the given layers from the block table record.
         ' ''---------------------------------------------------------------------------------------------------------------------------------------
 
-        Dim linePt As Autodesk.Civil.DatabaseServices.Entity
+        Dim linePt As Db.Entity
 
         For Each objId As ObjectId In btr
             ''Find objects of the correct type.
@@ -758,7 +758,7 @@ Public Class FDOTSAUtilities
                         OrElse objId.ObjectClass = RXObject.GetClass(GetType(Autodesk.AutoCAD.DatabaseServices.Polyline)) _
                         OrElse objId.ObjectClass = RXObject.GetClass(GetType(Autodesk.AutoCAD.DatabaseServices.Line)) Then
 
-                linePt = TryCast(tr.GetObject(objId, OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Entity)
+                linePt = TryCast(tr.GetObject(objId, OpenMode.ForRead), Db.Entity)
 
                 If Not linePt Is Nothing Then
 
@@ -879,6 +879,15 @@ Public Class FDOTSAUtilities
                     sMessage = " Left Inside Shoulder SE not defined "
                 End Try
 
+            Case SuperelevationCrossSegmentType.LeftOutShoulderCrossSlope 'Left Outside Shoulder
+                Try
+                    crossSlope = oAlignment.GetCrossSlopeAtStation(oCorridorState.CurrentStation, SuperelevationCrossSegmentType.LeftOutShoulderCrossSlope, True)
+                    error_Renamed = False
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                    error_Renamed = True
+                    sMessage = " Left Outside Shoulder SE not defined "
+                End Try
+
             Case SuperelevationCrossSegmentType.LeftInLaneCrossSlope 'Left Inside Lane
                 Try
                     crossSlope = oAlignment.GetCrossSlopeAtStation(oCorridorState.CurrentStation, SuperelevationCrossSegmentType.LeftInLaneCrossSlope, True)
@@ -957,7 +966,7 @@ Public Class FDOTSAUtilities
     ''' Compares without regard to case, after dropping everything up to the first pipe in the
     ''' entity's layer name, so "Base|EOP" matches "eop". Names in layers are compared whole.
     ''' </summary>
-    Public Shared Function InLayerList(ByVal ent As Autodesk.Civil.DatabaseServices.Entity, ByVal layers As String()) As Boolean
+    Public Shared Function InLayerList(ByVal ent As Db.Entity, ByVal layers As String()) As Boolean
 
         Dim inList As Boolean = False
         Dim entLayer As String = ent.Layer.ToLower
@@ -1549,7 +1558,7 @@ Public Class FDOTSAUtilities
         ' coincident points give NaN.
         Dim x As Double = (dY2 - dY1) / (dX2 - dX1)
 
-        If dY2 - dY1 = 0.0 AndAlso dX2 - dX1 = 0.0 Then
+        If Not (dY2 - dY1 = 0.0 AndAlso dX2 - dX1 = 0.0) Then
             If side = Left Then
                 x *= -1.0
             End If
