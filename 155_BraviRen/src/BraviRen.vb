@@ -624,7 +624,7 @@ Public Class BraviRen
                     ' Example: lane 0.092 gives front 0.022 and back -0.022.
                     Me.frontShoulderSlope = AdjLaneSlope - 0.07
                     Me.backShoulderSlope = Me.frontShoulderSlope * -1
-                ElseIf AdjLaneSlope < 0.09 AndAlso AdjLaneSlope >= 0.06 Then
+                ElseIf AdjLaneSlope <= 0.09 AndAlso AdjLaneSlope >= 0.06 Then
                     Me.frontShoulderSlope = 0.02
                     Me.backShoulderSlope = Me.AdjLaneSlopeDefault
                 ElseIf AdjLaneSlope < 0.06 AndAlso AdjLaneSlope >= 0.03 Then
@@ -713,6 +713,9 @@ Public Class BraviRen
                     ' tested before the slope-above-6% band, so it wins there.
                     Me.frontShoulderSlope = AdjLaneSlope + -0.07
                     Me.backShoulderSlope = Me.frontShoulderSlope * -1
+                ElseIf AdjLaneSlope > -0.1 AndAlso AdjLaneSlope <= -0.09 Then
+                    Me.frontShoulderSlope = AdjLaneSlope + 0.07
+                    Me.backShoulderSlope = Me.frontShoulderSlope * -1
                 ElseIf AdjLaneSlope > -0.09 AndAlso AdjLaneSlope <= BackSlopeDefault Then ' adjacent lane slope is between -9% and -6%
                     ' Lane slopes above -9% through -6% get a -2% front and a +2% back.
                     Me.frontShoulderSlope = Me.AdjLaneSlopeDefault  'front shoulder slope set to -2%, back shoulder slope set to 2%
@@ -760,7 +763,7 @@ Public Class BraviRen
                 ElseIf AdjLaneSlope > 0.09 AndAlso AdjLaneSlope < 0.1 Then
                     Me.frontShoulderSlope = AdjLaneSlope + -0.07
                     Me.backShoulderSlope = Me.frontShoulderSlope * -1
-                ElseIf AdjLaneSlope < 0.09 AndAlso AdjLaneSlope >= 0.06 Then
+                ElseIf AdjLaneSlope <= 0.09 AndAlso AdjLaneSlope >= 0.06 Then
                     Me.frontShoulderSlope = 0.02
                     Me.backShoulderSlope = Me.AdjLaneSlopeDefault
                 ElseIf AdjLaneSlope < 0.06 AndAlso AdjLaneSlope >= 0.03 Then
@@ -1011,7 +1014,7 @@ Public Class BraviRen
                 Dim topPoint(5) As Point
                 Dim topLink(5) As Link
 
-                topPoint(0) = corridorPoints.Add(topPointArray(0).Offset, topPointArray(0).Elevation - vDepthPavement1 - vDepthPavement2, "0")
+                topPoint(0) = corridorPoints.Add(topPointArray(0).Offset, topPointArray(0).Elevation - vDepthPavement1 - vDepthPavement2, FDOTSA.FDOTSAUtilities.FormatCodes(PointCodeBaseDefault, ","))
                 If vDepthPavement1 = 0 And vDepthPavement2 = 0 Then
                     topPoint(1) = corridorPoints.Add(topPoint(0).Offset + ((ShoulderPavementWidth + vOutsideExtension) * flip), topPoint(0).Elevation + ((ShoulderPavementWidth + vOutsideExtension) * frontShoulderSlope), FDOTSA.FDOTSAUtilities.FormatCodes(vPointCodeEdgeOfPavedShoulder, ","))
                 Else
@@ -1108,7 +1111,7 @@ Public Class BraviRen
                 topLink(4) = corridorLinks.Add(topPoint(4), topPoint(5), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodePave1Default, ","))
             End If
             topLink(5) = corridorLinks.Add(topPoint(5), topPoint(0), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodePave1Default, ","))
-            corridorShapes.Add(topLink, FDOTSA.FDOTSAUtilities.FormatCodes(ShapeCodePave1Default, ","))
+            corridorShapes.Add(topLink, FDOTSA.FDOTSAUtilities.FormatCodes(vShapeCodePave1, ","))
         End If
 
         ' project Pavement 2 condition
@@ -1427,7 +1430,7 @@ Public Class BraviRen
                 Dim topLink(5) As Link
 
                 topPoint(0) = corridorPoints.Add(topPointArray(2).Offset, topPointArray(2).Elevation - vDepthPavement1 - vDepthPavement2, FDOTSA.FDOTSAUtilities.FormatCodes(PointCodeBaseDefault, ","))
-                topPoint(1) = corridorPoints.Add(topPointArray(2).Offset - ((Me.ShoulderPavementWidth + vOutsideExtension) * Me.flip), topPoint(0).Elevation - ((Me.ShoulderPavementWidth + vOutsideExtension) * Me.frontShoulderSlope), FDOTSA.FDOTSAUtilities.FormatCodes(Me.vPointCodeEdgeOfPavedShoulder, ","))
+                topPoint(1) = corridorPoints.Add(topPointArray(2).Offset - ((Me.ShoulderPavementWidth + vOutsideExtension) * Me.flip), topPoint(0).Elevation - ((Me.ShoulderPavementWidth + vOutsideExtension) * Me.frontShoulderSlope), FDOTSA.FDOTSAUtilities.FormatCodes(If(vDepthPavement1 = 0 And vDepthPavement2 = 0, Me.vPointCodeEdgeOfPavedShoulder, Me.PointCodeBaseDefault), ","))
                 topPoint(2) = corridorPoints.Add(topPoint(1).Offset, topPoint(1).Elevation - vDepthBase, FDOTSA.FDOTSAUtilities.FormatCodes(Me.PointCodeBaseDefault, ","))
                 topPoint(3) = corridorPoints.Add(topPoint(2).Offset + ((Me.ShoulderPavementWidth + vOutsideExtension - vInsideExtension) * Me.flip), topPoint(2).Elevation + ((Me.ShoulderPavementWidth + vOutsideExtension - vInsideExtension) * Me.frontShoulderSlope), FDOTSA.FDOTSAUtilities.FormatCodes(Me.PointCodeBaseDefault, ","))
                 topPoint(5) = corridorPoints.Add(topPoint(0).Offset, topPoint(0).Elevation - vInsideExtensionDepth, FDOTSA.FDOTSAUtilities.FormatCodes(PointCodeBaseDefault, ","))
@@ -1435,7 +1438,7 @@ Public Class BraviRen
                 ' extension 2 with AdjLaneSlope -0.02 puts point 4 0.04 above point 5.
                 topPoint(4) = corridorPoints.Add(topPoint(3).Offset, topPoint(5).Elevation - Me.vInsideExtension * Me.AdjLaneSlope, FDOTSA.FDOTSAUtilities.FormatCodes(Me.PointCodeBaseDefault, ","))
 
-                topLink(0) = corridorLinks.Add(topPoint(0), topPoint(1), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodeSubbaseDefault + "," + vShapeCodeSubBase, ","))
+                topLink(0) = corridorLinks.Add(topPoint(0), topPoint(1), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodeBaseDefault + "," + vShapeCodeBase, ","))
                 topLink(1) = corridorLinks.Add(topPoint(1), topPoint(2), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodeBaseDefault, ","))
                 If vDepthSubbase = 0 Then
                     topLink(2) = corridorLinks.Add(topPoint(2), topPoint(3), FDOTSA.FDOTSAUtilities.FormatCodes(LinkCodeBaseDefault + "," + vLinkCodeDatum, ","))
