@@ -63,7 +63,7 @@ Public Class AlbeNor
             Try
                 ParamsLong.Item("Side").Value = value
             Catch ex As Exception
-                ParamsLong.Add("Side", SideDefault)
+                ParamsLong.Add("Side", value)
             End Try
             _side = value
         End Set
@@ -90,7 +90,7 @@ Public Class AlbeNor
             Try
                 ParamsLong.Item("Face").Value = value
             Catch ex As Exception
-                ParamsLong.Add("Face", FaceDefault)
+                ParamsLong.Add("Face", value)
             End Try
             _face = value
         End Set
@@ -117,7 +117,7 @@ Public Class AlbeNor
             Try
                 ParamsLong.Item("BeamType").Value = value
             Catch ex As Exception
-                ParamsLong.Add("BeamType", 0L)
+                ParamsLong.Add("BeamType", value)
             End Try
             _beamType = value
         End Set
@@ -142,7 +142,7 @@ Public Class AlbeNor
             Try
                 ParamsDouble.Item("BeamHeight").Value = value
             Catch ex As Exception
-                ParamsDouble.Add("BeamHeight", HeightDefault)
+                ParamsDouble.Add("BeamHeight", value)
             End Try
             _height = value
         End Set
@@ -166,7 +166,7 @@ Public Class AlbeNor
             Try
                 ParamsDouble.Item("PostDepth").Value = value
             Catch ex As Exception
-                ParamsDouble.Add("PostDepth", DepthDefault)
+                ParamsDouble.Add("PostDepth", value)
             End Try
             _depth = value
         End Set
@@ -195,7 +195,7 @@ Public Class AlbeNor
             Try
                 ParamsLong.Item("PostType").Value = value
             Catch ex As Exception
-                ParamsLong.Add("PostType", 0L)
+                ParamsLong.Add("PostType", value)
             End Try
             _postType = value
         End Set
