@@ -53,7 +53,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsLong("Side").Value = Value
             Catch
-                ParamsLong.Add("Side", SideDefault)
+                ParamsLong.Add("Side", Value)
             End Try
             _side = Value
         End Set
@@ -72,7 +72,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsLong("Face").Value = Value
             Catch
-                ParamsLong.Add("Face", FaceDefault)
+                ParamsLong.Add("Face", Value)
             End Try
             _face = Value
         End Set
@@ -91,7 +91,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsLong("GuiderailType").Value = Value
             Catch
-                ParamsLong.Add("GuiderailType", GuiderailTypeDefault)
+                ParamsLong.Add("GuiderailType", Value)
             End Try
             _guiderailType = Value
         End Set
@@ -110,7 +110,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsDouble("HorizontalOffset").Value = Value
             Catch
-                ParamsDouble.Add("HorizontalOffset", HorizontalOffsetDefault)
+                ParamsDouble.Add("HorizontalOffset", Value)
             End Try
             _horizontalOffset = Value
         End Set
@@ -129,7 +129,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsDouble("HandrailHeight").Value = Value
             Catch
-                ParamsDouble.Add("HandrailHeight", HandrailHeightDefault)
+                ParamsDouble.Add("HandrailHeight", Value)
             End Try
             _handrailHeight = Value
         End Set
@@ -148,7 +148,7 @@ Public Class PELTELINPipeGuiderail
             Try
                 ParamsDouble("TopRailHeight").Value = Value
             Catch
-                ParamsDouble.Add("TopRailHeight", TopRailHeightDefault)
+                ParamsDouble.Add("TopRailHeight", Value)
             End Try
             _topRailHeight = Value
         End Set
