@@ -2,6 +2,7 @@ Public Class OpenDBedit
     Implements Autodesk.AutoCAD.Runtime.IExtensionApplication
     Public Shared processID As Integer
     Public Shared processName As String
+    Private Shared launchedProcesses As New List(Of Process)
 
     ' Launch the database editor
     <Autodesk.AutoCAD.Runtime.CommandMethod("OpenDBedit", Autodesk.AutoCAD.Runtime.CommandFlags.Session)> _
@@ -20,7 +21,9 @@ Public Class OpenDBedit
         Try
             ' The host process name is passed to the editor as its only argument.
             Proc = Diagnostics.Process.Start(dllFolderPath, Process.GetCurrentProcess.ProcessName)
-            processID = Proc.Id 'For killing this process when acad is closing
+            processID = Proc.Id
+            launchedProcesses.Add(Proc)
+            RemoveHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.QuitWillStart, AddressOf AcadQuiting
             AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.QuitWillStart, AddressOf AcadQuiting
         Catch ex As System.Exception
             MsgBox("Unable to launch ZennoRio from location: " & dllFolderPath & vbLf & ex.Message, MsgBoxStyle.Exclamation)
@@ -28,18 +31,20 @@ Public Class OpenDBedit
     End Sub
 
     ''' <summary>
-    ''' Runs on QuitWillStart and kills only the process whose Id was stored at the last launch.
+    ''' Runs on QuitWillStart and kills the editor processes started by this command that are still running.
     ''' </summary>
     Public Shared Sub AcadQuiting()
         Try
             Dim processList As New List(Of String)
-            Dim procs() As Process = Process.GetProcesses()
-            For Each proc As Process In procs
-                If proc.Id = processID Then
-                    proc.Kill()
-                End If
+            For Each proc As Process In launchedProcesses
+                Try
+                    If Not proc.HasExited Then
+                        proc.Kill()
+                    End If
+                Catch ex As System.Exception
+                End Try
             Next
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
 
         End Try
     End Sub
