@@ -201,13 +201,6 @@ Public Class formEditAdd
                     .Rows.Insert(.SelectedRows(0).Index, values)
                 Next
                 Dim iRowIndex As Integer = .SelectedRows(0).Index
-                For Each row As DataGridViewRow In CopyRows
-                    Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(iRowIndex))
-                    Catch ex As Exception
-
-                    End Try
-                Next
                 .SelectedRows(0).Selected = False
                 iRowIndex = .CurrentRow.Index - CopyRows.Count
                 For Each row As DataGridViewRow In CopyRows
