@@ -153,7 +153,9 @@ Public Class formMain
         Next
         UpdatePayItemListviewEMX(Update:=True)
 
-        ListViewPayItemsEMX.EnsureVisible(TopItem)
+        If TopItem < ListViewPayItemsEMX.Items.Count Then
+            ListViewPayItemsEMX.EnsureVisible(TopItem)
+        End If
     End Sub
 
     Private Sub Search()
@@ -168,7 +170,7 @@ Public Class formMain
                 For Each PayItem In FoundCategory.PayItemList
                     ' Exact text match. The loop does not stop, so every duplicate number is
                     ' selected.
-                    If PayItem.ea.PayItem = ToolStripTextBoxPayItemSearch.Text Then
+                    If PayItem IsNot Nothing AndAlso PayItem.ea.PayItem = ToolStripTextBoxPayItemSearch.Text Then
                         Dim LI = PayItem.ea.ListViewItemOriginal
                         LI.EnsureVisible()
                         LI.Selected = True
@@ -269,6 +271,9 @@ Public Class formMain
         Dim MenuItem As ToolStripItem = CType(sender, ToolStripItem)
         ' The menu text is the full path as stored.
         LoadEntityManagerDB(MenuItem.Text)
+        frmMain.ToolStripTextBoxPayItemSearch.Enabled = True
+        frmMain.ToolStripTextBoxPayItemSearch.AutoCompleteCustomSource = PayitemsAutoCompleteEMX
+        frmMain.ToolStripStatusLabel1.Text = "Pay Item Data read from - " & PayitemDBEntityManager.Filename
     End Sub
 
     Private Sub SaveToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SaveToolStripMenuItem.Click
