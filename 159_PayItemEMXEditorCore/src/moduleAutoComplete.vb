@@ -36,8 +36,8 @@ Module moduleAutoComplete
     Public ComputeDescriptionsAutoCompleteAEC As AutoCompleteStringCollection
 
     ''' <summary>
-    ''' Any exception, including a list that is still Nothing, is caught here, so the lists stay
-    ''' filled only as far as the loop got.
+    ''' Any exception, including a list that is still Nothing, is passed on to the caller, and the
+    ''' lists stay filled only as far as the loop got.
     ''' </summary>
     Public Sub LoadAutoCompleteListsAEC()
         Try
@@ -76,6 +76,7 @@ Module moduleAutoComplete
                 ComputeDescriptionsAutoCompleteAEC.Add(desc)
             Next
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
