@@ -126,12 +126,14 @@ Module moduleMain
         ' carry over.
         BlockLibraryPairs = New SortedList
         Dim newnode As New TreeNode
+        If PayitemDBEntityManager.Categories Is Nothing = False Then
         For Each cat In PayitemDBEntityManager.Categories
             newnode = frmMain.TreeViewCategories.Nodes.Add(cat.Title)
 
             newnode.Tag = New category(cat, getPayItemList(cat.PayItems, newnode))
             RecurseCategories(cat, newnode)
         Next
+        End If
         PayitemDBEntityManager.SaveSHA()
         UpdateRecentFileList(name)
         LoadAutoCompleteListsEMX()
