@@ -309,15 +309,15 @@ Public Class BraneRo
                 BarrierPoint(5) = Points.Add(BarrierPoint(0).Offset, BarrierPoint(4).Elevation, FDOTSAUtilities.FormatCodes(PointCode, ","))
 
                 ' Add links
-                BarrierLink(0) = Links.Add(BarrierPoint(0), BarrierPoint(1), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
+                BarrierLink(0) = Links.Add(BarrierPoint(0), BarrierPoint(1), FDOTSAUtilities.FormatCodes(If(FootingDepth = 0, BottomLinkCode, LinkCodeDefault), ","))
                 BarrierLink(1) = Links.Add(BarrierPoint(1), BarrierPoint(2), FDOTSAUtilities.FormatCodes(TopLinkCode, ","))
                 BarrierLink(2) = Links.Add(BarrierPoint(2), BarrierPoint(3), FDOTSAUtilities.FormatCodes(TopLinkCode, ","))
                 BarrierLink(3) = Links.Add(BarrierPoint(3), BarrierPoint(4), FDOTSAUtilities.FormatCodes(TopLinkCode, ","))
                 BarrierLink(4) = Links.Add(BarrierPoint(4), BarrierPoint(5), FDOTSAUtilities.FormatCodes(TopLinkCode, ","))
-                ' With no footing, the bottom code goes on the closing link from point 5 to point
-                ' 0, the vertical face above the origin.
+                ' With no footing, the bottom code goes on the base link from point 0 to point 1.
+                ' The closing link from point 5 to point 0 is the vertical face above the origin.
                 If FootingDepth = 0 Then
-                    BarrierLink(5) = Links.Add(BarrierPoint(5), BarrierPoint(0), FDOTSAUtilities.FormatCodes(BottomLinkCode, ","))
+                    BarrierLink(5) = Links.Add(BarrierPoint(5), BarrierPoint(0), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
                     Dim BarrierShape As Shape = Shapes.Add(BarrierLink, FDOTSAUtilities.FormatCodes(BarrierShapeCode, ","))
                 Else
                     BarrierLink(5) = Links.Add(BarrierPoint(5), BarrierPoint(0), FDOTSAUtilities.FormatCodes(LinkCodeDefault, ","))
