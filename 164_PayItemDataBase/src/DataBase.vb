@@ -121,7 +121,7 @@ Public Class PayitemCategory
 
                 ' Only pay items under Category elements reach the shared lists. PayItem elements
                 ' placed directly under the root are never added.
-                rc.RecurseCategories(rc.Categories)
+                If rc.Categories IsNot Nothing Then rc.RecurseCategories(rc.Categories)
                 Return rc
             End Using
         Catch ex As FileNotFoundException
