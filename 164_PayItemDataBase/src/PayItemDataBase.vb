@@ -200,8 +200,8 @@ Public Class GEOPayItems
                 Return udefs.getComputeMethod(formula)
             Else
                 'split at separator ':' or assignment operator ':='
-                unit = formula.Split(sep)(0)
-                ' The unit is the text before the first ':' or '=', not trimmed, and is
+                unit = formula.Split(sep)(0).Trim()
+                ' The unit is the text before the first ':' or '=', trimmed, and is
                 ' compared upper-cased against the cases below.
                 Select Case unit.ToUpper
                     'units to check/translate
