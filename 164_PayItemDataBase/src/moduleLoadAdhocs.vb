@@ -55,7 +55,7 @@ Module moduleLoadAdhocs
                                 ' The first token names a compute method and the remaining tokens
                                 ' fill its variables in order. For example, "AREA:10:5" with
                                 ' "Q=L*W" gives ("l","10") and ("w","5"). If there are fewer
-                                ' values than variables, an index error ends the whole build.
+                                ' values than variables, the extra variables get no pair.
                                 If InStr(aName, ":") > 0 Or InStr(aName, "=") > 0 Then
                                     Dim sep As Char() = ":=*+-/{}[]()".ToCharArray
                                     Dim sepObjs As String() = aName.Split(sep, StringSplitOptions.RemoveEmptyEntries)
@@ -63,6 +63,7 @@ Module moduleLoadAdhocs
                                         Dim g = getComputeMethodVariables(udefs.getComputeMethod(sepObjs(0)))
                                         Dim n = 1
                                         For Each gName In g
+                                            If n >= sepObjs.Length Then Exit For
                                             CType(Parms.Item(aParm.Key), List(Of NameValuePair)).Add(New NameValuePair(gName, sepObjs(n)))
                                             n = n + 1
                                         Next
