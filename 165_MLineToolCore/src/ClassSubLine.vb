@@ -13,8 +13,8 @@ Public Class classSubLine
     Private _offset As Double
     Public Property Name As String
         Get
-            If _name IsNot String.Empty Then Return _name
-            If _layer IsNot String.Empty Then Return _layer
+            If Not String.IsNullOrEmpty(_name) Then Return _name
+            If Not String.IsNullOrEmpty(_layer) Then Return _layer
             Return _name
         End Get
         Set(value As String)
