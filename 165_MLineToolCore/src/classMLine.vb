@@ -294,6 +294,7 @@ Public Class classMLine
         Dim initialCount As Integer = exCol.Count + 1
 
         Dim lastVertex As Point3d = initialEdge.EndPoint
+        If initialEdge IsNot c Then initialEdge.Dispose()
 
         ' Loop through, until we've added them all
         While exCol.Count > 0 And exCol.Count < initialCount
@@ -322,10 +323,14 @@ Public Class classMLine
 
                     ' Remove the edge and bail off the for loop
                     exCol.Remove(edge)
+                    If edge IsNot c Then edge.Dispose()
                     Exit For
                 End If
             Next
         End While
+        For Each leftEdge As DBObject In exCol
+            If leftEdge IsNot c Then leftEdge.Dispose()
+        Next
 
         ' Ensure we have a correct start and end point
         Dim startPoint As Point3d
@@ -350,6 +355,7 @@ Public Class classMLine
         ' mean one point sits on an end, so the piece touching that end is kept. One piece means
         ' nothing was cut.
         Dim splitColl As DBObjectCollection = pline.GetSplitCurves(trimPoints)
+        Dim wholePline As Polyline = pline
         If splitColl.Count = 3 Then
             pline = CType(splitColl(1), Polyline)
         Else
@@ -365,6 +371,11 @@ Public Class classMLine
                 pline = CType(splitColl(0), Polyline)
             End If
         End If
+
+        For Each piece As DBObject In splitColl
+            If piece IsNot pline Then piece.Dispose()
+        Next
+        If wholePline IsNot pline Then wholePline.Dispose()
 
         Return pline
     End Function
@@ -387,7 +398,7 @@ Public Class classMLine
             Return ePoint
         End If
         Dim rtnDict = ParseStriping(l)
-        If IsNothing(rtnDict) Then
+        If IsNothing(rtnDict) OrElse rtnDict.Count = 0 Then
             Return ePoint
         End If
 
@@ -531,6 +542,12 @@ Public Class classMLine
 
                 If posCurves.Count > 1 Or negCurves.Count > 1 Then
                     ed1.WriteMessage(vbCrLf & "More than one positive or negitive offset curve found.")
+                    For Each extra As DBObject In posCurves
+                        extra.Dispose()
+                    Next
+                    For Each extra As DBObject In negCurves
+                        extra.Dispose()
+                    Next
                     Return Nothing
                 End If
 
@@ -566,10 +583,12 @@ Public Class classMLine
                 If posDist < negDist Then
                     offset = offset
                     side = "+"
+                    If negCurve IsNot Nothing Then negCurve.Dispose()
                     Return posCurve
                 Else
                     offset = -offset
                     side = "-"
+                    If posCurve IsNot Nothing Then posCurve.Dispose()
                     Return negCurve
                 End If
             Else
