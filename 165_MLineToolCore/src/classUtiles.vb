@@ -128,6 +128,7 @@ Public Class classUtiles
             Dim paperSizeName As String = "VGA (640.00 x 480.00 Pixels)"
 
 
+            Try
             Using tr As Transaction = db.TransactionManager.StartTransaction()
                 Dim btr As BlockTableRecord = tr.GetObject(db.CurrentSpaceId, OpenMode.ForRead)
                 Dim acLayout As Layout = tr.GetObject(btr.LayoutId, OpenMode.ForRead)
@@ -219,6 +220,15 @@ Public Class classUtiles
 
                 tr.Commit()
             End Using
+            Catch
+                'Delete the temporary line
+                Using trErase As Transaction = db.TransactionManager.StartTransaction()
+                    Dim tmpPlotLine As Line = TryCast(trErase.GetObject(plotLineObjId, OpenMode.ForWrite), Line)
+                    tmpPlotLine.Erase()
+                    trErase.Commit()
+                End Using
+                Throw
+            End Try
 
             Return Image.FromFile(imagePath)
         End If
