@@ -16,6 +16,7 @@ Public Class classXData
     Public Function CopyResultBufferToXData(ByVal rb As ResultBuffer, ByVal ObjectIDs() As ObjectId,
                                             Optional ByVal doc As Autodesk.AutoCAD.ApplicationServices.Document = Nothing) As Boolean
         CopyResultBufferToXData = False
+        If doc Is Nothing Then doc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
 
         'Use this method instead of interface locking, as the interface method is non-Cancelable
 
