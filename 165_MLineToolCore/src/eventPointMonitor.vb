@@ -113,12 +113,13 @@ Public Class eventPointMonitor
                 Try
                     'if this is an alignment, get the location along its up/down
                     If bAlign Then
+                        Try
                         Dim station As Double = 0
                         Dim offset As Double = 0
                         CurveEntity.StationOffset(retPoint.X, retPoint.Y, station, offset)
                         ' The plus sign is a literal in the format. For example, 1234.5 gives
-                        ' "12+34.5".
-                        Dim strStation As String = station.ToString("00+##.##")
+                        ' "12+34.50".
+                        Dim strStation As String = station.ToString("00+00.00")
 
                         Dim txt As New DBText()
                         txt.SetDatabaseDefaults()
@@ -130,6 +131,8 @@ Public Class eventPointMonitor
                         ' object is disposed right after drawing.
                         e.Context.DrawContext.Geometry.Draw(txt)
                         txt.Dispose()
+                        Catch
+                        End Try
                     End If
 
                     'Point to Point Line
