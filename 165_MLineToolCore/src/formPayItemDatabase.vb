@@ -39,6 +39,7 @@ Public Class formPayItemDatabase
             ' asked to locate the file.
             If Not (key Is Nothing) Then
                 dbFilePath = key.GetValue("Custom")
+                key.Close()
             End If
 
             If File.Exists(dbFilePath) Then
@@ -58,6 +59,7 @@ Public Class formPayItemDatabase
                             key = Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ZalroRa\Database")
                         End If
                         key.SetValue("Custom", openFileDialog.FileName())
+                        key.Close()
                     Else
                         MessageBox.Show("No project payitem database found.  " &
                                                "Please run Entity Manager to create and save the project payitem database",
