@@ -71,10 +71,9 @@ Public Class formSubLine
     End Sub
 
     Private Sub buttonAdd_Click(sender As Object, e As EventArgs) Handles buttonAdd.Click
+        ' Validation runs before Try, so an invalid offset leaves the form open for correction.
+        If Not ValidateForm() Then Exit Sub
         Try
-            ' Exit Sub still runs Finally, so an invalid offset closes the form without an OK
-            ' result.
-            If Not ValidateForm() Then Exit Sub
 
             Dim subline As New classSubLine
 
@@ -107,8 +106,8 @@ Public Class formSubLine
     End Sub
 
     Private Sub buttonEdit_Click(sender As Object, e As EventArgs) Handles buttonEdit.Click
+        If Not ValidateForm() Then Exit Sub
         Try
-            If Not ValidateForm() Then Exit Sub
 
             Dim subline As New classSubLine
 
@@ -177,10 +176,11 @@ Public Class formSubLine
                 MessageBox.Show($"Selected payitem's layer not found in drawing.  Please add the layer to the drawing.")
             End If
 
-            ' The layer stays locked to the pay item's choice even when no matching layer was
+            ' The layer is locked to the pay item's choice only when a matching layer was
             ' found.
-            comboBoxLayers.Enabled = False
+            comboBoxLayers.Enabled = Not foundLayer
         End If
+        pickform.Dispose()
 
     End Sub
     'Converts offset textbox to decimal when textbox loses focus.
