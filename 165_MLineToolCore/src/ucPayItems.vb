@@ -25,6 +25,7 @@ Public Class ucPayItems
             Dim projpayDBpath As String = String.Empty
             If regKey IsNot Nothing Then
                 projpayDBpath = CStr(regKey.GetValue("Custom"))
+                regKey.Close()
             End If
             ' A missing key or value leaves no usable path, so File.Exists fails and the user is
             ' asked for the file.
@@ -46,6 +47,7 @@ Public Class ucPayItems
 
                         End If
                         regKey.SetValue("Custom", openDlg.FileName)
+                        regKey.Close()
 
                     Else
                         MessageBox.Show("No project payitem database found.  Please run Entity Manager to create and save the project payitem database", "No project payitem database found", MessageBoxButtons.OK, MessageBoxIcon.Warning)
