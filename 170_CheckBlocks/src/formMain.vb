@@ -198,12 +198,12 @@ Public Class formMain
             ' Each entry pairs a library name with its block names. The Value is converted to
             ' List(Of String) on assignment and throws if it holds another type.
             For Each kvp As DictionaryEntry In slKnownBlocks
-                sw.WriteLine("  <Library Name=" & Chr(34) & kvp.Key & Chr(34) & " >")
+                sw.WriteLine("  <Library Name=" & Chr(34) & System.Security.SecurityElement.Escape(CStr(kvp.Key)) & Chr(34) & " >")
                 sw.WriteLine("      <Blocks>")
 
                 Dim lst As List(Of String) = kvp.Value
                 For Each blkname As String In lst
-                    sw.WriteLine("          <Block Name=" & Chr(34) & blkname & Chr(34) & " />")
+                    sw.WriteLine("          <Block Name=" & Chr(34) & System.Security.SecurityElement.Escape(blkname) & Chr(34) & " />")
                 Next
 
                 sw.WriteLine("      </Blocks>")
