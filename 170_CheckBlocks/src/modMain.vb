@@ -104,8 +104,8 @@ Module modMain
                     strSourceCellLibrary = strLine.Split(",")(2)
                     ' Only distinct names are kept, so the reverse compare tests each name once.
                     If Not AxiomDumpAllCells.Contains(strSourceCellName) Then AxiomDumpAllCells.Add(strSourceCellName)
-                Catch ex As Exception
-
+                Catch ex As System.Exception
+                    Continue Do
                 End Try
                 FoundMatch = False
                 If slKnownBlocks.Contains(strFileName) AndAlso CType(slKnownBlocks(strFileName), List(Of String)).Contains(strSourceCellName) Then
@@ -515,7 +515,9 @@ Module modMain
             Next cat
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            MsgBox("Exception in: " & MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
         Catch ex As System.Exception
+            MsgBox("Exception in: " & MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
         End Try
     End Sub
 
@@ -633,9 +635,9 @@ Module modMain
             srBlocks.WriteLine("All Blocks in Subject Libraries")
             srBlocks.WriteLine(",Block Names,,In Library,Status")
             Try
-                For Each strLibrary As String In bList
-                    ' The SortedList indexer returns Nothing for an unknown key. Only library text
-                    ' equal to a key in slKnownBlocks produces output.
+                For Each strLibrary As String In bList.ConvertAll(Function(l) l.ToLower).Distinct()
+                    ' The SortedList indexer returns Nothing for an unknown key. Each library is
+                    ' taken once, in lower case like the keys in slKnownBlocks.
                     Dim bln As List(Of String) = TryCast(slKnownBlocks(strLibrary), List(Of String))
                     If bln IsNot Nothing Then
                         ' This sorts the list held in slKnownBlocks itself, so later passes see it
