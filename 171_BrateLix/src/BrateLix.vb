@@ -47,7 +47,7 @@ Public Class BrateLix
         ' PadDepth and PadWidth are registered with literal values. PadDepthDefault and
         ' PadWidthDefault are used only as fallbacks in DrawImplement.
         paramsDouble.Add("PadDepth", 0.6667)
-        paramsDouble.Add("PadWidth", 1.0)
+        paramsDouble.Add("PadWidth", 3.5)
         Dim paramsString As ParamStringCollection = corridorState.ParamsString
         paramsString.Add("WallPointCode", Codes.RWall.Code)
         paramsString.Add("WallLinkCode", Codes.RWall.Code)
@@ -298,14 +298,14 @@ Public Class BrateLix
             Try
                 Dim wallConnectSurfaceTarget As Autodesk.AutoCAD.DatabaseServices.ObjectId = paramsSurface.Value("WallConnectionSurface")
 
-                ' The connection surface is sampled at origin + wallTopWidth for location 1, at
-                ' the origin for location 2, and at origin + wallTopWidth / 2 otherwise.
+                ' The connection surface is sampled at origin + wallTopWidth * mult for location 1,
+                ' at the origin for location 2, and at origin + wallTopWidth / 2 * mult otherwise.
                 If location = 1 Then
-                    FDOTSAUtilities.CalcElevationOnSurface(wallConnectSurfaceTarget, alignId, corridorState.CurrentStation, pimWallOrigin.Offset + wallTopWidth, targetWallConnectSurfaceElev)
+                    FDOTSAUtilities.CalcElevationOnSurface(wallConnectSurfaceTarget, alignId, corridorState.CurrentStation, pimWallOrigin.Offset + wallTopWidth * mult, targetWallConnectSurfaceElev)
                 ElseIf location = 2 Then
                     FDOTSAUtilities.CalcElevationOnSurface(wallConnectSurfaceTarget, alignId, corridorState.CurrentStation, pimWallOrigin.Offset, targetWallConnectSurfaceElev)
                 Else
-                    FDOTSAUtilities.CalcElevationOnSurface(wallConnectSurfaceTarget, alignId, corridorState.CurrentStation, pimWallOrigin.Offset + wallTopWidth / 2, targetWallConnectSurfaceElev)
+                    FDOTSAUtilities.CalcElevationOnSurface(wallConnectSurfaceTarget, alignId, corridorState.CurrentStation, pimWallOrigin.Offset + wallTopWidth / 2 * mult, targetWallConnectSurfaceElev)
                 End If
                 targetWallConnectSurfaceElev = targetWallConnectSurfaceElev - baseHeight
                 wallConnectSurfaceElevationFound = True
@@ -331,7 +331,7 @@ Public Class BrateLix
             If wallTopElevationFound And Not wallBottomElevationFound And Not wallConnectSurfaceElevationFound Then
                 y2 = targetWallTopElev - wallCopingCover
                 y3 = y2 - wallHeight
-                y4 = targetWallConnectSurfaceElev - groundCover
+                y4 = y3 - groundCover
             ElseIf wallTopElevationFound And wallBottomElevationFound And Not wallConnectSurfaceElevationFound Then
                 y2 = targetWallTopElev - wallCopingCover
                 y4 = targetWallBottomElev
@@ -392,8 +392,8 @@ Public Class BrateLix
                 y2 = y3 + wallHeight
                 y4 = y3 - groundCover
             End If
-            ' Whichever location 2 case ran, y2 is lowered here by the coping cover.
-            y2 = y2 - wallCopingCover
+            ' Unless a top-of-wall target already lowered it, y2 is lowered here by the coping cover.
+            If Not wallTopElevationFound Then y2 = y2 - wallCopingCover
         End If
 
         ' The elevations must run top, face connection, bottom from high to low. A conflict
@@ -438,22 +438,22 @@ Public Class BrateLix
             ' Location 1 puts the wall between the origin and wallTopWidth * mult, with the top
             ' split at its midpoint. The pad reaches one overhang past each face.
             wallPoints(0) = points.Add(y5, y2, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
-            wallPoints(1) = points.Add(wallPoints(0).Offset + wallTopWidth / 2 * mult, wallPoints(0).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(2) = points.Add(wallPoints(1).Offset + wallTopWidth / 2 * mult, wallPoints(1).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(3) = points.Add(wallPoints(2).Offset, y3, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(4) = points.Add(wallPoints(3).Offset, y4, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(5) = points.Add(wallPoints(4).Offset - wallTopWidth * mult, wallPoints(4).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
+            wallPoints(1) = points.Add(wallPoints(0).Offset + wallTopWidth / 2 * mult, wallPoints(0).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(2) = points.Add(wallPoints(1).Offset + wallTopWidth / 2 * mult, wallPoints(1).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(3) = points.Add(wallPoints(2).Offset, y3, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(4) = points.Add(wallPoints(3).Offset, y4, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(5) = points.Add(wallPoints(4).Offset - wallTopWidth * mult, wallPoints(4).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
             padPoints(0) = points.Add(wallPoints(5).Offset - (padWidth / 2 - wallTopWidth / 2) * mult, wallPoints(5).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
         Else
             ' The remaining locations start at the surface connection elevation on pimBaseLine's
             ' offset. The ring runs down to y4, out by wallTopWidth * mult, up, then back in two
             ' half-width steps that close on the start offset.
-            wallPoints(0) = points.Add(pimBaseLine.Offset, targetWallConnectSurfaceElev, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(1) = points.Add(wallPoints(0).Offset, y4, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(2) = points.Add(wallPoints(1).Offset - wallTopWidth * mult * -1, wallPoints(1).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(3) = points.Add(wallPoints(2).Offset, y2 - wallCopingCover, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(4) = points.Add(wallPoints(3).Offset + wallTopWidth / 2 * mult * -1, wallPoints(3).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
-            wallPoints(5) = points.Add(wallPoints(4).Offset + wallTopWidth / 2 * mult * -1, wallPoints(4).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
+            wallPoints(0) = points.Add(pimBaseLine.Offset, targetWallConnectSurfaceElev, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(1) = points.Add(wallPoints(0).Offset, y4, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(2) = points.Add(wallPoints(1).Offset - wallTopWidth * mult * -1, wallPoints(1).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(3) = points.Add(wallPoints(2).Offset, y2, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(4) = points.Add(wallPoints(3).Offset + wallTopWidth / 2 * mult * -1, wallPoints(3).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
+            wallPoints(5) = points.Add(wallPoints(4).Offset + wallTopWidth / 2 * mult * -1, wallPoints(4).Elevation, FDOTSAUtilities.FormatCodes(wallPointCode, ","))
             padPoints(0) = points.Add(wallPoints(0).Offset - (padWidth / 2 - wallTopWidth / 2) * mult, wallPoints(2).Elevation, FDOTSAUtilities.FormatCodes(padPointCode, ","))
         End If
 
