@@ -9,6 +9,12 @@ Public Class FrmReplaceCell
 
     End Sub
 
+    Private Sub FrmReplaceCell_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        ' The cell maintenance dialog is modeless, so the chosen cell is read when the form regains focus.
+        TextBox2.Text = Bentley.MstnPlatformNET.Settings.CellName
+        TextBox2.Refresh()
+    End Sub
+
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         Dim cfile As String = Utilities.ComApp.ActiveDesignFile.Name
         Dim ccell As String = TextBox2.Text
