@@ -604,12 +604,13 @@ Public Class GraphicsPlane
             xShift = wOriginX - (extDeltaX / 2)
             yShift = wExtentsY + (extDeltaY / 2)
         Else
-            originX = wOriginX
+            Dim extDeltaXH As Double = wWidth / HeightFactor - deltaX
+            originX = wOriginX - (extDeltaXH / 2)
             originY = wOriginY
-            extentsX = wExtentsX
+            extentsX = wExtentsX + (extDeltaXH / 2)
             extentsY = wExtentsY
 
-            xShift = wOriginX
+            xShift = wOriginX - (extDeltaXH / 2)
             yShift = wExtentsY
         End If
     End Sub
@@ -801,6 +802,8 @@ Public Class GraphicsPlane
         Dim toColor As SolidBrush = getCustomColor(elevation, vExtents, False, True)
         Dim boundingPen As New Pen(toColor)
         elementGraphics.DrawLine(boundingPen, startX, startY, endX, endY)
+        boundingPen.Dispose()
+        toColor.Dispose()
     End Sub
 #End Region
 
@@ -1385,7 +1388,7 @@ Public Class GraphicsPlane
 
     ' original code in delphi dxGDI+ demo.
     Public Shared Function HSL2RGB(ByVal h As Double, ByVal sl As Double, ByVal l As Double) As ColorRGB
-        ' h is a fraction of the colour circle, from 0 to below 1, and each sextant covers 60
+        ' h is a fraction of the colour circle, from 0 to 1 (1 is 0 again), and each sextant covers 60
         ' degrees. With sl and l both 0.5, v is 0.75 and m is 0.25, so hue 0 gives (191, 64, 64).
         Dim v As Double
         Dim r, g, b As Double
@@ -1408,7 +1411,7 @@ Public Class GraphicsPlane
             mid1 = m + vsf
             mid2 = v - vsf
             Select Case (sextant)
-                Case 0
+                Case 0, 6
                     r = v
                     g = mid1
                     b = m
@@ -1902,6 +1905,8 @@ Public Class GraphicsPlane
     ''' Clear all images stored in element Bitmap
     ''' </summary>
     Public Sub ClearAll()
+        If elementGraphics IsNot Nothing Then elementGraphics.Dispose()
+        If elementBit IsNot Nothing Then elementBit.Dispose()
         ' Creates the DrawingElement bitMap with the correct width and height
         elementBit = New Bitmap(Me.Width, Me.Height - toolBarZoom.Height)
         ' Retrieves the Graphics object for the bitMap that will be used for all drawing.
@@ -2108,9 +2113,12 @@ Public Class GraphicsPlane
                 Case CommandState.ZOOMDYNAMIC
                     pnts = getRectanglePoints()
                     ' The pixel corners go through the Integer overload, which converts them to
-                    ' world coordinates and appends the view to viewArray.
-                    setWindowCoords(pnts(0), pnts(1), pnts(2), pnts(3))
-                    RedrawAll()
+                    ' world coordinates and appends the view to viewArray. The width sets the scale,
+                    ' so a click or a drag with no width leaves the view as it is.
+                    If pnts(2) > pnts(0) Then
+                        setWindowCoords(pnts(0), pnts(1), pnts(2), pnts(3))
+                        RedrawAll()
+                    End If
                 Case CommandState.ZOOMCENTER
                     ZoomCenter(e)
                     RedrawAll()
