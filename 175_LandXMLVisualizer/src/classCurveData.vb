@@ -105,7 +105,7 @@ Public Class classCurveData
     Public Property LengthOut() As Double
         Get
             If (_lengthOut = 0) Then
-                Return _length / 2
+                Return Me.Length / 2
             End If
             Return _lengthOut
         End Get
