@@ -44,6 +44,7 @@ Public Class fromPenStyles
         End With
 
         e.Graphics.DrawLine(MyPen, pntStart, pntEnd)
+        MyPen.Dispose()
 
     End Sub
 
@@ -73,7 +74,7 @@ Public Class fromPenStyles
             If InStr(e.ToString, "active", CompareMethod.Text) > 0 Then Continue For
             ' These filters match substrings, ignoring case, so any colour whose name contains a
             ' word is dropped too.
-            If InStr(e.ToString, "black", CompareMethod.Text) > 0 Then Continue For
+            If InStr(e.ToString, "black", CompareMethod.Text) > 0 AndAlso e.ToString <> "Black" Then Continue For
             If InStr(e.ToString, "button", CompareMethod.Text) > 0 Then Continue For
             If InStr(e.ToString, "gradient", CompareMethod.Text) > 0 Then Continue For
             If InStr(e.ToString, "menu", CompareMethod.Text) > 0 Then Continue For
@@ -145,6 +146,7 @@ Public Class fromPenStyles
             .Width = ComboBoxWeight.SelectedItem
             .DashStyle = ComboBoxDashType.SelectedItem
         End With
+        MyPen.Dispose()
 
         StyleDisplayPanel.Refresh()
 
