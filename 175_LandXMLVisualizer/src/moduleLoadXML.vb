@@ -65,8 +65,8 @@ Module moduleLoadXML
 
             ' Load file contents 
             Dim srFile As New System.IO.FileStream(sfilename, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.None, 9024, False)
-            ' A load or parse failure ends this inner block with no message. The stream is still
-            ' closed, and the views are still reset with whatever was loaded.
+            ' A load or parse failure ends this inner block and is logged and shown on the status
+            ' bar. The stream is still closed, and the views are still reset with whatever was loaded.
             Try
                 xDoc.Load(srFile)
                 xDoc.Normalize()
@@ -104,7 +104,8 @@ Module moduleLoadXML
                 ' Load all data from the xml array
                 LoadAllLandXML(root)
             Catch ex As Exception
-
+                frmMain.ToolStripStatusLabel1.Text = "Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message
+                WriteLog("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message, True)
             End Try
             srFile.Close()
 
@@ -1677,6 +1678,7 @@ nextNode:
             Dim xlist As XmlNodeList = oCrossSections.ChildNodes
 
             For Each section As XmlNode In oCrossSections.ChildNodes
+                If section.NodeType <> XmlNodeType.Element Then Continue For
                 Dim sectionName As String = section.Name
 
                 attr = section.Attributes.GetNamedItem("name")
@@ -1706,6 +1708,7 @@ nextNode:
                 LastPoint = Nothing
 
                 For Each surfaces As XmlNode In section.ChildNodes
+                    If surfaces.NodeType <> XmlNodeType.Element Then Continue For
                     Dim surfaceName As String = surfaces.Name
 
                     attr = surfaces.Attributes.GetNamedItem("name")
