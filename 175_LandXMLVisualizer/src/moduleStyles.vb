@@ -84,9 +84,10 @@ Module moduleStyles
             End If
             'Load Defaults
             If myPens Is Nothing Then
-                Dim rStream As Stream = _
+                Using rStream As Stream = _
                     Assembly.GetAssembly(frmMain.GetType).GetManifestResourceStream("LandXMLVisualizer.PenStyleConfig.xml")
-                myPens = PenStyles.Read(rStream)
+                    myPens = PenStyles.Read(rStream)
+                End Using
                 WriteLog("Information: Pens Styles read from embedded resource.")
             End If
 
@@ -130,7 +131,13 @@ Module moduleStyles
     Private Function getColor(ByVal pen As PenStylesPen) As System.Drawing.Color
         Try
             ' Falls back to white only when this call throws.
-            Return System.Drawing.Color.FromName(pen.color)
+            Dim c As System.Drawing.Color = System.Drawing.Color.FromName(pen.color)
+            Dim argb As Integer
+            If Not c.IsKnownColor AndAlso _
+               Integer.TryParse(pen.color, Globalization.NumberStyles.HexNumber, Globalization.CultureInfo.InvariantCulture, argb) Then
+                c = System.Drawing.Color.FromArgb(argb)
+            End If
+            Return c
         Catch ex As Exception
             WriteLog("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
         End Try
