@@ -369,7 +369,7 @@ Module module_LoadPlanFeatures
                returnValue &= oIndex.ToString & " "
                'Add the chain to the tree node
                Dim oTreeNode1 As New TreeNode(nodeName, 0, 0) With {.Checked = True}
-               oTreeNode1.Tag = New DictionaryEntry(returnValue, Nothing)
+               oTreeNode1.Tag = New DictionaryEntry(oIndex, Nothing)
                Dim chainTreeNode As TreeNode = oTreeNode1
                For Each cgPoint As DrawPoint In FeaturePointList
                   oTreeNode1 = New TreeNode(cgPoint.PointName & " - " & cgPoint.PointGeometry.ToString) With {.Checked = True}
