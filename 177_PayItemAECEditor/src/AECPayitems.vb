@@ -195,13 +195,13 @@ Public Class AECPayItems
                 .roundUpField = roundUpField
                 If Not Me.AdhocGroup Is Nothing Then
                     .adhocs = New AdhocGroup()
-                    For Each adhoc As GEOPayItems.PayItem.AdhocClass In AdhocGroup.Adhocs
+                    For Each adhoc As GEOPayItems.PayItem.AdhocClass In If(AdhocGroup.Adhocs, New GEOPayItems.PayItem.AdhocClass() {})
                         .AdhocGroup.AddAdhoc(adhoc)
                     Next
                 End If
                 If Not Me.CompositeGroup Is Nothing Then
                     .composites = New CompositeGroup()
-                    For Each composite As CompositeGroup.CompositePayitemItem In CompositeGroup.CompositePayitems
+                    For Each composite As CompositeGroup.CompositePayitemItem In If(CompositeGroup.CompositePayitems, New CompositeGroup.CompositePayitemItem() {})
                         .CompositeGroup.AddCompositeItem(composite)
                     Next
                 End If
