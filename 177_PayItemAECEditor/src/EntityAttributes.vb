@@ -428,7 +428,7 @@ Imports PayItemAECEditor.moduleMain
                 Case Else
                     _computeMethodType = moduleMain.ComputeMethodEnum.Standard
             End Select
-            _attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, CStr(value))
+            _attributes(PayitemCol.ComputeMethodType) = New NameValuePair(PayitemCol.ComputeMethodType.ToString, CStr(ComputeMethodType))
         End Set
     End Property
 
