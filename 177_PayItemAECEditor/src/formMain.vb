@@ -239,7 +239,8 @@ Public Class formMain
                 ToolStripStatusLabel1.Text = "Pay item not found."
             End If
         Catch ex As Exception
-
+            ToolStripStatusLabel1.Text = "Search failed."
+            MsgBox("Exception in: " & System.Reflection.MethodBase.GetCurrentMethod().Name & " Reason: " & ex.Message)
         End Try
     End Sub
 
