@@ -54,7 +54,7 @@ Module moduleAutoComplete
 
 
         Catch ex As Exception
-
+            MsgBox("Autocomplete lists could not be fully loaded: " & ex.Message, MsgBoxStyle.Exclamation)
         End Try
 
     End Sub ' load
