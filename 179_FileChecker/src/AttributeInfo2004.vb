@@ -147,7 +147,7 @@ Public Class AttributeInfo2004
     End Function
 
     ''' <summary>
-    ''' Errors opening or serializing are caught here and not passed to the caller.
+    ''' Errors opening or serializing are passed to the caller.
     ''' </summary>
     Public Sub Write(ByVal fn As String)
         Try
@@ -163,6 +163,7 @@ Public Class AttributeInfo2004
                 objStreamWriter.Close()
             End Try
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
