@@ -39,9 +39,9 @@ Public Class FolderAttributeInfo
             Try
                 Dim di As New DirectoryInfo(ProjectPath)
                 ' The project root keeps its XML at ProjectPath plus its own name. Any other
-                ' folder keeps it inside itself, named after its last segment. This comparison is
-                ' case-sensitive.
-                If Folder = di.Name Then
+                ' folder keeps it inside itself, named after its last segment. This comparison
+                ' ignores case.
+                If String.Compare(Folder, di.Name, True) = 0 Then
                     Return ProjectPath + di.Name + ".xml"
                 Else
                     Dim fi As New FileInfo(Folder)
