@@ -61,8 +61,8 @@ Imports KeySheetFiles
         Dim fai As FolderAttributeInfo
         FolderName = modUtilities.StripSlash(FolderName)
         Try
-            For Each fai In Folders
-                If fai.FolderName.ToLower() = FolderName.ToLower() Then
+            For Each fai In If(Folders, New FolderAttributeInfo() {})
+                If fai.FolderName IsNot Nothing AndAlso fai.FolderName.ToLower() = FolderName.ToLower() Then
                     fai.isLoaded = True
                     Return fai
                 End If
