@@ -29,10 +29,14 @@ Public Class Search
 
         lName = mvarNameFilter
         ' Without regex mode, wildcards and spaces are removed so the filter becomes plain text,
-        ' e.g. " ab*c? " becomes "abc".
+        ' e.g. " ab*c? " becomes "abc". A leading asterisk is kept to mark a contains search.
         If mvarRegExpName = False Then
             lName = lName.Trim.Replace("?", "")
-            lName = lName.Replace("*", "")
+            If lName.StartsWith("*") Then
+                lName = "*" & lName.Replace("*", "")
+            Else
+                lName = lName.Replace("*", "")
+            End If
             lName = lName.Replace(" ", "")
         End If
 
@@ -49,7 +53,7 @@ Public Class Search
 
         ' Leading and trailing spaces in the search text are never searched for.
         lText = mvarTextFilter.Trim
-        If mvarCaseSensitive = False Then
+        If mvarCaseSensitive = False AndAlso mvarRegExpText = False Then
             lText = lText.ToLower
         End If
 
@@ -82,7 +86,7 @@ Public Class Search
         End If
 
         Try
-            rgxp = New System.Text.RegularExpressions.Regex(filter)
+            If mvarRegExpName = True Then rgxp = New System.Text.RegularExpressions.Regex(filter)
         Catch ex As Exception
             MsgBox("Regular expression exception. Reason: " & ex.Message)
             fNameFilter = colNewSearch
@@ -105,14 +109,13 @@ Public Class Search
             Application.DoEvents()
 
             If mvarRegExpName = True Then
-                m = rgxp.Match(lstr)
+                m = rgxp.Match(lstr.ToLower)
                 If m.Success Then
                     colNewSearch.Add(lFile)
                 End If
             Else
                 If Mid(filter, 1, 1) = "*" Then
-                    filter = Mid(filter, 2)
-                    If InStr(lstr, filter, CompareMethod.Text) Then
+                    If InStr(lstr, Mid(filter, 2), CompareMethod.Text) Then
                         colNewSearch.Add(lFile)
                     End If
                 Else
@@ -180,9 +183,9 @@ Public Class Search
                     colNewSearch.Add(lFile)
                 End If
             Else
-                ' The extension only has to occur somewhere in the filter text, e.g. ".vb" is
-                ' found in ".cs;.vb". Files without an extension never pass.
-                If lstr <> "" AndAlso InStr(filter, lstr, CompareMethod.Text) Then
+                ' The extension must equal one of the entries in the filter text, e.g. ".vb" is
+                ' found in ".cs,.vb" or ".cs;.vb". Files without an extension never pass.
+                If lstr <> "" AndAlso InStr("," & filter.Replace(";", ",") & ",", "," & lstr & ",", CompareMethod.Text) Then
                     colNewSearch.Add(lFile)
                 End If
             End If
@@ -219,6 +222,14 @@ Public Class Search
                 colFPResults.Add(x)
             Next
         Else
+            If mvarRegExpText = True Then
+                Try
+                    Dim rgxp As New System.Text.RegularExpressions.Regex(filter)
+                Catch ex As Exception
+                    MsgBox("Regular expression exception. Reason: " & ex.Message)
+                    Return colFPResults
+                End Try
+            End If
             For Each fname As String In files
                 If StopProcessing Then
                     Return New Collection
