@@ -337,7 +337,7 @@ Partial Public Class frmMain
         Dim CommentFile As New FileInfo(System.IO.Path.Combine(ProjectPath, "FileChecker.cmt"))
 
         ' Comments are loaded before LoadProject, so lists filled during loading can pick them up.
-        If Not CommentsImported And CommentFile.Exists Then
+        If Not CommentsImported Then
             LoadComments(CommentFile)
         End If
         LoadProject()
@@ -497,7 +497,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Replaces all comments with the file's contents. Quotes are removed and each line is split at
-    ''' "=", keeping the first two parts trimmed. A duplicate key makes Add throw, which ends
+    ''' the first "=", keeping both parts trimmed. A duplicate key makes Add throw, which ends
     ''' reading at that line and keeps the entries read so far.
     ''' </summary>
     Private Sub LoadComments(ByVal fi As FileInfo)
@@ -514,7 +514,7 @@ Partial Public Class frmMain
                     Do
                         strLine = sr.ReadLine
                         If strLine <> "" Then
-                            aryLine = strLine.Replace(ChrW(34), "").Split(ChrW(61))
+                            aryLine = strLine.Replace(ChrW(34), "").Split(New Char() {ChrW(61)}, 2)
                             If aryLine.Length > 1 Then
                                 Comments.Add(aryLine(0).Trim(), aryLine(1).Trim())
                             End If
