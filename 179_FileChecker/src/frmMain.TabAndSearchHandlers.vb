@@ -205,7 +205,7 @@ Partial Public Class frmMain
                         .Nodes(TK.Reports.ToString).Nodes(TK.Project_Files.ToString).Tag = TabProjectFiles
 
                         .Nodes(TK.Reports.ToString).Nodes(TK.MicroStation_Files.ToString).Tag = TabMicroStationFiles
-                        .Nodes(TK.Reports.ToString).Nodes(TK.MicroStation_Files.ToString).Nodes(TK.Quality_Control_Reports.ToString).Checked = CType(.Nodes(TK.Reports.ToString).Nodes(TK.Directory_Structure.ToString).Tag, Boolean)
+                        .Nodes(TK.Reports.ToString).Nodes(TK.MicroStation_Files.ToString).Nodes(TK.Quality_Control_Reports.ToString).Checked = CType(.Nodes(TK.Reports.ToString).Nodes(TK.MicroStation_Files.ToString).Tag, Boolean)
 
                         ' The Sheet Info and Pedds pages may be absent from the main tab control.
                         ' Their report nodes then keep whatever Tag they had before.
