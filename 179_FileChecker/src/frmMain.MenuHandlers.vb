@@ -75,6 +75,7 @@ Partial Public Class frmMain
                     End Try
                 End If
             Next
+            k.Close()
         Catch
         End Try
         Return fdotprojectspath
@@ -432,8 +433,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub MenuItemOpenAndTestAll_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItemOpenAndTestAll.Click
-        MenuItemOpenTest()
         StopProcessing = False
+        MenuItemOpenTest()
+        If StopProcessing Then StopProcessing = False : Exit Sub
         TestAll()
     End Sub
     ''' <summary>
