@@ -61,7 +61,7 @@ Partial Class frmMessage
         Me.Message.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.Message.Size = New System.Drawing.Size(596, 216)
         Me.Message.TabIndex = 3
-        Me.Message.WordWrap = False
+        Me.Message.WordWrap = True
         '
         'frmMessage
         '
