@@ -135,7 +135,7 @@ Module modMain
     ''' </summary>
     Friend Sub MainStartup()
         ProjectPath = Command()
-        ProjectPath = AppendSlash(ProjectPath.Trim)
+        ProjectPath = AppendSlash(ProjectPath.Trim.Trim(ChrW(34)).Trim)
         MyAppPath = Application.StartupPath
         If ProjectPath <> "" Then
             'Project path specified on command line
