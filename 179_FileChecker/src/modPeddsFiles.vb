@@ -72,7 +72,7 @@ Module modPeddsFiles
                         Application.DoEvents()
                         ' See if everything listed in the manifest file
                         ' is actually there, and appears to be unaltered.
-                        LoadPeddsFiles = ProcessManifestFile()
+                        If Not ProcessManifestFile() Then LoadPeddsFiles = False
                         ' See what each of the signature signs and seals
                         If sigdone > 0 Then
                             If Not ProcessSignatureFiles(fcProject) Then
@@ -142,6 +142,7 @@ Module modPeddsFiles
         NothingToReport(fmain.ListViewSignatureFiles)
         NothingToReport(fmain.ListViewSignatureFilesAll)
         NothingToReport(fmain.ListViewDiskFiles)
+        NothingToReport(fmain.ListViewDiskFilesAll)
         NothingToReport(fmain.ListViewIndexFiles)
         NothingToReport(fmain.ListViewIndexFilesAll)
         NothingToReport(fmain.ListViewNotSignedSealed)
@@ -172,6 +173,7 @@ Module modPeddsFiles
 
                 ' Get a reference to the current filesys obj
                 errtext = ""
+                tClr = Color.Green
                 Try
                     ' An absolute Postscript path makes the joined path invalid, and FileInfo
                     ' throws. The fallback rebuilds the path under ProjectPath and, if that also
@@ -342,7 +344,7 @@ Module modPeddsFiles
                     lvi.SubItems.Add("")
                 End Try
                 ' Path relative to the project
-                lvi.SubItems.Add(MakeRelative(entry.Key.ToString, ""))
+                lvi.SubItems.Add(MakeRelative(fi.DirectoryName, ""))
                 ' A manifest file counts as signed only if a signatory lists the identical
                 ' lowercased full path.
                 If slSignatoryFiles.Contains(entry.Key) Then
@@ -724,7 +726,12 @@ Module modPeddsFiles
                 End Try
 
                 fmain.StatusBar1.Text = "Processing - " & fi.Name.ToLower
-                spec = Ppp.SHA_1.Replace(vbLf, "")
+                Try
+                    spec = Ppp.SHA_1.Replace(vbLf, "")
+                Catch
+                    spec = "Unknown-SHA1"
+                    ProcessManifestFile = False
+                End Try
 
                 Try
                     lv = FindInProjectList(fi, spec)
