@@ -215,6 +215,7 @@ Module modProjectFiles
     Friend Function ProcessSize(ByRef errMessage As String, fi As IO.FileInfo) As System.Drawing.Color
         Dim SizeColor As System.Drawing.Color
         Dim size As String = getSize(fi.FullName, SizeColor)
+        ProcessSize = Color.Green
 
         ' Red from getSize means either an unreadable size ("?") or a zero-length file.
         If SizeColor.Equals(Drawing.Color.Red) Then
@@ -258,10 +259,10 @@ Module modProjectFiles
         TotalFiles += PlansFiles.Count
 
         Dim SpecsFiles() As IO.FileInfo = (New IO.DirectoryInfo(ProjectPath)).GetFiles(prjName & My.Settings.PROJ_NAME_DELIMETER & "SPECS*.pdf", IO.SearchOption.AllDirectories)
-        TotalFiles += PlansFiles.Count
+        TotalFiles += SpecsFiles.Count
 
         Dim CompbookFiles() As IO.FileInfo = (New IO.DirectoryInfo(ProjectPath)).GetFiles(prjName & My.Settings.PROJ_NAME_DELIMETER & "COMPBOOK*.pdf", IO.SearchOption.AllDirectories)
-        TotalFiles += PlansFiles.Count
+        TotalFiles += CompbookFiles.Count
 
         sizeColor = Drawing.Color.Red
 
@@ -295,7 +296,7 @@ Module modProjectFiles
                     ' Only the name of the immediate parent folder is compared, not the full path.
                     If Not PlansFi.Directory.Name.ToLower = (New IO.DirectoryInfo(ProjectPath)).Name.ToLower Then
                         lvi.ForeColor = Drawing.Color.Goldenrod
-                        errMessage = "Not in root folder; "
+                        errMessage &= "Not in root folder; "
                     End If
 
                     ' A red size result overrides the location warning. Otherwise a Goldenrod set
@@ -342,7 +343,7 @@ Module modProjectFiles
 
                     If Not SpecsFi.Directory.Name.ToLower = "specs" Then
                         lvi.ForeColor = Drawing.Color.Goldenrod
-                        errMessage = "Not in Specs folder; "
+                        errMessage &= "Not in Specs folder; "
                     End If
 
                     If lvi.ForeColor = Color.Green OrElse sizeColor = Drawing.Color.Red Then
@@ -386,7 +387,7 @@ Module modProjectFiles
 
                     If Not CompbookFi.Directory.Name.ToLower = "roadway" Then
                         lvi.ForeColor = Drawing.Color.Goldenrod
-                        errMessage = "Not in Roadway folder; "
+                        errMessage &= "Not in Roadway folder; "
                     End If
 
                     If lvi.ForeColor = Color.Green OrElse sizeColor = Drawing.Color.Red Then
@@ -641,7 +642,7 @@ Module modProjectFiles
         Dim fix_file_bug_limiter As Integer = 0
         Dim DeltaNDX_file As String = ""
         Dim file_names As String()
-        ReDim file_names(0)
+        ReDim file_names(-1)
 
 #Region " Create the temp Xml in order to read in the filenames data from XML file "
         WriteDeltaXML(fspec)
@@ -1037,7 +1038,7 @@ Module modProjectFiles
             lvi.SubItems.Add(getSize(fi.FullName))
             lvi.SubItems.Add(getModDate(fi.FullName))
 
-            ' Any failure while building the row, including a status of Nothing, drops the row
+            ' Any failure while building the row drops the row
             ' without a message.
             Dim status As String = IdentifyPRJDataType(fi.FullName)
             lvi.SubItems.Add(status)
@@ -1056,7 +1057,7 @@ Module modProjectFiles
     End Sub
 
     Private Function IdentifyPRJDataType(fspec As String) As String
-        Dim result As String
+        Dim result As String = "Data type was not determined."
         Dim sline As String
 
         Try
