@@ -608,7 +608,7 @@ Module modReport
                         fs.WriteLine("        <font size=""" & font & """ color=""" & fgClr & """>")
                         ' Blank text is written as &nbsp; so the cell still renders with its
                         ' border and background colour.
-                        If subitem.Text.Trim = "" Then fs.WriteLine("&nbsp;") Else fs.WriteLine("            " & subitem.Text)
+                        If subitem.Text.Trim = "" Then fs.WriteLine("&nbsp;") Else fs.WriteLine("            " & Cvt2Html(subitem.Text))
                         fs.WriteLine("        </font>")
                         fs.WriteLine("    </td>")
                     End If
@@ -640,7 +640,7 @@ Module modReport
                     fs.WriteLine("    <td bgcolor=""" & commentClr & """ colspan=""" & lv.Columns.Count.ToString & """>")
                     commentClr = "#008800"
                     fs.WriteLine("        <font size=""" & font & """ color=""" & commentClr & """>")
-                    fs.WriteLine("            Comment: " & item.Tag.ToString)
+                    fs.WriteLine("            Comment: " & Cvt2Html(item.Tag.ToString))
                     fs.WriteLine("        </font>")
                     fs.WriteLine("    </td>")
                     fs.WriteLine("</tr>")
@@ -692,7 +692,7 @@ Module modReport
                     ' the cell background has already been written.
                     bgClr = "#008800"
                     fs.WriteLine("        <font size=""" & font & """ color=""" & bgClr & """>")
-                    fs.WriteLine("            Comment: " & item.Tag.ToString)
+                    fs.WriteLine("            Comment: " & Cvt2Html(item.Tag.ToString))
                     fs.WriteLine("        </font>")
                     fs.WriteLine("    </td>")
                     fs.WriteLine("</tr>")
