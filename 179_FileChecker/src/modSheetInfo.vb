@@ -144,7 +144,7 @@ Module modSheetInfo
                                                     idx2 += 1
                                                     sheet = getPostscriptFilename(s, si, idx2)
 
-                                                    If PostscriptMatches(pfsi, sheet) Then
+                                                    If PostscriptMatches(psi, sheet) Then
                                                         FirstMatch = True
                                                         ' A match turns Goldenrod (on disk) into Green. Red
                                                         ' stays Red, so a missing file is never shown as OK.
@@ -215,16 +215,17 @@ Module modSheetInfo
                                     ourField = ourField & "Searching for OLD naming convention; "
                             End Select
                         Catch ex As Exception
+                            ourField = ourField & "Error reading Index.xml; "
                         End Try
 NewNamingCheck:
                         lvi.SubItems.Add(dpath)
 
                         Dim sn As String = ""
                         Seq = ""
-                        ' Detail columns are added only when some sheet metadata was visited.
+                        ' Detail columns are added for every row.
                         ' After an unsuccessful search, si still holds the last visited entry, so
                         ' FirstMatch, not si, picks the source of the columns.
-                        If si IsNot Nothing Then
+                        If si IsNot Nothing OrElse Not FirstMatch Then
 
                             If FirstMatch Then
                                 lvi.SubItems.Add(si.Obsolete)
@@ -591,15 +592,15 @@ Warn:
 #End Region
 
     ''' <summary>
-    ''' True when the first SheetInfo entry of fsi names the same path as the sheet's DGN folder
+    ''' True when the given SheetInfo entry names the same path as the sheet's DGN folder
     ''' plus "eng_data\" plus its plot file name. StrComp follows Option Compare Text here, so case
-    ''' is ignored. A missing first entry throws and counts as no match.
+    ''' is ignored.
     ''' </summary>
-    Private Function PostscriptMatches(fsi As PROJECTFileSheetInfo, s As Sheet) As Boolean
+    Private Function PostscriptMatches(psi As PROJECTFileSheetInfoSheetInfo, s As Sheet) As Boolean
 
         PostscriptMatches = False
         Try
-            If StrComp(fsi.SheetInfo(0).Postscript, System.IO.Path.Combine(System.IO.Path.GetDirectoryName(s.DGNFileName), "eng_data\" & s.PSFileName)) = 0 Then 'match
+            If StrComp(psi.Postscript, System.IO.Path.Combine(System.IO.Path.GetDirectoryName(s.DGNFileName), "eng_data\" & s.PSFileName)) = 0 Then 'match
                 PostscriptMatches = True
             End If
         Catch ex As Exception
@@ -740,7 +741,7 @@ Warn:
 
         Catch
         End Try
-        fmain.LoadComments(fmain.ListViewSheetInfo)
+        fmain.LoadComments(fmain.ListViewSheetInfoAll)
         fmain.ListViewSheetInfoAll.EndUpdate()
 
     End Function
