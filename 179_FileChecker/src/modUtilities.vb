@@ -309,14 +309,14 @@ Module modUtilities
             sArr = Trim(DateTime).Split(":".ToCharArray)
             Dim sYr As String = sArr(0)
             ' Input must be year, month, day, hour and minute separated by colons, "YYYY:M:D:h:m",
-            ' and is rebuilt as "M/D/YYYY hh:mm:00". CDate reads that text with the current
+            ' and is rebuilt as "M/D/YYYY hh:mm:00". That text is read with the invariant
             ' culture. Any failure gives "?".
             Dim sMn As String = CInt(sArr(1)).ToString("d")
             Dim sDy As String = CInt(sArr(2)).ToString("d")
             Dim sHr As String = CInt(sArr(3)).ToString("00")
             Dim sMi As String = CInt(sArr(4)).ToString("00")
             DateTime = sMn & "/" & sDy & "/" & sYr & " " & sHr & ":" & sMi & ":00"
-            Dim tDT As Date = CDate(DateTime)
+            Dim tDT As Date = Date.Parse(DateTime, System.Globalization.CultureInfo.InvariantCulture)
             Return tDT.ToString
         Catch ex As Exception
             Return "?"
@@ -397,7 +397,7 @@ Module modUtilities
             tStr = isValidCAiCEFileType(tStr)
             For i As Integer = 1 To Len(tStr)
                 cThis = Mid(tStr, i, 1).ToLower
-                If cThis <= "z" And cThis >= "a" Then
+                If AscW(cThis) <= AscW("z") And AscW(cThis) >= AscW("a") Then
                     'this is a-z
                 ElseIf cThis <= "9" And cThis >= "0" Then
                     'this is 0-9
@@ -425,7 +425,7 @@ Module modUtilities
             Dim cThis As String = ""
             For i As Integer = 1 To Len(tStr)
                 cThis = Mid(tStr, i, 1).ToLower
-                If cThis <= "z" And cThis >= "a" Then
+                If AscW(cThis) <= AscW("z") And AscW(cThis) >= AscW("a") Then
                     'this is a-z
                 ElseIf cThis <= "9" And cThis >= "0" Then
                     'this is 0-9
