@@ -230,6 +230,7 @@ Public Class KeysheetData
             Return Me
         End Try
         Try
+            Components = Nothing
             LoadComponents(dsgn.ComponentMetadata.Components)
         Catch ex As Exception
             [Error].Status = ErrLevel.Critical
