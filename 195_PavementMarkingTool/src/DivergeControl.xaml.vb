@@ -54,7 +54,11 @@ Public Class DivergeControl
         ' Window.GetWindow needs the control to be in a window's tree, so parentWindow is only set
         ' here. The pick handlers call Hide and Show on it and need Loaded to have run first.
         parentWindow = Window.GetWindow(Me)
-        LoadChevronStripingDropdown()
+        If chevrons.PavementMarking IsNot Nothing Then
+            UpdateChevronStripingDropdown(chevrons.PavementMarking)
+        Else
+            LoadChevronStripingDropdown()
+        End If
         LoadAlignmentNamesDropdown()
     End Sub
     Private Sub DivergeControl_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
@@ -63,8 +67,7 @@ Public Class DivergeControl
 
 
     ''' <summary>
-    ''' Only Side 1, Side 2 and the two point labels are reset here. The picked points stay on the
-    ''' chevrons object.
+    ''' Side 1, Side 2, the two picked points and their labels are reset here.
     ''' </summary>
     Sub DivergeControl_Clear()
         If chevrons IsNot Nothing Then
@@ -78,8 +81,10 @@ Public Class DivergeControl
                 chevrons.Side2.Dispose()
                 chevrons.Side2 = Nothing
             End If
+            chevrons.DivergeMergePoint = Nothing
             LabelDivergePoint.Content = ""
 
+            chevrons.BreakingLinePoint = Nothing
             LabelBreakLinePoint.Content = ""
         End If
 
@@ -111,8 +116,8 @@ Public Class DivergeControl
 
         Try
             ' The panel is hidden so the user can click in the drawing. Finally shows it again on
-            ' success, cancel or error, and exceptions from the pick are dropped without a
-            ' message.
+            ' success, cancel or error, and exceptions from the pick are reported in a message
+            ' box.
             parentWindow.Hide()
             Dim clickedButton As Button = TryCast(sender, Button)
             If clickedButton IsNot Nothing Then
@@ -229,7 +234,7 @@ Public Class DivergeControl
                 End Using
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Could not select side. " & ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Finally
             parentWindow.Show()
 
@@ -333,14 +338,14 @@ Public Class DivergeControl
             End If
 
             ' IsNumeric accepts the text, and the string is then converted implicitly for the
-            ' compare. "0" passes, "-2" is rejected, and "abc" is rejected before the compare
+            ' compare. "0" and "-2" are rejected, and "abc" is rejected before the compare
             ' runs.
             Dim temp As String = TextBoxDistanceBetweenChevrons.Text
             If Not IsNumeric(temp) Then
                 MessageBox.Show("Distance between chevrons must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error)
                 Exit Sub
             Else
-                If temp < 0 Then
+                If temp <= 0 Then
                     MessageBox.Show("Distance between chevrons must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error)
                     Exit Sub
                 End If
@@ -386,13 +391,15 @@ Public Class DivergeControl
     End Sub
 
     ''' <summary>
-    ''' The prompt status is not checked, so a cancelled or failed pick still returns whatever Value
-    ''' holds, and the caller stores it as the picked point.
+    ''' A cancelled or failed pick throws, so the caller keeps its previous point and label.
     ''' </summary>
     Private Function GetPoint(civilTran As Transaction, civilEd As Editor, message As String) As Point3d
 
         Dim ppo As New PromptPointOptions(vbNewLine & message)
         Dim ppr As PromptPointResult = civilEd.GetPoint(ppo)
+        If ppr.Status <> PromptStatus.OK Then
+            Throw New System.OperationCanceledException()
+        End If
         Return ppr.Value
 
     End Function
