@@ -123,14 +123,14 @@ Public Class MarkingToolWindow
 
             mainPayItem = Nothing
 
-            ' Persists the recent-item histories when the window unloads.
-            settings.SaveSettings()
-
             If ExternalCollection IsNot Nothing And ExternalCollection.Count > 0 Then
                 CleanUpDoc()
             End If
 
             Commands.IsWindowRunning = False
+
+            ' Persists the recent-item histories when the window unloads.
+            settings.SaveSettings()
         Catch ex As System.Exception
 
         End Try
@@ -211,6 +211,7 @@ Public Class MarkingToolWindow
                     Using doc.LockDocument
                         Using tr As Transaction = doc.TransactionManager.StartTransaction
                             For Each selectedId As ObjectId In ExternalCollection
+                                If selectedId.IsErased Then Continue For
                                 ' Opened for read and then upgraded, because Erase needs the
                                 ' object open for write.
                                 Dim curve As Curve = tr.GetObject(selectedId, OpenMode.ForRead)
