@@ -49,8 +49,8 @@ Public Class PayItemDatabaseWindow
     End Sub
 
     Private Sub PayItemDatabaseWindow_Initialized(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Initialized
+        Dim usercurrent As RegistryKey = Nothing
         Try
-            Dim usercurrent As RegistryKey
             ' Opened read-only; it is reopened writable only when a newly browsed path has to be
             ' saved.
             usercurrent = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ZalroRa\Database", False)
@@ -114,6 +114,10 @@ Public Class PayItemDatabaseWindow
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("Error retrieving payitem database: " & ex.Message)
             _dontShow = True
+        Finally
+            If Not usercurrent Is Nothing Then
+                usercurrent.Close()
+            End If
         End Try
     End Sub
 
