@@ -48,7 +48,12 @@ Public Class SeparationControl
         ' The host window is only available once the control is loaded. The pick handlers hide and
         ' show it through this field.
         Me.parentWindow = Window.GetWindow(Me)
-        LoadSeparatorStripingDropdown()
+        Dim selectedPM As PavementMarking = TryCast(Me.ComboBoxSeparatorStripe.SelectedValue, PavementMarking)
+        If selectedPM Is Nothing Then
+            LoadSeparatorStripingDropdown()
+        Else
+            UpdateSeparatorStripingDropdown(selectedPM)
+        End If
         LoadAlignmentNamesDropdown()
     End Sub
 
@@ -72,8 +77,11 @@ Public Class SeparationControl
                 Me.separators.Side2.Dispose()
                 Me.separators.Side2 = Nothing
             End If
-            ' The point labels are blanked, but the stored points are kept, so a later draw still
-            ' uses the earlier picks.
+            ' The point labels are blanked and the stored points are reset, so a later draw
+            ' needs new picks.
+            Me.separators.BeginPoint = Nothing
+            Me.separators.ReferencePoint = Nothing
+            Me.separators.EndPoint = Nothing
             Me.LabelBeginPoint.Content = ""
             Me.LabelReferencePoint.Content = ""
             Me.LabelEndPoint.Content = ""
@@ -221,7 +229,7 @@ Public Class SeparationControl
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show("Could not select side.", "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Finally
             parentWindow.Show()
         End Try
@@ -381,11 +389,11 @@ Public Class SeparationControl
             Me.separators.Tolerance = CType(TextBoxTolerance.Text, Double)
 
             'get and set final angle
-            If Not String.IsNullOrWhiteSpace(TextBoxStripeAngle.Tag.ToString()) Then
-                ' Both branches convert the degree value in the text box, never Tag itself; Tag
-                ' only decides which branch runs. For example, 45 becomes 45 × π / 180 ≈ 0.7854
-                ' radians.
-                tmpStr = (CType(TextBoxStripeAngle.Text, Double) * (Math.PI / 180)).ToString()
+            If TypeOf TextBoxStripeAngle.Tag Is Double Then
+                ' After a two-point pick Tag holds the angle in radians and is used directly.
+                ' Otherwise the degree value in the text box is converted. For example, 45 becomes
+                ' 45 × π / 180 ≈ 0.7854 radians.
+                tmpStr = CType(TextBoxStripeAngle.Tag, Double).ToString("R")
             ElseIf Not String.IsNullOrWhiteSpace(TextBoxStripeAngle.Text) Then
                 tmpStr = (CType(TextBoxStripeAngle.Text, Double) * (Math.PI / 180)).ToString()
             Else
@@ -403,7 +411,7 @@ Public Class SeparationControl
             Me.separators.DrawSeparatorStripes()
 
         Catch ex As Exception
-
+            MessageBox.Show("Could not draw separators.", "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         Finally
 
             ' This runs on every exit, including each validation Exit Sub inside the Try and any
