@@ -509,9 +509,9 @@ Public Class StripingControl
                     drawClass.OutsidePavementMarking = selectedOutsidePM
                     Dim alignments = CStr(ComboBoxAlign.SelectedValue)
                     If alignments.ToLower <> "none" Then
-                        drawClass.InsidePavementMarking.PavementPayItem.Attributes.AlignmentName = alignments
+                        drawClass.OutsidePavementMarking.PavementPayItem.Attributes.AlignmentName = alignments
                     Else
-                        drawClass.InsidePavementMarking.PavementPayItem.Attributes.AlignmentName = ""
+                        drawClass.OutsidePavementMarking.PavementPayItem.Attributes.AlignmentName = ""
                     End If
 
                 End If
