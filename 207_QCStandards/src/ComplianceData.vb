@@ -411,7 +411,9 @@ Public Class ComplianceData
                     cellText(cellcount) = ""
                     If currentCell IsNot Nothing Then
                         If currentCell.DataType IsNot Nothing Then
-                            If currentCell.DataType.Value = CellValues.SharedString Then
+                            If currentCell.CellValue Is Nothing Then
+                                If currentCell.InlineString IsNot Nothing Then cellText(cellcount) = currentCell.InlineString.InnerText
+                            ElseIf currentCell.DataType.Value = CellValues.SharedString Then
                                 cellText(cellcount) = sharedStrings.ChildElements(Int32.Parse(currentCell.CellValue.InnerText)).InnerText
                             Else
                                 cellText(cellcount) = currentCell.CellValue.InnerText
