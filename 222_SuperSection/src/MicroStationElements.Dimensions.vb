@@ -99,7 +99,8 @@ Partial Friend Class MicroStationElements
 
             pelLineColl.Add(rightElements.UpperCopingPt)
 
-            ' lastPt is not assigned in this routine.
+            ' lastPt is the first point of the chain.
+            lastPt = pelLineColl.Item(0)
             If lastPt.Y <> leftElements.UpperCopingPt.Y Then pelLineColl.Reverse()
 
             ' Segment dimensions are drawn only when a barrier point was added. Otherwise the
@@ -345,6 +346,7 @@ Partial Friend Class MicroStationElements
                                                             Nothing,
                                                             labelPt,
                                                             oMSApp.Matrix3dIdentity)
+            If oTextStyle Is Nothing Then oTextStyle = Me.oMSApp.ActiveSettings.TextStyle
             oTextStyle.NodeJustification = MicroStationDGN.MsdTextJustification.msdTextJustificationLeftCenter
             ' The lines run top cover, thickness, bottom cover, matching the vertical order of
             ' what they describe. Each formatted value is joined straight to its caption.
@@ -538,10 +540,10 @@ Partial Friend Class MicroStationElements
         Try
 
             dimStyle = Me.oMSApp.ActiveDesignFile.DimensionStyles.Find(Me.meSettings.SuperSectionSettingsSymbologiesField.DimensionStyle)
-            Me.oMSApp.CadInputQueue.SendCommand("dimstyle import " & dimStyle.Name)
-            Me.oMSApp.CadInputQueue.SendCommand("dimstyle active " & dimStyle.Name)
             'need to update the settings...
             If Not dimStyle Is Nothing Then
+                Me.oMSApp.CadInputQueue.SendCommand("dimstyle import " & dimStyle.Name)
+                Me.oMSApp.CadInputQueue.SendCommand("dimstyle active " & dimStyle.Name)
                 Me.oMSApp.ActiveSettings.DimensionStyle = dimStyle
                 Dim activeStyleName As String = Me.oMSApp.ActiveSettings.DimensionStyle.Name
                 Me.oMSApp.ActiveSettings.DimensionStyle = dimStyle
@@ -559,7 +561,7 @@ Partial Friend Class MicroStationElements
             dimElement.DimHeight = height
             dimElement.PrimaryText(1, MicroStationDGN.MsdDimTextField.msdDimTextFieldMain) = text
             ' The style's annotation scale is set to the drawing scale on every call.
-            dimStyle.AnnotationScale = Me.drawingScale
+            If Not dimStyle Is Nothing Then dimStyle.AnnotationScale = Me.drawingScale
             Dim oLevel As MicroStationDGN.Level = Me.oMSApp.ActiveDesignFile.Levels.Find(Me.meSettings.SuperSectionSettingsSymbologiesField.DimensionLevel)
             If Not oLevel Is Nothing Then
                 Me.oMSApp.ActiveSettings.Level = oLevel
