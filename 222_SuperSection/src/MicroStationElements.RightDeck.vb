@@ -276,6 +276,7 @@ Partial Friend Class MicroStationElements
             ' thickness under the final upper coping.
             rightElements.LowerCopingPt.X = rightElements.UpperCopingPt.X
             rightElements.LowerCopingPt.Y = rightElements.UpperCopingPt.Y - meData.Slab.SlabThickness
+            Return True
 
         Catch ex As Exception
 
@@ -582,7 +583,7 @@ Partial Friend Class MicroStationElements
                 ' The configuration name loses its extension text. Example: "user.ucf" becomes
                 ' "-wuuser", with its folder passed as WS_USTN_USER.
                 Dim MicroStationShell As String = """" & MicroStationLocation.FullName & """" _
-                        & " -WS_USTN_USER=" & UserConfigurationFile.DirectoryName & "\ -wu" _
+                        & " -WS_USTN_USER=""" & UserConfigurationFile.DirectoryName & "\\"" -wu" _
                         & UserConfigurationFile.Name.Replace(UserConfigurationFile.Extension, "") _
                         & " """ & DesignFile.FullName & """"
 
