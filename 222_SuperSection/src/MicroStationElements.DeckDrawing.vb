@@ -61,7 +61,7 @@ Partial Friend Class MicroStationElements
             oMSApp.ActiveModelReference.AddElement(dgnEl)
 
         Else
-            dgnEl = oMSApp.CreateLineElement2(Nothing, midBreakPt, deckEl.UpperBreakPt)
+            dgnEl = oMSApp.CreateLineElement2(Nothing, deckEl.GutterPt, deckEl.UpperBreakPt)
             dgnEl.Level = oMSApp.ActiveDesignFile.Levels.Item(meSettings.SuperSectionSettingsSymbologiesField.ConcreteDeckLevel)
             oMSApp.ActiveModelReference.AddElement(dgnEl)
         End If
@@ -109,6 +109,7 @@ Partial Friend Class MicroStationElements
                     ' Point3d is a structure, so distPt starts at zero and only X and Y are set
                     ' here; Z stays 0.
                     Dim distPt As MicroStationDGN.Point3d
+                    cellEl = Nothing
                     ' Y grows upward, so this branch runs when the rail back height point sits
                     ' below the rail back bottom point. The cell then goes in at distPt, raised to
                     ' the rail back bottom elevation, and a link line drops to PedBikeBarrierPt.
@@ -133,12 +134,12 @@ Partial Friend Class MicroStationElements
                         dgnEl = oMSApp.CreateLineElement2(Nothing, deckEl.RailBackHeightPt, deckEl.RailBackBottomPt)
                     End If
 
-                    If LeftDeck = True Then
+                    If LeftDeck = True AndAlso cellEl IsNot Nothing Then
                         ' distPt shares its X with PedBikeBarrierPt, so mirroring about
                         ' PedBikeBarrierPt flips a raised cell about the same vertical line.
                         cellEl.Rotate(deckEl.PedBikeBarrierPt, 0, PI, 0)
                     End If
-                    oMSApp.ActiveModelReference.AddElement(cellEl)
+                    If cellEl IsNot Nothing Then oMSApp.ActiveModelReference.AddElement(cellEl)
 
                     'create ped bike barrier traffic barrier link line. If ped bike rail top is below traffic barrier top.
                     If deckEl.RailBackHeightPt.Y < deckEl.RailBackBottomPt.Y = True Then
@@ -225,6 +226,7 @@ Partial Friend Class MicroStationElements
                     oMSApp.ActiveModelReference.AddElement(dgnEl)
 
                 End If
+                cellEl = Nothing
                 If deckEl.RailBackHeightPt.Y < deckEl.RailBackBottomPt.Y Then
                     distPt.X = deckEl.PedBikeBarrierPt.X
                     distPt.Y = deckEl.RailBackBottomPt.Y
@@ -245,10 +247,10 @@ Partial Friend Class MicroStationElements
                     dgnEl = oMSApp.CreateLineElement2(Nothing, deckEl.RailBackHeightPt, deckEl.RailBackBottomPt)
                 End If
 
-                If LeftDeck = True Then
+                If LeftDeck = True AndAlso cellEl IsNot Nothing Then
                     cellEl.Rotate(deckEl.PedBikeBarrierPt, 0, PI, 0)
                 End If
-                oMSApp.ActiveModelReference.AddElement(cellEl)
+                If cellEl IsNot Nothing Then oMSApp.ActiveModelReference.AddElement(cellEl)
                 'create ped bike barrier traffic barrier link line. If ped bike rail top is below traffic barrier top.
 
                 If deckEl.RailBackHeightPt.Y < deckEl.RailBackBottomPt.Y = True Then
