@@ -229,6 +229,7 @@ Partial Friend Class MicroStationElements
 
                         BeamList(intLoop).TopLeftPt.Y = BeamList(intLoop).CenterPt.Y - ((BeamList(intLoop).Beam.Width / 2) * leftElements.deckSlope)
                         BeamList(intLoop).TopRightPt.Y = BeamList(intLoop).TopLeftPt.Y + (BeamList(intLoop).Beam.Width * leftElements.deckSlope)
+                        BeamList(intLoop).CenterPt.Y = BeamList(intLoop).TopRightPt.Y
                     End If
 
                 Else
@@ -447,6 +448,7 @@ Partial Friend Class MicroStationElements
 
                                 BeamList(intLoop).TopLeftPt.Y = BeamList(intLoop).CenterPt.Y - ((BeamList(intLoop).Beam.Width / 2) * rightElements.deckSlope)
                                 BeamList(intLoop).TopRightPt.Y = BeamList(intLoop).TopLeftPt.Y + (BeamList(intLoop).Beam.Width * rightElements.deckSlope)
+                                BeamList(intLoop).CenterPt.Y = BeamList(intLoop).TopRightPt.Y
                             End If
                         Else
 
@@ -768,6 +770,7 @@ Partial Friend Class MicroStationElements
             pgl = oMSApp.CreateLineElement1(Nothing, pglPts)
             pgl.Level = oMSApp.ActiveDesignFile.Levels(meSettings.SuperSectionSettingsSymbologiesField.MajorCenterlineLevel)
             oMSApp.ActiveModelReference.AddElement(pgl)
+            drawPGL = True
 
         Catch ex As Exception
             ' Errors show a modal critical message instead of propagating to the caller.
