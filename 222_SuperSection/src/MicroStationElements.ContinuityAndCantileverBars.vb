@@ -120,11 +120,13 @@ Partial Class MicroStationElements
         '///////////////////////////////////////////////////////////////////////////////////////'
 
         Select Case CInt(meData.Reinforcing.SlabReinforcing.ContinuityBars)
-            ' With one bar per gap, sp * 2 equals the full longitudinal spacing. Only one side's
+            ' With one bar per gap, sp * 2 equals the full longitudinal spacing. Both sides'
             ' spacing is set in either case.
             Case 1
                 leftElements.continuitySpacing = sp * 2
+                rightElements.continuitySpacing = sp * 2
             Case Else
+                leftElements.continuitySpacing = sp
                 rightElements.continuitySpacing = sp
         End Select
 
