@@ -350,6 +350,10 @@ Partial Friend Class MicroStationElements
                 ' vertical bars.
                 If remainingBeamWidth - leftSpacing > meSettings.SuperSectionSettingsDiaphragmSettingsField.MaxVertBarOffset * 2 Then
                     MsgBox("Solution for vertical diaphragm bars could not be found with the" & vbLf & "specified spacing of: " & meData.Reinforcing.DiaphragmReinforcing.StirrupSpacing.ToString & " ft" & vbLf & " and the minimum beam cover of " & meSettings.SuperSectionSettingsDiaphragmSettingsField.MinVertBarOffset & "ft" & vbLf & " and the maximum beam cover of " & meSettings.SuperSectionSettingsDiaphragmSettingsField.MaxVertBarOffset & "ft")
+                    If Not p1 Is Nothing Then oMSApp.ActiveModelReference.RemoveElement(p1)
+                    If Not p2 Is Nothing Then oMSApp.ActiveModelReference.RemoveElement(p2)
+                    p1 = Nothing
+                    p2 = Nothing
                     Continue For
                 End If
 
