@@ -72,8 +72,10 @@ Partial Friend Class MicroStationElements
                             testBool = True
                         End If
                     Next
-                    tempPointLine.X = tempPt.X
-                    tempPointLine.Y = CType(lowPt.Y, Double)
+                    If lowPt.Y < tempPt.Y Then
+                        tempPointLine.X = tempPt.X
+                        tempPointLine.Y = CType(lowPt.Y, Double)
+                    End If
                 End If
             End If
             'If no intercetions found try to hit the upper longitudinal steel.
@@ -265,6 +267,7 @@ CleanUp:
                     End If
                 End If
             End If
+            maxY2 = rightBeam.CenterPt.Y - rightBeam.Beam.Height / 2
             If iPtsOnIntersector2 IsNot Nothing Then
                 If iPtsOnIntersector2.Length > 0 And Not bottomBool And Not fatBottom Then
                     highPt = New cPoint2D(tempPt2.X, tempPt2.Y)
@@ -319,7 +322,7 @@ CleanUp:
     ''' </summary>
     Public Sub AttemptExtraVerticalBarsOriginal(ByVal beam As ConcreteBeamItem, ByVal side As Integer, ByVal lineEl As MicroStationDGN.LineElement, ByVal skewAngle As Double)
         'retired sub runs in 17-57
-        Dim coverGraphicRange1 As MicroStationDGN.Element
+        Dim coverGraphicRange1 As MicroStationDGN.Element = Nothing
         Dim iPtsOnIntersector1() As MicroStationDGN.Point3d = Nothing
         Dim tempPt As MicroStationDGN.Point3d, tempPt2 As MicroStationDGN.Point3d
         Dim exLine As MicroStationDGN.LineElement
@@ -384,10 +387,11 @@ CleanUp:
                     End If
                 End If
             End If
-            'remove the cell
-            oMSApp.ActiveModelReference.RemoveElement(coverGraphicRange1)
         Catch ex As Exception
             MsgBox("Error in MicroStationElements.AttemptExtraVerticalBars routine" & vbLf & ex.Message)
+        Finally
+            'remove the cell
+            If coverGraphicRange1 IsNot Nothing Then oMSApp.ActiveModelReference.RemoveElement(coverGraphicRange1)
         End Try
     End Sub
 
