@@ -22,9 +22,11 @@ Partial Friend Class MicroStationElements
         Dim intersectPts() As MicroStationDGN.Point3d
         Dim coverPt1 As MicroStationDGN.Point3d
         Dim coverPt2 As MicroStationDGN.Point3d
-        ' botCoverEl is set only for the first and last pair and kept for the pairs between. It is
-        ' never added to the model; it only serves as the intersector for trimming.
+        ' botCoverEl is set only for the first pair and kept for the pairs after it; endCoverEl is
+        ' set for the last pair. They are never added to the model; they only serve as the
+        ' intersectors for trimming.
         Dim botCoverEl As MicroStationDGN.Element = Nothing
+        Dim endCoverEl As MicroStationDGN.Element = Nothing
 
         Try
             ' BeamList needs at least two items; with fewer the loop body never runs.
@@ -45,15 +47,14 @@ Partial Friend Class MicroStationElements
                     coverPt1.Y = curBeam.CenterPt.Y + 20
                     coverPt2.Y = coverPt1.Y - 40
                     botCoverEl = oMSApp.CreateLineElement2(Nothing, coverPt1, coverPt2)
-                Else
-                    If n = BeamList.Length - 1 Then
-                        coverPt1.X = nextBeam.CenterPt.X + (nextBeam.Beam.WebThickness / 2) - meData.Reinforcing.DiaphragmReinforcing.BottomCover
+                End If
+                If n = BeamList.Length - 1 Then
+                    coverPt1.X = nextBeam.CenterPt.X + (nextBeam.Beam.WebThickness / 2) - meData.Reinforcing.DiaphragmReinforcing.BottomCover
 
-                        coverPt2.X = coverPt1.X
-                        coverPt1.Y = nextBeam.CenterPt.Y + 20
-                        coverPt2.Y = coverPt1.Y - 40
-                        botCoverEl = oMSApp.CreateLineElement2(Nothing, coverPt1, coverPt2)
-                    End If
+                    coverPt2.X = coverPt1.X
+                    coverPt1.Y = nextBeam.CenterPt.Y + 20
+                    coverPt2.Y = coverPt1.Y - 40
+                    endCoverEl = oMSApp.CreateLineElement2(Nothing, coverPt1, coverPt2)
                 End If
 
                 ' At most eleven bars per pair, each HorizontalSpacing above the one before.
@@ -93,6 +94,8 @@ Partial Friend Class MicroStationElements
 
                             pt2.X = curBeam.BottomRightFlangePt.X
                             pt2.Y = pt1.Y
+
+                            slopeBarEl = oMSApp.CreateLineElement2(Nothing, pt1, pt2)
                         End If
                     Else
                         If Not curBeam.Beam.Height = nextBeam.Beam.Height And n = BeamList.Length - 1 Then
@@ -114,6 +117,8 @@ Partial Friend Class MicroStationElements
 
                                 pt2.X = curBeam.BottomRightFlangePt.X
                                 pt2.Y = pt1.Y
+
+                                slopeBarEl = oMSApp.CreateLineElement2(Nothing, pt1, pt2)
                             End If
 
                         Else
@@ -191,7 +196,7 @@ Partial Friend Class MicroStationElements
                         ' needs half the web minus BottomCover to stay under 50.
                         normalBarEl = oMSApp.CreateLineElement2(Nothing, pt1, pt2)
 
-                        intersectPts = normalBarEl.GetIntersectionPointsOnIntersector(botCoverEl, oMSApp.Matrix3dIdentity())
+                        intersectPts = normalBarEl.GetIntersectionPointsOnIntersector(endCoverEl, oMSApp.Matrix3dIdentity())
                         slopeBarEl = oMSApp.CreateLineElement2(Nothing, pt1, intersectPts(0))
 
                         slopeBarEl.Level = oMSApp.ActiveDesignFile.Levels.Item(meSettings.SuperSectionSettingsSymbologiesField.DiaphragmRebarLevel)
@@ -343,6 +348,8 @@ Partial Friend Class MicroStationElements
                 ' removed before the next pair builds its own.
                 oMSApp.ActiveModelReference.RemoveElement(botCoverEl)
                 oMSApp.ActiveModelReference.RemoveElement(topCoverEl)
+                botCoverEl = Nothing
+                topCoverEl = Nothing
             Next
         Catch ex As Exception
             MsgBox("Error in MicroStationElements.DrawIntermediateDiaphragmHorizontalBars Routine" & vbLf & ex.Message + vbLf + vbLf + _
