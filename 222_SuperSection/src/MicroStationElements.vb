@@ -110,8 +110,12 @@ Partial Friend Class MicroStationElements
             CalcSeparatorKeyPoints()
             ' CalcSeparatorKeyPoints runs first and copies midBreakPt into centerPt before this
             ' routine sets midBreakPt to the origin.
-            CalcLeftDeckKeyPoints()
-            CalcRightDeckKeyPoints()
+            If Not CalcLeftDeckKeyPoints() Then
+                Exit Sub
+            End If
+            If Not CalcRightDeckKeyPoints() Then
+                Exit Sub
+            End If
             ' Slab lines must exist before LinesCross reads bottomSlabLines(3) below.
             CreateBottombottomSlabLines(bottomSlabLines)
             CreateTopSlabLines(topSlabLines)
@@ -423,6 +427,7 @@ Partial Friend Class MicroStationElements
             ' thickness.
             leftElements.LowerCopingPt.X = leftElements.UpperCopingPt.X
             leftElements.LowerCopingPt.Y = leftElements.UpperCopingPt.Y - meData.Slab.SlabThickness
+            Return True
 
         Catch ex As Exception
             MsgBox("Error in MicroStationElements.CalcLeftDeckKeyPoints routine" & vbLf & ex.Message)
