@@ -509,9 +509,9 @@ Partial Public Class frmSuperSection
             End If
 
         Else
-            ' Whenever flat slab is off, the diaphragm group is enabled here regardless of the
-            ' beam type tested just above.
-            gbDiaphragmReinforcing.Enabled = True
+            ' Whenever flat slab is off, the diaphragm group follows the beam type tested just
+            ' above.
+            gbDiaphragmReinforcing.Enabled = rbAASHTO.Checked
             cbCantileverBars.Enabled = True
 
             rbDistributionUniformSpacing.Text = "Uniform Spacing"
