@@ -383,7 +383,7 @@ Partial Public Class frmSuperSection
                     MSElements.UpdateView()
 
 
-                    MSElements.oMSApp.StartBusyCursor()
+                    MSElements.oMSApp.EndBusyCursor()
 
                     ' Shown only after every step above has returned without an exception.
                     MsgBox("Drawing Complete")
@@ -395,7 +395,7 @@ Partial Public Class frmSuperSection
             MsgBox("Error in frmSuperSection.cmdDraw_Click routine" & vbLf &
                    ex.Message)
             If MSElements IsNot Nothing Then
-                If MSElements.oMSApp IsNot Nothing Then MSElements.oMSApp.StartBusyCursor()
+                If MSElements.oMSApp IsNot Nothing Then MSElements.oMSApp.EndBusyCursor()
             End If
         End Try
 
@@ -413,7 +413,7 @@ Partial Public Class frmSuperSection
             MsgBox("Number of Beams must be atleast 2", vbOKOnly + vbExclamation, "Input Error")
             ' Brings the beams tab and then the count field forward, so the user lands on the
             ' value to correct.
-            tbPageBeams.Focus()
+            tabPageDraw.SelectedTab = tbPageBeams
             txtNumberOfBeams.Focus()
             Return False
         End If

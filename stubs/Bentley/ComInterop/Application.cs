@@ -38,5 +38,6 @@ namespace MicroStationDGN
         Bentley.Interop.MicroStationDGN.LineStyle ByLevelLineStyle();
         int ByLevelLineWeight();
         void StartBusyCursor();
+        void EndBusyCursor();
     }
 }

@@ -88,5 +88,11 @@ namespace Bentley.Interop.MicroStationDGN
         {
             HostRuntime.Print("[Cursor] busy");
         }
+
+        /// <summary>Ends the host's busy cursor: printed, as StartBusyCursor.</summary>
+        public void EndBusyCursor()
+        {
+            HostRuntime.Print("[Cursor] normal");
+        }
     }
 }
