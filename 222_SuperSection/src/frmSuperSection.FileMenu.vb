@@ -15,6 +15,7 @@ Partial Public Class frmSuperSection
                     If IsFile(fOpen.FileName) Then
                         Me.Text = "Super Section Generator - " & fOpen.FileName
                         ssData = SuperSectionData.Read(fOpen.FileName)
+                        fileName = fOpen.FileName
                         Call loadSSData(ssData)
 
                         Call SetSlabTabControls()
@@ -126,6 +127,7 @@ Partial Public Class frmSuperSection
             If fileName = "" Then
                 SaveDataFile(ssData)
             Else
+                Call PopulateDataClass(ssData)
                 ssData.Write(fileName)
             End If
         Catch ex As Exception
@@ -333,8 +335,8 @@ Partial Public Class frmSuperSection
     ''' <summary>
     ''' Reads the txtBeamSpace&lt;n&gt; boxes in gbBeamSpacing and returns their positive values
     ''' ordered by n, with zero entries dropped. Example: box 1 = 8.5, box 2 = 0, box 3 = 9 gives
-    ''' {8.5, 9}. An entry that cannot be compared with 0 (for example, empty text) raises, the
-    ''' catch shows the message, and the result is Nothing.
+    ''' {8.5, 9}. Empty boxes are skipped. Any other entry that cannot be compared with 0 raises,
+    ''' the catch shows the message, and the result is Nothing.
     ''' </summary>
     Private Function retrieveVariableSpacedBeams() As SuperSectionDataBeamsBeamSpacingsSpacing()
         Try
@@ -347,13 +349,13 @@ Partial Public Class frmSuperSection
             Dim ctrl As Control
             For Each ctrl In gbBeamSpacing.Controls
                 If TypeOf ctrl Is TextBox And ctrl.Name.ToLower.Contains("txtbeamspace") Then
-                    If ctrl.Text > 0 Then
+                    If ctrl.Text.Trim() <> "" AndAlso ctrl.Text > 0 Then
                         Dim beamName = ctrl.Name.ToLower.Replace("txtbeamspace", "")
                         Dim beamnumber As Integer = CInt(beamName)
                         Dim beamspace = CDbl(ctrl.Text)
-                        ' Only numbers below maxVariableBeams - 1 are kept. With maxVariableBeams
-                        ' = 10, boxes 1 to 8 are stored.
-                        If beamnumber < (maxVariableBeams - 1) Then
+                        ' Only numbers up to maxVariableBeams are kept. With maxVariableBeams
+                        ' = 15, boxes 1 to 15 are stored.
+                        If beamnumber <= maxVariableBeams Then
                             beamSpaceArray(beamnumber - 1) = beamspace
                             cnt += 1
                         End If
