@@ -92,10 +92,10 @@ Module modGeneral
             Dim sDirs1() As String
             Dim sDirs2() As String
 
-            ' Both separators are treated alike. A trailing separator adds an empty last part, so
-            ' "C:\a\" has one part more than "C:\a".
-            sDirs1 = dir1.Replace("/", "\").Split(CType("\", Char))
-            sDirs2 = dir2.Replace("/", "\").Split(CType("\", Char))
+            ' Both separators are treated alike. A trailing separator is dropped, so "C:\a\" and
+            ' "C:\a" split into the same parts.
+            sDirs1 = dir1.Replace("/", "\").TrimEnd("\"c).Split(CType("\", Char))
+            sDirs2 = dir2.Replace("/", "\").TrimEnd("\"c).Split(CType("\", Char))
 
             'Any subFolder will have more parts
             If sDirs2.Length < sDirs1.Length Then Return False
