@@ -195,21 +195,21 @@ Public Class KeyinCommands
         Dim lineSpacing As Double = oTextstyle.NodeLineSpacing
         For idx As Integer = firstBoreNum To lastBoreNum
             Dim pPoint(3) As Point3d
+            ' The first boring on a sheet sits 0.75 plotScale right of labelX. Later ones sit
+            ' 2 plotScale right of wherever the previous boring's lines and labels ended.
+            If idx = firstBoreNum Then
+                cellPoint.X = labelX + (0.75 * plotScale)
+            Else
+                cellPoint.X = labelX + (2 * plotScale)
+            End If
+            ' Each boring's top is placed below the sheet's highest boring by its elevation
+            ' difference times yScale. With a max of 50, an elevation of 42 and a yScale of 2,
+            ' the top is at 50 - 16 = 34.
+            cellPoint.Y = maxNElevation - ((maxNElevation - borings(idx).Elevation) * yScale)
             ' Borings with no material layers skip the column, details and water marks. The
             ' lab-note section below still runs for them.
             If borings(idx).Material.Count > 0 Then
                 lowestPointY = 9999999999999
-                ' The first boring on a sheet sits 0.75 plotScale right of labelX. Later ones sit
-                ' 2 plotScale right of wherever the previous boring's lines and labels ended.
-                If idx = firstBoreNum Then
-                    cellPoint.X = labelX + (0.75 * plotScale)
-                Else
-                    cellPoint.X = labelX + (2 * plotScale)
-                End If
-                ' Each boring's top is placed below the sheet's highest boring by its elevation
-                ' difference times yScale. With a max of 50, an elevation of 42 and a yScale of 2,
-                ' the top is at 50 - 16 = 34.
-                cellPoint.Y = maxNElevation - ((maxNElevation - borings(idx).Elevation) * yScale)
 
                 For idx2 As Integer = 0 To borings(idx).Material.Count - 1
                     pPoint(0).X = cellPoint.X
@@ -263,6 +263,7 @@ Public Class KeyinCommands
                         boxElement.Redraw()
 
                     End If
+                    If idx2 = 0 Then
                     Dim lineArray(1) As Point3d
                     lineArray(0).X = cellPoint.X
                     lineArray(0).Y = cellPoint.Y
@@ -298,6 +299,7 @@ Public Class KeyinCommands
                     oLine = msApp.CreateLineElement1(Nothing, lineArray)
                     oLine.Level = oScaleLevel
                     msApp.ActiveModelReference.AddElement(oLine)
+                    End If
                 Next
 
                 If Not borings(idx).BlowData Is Nothing AndAlso borings(idx).BlowData.Count > 0 Then 'print blowcounts
@@ -717,6 +719,8 @@ Public Class KeyinCommands
                     End If
                 Next
             End If
+            oTextstyle = msApp.ActiveDesignFile.TextStyles.Item(textStyleDefault)
+            msApp.ActiveSettings.TextStyle = oTextstyle
         Next
 
         Try
@@ -732,6 +736,7 @@ Public Class KeyinCommands
         Dim yNRoundedUp As Double = RND_TO_NEAREST(maxNElevation, 5, "UP")
         lowLabelPoint.X = lowLabelPoint.X - plotScale
         lowLabelPoint.Y = maxNElevation + ((yNRoundedUp - maxNElevation) * yScale)
+        If minNElevation = 9999999999999 Then minNElevation = maxNElevation
         Dim yNRoundedDown As Double = RND_TO_NEAREST(minNElevation, 5, "DOWN")
         lowTextPoint.X = lowLabelPoint.X
         lowTextPoint.Y = lowLabelPoint.Y - ((yNRoundedUp - yNRoundedDown) * yScale)
@@ -842,7 +847,7 @@ Public Class KeyinCommands
                 Dim boxElement As ShapeElement = msApp.CreateShapeElement1(Nothing, pPoint, MsdFillMode.msdFillModeNotFilled)
                 boxElement.Level = oSoilBoxLevel
                 msApp.ActiveModelReference.AddElement(boxElement)
-                If Not str = "pat-Asphalt" Then
+                If Not patCellName = "pat-Asphalt" Then
 
                     If Not patCellName = "" Then
 
@@ -852,14 +857,13 @@ Public Class KeyinCommands
                         Catch ex As Exception
                             'failed to place pattern, continue
                         End Try
-                    Else
-                        boxElement.FillMode = MsdFillMode.msdFillModeFilled
-                        boxElement.FillColor = 0 ' black for now
                     End If
-                    boxElement.Rewrite()
-                    boxElement.Redraw()
-
+                Else
+                    boxElement.FillMode = MsdFillMode.msdFillModeFilled
+                    boxElement.FillColor = 0 ' black for now
                 End If
+                boxElement.Rewrite()
+                boxElement.Redraw()
 
                 Dim txtPoint3 As New Point3d
                 txtPoint3.X = pPoint(1).X + (4 * textHeight * plotScale)
@@ -1099,7 +1103,7 @@ Public Class KeyinCommands
         Dim cellname As String = Nothing
         If Not soilType = "" Then soilType = soilType.Replace(" ", "")
         Select Case soilType
-            Case "None (Cavity)"
+            Case "None(Cavity)"
                 patternBore = False
             Case "Muck"
                 patternBore = True
