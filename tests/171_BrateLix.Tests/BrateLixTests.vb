@@ -40,6 +40,13 @@ Public Class BrateLixTests
     End Sub
 
     <Fact>
+    Public Sub PadIsThreeAndAHalfWideByDefault()
+        Dim s = SubassemblyRun.Run(Dll, Cls, NoDrawing).First
+        AssertPoint(s, 6, -1.75, -12)
+        AssertPoint(s, 7, 1.75, -12)
+    End Sub
+
+    <Fact>
     Public Sub FaceOfWallInsertionOnTheLeftPutsTheTopCodeOnTheFace()
         Dim s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param InsertionPoint 1", "param Side 1", "param WallHeight 6").First
         AssertPoint(s, 2, -0.8, 0)
@@ -70,10 +77,31 @@ Public Class BrateLixTests
     End Sub
 
     <Fact>
-    Public Sub TopProfileAloneWithATallWallPutsTheFaceBelowTheBottomAndDrawsNothing()
+    Public Sub TopProfileAloneHangsTheWallAndItsGroundCoverFromTheTop()
         Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, InCorridor("elevationtarget WallTopControlElevation TOP")).First
-        Assert.Empty(s.Points)
-        Assert.Contains(s.Errors, Function(e) e.StartsWith("Error ") AndAlso e.Contains(":Face of Wall connection is below Bottom of Wall"))
+        Assert.Empty(s.Errors)
+        AssertPoint(s, 0, 0, 4.25)
+        AssertPoint(s, 2, -0.4, -5.75)
+        AssertPoint(s, 3, -0.4, -7.75)
+    End Sub
+
+    <Fact>
+    Public Sub BehindWallInsertionTakesTheTopProfileLessOneCopingCoverAndKeepsTheWallCodes()
+        Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, InCorridor("param InsertionPoint 2", "param PadPointCode PAD", "elevationtarget WallTopControlElevation TOP",
+                                                                 "elevationtarget WallBottomControlElevation BOTTOM")).First
+        Assert.Empty(s.Errors)
+        AssertPoint(s, 3, 0.8, 4.25)
+        Assert.All(s.Points.Take(6), Sub(p) Assert.Equal("RWall", p.Codes))
+        Assert.All(s.Points.Skip(6), Sub(p) Assert.Equal("PAD", p.Codes))
+    End Sub
+
+    <Fact>
+    Public Sub MirroredWallSamplesTheConnectionSurfaceOnItsOwnSide()
+        ' SLOPE rises 1 a unit north, so 0.8 left of CL it is at 99.8.
+        Dim s = SubassemblyRun.Run(Dll, Cls, {"ALIGNMENT CL 0,0 1000,0", "SURFACE SLOPE 99 0 1", "LAYER Make TOP", "LINE 0,-5,105 1000,-5,105", ""},
+                                   InCorridor("param InsertionPoint 1", "param Side 1", "elevationtarget WallTopControlElevation TOP", "surface WallConnectionSurface SLOPE")).First
+        Assert.Empty(s.Errors)
+        AssertPoint(s, 3, -0.8, -0.2)
     End Sub
 
     <Fact>
