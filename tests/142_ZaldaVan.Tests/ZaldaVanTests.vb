@@ -43,7 +43,7 @@ Public Class ZaldaVanTests
         Assert.Equal(1, state.ParamsLong.Value("CurbType"))
         Assert.Equal(0.333, state.ParamsDouble.Value("WidthExtensionBaseOutside"), 4)
         Assert.Equal("Flowline_Gutter", state.ParamsString.Value("CodeGutter"))
-        Assert.Equal("Top, TopCurb", state.ParamsString.Value("CodeCurb"))
+        Assert.Equal("Curb", state.ParamsString.Value("CodeCurb"))
         Assert.Equal(ParamAccessType.Output, state.ParamsDouble.Item("DepthSubBase").Access)
     End Sub
 End Class
