@@ -45,7 +45,8 @@ Public Class BraneRoTests
         AssertPoint(s, 1, 1.25, 0)
         AssertPoint(s, 4, 1.25 - 7.75 / 12, 32.0 / 12)
         AssertPoint(s, 5, 0, 32.0 / 12)
-        Assert.Equal("Datum", s.Links(5).Codes)
+        Assert.Equal("Datum", s.Links(0).Codes)
+        Assert.Equal("Barrier", s.Links(5).Codes)
     End Sub
 
     <Fact>
