@@ -33,18 +33,24 @@ Public Class OpenDBeditTests
     End Sub
 
     <Fact>
-    Public Sub AcadQuiting_EndsOnlyTheProcessStartedLast()
+    Public Sub AcadQuiting_EndsEveryEditorTheCommandStartedAndNothingElse()
         Run("NETLOAD " & Plugin)
+        Dim first = Process.Start(New ProcessStartInfo("sleep", "30") With {.UseShellExecute = False})
         Dim editor = Process.Start(New ProcessStartInfo("sleep", "30") With {.UseShellExecute = False})
         Dim other = Process.Start(New ProcessStartInfo("sleep", "30") With {.UseShellExecute = False})
         Try
+            ' as two runs of the command leave them: the editors kept, the last one's id stored
+            Dim started = DirectCast(PluginType().GetField("launchedProcesses", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Process))
+            started.AddRange({first, editor})
             PluginType().GetField("processID").SetValue(Nothing, editor.Id)
             PluginType().GetMethod("AcadQuiting").Invoke(Nothing, Nothing)
+            Assert.True(first.WaitForExit(5000))
             Assert.True(editor.WaitForExit(5000))
             Assert.False(other.HasExited)
         Finally
-            If Not editor.HasExited Then editor.Kill()
-            other.Kill()
+            For Each p In {first, editor, other}
+                If Not p.HasExited Then p.Kill()
+            Next
         End Try
     End Sub
 End Class
