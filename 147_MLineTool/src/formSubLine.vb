@@ -92,8 +92,8 @@ Public Class formSubLine
     End Sub
 
     Private Sub buttonAdd_Click(sender As System.Object, e As System.EventArgs) Handles buttonAdd.Click
+        If Not ValidateForm() Then Exit Sub
         Try
-            If Not ValidateForm() Then Exit Sub
 
             Dim subline As New classSubLine
             selLayer = DirectCast(comboBoxLayers.SelectedItem, classLayer).Name
@@ -116,15 +116,13 @@ Public Class formSubLine
         Catch ex As Exception
             Throw New Exception(String.Format("Error, could not add subline."))
         Finally
-            ' Exit Sub inside the Try still runs this, so a failed validation also closes the
-            ' dialog without DialogResult.OK.
             Me.Close()
         End Try
     End Sub
 
     Private Sub buttonEdit_Click(sender As System.Object, e As System.EventArgs) Handles buttonEdit.Click
+        If Not ValidateForm() Then Exit Sub
         Try
-            If Not ValidateForm() Then Exit Sub
 
             Dim subline As New classSubLine
             selLayer = DirectCast(comboBoxLayers.SelectedItem, classLayer).Name
@@ -149,8 +147,6 @@ Public Class formSubLine
         Catch ex As Exception
             Throw New Exception(String.Format("Error, could not edit subline."))
         Finally
-            ' Exit Sub inside the Try still runs this, so a failed validation also closes the
-            ' dialog without DialogResult.OK.
             Me.Close()
         End Try
     End Sub
@@ -191,10 +187,10 @@ Public Class formSubLine
             Next
 
             If Not itemFound Then MessageBox.Show(String.Format("Selected payitem's layer not found in drawing.  Please add the layer to the drawing."))
-            ' The layer now follows the pay item, so the combo is locked even when the layer was
-            ' not found.
-            comboBoxLayers.Enabled = False
+            ' The layer follows the pay item, so the combo is locked only when that layer was found.
+            comboBoxLayers.Enabled = Not itemFound
         End If
+        f.Dispose()
     End Sub
 
     Private Sub textboxOffset_LostFocus(sender As Object, e As System.EventArgs) Handles textboxOffset.LostFocus
