@@ -15,7 +15,7 @@ Public Class formSubLine
         labelPayItem.Tag = payitem
         labelPayItem.Text = payitem.Attributes.Description
         textboxOffset.Text = offset
-        buttonEdit.Visible = True
+        buttonEdit.Visible = False
     End Sub
 
     Public Sub New(ByVal subline As classSubLine)
