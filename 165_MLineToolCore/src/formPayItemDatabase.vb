@@ -45,7 +45,7 @@ Public Class formPayItemDatabase
             If File.Exists(dbFilePath) Then
                 PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(dbFilePath)
             Else
-                Dim openFileDialog As New OpenFileDialog()
+                Using openFileDialog As New OpenFileDialog()
                 openFileDialog.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 If openFileDialog.ShowDialog() = DialogResult.OK Then
                     PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(openFileDialog.FileName())
@@ -71,6 +71,7 @@ Public Class formPayItemDatabase
                     ' and leaves the tree empty.
                     Throw New System.Exception("No payitem database found.")
                 End If
+                End Using
             End If
 
             If Not (PayItemDataBase Is Nothing) Then
@@ -131,15 +132,17 @@ Public Class formPayItemDatabase
             Dim n0 As TreeNode = Nothing
             Dim bResult As String = String.Empty
             n0 = TreeViewPayItems.SelectedNode
-            ' OK on a category node still closes with OK but leaves SelectedPayItem unchanged, so
-            ' callers must check it for Nothing.
+            ' A category node keeps the dialog open, so OK is returned only with a pay item.
             If Not (n0 Is Nothing) Then
                 If Not (n0.Tag Is Nothing) Then
                     SelectedPayItem = n0.Tag
                     n0 = n0.Parent
+                    Me.DialogResult = DialogResult.OK
+                    Me.Close()
+                Else
+                    MessageBox.Show("Please select a payitem.", "No Payitem Selected",
+                                   MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
-                Me.DialogResult = DialogResult.OK
-                Me.Close()
             Else
                 MessageBox.Show("Nothing selected. Please select a payitem.", "No Payitem Selected",
                                MessageBoxButtons.OK, MessageBoxIcon.Warning)
