@@ -32,7 +32,7 @@ Public Class ucPayItems
             If File.Exists(projpayDBpath) Then
                 PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(projpayDBpath)
             Else
-                Dim openDlg As New OpenFileDialog
+                Using openDlg As New OpenFileDialog
                 openDlg.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 If openDlg.ShowDialog = DialogResult.OK Then  'find and read user's payitemdatabase.xml file
                     PayItemDataBase = PayItemDatabaseCore.PayitemCategory.Read(openDlg.FileName)
@@ -57,6 +57,7 @@ Public Class ucPayItems
                     Throw New Exception("No payitem database found.")
 
                 End If
+                End Using
             End If
 
             If PayItemDataBase IsNot Nothing Then
