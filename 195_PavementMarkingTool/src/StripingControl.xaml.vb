@@ -160,6 +160,7 @@ Public Class StripingControl
             curveEntity.Unhighlight()
             curveEntity.Dispose()
             curveEntity = Nothing
+            selAlignment = Nothing
         End If
 
         MarkingToolWindow.CleanUpDoc()
@@ -255,6 +256,7 @@ Public Class StripingControl
                 curveEntity.Unhighlight()
                 curveEntity.Dispose()
                 curveEntity = Nothing
+                selAlignment = Nothing
             End If
 
             ' Code run from a window event has no command context, so the document is locked
