@@ -31,7 +31,7 @@ Public Class ucPayItems
                 PayItemDataBase = PayitemCategory.Read(filename)
             Else
                 ' Try to load current payitem.xml file
-                Dim fd As New OpenFileDialog
+                Using fd As New OpenFileDialog
                 fd.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 If fd.ShowDialog = Windows.Forms.DialogResult.OK Then
                     PayItemDataBase = PayitemCategory.Read(fd.FileName)
@@ -52,6 +52,7 @@ Public Class ucPayItems
                     ' empty.
                     Throw New Exception("No payitem database found.")
                 End If
+                End Using
             End If
 
             If PayItemDataBase IsNot Nothing Then
