@@ -306,6 +306,7 @@ Partial Public Class StripingControl
             If clickedButton IsNot Nothing AndAlso (clickedButton.Name.ToLower() = Me.ButtonSelectBeginPoint.Name.ToLower() Or clickedButton.Name.ToLower() = Me.ButtonSelectEndPoint.Name.ToLower()) Then
                 Dim handlers As New PointMonitorEventHandlers
                 Dim pointToReturn As Point3d = handlers.GetPointOnCurve(curveEntity)
+                If pointToReturn = Nothing Then Exit Sub
                 Dim textBoxValue As String = String.Empty
                 If selAlignment IsNot Nothing Then
 
