@@ -345,6 +345,7 @@ Public Class StripingControl
                 ' Any failure, including having no reference entity, is swallowed and leaves both
                 ' point boxes unchanged.
                 Dim closestPt As Point3d = ptMon.GetPointOnCurve(Me.curveEntity)
+                If closestPt = Nothing Then Exit Sub
                 Dim txtPoint As String = String.Empty
 
                 If Not selAlignment Is Nothing Then
