@@ -153,14 +153,15 @@ Public Class eventPointMonitor
 
                         ' draw text
                         If IsAlign = True Then
+                            Try
 
                             Dim st As Double = 0
                             Dim os As Double = 0
 
                             CurveEntity.StationOffset(pointTocheck.X, pointTocheck.Y, st, os)
                             ' The plus sign is a literal among the digit placeholders, so 1234.5
-                            ' becomes "12+34.5".
-                            Dim stOffset As String = st.ToString("00+##.##")
+                            ' becomes "12+34.50".
+                            Dim stOffset As String = st.ToString("00+00.00")
 
                             ' Text String
                             Dim dbText As New DBText
@@ -173,6 +174,8 @@ Public Class eventPointMonitor
                             e.Context.DrawContext.Geometry.Draw(dbText)
                             ' Transient entities are only drawn and are disposed at once.
                             dbText.Dispose()
+                            Catch
+                            End Try
 
                         End If
 
