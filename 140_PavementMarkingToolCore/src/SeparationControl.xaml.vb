@@ -53,7 +53,12 @@ Partial Public Class SeparationControl
     Private Sub SeparationControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' The pick handlers use parentWindow, so they depend on this Loaded event having run.
         parentWindow = Window.GetWindow(Me)
-        LoadSeparatorStripingDropdown()
+        Dim selectedPM As PavementMarking = TryCast(ComboBoxSeparatorStripe.SelectedValue, PavementMarking)
+        If selectedPM Is Nothing Then
+            LoadSeparatorStripingDropdown()
+        Else
+            UpdateSeparatorStripingDropdown(selectedPM)
+        End If
         LoadAlignmentNamesDropdown()
     End Sub
 
@@ -92,6 +97,9 @@ Partial Public Class SeparationControl
                 separators.Side2.Dispose()
                 separators.Side2 = Nothing
             End If
+            separators.BeginPoint = Nothing
+            separators.ReferencePoint = Nothing
+            separators.EndPoint = Nothing
             LabelBeginPoint.Content = ""
             LabelReferencePoint.Content = ""
             LabelEndPoint.Content = ""
@@ -395,10 +403,10 @@ Partial Public Class SeparationControl
                     MessageBox.Show("Tolerance must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                     Exit Sub
                 End If
-                ' Both branches convert the degree value in Text to radians. Tag only decides
-                ' which branch runs. For example, 90 × 0.0174533 = 1.5708 rad.
-                If Not String.IsNullOrWhiteSpace(TextBoxStripeAngle.Tag.ToString) Then
-                    checkValue = (CDbl(TextBoxStripeAngle.Text) * 0.017453292519943295).ToString
+                ' After a two-point pick Tag holds the angle in radians and is used as it is.
+                ' Otherwise the degree value in Text is converted, e.g. 90 × 0.0174533 = 1.5708 rad.
+                If TypeOf TextBoxStripeAngle.Tag Is Double Then
+                    checkValue = CDbl(TextBoxStripeAngle.Tag).ToString("R")
                 ElseIf Not String.IsNullOrWhiteSpace(TextBoxStripeAngle.Text) Then
                     checkValue = (CDbl(TextBoxStripeAngle.Text) * 0.017453292519943295).ToString
                 Else
