@@ -219,8 +219,8 @@ Public Class EMXEditorJobs
             ' Insert copies the selected row in above it (the copy's cells are Mono's to fill).
             Assert.Equal(3, seen(1).Length)
             Assert.Equal({"SY", "width"}, seen(2))
-            ' Paste puts the copied row in place of the selected one.
-            Assert.Equal({"SY", "SY"}, seen(3))
+            ' Paste inserts the copied row above the selected one and keeps every row.
+            Assert.Equal({"SY", "SY", "width"}, seen(3))
             ' Cancel leaves the item as it was.
             Assert.Equal(2, CType(List(frm).Items(0).Tag, PayitemCategory.PayItem).ea.Adhocs.Length)
         Finally
