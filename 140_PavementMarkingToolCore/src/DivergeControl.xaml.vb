@@ -320,8 +320,7 @@ Public Class DivergeControl
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
             End If
-            ' Zero passes both checks; only negative values are rejected.
-            If inputText < 0 Then
+            If inputText <= 0 Then
                 MessageBox.Show("Distance between chevrons must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
@@ -333,7 +332,7 @@ Public Class DivergeControl
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Return
             End If
-            ' As with spacing, a tolerance of zero is accepted.
+            ' A tolerance of zero is accepted.
             If inputText < 0 Then
                 MessageBox.Show("Tolerance must be a positive number.",
                                   "Incorrect Value", Windows.MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
