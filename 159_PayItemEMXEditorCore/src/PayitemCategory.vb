@@ -452,6 +452,7 @@ Public Class UnitDefinitions
             Else
                 isr = New IO.StreamReader(Reflection.Assembly.GetAssembly(Me.GetType).GetManifestResourceStream("PayItemEMXEditorCore.UnitDefinitions.csv"))
             End If
+            UnitsDefinitions = Nothing
 
             Try
                 Do
