@@ -379,8 +379,7 @@ Partial Public Class SeparationControl
                 End If
                 Dim checkValue As String = TextBoxDistanceBetweenStripes.Text
                 If IsNumeric(checkValue) Then
-                    ' Zero passes this check. Only negative values are rejected.
-                    If CDbl(checkValue) >= 0.0 Then
+                    If CDbl(checkValue) > 0.0 Then
                         separators.DistanceBetweenPavementMarkings = CDbl(TextBoxDistanceBetweenStripes.Text)
                     Else
                         MessageBox.Show("Distance between separators must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
@@ -392,7 +391,7 @@ Partial Public Class SeparationControl
                 End If
                 checkValue = TextBoxTolerance.Text
                 If IsNumeric(checkValue) Then
-                    ' As with the distance, a tolerance of zero is accepted.
+                    ' A tolerance of zero is accepted.
                     If CDbl(checkValue) >= 0.0 Then
                         separators.Tolerance = CDbl(TextBoxTolerance.Text)
                     Else
