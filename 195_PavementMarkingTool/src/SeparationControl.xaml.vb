@@ -367,8 +367,7 @@ Public Class SeparationControl
                 MessageBox.Show("Distance between separators must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Exit Sub
             End If
-            ' Only negative values are rejected; zero passes.
-            If CType(tmpStr, Double) < 0 Then
+            If CType(tmpStr, Double) <= 0 Then
                 MessageBox.Show("Distance between separators must be a positive number.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Exit Sub
             End If
