@@ -182,14 +182,7 @@ Public Class formEditAddAEC
                     .Rows.Insert(.SelectedRows(0).Index, New String() {dgvr.Cells(0).Value.ToString, dgvr.Cells(1).Value.ToString})
                 Next
 
-                ' delete the rows copies (if rows were cut)
                 Dim index As Integer = .SelectedRows(0).Index
-                For Each o In CopyRows
-                    Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(index))
-                    Catch ex As Exception
-                    End Try
-                Next
 
                 ' select the rows that were pasted
                 .SelectedRows(0).Selected = False
