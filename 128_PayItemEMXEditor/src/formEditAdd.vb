@@ -291,22 +291,12 @@ Public Class formEditAdd
                     ' A cell holding Nothing is pasted as an empty string, so every copied row is
                     ' inserted.
                     Dim newId As String() = New String() {Convert.ToString(r.Cells(0).Value), Convert.ToString(r.Cells(1).Value), Convert.ToString(r.Cells(2).Value), Convert.ToString(r.Cells(3).Value)}
-                    ' Paste overwrites rows starting at the selected one. Each insert pushes the
-                    ' selected row down, so the copies land in order above it. The loop below then
-                    ' removes the selected row and the rows after it, one per copied row. Example:
-                    ' with row 2 selected and 3 copied rows, the copies fill rows 2 to 4 and the
-                    ' old rows 2 to 4 are removed.
+                    ' Each insert pushes the selected row down, so the copies land in order above
+                    ' it and no row is removed.
                     .Rows.Insert(.SelectedRows(0).Index, newId)
                 Next
 
-                ' Delete Row
                 Dim index As Integer = .SelectedRows(0).Index
-                For Each r As DataGridViewRow In CopyRows
-                    Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(index))
-                    Catch
-                    End Try
-                Next
 
                 ' Re-select rows
                 .SelectedRows(0).Selected = False
