@@ -55,6 +55,21 @@ Public Class VelneVelTests
     End Sub
 
     <Fact>
+    Public Sub SmallTargetDeltaDrawsTheStepFromTheTargetWithTheDatumUnderTheFooting()
+        ' Origin at 100, lane connection at 100.3: the low-step shape steps 0.3, not the LaneDelta of 2.
+        Dim s = SubassemblyRun.Run(Dll, Cls, Corridor("100.3"), "mode corridor", "alignment CL", "station 100", "elevation 100",
+                                   "elevationtarget LaneConnection LANE").First
+        Assert.Equal(11, s.Points.Count)
+        Assert.Equal(-(4.0 / 3 + 0.3), s.Points(1).Elevation, 4)
+        Assert.Equal(-0.3, s.Points(3).Elevation, 4)
+        Assert.Equal("Barrier", s.Links(0).Codes)
+        Assert.Equal("Datum", s.Links(1).Codes)
+        ' With the footing hung below, the origin side's sloped edge breaks 7/12 above the back face's top.
+        Dim h = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param InsertionPoint 1").First
+        Assert.Equal(1 / 4.0 + 7.0 / 12, h.Points(11).Elevation, 4)
+    End Sub
+
+    <Fact>
     Public Sub TooLargeADifferenceRecordsAnErrorAndDrawsNothing()
         Dim s = SubassemblyRun.Run(Dll, Cls, Corridor("95.5"), "mode corridor", "alignment CL", "station 100", "elevation 100",
                                    "elevationtarget LaneConnection LANE").First
