@@ -65,6 +65,17 @@ Public Class SeparationControl
     Public Sub SeparationControl_Clear()
         'clear sepaators if it exists 
         If Not Me.separators Is Nothing Then
+            'Unhighlight any entities picked in multiple mode
+            Dim doc As Document = Application.DocumentManager.MdiActiveDocument
+            If Not doc Is Nothing Then
+                Using doc.LockDocument()
+                    Using civilTran As Transaction = doc.Database.TransactionManager.StartTransaction()
+                        UnhighlightSelectionSet(civilTran, Me.separators.Side1SelectionSet)
+                        UnhighlightSelectionSet(civilTran, Me.separators.Side2SelectionSet)
+                        civilTran.Commit()
+                    End Using
+                End Using
+            End If
             ' Each side is unhighlighted before Dispose and then set to Nothing, so the draw
             ' checks later report it as not selected.
             If Not Me.separators.Side1 Is Nothing Then
@@ -145,6 +156,7 @@ Public Class SeparationControl
                     ' before the transaction opens entities and highlights them.
                     Using doc.LockDocument()
                         Using civilTran As Transaction = db.TransactionManager.StartTransaction
+                            UnhighlightSelectionSet(civilTran, Me.separators.Side1SelectionSet)
                             'get selection set and then get curve
 
                             If Me.ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
@@ -195,6 +207,7 @@ Public Class SeparationControl
 
                     Using doc.LockDocument()
                         Using civilTran As Transaction = db.TransactionManager.StartTransaction
+                            UnhighlightSelectionSet(civilTran, Me.separators.Side2SelectionSet)
                             'get selection set and then get curve
                             If Me.ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
 
@@ -234,6 +247,16 @@ Public Class SeparationControl
             parentWindow.Show()
         End Try
 
+    End Sub
+
+    Private Sub UnhighlightSelectionSet(ByVal civilTran As Transaction, ByVal selSet As SelectionSet)
+        If selSet Is Nothing Then Exit Sub
+        For Each selobj As SelectedObject In selSet
+            If Not selobj Is Nothing AndAlso Not selobj.ObjectId.IsErased Then
+                Dim ent As Entity = civilTran.GetObject(selobj.ObjectId, OpenMode.ForRead)
+                If Not ent Is Nothing Then ent.Unhighlight()
+            End If
+        Next
     End Sub
 
     Private Sub ButtonPickBeginPoint_Click(ByVal sender As Object, e As RoutedEventArgs) Handles ButtonPickBeginPoint.Click
@@ -301,7 +324,10 @@ Public Class SeparationControl
     'prompt for and return a point
     Private Function GetPoint(ByVal civilTran As Transaction, ByVal civilEd As Editor, ByVal message As String) As Point3d
         Dim pntOps As PromptPointOptions = New PromptPointOptions(vbNewLine + message)
-        Return civilEd.GetPoint(pntOps).Value
+        Dim pntRes As PromptPointResult = civilEd.GetPoint(pntOps)
+        ' A cancelled or failed pick throws, so the caller keeps its previous point and label.
+        If pntRes.Status <> PromptStatus.OK Then Throw New System.OperationCanceledException()
+        Return pntRes.Value
     End Function
 
     Private Sub ButtonDrawChevrons_Click(ByVal sender As Object, e As RoutedEventArgs) Handles ButtonDrawChevrons.Click
