@@ -119,13 +119,13 @@ Public Class PavementMarkingWindow
             ' Clearing the shared main pay item keeps the next window from opening with this one's
             ' selection.
             mainPayItem = Nothing
-            ' History is persisted only here. Any exception in this block is swallowed.
-            settings.SaveSettings()
 
             If ExternalCollection IsNot Nothing And ExternalCollection.Count > 0 Then
                 Me.CleanUpDoc()
             End If
             Commands.IsWindowRunning = False
+            ' History is persisted only here. Any exception in this block is swallowed.
+            settings.SaveSettings()
 
         Catch ex As System.Exception
 
@@ -202,6 +202,7 @@ Public Class PavementMarkingWindow
                     Using docLock As DocumentLock = doc.LockDocument
                         Using t As Transaction = doc.TransactionManager.StartTransaction()
                             For Each id As ObjectId In ExternalCollection
+                                If id.IsErased Then Continue For
                                 ' The entity is opened for read and then upgraded, because Erase
                                 ' needs write access.
                                 Dim line As Curve = t.GetObject(id, OpenMode.ForRead)
