@@ -58,10 +58,11 @@ Public Class PayItemDatabaseWindow
     ''' shown.
     ''' </summary>
     Private Sub PayItemDatabaseWindow_Initialized(sender As Object, e As EventArgs) Handles Me.Initialized
+        Dim pathReg As RegistryKey = Nothing
         Try
             ' The key is opened read-only here and is reopened writable before any value is
             ' written.
-            Dim pathReg As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ZalroRa\Database", False)
+            pathReg = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ZalroRa\Database", False)
             Dim DatabaseFilePath As String = String.Empty
 
             If Not settings Is Nothing Then
@@ -115,6 +116,10 @@ Public Class PayItemDatabaseWindow
             Forms.MessageBox.Show("Error retrieving payitem database: " & ex.Message)
 
             _dontShow = True
+        Finally
+            If pathReg IsNot Nothing Then
+                pathReg.Close()
+            End If
         End Try
     End Sub
 
