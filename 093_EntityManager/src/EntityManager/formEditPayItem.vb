@@ -341,16 +341,7 @@ Public Class formEditPayItem
                     .Rows.Insert(.SelectedRows(0).Index, a)
                 Next
 
-                '---- Remove Selected Rows
                 Dim SelectedRowIndex As Integer = .SelectedRows(0).Index
-                For Each CopyRow In CopyRows
-                    Try
-                        ' Removes as many rows as were pasted, starting at the old target. In the
-                        ' example above, rows 7 and 8 go. Removal past the end is ignored.
-                        DataGridViewAdhocs.Rows.Remove(.Rows(SelectedRowIndex))
-                    Catch
-                    End Try
-                Next
                 .SelectedRows(0).Selected = False
 
                 '---- Select Pasted Lines
