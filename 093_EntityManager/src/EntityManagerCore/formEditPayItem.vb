@@ -352,12 +352,6 @@ Public Class formEditPayItem
                     .Rows.Insert(.SelectedRows(0).Index, row)
                 Next
                 Dim i As Integer = .SelectedRows(0).Index
-                For Each cr As DataGridViewRow In CopyRows
-                    Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(i))
-                    Catch
-                    End Try
-                Next
                 .SelectedRows(0).Selected = False
                 i = .CurrentRow.Index - CopyRows.Count
                 For Each r As DataGridViewRow In CopyRows
