@@ -461,16 +461,7 @@ Public Class formEditEntity
                     .Rows.Insert(.SelectedRows.Item(0).Index, rowArray)
                 Next
 
-                ' The pasted rows replace the target and the rows after it, one per copied row.
-                ' Example: two rows pasted on row 5 land at 5 and 6, the target moves to 7, and
-                ' rows 7 and 8 are removed. Removal past the end is ignored.
                 Dim x As Integer = .SelectedRows.Item(0).Index
-                For Each gridrow As DataGridViewRow In CopyRows
-                    Try
-                        DataGridViewAdhocs.Rows.Remove(.Rows(x))
-                    Catch
-                    End Try
-                Next
 
                 .SelectedRows.Item(0).Selected = False
                 x = (.CurrentRow.Index) - CopyRows.Count
