@@ -208,7 +208,9 @@ Public Class formMain
 
         UpdatePayItemListviewAEC(True)
 
-        ListViewPayItemsAEC.EnsureVisible(SelectIndex)
+        If SelectIndex < ListViewPayItemsAEC.Items.Count Then
+            ListViewPayItemsAEC.EnsureVisible(SelectIndex)
+        End If
 
     End Sub
 
