@@ -181,7 +181,7 @@ Public Class GEOPayItems
             Else
                 ' The unit is the text before the first ':' or '='; "cy:2" gives "CY" after
                 ' ToUpper. A formula with neither character is matched whole.
-                rest = formula.Split(sep)(0)
+                rest = formula.Split(sep)(0).Trim()
             End If
             Select Case rest.ToUpper
                 Case "CY", "EA", "LF", "CYE", "LB", "GM"
