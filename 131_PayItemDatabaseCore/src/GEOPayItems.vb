@@ -155,7 +155,7 @@ Public Class GEOPayItems
         Try
             ' A two-character formula is looked up whole, whatever characters it holds.
             If formula.Length = 2 Then Return udefs.getComputeMethod(formula)
-            key = formula.Split(stopper)(0)
+            key = formula.Split(stopper)(0).Trim()
             Select Case key.ToUpper
                 Case "CY",
                     "LF",
