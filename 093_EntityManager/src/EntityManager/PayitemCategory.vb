@@ -649,7 +649,7 @@ Public Class GEOPayItems
                 Return udefs.getComputeMethod(inFormula)
             End If
 
-            methodName = inFormula.Split(separator)(0)
+            methodName = inFormula.Split(separator)(0).Trim()
             Select Case methodName.ToUpper
                 Case "LF_INCR" : Return udefs.getComputeMethod("LF")
                 Case "TN" : Return udefs.getComputeMethod(methodName)
