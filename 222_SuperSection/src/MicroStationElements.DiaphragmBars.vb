@@ -384,6 +384,8 @@ Partial Friend Class MicroStationElements
 
                 If Not p1 Is Nothing Then oMSApp.ActiveModelReference.RemoveElement(p1)
                 If Not p2 Is Nothing Then oMSApp.ActiveModelReference.RemoveElement(p2)
+                p1 = Nothing
+                p2 = Nothing
 
             Next
         Catch ex As Exception
