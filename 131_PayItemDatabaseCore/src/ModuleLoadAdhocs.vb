@@ -62,8 +62,8 @@ Module moduleLoadAdhocs
                                     ' The first token names the compute method, and the remaining
                                     ' tokens are paired in order with its variables. "CM:3:4" with
                                     ' variables a and b adds (a, "3") and (b, "4"). '-' is a
-                                    ' delimiter, so "CM:-2" yields "2". Fewer values than
-                                    ' variables throws.
+                                    ' delimiter, so "CM:-2" yields "2". With fewer values than
+                                    ' variables, the extra variables get no pair.
                                     Dim delim() As Char = {":"c, "="c, "*"c, "+"c, "-"c, "/"c, "{"c, "}"c, "["c, "]"c, "("c, ")"c}
                                     Dim CMSplit() As String = strValue.Split(delim, StringSplitOptions.RemoveEmptyEntries)
                                     If CMSplit.Length > 1 Then
@@ -71,6 +71,7 @@ Module moduleLoadAdhocs
 
                                         Dim valueIndex As Integer = 1
                                         For Each v As String In vars
+                                            If valueIndex >= CMSplit.Length Then Exit For
                                             CType(Parms.Item(de.Key), List(Of NameValuePair)).Add(
                                                 New NameValuePair(v, CMSplit(valueIndex))
                                             )
