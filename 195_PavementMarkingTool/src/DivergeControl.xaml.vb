@@ -71,6 +71,17 @@ Public Class DivergeControl
     ''' </summary>
     Sub DivergeControl_Clear()
         If chevrons IsNot Nothing Then
+            'Unhighlight any entities picked in multiple mode
+            Dim cDoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
+            If cDoc IsNot Nothing Then
+                Using cDoc.LockDocument
+                    Using cTran As Transaction = cDoc.Database.TransactionManager.StartTransaction
+                        UnhighlightSelectionSet(cTran, chevrons.Side1SelectionSet)
+                        UnhighlightSelectionSet(cTran, chevrons.Side2SelectionSet)
+                        cTran.Commit()
+                    End Using
+                End Using
+            End If
             If chevrons.Side1 IsNot Nothing Then
                 chevrons.Side1.Unhighlight()
                 chevrons.Side1.Dispose()
@@ -140,6 +151,7 @@ Public Class DivergeControl
                     ' must be locked before the transaction touches the database.
                     Using cDoc.LockDocument
                         Using cTran As Transaction = cDB.TransactionManager.StartTransaction
+                            UnhighlightSelectionSet(cTran, chevrons.Side1SelectionSet)
                             If ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
                                 'select an entity (usuallya  polyline)
                                 Dim str As String = "Select Side 1"
@@ -193,6 +205,7 @@ Public Class DivergeControl
                 End If
                 Using cDoc.LockDocument
                     Using cTran As Transaction = cDB.TransactionManager.StartTransaction
+                        UnhighlightSelectionSet(cTran, chevrons.Side2SelectionSet)
                         If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
                             'select an entity (usuallya  polyline)
                             Dim str As String = "Select Side 2"
@@ -240,6 +253,16 @@ Public Class DivergeControl
 
         End Try
 
+    End Sub
+
+    Private Sub UnhighlightSelectionSet(cTran As Transaction, selSet As SelectionSet)
+        If selSet Is Nothing Then Exit Sub
+        For Each selObj As SelectedObject In selSet
+            If selObj IsNot Nothing AndAlso Not selObj.ObjectId.IsErased Then
+                Dim ent1 As Entity = cTran.GetObject(selObj.ObjectId, OpenMode.ForRead)
+                If ent1 IsNot Nothing Then ent1.Unhighlight()
+            End If
+        Next
     End Sub
 
     Private Sub ButtonPickDivergePoint_Click(sender As Object, e As RoutedEventArgs) Handles ButtonPickDivergePoint.Click
