@@ -124,7 +124,7 @@ Partial Friend Class MicroStationElements
             testTextStyle = oMSApp.ActiveDesignFile.TextStyles.Find(meSettings.SuperSectionSettingsSymbologiesField.TextStyle)
             ' This changes the session's active text style and its justification, and both stay
             ' changed after the call.
-            oMSApp.ActiveSettings.TextStyle = testTextStyle
+            If Not testTextStyle Is Nothing Then oMSApp.ActiveSettings.TextStyle = testTextStyle
             oMSApp.ActiveSettings.TextStyle.Justification = CType(13, MicroStationDGN.MsdTextJustification)
             Dim testLevel As MicroStationDGN.Level
             testLevel = oMSApp.ActiveDesignFile.Levels.Item("Default")
