@@ -58,6 +58,30 @@ Public Class BraviRenTests
     End Sub
 
     <Fact>
+    Public Sub RampShoulderAtNinePercentAndOutsideEdgeAtMinusNineAndAHalfBreakOver()
+        ' Ramp table, 9% lane: +2% front, -2% back.
+        Dim s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param ShoulderPavementWidth 0", "param MedianShoulder 1", "param AdjLaneSlope 0.09").First
+        AssertPoint(s, 1, 6, 0.12)
+        AssertPoint(s, 2, 12, 0)
+        ' Outside-edge origin, -9.5% lane: +2.5% back walked from the edge, then -2.5% front.
+        s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param ShoulderPavementWidth 0", "param InsertionPoint 1", "param AdjLaneSlope -0.095").First
+        AssertPoint(s, 1, 6, 0.15)
+        AssertPoint(s, 2, 12, 0)
+    End Sub
+
+    <Fact>
+    Public Sub SteppedBaseAndWidePavementKeepTheirLayerCodes()
+        Dim s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param ShoulderPavementWidth 8", "param ShapeCodePavement1 Mill").First
+        Assert.Equal("Mill,Pave1", s.Shapes(0).Codes)
+        s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param InsideExtension 2").First
+        Assert.DoesNotContain(s.Points, Function(p) p.Codes = "0")
+        ' Outside-edge origin: EPS only on the pavement edge; the base shape's top link is coded Base.
+        s = SubassemblyRun.Run(Dll, Cls, NoDrawing, "param InsertionPoint 1", "param InsideExtension 2").First
+        Assert.Single(s.Points, Function(p) p.Codes = "EPS")
+        Assert.Equal("Base", s.Links(s.Shapes.Single(Function(x) x.Codes = "Base").Points(0)).Codes)
+    End Sub
+
+    <Fact>
     Public Sub TargetsAndSuperelevationSetTheShoulderInCorridorMode()
         ' Origin 12 right of CL, outside edge at 20: an 8 ft shoulder; the 4% superelevated lane gives -3%.
         Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, "mode corridor", "alignment CL", "station 100", "offset 12", "elevation 100",
