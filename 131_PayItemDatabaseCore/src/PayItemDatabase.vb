@@ -187,7 +187,7 @@ End Class
                 rootCategory.Filename = InputName
 
                 Dim cats() As PayitemCategory = rootCategory.Categories
-                rootCategory.RecurseCategories(cats)
+                If cats IsNot Nothing Then rootCategory.RecurseCategories(cats)
 
                 Return rootCategory
             End Using
