@@ -105,7 +105,7 @@ Public Class PayItemDatabaseWindow
 
         TreeViewPayItems.Nodes.Clear()
 
-        If PayItemDataBase IsNot Nothing Then
+        If PayItemDataBase IsNot Nothing AndAlso PayItemDataBase.Categories IsNot Nothing Then
             For Each c As PayitemCategory In PayItemDataBase.Categories
                 Dim tnDB As New TreeNode(c.Title)
                 getCategories(tnDB, c.Categories)
