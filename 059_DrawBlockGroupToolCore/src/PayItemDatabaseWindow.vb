@@ -116,7 +116,7 @@ Public Class PayItemDatabaseWindow
         Dim selNode As TreeNode = TreeViewPayItems.SelectedNode
         Dim viewCount As Integer = 0
         TreeViewPayItems.Nodes.Clear()
-        If (PayItemDataBase IsNot Nothing) Then
+        If (PayItemDataBase IsNot Nothing AndAlso PayItemDataBase.Categories IsNot Nothing) Then
             Dim cat As PayitemCategory
             For Each cat In PayItemDataBase.Categories
                 Dim subCats As TreeNode = New TreeNode(cat.Title)
