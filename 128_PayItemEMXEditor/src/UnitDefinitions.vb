@@ -232,6 +232,7 @@ Public Class UnitDefinitions
             Else
                 sr = New StreamReader(reflection.Assembly.GetAssembly(Me.GetType()).GetManifestResourceStream("PayItemEMXEditor.UnitDefinitions.csv"))
             End If
+            UnitsDefinitions = Nothing
             Try
                 ' Every line becomes a definition, a header row included; an empty file adds
                 ' none. A row with fewer than seven fields keeps the fields read before the
