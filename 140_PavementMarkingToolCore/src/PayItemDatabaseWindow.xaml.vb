@@ -222,7 +222,7 @@ Public Class PayItemDatabaseWindow
         ' are lost.
         TreeViewPayItem.Items.Clear()
 
-        If Not PayItemDataBase Is Nothing Then
+        If Not PayItemDataBase Is Nothing AndAlso PayItemDataBase.Categories IsNot Nothing Then
             For Each cat In PayItemDataBase.Categories
                 ' Only top-level categories whose title contains "Pavement Markings"
                 ' (case-sensitive) are shown. They are added even when nothing under them
