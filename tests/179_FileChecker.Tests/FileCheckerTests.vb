@@ -226,6 +226,19 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub SheetInfo_MatchesEachSheetOfAnEntry_AndGoesOnPastAnUnreadableIndexSheet()
+        Using d As New TestData()
+            d.MakeProject()
+            d.MakeTwoSheetIndex()
+            Dim r = Run(d, "SheetInfoClassic", "RadioButtonClassic")
+            Assert.DoesNotContain("DIALOG Error", r.Output)
+            Assert.Contains("| Roadway Plans |  | 7 | Sheet 7 |", Row(r, "ListViewSheetInfo", "000100070rdplan01.PS"))
+            Assert.Contains("| Roadway Plans |  | 8 | Sheet 8 |", Row(r, "ListViewSheetInfo", "000100080rdplan01.PS"))
+            Assert.EndsWith("| Error reading Index.xml. | 010000000000090000 {Goldenrod}", Row(r, "ListViewSheetInfo", "000100090rdprof01.PS"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HelpAndExit()
         Using d As New TestData()
             d.MakeProject()

@@ -140,6 +140,35 @@ Public Class TestData
             "</PROJECT>")
     End Sub
 
+    ''' <summary>
+    ''' A classic delivery whose rdplan01.dgn holds sheets 7 and 8, both delivered in one
+    ''' ProjectIndex.xml entry, and whose rdxs01.dgn holds a sheet without a number; a third
+    ''' delivered plot file, on disk, is in no Index.xml sheet.
+    ''' </summary>
+    Public Sub MakeTwoSheetIndex()
+        For Each n As String In {"000100070rdplan01.PS", "000100080rdplan01.PS", "000100090rdprof01.PS"}
+            WriteFile("roadway/eng_data/" & n, "%!PS")
+        Next
+        Dim components As String = "<ComponentMetadata primary_component=""1""><Components><Component ref_id=""1"" name=""Roadway Plans"" /></Components></ComponentMetadata>"
+        Dim sheet As String = "<SheetMetadata><Plot>Yes</Plot><SheetNumber>{0}</SheetNumber><SheetDescription>Sheet {0}</SheetDescription><SheetComponent sequence=""1"">Roadway Plans</SheetComponent></SheetMetadata>"
+        WriteFile("Index.xml",
+            "<ProjectAttributes>" & components & "<FolderData NAME=""roadway"">" &
+            "<AttributeInfo NAME=""roadway/rdplan01.dgn""><DgnMetadata><FileLocation><FileName>rdplan01.dgn</FileName></FileLocation>" &
+            String.Format(sheet, 7) & String.Format(sheet, 8) & "</DgnMetadata></AttributeInfo>" &
+            "<AttributeInfo NAME=""roadway/rdxs01.dgn""><DgnMetadata><FileLocation><FileName>rdxs01.dgn</FileName></FileLocation>" &
+            "<SheetMetadata><Plot>Yes</Plot></SheetMetadata></DgnMetadata></AttributeInfo>" &
+            "</FolderData></ProjectAttributes>")
+        Dim info As String = "<SheetInfo><Number>{0}</Number><NumberOrder>{0}</NumberOrder><SheetOrder>1</SheetOrder><Complete>Sheet</Complete><Postscript>{1}</Postscript></SheetInfo>"
+        WriteFile("ProjectIndex.xml",
+            "<PROJECT PATH="""" SUPPORT="""">" & components &
+            "<FileSheetInfo><Discipline>roadway</Discipline><Path>roadway</Path><Name>rdplan01</Name><Extension>dgn</Extension>" &
+            String.Format(info, 7, Path.Combine("roadway", "eng_data\000100070rdplan01.PS")) &
+            String.Format(info, 8, Path.Combine("roadway", "eng_data\000100080rdplan01.PS")) & "</FileSheetInfo>" &
+            "<FileSheetInfo><Discipline>roadway</Discipline><Path>roadway</Path><Name>rdprof01</Name><Extension>dgn</Extension>" &
+            String.Format(info, 9, Path.Combine("roadway", "eng_data\000100090rdprof01.PS")) & "</FileSheetInfo>" &
+            "</PROJECT>")
+    End Sub
+
     ' The sheet "Rule_Filename": a header row, then one row per rule (critical, discipline, -,
     ' name, model, description, -, -, obsolete), every cell a shared string.
     Private Shared Sub WriteWorkbook(file As String, ParamArray rules As String()())
