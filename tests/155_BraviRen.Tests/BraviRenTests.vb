@@ -93,6 +93,14 @@ Public Class BraviRenTests
     End Sub
 
     <Fact>
+    Public Sub LeftShoulderTakesTheLeftOutsideShoulderSuperelevation()
+        Dim s = SubassemblyRun.Run(Dll, Cls, {"ALIGNMENT CL 0,0 1000,0 0 LeftOutShoulderCrossSlope=0.04"}, "mode corridor", "alignment CL", "station 100",
+                                   "offset -12", "elevation 100", "param Side 1", "param SuperelevationType 6").First
+        Assert.Empty(s.Errors)
+        Assert.Equal(0.04, s.Output("AdjLaneSlope"), 4)
+    End Sub
+
+    <Fact>
     Public Sub OutsideEdgeTargetInsideThePavementIsCaughtAfterTheTargets()
         Dim s = SubassemblyRun.Run(Dll, Cls, Drawing, "mode corridor", "alignment CL", "station 100", "offset 16", "elevation 100",
                                    "offsettarget ShoulderOutsideEdgeTarget EDGE").First
