@@ -10,7 +10,7 @@ Imports Microsoft.VisualBasic.FileIO
 ''' </summary>
 Public Class FrmSuperScrubORD
 
-    Private WithEvents Reg As New System.Speech.Recognition.SpeechRecognitionEngine
+    Private WithEvents Reg As System.Speech.Recognition.SpeechRecognitionEngine
 
     Public Sub New()
         InitializeComponent()
@@ -455,9 +455,8 @@ Public Class FrmSuperScrubORD
                 CheckBox6.Font = New Drawing.Font(FontFamily.GenericSansSerif, 8, FontStyle.Bold)
             End If
 
-            ' One Try covers every folder in this step. The first error, or a cancel in one of the
-            ' AllDialogs prompts, skips every folder after it, and the bar advances only once for
-            ' the whole step.
+            ' Each folder delete has its own Try, so an error, or a cancel in one of the AllDialogs
+            ' prompts, skips only that folder. The bar advances only once for the whole step.
             Try
                 ';Phocaz Logs
 
@@ -483,98 +482,170 @@ Public Class FrmSuperScrubORD
                 If My.Computer.FileSystem.DirectoryExists(dirviewString) Then
                     ' AllDialogs shows the shell's progress and confirmation dialogs for each
                     ' folder. ThrowException turns a cancel into an OperationCanceledException.
-                    My.Computer.FileSystem.DeleteDirectory(dirviewString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirviewString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' MicroStation Folders
                 Dim dirMicroString As String = (LocalAppPath & "\Bentley\MicroStation\24.0.0\")
                 If My.Computer.FileSystem.DirectoryExists(dirMicroString) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirMicroString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirMicroString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Open Roads Designer Folders
                 Dim dirORDString As String = (LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\")
                 If My.Computer.FileSystem.DirectoryExists(dirORDString) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirORDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirORDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Open Bridge Modeler Folders
                 Dim dirMELTARAString As String = (LocalAppPath & "\Bentley\OpenBridgeModeler\24.0.0\")
                 If My.Computer.FileSystem.DirectoryExists(dirMELTARAString) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirMELTARAString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirMELTARAString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Open Bridge Modeler Folders Remove other 24.0.0 folder
                 Dim dirMELTARAString24 As String = (LocalAppPath & "\Bentley\OpenBridgeModeler\24.0.0_1\")
                 If My.Computer.FileSystem.DirectoryExists(dirMELTARAString24) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirMELTARAString24, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirMELTARAString24, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
                 ' Open Bridge Designer Folders
                 Dim dirOBDString As String = (LocalAppPath & "\Bentley\OpenBridgeDesigner\24.0.0\")
                 If My.Computer.FileSystem.DirectoryExists(dirOBDString) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirOBDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirOBDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Pro Structures Folders
                 Dim dirPROString As String = (LocalAppPath & "\Bentley\ProStructures\24.0.0\")
                 If My.Computer.FileSystem.DirectoryExists(dirPROString) Then
-                    My.Computer.FileSystem.DeleteDirectory(dirPROString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(dirPROString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove Phocaz Logs
                 If My.Computer.FileSystem.DirectoryExists(phocazLogs) Then
-                    My.Computer.FileSystem.DeleteDirectory(phocazLogs, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(phocazLogs, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempView
                 If My.Computer.FileSystem.DirectoryExists(tempView) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempView, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempView, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
 
                 End If
 
                 ' Remove tempORD
                 If My.Computer.FileSystem.DirectoryExists(tempORD) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempORD, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempORD, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 '  Remove tempMELTARA
                 If My.Computer.FileSystem.DirectoryExists(tempMELTARA) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempMELTARA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempMELTARA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempMicro
                 If My.Computer.FileSystem.DirectoryExists(tempMicro) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempMicro, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempMicro, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempCIFSchema
                 If My.Computer.FileSystem.DirectoryExists(tempCIFSchema) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempCIFSchema, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempCIFSchema, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempSUDA
                 If My.Computer.FileSystem.DirectoryExists(tempSUDA) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempSUDA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempSUDA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempSUE
                 If My.Computer.FileSystem.DirectoryExists(tempSUE) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempSUE, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempSUE, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove AppSUDA
                 If My.Computer.FileSystem.DirectoryExists(AppSUDA) Then
-                    My.Computer.FileSystem.DeleteDirectory(AppSUDA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(AppSUDA, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove AppSUE
                 If My.Computer.FileSystem.DirectoryExists(AppSUE) Then
-                    My.Computer.FileSystem.DeleteDirectory(AppSUE, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(AppSUE, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
                 ' Remove tempProStructures
                 If My.Computer.FileSystem.DirectoryExists(tempProStructures) Then
-                    My.Computer.FileSystem.DeleteDirectory(tempProStructures, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Try
+                        My.Computer.FileSystem.DeleteDirectory(tempProStructures, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+                    Catch ex As Exception
+                        Console.WriteLine(ex.ToString)
+                    End Try
                 End If
 
             Catch ex As Exception
@@ -683,9 +754,9 @@ Public Class FrmSuperScrubORD
 
     ''' <summary>
     ''' Configure Workspace. The same per-user 24.0.0 folders as step 4 are recycled first, and only
-    ''' then are the ConfigurationSetup.cfg files edited. None of this is inside Try, so cancelling
-    ''' a delete dialog throws OperationCanceledException out of the handler before any cfg file is
-    ''' touched.
+    ''' then are the ConfigurationSetup.cfg files edited. Each folder delete has its own Try, so a
+    ''' cancelled delete dialog or a locked file skips only that folder. Without the organization
+    ''' variable no cfg file is touched.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
@@ -695,47 +766,76 @@ Public Class FrmSuperScrubORD
         ' View Folders
         Dim dirviewString As String = (LocalAppPath & "\Bentley\View\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirviewString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirviewString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirviewString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' MicroStation Folders
         Dim dirMicroString As String = (LocalAppPath & "\Bentley\MicroStation\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirMicroString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirMicroString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirMicroString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' Open Roads Designer Folders
         Dim dirORDString As String = (LocalAppPath & "\Bentley\OpenRoadsDesigner\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirORDString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirORDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirORDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' Open Bridge Modeler Folders
         Dim dirMELTARAString As String = (LocalAppPath & "\Bentley\OpenBridgeModeler\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirMELTARAString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirMELTARAString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirMELTARAString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' Remove other MELTARA "24.0.0_1" folder
         Dim dirMELTARAString24 As String = (LocalAppPath & "\Bentley\OpenBridgeModeler\24.0.0_1\")
         If My.Computer.FileSystem.DirectoryExists(dirMELTARAString24) Then
-            My.Computer.FileSystem.DeleteDirectory(dirMELTARAString24, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirMELTARAString24, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' Open Bridge Designer Folders
         Dim dirOBDString As String = (LocalAppPath & "\Bentley\OpenBridgeDesigner\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirOBDString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirOBDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirOBDString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
         ' Pro Structures Folders
         Dim dirPROString As String = (LocalAppPath & "\Bentley\ProStructures\24.0.0\")
         If My.Computer.FileSystem.DirectoryExists(dirPROString) Then
-            My.Computer.FileSystem.DeleteDirectory(dirPROString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Try
+                My.Computer.FileSystem.DeleteDirectory(dirPROString, UIOption.AllDialogs, RecycleOption.SendToRecycleBin, UICancelOption.ThrowException)
+            Catch ex As Exception
+                Console.WriteLine(ex.ToString)
+            End Try
         End If
 
 
         ' Set Orginization Sub System Variable
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_2024")) Then Exit Sub
         Dim sOrgPathVar = Replace(Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_2024"), "\", "/", 1)
         ' VB Replace with start 1 replaces every match and is case-sensitive by default. Example:
         ' "C:\CAD\PELTELIN\Organization-Civil\" becomes "C:/CAD/PELTELIN/Organization-Civil/" and
