@@ -146,4 +146,45 @@ Public Class SuperSectionTests
         Click("cmdDraw_Click")
         Assert.Equal({"Number of Beams must be atleast 2"}, driver.Messages)
     End Sub
+
+    <Fact>
+    Public Sub SaveAfterOpen_WritesTheEditedFormToTheOpenedFile()
+        Dim first As String = Path.Combine(dir, "first.ssx"), second As String = Path.Combine(dir, "second.ssx")
+        driver.OnFileDialog(Function(d) first)
+        Click("SaveAsToolStripMenuItem_Click")
+        System.IO.File.Copy(first, second)
+        driver.OnFileDialog(Function(d) second)
+        Click("OpenToolStripMenuItem_Click")
+        Box(Of TextBox)("txtDeckWidth").Text = "52"
+        Click("SaveToolStripMenuItem_Click")
+        Assert.Contains("<DeckWidth>52</DeckWidth>", System.IO.File.ReadAllText(second))
+        Assert.Contains("<DeckWidth>40</DeckWidth>", System.IO.File.ReadAllText(first))
+    End Sub
+
+    <Fact>
+    Public Sub VariableSpacing_SavesTheLastBoxesAndPassesOverEmptyOnes()
+        Dim file As String = Path.Combine(dir, "spacings.ssx")
+        driver.OnFileDialog(Function(d) file)
+        Box(Of CheckBox)("cbConstantBeamSpacing").Checked = False
+        Box(Of TextBox)("txtBeamSpace1").Text = "8.5"
+        Box(Of TextBox)("txtBeamSpace2").Text = ""
+        Box(Of TextBox)("txtBeamSpace15").Text = "9"
+        Click("SaveAsToolStripMenuItem_Click")
+        Assert.Equal({8.5, 9.0}, SuperSectionData.Read(file).Beams.BeamSpacings.Select(Function(s) s.Value))
+    End Sub
+
+    <Fact>
+    Public Sub SteelGirders_DisableTheDiaphragmReinforcing()
+        Box(Of RadioButton)("rbSteelGirder").Checked = True
+        Assert.False(Box(Of GroupBox)("gbDiaphragmReinforcing").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Draw_WithFewerThanTwoBeams_BringsTheBeamsTabForward()
+        Dim tabs As TabControl = Box(Of TabControl)("tabPageDraw")
+        tabs.SelectedTab = Box(Of TabPage)("tbPageSlab")
+        Box(Of TextBox)("txtNumberOfBeams").Text = "1"
+        Click("cmdDraw_Click")
+        Assert.Same(Box(Of TabPage)("tbPageBeams"), tabs.SelectedTab)
+    End Sub
 End Class
