@@ -134,6 +134,22 @@ Public Class FrmSuperScrubORDTests
         End SyncLock
     End Sub
 
+    ' Without the organization variable the per-user folders still go, but no cfg file is rewritten.
+    <Fact>
+    Public Sub ConfigureWorkspace_WithoutTheOrganizationLeavesTheCfgAlone()
+        SyncLock GetType(ProgramDriver)
+            Dim e = Env()
+            Dim ordUser = Touch(e("XDG_DATA_HOME"), "Bentley", "OpenRoadsDesigner", "24.0.0", "x.dat")
+            Dim msCfg = Touch(ProgramDriver.TempDir("137.cfg"), "MS", "ConfigurationSetup.cfg")
+            File.WriteAllText(msCfg, "_USTN_CUSTOM_CONFIGURATION=D:/Old/" & vbCrLf)
+            ProgramDriver.SetMachineValue("SOFTWARE\Bentley\MicroStation\{B7DEF9B8-26A3-3844-908C-1B245F257B09}", "ConfigurationPath", Path.GetDirectoryName(msCfg) & "/")
+            Dim r = ProgramDriver.Run(ProgramDriver.PartExe(Exe), e, 60000, "click:Button1")
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.False(File.Exists(ordUser))
+            Assert.Equal({"_USTN_CUSTOM_CONFIGURATION=D:/Old/"}, Lines(msCfg))
+        End SyncLock
+    End Sub
+
     <Fact>
     Public Sub SupportedVersions_OpensThePageThroughTheShell()
         SyncLock GetType(ProgramDriver)

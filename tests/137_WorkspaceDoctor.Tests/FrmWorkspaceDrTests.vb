@@ -21,4 +21,23 @@ Public Class FrmWorkspaceDrTests
             Assert.Equal("/cad/ws/", r.Line("TextBox2"))
         End SyncLock
     End Sub
+
+    ' Reset without the organization variable: the per-user folders go, the product cfg files stay.
+    <Fact>
+    Public Sub Reset_WithoutTheOrganizationLeavesTheCfgAlone()
+        SyncLock GetType(ProgramDriver)
+            Dim e As New Dictionary(Of String, String) From {{"MONO_REGISTRY_PATH", ProgramDriver.RegistryPath()}, {"PELTELIN_ORGANIZATION_2024", ""}}
+            ProgramDriver.TempHome(e)
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Bentley", False)
+            Dim user = IO.Path.Combine(e("XDG_DATA_HOME"), "Bentley", "View", "24.0.0")
+            IO.Directory.CreateDirectory(user)
+            Dim cfg = IO.Path.Combine(ProgramDriver.TempDir("137.cfg"), "ConfigurationSetup.cfg")
+            IO.File.WriteAllText(cfg, "_USTN_CUSTOM_CONFIGURATION=D:/Old/" & vbCrLf)
+            ProgramDriver.SetMachineValue("SOFTWARE\Bentley\OpenRoadsDesigner\{C74F3DF2-8660-3472-8A61-ADB2D696C8DF}", "ConfigurationPath", IO.Path.GetDirectoryName(cfg) & "/")
+            Dim r = ProgramDriver.Run(ProgramDriver.PartExe("WorkspaceDoctor.exe") & "|WorkspaceDoctor.FrmWorkspaceDr", e, 60000, "click:Button1")
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.False(IO.Directory.Exists(user))
+            Assert.Equal("_USTN_CUSTOM_CONFIGURATION=D:/Old/" & vbCrLf, IO.File.ReadAllText(cfg))
+        End SyncLock
+    End Sub
 End Class
