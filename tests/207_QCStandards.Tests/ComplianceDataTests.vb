@@ -80,6 +80,23 @@ Public Class ComplianceDataTests
     End Sub
 
     <Fact>
+    Public Sub WorkbookFile_ReadsInlineStringCells_AndTheRowsAfterThem()
+        Dim file = Workbook("Rule_Filename", New String() {"", "striping", "Plans", "STRPPL*", "Sheet", "", "", "", ""},
+                            New String() {"", "striping", "Plans", "STRPDT*", "Sheet", "Striping details", "", "", ""})
+        ' The first rule's description is typed as an inline string, which holds no cell value.
+        Using doc = SpreadsheetDocument.Open(file, True)
+            Dim cell = doc.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of Row)().ElementAt(1).Elements(Of Cell)().ElementAt(5)
+            cell.DataType = CellValues.InlineString
+            cell.CellValue = Nothing
+            cell.InlineString = New InlineString(New Text("Striping plans"))
+        End Using
+        Assert.True(ComplianceData.LoadComplianceDataXSLX(file))
+
+        Assert.Equal("Striping plans", ComplianceData.FindDescriptionData(Path.Combine(Dir, "striping", "STRPPL01.dgn"), False).Description)
+        Assert.Equal("Striping details", ComplianceData.FindDescriptionData(Path.Combine(Dir, "striping", "STRPDT01.dgn"), False).Description)
+    End Sub
+
+    <Fact>
     Public Sub WorkbookWithoutTheRuleSheet_Throws()
         Dim file = Workbook("Other", New String() {"", "roadway", "", "XYZ*", "", "", "", "", ""})
         Assert.Throws(Of InvalidOperationException)(Function() ComplianceData.LoadComplianceDataXSLX(file))
