@@ -61,14 +61,14 @@ Public Class FrmSupportTests
         End SyncLock
     End Sub
 
-    ' Without pictures there is no first topic to select: the form fails to load.
+    ' Without pictures there is no first topic to select: the form opens with an empty list.
     <Fact>
-    Public Sub Load_WithoutPictures_Fails()
+    Public Sub Load_WithoutPictures_OpensWithAnEmptyList()
         SyncLock GetType(ProgramDriver)
             Dim s = Program(pictures:=False)
             Dim r = ProgramDriver.Run(s.Exe, s.Env, 60000, "print:TextBox2")
-            Assert.NotEqual(3, r.ExitCode)
-            Assert.Contains("ArgumentOutOfRange", r.Output)
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.DoesNotContain("ArgumentOutOfRange", r.Output)
         End SyncLock
     End Sub
 
