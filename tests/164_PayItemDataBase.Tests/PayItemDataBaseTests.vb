@@ -63,6 +63,15 @@ Public Class PayItemDataBaseTests
     End Sub
 
     <Fact>
+    Public Sub Read_FileWithoutCategories_GivesTheDatabase()
+        Dim fn As String = Path.GetTempFileName()
+        File.WriteAllText(fn, "<PayitemDatabase><PayItem><Attributes><Id>0101  1</Id></Attributes></PayItem></PayitemDatabase>")
+        Dim db As PayitemCategory = PayitemCategory.Read(fn)
+        Assert.NotNull(db)
+        Assert.Null(db.Categories)
+    End Sub
+
+    <Fact>
     Public Sub ResultBuffer_WritesZalroRaXdataAndFormulaParameters()
         Dim db As PayitemCategory = PayitemCategory.Read(WriteCatalog())
         Dim pi As Payitem = db.getPayItem("0285709")
@@ -103,6 +112,17 @@ Public Class PayItemDataBaseTests
     End Sub
 
     <Fact>
+    Public Sub ResultBuffer_UnitWithFewerValuesThanVariables_KeepsTheLaterUnits()
+        Dim pi As New Payitem
+        pi.Attributes.Id = "0285709"
+        pi.Attributes.Adhocs = {New Adhoc With {.Name = "1", .Type = "3", .Locked = "1", .Value = "SY:100"},
+                                New Adhoc With {.Name = "2", .Type = "3", .Locked = "1", .Value = "LF:40"}}
+        Dim texts = pi.ResultBuffer().AsArray().Select(Function(v) CStr(v.Value)).ToList
+        Assert.Equal("100", texts(texts.IndexOf("length") + 1))
+        Assert.Equal("40", texts(texts.LastIndexOf("length") + 1))
+    End Sub
+
+    <Fact>
     Public Sub UnitDefinitions_ReadEmbeddedCsv()
         Dim u As New UnitDefinitions
         Assert.True(u.Count > 0)
@@ -118,6 +138,7 @@ Public Class PayItemDataBaseTests
     <Fact>
     Public Sub TranslateComputeMethod_PicksUnitsByKey()
         Assert.Equal("LF=length", GEOPayItems.TranslateComputeMethod("LF:20"))
+        Assert.Equal("LF=length", GEOPayItems.TranslateComputeMethod("LF : 20"))
         Assert.Equal("LF=length", GEOPayItems.TranslateComputeMethod("LF_INCR=5"))
         Assert.Equal("CY=length*width*thickness/27", GEOPayItems.TranslateComputeMethod("cy"))
         Assert.Equal("SY=a*b", GEOPayItems.TranslateComputeMethod("SY=a*b"))
