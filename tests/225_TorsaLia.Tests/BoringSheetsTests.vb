@@ -51,10 +51,10 @@ Public Class BoringSheetsTests
         Return DirectCast(form.Controls.Find(name, True)(0), T)
     End Function
 
-    Private Function AnswerWithProject(rock As Boolean, soil As Boolean) As Action(Of frmSPT)
+    Private Function AnswerWithProject(rock As Boolean, soil As Boolean, Optional perSheet As String = "1") As Action(Of frmSPT)
         Return Sub(f)
                    Ctl(Of TextBox)(f, "txtFilename").Text = gmlFile
-                   Ctl(Of TextBox)(f, "txtNumBoresPerSheet").Text = "1"
+                   Ctl(Of TextBox)(f, "txtNumBoresPerSheet").Text = perSheet
                    Ctl(Of NumericUpDown)(f, "nudScale").Value = 50
                    Ctl(Of CheckBox)(f, "cbRockResults").Checked = rock
                    Ctl(Of CheckBox)(f, "cbSoilResults").Checked = soil
@@ -105,6 +105,19 @@ Public Class BoringSheetsTests
         ' casing lines at weight 6, water marks from the library for B-1 only
         Assert.Equal(2, HostRuntime.ActiveModel.Elements.Where(Function(e) e.Type = "Line" AndAlso e.Values.ContainsKey("weight") AndAlso e.Number("weight") = 6).Count)
         Assert.Equal({"WaterElev", "24hr-WaterElev"}, Elements("Cell").Select(Function(c) c.Values("name")))
+    End Sub
+
+    <Fact>
+    Public Sub Dialog_TwoBoringsOnASheetGetOneScaleMarkEachInTheStandardStyle()
+        NewDesign(True)
+        Using driver As New ModalDriver()
+            driver.On(Of frmSPT)(AnswerWithProject(True, True, perSheet:="2"))
+            Ustation.Ustation.Run("UstnBoringSheets Dialog")
+            Assert.Empty(driver.Messages)
+        End Using
+        Dim marks As List(Of ElementData) = Elements("Text").Where(Function(e) String.Join("|", TextData.Lines(e)) = "N").ToList()
+        Assert.Equal(2, marks.Count)
+        Assert.All(marks, Sub(m) Assert.Equal("PELTELIN (Small)", m.Values("textstyle")))
     End Sub
 
     <Fact>
