@@ -148,6 +148,30 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub Search_NamesContainingATextAmongTheChosenTypes()
+        Using d As New TestData()
+            d.MakeProject()
+            d.WriteFile("roadway/rdplan02.d", "not a design file")
+            Dim r = Run(d, "SearchContains")
+            Dim found = r.Values("ListViewSearchResults")
+            Assert.Single(found)
+            Assert.StartsWith(" | rdplan01 | dgn |", found(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RequiredFiles_GoodPlansShowGreen_AndASizeWarningStays()
+        Using d As New TestData()
+            d.MakeProject()
+            d.WriteFile("prj1-PLANS.pdf", New String("x"c, 6000))
+            d.WriteFile("roadway/prj1-SPECS.pdf", "")
+            Dim r = Run(d, "RequiredFiles")
+            Assert.EndsWith("| OK {Green}", Row(r, "ListViewRequiredEDFiles", "prj1-plans"))
+            Assert.EndsWith("| Zero length file; Not in Specs folder. {Red}", Row(r, "ListViewRequiredEDFiles", "prj1-specs"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Report_WritesTheCheckedSectionsAsHtml()
         Using d As New TestData()
             d.MakeProject()
@@ -185,6 +209,27 @@ Public Class FileCheckerTests
             Assert.Contains("DIALOG Applying Comment Data |", r.Output)
             Assert.Contains("xyz1 | renamed next week", r.Values("Comment"))
             Assert.Contains("drxs01 | ", r.Values("Comment"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommentsOpen_KeepsTheTextAfterAnEqualsSign()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim key = ("ListViewMSFileNames+xyz1+dgn+" & Path.Combine(d.Project, "roadway").ToLower()).Replace(" ", "_")
+            d.WriteFile("FileChecker.cmt", key & " = rename to xyz = abc" & vbCrLf)
+            Dim r = Run(d, "CommentsOpen", "Open;OK")
+            Assert.Contains("xyz1 | rename to xyz = abc", r.Values("Comment"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Start_AnAccentedLetterInAFolderNameIsASpecialCharacter()
+        Using d As New TestData()
+            d.MakeProject()
+            d.WriteFile("caf" & ChrW(233) & "/keep.txt", "keep")
+            Dim r = Run(d, "Opened")
+            Assert.Contains(".\caf" & ChrW(233) & " | Special character(s).  {Red}", r.Values("ListViewInvalidFolderNames"))
         End Using
     End Sub
 

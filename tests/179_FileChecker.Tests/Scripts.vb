@@ -211,6 +211,21 @@ Public Module Scripts
         Print("AllTypes", CType(Member(f, "ListViewSearchResults"), ListView).Items.Count)
     End Sub
 
+    ' The Search page: names that contain a text (a leading "*") among files of the chosen types.
+    Public Sub SearchContains(f As Form)
+        Handler(f, "MenuItemSearch_Click")
+        CType(Member(f, "TextBoxNameFilter"), TextBox).Text = "*plan"
+        CType(Member(f, "ComboBoxTypeFilter"), ComboBox).Text = "*.dgn,*.shg,*.plg"
+        CType(Member(f, "ButtonSearch"), Button).PerformClick()
+        PrintList(f, "ListViewSearchResults")
+    End Sub
+
+    ' The Project Files page's required files of a digital delivery, after Test All.
+    Public Sub RequiredFiles(f As Form)
+        Handler(f, "MenuItemTestAll_Click")
+        PrintList(f, "ListViewRequiredEDFiles")
+    End Sub
+
     ' Reports > Create Report after Test All, into the file the report dialog is given.
     Public Sub Report(f As Form)
         Handler(f, "MenuItemTestAll_Click")
