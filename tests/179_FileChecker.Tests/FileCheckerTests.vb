@@ -252,6 +252,19 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub Pedds_GoesOnPastAManifestEntryWithoutSha()
+        Using d As New TestData()
+            d.MakeProject()
+            d.MakeDelivery()
+            Dim manifest = Path.Combine(d.Project, "_meta_info", "manifest.xml")
+            File.WriteAllText(manifest, File.ReadAllText(manifest).Replace("xyz1.dgn</URL><SHA-1>00000000-00000000-00000000-00000000-00000000</SHA-1>", "xyz1.dgn</URL>"))
+            Dim r = Run(d, "PeddsClassic", "RadioButtonClassic")
+            Assert.EndsWith("| Not Found on Disk. {Red}", Row(r, "ListViewPedds", "gone"))
+            Assert.Contains("| dgn | " & Path.Combine(d.Project, "roadway") & " | ", Row(r, "ListViewNotSignedSealed", "gone"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SheetInfoAndDesignAttributes_FromTheIndex()
         Using d As New TestData()
             d.MakeProject()
