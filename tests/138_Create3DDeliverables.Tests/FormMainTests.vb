@@ -117,6 +117,37 @@ Public Class FormMainTests
         Assert.Equal({"P-EG.xml", "P-FG.xml"}, targets)
     End Sub
 
+    ' Without prefix and suffix a single source still lists its files; a command that fails is
+    ' named in the status bar.
+    <Fact>
+    Public Sub Actions_SingleSourceWithoutPrefixOrSuffixAndAFailingCommand()
+        Dim s = Program()
+        ProgramDriver.Run(s.Exe, s.Env, 60000)
+        Write(s.UserData(), "<C3DDeliverables><AutoCAD><Command Source=""Surfaces/*Surf.xml"" Destination=""Out"" Naming=""P-"" /></AutoCAD></C3DDeliverables>")
+        Write(Path.Combine(s.Project, "Surfaces", "EGSurf.xml"), "eg")
+        Dim r = ProgramDriver.Run(s.Exe, s.Env, 60000, "dialog:Browse For Folder=ok:", "click:ToolStripMenuItemOpen", "print:ListViewActions", "print:ToolStripStatusLabel1")
+        Assert.True(r.ExitCode = 3, r.Output)
+        Assert.Equal({"P-EG.xml"}, Rows(r, "ListViewActions").Select(Function(a) Path.GetFileName(a.Split({" | "}, StringSplitOptions.None)(1))).ToArray())
+        Assert.Equal("Actions up-to-date. Ready to Process Actions.", r.Line("ToolStripStatusLabel1"))
+        Write(s.UserData(), "<C3DDeliverables><AutoCAD><Command Source=""x"" Destination=""Out"" Naming="""" /></AutoCAD></C3DDeliverables>")
+        r = ProgramDriver.Run(s.Exe, s.Env, 60000, "dialog:Browse For Folder=ok:", "click:ToolStripMenuItemOpen", "print:ToolStripStatusLabel1")
+        Assert.StartsWith("Error(s) occurred. Last error: ", r.Line("ToolStripStatusLabel1"))
+    End Sub
+
+    ' A command file that cannot be written: the program still starts, and Reset says the save failed.
+    <Fact>
+    Public Sub Reset_TellsWhenTheCommandsCannotBeWritten()
+        Dim s = Program()
+        ProgramDriver.Run(s.Exe, s.Env, 60000)
+        Dim user = s.UserData()
+        File.Delete(user)
+        Directory.CreateDirectory(user)
+        Dim r = ProgramDriver.Run(s.Exe, s.Env, 60000, "print:ToolStripStatusLabel1", "click:ToolStripMenuItemReset", "print:ToolStripStatusLabel1")
+        Assert.True(r.ExitCode = 3, r.Output)
+        Assert.Contains("ToolStripStatusLabel1=Commands read from embedded resource.", r.Output)
+        Assert.Equal("Error writing settings file " & user & ".", r.Output.Split(ChrW(10)).Last(Function(l) l.StartsWith("ToolStripStatusLabel1=")).Trim().Substring(22))
+    End Sub
+
     ' Reset: the embedded commands of the chosen platform replace the user's, and are saved.
     <Fact>
     Public Sub Reset_LoadsTheEmbeddedCommandsOfThePlatformAndSavesThem()
