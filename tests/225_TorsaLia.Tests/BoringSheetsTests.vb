@@ -51,9 +51,9 @@ Public Class BoringSheetsTests
         Return DirectCast(form.Controls.Find(name, True)(0), T)
     End Function
 
-    Private Function AnswerWithProject(rock As Boolean, soil As Boolean, Optional perSheet As String = "1") As Action(Of frmSPT)
+    Private Function AnswerWithProject(rock As Boolean, soil As Boolean, Optional perSheet As String = "1", Optional project As String = Nothing) As Action(Of frmSPT)
         Return Sub(f)
-                   Ctl(Of TextBox)(f, "txtFilename").Text = gmlFile
+                   Ctl(Of TextBox)(f, "txtFilename").Text = If(project, gmlFile)
                    Ctl(Of TextBox)(f, "txtNumBoresPerSheet").Text = perSheet
                    Ctl(Of NumericUpDown)(f, "nudScale").Value = 50
                    Ctl(Of CheckBox)(f, "cbRockResults").Checked = rock
@@ -118,6 +118,23 @@ Public Class BoringSheetsTests
         Dim marks As List(Of ElementData) = Elements("Text").Where(Function(e) String.Join("|", TextData.Lines(e)) = "N").ToList()
         Assert.Equal(2, marks.Count)
         Assert.All(marks, Sub(m) Assert.Equal("PELTELIN (Small)", m.Values("textstyle")))
+    End Sub
+
+    <Fact>
+    Public Sub Dialog_FillsAsphaltBlackAndLeavesACavityUnpatterned()
+        Dim project As String = Path.Combine(dir, "project.xml")
+        File.WriteAllText(project, File.ReadAllText(gmlFile).Replace("Soil=""Clay""", "Soil=""Asphalt""").Replace("Soil=""Sand"" reportedTestResult", "Soil=""None (Cavity)"" reportedTestResult"))
+        NewDesign(True)
+        Using driver As New ModalDriver()
+            driver.On(Of frmSPT)(AnswerWithProject(False, False, project:=project))
+            Ustation.Ustation.Run("UstnBoringSheets Dialog")
+            Assert.Empty(driver.Messages)
+        End Using
+        ' B-1's sand and asphalt boxes and their two legend swatches, B-2's cavity box
+        Dim boxes As List(Of ElementData) = Elements("Shape")
+        Assert.Equal(5, boxes.Count)
+        Assert.Equal(2, boxes.Where(Function(b) b.Values.ContainsKey("fill")).Count)
+        Assert.Equal(2, boxes.Where(Function(b) b.Values.ContainsKey("pattern")).Count)
     End Sub
 
     <Fact>
