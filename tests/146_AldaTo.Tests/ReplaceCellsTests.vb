@@ -100,6 +100,27 @@ Public Class ReplaceCellsTests
     End Sub
 
     <Fact>
+    Public Sub PictureButtons_MoveEverySelectedFile()
+        Ustation.Ustation.Run("mdl load AldaTo")
+        Dim form As AldaTo.FrmReplaceCells = Application.OpenForms.OfType(Of AldaTo.FrmReplaceCells)().Single()
+        Dim available As ListBox = ModalDriver.Field(Of ListBox)(form, "_ListBox1")
+        Dim toProcess As ListBox = ModalDriver.Field(Of ListBox)(form, "_ListBox2")
+        Dim files As Object() = available.Items.Cast(Of Object)().ToArray()
+
+        available.SetSelected(0, True)
+        available.SetSelected(1, True)
+        ModalDriver.Call(form, "PictureBox1_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(files, toProcess.Items.Cast(Of Object)().ToArray())
+        Assert.Empty(available.Items)
+
+        toProcess.SetSelected(0, True)
+        toProcess.SetSelected(1, True)
+        ModalDriver.Call(form, "PictureBox2_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(files, available.Items.Cast(Of Object)().ToArray())
+        Assert.Empty(toProcess.Items)
+    End Sub
+
+    <Fact>
     Public Sub ReplaceCurrentFile_DeletesTheOldCellsAndPlacesTheRoadwayBorderOnEverySheet()
         Using form As New AldaTo.FrmReplaceCells()
             ModalDriver.Call(form, "Button5_Click", Nothing, EventArgs.Empty)
@@ -137,6 +158,22 @@ Public Class ReplaceCellsTests
 
         Assert.Equal(Replaced, Cells(HostRuntime.ActiveDesign, "Sheet"))
         Assert.Empty(Cells(HostRuntime.ActiveDesign, "Default"))
+    End Sub
+
+    <Fact>
+    Public Sub ReplaceAllSelectedFiles_ReplacesTheBorderOnEverySheetModel()
+        Dim file As String = Path.Combine(dir, "sheet04.dgn")
+        Ustation.Ustation.Run("file new """ & file & """", "model type Sheet", "attach library """ & library & """",
+            "active cell Old Title", "place cell", "point absolute 0.04,0.004", "reset",
+            "model create ""Sheet 2""", "model type Sheet", "active cell Old Title", "place cell", "point absolute 0.04,0.004", "reset",
+            "model active Default", "file save", "file open """ & Path.Combine(dir, "sheet01.dgn") & """")
+        Using form As New AldaTo.FrmReplaceCells()
+            ModalDriver.Field(Of ListBox)(form, "_ListBox2").Items.Add(file)
+            ModalDriver.Call(form, "Button3_Click", Nothing, EventArgs.Empty)
+        End Using
+
+        Assert.Equal(Replaced, Cells(HostRuntime.ActiveDesign, "Default"))
+        Assert.Equal(Replaced, Cells(HostRuntime.ActiveDesign, "Sheet 2"))
     End Sub
 
     <Fact>
