@@ -36,6 +36,18 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub Start_OpensAQuotedProjectPathWithASpace()
+        Using d As New TestData()
+            d.MakeProject()
+            Dim spaced As String = Path.Combine(d.Root, "my prj")
+            Directory.Move(d.Project, spaced)
+            Dim r = ProgramRun.Run("Opened", """" & spaced & """", d.Server, d.Home)
+            Assert.True(r.ExitCode = 3, r.Output)
+            Assert.Matches("my prj[/\\]* - DIGITAL DELIVERY$", r.Values("Text").Single())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Start_WithoutTheServer_UsesTheEmbeddedTemplateAndSaysSo()
         Using d As New TestData()
             d.MakeProject()
