@@ -200,6 +200,22 @@ Public Class FileCheckerTests
     End Sub
 
     <Fact>
+    Public Sub Report_WritesRowTextAndCommentsAsText()
+        Using d As New TestData()
+            d.MakeProject()
+            d.WriteFile("temp stuff/<draft>.txt", "draft")
+            Dim key = ("ListViewProjectFiles+<draft>+txt+" & Path.Combine(d.Project, "temp stuff")).Replace(" ", "_")
+            d.WriteFile("FileChecker.cmt", key & " = rename to <final>" & vbCrLf)
+            Run(d, "Report", "Open")
+            Dim html = File.ReadAllText(Path.Combine(d.Project, "FileChecker.htm"))
+            Assert.Contains("&lt;draft&gt;", html)
+            Assert.Contains("Comment: rename to &lt;final&gt;", html)
+            Assert.DoesNotContain("<draft>", html)
+            Assert.DoesNotContain("<final>", html)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Comment_IsKeptOnTheRowAndSavedWithTheProject()
         Using d As New TestData()
             d.MakeProject()
