@@ -75,9 +75,9 @@ Public Class formMLine
             If Not selAlignment Is Nothing Then
                 ' Tag must be set after Text. Setting Text raises TextChanged, which rebuilds Tag
                 ' from the rounded station; this line then puts back the exact alignment point.
-                TextBoxBeginPoint.Text = $"{selAlignment.StartingStation.ToString("00+##.##")}"
+                TextBoxBeginPoint.Text = $"{selAlignment.StartingStation.ToString("00+00.00")}"
                 TextBoxBeginPoint.Tag = selAlignment.StartPoint
-                TextBoxEndPoint.Text = $"{selAlignment.EndingStation.ToString("00+##.##")}"
+                TextBoxEndPoint.Text = $"{selAlignment.EndingStation.ToString("00+00.00")}"
                 TextBoxEndPoint.Tag = selAlignment.EndPoint
             Else
                 If Not AppVars.CurveEntity Is Nothing Then
@@ -560,7 +560,7 @@ Public Class formMLine
                                 ' at 1000 gives 1234.56, shown as "12+34.56". Tag is set on the
                                 ' next line, after TextChanged has run, so it keeps the exact
                                 ' picked point.
-                                TextBoxBeginPoint.Text = $"{(selAlignment.GetDistAtPoint(selPoint) + selAlignment.StartingStation).ToString("00+##.##")}"
+                                TextBoxBeginPoint.Text = $"{(selAlignment.GetDistAtPoint(selPoint) + selAlignment.StartingStation).ToString("00+00.00")}"
                                 TextBoxBeginPoint.Tag = selPoint
                             Else
                                 acadEditor.WriteMessage($"{vbCrLf}Selected Point: ({ selPoint.X}, { selPoint.Y}, { selPoint.Z}){vbCrLf}")
@@ -569,7 +569,7 @@ Public Class formMLine
                             End If
                         Else
                             If Not selAlignment Is Nothing Then
-                                TextBoxEndPoint.Text = $"{(selAlignment.GetDistAtPoint(selPoint) + selAlignment.StartingStation).ToString("00+##.##")}"
+                                TextBoxEndPoint.Text = $"{(selAlignment.GetDistAtPoint(selPoint) + selAlignment.StartingStation).ToString("00+00.00")}"
                                 TextBoxEndPoint.Tag = selPoint
                             Else
                                 acadEditor.WriteMessage($"{vbCrLf}Selected Point: ({ selPoint.X}, { selPoint.Y}, { selPoint.Z}){vbCrLf}")
