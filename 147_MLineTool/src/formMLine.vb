@@ -83,10 +83,10 @@ Public Class formMLine
                 ' rebuilt from the rounded station, and the next line replaces it with the exact
                 ' point.
                 Me.TextBoxBeginPoint.Text =
-                    String.Format("{0}", (selAlignment.StartingStation).ToString("00+##.##"))
+                    String.Format("{0}", (selAlignment.StartingStation).ToString("00+00.00"))
                 Me.TextBoxBeginPoint.Tag = selAlignment.StartPoint
                 Me.TextBoxEndPoint.Text =
-                    String.Format("{0}", (selAlignment.EndingStation).ToString("00+##.##"))
+                    String.Format("{0}", (selAlignment.EndingStation).ToString("00+00.00"))
                 Me.TextBoxEndPoint.Tag = selAlignment.EndPoint
             ElseIf AppVars.CurveEntity IsNot Nothing Then
                 Dim beginPoint As Point3d = AppVars.CurveEntity.StartPoint()
@@ -507,7 +507,7 @@ Public Class formMLine
                                 ' buttonSelectEntity_Click. The exact picked point must overwrite
                                 ' the Tag rebuilt from the rounded station.
                                 Me.TextBoxBeginPoint.Text =
-                                    String.Format("{0}", (selAlignment.GetDistAtPoint(myPointOnCurve) + selAlignment.StartingStation).ToString("00+##.##"))
+                                    String.Format("{0}", (selAlignment.GetDistAtPoint(myPointOnCurve) + selAlignment.StartingStation).ToString("00+00.00"))
                                 Me.TextBoxBeginPoint.Tag = myPointOnCurve
                             Else
                                 ed.WriteMessage( _
@@ -521,7 +521,7 @@ Public Class formMLine
                         Else
                             If selAlignment IsNot Nothing Then
                                 Me.TextBoxEndPoint.Text =
-                                    String.Format("{0}", (selAlignment.GetDistAtPoint(myPointOnCurve) + selAlignment.StartingStation).ToString("00+##.##"))
+                                    String.Format("{0}", (selAlignment.GetDistAtPoint(myPointOnCurve) + selAlignment.StartingStation).ToString("00+00.00"))
                                 Me.TextBoxEndPoint.Tag = myPointOnCurve
                             Else
                                 ed.WriteMessage( _
