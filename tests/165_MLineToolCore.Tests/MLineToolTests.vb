@@ -172,7 +172,7 @@ Public Class MLineToolTests
         ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectBeginPoint"), EventArgs.Empty)
         Answers.Enqueue("170.25,40")
         ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectEndPoint"), EventArgs.Empty)
-        Assert.Equal("01+50", Ctl(Of TextBox)(form, "TextBoxBeginPoint").Text)
+        Assert.Equal("01+50.00", Ctl(Of TextBox)(form, "TextBoxBeginPoint").Text)
         Assert.Equal("02+70.25", Ctl(Of TextBox)(form, "TextBoxEndPoint").Text)
         Assert.Equal(New Point3d(50, 50, 0), CType(Ctl(Of TextBox)(form, "TextBoxBeginPoint").Tag, Point3d))
     End Sub
