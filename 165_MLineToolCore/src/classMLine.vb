@@ -154,7 +154,7 @@ Public Class classMLine
     ''' <summary>
     ''' Draws one polyline per subline at the subline offset plus offset, on the side nearest the
     ''' cursor. An error in one subline is only reported and the rest still draw. The transaction is
-    ''' committed either way, so lines already added stay. The return value is always False.
+    ''' committed either way, so lines already added stay, and True is returned.
     ''' </summary>
     Public Function Draw(offset As Double) As Boolean
         Try
@@ -255,7 +255,7 @@ Public Class classMLine
                 End Using
             End Using
 
-            Return False
+            Return True
         Catch ex As Exception
             Throw
         End Try
@@ -443,15 +443,18 @@ Public Class classMLine
 
         ' If the leftover covers the stripes, the line ends after them. Otherwise it steps back
         ' over the previous skip to the end of the last full stripe. So 95 ends at 90 and 85 ends
-        ' at 50. A length shorter than the first stripe gives a negative distance, which makes
-        ' GetPointAtDist throw.
+        ' at 50. A length shorter than the first stripe gives a negative distance, so the end
+        ' point is kept.
         If remDist >= striped1 + striped2 Then
             initDist += striped1 + striped2
         Else
             initDist -= skip
         End If
 
-        ePoint = p.GetPointAtDist(initDist)
+        If initDist >= 0 Then ePoint = p.GetPointAtDist(initDist)
+        For Each piece As DBObject In splitColl
+            piece.Dispose()
+        Next
 
         Return ePoint
     End Function
