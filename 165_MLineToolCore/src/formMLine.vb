@@ -206,7 +206,11 @@ Public Class formMLine
             ' "None" is the first entry.
             assAlignment = comboBoxAssociateAlignment.SelectedValue
             ' Tag holds the Point3d set by selection or by TextChanged. It is Nothing when no
-            ' point has been chosen.
+            ' point has been chosen, or when the typed station could not be read.
+            If AppVars.CurveEntity IsNot Nothing AndAlso (TextBoxBeginPoint.Tag Is Nothing OrElse TextBoxEndPoint.Tag Is Nothing) Then
+                System.Windows.MessageBox.Show("The begin or end station could not be read.", "Error Drawing Pattern", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
+                Exit Sub
+            End If
             MLine.ActualStartingPoint = TextBoxBeginPoint.Tag
             MLine.ActualEndingPoint = TextBoxEndPoint.Tag
             Dim offset As Double = 0.0
@@ -595,8 +599,8 @@ Public Class formMLine
     End Sub
 
     ''' <summary>
-    ''' Failures here are swallowed, including a missing selAlignment or text that won't parse as a
-    ''' number, and Tag keeps its previous value.
+    ''' Failures here, including a missing selAlignment or text that won't parse as a number, clear
+    ''' Tag, so Draw does not use the previous point.
     ''' </summary>
     Private Sub TextBoxBeginPoint_TextChanged(sender As Object, e As EventArgs) Handles TextBoxBeginPoint.TextChanged, TextBoxEndPoint.TextChanged
         Try
@@ -622,6 +626,8 @@ Public Class formMLine
                 End If
             End If
         Catch
+            Dim failedBox As TextBox = TryCast(sender, TextBox)
+            If failedBox IsNot Nothing Then failedBox.Tag = Nothing
         End Try
     End Sub
 
