@@ -251,6 +251,53 @@ Public Class MLineToolTests
     End Sub
 
     <Fact>
+    Public Sub AddSubLine_ABadOffsetOrACategoryKeepsTheWindowOpen_AMissingPayItemLayerLeavesTheListFree()
+        Dim form = Start()
+        Dim file As String = Path.Combine(dir, "payitems.xml")
+        IO.File.WriteAllText(file, PayItems)
+        Using key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\VB and VBA Program Settings\ZalroRa\Database")
+            key.SetValue("Custom", file)
+        End Using
+        Call New classAppSettings With {.PayItemDialogWidth = 500, .PayItemDialogHeight = 400}.SaveSettings()
+        Dim failed As Exception = Nothing
+        Dim pickOpen, subLineOpen, layersFree As Boolean
+        driver.On(Of formPayItemDatabase)(
+            Sub(p) opened.Add(p).BeginInvoke(New Action(
+                Sub()
+                    ' OK on the category, then on SKIP STRIPE, whose layer STRIPE the drawing lacks.
+                    Dim tree = Ctl(Of TreeView)(p, "TreeViewPayItems")
+                    tree.SelectedNode = tree.Nodes(0)
+                    Click(p, "ButtonOK_Click")
+                    pickOpen = p.Visible
+                    tree.SelectedNode = tree.Nodes(0).Nodes(1)
+                    Click(p, "ButtonOK_Click")
+                End Sub)))
+        driver.On(Of formSubLine)(
+            Sub(f) opened.Add(f).BeginInvoke(New Action(
+                Sub()
+                    Try
+                        Click(f, "buttonPayItem_Click")
+                    Catch ex As Exception
+                        failed = ex
+                    End Try
+                    layersFree = Ctl(Of ComboBox)(f, "comboBoxLayers").Enabled
+                    Ctl(Of TextBox)(f, "textboxOffset").Text = "abc"
+                    Click(f, "buttonAdd_Click")
+                    subLineOpen = f.Visible
+                    Ctl(Of TextBox)(f, "textboxOffset").Text = "4"
+                    Click(f, "buttonAdd_Click")
+                End Sub)))
+        Click(form, "buttonAdd_Click")
+        Assert.Null(failed)
+        Assert.True(pickOpen)
+        Assert.True(layersFree)
+        Assert.True(subLineOpen)
+        Assert.Equal({"Please select a payitem.", "Selected payitem's layer not found in drawing.  Please add the layer to the drawing."}, driver.Messages)
+        Dim subLine = Assert.Single(formMLine.MLine.SubLines)
+        Assert.Equal((4.0, "0", "0710 11201"), (subLine.Offset, subLine.Layer, subLine.PayItemId))
+    End Sub
+
+    <Fact>
     Public Sub SaveNewOpen_KeepTheSubLinesInTheDefinitionFile()
         Dim form = Start()
         formMLine.MLine.SubLines.Add(New classSubLine("Edge", Nothing, "EDGE", 5))
@@ -310,6 +357,46 @@ Public Class MLineToolTests
         Answers.Enqueue("40,-7")
         Click(form, "buttonDraw_Click")
         Assert.Equal("0,-5 90,-5", Vertices(Drawn().Single()))
+    End Sub
+
+    <Fact>
+    Public Sub Draw_ASkipStripeShorterThanOneStripeIsDrawnWhole()
+        ' Layer "STRIPE (10-30)": the picked range, 6 long, is shorter than one 10 stripe.
+        Dim form = Start()
+        Answers.Enqueue(sHandle)
+        Click(form, "buttonSelectEntity_Click")
+        Answers.Enqueue("0,-1")
+        ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectBeginPoint"), EventArgs.Empty)
+        Answers.Enqueue("6,-1")
+        ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectEndPoint"), EventArgs.Empty)
+        formMLine.MLine.SubLines.Add(New classSubLine("Skip", PayItem("0710 11201"), "STRIPE (10-30)", 5))
+        Answers.Enqueue("40,-7")
+        Click(form, "buttonDraw_Click")
+        Assert.Equal("0,-5 6,-5", Vertices(Drawn().Single()))
+    End Sub
+
+    <Fact>
+    Public Sub Draw_AStationThatCannotBeReadDrawsNothingAndSaysSo()
+        Dim form = Start()
+        Answers.Enqueue(clHandle)
+        Click(form, "buttonSelectEntity_Click")
+        formMLine.MLine.SubLines.Add(New classSubLine("Edge", Nothing, "EDGE", 5))
+        Ctl(Of TextBox)(form, "TextBoxEndPoint").Text = "02+x"
+        Answers.Enqueue("40,45")
+        Click(form, "buttonDraw_Click")
+        Assert.Empty(Drawn())
+        Assert.Equal({"The begin or end station could not be read."}, driver.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub PickStation_ShowsHundredsPlusTwoDigitsAndTwoDecimals()
+        Dim form = Start()
+        Answers.Enqueue(clHandle)
+        Click(form, "buttonSelectEntity_Click")
+        Answers.Enqueue("5.5,60")
+        ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectBeginPoint"), EventArgs.Empty)
+        Dim label = session.ActiveDocument.Editor.LastMonitorDraw.Geometry.Drawn.OfType(Of DBText)().Single()
+        Assert.Equal(("01+05.50", "01+05.50"), (label.TextString, Ctl(Of TextBox)(form, "TextBoxBeginPoint").Text))
     End Sub
 
     <Fact>
