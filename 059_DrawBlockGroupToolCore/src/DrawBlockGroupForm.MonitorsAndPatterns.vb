@@ -403,13 +403,14 @@ Partial Public Class DrawBlockGroupForm
                     Dim dy As Double = 10 / vport.Y
                     Try
                         If isAlignment Then
+                            Try
                             Dim sta As Double = 0
                             Dim offset As Double = 0
                             align.StationOffset(curPoint.X, curPoint.Y, sta, offset)
                             ' The plus sign is a literal in this custom format, so station 1234.5
-                            ' shows as 12+34.5. The station comes from the cursor point, not the
+                            ' shows as 12+34.50. The station comes from the cursor point, not the
                             ' point snapped to the curve.
-                            Dim s As String = sta.ToString("00+##.##")
+                            Dim s As String = sta.ToString("00+00.00")
                             Dim txt As New DBText
                             txt.SetDatabaseDefaults()
                             txt.Color = Color.FromColor(System.Drawing.Color.White)
@@ -421,6 +422,8 @@ Partial Public Class DrawBlockGroupForm
                             ' straight after drawing, so they last for this cursor move only.
                             e.Context.DrawContext.Geometry.Draw(txt)
                             txt.Dispose()
+                            Catch
+                            End Try
                         End If
                         Dim guideLine As New Line(curPoint, pointOnCurve)
                         guideLine.Color = Color.FromColor(System.Drawing.Color.Red)
