@@ -295,15 +295,16 @@ Partial Public Class DrawBlockGroupForm
 
                     ' draw the text label if we have an alignment
                     If enableSTationOffset Then
+                        Try
 
                         ' get the station of the aligment for the selected location - cursorLocation is the point, pointOnAlign is being Returned 
                         alignment.StationOffset(cursorLocation.X, cursorLocation.Y, pointOnAlign, stationOfPoint)
 
                         ' StationOffset fills its third argument with the station and its fourth
                         ' with the offset, so pointOnAlign holds the station shown here. The "+"
-                        ' is a literal in the format. Worked example: 1234.5 becomes "12+34.5" and
+                        ' is a literal in the format. Worked example: 1234.5 becomes "12+34.50" and
                         ' 56.78 becomes "00+56.78".
-                        Dim labelText As String = pointOnAlign.ToString("00+##.##")
+                        Dim labelText As String = pointOnAlign.ToString("00+00.00")
                         Dim txt As New AcadDB.DBText
                         txt.SetDatabaseDefaults()
                         ' update the temp text color
@@ -321,6 +322,8 @@ Partial Public Class DrawBlockGroupForm
                         ' database. It is disposed after each draw because a new one is built on
                         ' every mouse move.
                         txt.Dispose()
+                        Catch
+                        End Try
 
                     End If
                     ' draw a line from the cursor point to the location tha will be offset
