@@ -149,8 +149,8 @@ Public Class PointMonitorEventHandlers
                             Dim station As Double = 0.0, offset As Double = 0.0
                             align.StationOffset(mousePoint.X, mousePoint.Y, station, offset)
                             ' Custom format with a literal plus; for example, 1234.5 formats as
-                            ' 12+34.5.
-                            Dim formattedStation As String = station.ToString("00+##.##")
+                            ' 12+34.50.
+                            Dim formattedStation As String = station.ToString("00+00.00")
                             Dim dbText As New DBText
                             dbText.SetDatabaseDefaults()
                             dbText.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.White)
