@@ -113,8 +113,8 @@ namespace PavementMarkingToolsCore
                         double station = 0, offset = 0;
                         curveAsAlignment.StationOffset(point.X, point.Y, ref station, ref offset);
                         // Custom format with no group separator; for example 1234.5 shows as
-                        // "12+34.5".
-                        string strMsg = station.ToString("00+##.##");//station to display on the screen
+                        // "12+34.50".
+                        string strMsg = station.ToString("00+00.00");//station to display on the screen
                         DBText text = new DBText();
                         text.SetDatabaseDefaults();
                         text.Color = Autodesk.AutoCAD.Colors.Color.FromColor(System.Drawing.Color.White);
