@@ -147,9 +147,9 @@ namespace PlaceBlockGroupCore.Drawing
                     if (alignment != null)
                     {
                         alignment.StationOffset(point.X, point.Y, ref _station, ref _offset);
-                        // Station is formatted with a fixed pattern; a station of 1234.5 renders
-                        // through the custom format rather than as standard station notation.
-                        var text = _station.ToString("00+##.##");
+                        // Station notation with a literal plus: a station of 1234.5 shows as
+                        // "12+34.50".
+                        var text = _station.ToString("00+00.00");
 
                         var myText = new DBText();
                         myText.SetDatabaseDefaults();
