@@ -71,7 +71,7 @@ Public Class PayItemDatabaseWindow
             If (File.Exists(DatabasePath)) Then
                 PayItemDataBase = PayitemCategory.Read(DatabasePath)
             Else
-                Dim fd As OpenFileDialog = New OpenFileDialog()
+                Using fd As OpenFileDialog = New OpenFileDialog()
 
                 fd.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
 
@@ -101,6 +101,7 @@ Public Class PayItemDatabaseWindow
                     ' and the tree is not loaded.
                     Throw New System.Exception("No payitem database found.")
                 End If
+                End Using
             End If
             loadTreeview()
             ' The dialog starts with no selection, so OK reports "Nothing selected" until a node
