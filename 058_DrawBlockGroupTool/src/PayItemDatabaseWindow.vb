@@ -57,7 +57,7 @@ Public Class PayItemDatabaseWindow
                 PayItemDataBase = PayitemCategory.Read(Database)
             Else
 
-                Dim dlg = New OpenFileDialog
+                Using dlg = New OpenFileDialog
                 dlg.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
                     PayItemDataBase = PayitemCategory.Read(dlg.FileName)
@@ -86,6 +86,7 @@ Public Class PayItemDatabaseWindow
                     ' message and the tree is left unfilled.
                     Throw New Exception("No payitem database found.")
                 End If
+                End Using
             End If
             loadTreeview()
             ' With the selection cleared, pressing OK before picking an item shows the warning.
