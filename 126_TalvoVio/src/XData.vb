@@ -20,7 +20,8 @@ Public Class XData
 
         Dim bRet As Boolean = False
 
-        ' Doc is optional but is used at once, so callers must pass a document.
+        ' Without a document, the active one is used.
+        If doc Is Nothing Then doc = Core.Application.DocumentManager.MdiActiveDocument
         Using doc.LockDocument
             Using trans As Transaction = doc.TransactionManager.StartTransaction()
                 Try
