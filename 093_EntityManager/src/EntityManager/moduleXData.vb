@@ -202,8 +202,8 @@ Module moduleXData
         Dim sResult As Boolean = False
 
         Try
-            ' With doc left as Nothing, this throws before anything is written. The outer handler
-            ' logs it and the function returns False.
+            ' With doc left as Nothing, the active document is used.
+            If doc Is Nothing Then doc = acApp.DocumentManager.MdiActiveDocument
             Using doc.LockDocument
 
                 Try
