@@ -208,11 +208,11 @@ Module moduleXData
         Return CopyResultBufferToXData(rb, {_objectID}, doc)
     End Function
     ''' <summary>
-    ''' doc must be supplied: with Nothing the lock fails, is logged and False is returned. Every
-    ''' object gets the same buffer.
+    ''' With doc left as Nothing, the active document is used. Every object gets the same buffer.
     ''' </summary>
     Public Function CopyResultBufferToXData(rb As ResultBuffer, ObjectIDs() As ObjectId, Optional doc As Document = Nothing) As Boolean
         CopyResultBufferToXData = False
+        If doc Is Nothing Then doc = ACAD.Application.DocumentManager.MdiActiveDocument
 
         Try
             Using myLock As DocumentLock = doc.LockDocument()
