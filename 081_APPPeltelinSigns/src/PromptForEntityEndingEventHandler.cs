@@ -160,7 +160,7 @@ namespace APP.PeltelinSigns
                             if (selectedCurve is Polyline3d)
                             {
                                 Polyline3d p3d = selectedCurve as Polyline3d;
-                                if (p3d != null) { selectedCurve = CreatePolylineFromPolyline3d(p3d); }
+                                if (p3d != null) { selectedCurve = CreatePolylineFromPolyline3d(p3d); p3d.Dispose(); }
                             }
 
                             xRefTr.Commit();
