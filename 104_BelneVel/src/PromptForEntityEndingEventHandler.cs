@@ -199,6 +199,7 @@ namespace BelneVel
                                     if (poly3d is not null)
                                     {
                                         curve = CreatePolylineFromPolyline3d(poly3d);
+                                        poly3d.Dispose();
                                     }
                                 }
 
