@@ -87,9 +87,9 @@ Public Class Pline
         Dim basePoly As Polyline2d = Nothing
         Dim points2d As New Point3dCollection
         Using tr As Transaction = Core.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
-            For Each vertId As ObjectId In poly3d
-                Dim vert3d As PolylineVertex3d = DirectCast(tr.GetObject(vertId, OpenMode.ForRead), PolylineVertex3d)
-                points2d.Add(New Point3d(vert3d.Position.X, vert3d.Position.Y, 0))
+            For i As Integer = CInt(poly3d.StartParam) To If(poly3d.Closed, CInt(poly3d.EndParam) - 1, CInt(poly3d.EndParam))
+                Dim vert3d As Point3d = poly3d.GetPointAtParameter(i)
+                points2d.Add(New Point3d(vert3d.X, vert3d.Y, 0))
             Next
             basePoly = New Polyline2d(Poly2dType.SimplePoly, points2d, 0, False, 0, 0, Nothing)
             tr.Commit()
