@@ -263,6 +263,12 @@ Partial Public Class DrawBlockGroupForm
             Dim allNegOffsets As DBObjectCollection = CurveEntity.GetOffsetCurves(-offset)
             If allPosOffsets.Count > 1 Or allNegOffsets.Count > 1 Then
                 editor.WriteMessage(vbCrLf & "More than one positive or negitive offset curve found.")
+                For Each extra As Curve In allPosOffsets
+                    extra.Dispose()
+                Next
+                For Each extra As Curve In allNegOffsets
+                    extra.Dispose()
+                Next
                 Return Nothing
             Else
                 Dim offsetPos As Curve = If(allPosOffsets.Count > 0, TryCast(allPosOffsets(0), Curve), Nothing)
@@ -292,9 +298,11 @@ Partial Public Class DrawBlockGroupForm
                 End If
                 If offsetNeg Is Nothing OrElse (offsetPos IsNot Nothing AndAlso offsetPosDist < offsetNegDist) Then
                     offset = offset
+                    If offsetNeg IsNot Nothing Then offsetNeg.Dispose()
                     Return offsetPos
                 Else
                     offset = -offset
+                    If offsetPos IsNot Nothing Then offsetPos.Dispose()
                     Return offsetNeg
                 End If
             End If
