@@ -78,6 +78,12 @@ Partial Public Class DrawBlockGroupForm
             If positiveOffset.Count > 1 Or negitiveOffset.Count > 1 Then
                 ' notify that something went wrong
                 ed.WriteMessage(vbNewLine & "More than one positive or negitive offset curve found.")
+                For Each extra As AcadDB.DBObject In positiveOffset
+                    extra.Dispose()
+                Next
+                For Each extra As AcadDB.DBObject In negitiveOffset
+                    extra.Dispose()
+                Next
                 ' Split offsets are rejected outright. Nothing is returned and the ByRef offset is
                 ' left with its incoming value and sign.
                 DetermineOffsetToUse = Nothing
@@ -127,11 +133,13 @@ Partial Public Class DrawBlockGroupForm
                     ' The ByRef offset comes back signed. It is unchanged for the positive side.
                     offset = offset
                     DetermineOffsetToUse = positiveCurve
+                    If negitiveCurve IsNot Nothing Then negitiveCurve.Dispose()
                 Else
                     ' This branch also runs on equal distances, so a tie goes to the negative side
                     ' and the returned offset is negated.
                     offset = -offset
                     DetermineOffsetToUse = negitiveCurve
+                    If positiveCurve IsNot Nothing Then positiveCurve.Dispose()
                 End If
 
             End If
