@@ -916,6 +916,12 @@ Public Class DrawPavmentMarkings
 
                 If (curveCollectionOff.Count > 1) Or (curveCollectionNegOff.Count > 1) Then
                     ed.WriteMessage(vbCrLf & "More than one positive or negitive offset curve found.")
+                    For Each extra As DBObject In curveCollectionOff
+                        extra.Dispose()
+                    Next
+                    For Each extra As DBObject In curveCollectionNegOff
+                        extra.Dispose()
+                    Next
                     Return Nothing
                 End If
 
