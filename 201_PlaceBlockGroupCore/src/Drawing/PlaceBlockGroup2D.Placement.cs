@@ -246,6 +246,8 @@ namespace PlaceBlockGroupCore.Drawing
             if (positiveOffsets.Count > 1 || negativeOffsets.Count > 1)
             {
                 Active.InfoMessage("More than one positive or negitive offset curve found.");
+                foreach (DBObject extra in positiveOffsets) extra.Dispose();
+                foreach (DBObject extra in negativeOffsets) extra.Dispose();
                 return null;
             }
 
@@ -285,10 +287,14 @@ namespace PlaceBlockGroupCore.Drawing
 
             // On a tie, including both distances left at zero, the negative side is chosen.
             if (negitiveOffsetCurve == null || (positiveOffsetCurve != null && closestPositiveDistance < closestNegitiveDistance))
+            {
+                negitiveOffsetCurve?.Dispose();
                 return positiveOffsetCurve;
+            }
             else
             {
                 offset = -offset;
+                positiveOffsetCurve?.Dispose();
                 return negitiveOffsetCurve;
             }
 
