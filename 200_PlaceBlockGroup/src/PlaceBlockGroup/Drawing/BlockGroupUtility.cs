@@ -229,6 +229,8 @@ namespace PlaceBlockGroup.Drawing
             if (posOffsetCurves.Count > 1 || negOffsetCurves.Count > 1)
             {
                 Active.InfoMessage("More than one positive or negitive offset curve found.");
+                foreach (DBObject extra in posOffsetCurves) extra.Dispose();
+                foreach (DBObject extra in negOffsetCurves) extra.Dispose();
                 return null;
             }
 
@@ -267,12 +269,14 @@ namespace PlaceBlockGroup.Drawing
 
             if (posDist < negDist)
             {
+                negCurve?.Dispose();
                 return posCurve;
             }
 
             // The negative side also wins a tie, including when both distances stay at their
             // initial value because neither offset curve was produced.
             offset = -offset;
+            posCurve?.Dispose();
             return negCurve;
         }
     }
