@@ -206,14 +206,13 @@ Partial Public Class DrawBlockGroupForm
 
                         If Not selAlignment Is Nothing Then
                             ' The custom format inserts a literal "+" between digit groups: a
-                            ' station of 1234.5 shows as "12+34.5", 1234 as "12+34" because an
-                            ' empty fraction drops its decimal point, and 12345.67 as
-                            ' "123+45.67". The text is for display only; the Tag carries the
+                            ' station of 1234.5 shows as "12+34.50", 1234 as "12+34.00", and
+                            ' 12345.67 as "123+45.67". The text is for display only; the Tag carries the
                             ' actual Point3d.
-                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+##.##"))
+                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+00.00"))
                             TextBoxBeginPoint.Tag = CType(selAlignment, Curve).StartPoint
 
-                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"))
+                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"))
                             TextBoxEndPoint.Tag = CType(selAlignment, Curve).EndPoint
                         Else
                             TextBoxBeginPoint.Text = String.Format("({0}, {1}, {2})", CurveEntity.StartPoint.X.ToString("0.##"), CurveEntity.StartPoint.Y.ToString("0.##"), CurveEntity.StartPoint.Z.ToString("0.##"))
@@ -275,8 +274,8 @@ Partial Public Class DrawBlockGroupForm
                         If Not selAlignment Is Nothing Then
                             ' Station is the distance along the alignment from its start plus
                             ' StartingStation; with StartingStation 1000 and a pick 234.5
-                            ' along, the box shows "12+34.5".
-                            TextBoxBeginPoint.Text = String.Format("{0}", (selAlignment.GetDistAtPoint(pointOnCurve) + selAlignment.StartingStation).ToString("00+##.##"))
+                            ' along, the box shows "12+34.50".
+                            TextBoxBeginPoint.Text = String.Format("{0}", (selAlignment.GetDistAtPoint(pointOnCurve) + selAlignment.StartingStation).ToString("00+00.00"))
                             TextBoxBeginPoint.Tag = pointOnCurve
                         Else
                             ed.WriteMessage(String.Format(vbCrLf & "Selected Point: ({0}, {1}, {2}){3}", pointOnCurve.X, pointOnCurve.Y, pointOnCurve.Z, vbCrLf))
@@ -321,7 +320,7 @@ Partial Public Class DrawBlockGroupForm
                         If res2.Status <> PromptStatus.OK Then Exit Sub
 
                         If Not selAlignment Is Nothing Then
-                            TextBoxEndPoint.Text = String.Format("{0}", (selAlignment.GetDistAtPoint(pointOnCurve) + selAlignment.StartingStation).ToString("00+##.##"))
+                            TextBoxEndPoint.Text = String.Format("{0}", (selAlignment.GetDistAtPoint(pointOnCurve) + selAlignment.StartingStation).ToString("00+00.00"))
                             TextBoxEndPoint.Tag = pointOnCurve
                         Else
                             ed.WriteMessage(String.Format(vbCrLf & "Point: ({0}, {1}, {2}){3}", pointOnCurve.X, pointOnCurve.Y, pointOnCurve.Z, vbCrLf))
