@@ -153,11 +153,11 @@ Partial Public Class DrawBlockGroupForm
                     DirectCast(CurveEntity, Autodesk.AutoCAD.DatabaseServices.Entity).Highlight()
                     LabelEntitySelected.Text = selAlignment.Name
                     ' The custom format puts a literal plus sign among the integer digits, so
-                    ' 1234.5 shows as "12+34.5" and 50 as "00+50". The exact point goes in the
+                    ' 1234.5 shows as "12+34.50" and 50 as "00+50.00". The exact point goes in the
                     ' Tag, and the text is only for display.
-                    TextBoxBeginPoint.Text = selAlignment.StartingStation.ToString("00+##.##")
+                    TextBoxBeginPoint.Text = selAlignment.StartingStation.ToString("00+00.00")
                     TextBoxBeginPoint.Tag = selAlignment.StartPoint
-                    TextBoxEndPoint.Text = selAlignment.EndingStation.ToString("00+##.##")
+                    TextBoxEndPoint.Text = selAlignment.EndingStation.ToString("00+00.00")
                     TextBoxEndPoint.Tag = selAlignment.EndPoint
                     ' The Double 0.0 is converted to the text "0" when it is assigned.
                     TextBoxBeginPointBufferDistance.Text = 0.0
