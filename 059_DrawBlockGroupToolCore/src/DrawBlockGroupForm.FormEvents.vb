@@ -244,14 +244,14 @@ Partial Public Class DrawBlockGroupForm
 
                         LabelEntitySelected.Text = selectedEntity.Message
                         If Not selAlignment Is Nothing Then
-                            ' In "00+##.##" the plus is a literal placed after the last two whole
-                            ' digits. For example, 1234.5 shows as "12+34.5", 12345.67 as
-                            ' "123+45.67", and 50 as "00+50". Trailing zero decimals are dropped.
-                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+##.##"))
+                            ' In "00+00.00" the plus is a literal placed after the last two whole
+                            ' digits. For example, 1234.5 shows as "12+34.50", 12345.67 as
+                            ' "123+45.67", and 50 as "00+50.00".
+                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+00.00"))
                             ' Tag holds the true Point3d, while Text is only for display and may
                             ' be rounded or show a station.
                             TextBoxBeginPoint.Tag = selAlignment.StartPoint
-                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"))
+                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"))
                             TextBoxEndPoint.Tag = selAlignment.EndPoint
                         Else
                             ' "0.##" rounds to two places and drops trailing zeros, so 3.456 shows
@@ -329,11 +329,11 @@ Partial Public Class DrawBlockGroupForm
                         If Not selAlignment Is Nothing Then
                             ' Station is the distance along the alignment plus StartingStation.
                             ' For example, a start station of 1000 and a pick 234.5 along gives
-                            ' 1234.5, shown as "12+34.5". Tag keeps the picked point itself.
+                            ' 1234.5, shown as "12+34.50". Tag keeps the picked point itself.
                             TextBoxBeginPoint.Text = String.Format("{0}",
                                                                    (selAlignment.GetDistAtPoint(pointOnCurve) _
                                                                     + selAlignment.StartingStation).ToString(
-                                                                       "00+##.##"))
+                                                                       "00+00.00"))
                             TextBoxBeginPoint.Tag = pointOnCurve
                         Else
                             ed.WriteMessage(String.Format(vbCrLf & "Selected Point: ({0}, {1}, {2}){3}",
@@ -392,7 +392,7 @@ Partial Public Class DrawBlockGroupForm
                             TextBoxEndPoint.Text = String.Format("{0}",
                                                                  (selAlignment.GetDistAtPoint(pointOnCurve) +
                                                                  selAlignment.StartingStation).ToString(
-                                                                    "00+##.##"))
+                                                                    "00+00.00"))
                             TextBoxEndPoint.Tag = pointOnCurve
                         Else
                             ed.WriteMessage(String.Format(vbCrLf & "Point: ({0}, {1}, {2}){3}", pointOnCurve.X,
