@@ -111,10 +111,10 @@ Partial Public Class DrawBlockGroupForm
                     CurveEntity.Highlight()
                     LabelEntitySelected.Text = selAlignment.Name
                     'Update textbox values
-                    TextBoxBeginPoint.Text = $"{selAlignment.StartingStation.ToString("00+##.##")}"
+                    TextBoxBeginPoint.Text = $"{selAlignment.StartingStation.ToString("00+00.00")}"
                     ' The Tag keeps the start point next to the formatted station that is shown.
                     TextBoxBeginPoint.Tag = selAlignment.StartPoint
-                    TextBoxEndPoint.Text = $"{selAlignment.EndingStation.ToString("00+##.##")}"
+                    TextBoxEndPoint.Text = $"{selAlignment.EndingStation.ToString("00+00.00")}"
                     TextBoxEndPoint.Tag = selAlignment.EndPoint
                     ' The Double is converted to text and shows as "0".
                     TextBoxBeginPointBufferDistance.Text = 0.0
