@@ -23,10 +23,10 @@ namespace PlaceBlockGroup.Drawing
         public static string FormatPointString(Point3d selectedPoint, Alignment selAlignment)
         {
             // For an alignment, the station is the distance along it plus its starting station,
-            // using the "00+##.##" custom format. Otherwise the raw coordinates are shown to two
+            // using the "00+00.00" custom format. Otherwise the raw coordinates are shown to two
             // decimals.
             if (selAlignment != null)
-                return String.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+##.##"));
+                return String.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+00.00"));
 
             return String.Format("({0}, {1}, {2})", selectedPoint.X.ToString("0.##"), selectedPoint.Y.ToString("0.##"), selectedPoint.Z.ToString("0.##"));
         }
