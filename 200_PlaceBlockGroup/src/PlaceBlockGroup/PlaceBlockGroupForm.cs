@@ -1876,12 +1876,12 @@ namespace PlaceBlockGroup
             string endPointText = string.Empty;
             if (selAlignment != null)
             {
-                // Stations use the custom format "00+##.##", where '+' is a literal and the
-                // integer digits fill from the right. So 1234.5 gives "12+34.5", 105 gives
-                // "01+05", 5 gives "00+5", and 12345.67 gives "123+45.67". The decimal separator
+                // Stations use the custom format "00+00.00", where '+' is a literal and the
+                // integer digits fill from the right. So 1234.5 gives "12+34.50", 105 gives
+                // "01+05.00", 5 gives "00+05.00", and 12345.67 gives "123+45.67". The decimal separator
                 // follows the current culture.
-                startPointText = string.Format($"{selAlignment.StartingStation.ToString("00+##.##")}");
-                endPointText = string.Format($"{selAlignment.EndingStation.ToString("00+##.##")}");
+                startPointText = string.Format($"{selAlignment.StartingStation.ToString("00+00.00")}");
+                endPointText = string.Format($"{selAlignment.EndingStation.ToString("00+00.00")}");
             }
             else
             {
