@@ -16,14 +16,14 @@ namespace PlaceBlockGroupCore.Drawing
     {
         /// <summary>
         /// With an alignment the result is a station: distance along it plus its starting station,
-        /// e.g. 1234.5 becomes "12+34.5". Without one the point's X, Y, Z are written to at most
+        /// e.g. 1234.5 becomes "12+34.50". Without one the point's X, Y, Z are written to at most
         /// two decimals.
         /// </summary>
         public static string FormatPointString(Point3d selectedPoint, Alignment selAlignment)
         {
             if (selAlignment != null)
             {
-                return $"{(selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+##.##")}";
+                return $"{(selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+00.00")}";
             }
             else
             {
