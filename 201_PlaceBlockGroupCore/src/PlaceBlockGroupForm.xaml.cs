@@ -1683,10 +1683,10 @@ namespace PlaceBlockGroupCore
             string begin = string.Empty, end = string.Empty;
             if (selAlignment != null)
             {
-                // "00+##.##" puts '+' before the last two integer digits: 1234.5 -> "12+34.5", 5.5
-                // -> "00+5.5".
-                begin = $"{selAlignment.StartingStation.ToString("00+##.##")}";
-                end = $"{selAlignment.EndingStation.ToString("00+##.##")}";
+                // "00+00.00" puts '+' before the last two integer digits: 1234.5 -> "12+34.50", 5.5
+                // -> "00+05.50".
+                begin = $"{selAlignment.StartingStation.ToString("00+00.00")}";
+                end = $"{selAlignment.EndingStation.ToString("00+00.00")}";
             }
             else
             {
