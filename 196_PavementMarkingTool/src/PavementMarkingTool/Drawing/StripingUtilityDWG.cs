@@ -746,8 +746,8 @@ namespace PavementMarkingTool.Drawing
             {
                 // With an alignment, stations are shown. Without one, the curve's end coordinates
                 // are shown to two decimals.
-                startpointmessage = string.Format("{0}", selAlignment.StartingStation.ToString("00+##.##")); 
-                endpointmessage = string.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"));
+                startpointmessage = string.Format("{0}", selAlignment.StartingStation.ToString("00+00.00")); 
+                endpointmessage = string.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"));
             }
             else
             {
@@ -795,7 +795,7 @@ namespace PavementMarkingTool.Drawing
             // alignment that starts at 1000 reports a point 250 along it as 1250 before
             // formatting.
             if (selAlignment != null)
-            return string.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+##.##"));
+            return string.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+00.00"));
             else
             return string.Format("({0}, {1}, {2})", selectedPoint.X.ToString("0.##"), selectedPoint.Y.ToString("0.##"), selectedPoint.Z.ToString("0.##"));
         }
