@@ -692,10 +692,10 @@ namespace PavementMarkingToolsCore.Drawing
 
             if (selAlignment != null)
             {
-                // Stations use the custom format 00+##.##, with the + written as a literal. 1234.5
-                // shows as 12+34.5, and 45.6 shows as 00+45.6.
-                startpointmessage = string.Format("{0}", selAlignment.StartingStation.ToString("00+##.##"));
-                endpointmessage = string.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"));
+                // Stations use the custom format 00+00.00, with the + written as a literal. 1234.5
+                // shows as 12+34.50, and 45.6 shows as 00+45.60.
+                startpointmessage = string.Format("{0}", selAlignment.StartingStation.ToString("00+00.00"));
+                endpointmessage = string.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"));
             }
             else
             {
@@ -736,9 +736,9 @@ namespace PavementMarkingToolsCore.Drawing
         public static string FormatPointString(Point3d selectedPoint, Alignment selAlignment)
         {
             // The station is the distance along the alignment plus its starting station. A start
-            // of 1000 and a point 234.5 along gives 1234.5, shown as 12+34.5.
+            // of 1000 and a point 234.5 along gives 1234.5, shown as 12+34.50.
             if (selAlignment != null)
-                return string.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+##.##"));
+                return string.Format("{0}", (selAlignment.GetDistAtPoint(selectedPoint) + selAlignment.StartingStation).ToString("00+00.00"));
             else
                 return string.Format("({0}, {1}, {2})", selectedPoint.X.ToString("0.##"), selectedPoint.Y.ToString("0.##"), selectedPoint.Z.ToString("0.##"));
 
