@@ -1139,10 +1139,10 @@ namespace PavementMarkingToolsCore
 
             if (StripeUtility.StripingMethodAlignment)
             {
-                // The "00+##.##" format prints stations in station notation. For example, 1234.5
-                // becomes "12+34.5" and 50 becomes "00+50".
-                Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+##.##}";
-                Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+##.##}";
+                // The "00+00.00" format prints stations in station notation. For example, 1234.5
+                // becomes "12+34.50" and 50 becomes "00+50.00".
+                Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+00.00}";
+                Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+00.00}";
             }
 
             // This replaces the station text set above with the values from
@@ -1195,8 +1195,8 @@ namespace PavementMarkingToolsCore
 
                 if (StripeUtility.StripingMethodAlignment)
                 {
-                    Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+##.##}";
-                    Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+##.##}";
+                    Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+00.00}";
+                    Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+00.00}";
                     InitializeStationControls();
                 }
             }
@@ -1224,8 +1224,8 @@ namespace PavementMarkingToolsCore
 
                     if (StripeUtility.StripingMethodAlignment)
                     {
-                        Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+##.##}";
-                        Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+##.##}";
+                        Settings.Default.userStartStation = $"{selAlignment.StartingStation:00+00.00}";
+                        Settings.Default.userEndStation = $"{selAlignment.EndingStation:00+00.00}";
                         InitializeStationControls();
                     }
                 }
@@ -1329,7 +1329,7 @@ namespace PavementMarkingToolsCore
             // StationOffset converts the picked point's plan X and Y into a station and an offset
             // along the alignment. Only the station is kept.
             selAlignment.StationOffset(selpoint.X, selpoint.Y, ref station, ref offset);
-            Settings.Default.userStartStation = $"{station:00+##.##}";
+            Settings.Default.userStartStation = $"{station:00+00.00}";
         }
 
         /// <summary>
@@ -1352,7 +1352,7 @@ namespace PavementMarkingToolsCore
             double station = 0.0;
             double offset = 0.0;
             selAlignment.StationOffset(selpoint.X, selpoint.Y, ref station, ref offset);
-            Settings.Default.userEndStation = $"{station:00+##.##}";
+            Settings.Default.userEndStation = $"{station:00+00.00}";
         }
     }
 }
