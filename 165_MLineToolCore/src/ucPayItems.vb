@@ -60,7 +60,7 @@ Public Class ucPayItems
                 End Using
             End If
 
-            If PayItemDataBase IsNot Nothing Then
+            If PayItemDataBase IsNot Nothing AndAlso PayItemDataBase.Categories IsNot Nothing Then
                 For Each cat In PayItemDataBase.Categories
                     Dim node As New TreeNode(cat.Title)
                     getCategories(node, cat.Categories)
