@@ -74,7 +74,7 @@ Public Class formPayItemDatabase
                 End Using
             End If
 
-            If Not (PayItemDataBase Is Nothing) Then
+            If Not (PayItemDataBase Is Nothing) AndAlso PayItemDataBase.Categories IsNot Nothing Then
                 'load the data into a treeview structure
                 For Each cat As PayItemDatabaseCore.PayitemCategory In PayItemDataBase.Categories
                     Dim root As New TreeNode(cat.Title)
