@@ -66,7 +66,7 @@ Public Class formPayItemDatabase
                 End Using
             End If
 
-            If PayItemDataBase IsNot Nothing Then
+            If PayItemDataBase IsNot Nothing AndAlso PayItemDataBase.Categories IsNot Nothing Then
                 ' Get list of payitem categories
                 For Each cat In PayItemDataBase.Categories
                     Dim n As New TreeNode(cat.Title)
