@@ -54,7 +54,7 @@ namespace DalvoLor
 
         private String BrowseForDbPath()
         {
-            OpenFileDialog dlg = new OpenFileDialog();
+            using OpenFileDialog dlg = new OpenFileDialog();
             dlg.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*";
             dlg.Multiselect = false;
             dlg.Title = "Payitem Database";
@@ -83,7 +83,7 @@ namespace DalvoLor
                 Properties.Settings.Default.Save();
 
                 payitemdatafile = String.Empty;
-                var key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"Software\PELTELIN\PELTELIN_CONNECT");
+                using var key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"Software\PELTELIN\PELTELIN_CONNECT");
                 if (key == null) return payitemdatafile;
                 var peltelinOrgValue = key.GetValue("PELTELIN_ORGANIZATION") as string;
                 if (String.IsNullOrEmpty(peltelinOrgValue)) return payitemdatafile;
