@@ -28,7 +28,7 @@ namespace Common
         /// </summary>
         public static PayitemDatabase InitializePayItemDatabase()
         {
-            Microsoft.Win32.RegistryKey rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
+            using Microsoft.Win32.RegistryKey rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
             if(rkey == null)
             {
                 return null;
@@ -69,7 +69,7 @@ namespace Common
         /// </summary>
         public static string BrowseForDbPath(string title)
         {
-            System.Windows.Forms.OpenFileDialog ofdf = new System.Windows.Forms.OpenFileDialog();
+            using System.Windows.Forms.OpenFileDialog ofdf = new System.Windows.Forms.OpenFileDialog();
             ofdf.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*";
             ofdf.Multiselect = false;
             ofdf.Title = title;
@@ -236,7 +236,7 @@ namespace Common
         /// </summary>
         public static string GetPayItemDatabaseLocation()
         {
-            Microsoft.Win32.RegistryKey rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
+            using Microsoft.Win32.RegistryKey rkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
             if (rkey == null)
             {
                 return string.Empty;
