@@ -36,7 +36,7 @@ namespace Common
     public static PayitemDatabase InitializePayItemDatabase()
     {
       // Get database location from registry
-      RegistryKey key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
+      using RegistryKey key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
       if (key == null)
       {
         return null;
@@ -69,7 +69,7 @@ namespace Common
 
     public static string BrowseForDbPath(string title)
     {
-      var dialog = new System.Windows.Forms.OpenFileDialog();
+      using var dialog = new System.Windows.Forms.OpenFileDialog();
       dialog.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*";
       dialog.Multiselect = false;
       dialog.Title = title;
@@ -214,7 +214,7 @@ namespace Common
     /// </summary>
     public static string GetDatabaseLocation(string dbFile = "")
     {
-      RegistryKey key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
+      using RegistryKey key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\VB and VBA Program Settings\ZalroRa\Database", false);
       if (key == null)
         return string.Empty;
       string dbPath = key.GetValue("Custom") as string;
