@@ -29,7 +29,7 @@ namespace Common
         {
             // Location comes from a per-user registry value; a missing key, empty value or missing
             // file gives null and leaves pid as it was.
-            var key = Registry.CurrentUser.OpenSubKey( "SOFTWARE\\VB and VBA Program Settings\\ZalroRa\\Database", false );
+            using var key = Registry.CurrentUser.OpenSubKey( "SOFTWARE\\VB and VBA Program Settings\\ZalroRa\\Database", false );
             if ( key == null )
             {
                 return null;
@@ -64,7 +64,7 @@ namespace Common
 
         public static string BrowseForDbPath( string title )
         {
-            System.Windows.Forms.OpenFileDialog openFileDialog1 = new System.Windows.Forms.OpenFileDialog();
+            using System.Windows.Forms.OpenFileDialog openFileDialog1 = new System.Windows.Forms.OpenFileDialog();
             openFileDialog1.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*";
             openFileDialog1.Multiselect = false;
             openFileDialog1.Title = title;
@@ -197,7 +197,7 @@ namespace Common
 
         public static string GetPayItemDatabaseLocation()
         {
-            var key = Registry.CurrentUser.OpenSubKey( "SOFTWARE\\VB and VBA Program Settings\\ZalroRa\\Database", false );
+            using var key = Registry.CurrentUser.OpenSubKey( "SOFTWARE\\VB and VBA Program Settings\\ZalroRa\\Database", false );
             if ( key == null )
             {
                 return string.Empty;
