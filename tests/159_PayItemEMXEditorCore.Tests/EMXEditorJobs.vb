@@ -62,6 +62,21 @@ Public Class EMXEditorJobs
         Try
             Assert.Equal(0, Tree(frm).Nodes.Count)
             Assert.False(Member(Of ToolStripTextBox)(frm, "ToolStripTextBoxPayItemSearch").Enabled)
+            ' Reopening the file from the recent-files menu enables the search as Load does.
+            Invoke(frm, "ToolStripDropDownButtonFile_DropDownOpening", Member(Of ToolStripMenuItem)(frm, "FileToolStripMenuItem"), EventArgs.Empty)
+            Member(Of ToolStripMenuItem)(frm, "ToolStripMenuItemRecentFiles").DropDownItems(0).PerformClick()
+            Assert.True(Member(Of ToolStripTextBox)(frm, "ToolStripTextBoxPayItemSearch").Enabled)
+            Assert.Equal("Pay Item Data read from - " & New FileInfo(db).FullName, Status(frm))
+        Finally
+            CloseDiscarding(frm)
+        End Try
+        ' A database without categories opens with an empty tree.
+        Dim empty As String = db & ".empty.xml"
+        File.WriteAllText(empty, "<?xml version=""1.0""?><PayitemDatabase Title=""Empty"" />")
+        frm = OpenOn(empty)
+        Try
+            Assert.Equal(0, Tree(frm).Nodes.Count)
+            Assert.Equal("Pay Item Data read from - " & empty, Status(frm))
         Finally
             CloseDiscarding(frm)
         End Try
