@@ -79,7 +79,7 @@ Public Class PayItemDatabaseWindow
             If File.Exists(DatabaseFilePath) Then
                 PayItemDataBase = Global.PayItemDataBase.PayitemCategory.Read(DatabaseFilePath)
             Else
-                Dim dlg = New System.Windows.Forms.OpenFileDialog()
+                Using dlg = New System.Windows.Forms.OpenFileDialog()
                 dlg.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
 
                 If dlg.ShowDialog() = Forms.DialogResult.OK Then
@@ -104,6 +104,7 @@ Public Class PayItemDatabaseWindow
                     ' DontShow so the caller can skip showing the dialog.
                     Throw New Exception("No payitem database found.")
                 End If
+                End Using
             End If
 
             ' Also reached when the read returned Nothing; loadTreeview checks for that and
