@@ -106,9 +106,9 @@ Partial Public Class StripingControl
                 Me.LabelSelectedEntity.Content = civillAlignment.Name
                 ' Stations print with a literal plus: 1234.56 becomes "12+34.56". Setting Text
                 ' raises TextChanged, which recomputes Tag, so Tag must be assigned after Text.
-                Me.TextBoxBeginPoint.Text = $"{(selAlignment.StartingStation).ToString("00+##.##")}"
+                Me.TextBoxBeginPoint.Text = $"{(selAlignment.StartingStation).ToString("00+00.00")}"
                 Me.TextBoxBeginPoint.Tag = curveEntity.StartPoint
-                Me.TextBoxEndPoint.Text = $"{(selAlignment.EndingStation).ToString("00+##.##")}"
+                Me.TextBoxEndPoint.Text = $"{(selAlignment.EndingStation).ToString("00+00.00")}"
                 Me.TextBoxEndPoint.Tag = curveEntity.EndPoint
             End If
         Catch ex As System.Exception
@@ -261,9 +261,9 @@ Partial Public Class StripingControl
                         curveEntity.Highlight()
                         Me.LabelSelectedEntity.Content = selection.Message
                         If selAlignment IsNot Nothing Then
-                            Me.TextBoxBeginPoint.Text = $"{(selAlignment.StartingStation).ToString("00+##.##")}"
+                            Me.TextBoxBeginPoint.Text = $"{(selAlignment.StartingStation).ToString("00+00.00")}"
                             Me.TextBoxBeginPoint.Tag = curveEntity.StartPoint
-                            Me.TextBoxEndPoint.Text = $"{(selAlignment.EndingStation).ToString("00+##.##")}"
+                            Me.TextBoxEndPoint.Text = $"{(selAlignment.EndingStation).ToString("00+00.00")}"
                             Me.TextBoxEndPoint.Tag = curveEntity.EndPoint
                         Else
                             ' Coordinates are rounded to two places for display only, while Tag
@@ -313,7 +313,7 @@ Partial Public Class StripingControl
                     ' GetDistAtPoint measures from the curve start, so the starting station is
                     ' added. For example, a start of 1000 and 250 along gives 1250, shown as
                     ' "12+50".
-                    textBoxValue = $"{(selAlignment.GetDistAtPoint(pointToReturn) + selAlignment.StartingStation).ToString("00+##.##")}"
+                    textBoxValue = $"{(selAlignment.GetDistAtPoint(pointToReturn) + selAlignment.StartingStation).ToString("00+00.00")}"
 
                 Else
                     textBoxValue = $"({pointToReturn.X.ToString("0.##")}, {pointToReturn.Y.ToString("0.##")}, {pointToReturn.Z.ToString("0.##")})"
