@@ -74,7 +74,7 @@ Public Class PayItemDatabaseWindow
                 ' same name in expressions.
                 PayItemDataBase = Global.PayItemDataBase.PayitemCategory.Read(DBPath)
             Else
-                Dim filebrowse As New System.Windows.Forms.OpenFileDialog()
+                Using filebrowse As New System.Windows.Forms.OpenFileDialog()
                 filebrowse.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*"
                 Dim isOK = filebrowse.ShowDialog
                 If isOK = System.Windows.Forms.DialogResult.OK Then
@@ -106,6 +106,7 @@ Public Class PayItemDatabaseWindow
                     ' skip showing the dialog.
                     Throw New Exception("No payitem database found.")
                 End If
+                End Using
             End If
 
             Me.loadTreeview()
