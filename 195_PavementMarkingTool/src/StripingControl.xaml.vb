@@ -104,15 +104,15 @@ Public Class StripingControl
                 curveEntity.Highlight()
 
                 LabelSelectedEntity.Content = aligniment.Name
-                ' "00+##.##" puts a literal plus before the last two integer digits, so a station
-                ' of 1234.5 shows as "12+34.5". The TextChanged handlers strip the plus to read it
+                ' "00+00.00" puts a literal plus before the last two integer digits, so a station
+                ' of 1234.5 shows as "12+34.50". The TextChanged handlers strip the plus to read it
                 ' back.
-                TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+##.##"))
+                TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+00.00"))
                 ' Tag is set after Text on purpose: setting Text raises TextChanged, which
                 ' recomputes Tag from the station, and this line then replaces that with the
                 ' alignment's exact start point.
                 TextBoxBeginPoint.Tag = curveEntity.StartPoint
-                TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"))
+                TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"))
                 TextBoxEndPoint.Tag = curveEntity.EndPoint
 
             End If
@@ -290,9 +290,9 @@ Public Class StripingControl
                         LabelSelectedEntity.Content = selObj.Message
 
                         If Not selAlignment Is Nothing Then
-                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+##.##"))
+                            TextBoxBeginPoint.Text = String.Format("{0}", selAlignment.StartingStation.ToString("00+00.00"))
                             TextBoxBeginPoint.Tag = curveEntity.StartPoint
-                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+##.##"))
+                            TextBoxEndPoint.Text = String.Format("{0}", selAlignment.EndingStation.ToString("00+00.00"))
                             TextBoxEndPoint.Tag = curveEntity.EndPoint
                         Else
 
@@ -352,7 +352,7 @@ Public Class StripingControl
                     ' Station is the distance along the alignment plus its starting station, the
                     ' inverse of the TextChanged handlers. A point 250 along an alignment starting
                     ' at 1000 shows as "12+50".
-                    txtPoint = String.Format("{0}", (selAlignment.GetDistAtPoint(closestPt) + selAlignment.StartingStation).ToString("00+##.##"))
+                    txtPoint = String.Format("{0}", (selAlignment.GetDistAtPoint(closestPt) + selAlignment.StartingStation).ToString("00+00.00"))
 
                 Else
                     txtPoint = String.Format("({0}, {1}, {2})",
