@@ -94,6 +94,34 @@ Public Class AECEditorTests
     End Sub
 
     <Fact>
+    Public Sub EditAdd_AddsACopyOfAnItemWhoseAdhocsWereAllDeleted()
+        Dim frm As formMain = OpenMain()
+        Try
+            Tree(frm).SelectedNode = FindNode(Tree(frm).Nodes, "Base Courses")
+            List(frm).Items(0).Selected = True
+            WhenShown(Of formEditAddAEC)(
+                Sub(dlg)
+                    Member(Of DataGridView)(dlg, "DataGridViewAdhocs").Rows.Clear()
+                    Member(Of Button)(dlg, "ButtonApply").PerformClick()
+                End Sub)
+            Click(frm, "ToolStripMenuItemEditAddAEC_Click")
+            Assert.Null(CType(List(frm).Items(0).Tag, AECPayItems.PayItem).AdhocGroup.Adhocs)
+
+            List(frm).Items(0).Selected = True
+            WhenShown(Of formEditAddAEC)(
+                Sub(dlg)
+                    Member(Of CheckBox)(dlg, "CheckBoxAddPayItem").Checked = True
+                    Member(Of TextBox)(dlg, "TextBoxPayItemID").Text = "285-710"
+                    Member(Of Button)(dlg, "ButtonApply").PerformClick()
+                End Sub)
+            Click(frm, "ToolStripMenuItemEditAddAEC_Click")
+            Assert.Equal({"0285709", "0285710"}, Rows(frm).ToArray)
+        Finally
+            frm.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EditAdd_Apply_RefusesAnEmptyId()
         Dim frm As formMain = OpenMain()
         Try
