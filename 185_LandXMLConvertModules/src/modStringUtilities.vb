@@ -18,8 +18,8 @@ Module modStringUtilities
     ''' <summary>
     ''' Shortens a compressed, space separated point list by writing runs of consecutive numbers
     ''' with the same prefix as one ChainRange: "CP10 CP11 CP12 CP15" gives "CP10-12 CP15". A name
-    ''' that has no prefix, no trailing number or a number with a leading zero stays as written,
-    ''' since ChainRange would not give it back unchanged.
+    ''' that has no prefix stays as written, and so does one with no trailing number or a number
+    ''' with a leading zero, since ChainRange would not give it back unchanged.
     ''' </summary>
     Friend Function Condense(ByVal s1 As String) As String
         Dim parts As New List(Of String)
