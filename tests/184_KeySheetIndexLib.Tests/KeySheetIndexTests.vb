@@ -64,6 +64,20 @@ Public Class KeySheetIndexTests
     End Sub
 
     <Fact>
+    Public Sub Read_OfASecondIndex_TakesTitlesFromThatIndex()
+        Dim body As String = "<FileSheetInfo><Discipline>RD</Discipline><Name>plan</Name>" & Sheet("1", "1", "Key Sheet") & "</FileSheetInfo>"
+        Dim first As KeysheetData = New KeysheetData().Read(WriteIndex(body))
+        Assert.Equal("Roadway Plans", first.Keysheets(0).Component.Title)
+        Dim f As String = Path.Combine(dir, "Second.xml")
+        File.WriteAllText(f, File.ReadAllText(WriteIndex(body)).Replace("Roadway Plans", "Bridge Plans"))
+
+        Dim ks As KeysheetData = New KeysheetData().Read(f)
+
+        Assert.Equal("Bridge Plans", ks.Keysheets(0).Component.Title)
+        Assert.Equal("Bridge Plans", ks.Keysheets(0).Sheets(0).CompTitle)
+    End Sub
+
+    <Fact>
     Public Sub Read_UnreadableIndexIsCritical()
         Dim f As String = Path.Combine(dir, "bad.xml")
         File.WriteAllText(f, "<NOTPROJECT/>")
