@@ -225,6 +225,48 @@ Public Class CheckBlocksTests
     End Sub
 
     <Fact>
+    Public Sub AxiomDump_SkipsABlankLine()
+        Dim dump = Write("AxiomDump.csv", "C:\Cells\Signs.cel,GONE,lib" & vbLf & vbLf & "C:\Cells\Signs.cel,STOP,x" & vbLf)
+        Using d = Driver()
+            Dim form = Menu(Open(d), "AxiomCellLibDumpCSVToolStripMenuItem_Click", dump)
+            Assert.Equal({"gone|gone|signs.dwg|na|lib"}, Rows(form, Node(form, "Sign Cells")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenSignsThenSave_ListsTheBlocksOfEachLibraryOnce()
+        ' The data names the library "Signs.dwg"; here every block of it is listed, so no reverse-compare row names
+        ' "signs.dwg" too.
+        Dim allListed = Signs.Replace("<Panel name=""Inlet"" block=""InletC"" description=""misplaced""/>",
+                                      "<Panel name=""Yield"" block=""YIELD"" description=""R1-2""/><Panel name=""Old"" block=""OLDSIGN"" description=""old""/>")
+        For Each signsXml As String In {Signs, allListed}
+            Dim report = Path.Combine(Dir, Guid.NewGuid().ToString("N") & ".csv")
+            Using d = Driver()
+                Dim form = Menu(Open(d), "OpenToolStripMenuItem_Click", Write("Peltelin.Signs.xml", signsXml))
+                Menu(form, "SaveToolStripMenuItem_Click", report)
+                form.Dispose()
+            End Using
+            Assert.Single(File.ReadAllLines(report), ",STOP,,SIGNS.DWG, Current")
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ExportBlockLibraries_KeepsAnAmpersandInNames()
+        Dim walls = Path.Combine(Library, "Walls & Rails.dwg")
+        MakeLibrary("Walls & Rails.dwg", "RAIL&POST")
+        Try
+            Dim xml = Path.Combine(Dir, "libraries.xml")
+            Using d = Driver()
+                Menu(Open(d), "ExportBlockLibrariesToolStripMenuItem_Click", xml)
+            End Using
+            Dim library = XDocument.Load(xml).Root.Elements("Library").Single(Function(l) l.Attribute("Name").Value = "walls & rails.dwg")
+            Assert.Equal("rail&post", library.Descendants("Block").Single().Attribute("Name").Value)
+        Finally
+            File.Delete(walls)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AboutAndExit()
         Using d = Driver()
             Dim form = Open(d)
