@@ -137,6 +137,32 @@ Public Class VisualizerTests
         Return New Double() {Member(Of Double)(plane, "originX"), Member(Of Double)(plane, "originY"), Member(Of Double)(plane, "extentsX"), Member(Of Double)(plane, "extentsY")}
     End Function
 
+    ''' <summary>
+    ''' Points T1 to T3 span easting 2000 to 2050 and northing 5000 to 5400, taller than the view; the
+    ''' Walls feature has two chains over them.
+    ''' </summary>
+    Private Function TallFile() As String
+        Dim p As String = Path.Combine(Home, "tall.xml")
+        File.WriteAllText(p, "<LandXML xmlns=""http://www.landxml.org/schema/LandXML-1.2""><CgPoints name=""Tall"">" &
+            "<CgPoint name=""T1"" pointGeometry=""point"">5000.0 2000.0 100.0</CgPoint>" &
+            "<CgPoint name=""T2"" pointGeometry=""point"">5400.0 2050.0 100.0</CgPoint>" &
+            "<CgPoint name=""T3"" pointGeometry=""point"">5200.0 2000.0 100.0</CgPoint></CgPoints>" &
+            "<PlanFeatures><PlanFeature name=""Walls""><CoordGeom><Chain name=""A"">T1 T3</Chain><Chain name=""B"">T3 T2</Chain>" &
+            "</CoordGeom></PlanFeature></PlanFeatures></LandXML>")
+        Return p
+    End Function
+
+    Private Function SelectPlanNode(text As String) As TreeNode
+        Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
+        tree.SelectedNode = FindNode(tree.Nodes, text)
+        frm.GetType().GetField("CurrentTreeview", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, tree)
+        Return tree.SelectedNode
+    End Function
+
+    Private Shared Function LastIndex(node As TreeNode) As Integer
+        Return CInt(CStr(CType(node.Tag, DictionaryEntry).Key).Trim().Split(" "c).Last())
+    End Function
+
     <Fact>
     Public Sub Start_LogsUnderTheUsersAppDataAndDefinesEveryPenStyle()
         Dim logfile As String = CStr(ModuleMember("moduleMain", "LogFileName"))
@@ -327,6 +353,81 @@ Public Class VisualizerTests
         Dim xml As String = File.ReadAllText(saved)
         Assert.Contains("<Pen name=""CgPoint"">" & Environment.NewLine & "    <color>Blue</color>", xml)
         Assert.Contains("Closed at", LogText)
+    End Sub
+
+    <Fact>
+    Public Sub Open_SkipsCommentsAmongSectionsAndLogsAFileItCannotRead()
+        Dim commented As String = Path.Combine(Home, "commented.xml")
+        File.WriteAllText(commented, File.ReadAllText(site).Replace("<CrossSect sta=""50.0"">", "<!-- sections --><CrossSect sta=""50.0""><!-- station -->"))
+        CallModule("moduleLoadXML", "LoadLandXMLFile", commented)
+        Assert.NotNull(FindNode(Member(Of TreeView)(frm, "TreeViewSections").Nodes, "Sta. 50.0"))
+        Assert.NotNull(FindNode(Member(Of TreeView)(frm, "TreeViewPlan").Nodes, "PlanFeature - Fence"))
+
+        Dim broken As String = Path.Combine(Home, "broken.xml")
+        File.WriteAllText(broken, "<LandXML><CgPoints>")
+        CallModule("moduleLoadXML", "LoadLandXMLFile", broken)
+        Assert.Contains("Exception in: LoadLandXMLFile", LogText)
+    End Sub
+
+    <Fact>
+    Public Sub TreeMenu_HideShowOnAChainHidesThatChainOnly()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", TallFile())
+        Dim a As Integer = LastIndex(FindNode(Member(Of TreeView)(frm, "TreeViewPlan").Nodes, "Chain - A"))
+        Dim b As Integer = LastIndex(SelectPlanNode("Chain - B"))
+        Handler(frm, "ToolStripMenuItemHideShow_Click")
+        Assert.False(Plan().getDrawingObject(b).Show)
+        Assert.True(Plan().getDrawingObject(a).Show)
+    End Sub
+
+    <Fact>
+    Public Sub ViewToolbar_ZoomToATallGroupCentresItAndADynamicZoomClickKeepsTheView()
+        CallModule("moduleLoadXML", "LoadLandXMLFile", TallFile())
+        Dim plane As GraphicsPlane = Plan()
+        SelectPlanNode("CgPoints - Tall")
+        Handler(frm, "ZoomToToolStripMenuItem_Click")
+        ' The height sets the scale; the points' middle lies in the middle of the view.
+        Assert.InRange(plane.translateX(2025), plane.Width / 2 - 1, plane.Width / 2 + 1)
+        Dim w As Double() = Window(plane)
+        Assert.Equal(2025.0, (w(0) + w(2)) / 2, 3)
+
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        plane.GetType().GetMethod("toolBar_ButtonClick", flags).Invoke(plane, New Object() {plane, New ToolBarButtonClickEventArgs(Member(Of ToolBarButton)(plane, "toolBarZoomDynamic"))})
+        Dim click As New MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0)
+        plane.GetType().GetMethod("GraphicsPlane_MouseDown", flags).Invoke(plane, New Object() {plane, click})
+        plane.GetType().GetMethod("GraphicsPlane_MouseUp", flags).Invoke(plane, New Object() {plane, click})
+        Assert.Equal(w, Window(plane))
+    End Sub
+
+    <Fact>
+    Public Sub PenStyles_KeepAnArgbColourAndBlackThroughSaveLoadAndCustomize()
+        Dim parcel As DisplayStyle = Nothing, monument As DisplayStyle = Nothing
+        StyleManager().GetDisplayStyle(parcel, "Parcel")
+        StyleManager().GetDisplayStyle(monument, "Monument")
+        Dim saved As String = Path.Combine(Path.GetDirectoryName(Application.LocalUserAppDataPath), "PenStyleConfig.xml")
+        Try
+            StyleManager().AddReplaceDisplayStyle(New DisplayStyle("Parcel", System.Drawing.Color.FromArgb(&HFF336699), 1))
+            StyleManager().AddReplaceDisplayStyle(New DisplayStyle("Monument", System.Drawing.Color.Black, 1))
+            CallModule("moduleStyles", "SavePenStyles")
+            CallModule("moduleStyles", "LoadPenStyles")
+            Dim ds As DisplayStyle = Nothing
+            Assert.True(StyleManager().GetDisplayStyle(ds, "Parcel"))
+            Assert.Equal(&HFF336699, ds.StyleColor.ToArgb())
+
+            ' Customize shows the black style as Black and keeps it so.
+            Dim styles As New fromPenStyles()
+            styles.Show(frm)
+            Application.DoEvents()
+            Member(Of ComboBox)(styles, "ComboBoxStyleName").SelectedItem = "Monument"
+            Assert.Equal("Black", Member(Of ComboBox)(styles, "ComboBoxColor").SelectedItem)
+            Assert.True(StyleManager().GetDisplayStyle(ds, "Monument"))
+            Assert.Equal("Black", ds.StyleColor.Name)
+            styles.Close()
+        Finally
+            StyleManager().AddReplaceDisplayStyle(parcel)
+            StyleManager().AddReplaceDisplayStyle(monument)
+            CallModule("moduleStyles", "SavePenStyles")
+            File.Delete(saved)
+        End Try
     End Sub
 
 End Class
