@@ -29,7 +29,6 @@ Public Class formSubLine
         labelPayItem.Tag = payitem
         labelPayItem.Text = payitem.Attributes.Description
         textboxOffset.Text = offset
-        buttonEdit.Visible = False
 
     End Sub
 

@@ -8,14 +8,13 @@ Public Class formSubLine
         InitializeComponent()
     End Sub
 
-    'Loads the supblines info into the form, used only for the edit feature.
+    'Loads the supblines info into the form; with no subline to replace, Apply stays hidden.
     Public Sub New(ByVal name As String, ByVal payitem As PayItemDatabaseCore.Payitem, ByVal offset As Double)
         InitializeComponent()
         textboxName.Text = name
         labelPayItem.Tag = payitem
         labelPayItem.Text = payitem.Attributes.Description
         textboxOffset.Text = offset
-        buttonEdit.Visible = False
     End Sub
 
     Public Sub New(ByVal subline As classSubLine)
