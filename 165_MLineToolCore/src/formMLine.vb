@@ -626,8 +626,7 @@ Public Class formMLine
                 End If
             End If
         Catch
-            Dim failedBox As TextBox = TryCast(sender, TextBox)
-            If failedBox IsNot Nothing Then failedBox.Tag = Nothing
+            CType(sender, TextBox).Tag = Nothing
         End Try
     End Sub
 
