@@ -173,7 +173,7 @@ Public Class eventPromptForEntityEnding
                                     If Not line3d Is Nothing Then
 
                                         tempCurve = classPLine.CreatePolylineFromPolyline3d(line3d)
-                                        If tempCurve IsNot line3d Then line3d.Dispose()
+                                        line3d.Dispose()
 
                                     End If
 
