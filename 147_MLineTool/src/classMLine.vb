@@ -416,11 +416,7 @@ Public Class classMLine
         Else
             difference = difference - skip
         End If
-        If difference < 0 Then
-            DisposeAll(col)
-            Return ePoint
-        End If
-        ePoint = p.GetPointAtDist(difference)
+        If difference >= 0 Then ePoint = p.GetPointAtDist(difference)
         DisposeAll(col)
         Return ePoint
     End Function
