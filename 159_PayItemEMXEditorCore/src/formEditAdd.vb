@@ -200,9 +200,8 @@ Public Class formEditAdd
 
                     .Rows.Insert(.SelectedRows(0).Index, values)
                 Next
-                Dim iRowIndex As Integer = .SelectedRows(0).Index
                 .SelectedRows(0).Selected = False
-                iRowIndex = .CurrentRow.Index - CopyRows.Count
+                Dim iRowIndex As Integer = .CurrentRow.Index - CopyRows.Count
                 For Each row As DataGridViewRow In CopyRows
                     .Rows(iRowIndex).Selected = True
                     iRowIndex += 1
