@@ -182,11 +182,9 @@ Public Class formEditAddAEC
                     .Rows.Insert(.SelectedRows(0).Index, New String() {dgvr.Cells(0).Value.ToString, dgvr.Cells(1).Value.ToString})
                 Next
 
-                Dim index As Integer = .SelectedRows(0).Index
-
                 ' select the rows that were pasted
                 .SelectedRows(0).Selected = False
-                index = .CurrentRow.Index - CopyRows.Count
+                Dim index As Integer = .CurrentRow.Index - CopyRows.Count
                 For Each o In CopyRows
                     .Rows(index).Selected = True
                     index += 1
