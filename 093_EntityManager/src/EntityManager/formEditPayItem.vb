@@ -341,11 +341,10 @@ Public Class formEditPayItem
                     .Rows.Insert(.SelectedRows(0).Index, a)
                 Next
 
-                Dim SelectedRowIndex As Integer = .SelectedRows(0).Index
                 .SelectedRows(0).Selected = False
 
                 '---- Select Pasted Lines
-                SelectedRowIndex = .CurrentRow.Index - CopyRows.Count
+                Dim SelectedRowIndex As Integer = .CurrentRow.Index - CopyRows.Count
                 For Each CopyRow In CopyRows
                     .Rows(SelectedRowIndex).Selected = True
                     SelectedRowIndex += 1

@@ -461,10 +461,8 @@ Public Class formEditEntity
                     .Rows.Insert(.SelectedRows.Item(0).Index, rowArray)
                 Next
 
-                Dim x As Integer = .SelectedRows.Item(0).Index
-
                 .SelectedRows.Item(0).Selected = False
-                x = (.CurrentRow.Index) - CopyRows.Count
+                Dim x As Integer = (.CurrentRow.Index) - CopyRows.Count
                 For Each gridrow As DataGridViewRow In CopyRows
                     .Rows(x).Selected = True
                     x += 1

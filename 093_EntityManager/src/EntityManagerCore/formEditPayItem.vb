@@ -351,9 +351,8 @@ Public Class formEditPayItem
                     Dim row() As String = {Convert.ToString(r.Cells(0).Value), Convert.ToString(r.Cells(1).Value), Convert.ToString(r.Cells(2).Value), Convert.ToString(r.Cells(3).Value)}
                     .Rows.Insert(.SelectedRows(0).Index, row)
                 Next
-                Dim i As Integer = .SelectedRows(0).Index
                 .SelectedRows(0).Selected = False
-                i = .CurrentRow.Index - CopyRows.Count
+                Dim i As Integer = .CurrentRow.Index - CopyRows.Count
                 For Each r As DataGridViewRow In CopyRows
                     .Rows(i).Selected = True
                     i += 1
