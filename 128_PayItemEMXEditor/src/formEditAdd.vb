@@ -296,11 +296,9 @@ Public Class formEditAdd
                     .Rows.Insert(.SelectedRows(0).Index, newId)
                 Next
 
-                Dim index As Integer = .SelectedRows(0).Index
-
                 ' Re-select rows
                 .SelectedRows(0).Selected = False
-                index = .CurrentRow.Index - CopyRows.Count
+                Dim index As Integer = .CurrentRow.Index - CopyRows.Count
                 For Each r As DataGridViewRow In CopyRows
                     .Rows(index).Selected = True
                     index += 1
