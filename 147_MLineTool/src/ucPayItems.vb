@@ -23,10 +23,8 @@ Public Class ucPayItems
             ' throws on a read-only key.
             Dim sKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\VB and VBA Program Settings\ZalroRa\Database", False)
             Dim filename = String.Empty
-            If sKey IsNot Nothing Then
-                filename = sKey.GetValue("Custom")
-                sKey.Close()
-            End If
+            If sKey IsNot Nothing Then filename = sKey.GetValue("Custom")
+            If sKey IsNot Nothing Then sKey.Close()
             If IO.File.Exists(filename) Then
                 PayItemDataBase = PayitemCategory.Read(filename)
             Else
