@@ -352,10 +352,7 @@ Partial Public Class SeparationControl
             ' chosen alignment.
             separators.XData = separators.PavementMarking.PavementPayItem.ResultBuffer
 
-            If separators.PavementMarking Is Nothing Then
-                MessageBox.Show("No payitem selected.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
-                Exit Sub
-            ElseIf separators.Side1 Is Nothing Then
+            If separators.Side1 Is Nothing Then
                 MessageBox.Show("Side 1 not selected.", "Incorrect Value", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK, MessageBoxOptions.None)
                 Exit Sub
             ElseIf separators.Side2 Is Nothing Then
