@@ -312,7 +312,7 @@ Partial Public Class StripingControl
 
                     ' GetDistAtPoint measures from the curve start, so the starting station is
                     ' added. For example, a start of 1000 and 250 along gives 1250, shown as
-                    ' "12+50".
+                    ' "12+50.00".
                     textBoxValue = $"{(selAlignment.GetDistAtPoint(pointToReturn) + selAlignment.StartingStation).ToString("00+00.00")}"
 
                 Else
