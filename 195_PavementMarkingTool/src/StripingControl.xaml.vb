@@ -351,7 +351,7 @@ Public Class StripingControl
                 If Not selAlignment Is Nothing Then
                     ' Station is the distance along the alignment plus its starting station, the
                     ' inverse of the TextChanged handlers. A point 250 along an alignment starting
-                    ' at 1000 shows as "12+50".
+                    ' at 1000 shows as "12+50.00".
                     txtPoint = String.Format("{0}", (selAlignment.GetDistAtPoint(closestPt) + selAlignment.StartingStation).ToString("00+00.00"))
 
                 Else
