@@ -223,7 +223,7 @@ Public Class PayItemDatabaseWindow
     Private Sub loadTreeview()
         ' Clearing first keeps a new search from appending a second copy of the tree.
         TreeViewPayItem.Items.Clear()
-        If Not Me.PayItemDataBase Is Nothing AndAlso Me.PayItemDataBase.Categories IsNot Nothing Then
+        If Not Me.PayItemDataBase Is Nothing AndAlso Not Me.PayItemDataBase.Categories Is Nothing Then
             For Each cat As PayItemDataBase.PayitemCategory In Me.PayItemDataBase.Categories
                 ' Only top-level categories whose title contains this text are shown, and the
                 ' match is case-sensitive.
