@@ -130,7 +130,6 @@ namespace PlaceBlockGroupCore
                 registrykey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\\VB and VBA Program Settings\\ZalroRa\\Database", true);
             }
             registrykey.SetValue("Custom", filename);
-            registrykey.Close();
         }
 
         /// <summary>

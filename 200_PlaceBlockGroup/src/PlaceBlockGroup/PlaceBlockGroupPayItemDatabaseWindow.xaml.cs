@@ -133,7 +133,6 @@ namespace PlaceBlockGroup
                 registrykey = Registry.CurrentUser.OpenSubKey(@"Software\VB and VBA Program Settings\ZalroRa\Database", true);
             }
             registrykey.SetValue("Custom", filename);
-            registrykey.Close();
         }
 
         /// <summary>
