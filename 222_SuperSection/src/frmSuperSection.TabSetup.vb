@@ -509,9 +509,6 @@ Partial Public Class frmSuperSection
             End If
 
         Else
-            ' Whenever flat slab is off, the diaphragm group follows the beam type tested just
-            ' above.
-            gbDiaphragmReinforcing.Enabled = rbAASHTO.Checked
             cbCantileverBars.Enabled = True
 
             rbDistributionUniformSpacing.Text = "Uniform Spacing"
