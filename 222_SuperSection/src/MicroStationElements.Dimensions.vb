@@ -20,7 +20,6 @@ Partial Friend Class MicroStationElements
     Private Sub DimensionDeck()
         Dim I As Integer
         Dim currentPt As MicroStationDGN.Point3d
-        Dim lastPt As MicroStationDGN.Point3d
         Dim notePt As MicroStationDGN.Point3d
         Dim yProfile As Double
         Dim lineOffset As Double
@@ -98,10 +97,6 @@ Partial Friend Class MicroStationElements
             End If
 
             pelLineColl.Add(rightElements.UpperCopingPt)
-
-            ' lastPt is the first point of the chain.
-            lastPt = pelLineColl.Item(0)
-            If lastPt.Y <> leftElements.UpperCopingPt.Y Then pelLineColl.Reverse()
 
             ' Segment dimensions are drawn only when a barrier point was added. Otherwise the
             ' overall dimension already spans coping to coping. Height is lineOffset minus the
