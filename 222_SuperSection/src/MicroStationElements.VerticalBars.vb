@@ -204,6 +204,7 @@ CleanUp:
                 iPtsOnIntersector2 = intersectline.GetIntersectionPointsOnIntersector(
                     CType(rightCoverEl, MicroStationDGN.Element), oMSApp.Matrix3dIdentity)
             End If
+            maxY2 = rightBeam.CenterPt.Y - rightBeam.Beam.Height / 2
             'if the vertical line hits one or both of the beams but not the diaphragm rebar use these parameters for Top, Left, and Right. Else use diaphgram rebar for Top.  
             If iPtsOnIntersector1 IsNot Nothing Then
                 'check for needless bar, the bar hits the bottom of the left or right beam.
@@ -221,7 +222,6 @@ CleanUp:
                 End If
             ElseIf iPtsOnIntersector2 IsNot Nothing Then
                 If iPtsOnIntersector2.Length > 0 And Not fatBottom Then
-                    maxY2 = rightBeam.CenterPt.Y - rightBeam.Beam.Height / 2
                     lowPt = New cPoint2D(tempPt.X, tempPt.Y)
                     For ipoint As Integer = 0 To iPtsOnIntersector2.Length - 1
                         If iPtsOnIntersector2(ipoint).Y < lowPt.Y And iPtsOnIntersector2(ipoint).Y > maxY2 Then
@@ -267,7 +267,6 @@ CleanUp:
                     End If
                 End If
             End If
-            maxY2 = rightBeam.CenterPt.Y - rightBeam.Beam.Height / 2
             If iPtsOnIntersector2 IsNot Nothing Then
                 If iPtsOnIntersector2.Length > 0 And Not bottomBool And Not fatBottom Then
                     highPt = New cPoint2D(tempPt2.X, tempPt2.Y)
