@@ -203,7 +203,6 @@ Public Class frmSupport
         Try
             outlookApp = CreateObject("Outlook.Application")
         Catch ex As Exception
-            outlookApp = Nothing
         End Try
         If (outlookApp IsNot Nothing) Then
             ' Item type 0 is a mail item.
