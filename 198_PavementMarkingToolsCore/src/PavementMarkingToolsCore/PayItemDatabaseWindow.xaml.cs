@@ -56,17 +56,13 @@ namespace PavementMarkingToolsCore
             RegistryKey key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\VB and VBA Program Settings\ZalroRa\Database");
             string val = string.Empty;
             if (key != null)
-            {
                 val = (string)key.GetValue("Custom");
-                key.Close();
-            }
 
             if (System.IO.File.Exists(val))
                 return val;
             else
             {
-                using (forms.OpenFileDialog openFileDialog = new forms.OpenFileDialog())
-                {
+                forms.OpenFileDialog openFileDialog = new forms.OpenFileDialog();
                 openFileDialog.Filter = "Xml file (*.xml)|*.xml|All files (*.*)|*.*";
                 if (openFileDialog.ShowDialog() == forms.DialogResult.OK)
                 {
@@ -82,8 +78,6 @@ namespace PavementMarkingToolsCore
                     else
                         key = Registry.CurrentUser.CreateSubKey(@"Software\VB and VBA Program Settings\ZalroRa\Database");
                     key.SetValue("Custom", openFileDialog.FileName);
-                    key.Close();
-                }
                 }
                 return val;
             }
