@@ -263,7 +263,8 @@ Public Class KeyinCommands
                         boxElement.Redraw()
 
                     End If
-                    If idx2 = 0 Then
+                    ' The scale marks use only the column point, so only the first layer draws them.
+                    If idx2 > 0 Then Continue For
                     Dim lineArray(1) As Point3d
                     lineArray(0).X = cellPoint.X
                     lineArray(0).Y = cellPoint.Y
@@ -299,7 +300,6 @@ Public Class KeyinCommands
                     oLine = msApp.CreateLineElement1(Nothing, lineArray)
                     oLine.Level = oScaleLevel
                     msApp.ActiveModelReference.AddElement(oLine)
-                    End If
                 Next
 
                 If Not borings(idx).BlowData Is Nothing AndAlso borings(idx).BlowData.Count > 0 Then 'print blowcounts
