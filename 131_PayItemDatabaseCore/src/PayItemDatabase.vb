@@ -171,8 +171,8 @@ End Class
 #Region "Methods"
 
     ''' <summary>
-    ''' Returns Nothing on any failure: a missing file, bad XML, a root with no Category element, or
-    ''' a pay item without Attributes. Items indexed before the failure are removed from the shared lists.
+    ''' Returns Nothing on any failure: a missing file, bad XML, or a pay item without Attributes.
+    ''' Items indexed before the failure are removed from the shared lists.
     ''' </summary>
     Shared Function Read(ByVal InputName As String) As PayitemCategory
         Dim nameCount As Integer = _PayItemNames.Count
