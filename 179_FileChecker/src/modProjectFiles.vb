@@ -1038,8 +1038,7 @@ Module modProjectFiles
             lvi.SubItems.Add(getSize(fi.FullName))
             lvi.SubItems.Add(getModDate(fi.FullName))
 
-            ' Any failure while building the row drops the row
-            ' without a message.
+            ' Any failure while building the row drops the row without a message.
             Dim status As String = IdentifyPRJDataType(fi.FullName)
             lvi.SubItems.Add(status)
             ' The status prefix sets the colour: "Error..." gives Red and "Data type was not
