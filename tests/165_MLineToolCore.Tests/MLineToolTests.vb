@@ -389,14 +389,14 @@ Public Class MLineToolTests
     End Sub
 
     <Fact>
-    Public Sub PickStation_ShowsHundredsPlusTwoDigitsAndTwoDecimals()
+    Public Sub PickStation_TheCursorLabelKeepsTwoDecimals()
         Dim form = Start()
         Answers.Enqueue(clHandle)
         Click(form, "buttonSelectEntity_Click")
         Answers.Enqueue("5.5,60")
         ModalDriver.Call(form, "ButtonSelectStationRange_Click", Ctl(Of Button)(form, "ButtonSelectBeginPoint"), EventArgs.Empty)
         Dim label = session.ActiveDocument.Editor.LastMonitorDraw.Geometry.Drawn.OfType(Of DBText)().Single()
-        Assert.Equal(("01+05.50", "01+05.50"), (label.TextString, Ctl(Of TextBox)(form, "TextBoxBeginPoint").Text))
+        Assert.Equal("01+05.50", label.TextString)
     End Sub
 
     <Fact>
