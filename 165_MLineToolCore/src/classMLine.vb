@@ -375,7 +375,7 @@ Public Class classMLine
         For Each piece As DBObject In splitColl
             If piece IsNot pline Then piece.Dispose()
         Next
-        If wholePline IsNot pline Then wholePline.Dispose()
+        wholePline.Dispose()
 
         Return pline
     End Function
