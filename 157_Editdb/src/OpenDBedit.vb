@@ -23,8 +23,7 @@ Public Class OpenDBedit
             Proc = Diagnostics.Process.Start(dllFolderPath, Process.GetCurrentProcess.ProcessName)
             processID = Proc.Id
             launchedProcesses.Add(Proc)
-            RemoveHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.QuitWillStart, AddressOf AcadQuiting
-            AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.QuitWillStart, AddressOf AcadQuiting
+            If launchedProcesses.Count = 1 Then AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.QuitWillStart, AddressOf AcadQuiting
         Catch ex As System.Exception
             MsgBox("Unable to launch ZennoRio from location: " & dllFolderPath & vbLf & ex.Message, MsgBoxStyle.Exclamation)
         End Try
