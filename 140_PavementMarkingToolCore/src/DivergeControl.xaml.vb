@@ -72,8 +72,8 @@ Public Class DivergeControl
             If doc IsNot Nothing Then
                 Using doc.LockDocument
                     Using tran As Transaction = doc.Database.TransactionManager.StartTransaction
-                        UnhighlightSelectionSet(tran, chevrons.Side1SelectionSet)
-                        UnhighlightSelectionSet(tran, chevrons.Side2SelectionSet)
+                        Utilities.UnhighlightSelectionSet(tran, chevrons.Side1SelectionSet)
+                        Utilities.UnhighlightSelectionSet(tran, chevrons.Side2SelectionSet)
                         tran.Commit()
                     End Using
                 End Using
@@ -145,7 +145,7 @@ Public Class DivergeControl
 
                     Using doc.LockDocument
                         Using tran As Transaction = db.TransactionManager.StartTransaction
-                            UnhighlightSelectionSet(tran, chevrons.Side1SelectionSet)
+                            Utilities.UnhighlightSelectionSet(tran, chevrons.Side1SelectionSet)
 
                             ' Item text containing "single" means one curve is prompted for; any
                             ' other choice builds one polyline from a selection set.
@@ -196,7 +196,7 @@ Public Class DivergeControl
 
                     Using doc.LockDocument
                         Using tran As Transaction = db.TransactionManager.StartTransaction
-                            UnhighlightSelectionSet(tran, chevrons.Side2SelectionSet)
+                            Utilities.UnhighlightSelectionSet(tran, chevrons.Side2SelectionSet)
                             If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
                                 Dim message As String = "Select Side 2"
                                 Dim selectedEntity As SelectedEntity = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tran, message)
@@ -236,16 +236,6 @@ Public Class DivergeControl
         End Try
     End Sub
 
-
-    Private Sub UnhighlightSelectionSet(tran As Transaction, selSet As SelectionSet)
-        If selSet Is Nothing Then Exit Sub
-        For Each itm As SelectedObject In selSet
-            If itm IsNot Nothing AndAlso Not itm.ObjectId.IsErased Then
-                Dim ent As Entity = tran.GetObject(itm.ObjectId, OpenMode.ForRead)
-                If ent IsNot Nothing Then ent.Unhighlight()
-            End If
-        Next
-    End Sub
 
     Private Sub ButtonPickDivergePoint_Click(sender As Object, e As RoutedEventArgs) Handles ButtonPickDivergePoint.Click
         Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument

@@ -80,8 +80,8 @@ Partial Public Class SeparationControl
             If Not doc Is Nothing Then
                 Using doclock = doc.LockDocument
                     Using tr = doc.Database.TransactionManager.StartTransaction
-                        UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
-                        UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
+                        Utilities.UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
+                        Utilities.UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
                         tr.Commit()
                     End Using
                 End Using
@@ -164,7 +164,7 @@ Partial Public Class SeparationControl
                     Using doclock = doc.LockDocument
                         'Start transaction
                         Using tr = db.TransactionManager.StartTransaction
-                            UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
+                            Utilities.UnhighlightSelectionSet(tr, separators.Side1SelectionSet)
                             ' The mode is read from the item text. Any text containing "single"
                             ' picks one curve, and anything else uses a selection set.
                             If ComboBoxSide1.SelectedItem.Content.ToLower.Contains("single") Then
@@ -210,7 +210,7 @@ Partial Public Class SeparationControl
                     Using doclock = doc.LockDocument
                         'Start transaction
                         Using tr = db.TransactionManager.StartTransaction
-                            UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
+                            Utilities.UnhighlightSelectionSet(tr, separators.Side2SelectionSet)
                             If ComboBoxSide2.SelectedItem.Content.ToLower.Contains("single") Then
                                 Dim ent = TalvoVioCore.PromptForEntityEndingEventHandler.GetEntity(doc, tr, "Select Side 2")
                                 Dim selectedCurve = CType(ent.SelectedObject, Curve)
@@ -245,16 +245,6 @@ Partial Public Class SeparationControl
             parentWindow.Show()
         End Try
 
-    End Sub
-
-    Private Sub UnhighlightSelectionSet(tr As Transaction, selSet As SelectionSet)
-        If selSet Is Nothing Then Exit Sub
-        For Each item As SelectedObject In selSet
-            If Not item Is Nothing AndAlso Not item.ObjectId.IsErased Then
-                Dim selectedent As Entity = tr.GetObject(item.ObjectId, OpenMode.ForRead)
-                If Not selectedent Is Nothing Then selectedent.Unhighlight()
-            End If
-        Next
     End Sub
 
     Private Sub ButtonPickBeginPoint_Click(sender As Object, e As RoutedEventArgs) Handles ButtonPickBeginPoint.Click

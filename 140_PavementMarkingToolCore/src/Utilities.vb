@@ -60,4 +60,17 @@ Public Class Utilities
         Return alignment
 
     End Function
+
+    ''' <summary>
+    ''' Unhighlights the entities of a selection set picked in multiple mode; erased ones are passed over.
+    ''' </summary>
+    Public Shared Sub UnhighlightSelectionSet(tr As Transaction, selSet As SelectionSet)
+        If selSet Is Nothing Then Exit Sub
+        For Each item As SelectedObject In selSet
+            If item IsNot Nothing AndAlso Not item.ObjectId.IsErased Then
+                Dim ent As AutoCAD.DatabaseServices.Entity = tr.GetObject(item.ObjectId, OpenMode.ForRead)
+                If ent IsNot Nothing Then ent.Unhighlight()
+            End If
+        Next
+    End Sub
 End Class
