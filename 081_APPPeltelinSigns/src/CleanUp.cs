@@ -9,7 +9,7 @@ using SignsCommon;
 namespace APP.PeltelinSigns
 {
     /// <summary>
-    /// The drawing checks and repairs behind WindowCleanUp (declared nowhere in the first commit; written from the
+    /// The drawing checks and repairs behind WindowCleanUp (written from the
     /// window's calls): note label styles no label uses, signs with more than one label, labels whose sign is gone,
     /// assemblies whose alignment is gone; each issue can be removed or shown (zoomed to and highlighted).
     /// </summary>

@@ -17,7 +17,7 @@ using Entity = Autodesk.AutoCAD.DatabaseServices.Entity;
 namespace APP.PeltelinSigns
 {
     /// <summary>
-    /// The sign plug-in's state (declared nowhere in the first commit; written from its ~500 calls): the open
+    /// The sign plug-in's state (written from its ~500 calls): the open
     /// assemblies and the one being edited, the editing mode, the settings read from Peltelin.Signs.xml, the label
     /// presets, the tool windows, and the drawing helpers the commands share. A sign block carries its data in
     /// xrecords of its extension dictionary: "Panel" (assembly, application, class, code, name, size, state, front,

@@ -6,7 +6,7 @@ using Autodesk.AutoCAD.Runtime;
 namespace BelneVel
 {
     /// <summary>
-    /// The plug-in's start (nothing created SignsApp in the first commit): on netload the host calls Initialize,
+    /// The plug-in's start: on netload the host calls Initialize,
     /// which creates SignsApp (logging, then the PeltelinSigns state the commands run through).
     /// </summary>
     public class SignsAppStart : IExtensionApplication

@@ -3,8 +3,8 @@ using System.Windows;
 namespace APP.PeltelinSigns.Forms
 {
     /// <summary>
-    /// The borderless window the label-select jig shows beside the cursor over a sign panel (declared nowhere in
-    /// the first commit; written from the jig's calls): it holds 104's ToolTipPanel and shows the panel's name,
+    /// The borderless window the label-select jig shows beside the cursor over a sign panel (written from
+    /// the jig's calls): it holds 104's ToolTipPanel and shows the panel's name,
     /// size, first pay item, assembly and alignment.
     /// </summary>
     public class WindowPanel : Window

@@ -4,8 +4,8 @@ using System.Windows;
 namespace APP.PeltelinSigns.Forms
 {
     /// <summary>
-    /// The borderless window the label-select jig shows beside the cursor over a sign post (declared nowhere in
-    /// the first commit; written from the jig's calls): it holds 104's ToolTipPost and shows the post's pay
+    /// The borderless window the label-select jig shows beside the cursor over a sign post (written from
+    /// the jig's calls): it holds 104's ToolTipPost and shows the post's pay
     /// items, station, assembly and alignment.
     /// </summary>
     public class WindowPost : Window

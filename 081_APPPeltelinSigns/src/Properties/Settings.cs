@@ -1,4 +1,4 @@
-// The sign plug-in's user settings (the Settings designer file the first commit lacks): the user* values its
+// The sign plug-in's user settings (the Settings designer file): the user* values its
 // forms and drawing code read and write, saved per user by the framework's settings store. Defaults follow the
 // code's own use; SettingsDefault.xml and the assembly XML files overwrite them.
 namespace Dralelin.Properties

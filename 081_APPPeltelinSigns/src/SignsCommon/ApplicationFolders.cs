@@ -13,7 +13,7 @@ namespace SignsCommon
 {
     /// <summary>
     /// The plug-in's own folder, where its data files (SettingsDefault.xml, Peltelin.Signs.xml, SettingsLabel.xml,
-    /// Blocks.txt, Cells.txt) ship (declared nowhere in the first commit; written from its callers). The folder is
+    /// Blocks.txt, Cells.txt) ship (written from its callers). The folder is
     /// the one of the assembly at AssemblyLocation, this assembly's unless a caller sets it.
     /// </summary>
     public class ApplicationFolders

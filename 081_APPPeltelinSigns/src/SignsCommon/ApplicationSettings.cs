@@ -7,8 +7,8 @@ using System.Xml;
 namespace SignsCommon
 {
     /// <summary>
-    /// The sign settings read from Peltelin.Signs.xml beside the plug-in (declared nowhere in the first commit;
-    /// written from its callers): the panel definitions (applications, classes with their block library, layer
+    /// The sign settings read from Peltelin.Signs.xml beside the plug-in
+    /// (written from its callers): the panel definitions (applications, classes with their block library, layer
     /// and guide-sign flag, panels with block, description and sizes), the states with their panel and post layers
     /// and label text, and the post definitions PeltelinSignsXmlPosts reads from the same document.
     /// </summary>
