@@ -8,7 +8,7 @@ namespace ResetTextAngle
 {
     internal class ProgName: DgnElementSetTool
     {
-        private Form1 form = new Form1();
+        private ResetTextAngleForm form = new ResetTextAngleForm();
 
         public static double degreesToRotate { get; set; }
         public static bool viewAngle { get; set; }

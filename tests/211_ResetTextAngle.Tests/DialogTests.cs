@@ -25,7 +25,7 @@ namespace ResetTextAngle.Tests
 
         public void Dispose()
         {
-            foreach (Form1 form in Application.OpenForms.OfType<Form1>().ToList())
+            foreach (ResetTextAngleForm form in Application.OpenForms.OfType<ResetTextAngleForm>().ToList())
                 form.Close();
             Ustation.Ustation.Reset();
             Directory.Delete(dir, true);
@@ -44,7 +44,7 @@ namespace ResetTextAngle.Tests
             DgnElementSetTool tool = Assert.IsAssignableFrom<DgnElementSetTool>(HostRuntime.ActiveTool);
             Assert.Equal("ProgName", tool.GetType().Name);
             Assert.True(tool.DynamicsStarted);
-            Form1 form = Assert.Single(Application.OpenForms.OfType<Form1>());
+            ResetTextAngleForm form = Assert.Single(Application.OpenForms.OfType<ResetTextAngleForm>());
             Assert.True(form.Visible && form.TopMost, output);
 
             ModalDriver.Field<TextBox>(form, "textBoxDegrees").Text = "45";
@@ -58,7 +58,7 @@ namespace ResetTextAngle.Tests
             Assert.Null(HostRuntime.ActiveTool);
             Assert.False(tool.DynamicsStarted);
             Assert.True(form.IsDisposed);
-            Assert.Empty(Application.OpenForms.OfType<Form1>());
+            Assert.Empty(Application.OpenForms.OfType<ResetTextAngleForm>());
             Assert.Empty(HostRuntime.Selection);
             Assert.Contains("Tool exited: ProgName", output);
         }
@@ -67,12 +67,12 @@ namespace ResetTextAngle.Tests
         public void Dialog_TypedAgain_ClosesTheOptionsFormOfTheToolItReplaces()
         {
             Ustation.Ustation.Run("ResetTextAngle Dialog");
-            Form1 first = Assert.Single(Application.OpenForms.OfType<Form1>());
+            ResetTextAngleForm first = Assert.Single(Application.OpenForms.OfType<ResetTextAngleForm>());
 
             Ustation.Ustation.Run("ResetTextAngle Dialog");
 
             Assert.True(first.IsDisposed);
-            Assert.Single(Application.OpenForms.OfType<Form1>());
+            Assert.Single(Application.OpenForms.OfType<ResetTextAngleForm>());
         }
     }
 }

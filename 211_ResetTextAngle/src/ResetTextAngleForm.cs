@@ -8,9 +8,9 @@ namespace ResetTextAngle
     /// Options of the Reset Text Angle tool (ProgName): the degrees to rotate text by and whether to use the view angle.
     /// Each entry sets the tool's option as it changes.
     /// </summary>
-    public partial class Form1 : Form
+    public partial class ResetTextAngleForm : Form
     {
-        public Form1()
+        public ResetTextAngleForm()
         {
             InitializeComponent();
         }
