@@ -1,4 +1,4 @@
-// The sign add-in's user settings (the Settings designer file the first commit lacks): the user* values its forms and
+// The sign add-in's user settings (the Settings designer file): the user* values its forms and
 // element code read and write, saved per user by the framework's settings store (SignsApp.Run saves each change).
 // Defaults follow the code's own use; the settings XML files overwrite them. The code names the class both
 // Cadmanage.Properties.Settings and Dralelin.Properties.Settings: one store, the second derives from the first.

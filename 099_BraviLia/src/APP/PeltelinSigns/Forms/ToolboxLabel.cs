@@ -1,4 +1,4 @@
-// The Labels tab of the sign panel (MainForm hosts it; the first commit names it and lacks it), in its plainest working
+// The Labels tab of the sign panel (MainForm hosts it), in its plainest working
 // form: the label tools the add-in holds, one button each: Place Label Panel (PlaceLabelPanel) and Post Count Label
 // (DrawPostCountLabelLocate: pick a post, then place the count label).
 using System.Windows;

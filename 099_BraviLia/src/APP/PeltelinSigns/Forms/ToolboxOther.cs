@@ -1,4 +1,4 @@
-// The Tools tab of the sign panel (MainForm hosts it; the first commit names it and lacks it), in its plainest working
+// The Tools tab of the sign panel (MainForm hosts it), in its plainest working
 // form: the other tools the add-in holds, one button each: Copy Assembly (CopyAssemblyTool), Remove Alignment Name
 // (RemoveAlignmentName: pick an element) and Update Item Types (ItemTypeUpdater on the panels and posts).
 using System.Windows;
