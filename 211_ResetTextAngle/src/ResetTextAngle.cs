@@ -60,7 +60,7 @@ namespace ResetTextAngle
         internal void progName()
         {
 
-            ProgName.InstallNewInstance();
+            ResetTextAngleTool.InstallNewInstance();
         }
 
 

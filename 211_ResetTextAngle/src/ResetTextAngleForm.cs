@@ -5,7 +5,7 @@ using System.Windows.Forms;
 namespace ResetTextAngle
 {
     /// <summary>
-    /// Options of the Reset Text Angle tool (ProgName): the degrees to rotate text by and whether to use the view angle.
+    /// Options of the Reset Text Angle tool (ResetTextAngleTool): the degrees to rotate text by and whether to use the view angle.
     /// Each entry sets the tool's option as it changes.
     /// </summary>
     public partial class ResetTextAngleForm : Form
@@ -19,12 +19,12 @@ namespace ResetTextAngle
         {
             double degrees;
             if (double.TryParse(textBoxDegrees.Text, NumberStyles.Float, CultureInfo.CurrentCulture, out degrees))
-                ProgName.degreesToRotate = degrees;
+                ResetTextAngleTool.degreesToRotate = degrees;
         }
 
         private void checkBoxViewAngle_CheckedChanged(object sender, EventArgs e)
         {
-            ProgName.viewAngle = checkBoxViewAngle.Checked;
+            ResetTextAngleTool.viewAngle = checkBoxViewAngle.Checked;
         }
     }
 }

@@ -42,7 +42,7 @@ namespace ResetTextAngle.Tests
             string output = Ustation.Ustation.Run("ResetTextAngle Dialog");
 
             DgnElementSetTool tool = Assert.IsAssignableFrom<DgnElementSetTool>(HostRuntime.ActiveTool);
-            Assert.Equal("ProgName", tool.GetType().Name);
+            Assert.Equal("ResetTextAngleTool", tool.GetType().Name);
             Assert.True(tool.DynamicsStarted);
             ResetTextAngleForm form = Assert.Single(Application.OpenForms.OfType<ResetTextAngleForm>());
             Assert.True(form.Visible && form.TopMost, output);
@@ -60,7 +60,7 @@ namespace ResetTextAngle.Tests
             Assert.True(form.IsDisposed);
             Assert.Empty(Application.OpenForms.OfType<ResetTextAngleForm>());
             Assert.Empty(HostRuntime.Selection);
-            Assert.Contains("Tool exited: ProgName", output);
+            Assert.Contains("Tool exited: ResetTextAngleTool", output);
         }
 
         [Fact]

@@ -6,7 +6,7 @@ using ResetTextAngle;
 
 namespace ResetTextAngle
 {
-    internal class ProgName: DgnElementSetTool
+    internal class ResetTextAngleTool: DgnElementSetTool
     {
         private ResetTextAngleForm form = new ResetTextAngleForm();
 
@@ -50,7 +50,7 @@ namespace ResetTextAngle
 
         public static void InstallNewInstance()
         {
-            ProgName testingTool = new ProgName();
+            ResetTextAngleTool testingTool = new ResetTextAngleTool();
             testingTool.InstallTool();
         }
 
