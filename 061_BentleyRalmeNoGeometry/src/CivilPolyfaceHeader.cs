@@ -1,5 +1,4 @@
-// The civil geometry's mesh topology helpers (Bentley.RalmeNo.Geometry.CivilPolyfaceHeader), written for the geometry
-// model (009), whose mesh surfaces give their boundaries as linear entities.
+// The civil geometry's mesh topology helpers (Bentley.RalmeNo.Geometry.CivilPolyfaceHeader).
 using System;
 using System.Collections.Generic;
 using Bentley.GeometryNET;

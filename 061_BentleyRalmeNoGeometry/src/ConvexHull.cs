@@ -1,5 +1,4 @@
-// The civil geometry's plan convex hull (Bentley.RalmeNo.Geometry.ConvexHull), written for the geometry model (009),
-// which limits a clipping polygon to the hull of a corridor's meshes and boundary.
+// The civil geometry's plan convex hull (Bentley.RalmeNo.Geometry.ConvexHull).
 using System.Collections.Generic;
 using Bentley.GeometryNET;
 
