@@ -310,10 +310,10 @@ Public Class PayItemDatabaseWindow
         ' Both branches rebuild the tree; blank text clears the filter, so every block item shows
         ' again.
         If Not String.IsNullOrWhiteSpace(TextBoxSearch.Text) Then
-            FilterString = CType(TextBoxSearch.Text, String)
+            FilterString = TextBoxSearch.Text
             loadTreeview()
         Else
-            FilterString = CType(TextBoxSearch.Text, String)
+            FilterString = TextBoxSearch.Text
             loadTreeview()
         End If
     End Sub
