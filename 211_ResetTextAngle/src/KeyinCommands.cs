@@ -8,7 +8,7 @@ namespace ResetTextAngle
         /// </summary>
         public static void Dialog(string unparsed)
         {
-            ResetTextAngle.Instance().progName();
+            ResetTextAngle.Instance().StartTool();
         }
        
     }

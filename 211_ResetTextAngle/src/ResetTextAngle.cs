@@ -57,7 +57,7 @@ namespace ResetTextAngle
         #endregion
 
         #region Non-Static Methods/Functions
-        internal void progName()
+        internal void StartTool()
         {
 
             ResetTextAngleTool.InstallNewInstance();

@@ -15,7 +15,7 @@ namespace StandardsLevelUI
         {
             if (IsEditEnabled())
             {
-                StandardsLevelUI.Instance().progName();
+                StandardsLevelUI.Instance().StartTool();
             }
         }
 

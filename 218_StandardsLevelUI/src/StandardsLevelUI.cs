@@ -67,7 +67,7 @@ namespace StandardsLevelUI
         /// <summary>
         /// Installs a new instance of the level update tool, making it the active tool.
         /// </summary>
-        internal void progName()
+        internal void StartTool()
         {
             // Create and invoke the tool, that is, 'switch to the tool'
             Bentley.MicroStation.Win.StandardsLevelsUI.LevelUpdateSetTool.InstallNewInstance();
