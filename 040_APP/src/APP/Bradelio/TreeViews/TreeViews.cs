@@ -229,9 +229,9 @@ namespace APP.Bradelio.TreeViews
                             // Once any mask list exists, it overrides both the template and the
                             // user "active" setting. Only listed names stay active.
                             active = false;
-                            foreach (string tmp in masks)
+                            foreach (string mask in masks)
                             {
-                                if (treeview_name.ToUpper() == tmp)
+                                if (treeview_name.ToUpper() == mask)
                                 {
                                     active = true;
                                     break;
