@@ -1254,40 +1254,33 @@ Public Class GraphicsPlane
     End Function
 
     Private Function AverageX(ByVal pts() As Point3D) As Double
-        Dim ave As Double = (pts(0).X + pts(1).X + pts(2).X) / 3
-        Return ave
+        Return (pts(0).X + pts(1).X + pts(2).X) / 3
     End Function
 
     'Overload for PointF and Average X and Y
     Private Function AverageX(ByVal pts() As PointF) As Double
-        Dim ave As Double = (pts(0).X + pts(1).X + pts(2).X) / 3
-        Return ave
+        Return (pts(0).X + pts(1).X + pts(2).X) / 3
     End Function
 
     Private Function AverageY(ByVal pts() As Point3D) As Double
-        Dim ave As Double = (pts(0).Y + pts(1).Y + pts(2).Y) / 3
-        Return ave
+        Return (pts(0).Y + pts(1).Y + pts(2).Y) / 3
     End Function
 
     'Overload for PointF and Average X and Y
     Private Function AverageY(ByVal pts() As PointF) As Double
-        Dim ave As Double = (pts(0).Y + pts(1).Y + pts(2).Y) / 3
-        Return ave
+        Return (pts(0).Y + pts(1).Y + pts(2).Y) / 3
     End Function
 
     Private Function DifferX(ByVal pts() As Point3D) As Double
-        Dim dx As Double = getDelta(pts(0).X, pts(1).X, pts(2).X)
-        Return dx
+        Return getDelta(pts(0).X, pts(1).X, pts(2).X)
     End Function
 
     Private Function DifferY(ByVal pts() As Point3D) As Double
-        Dim dy As Double = getDelta(pts(0).Y, pts(1).Y, pts(2).Y)
-        Return dy
+        Return getDelta(pts(0).Y, pts(1).Y, pts(2).Y)
     End Function
 
     Private Function DifferZ(ByVal pts() As Point3D) As Double
-        Dim dz As Double = getDelta(pts(0).Z, pts(1).Z, pts(2).Z)
-        Return dz
+        Return getDelta(pts(0).Z, pts(1).Z, pts(2).Z)
     End Function
 
     ''' <summary>
