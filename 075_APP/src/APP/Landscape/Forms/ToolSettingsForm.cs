@@ -567,9 +567,7 @@ namespace APP.Landscape.Forms
 
 			XmlHelper.AppendAttribute(SymbologyNode, "style", PlaceLinearCommand.GetActiveStyle());
 
-			string ans = ReturnDoc.OuterXml;
-
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -583,8 +581,7 @@ namespace APP.Landscape.Forms
 			XmlHelper.AppendAttribute(QuantityNoteNode, "library", PlaceQuantityLabelCommand.GetActiveLabelLibrary());
 			XmlHelper.AppendAttribute(QuantityNoteNode, "cellname", PlaceQuantityLabelCommand.GetActiveLabelCellName());
 
-			string ans = ReturnDoc.OuterXml;
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -607,9 +604,7 @@ namespace APP.Landscape.Forms
 			XmlNode CellRotationNode = XmlHelper.CreateChildNode(ReturnDoc, "CellRotation");
 			XmlHelper.SetInnerText(CellRotationNode, ".", PlaceCellCommand.GetRotation());
 
-			string ans = ReturnDoc.OuterXml;
-
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -631,8 +626,7 @@ namespace APP.Landscape.Forms
 			XmlNode CellCountNode = XmlHelper.CreateChildNode(ReturnDoc, "CellCount");
 			XmlHelper.SetInnerText(CellCountNode, ".", PlaceCellCommand.GetCount());
 
-			string ans = ReturnDoc.OuterXml;
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -647,8 +641,7 @@ namespace APP.Landscape.Forms
 			XmlNode ColumnSpacingNode = XmlHelper.CreateChildNode(ReturnDoc, "ColumnSpacing");
 			XmlHelper.SetInnerText(ColumnSpacingNode, ".", PlaceCellCommand.GetColumnSpacing());
 
-			string ans = ReturnDoc.OuterXml;
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -660,8 +653,7 @@ namespace APP.Landscape.Forms
 			XmlNode ReturnCommandNode = XmlHelper.CreateChildNode(ReturnDoc, "ReturnCommand");
 			XmlHelper.SetInnerText(ReturnCommandNode, ".", SelectTaggedElementCommand.GetReturnCommandName());
 
-			string ans = ReturnDoc.OuterXml;
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 
 
@@ -694,9 +686,7 @@ namespace APP.Landscape.Forms
 			XmlNode CellNameNode = XmlHelper.CreateChildNode(ReturnDoc, "CellName");
 			XmlHelper.SetInnerText(CellNameNode, ".", CrossHatchShapeElementCommand.GetCellName());
 
-			string ans = ReturnDoc.OuterXml;
-
-			return ans;
+			return ReturnDoc.OuterXml;
 		}
 	}
 }
