@@ -7,7 +7,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
 {
     // The members of the SDK's entities that the add-ins read and the given halves lack: names, feature names, an
     // alignment's geometry, stationing and model, a stationing's equations, a geometric model's surfaces and points, a surface's terrain. Each
-    // reads the native item (the natives are declared without bodies in Module1.Written.cs).
+    // reads the native item (the natives are declared without bodies in Module1.EntityGetters.cs).
     public abstract partial class NamedModelEntity
     {
         /// <summary>The entity's name.</summary>
