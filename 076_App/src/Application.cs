@@ -835,8 +835,7 @@ namespace App
 
         internal static DialogResult ShowUserPrompt(System.String msg, MessageBoxButtons buttons, MessageBoxDefaultButton defaultButton)
         {
-            DialogResult ret = System.Windows.Forms.MessageBox.Show(new MicroStationWin32(), msg, "Linked Data Manager", buttons, MessageBoxIcon.Asterisk, defaultButton);
-            return ret;
+            return System.Windows.Forms.MessageBox.Show(new MicroStationWin32(), msg, "Linked Data Manager", buttons, MessageBoxIcon.Asterisk, defaultButton);
         }
     }
 }

@@ -331,13 +331,11 @@ namespace App.Settings {
         internal XmlNodeList GetTemplateGroupNodes() {
             string xpath = this.XPATH_TEMPLATES + "/Group";
 
-            XmlNodeList nodes = this.Doc.SelectNodes(xpath);
-            return nodes;
+            return this.Doc.SelectNodes(xpath);
         }
         internal XmlNode GetTemplateGroupNode(string groupName) {
             string xpath = this.XPATH_TEMPLATES + "/Group[@name=" + XmlHelper.CleanXpath(groupName) + "]";
-            XmlNode node = this.Doc.SelectSingleNode(xpath);
-            return node;
+            return this.Doc.SelectSingleNode(xpath);
         }
 
         internal string GetTemplateGroupName(XmlNode groupNode) {
@@ -364,14 +362,12 @@ namespace App.Settings {
             if (this.Doc == null) { return null; } //invalid document!
             string xpath = this.XPATH_SETTINGS + "/Group";
 
-            XmlNodeList nodes = this.Doc.SelectNodes(xpath);
-            return nodes;
+            return this.Doc.SelectNodes(xpath);
         }
         internal XmlNode GetSettingsGroupNode(string groupName) {
 
             string xpath = this.XPATH_SETTINGS + "/Group[@name=" + XmlHelper.CleanXpath(groupName) + "]";
-            XmlNode node = this.Doc.SelectSingleNode(xpath);
-            return node;
+            return this.Doc.SelectSingleNode(xpath);
         }
 
         /// <summary>

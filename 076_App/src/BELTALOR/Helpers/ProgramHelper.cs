@@ -423,8 +423,7 @@ namespace BELTALOR.Helpers
             Excel.Range wRange = GetRange(row, col, sheetIndex);
             // Value2 is null for an empty cell, which is returned as an empty string.
             object cellValue = wRange.Value2;
-            string returnValue = cellValue == null ? "" : cellValue.ToString();
-            return returnValue;
+            return cellValue == null ? "" : cellValue.ToString();
         }
 
         #endregion Methods

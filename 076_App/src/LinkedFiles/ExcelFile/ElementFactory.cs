@@ -209,8 +209,7 @@ namespace App.LinkedFiles.ExcelFile
             origin.X = 0;
             origin.Y = 0;
             origin.Z = 0;
-            var ele = AddInMain.ComApp.CreateCellElement1(cellName, ref elements, ref origin);
-            return ele;
+            return AddInMain.ComApp.CreateCellElement1(cellName, ref elements, ref origin);
         }
 
         private List<string> getExcelWorksheetNames(string fullFilePath)
@@ -840,8 +839,7 @@ namespace App.LinkedFiles.ExcelFile
                 {
                     if (findCellName(cellName))
                     {
-                        CellElement ele = AddInMain.ComApp.CreateCellElement2(cellName, ref origin, ref axis, false, ref rotation);
-                        return ele;
+                        return AddInMain.ComApp.CreateCellElement2(cellName, ref origin, ref axis, false, ref rotation);
                     }
                 }
             }
