@@ -1,4 +1,4 @@
-// The add-in's user settings (the Settings designer file is not in the first commit): the names 202's code and forms
+// The add-in's user settings: the names 202's code and forms
 // read, with the types and defaults 201's copy of the same tool gives them (the first item each list offers); the cell
 // library, field and custom offset names only 202 has are text, numbers (0) and a flag (off). The pay-item and AEC merge
 // database locations are the shared Common library's settings, which its PayItemDBUtility reads.

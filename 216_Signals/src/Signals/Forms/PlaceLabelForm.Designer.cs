@@ -1,4 +1,4 @@
-// The place-label dialog's layout (missing from the first commit), laid out as EditSignalForm's.
+// The place-label dialog's layout, laid out as EditSignalForm's.
 namespace Signals
 {
     partial class PlaceLabelForm

@@ -1,4 +1,4 @@
-// The modal dialog Program.LoadPlaceLabelForm opens (missing from the first commit): it hosts the PlaceLabel options panel,
+// The modal dialog Program.LoadPlaceLabelForm opens: it hosts the PlaceLabel options panel,
 // whose choices go straight to the settings; Place closes it and starts the label tool, which reads those settings.
 using System;
 using System.Windows.Forms;

@@ -1,4 +1,4 @@
-// The placement options panel PlaceSignalForm hosts (missing from the first commit), written from the panel's calls
+// The placement options panel PlaceSignalForm hosts, written from the panel's calls
 // (Reset, PayItemType, AdditionalSignalPayItems, Initialize(pattern)) and the settings the placement tools read: type,
 // cell (and a mast arm's dimensions from the cell mapping), category, pay item, quantity factor, extra length, rotation,
 // alignment; the additional pay items are appended from the pay-item database as EditSignal appends them.

@@ -1,4 +1,4 @@
-// The save-pattern dialog PlaceSignalForm and EditSignalForm open (missing from the first commit): it asks for a pattern
+// The save-pattern dialog PlaceSignalForm and EditSignalForm open: it asks for a pattern
 // name and saves the given signal under it in the signal pattern database (which asks before overwriting).
 using System;
 using System.Windows.Forms;

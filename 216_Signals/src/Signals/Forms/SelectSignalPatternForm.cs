@@ -1,4 +1,4 @@
-// The pattern chooser PlaceSignalForm's From Pattern opens (missing from the first commit): it lists the signal pattern
+// The pattern chooser PlaceSignalForm's From Pattern opens: it lists the signal pattern
 // database's patterns; OK leaves the chosen name in the PatternName setting, which the caller then loads.
 using System;
 using System.Windows.Forms;

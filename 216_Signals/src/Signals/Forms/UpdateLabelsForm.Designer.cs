@@ -1,4 +1,4 @@
-// The update-labels dialog's layout (missing from the first commit), laid out as EditSignalForm's.
+// The update-labels dialog's layout, laid out as EditSignalForm's.
 namespace Signals
 {
     partial class UpdateLabelsForm

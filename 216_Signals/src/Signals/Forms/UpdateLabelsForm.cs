@@ -1,4 +1,4 @@
-// The modal dialog Program.LoadUpdateLabelsForm opens (missing from the first commit): it hosts the UpdateLabels panel and
+// The modal dialog Program.LoadUpdateLabelsForm opens: it hosts the UpdateLabels panel and
 // reads its two check boxes; Update deletes the unused labels and/or refreshes the labels' content.
 using System;
 using System.Windows.Forms;

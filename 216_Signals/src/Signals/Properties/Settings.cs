@@ -1,4 +1,4 @@
-// The add-in's user settings (the Settings designer file is not in the first commit): the names 216's code reads, with
+// The add-in's user settings: the names 216's code reads, with
 // the types its code gives them; defaults empty or 0, PayItemType -1 (no item chosen, as the place panel sets it), QuantityFactor 1.
 // The AEC merge database location is the shared Common library's setting, which its PayItemDBUtility reads.
 namespace Signals.Properties
