@@ -291,10 +291,10 @@ Public Class classLayerRules : Inherits ECSO_LevelRulesFileData
             ' Rule_Level must be loaded first. LoadRuleFiles attaches file rules to the level
             ' rules it returns by matching rule ids. First() throws if either sheet is missing,
             ' and the constructor turns that into Status.
-            Dim relationshipId As String = (From sheet In sheets Where CType(sheet, Sheet).Name = "Rule_Level" Select CType(sheet.Id, String)).First()
+            Dim relationshipId As String = (From sheet In sheets Where sheet.Name = "Rule_Level" Select CType(sheet.Id, String)).First()
             Dim worksheetPart1 As Packaging.WorksheetPart = CType(document.WorkbookPart.GetPartById(relationshipId), Packaging.WorksheetPart)
             Dim rl As ECSO_LevelRulesFileData = LoadRuleLevels(worksheetPart1.Worksheet, sharedStringTable)
-            relationshipId = (From sheet In sheets Where CType(sheet, Sheet).Name = "Rule_Filename" Select CType(sheet.Id, String)).First()
+            relationshipId = (From sheet In sheets Where sheet.Name = "Rule_Filename" Select CType(sheet.Id, String)).First()
             Dim worksheetPart2 As Packaging.WorksheetPart = CType(document.WorkbookPart.GetPartById(relationshipId), Packaging.WorksheetPart)
             rl = LoadRuleFiles(worksheetPart2.Worksheet, sharedStringTable, rl)
             Return rl
