@@ -29,7 +29,7 @@ Public Class frmLandXMLConvert
     ''' Runs before any other handler. The form reference is stored first so that the conversion
     ''' module can write log lines back to this form.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmLandXMLConvert_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Make STAFF form var accessible for logging function
         LandXMLConvert.frmMain = Me
         ' Populate help info
