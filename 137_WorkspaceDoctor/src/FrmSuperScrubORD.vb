@@ -706,7 +706,7 @@ Public Class FrmSuperScrubORD
     ''' F1 raises HelpRequested. The variable is concatenated with no separator, so it must end in a
     ''' slash or backslash for the help page path to be valid.
     ''' </summary>
-    Private Sub Form1_helpRequested(sender As Object, hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
+    Private Sub FrmSuperScrubORD_HelpRequested(sender As Object, hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
 
         Dim sOrg_Path = Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_2024")
         Dim helpLocation As String

@@ -21,7 +21,7 @@ Public Class FrmWorkspaceDr
   ''' <summary>
   ''' Fills the version labels and variable text before starting the one-second clock timer.
   ''' </summary>
-  Private Sub Formm1_load(sender As Object, e As EventArgs) Handles MyBase.Load
+  Private Sub FrmWorkspaceDr_Load(sender As Object, e As EventArgs) Handles MyBase.Load
     GetVersions()
     GetSysVar()
     GetTimer1.Enabled = True
@@ -433,7 +433,7 @@ Public Class FrmWorkspaceDr
 
   End Sub
 
-  Private Sub Form1_helpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
+  Private Sub FrmWorkspaceDr_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
     Process.Start("explorer.exe", "file:///" & Environment.GetEnvironmentVariable("PELTELIN_ORGANIZATION_2024") & "PELTELIN/Apps/WorkspaceDoctor/WorkspaceDoctor.htm")
   End Sub
   Private Sub CmdSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSelectAll.Click
