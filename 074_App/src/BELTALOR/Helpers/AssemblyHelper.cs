@@ -134,8 +134,7 @@ namespace BELTALOR.Helpers
         }
         internal Assembly GetAssembly()
         {
-            var asm = GetType().Assembly;
-            return asm;
+            return GetType().Assembly;
         }
     }
 }

@@ -17,8 +17,7 @@ namespace BELTALOR.Helpers
             double y = p1.Y - p2.Y;
             y *= y;
 
-            var dist = Math.Sqrt(x + y);
-            return dist;
+            return Math.Sqrt(x + y);
         }
         public static Bentley.Interop.MicroStationDGN.LineElement CreateLine(double x1, double y1, double x2, double y2)
         {
@@ -33,8 +32,7 @@ namespace BELTALOR.Helpers
             p2.Z = 0.0;
 
             // The null first argument means no template element is used for the new line.
-            var line = App.AddInMain.ComApp.CreateLineElement2(null, ref p1, ref p2);
-            return line;
+            return App.AddInMain.ComApp.CreateLineElement2(null, ref p1, ref p2);
         }
         /// <summary>
         /// Exact floating-point comparison of X and Y only; Z is not checked, and values differing
