@@ -15,8 +15,7 @@ namespace PELTELIN.ClearELS
                 int i = path.ToLower().IndexOf(@"file:///");
                 if (i >= 0)
                     path = path.Substring(i + 8, path.Length - (i + 8));
-                string result = Path.GetDirectoryName(path);
-                return result;
+                return Path.GetDirectoryName(path);
             }
         }
 
