@@ -69,8 +69,7 @@ namespace BELTALOR.Helpers
             if (x1 <= x2)
             {
                  // The original filename is used here, so its slashes are kept as given.
-                 string temp2 = filename + new_extension;
-                 return temp2;
+                 return filename + new_extension;
            }
 
             //replace it.
