@@ -5,7 +5,7 @@ Namespace EntityManager
 ''' <summary>
 ''' This class is an implementation of the 'IComparer' interface.
 ''' </summary>
-Public Class ListViewItemComparer1
+Public Class ListViewTextComparer
     Implements IComparer
     ''' <summary>
     ''' Sorts rows by the text of one subitem column. Direction is read from lv.Sorting on every
@@ -63,7 +63,7 @@ Public Class ListViewItemComparer1
 
 End Class
 ''' <summary>
-''' Like ListViewItemComparer1, but columns 4 and 5 are compared as dates.
+''' Like ListViewTextComparer, but columns 4 and 5 are compared as dates.
 ''' </summary>
 Public Class ListViewItemComparer
     Implements IComparer

@@ -139,7 +139,7 @@ Public Class formPayItemExceptions
             End If
             ' Setting the sorter sorts at once and Sort() sorts again; clearing it afterwards
             ' stops later item additions, such as a reload, from being re-sorted.
-            .ListViewItemSorter = New ListViewItemComparer1(e.Column, myListView)
+            .ListViewItemSorter = New ListViewTextComparer(e.Column, myListView)
             .Sort()
             .ListViewItemSorter = Nothing
         End With

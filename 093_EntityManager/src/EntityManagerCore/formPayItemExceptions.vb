@@ -135,7 +135,7 @@ Public Class formPayItemExceptions
             End If
 
             ' Sort direction flips on every click, even when a different column is clicked.
-            .ListViewItemSorter = New ListViewItemComparer1(e.Column, listView1)
+            .ListViewItemSorter = New ListViewTextComparer(e.Column, listView1)
             .Sort()
             ' Clearing the comparer means it applies only to this one sort.
             .ListViewItemSorter = Nothing
