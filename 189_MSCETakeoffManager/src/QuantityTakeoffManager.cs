@@ -2025,8 +2025,7 @@ namespace MSCETakeoffManager
             // The cast happens before the division, so this is integer division.
             int stationIntValue = (int)unrounded_value / 100;
             double checkValue = unrounded_value % 100;
-            string retVal = stationIntValue.ToString("###0") + "+" + checkValue.ToString("00.00") + "'";
-            return retVal;
+            return stationIntValue.ToString("###0") + "+" + checkValue.ToString("00.00") + "'";
         }
         #endregion
     }
