@@ -384,8 +384,7 @@ namespace ORDGeotechnicalTools
                 comElement = null;
             }
             double mastersPerMetric = Session.Instance.GetActiveDgnModel().GetModelInfo().UorPerMaster;
-            DPoint3d rangeTemp = new DPoint3d(range.High.X * mastersPerMetric, range.High.Y * mastersPerMetric,0);
-            return rangeTemp;
+            return new DPoint3d(range.High.X * mastersPerMetric, range.High.Y * mastersPerMetric,0);
         }
 
 
