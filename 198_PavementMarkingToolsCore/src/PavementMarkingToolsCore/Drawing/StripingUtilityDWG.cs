@@ -342,8 +342,7 @@ namespace PavementMarkingToolsCore.Drawing
         public static Point3d ReadPointFromCurve(Curve curveEntity)
         {
             PointMonitorEventHandlers monitor = new PointMonitorEventHandlers();
-            Point3d result = monitor.GetPointOnCurve(curveEntity);
-            return result;
+            return monitor.GetPointOnCurve(curveEntity);
         }
 
 
