@@ -59,8 +59,7 @@ namespace PlaceBlockGroup.Drawing
         // The custom-center setting switches all three roles to the custom cell names. The
         // property returns null when no block in the collection has that name.
         string cellName = Settings.Default.userCustomCenterDraw ? Settings.Default.userCustomUpstreamCellName : Settings.Default.userUpstreamCell;
-        var result = UpStreamBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
-        return result;
+        return UpStreamBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
       }
     }
 
@@ -92,8 +91,7 @@ namespace PlaceBlockGroup.Drawing
       get
       {
         string cellName = Settings.Default.userCustomCenterDraw ? Settings.Default.userCustomCenterCellName : Settings.Default.userCenterCell;
-        var result = CenterBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
-        return result;
+        return CenterBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
       }
     }
 
@@ -108,8 +106,7 @@ namespace PlaceBlockGroup.Drawing
       get
       {
         string cellName = Settings.Default.userCustomCenterDraw ? Settings.Default.userCustomDownstreamCellName : Settings.Default.userDownstreamCell;
-        var result = DownStreamBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
-        return result;
+        return DownStreamBlockCollection.FirstOrDefault(x => x.Name.Equals(cellName));
       }
     }
 
