@@ -17,7 +17,7 @@ namespace MileRix
         /// Each tool instance owns one form. The shape and name checks read the form's current
         /// choice through combinedName().
         /// </summary>
-        Form1 form = new Form1();
+        ShapeSelectionForm form = new ShapeSelectionForm();
 
         //called as part of the install lifecycle to begin the form and data inputs
         protected override void OnPostInstall()
@@ -198,7 +198,7 @@ namespace MileRix
         }
         protected override void OnRestartTool()
         {
-            // A restart installs a fresh DrawShape. Each instance builds its own Form1 in its
+            // A restart installs a fresh DrawShape. Each instance builds its own ShapeSelectionForm in its
             // field initializer and shows it in OnPostInstall.
             InstallNewInstance();
         }

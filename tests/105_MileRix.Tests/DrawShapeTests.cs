@@ -33,14 +33,14 @@ namespace MileRix.Tests
             Directory.Delete(dir, true);
         }
 
-        private static Form Form1()
+        private static Form SelectionForm()
         {
-            return Application.OpenForms.Cast<Form>().Single(f => f.GetType().Name == "Form1");
+            return Application.OpenForms.Cast<Form>().Single(f => f.GetType().Name == "ShapeSelectionForm");
         }
 
         private static void Choose(string box, string item)
         {
-            ComboBox list = ModalDriver.Field<ComboBox>(Form1(), box);
+            ComboBox list = ModalDriver.Field<ComboBox>(SelectionForm(), box);
             list.SelectedItem = list.Items.Cast<object>().Single(i => i.ToString() == item);
         }
 
@@ -120,13 +120,13 @@ namespace MileRix.Tests
         public void LoadAISCTable_FromAOneFileZip_ReadsItsShapes_AndRefusesAZipOfMore()
         {
             using (ModalDriver driver = new ModalDriver().OnFileDialog(d => Zip(false)))
-                ModalDriver.Call(Form1(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
+                ModalDriver.Call(SelectionForm(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
             Choose("type_Combobox", "W");
-            Assert.Contains("16", ModalDriver.Field<ComboBox>(Form1(), "name_Combobox").Items.Cast<object>().Select(i => i.ToString()));
+            Assert.Contains("16", ModalDriver.Field<ComboBox>(SelectionForm(), "name_Combobox").Items.Cast<object>().Select(i => i.ToString()));
 
             using (ModalDriver driver = new ModalDriver().OnFileDialog(d => Zip(true)))
             {
-                ModalDriver.Call(Form1(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
+                ModalDriver.Call(SelectionForm(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
                 Assert.Contains("There are too many files in this ZIP.", driver.Messages);
             }
         }
@@ -138,10 +138,10 @@ namespace MileRix.Tests
             string table = Path.Combine(dir, "shapes.txt");
             File.WriteAllLines(table, new[] { "W33X118 1 32.9 0.55 11.5 0.74 1.54", "W36X135 1 35.6 0.6 12.0 0.79 1.54" });
             using (ModalDriver driver = new ModalDriver().OnFileDialog(d => table))
-                ModalDriver.Call(Form1(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
+                ModalDriver.Call(SelectionForm(), "loadAISCTableToolStripMenuItem_Click", null, EventArgs.Empty);
             Choose("type_Combobox", "W");
 
-            var sizes = ModalDriver.Field<ComboBox>(Form1(), "name_Combobox").Items.Cast<object>().Select(i => i.ToString()).ToList();
+            var sizes = ModalDriver.Field<ComboBox>(SelectionForm(), "name_Combobox").Items.Cast<object>().Select(i => i.ToString()).ToList();
             Assert.Contains("33", sizes);
             Assert.Contains("36", sizes);
         }
@@ -150,7 +150,7 @@ namespace MileRix.Tests
         public void ClosingTheForm_EndsTheToolAndClearsTheLists()
         {
             Choose("type_Combobox", "W");
-            Form form = Form1();
+            Form form = SelectionForm();
 
             form.Close();
 

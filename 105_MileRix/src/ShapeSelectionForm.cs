@@ -11,7 +11,7 @@ namespace MileRix
     using System.Text.RegularExpressions;
     using System.IO.Compression;
 
-    public partial class Form1 : Adapter
+    public partial class ShapeSelectionForm : Adapter
     {
         private string loadedfilename = "aisc-shapes-database-v15.0.xlsx";
         private string loadedfileextension;
@@ -26,7 +26,7 @@ namespace MileRix
         /// </summary>
         private string[] delimiterChars = { "Pipe", "STD", "XXS", "XS", "L", "HP", "ST", "S", "MC", "MT", "M", "C", "WT", "W", "HSS", "X" };
 
-        public Form1()
+        public ShapeSelectionForm()
         {
             this.InitializeComponent();
         }
@@ -34,7 +34,7 @@ namespace MileRix
         /// <summary>
         /// This method is called when the dialog is initialized.
         /// </summary>
-        private void Form1_Load(object sender, EventArgs e)
+        private void ShapeSelectionForm_Load(object sender, EventArgs e)
         {
             //This adds a string to the dialog name.
             this.Text = "MileRix (v.1.52)";
@@ -699,7 +699,7 @@ namespace MileRix
         /// <summary>
         /// This method is called when the close button is pressed on the dialog.
         /// </summary>
-        private void Form1_FormClosing(object sender, FormClosingEventArgs e)
+        private void ShapeSelectionForm_FormClosing(object sender, FormClosingEventArgs e)
         {
             Cursor.Current = Cursors.Default;
         }
@@ -707,7 +707,7 @@ namespace MileRix
         /// <summary>
         /// This method is called when the dialog is closed and removes all forms off the userform.
         /// </summary>
-        private void Form1_FormClosed(object sender, FormClosedEventArgs e)
+        private void ShapeSelectionForm_FormClosed(object sender, FormClosedEventArgs e)
         {
             // StartDefaultCommand returns MicroStation to its default command, so closing the
             // dialog does not leave a placement command running.

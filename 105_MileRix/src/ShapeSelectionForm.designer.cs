@@ -2,7 +2,7 @@ namespace MileRix
 {
     using Bentley.MstnPlatformNET.WinForms;
 
-    partial class Form1 : Adapter
+    partial class ShapeSelectionForm : Adapter
     {
         /// <summary>
         /// Required designer variable.
@@ -220,8 +220,8 @@ namespace MileRix
             this.MinimizeBox = false;
             this.Name = "Form1";
             this.ShowInTaskbar = false;
-            this.FormClosed += new System.Windows.Forms.FormClosedEventHandler(this.Form1_FormClosed);
-            this.Load += new System.EventHandler(this.Form1_Load);
+            this.FormClosed += new System.Windows.Forms.FormClosedEventHandler(this.ShapeSelectionForm_FormClosed);
+            this.Load += new System.EventHandler(this.ShapeSelectionForm_Load);
             this.menuStrip1.ResumeLayout(false);
             this.menuStrip1.PerformLayout();
             ((System.ComponentModel.ISupportInitialize)(this.pb_Shapes)).EndInit();
