@@ -61,8 +61,7 @@ Public Class PayitemCategory
     <XmlAttribute("Title")> _
     Public Property Title() As String
         Get
-            Dim result As String = _title
-            Return result
+            Return _title
         End Get
         Set(ByVal Value As String)
             _title = Value
@@ -83,8 +82,7 @@ Public Class PayitemCategory
     <XmlAttribute("Description")> _
     Public Property Description() As String
         Get
-            Dim result As String = _description
-            Return result
+            Return _description
         End Get
         Set(ByVal Value As String)
             _description = Value
