@@ -182,17 +182,17 @@ Public Class ControlFile
                 ' targetDiscipline and grouplist are class references, so adding to them updates
                 ' the entries inside disciplineList even though KeyValuePair is a structure.
                 If found Then 'add to exiting group
-                    grouplist.f.Add(record)
+                    grouplist.Records.Add(record)
                 Else
                     Dim grl As New ControlFileRecordList
-                    grl.f.Add(record)
+                    grl.Records.Add(record)
                     Dim tmpPair = New KeyValuePair(Of String, ControlFileRecordList)(filegroup, grl)
                     targetDiscipline.ControlFileGroupList.Add(tmpPair)
                 End If
 
             Else 'No discipline exit so create a new
                 Dim tmplist As New ControlFileRecordList
-                tmplist.f.Add(record)
+                tmplist.Records.Add(record)
                 Dim cgroup As New ControlFileGroup
                 Dim tmpPair = New KeyValuePair(Of String, ControlFileRecordList)(filegroup, tmplist)
                 cgroup.ControlFileGroupList.Add(tmpPair)
@@ -222,7 +222,7 @@ Public Class ControlFileGroup
 End Class
 
 Public Class ControlFileRecordList
-    Public f As New List(Of ControlFileRecord) 'Records
+    Public Records As New List(Of ControlFileRecord)
 End Class
 
 Public Class ControlFileRecord

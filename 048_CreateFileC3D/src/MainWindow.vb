@@ -94,7 +94,7 @@ Public Class MainWindow
 
     Private Function SelectedRecords() As List(Of ControlFileRecord)
         If control Is Nothing OrElse control.ControlFileObj Is Nothing OrElse comboBoxFileGroup.Text = "" Then Return New List(Of ControlFileRecord)
-        Return SelectedDiscipline().ControlFileGroupList.First(Function(g) g.Key = comboBoxFileGroup.Text).Value.f
+        Return SelectedDiscipline().ControlFileGroupList.First(Function(g) g.Key = comboBoxFileGroup.Text).Value.Records
     End Function
 
     Private Function SelectedRecord() As ControlFileRecord

@@ -148,7 +148,7 @@ Public Class CreateFileTests
         Assert.Equal({"Roadway", "Drainage"}, control.ControlFileObj.Select(Function(d) d.Key))
         Dim roadway As ControlFileGroup = control.ControlFileObj(0).Value
         Assert.Equal({"Plans"}, roadway.ControlFileGroupList.Select(Function(g) g.Key))
-        Dim plans As List(Of ControlFileRecord) = roadway.ControlFileGroupList(0).Value.f
+        Dim plans As List(Of ControlFileRecord) = roadway.ControlFileGroupList(0).Value.Records
         Assert.Equal({"PLANRD", "PROFRD"}, plans.Select(Function(r) r.BaseFilename))
         Assert.Equal("Seed.dwt", plans(0).Template)
         Assert.Equal("roadway", plans(0).DefaultFolder)
