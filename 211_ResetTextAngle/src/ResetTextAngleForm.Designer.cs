@@ -45,14 +45,14 @@ namespace ResetTextAngle
             this.checkBoxViewAngle.Text = "View angle";
             this.checkBoxViewAngle.CheckedChanged += new System.EventHandler(this.checkBoxViewAngle_CheckedChanged);
             // 
-            // ResetTextAngleForm
+            // Form1
             // 
             this.ClientSize = new System.Drawing.Size(214, 75);
             this.Controls.Add(this.labelDegrees);
             this.Controls.Add(this.textBoxDegrees);
             this.Controls.Add(this.checkBoxViewAngle);
             this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow;
-            this.Name = "ResetTextAngleForm";
+            this.Name = "Form1";
             this.Text = "Reset Text Angle";
             this.ResumeLayout(false);
             this.PerformLayout();
