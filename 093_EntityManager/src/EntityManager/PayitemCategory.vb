@@ -83,8 +83,7 @@ Public Class PayitemCategory
     <XmlAttribute("Title")>
     Public Property Title() As String
         Get
-            Dim s As String = _title
-            Return s
+            Return _title
         End Get
         Set(value As String)
             Me._title = value
@@ -108,8 +107,7 @@ Public Class PayitemCategory
     <XmlAttribute("Description")>
     Public Property Description() As String
         Get
-            Dim s As String = _description
-            Return s
+            Return _description
         End Get
         Set(value As String)
             _description = value

@@ -230,9 +230,7 @@ Module moduleUtilities
                 If Not uniqueArray.Contains(cleanToken) Then finalDescription += ss + " "
             Next
 
-            Dim result = (Trim(finalDescription) + ")").Replace(",,", ",").Replace(",)", ")")
-
-            Return result
+            Return (Trim(finalDescription) + ")").Replace(",,", ",").Replace(",)", ")")
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Log.Error("Exception in: " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " Reason: " & ex.Message)
