@@ -80,7 +80,7 @@ namespace Bentley.RalmeNo.CadSystem
         LevelMask = 99,
         ReferenceAttachment = 100,
         MeshHeader = 105,
-        // The element kinds a graphical filter keeps (011's Filter.GetSupportedElementTypes), past the DGN types above.
+        // The element kinds a graphical filter keeps (the graphical filter model's Filter.GetSupportedElementTypes), past the DGN types above.
         Cell = 200,
         DgnTagElement,
         Model,
@@ -95,7 +95,7 @@ namespace Bentley.RalmeNo.CadSystem
         Template,
         Faceted,
         Shape2D,
-        // 024's terrain filters' kinds.
+        // The terrain graphical filters' kinds.
         HotspotPoint,
         AnnotationEntry
         }

@@ -32,7 +32,7 @@ namespace Bentley.RalmeNo.CadSystem
             /// AfterReload
             /// </summary>
             AfterReload,
-            // The changes 024's filter model manager follows.
+            // The changes the terrain filter model manager follows.
             ClientChanged,
             ObjectSpaceClosed,
             ObjectSpaceOpened,
