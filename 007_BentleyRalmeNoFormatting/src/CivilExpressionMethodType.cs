@@ -70,7 +70,7 @@ namespace Bentley.RalmeNo.Formatting
         /// <summary>Length of some mesh.</summary>
         MeshLength,
 
-        /// <summary>The element at the index along an alignment (019's curve information).</summary>
+        /// <summary>The element at the index along an alignment (the presentation library's curve information).</summary>
         Alignment_StationAtIndex
         }
     }
