@@ -43,7 +43,7 @@ namespace Bentley.RalmeNo.Graphics
         Invalid = 11,
         Inactive = 12,
         /// <summary>
-        /// The names 019's manipulators draw under: a plain control, one that cannot be picked, a locked one, a
+        /// The names the presentation library's manipulators draw under: a plain control, one that cannot be picked, a locked one, a
         /// highlighted one.
         /// </summary>
         None = Normal,

@@ -31,7 +31,7 @@ namespace Bentley.RalmeNo.Graphics
         /// 127 is kept outside the range of the other justification values.
         /// </summary>
         NoJustfication = 127,
-        /// <summary>The centre of the text's baseline (019's stacked property texts).</summary>
+        /// <summary>The centre of the text's baseline (the presentation library's stacked property texts).</summary>
         CenterBaseline = 21
         }
     }

@@ -62,7 +62,7 @@ namespace Bentley.RalmeNo.Graphics
         SuperElevation = 9,
         LinearAssociatedSpace = 10,
         /// <summary>
-        /// The isometric rotations 019's manipulators are shown in (Isometric is the host's default one).
+        /// The isometric rotations the presentation library's manipulators are shown in (Isometric is the host's default one).
         /// </summary>
         IsoLeft = 11,
         IsoRight = 12,
