@@ -1,4 +1,4 @@
-// Members of the cant calculator the geometry model's (009) cant entity and station points call: the cant projected
+// Members of the cant calculator the geometry model's cant entity and station points call: the cant projected
 // from a mainline onto another alignment between two stations, the mainline point at a station of such a cant, and the
 // rail and center values at a station. The cant is computed by the native engine (declared without bodies, as the
 // calculator's other natives).

@@ -1,4 +1,4 @@
-// Whether an arc's chord-definition flag was already set on it (the geometry model's (009) linear entity keeps such an
+// Whether an arc's chord-definition flag was already set on it (the geometry model's linear entity keeps such an
 // arc's flag when it assigns the setting's). The flag is the native engine's, declared without a body below as the
 // part's other natives.
 using System;

@@ -1,6 +1,6 @@
 namespace Bentley.RalmeNo.LinearGeometry
 {
-    /// <summary>The clothoid formulations a spiral may follow (013's spirals and 014's spiral shifts name them).</summary>
+    /// <summary>The clothoid formulations a spiral may follow (this library's spirals and the complex constructions' spiral shifts name them).</summary>
     public enum ClothoidType
     {
         Normal = 0,

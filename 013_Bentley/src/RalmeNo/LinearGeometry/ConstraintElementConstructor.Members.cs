@@ -1,4 +1,4 @@
-// The construction elements the geometry model's point rules (009) intersect: each constraint on a point (a distance
+// The construction elements the geometry model's point rules intersect: each constraint on a point (a distance
 // or direction from a point, a delta x/y in a rotated frame, a station or offset along an element, a profile station or offset)
 // as the line or element on which the point must lie.
 namespace Bentley.RalmeNo.LinearGeometry

@@ -1,4 +1,4 @@
-// The chaining of curve pieces the geometry model's (009) slope trace rule calls: line strings that meet end to end
+// The chaining of curve pieces the geometry model's slope trace rule calls: line strings that meet end to end
 // joined into as few line strings as there are chains.
 using System.Collections.Generic;
 using Bentley.GeometryNET;

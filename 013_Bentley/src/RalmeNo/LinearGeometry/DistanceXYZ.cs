@@ -1,5 +1,5 @@
-// The linear geometry's distance helpers (Bentley.RalmeNo.LinearGeometry.DistanceXYZ), written for the geometry model
-// (009), which measures where a run of points starts and ends on its element from the first point's distance along.
+// The linear geometry's distance helpers (Bentley.RalmeNo.LinearGeometry.DistanceXYZ), as the geometry model
+// calls them: it measures where a run of points starts and ends on its element from the first point's distance along.
 using System;
 
 namespace Bentley.RalmeNo.LinearGeometry

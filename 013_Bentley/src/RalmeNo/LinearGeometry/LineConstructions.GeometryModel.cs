@@ -1,4 +1,4 @@
-// Constructions the geometry model (009) calls in these forms: a 3d line between two points, a profile complex of two
+// Constructions the geometry model calls in these forms: a 3d line between two points, a profile complex of two
 // elements, and the lines leaving two elements at given offsets and angles (the native engine's solutions, bodiless
 // below as the part's other natives; the one nearest to two points is picked here).
 using System;

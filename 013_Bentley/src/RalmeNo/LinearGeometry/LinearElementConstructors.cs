@@ -1,4 +1,4 @@
-// Constructors of the linear elements that the geometry model (009) calls: line strings and closed line strings
+// Constructors of the linear elements that the geometry model calls: line strings and closed line strings
 // through points, closed complexes of components, compound elements of a plan and a profile (native work reached
 // through NativeElementConstruction, declared without bodies), and a profile line through a point along a direction.
 using System;

@@ -1,4 +1,4 @@
-// LinearElement's extension by lengths in the form the geometry model (009) calls it (LinearElement.ExtendElement with
+// LinearElement's extension by lengths in the form the geometry model calls it (LinearElement.ExtendElement with
 // the start and end lengths by reference): the native engine's work, reached through NativeElementExtension and
 // declared without a body as the part's other natives.
 using System;

@@ -1,4 +1,4 @@
-// Members of the linear elements the geometry model (009) calls: line string vertices, intersections by index, a
+// Members of the linear elements the geometry model calls: line string vertices, intersections by index, a
 // point collection made of bare points, a point inserted with projection, the projection of one collection on another,
 // the matches of distances along (and positions) between two versions of an element, stroking at connection points,
 // a complex's curve-set conversion, type and component infos, its sub-element at a parameter, and a text dump of an

@@ -1,4 +1,4 @@
-// The point selection of an element in the form the geometry model (009) calls it: no stroking steps, the point-to-point
+// The point selection of an element in the form the geometry model calls it: no stroking steps, the point-to-point
 // tolerance as the overloads without one use (Base.__TOL__).
 namespace Bentley.RalmeNo.LinearGeometry
 {

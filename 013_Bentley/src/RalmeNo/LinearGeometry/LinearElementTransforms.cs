@@ -1,4 +1,4 @@
-// Members of LinearElement and ProfileElement that the geometry model (009) calls: a transformed copy, the part
+// Members of LinearElement and ProfileElement that the geometry model calls: a transformed copy, the part
 // between two parameters, extension or trim by parameter, extension to meet another element, and a profile read in
 // the reverse direction (native work reached through NativeElementEditing, declared without bodies).
 using System;

@@ -1,4 +1,4 @@
-// Members of LinearElement, ProfileElement and LinearPointCollection that the geometry model (009) calls: the
+// Members of LinearElement, ProfileElement and LinearPointCollection that the geometry model calls: the
 // element's copy and user data, a profile's elevation at a station and its shifted or offset copies (native work
 // reached through NativeProfileGeometry, declared without bodies), and the point collection's vertices, elevation
 // along it (managed, from its points), point insertion and range by parameter (native).

@@ -1,4 +1,4 @@
-// Profile constructions the geometry model (009) calls: parabolas and arcs tangent to one or two profile elements (by
+// Profile constructions the geometry model calls: parabolas and arcs tangent to one or two profile elements (by
 // length, radius, K value, through point, end grade), asymmetrical vertical curves, lines tangent to a profile element
 // with a length or a grade, and a profile arc through three points. The tangency solver is native (declared without
 // bodies below, as the part's other natives); its solutions come back as native elements wrapped by the managed

@@ -1,4 +1,4 @@
-// Members of the profile curves, arcs and spirals that the geometry model (009) reads: a profile curve's slopes,
+// Members of the profile curves, arcs and spirals that the geometry model reads: a profile curve's slopes,
 // vertical point of intersection (VPI), tangent lengths and K value (computed here from its end points and tangents),
 // a plan arc's point of intersection, a profiled element's elevation along it, and a spiral's radii, sweep, deflection,
 // hand, start direction and local abscissa (native values read through NativeCurveValues, declared without bodies).

@@ -1,4 +1,4 @@
-// Profile constructions the geometry model (009) calls: the arcs tangent to a profile element through or at a point
+// Profile constructions the geometry model calls: the arcs tangent to a profile element through or at a point
 // and ending at another (or of a given radius), and the lines tangent to two profile elements. The tangency solver is
 // native (reached through NativeTangentConstruction, declared without bodies); each solution comes back as a native
 // element and is wrapped by the managed factory.
