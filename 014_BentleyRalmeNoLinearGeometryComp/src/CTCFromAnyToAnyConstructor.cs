@@ -1,4 +1,4 @@
-// The chamfer construction the geometry model's chamfer rule (009) builds: an arc, a connecting element set by a
+// The chamfer construction the geometry model's chamfer rule builds: an arc, a connecting element set by a
 // chamfer parameter, and an arc, from one element to another, each element offset. Set up managed; solved by the
 // civil engine's native constructor, reached through this assembly's Module1 (declared without bodies).
 using System;

@@ -1,4 +1,4 @@
-// The members of the complex constructions and transition links that the geometry model's rules (009) call: their
+// The members of the complex constructions and transition links that the geometry model's rules call: their
 // constructors from the elements they join, the values they are set up with, and their solutions (the S-curve's with
 // both elements adjusted alike). The construction work is native (the civil engine's constructors), reached through
 // this assembly's Module1, declared without bodies as the other natives are.

@@ -1,4 +1,4 @@
-// The construction result the geometry model's (009) fillet and transition rules assemble: their pieces joined into
+// The construction result the geometry model's fillet and transition rules assemble: their pieces joined into
 // one complex, led by the start element up to the first piece and followed by the end element from the last piece
 // when those are to be adjusted.
 using System.Collections.Generic;
