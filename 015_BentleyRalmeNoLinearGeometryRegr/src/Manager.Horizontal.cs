@@ -1,4 +1,4 @@
-// The regression assembly's entries for horizontal (plan) regression the geometry model's (009) best-fit horizontal
+// The regression assembly's entries for horizontal (plan) regression the geometry model's best-fit horizontal
 // rule calls: one element through weighted sample points, several elements (lines, arcs and, when asked, spirals)
 // through points or between two edges. The native regression engine is not in the tree: its functions are declared
 // without bodies, as the vertical ones.
