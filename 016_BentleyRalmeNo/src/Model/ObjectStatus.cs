@@ -39,17 +39,17 @@ namespace Bentley.RalmeNo.Model
 			Microstation = 4,
 
 			/// <summary>
-			/// A construction the geometry rules rejected (009)
+			/// A construction the geometry rules rejected
 			/// </summary>
 			ConstructionRejected = 5,
 
 			/// <summary>
-			/// A problem met while processing terrain data (009)
+			/// A problem met while processing terrain data
 			/// </summary>
 			DataProcessing = 6,
 
 			/// <summary>
-			/// A design that does not meet its criteria (009's slope monitor)
+			/// A design that does not meet its criteria (the geometry model's slope monitor)
 			/// </summary>
 			UnsatisfiedDesign = 7
 		}
