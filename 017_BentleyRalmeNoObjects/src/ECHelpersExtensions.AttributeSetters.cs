@@ -2,7 +2,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.RalmeNo.Objects
 {
-    // ECHelpers' helpers in the extension form 009's schema factory calls them in.
+    // ECHelpers' helpers in the extension form the geometry model's schema factory calls them in.
     public static partial class ECHelpersRelationshipExtensions
     {
         public static void SetRelationshipConstraintSameElementBackward(this IECRelationshipClass rel)

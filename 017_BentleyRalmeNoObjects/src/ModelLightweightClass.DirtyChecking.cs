@@ -3,7 +3,7 @@ namespace Bentley.RalmeNo.Objects
     public partial class ModelLightweightClass
     {
         /// <summary>
-        /// Sets the dirty checking delegates of a class whose instances need nothing disposed (009's geometric entities).
+        /// Sets the dirty checking delegates of a class whose instances need nothing disposed (the geometry model's geometric entities).
         /// </summary>
         public void SetDirtyCheckingDelegates(GetSnapshotDelegate getSnapshotDelegate, SynchronizeInstanceDelegate synchronizeIntanceDelegate)
         {

@@ -31,7 +31,7 @@ namespace Bentley.RalmeNo.Objects
 		Error = Rejected,
 		Failure = Rejected,
 		Failed = Rejected,
-		// Results of the civil geometry model's rules that are neither accepted nor a rejection of the changes (009):
+		// Results of the civil geometry model's rules that are neither accepted nor a rejection of the changes:
 		// a rule that can be repaired, a change the rule does not handle, a failure the rule is not to blame for.
 		Repairable = 6,
 		UnsupportedFunction = 7,

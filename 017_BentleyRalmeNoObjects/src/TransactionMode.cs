@@ -23,7 +23,7 @@ namespace Bentley.RalmeNo.Objects
     Dynamics     = 3,
     Dynamic      = Dynamics,
     /// <summary>
-    /// Objects copied with everything they own into another model (009's long section space copies itself only in it).
+    /// Objects copied with everything they own into another model (the geometry model's long section space copies itself only in it).
     /// </summary>
     DeepCopy     = 4
   }
