@@ -896,10 +896,10 @@ Module modPeddsFiles
             ' The .xml file spec matching a password file
             Dim listXML As String
             ' Full spec of the password file
-            Dim pdf As String
+            Dim pwdPath As String
             Dim sealed As Boolean
             Dim cf As cFile
-            Dim fifile As FileInfo, xxfile As FileInfo
+            Dim fifile As FileInfo, pwdFile As FileInfo
             For Each cf In Manifest.Header.Signature_Files.Files
                 Try
                     fn = Path.GetFileName(cf.URL.Replace(vbLf, ""))
@@ -919,13 +919,13 @@ Module modPeddsFiles
 
             ' Look for password files whose signatory was not loaded from the
             ' manifest file, and add the matching .xml signature file, if any.
-            For Each xxfile In di.GetFiles("*.pwd")
-                If Not isSignatureInManifest(xxfile) Then
+            For Each pwdFile In di.GetFiles("*.pwd")
+                If Not isSignatureInManifest(pwdFile) Then
                     Try
                         ' We have found a file that is missing from the manifest, 
                         ' so load the xml version of that file so we can view it.
-                        pdf = xxfile.FullName
-                        listXML = Path.Combine(xxfile.DirectoryName, Path.GetFileNameWithoutExtension(pdf) & ".xml")
+                        pwdPath = pwdFile.FullName
+                        listXML = Path.Combine(pwdFile.DirectoryName, Path.GetFileNameWithoutExtension(pwdPath) & ".xml")
                         fiXML = New FileInfo(listXML)
                         If fiXML.Exists Then
 
