@@ -82,8 +82,7 @@ namespace APP.Documents
         {
             try
             {
-                XmlDocument xmldoc = XmlHelper.Serialize(this, this.GetType());
-                return xmldoc;
+                return XmlHelper.Serialize(this, this.GetType());
             }
             catch
             {

@@ -37,8 +37,7 @@ namespace APP.Documents.ProcessingInstructions
         {
             // Calls the protected base overload taking a Type, not this method again, because the
             // argument count differs.
-            Document doc = (Document)Document.Create(xmldoc, typeof(Document));
-            return doc;
+            return (Document)Document.Create(xmldoc, typeof(Document));
         }
 
         /// <summary>
@@ -46,14 +45,12 @@ namespace APP.Documents.ProcessingInstructions
         /// </summary>
         public static Document Create(string xml)
         {
-            Document doc = (Document)Document.Create(xml, typeof(Document));
-            return doc;
+            return (Document)Document.Create(xml, typeof(Document));
         }
 
         public static Document CreateFromFile(string fullpath)
         {
-            Document doc = (Document)Document.CreateFromFile(fullpath, typeof(Document));
-            return doc;
+            return (Document)Document.CreateFromFile(fullpath, typeof(Document));
         }
 
         /// <summary>
