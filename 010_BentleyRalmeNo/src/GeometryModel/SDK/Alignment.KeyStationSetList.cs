@@ -6,7 +6,7 @@ namespace Bentley.RalmeNo.GeometryModel.SDK
     public abstract partial class Alignment
     {
         /// <summary>
-        /// The key station lists of this alignment (194's Test key-in reads them), walked through the engine's native
+        /// The key station lists of this alignment (an add-in's Test key-in reads them), walked through the engine's native
         /// collection as the other collections of the facade are.
         /// </summary>
         public IEnumerable<KeyStationList> KeyStationSetList

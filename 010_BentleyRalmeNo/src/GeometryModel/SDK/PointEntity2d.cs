@@ -102,7 +102,7 @@ public abstract class PointEntity2d : FeaturizedModelEntity
         }
         }
         /// <summary>
-        ///  The point location (193 reads it)
+        ///  The point location
         /// </summary>
         public Bentley.GeometryNET.DPoint3d Coordinates
         {

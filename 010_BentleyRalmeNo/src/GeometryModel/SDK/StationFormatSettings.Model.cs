@@ -4,7 +4,7 @@ using Bentley.DgnPlatformNET;
 namespace Bentley.RalmeNo.GeometryModel.SDK
 {
     /// <summary>
-    /// What 216's alignment utility reads of the station format: the settings a model keeps and unit-length stationing,
+    /// What an add-in's alignment utility reads of the station format: the settings a model keeps and unit-length stationing,
     /// and the formatter's station text both ways. Native work, as the rest of the formatter (the natives have no bodies
     /// here).
     /// </summary>
