@@ -119,8 +119,7 @@ namespace Bentley.InRoads.Sdk.Cogo
         {
             // Exposes the raw engine pointer; it stays valid only as long as the engine keeps the
             // alignment.
-            IntPtr pointeType=new IntPtr(AlignmentPointer);
-            return pointeType;
+            return new IntPtr(AlignmentPointer);
         }
         
         internal unsafe Alignment(ALGproject* project,ALGalign* pointer)

@@ -12,8 +12,7 @@ namespace Bentley.InRoads.Sdk.Cogo
         /// </summary>
         public unsafe IntPtr GetUnmanagedPointer()
         {
-            IntPtr pointeType=new IntPtr(UnmanagedPointer);
-            return pointeType;
+            return new IntPtr(UnmanagedPointer);
         }
         
         /// <summary>
