@@ -10,7 +10,7 @@ Public Class frmSupport
     Public FixedHeight As Long
     Public TempPath As String = System.IO.Path.GetTempPath()
 
-    Public Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Public Sub frmSupport_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' This is built from the exe file path, so Parent is the folder holding the exe.
         Dim exeDir As New DirectoryInfo(Application.ExecutablePath)
