@@ -75,7 +75,7 @@ Public Class DrawingJobsTests
     End Function
 
     Private Shared Function PayItemOf(e As Entity) As String
-        Return e.XData.AsArray().Select(Function(v) CStr(v.Value.ToString())).First(Function(s) s.StartsWith("PayItem="))
+        Return e.XData.AsArray().Select(Function(v) v.Value.ToString()).First(Function(s) s.StartsWith("PayItem="))
     End Function
 
     <Fact>
