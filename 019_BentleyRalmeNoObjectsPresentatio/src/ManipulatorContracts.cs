@@ -81,7 +81,7 @@ namespace Bentley.RalmeNo.Objects.Presentation
     }
 
     /// <summary>
-    /// The manipulator sprites (icons) the host hands out, by id (005 maps 1 to 3 and 6 to 10; 0 is none); no file
+    /// The manipulator sprites (icons) the host hands out, by id (the Dgn library maps 1 to 3 and 6 to 10; 0 is none); no file
     /// names a value.
     /// </summary>
     public enum ManipulatorSprite

@@ -1,6 +1,6 @@
 // Stand-in for the civil engine's command handler provider (declared by no part): registered per domain class with
 // ObjectHandlerManager.RegisterCommandHandlerProvider, it makes the command handler of a type for an object.
-// Compiled with 019 because it names 019's CommandHandler.
+// Compiled with this library because it names its CommandHandler.
 using System;
 using Bentley.RalmeNo.Objects.Presentation.MSCommands;
 

@@ -1,5 +1,5 @@
 // Stand-in for the civil engine's drag manipulator contract (declared by no part): the steps the CAD layer's
-// manipulation tool takes with a manipulator (controls, selection, drag). Compiled with 019 because it names 019's own
+// manipulation tool takes with a manipulator (controls, selection, drag). Compiled with this library because it names its own
 // types; ComplexManipulatorBase implements it.
 using System.Windows.Forms;
 using Bentley.RalmeNo.Graphics;

@@ -1,5 +1,5 @@
 // Stand-in for the civil engine's handler dispatcher contract (declared by no part): what the CAD layer asks of the
-// presentation library for an object key. Compiled with 019 because it names 019's own types; ObjectHandlerManager
+// presentation library for an object key. Compiled with this library because it names its own types; ObjectHandlerManager
 // implements it.
 using System;
 using Bentley.ECObjects.Instance;

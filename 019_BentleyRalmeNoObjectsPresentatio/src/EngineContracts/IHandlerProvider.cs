@@ -1,6 +1,6 @@
 // Stand-in for the civil engine's handler provider contract (declared by no part): the CAD layer's side that
 // ObjectHandlerManager.Initialize is given (it takes the dispatcher, the presentation and published schemas, and
-// offers the tree definitions and the presentation instance factory). Compiled with 019 because it names 019's types.
+// offers the tree definitions and the presentation instance factory). Compiled with this library because it names its types.
 using System.Collections.Generic;
 using Bentley.EC.Controls;
 using Bentley.ECObjects.Schema;

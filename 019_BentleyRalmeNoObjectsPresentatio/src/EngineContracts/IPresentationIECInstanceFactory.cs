@@ -1,5 +1,5 @@
 // Stand-in for the civil engine's factory of presentation instances (declared by no part), offered by the handler
-// provider: the concrete instance over instanceData for a presentation class. Compiled with 019 because it names 019's
+// provider: the concrete instance over instanceData for a presentation class. Compiled with this library because it names its
 // PresentationLightweightClass.
 using Bentley.ECObjects.Instance;
 
