@@ -19,11 +19,11 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
     /// </summary>
     NoTransients,
     /// <summary>
-    /// the name the civil model's deferred rules give (016, 009); the rule manager treats it as Normal
+    /// the name the civil and geometry models' deferred rules give; the rule manager treats it as Normal
     /// </summary>
     Lazy,
     /// <summary>
-    /// the other names the civil geometry model's rules give (009); the rule manager treats them as Normal
+    /// the other names the civil geometry model's rules give; the rule manager treats them as Normal
     /// </summary>
     Deferred, Static, Immediate, ImmediateEvaluate, Construction, Constructed, Construct, Active, Dynamic, Sequential,
     ByChange, Manual, Explicit, UponApplicationRequest, Final, OnChanges, EventDriven, TargetSurgical, Asynchronous,

@@ -16,7 +16,7 @@ namespace Bentley.RalmeNo.Objects.RuleManagement
     Activate,
     Deactivate,
     Resolve,
-    // The other states the civil geometry model's rules give (009); the rule manager treats them as Activate.
+    // The other states the civil geometry model's rules give; the rule manager treats them as Activate.
     Full, InUse, Independent, Modifying, DELETED, None, Saved, Undefined
   }
 #pragma warning restore CS1591 // Missing XML comment for publicly visible type or member
