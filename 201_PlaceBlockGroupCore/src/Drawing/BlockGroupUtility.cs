@@ -353,7 +353,7 @@ namespace PlaceBlockGroupCore.Drawing
                 var HwndPtr = parentDoc.Window.Handle;
                 // Init runs before every placement, with a wrapper around the active document's
                 // window handle.
-                PlaceBlockGroup2D.Init(new WindowClass2(HwndPtr));
+                PlaceBlockGroup2D.Init(new DrawingWindow(HwndPtr));
                 PlaceBlockGroup2D.AddBlocksToDrawing(curveEntity, upstreamblockCol, centerblockCol, downstreamblockCol, beginPoint, endPoint, ptWhichSide);
                 LogUtility.LogInfo("BlockGroup::AddBlocksToDrawing() FINISHED");
             }

@@ -6,9 +6,9 @@ namespace PlaceBlockGroupCore.Drawing
     /// <summary>
     /// The drawing window, by its handle, as an owner for the placement's windows.
     /// </summary>
-    public class WindowClass2 : IWin32Window
+    public class DrawingWindow : IWin32Window
     {
-        public WindowClass2(IntPtr handle)
+        public DrawingWindow(IntPtr handle)
         {
             Handle = handle;
         }
