@@ -1,4 +1,4 @@
-// The module class's native for 224's cross-section windows, declared without a body (the native SDK is not in the tree).
+// The module class's native for the cross-section windows (CrossSection.GetWindow), declared without a body (the native SDK is not in the tree).
 using System.Runtime.CompilerServices;
 using System.Security;
 

@@ -3,7 +3,7 @@ namespace Bentley.InRoads.Sdk.CrossSection
     public partial class CrossSection
     {
         /// <summary>
-        /// Where the engine drew the section (224): its window's lower left corner in the drawing (master units), the
+        /// Where the engine drew the section: its window's lower left corner in the drawing (master units), the
         /// offsets and elevations at its sides and the vertical scale it was drawn with.
         /// </summary>
         public unsafe void GetWindow(out double originX, out double originY, out double leftOffset, out double rightOffset,
