@@ -40,7 +40,7 @@ namespace C3DLightPoleData
         public string offset { get; set; }
         public string armRise { get; set; }
         public string payItemNumber { get; set; }
-        /// <summary>The Bentley pole manager's (204) element id and luminaire angle.</summary>
+        /// <summary>The Bentley pole manager's element id and luminaire angle.</summary>
         public long elementId { get; set; }
         public string luminaireAngle { get; set; }
 

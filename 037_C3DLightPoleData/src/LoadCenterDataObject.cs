@@ -22,7 +22,7 @@ namespace C3DLightPoleData
         public double latitude { get; set; }
         public double longitude { get; set; }
         public string payItemNumber { get; set; }
-        /// <summary>The Bentley pole manager's (204) element id.</summary>
+        /// <summary>The Bentley pole manager's element id.</summary>
         public long elementId { get; set; }
 
 
