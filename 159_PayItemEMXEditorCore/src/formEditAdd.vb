@@ -34,8 +34,8 @@ Public Class formEditAdd
         ColumnAdhocType.Items.AddRange(New Object() {AdhocType.String.ToString, AdhocType.Numeric.ToString, AdhocType.Quantity.ToString, AdhocType.Unit.ToString, AdhocType.Remarks.ToString, AdhocType.Unknown.ToString})
         ' Locked is held as "0"/"1" strings, replacing the designer's Yes/No, so adhoc.Locked must
         ' use the same values.
-        ColumnAdhocLocked.FalseValue = CType("0", String)
-        ColumnAdhocLocked.TrueValue = CType("1", String)
+        ColumnAdhocLocked.FalseValue = "0"
+        ColumnAdhocLocked.TrueValue = "1"
         DataGridViewAdhocs.AutoResizeColumns()
 
         TextBoxPayItemID.AutoCompleteCustomSource = PayitemsAutoCompleteEMX
