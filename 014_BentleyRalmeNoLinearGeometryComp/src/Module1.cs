@@ -1,6 +1,6 @@
 // The module class of this mixed-mode assembly: the native functions its managed code calls, declared without bodies
-// (the civil engine's native constructors are not in the tree). The given code's names are kept; the ones the written
-// halves need have plain names.
+// (the civil engine's native constructors are not in the tree). The names are kept as the code calls them; the ones the
+// other halves need have plain names.
 using System.Runtime.CompilerServices;
 using System.Security;
 using Bentley.Cif.LinearGeometry;
