@@ -1,5 +1,5 @@
 // The native functions of this mixed-mode assembly that its managed code calls, declared without bodies (the native
-// civil engine is not in the tree). The names are kept as the code calls them; the ones the written halves need
+// civil engine is not in the tree). The names are kept as the code calls them; the ones the other halves need
 // have plain names.
 using System.Runtime.CompilerServices;
 using System.Security;
