@@ -142,7 +142,7 @@ namespace BRIVABEX.Helpers
 
 		
 		/// <summary>
-		/// The project folder of a path (075 calls it): the first folder, from the path's own up, that holds a
+		/// The project folder of a path: the first folder, from the path's own up, that holds a
 		/// sub folder named marker; the path itself, unchanged, when none does.
 		/// </summary>
 		internal static string GetProjectRoot(string path, string marker)

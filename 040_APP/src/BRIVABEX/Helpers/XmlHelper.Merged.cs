@@ -7,7 +7,7 @@ namespace BRIVABEX.Helpers
 {
 	/// <summary>
 	/// The XmlHelper members that the other parts' copies hold and 040's lacks, merged here so the class is
-	/// built once (each marked with the part it comes from), and GetNodeIndex, which 080 calls and no copy holds.
+	/// built once (each marked with the part it comes from), and GetNodeIndex, which no copy holds.
 	/// </summary>
 	internal partial class XmlHelper
 	{
