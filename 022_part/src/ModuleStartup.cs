@@ -1,4 +1,4 @@
-// The other half of this mixed-mode assembly's module class: the start-up state its given half reads and writes, and
+// The other half of this mixed-mode assembly's module class: the start-up state Module1.cs reads and writes, and
 // the C runtime start-up steps and native callbacks it calls, declared without bodies (the native image and its C
 // runtime are not in the tree).
 using System.Runtime.CompilerServices;
