@@ -180,9 +180,7 @@ namespace TRNSport
             // Unlike the double and int overloads, the string overload below this has no try, so
             // errors reach the caller.
             var nd = parent_node.SelectSingleNode(child_node);
-            var value = XmlHelper.GetAttributeValue(nd, att_name);
-
-            return value;
+            return XmlHelper.GetAttributeValue(nd, att_name);
         }
 
 
