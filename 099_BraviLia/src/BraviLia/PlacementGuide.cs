@@ -571,8 +571,7 @@ namespace BraviLia
 				// before projecting onto it.
 				DPoint3d meterPoint = PointUtility.ConvertNetPointMastertoMeter(point);
 				Bentley.RalmeNo.LinearGeometry.LinearPoint plp = alignment.LinearGeometry.ProjectPointOnPerpendicular(meterPoint, 0.0001);
-				var result = GetStationFromPoint(alignment, plp);
-				return result;
+				return GetStationFromPoint(alignment, plp);
 			} // using
 		} // GetStation()
 
