@@ -7,7 +7,7 @@ namespace UpdatePELTELINProfile
         /// </summary>
         static void Main(string[] args)
         {
-            UpdatePELTELINCivil3DArgFile.Update2025ArgFile(args[0], args[1]);
+            UpdatePELTELINCivil3DArgFile.UpdateArgFile(args[0], args[1]);
 
         }        
     }

@@ -24,7 +24,7 @@ namespace UpdatePELTELINProfile
  	/// Only the exact value "Civil3D" selects the civil profile; any other platform value falls
  	/// back to the plain CAD profile.
  	/// </summary>
- 	public static void Update2025ArgFile(string replacement, string platform)
+ 	public static void UpdateArgFile(string replacement, string platform)
         { 
             string text = "";
 	    string file = "";
