@@ -210,8 +210,7 @@ namespace Common
         public static uint GetGraphicGroupNumber(Element element)
         {
             var epg = new ElementPropertiesGetter(element);
-            var gn =  epg.GraphicGroup;
-            return gn;
+            return epg.GraphicGroup;
         }
         #endregion
         #region SetGraphicGroupNumber member - sets the graphics group number value of the element
