@@ -98,15 +98,15 @@ namespace FenvaVia
                         {
                             // The name is split on '-' so that only the last segment is parsed.
                             // Any earlier dashes in the name do not affect the number.
-                            string[] data1 = entity.Name.Split('-');
-                            string Idk = data1[data1.Length - 1];
-                            string[] data2 = Idk.Split('(');
+                            string[] nameParts = entity.Name.Split('-');
+                            string lastPart = nameParts[nameParts.Length - 1];
+                            string[] holeNumberParts = lastPart.Split('(');
                             // This guard keeps Holes.Add from throwing on a repeated hole number.
                             // The first object found for each number wins.
-                            if (!ints.Contains(Int32.Parse(data2[0])))
+                            if (!ints.Contains(Int32.Parse(holeNumberParts[0])))
                             {
-                                ints.Add(Int32.Parse(data2[0]));
-                                Holes.Add(Int32.Parse(data2[0]), id);
+                                ints.Add(Int32.Parse(holeNumberParts[0]));
+                                Holes.Add(Int32.Parse(holeNumberParts[0]), id);
 
                             }
                         }
@@ -150,13 +150,13 @@ namespace FenvaVia
                     {
                         if (entity.Name.Contains("AcadPoint") && entity.Layer == "GeotechMisc")
                         {
-                            string[] data1 = entity.Name.Split('-');
-                            string Idk = data1[data1.Length - 1];
-                            string[] data2 = Idk.Split('(');
-                            if (!ints.Contains(Int32.Parse(data2[0])))
+                            string[] nameParts = entity.Name.Split('-');
+                            string lastPart = nameParts[nameParts.Length - 1];
+                            string[] holeNumberParts = lastPart.Split('(');
+                            if (!ints.Contains(Int32.Parse(holeNumberParts[0])))
                             {
-                                ints.Add(Int32.Parse(data2[0]));
-                                Holes.Add(Int32.Parse(data2[0]), id);
+                                ints.Add(Int32.Parse(holeNumberParts[0]));
+                                Holes.Add(Int32.Parse(holeNumberParts[0]), id);
 
                             }
                         }
@@ -206,13 +206,13 @@ namespace FenvaVia
                     {
                         if (entity.Name.Contains("0hrWater") && entity.Layer == "Geotech_0Water_em")
                         {
-                            string[] data1 = entity.Name.Split('-');
-                            string Idk = data1[data1.Length - 1];
-                            string[] data2 = Idk.Split('(');
-                            if (!ints.Contains(Int32.Parse(data2[0])))
+                            string[] nameParts = entity.Name.Split('-');
+                            string lastPart = nameParts[nameParts.Length - 1];
+                            string[] holeNumberParts = lastPart.Split('(');
+                            if (!ints.Contains(Int32.Parse(holeNumberParts[0])))
                             {
-                                ints.Add(Int32.Parse(data2[0]));
-                                Holes.Add(Int32.Parse(data2[0]), id);
+                                ints.Add(Int32.Parse(holeNumberParts[0]));
+                                Holes.Add(Int32.Parse(holeNumberParts[0]), id);
 
                             }
                         }
@@ -262,13 +262,13 @@ namespace FenvaVia
                     {
                         if (entity.Name.Contains("24hrWater") && entity.Layer == "Geotech_24Water_em")
                         {
-                            string[] data1 = entity.Name.Split('-');
-                            string Idk = data1[data1.Length - 1];
-                            string[] data2 = Idk.Split('(');
-                            if (!ints.Contains(Int32.Parse(data2[0])))
+                            string[] nameParts = entity.Name.Split('-');
+                            string lastPart = nameParts[nameParts.Length - 1];
+                            string[] holeNumberParts = lastPart.Split('(');
+                            if (!ints.Contains(Int32.Parse(holeNumberParts[0])))
                             {
-                                ints.Add(Int32.Parse(data2[0]));
-                                Holes.Add(Int32.Parse(data2[0]), id);
+                                ints.Add(Int32.Parse(holeNumberParts[0]));
+                                Holes.Add(Int32.Parse(holeNumberParts[0]), id);
                             }
                         }
                     }
