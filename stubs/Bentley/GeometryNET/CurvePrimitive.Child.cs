@@ -70,7 +70,7 @@ namespace Bentley.GeometryNET
         }
     }
 
-    public static class PolyfaceHeaderMembers009
+    public static class PolyfaceHeaderMembers
     {
         extension(PolyfaceHeader mesh)
         {

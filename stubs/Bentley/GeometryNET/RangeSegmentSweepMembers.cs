@@ -66,7 +66,7 @@ namespace Bentley.GeometryNET
         }
     }
 
-    public static class GeometryMembers009Kernel
+    public static class RangeSegmentSweepMembers
     {
         extension(DRange3d)
         {

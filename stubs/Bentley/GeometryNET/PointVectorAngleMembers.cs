@@ -6,7 +6,7 @@ using System;
 
 namespace Bentley.GeometryNET
 {
-    public static class GeometryMembers009
+    public static class PointVectorAngleMembers
     {
         extension(DPoint3d)
         {
@@ -145,7 +145,7 @@ namespace Bentley.GeometryNET
     }
 
     /// <summary>Radian normalization on an angle's radians (apart from Angle's static forms, which lower to the same signatures).</summary>
-    public static class GeometryMembers009Radians
+    public static class RadianMembers
     {
         extension(double radians)
         {
