@@ -24,7 +24,7 @@ namespace Bentley.ECObjects.Schema
         public void Add(IECProperty property)
         {
             properties.Add(property);
-            ECPropertyMembers019.SetOwner(property, this);
+            ECPropertyMembers.SetOwner(property, this);
         }
 
         public IECProperty this[string propertyName]

@@ -6,7 +6,7 @@ using Bentley.ECObjects.Instance;
 
 namespace Bentley.ECObjects.Schema
 {
-    public static class ECPropertyMembers019
+    public static class ECPropertyMembers
     {
         private sealed class Data
         {

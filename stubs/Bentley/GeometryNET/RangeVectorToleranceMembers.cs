@@ -4,7 +4,7 @@ using System;
 
 namespace Bentley.GeometryNET
 {
-    public static class GeometryMembers019
+    public static class RangeVectorToleranceMembers
     {
         extension(DRange3d)
         {

@@ -6,7 +6,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.UI
 {
-    public static class ECPropertyPaneMembers019
+    public static class ECPropertyPaneMembers
     {
         extension(ECPropertyPane)
         {

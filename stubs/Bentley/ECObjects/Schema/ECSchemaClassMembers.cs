@@ -15,7 +15,7 @@ namespace Bentley.ECObjects.Schema
         }
     }
 
-    public static class ECSchemaMembers019
+    public static class ECSchemaClassMembers
     {
         extension(IECSchema schema)
         {

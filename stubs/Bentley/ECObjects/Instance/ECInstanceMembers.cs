@@ -6,7 +6,7 @@ using Bentley.ECObjects.Schema;
 
 namespace Bentley.ECObjects.Instance
 {
-    public static class ECInstanceMembers019
+    public static class ECInstanceMembers
     {
         private sealed class EnablerHolder
         {

@@ -22,7 +22,7 @@ namespace Bentley.ECObjects.Schema
         }
     }
 
-    public static class ECClassMembers019
+    public static class ECClassMembers
     {
         private const string DontShowNullPropertiesName = "DontShowNullProperties";
 

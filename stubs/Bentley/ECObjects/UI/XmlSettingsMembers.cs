@@ -2,7 +2,7 @@
 // AddStringToSettings), for 019's navigator options: entries of one "Settings" section.
 namespace Bentley.ECObjects.UI
 {
-    public static class XmlSettingsMembers019
+    public static class XmlSettingsMembers
     {
         private const string Section = "Settings";
 
