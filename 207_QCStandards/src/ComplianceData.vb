@@ -106,7 +106,7 @@ Public Class ComplianceData
             ' searched. Any exception yields Nothing.
             Dim disciplineName, testname As String
             Dim extension As String = fi.Extension.ToLower
-            Dim tmp As ComplianceData
+            Dim match As ComplianceData
 
             testname = Path.GetFileNameWithoutExtension(fi.Name).ToLower
             disciplineName = fi.Directory.Name.ToLower
@@ -119,53 +119,53 @@ Public Class ComplianceData
             ' the same starting at characters 2 to 5. Example: "xbridge" tries "xbridge",
             ' "xbridg", ..., "xbri", then "bridge", ... Names under 4 characters skip every loop.
             For count As Integer = namelength To minimum Step -1
-                tmp = SearchByKeys(Mid(testname, 1, count), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp  'We found it
+                match = SearchByKeys(Mid(testname, 1, count), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match  'We found it
                 End If
             Next
 
             For count As Integer = namelength To minimum Step -1
-                tmp = SearchByKeys(Mid(testname, 2, count), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp  'We found it
+                match = SearchByKeys(Mid(testname, 2, count), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match  'We found it
                 End If
             Next
 
             For count As Integer = namelength To minimum Step -1
-                tmp = SearchByKeys(Mid(testname, 3, count), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp  'We found it
+                match = SearchByKeys(Mid(testname, 3, count), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match  'We found it
                 End If
             Next
 
             For count As Integer = namelength To minimum Step -1
-                tmp = SearchByKeys(Mid(testname, 4, count), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp  'We found it
+                match = SearchByKeys(Mid(testname, 4, count), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match  'We found it
                 End If
             Next
 
             For count As Integer = namelength To minimum Step -1
-                tmp = SearchByKeys(Mid(testname, 5, count), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp  'We found it
+                match = SearchByKeys(Mid(testname, 5, count), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match  'We found it
                 End If
             Next
 
             ' The loops never try a 3-character key, so the rules named "cm_", "cs_" and "edi" can
             ' only be reached here.
             If (Left(testname, 3).ToLower = "cm_") OrElse (Left(testname, 3).ToLower = "cs_") Then
-                tmp = SearchByKeys(Left(testname, 3), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp      'We found it
+                match = SearchByKeys(Left(testname, 3), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match      'We found it
                 End If
             End If
 
             If testname.ToLower = "edi" Then       'Fix for the old EDI Extension Standard Name
-                tmp = SearchByKeys(Left(testname, 3), extension, disciplineName)
-                If tmp IsNot Nothing Then
-                    Return tmp      'We found it
+                match = SearchByKeys(Left(testname, 3), extension, disciplineName)
+                If match IsNot Nothing Then
+                    Return match      'We found it
                 End If
             End If
         Catch ex As Exception
@@ -182,15 +182,15 @@ Public Class ComplianceData
         ' threshold. Val reads the leading number: "94.5%" gives 94.5, and text that is not
         ' numeric gives 0. A Nothing percent lands in the Catch and returns True.
         If (CompThreshold = -1) Or (CompThreshold = 0) Then Return False
-        Dim tmp As Double
+        Dim percentValue As Double
 
         Try
-            tmp = Val(percent.Replace("%", ""))
+            percentValue = Val(percent.Replace("%", ""))
         Catch ex As Exception
             Return True
         End Try
 
-        If tmp < CompThreshold Then Return True
+        If percentValue < CompThreshold Then Return True
 
         Return False
 
@@ -198,16 +198,16 @@ Public Class ComplianceData
 
     Public Function AddedThresholdMet(ByVal percent As String) As Boolean
 
-        Dim tmp As Double
+        Dim percentValue As Double
 
         Try
-            tmp = Val(percent.Replace("%", ""))
+            percentValue = Val(percent.Replace("%", ""))
         Catch ex As Exception
             Return True
         End Try
 
         ' True for any added content above zero, or when percent is Nothing.
-        If tmp > 0 Then Return True
+        If percentValue > 0 Then Return True
 
         Return False
 
@@ -423,39 +423,39 @@ Public Class ComplianceData
                 Next
                 Dim ruleName As String
                 ruleName = Trim(cellText(3))
-                Dim tmp As New ComplianceData(ruleName.ToLower)
+                Dim rule As New ComplianceData(ruleName.ToLower)
 
-                tmp.Discipline = cellText(1)
-                If Trim(tmp.Discipline) = "" Then tmp.Discipline = "roadway"
+                rule.Discipline = cellText(1)
+                If Trim(rule.Discipline) = "" Then rule.Discipline = "roadway"
 
-                tmp.Model = cellText(4)
-                If Trim(tmp.Model) = "" Then tmp.Model = "default"
+                rule.Model = cellText(4)
+                If Trim(rule.Model) = "" Then rule.Model = "default"
 
-                tmp.Description = cellText(5)
+                rule.Description = cellText(5)
 
                 Dim critical As String
                 critical = Trim(cellText(0))
                 ' Any non-blank text in the first column marks the rule critical, which raises the
                 ' comparison threshold from 80 to 95.
-                tmp.isCritical = (Trim(cellText(0)) <> "")
+                rule.isCritical = (Trim(cellText(0)) <> "")
 
-                If tmp.isCritical Then
-                    tmp.CompThreshold = 95
+                If rule.isCritical Then
+                    rule.CompThreshold = 95
                 Else
-                    tmp.CompThreshold = 80
+                    rule.CompThreshold = 80
                 End If
-                tmp.AddedThreshold = 100
+                rule.AddedThreshold = 100
 
-                tmp.isObsolete = (Trim(cellText(8)) <> "")
+                rule.isObsolete = (Trim(cellText(8)) <> "")
 
                 ' Key picks a free suffix, so rules with the same name and discipline do not
                 ' collide on Add.
-                ComplianceData.slDescriptionData.Add(tmp.Key, tmp)     'Add it to our database of BR data
+                ComplianceData.slDescriptionData.Add(rule.Key, rule)     'Add it to our database of BR data
 
                 Dim disc, index As String
                 Dim pos As Integer
 
-                disc = tmp.Discipline.ToLower
+                disc = rule.Discipline.ToLower
                 If Not Filenames.Contains(disc) Then
                     Filenames.Add(disc, New SortedList)
                 End If
