@@ -340,28 +340,28 @@ namespace FenvaVia
                         {
                             if (HolesId24hrs.ContainsKey(objectID))
                             {
-                                HolesId24hrs.TryGetValue(objectID, out int idk);
+                                HolesId24hrs.TryGetValue(objectID, out int rank);
                                 // AttachPropertySet starts its own transaction inside this one.
                                 // That nested work only becomes permanent when this outer
                                 // transaction commits below.
-                                AttachPropertySet(borholes24hr[idk], objectID, entity.Layer, idPropSetWater);
+                                AttachPropertySet(borholes24hr[rank], objectID, entity.Layer, idPropSetWater);
                             }
                         }
                         else if (entity.Layer == "Geotech_0Water_em")
                         {
                             if (HolesId0hrs.ContainsKey(objectID))
                             {
-                                HolesId0hrs.TryGetValue(objectID, out int idk);
-                                AttachPropertySet(borholes0hr[idk], objectID, entity.Layer, idPropSetWater);
+                                HolesId0hrs.TryGetValue(objectID, out int rank);
+                                AttachPropertySet(borholes0hr[rank], objectID, entity.Layer, idPropSetWater);
                             }
                         }
                         else if (entity.Layer == "Geotech_Strata_em")
                         {
                             if (HolesIdCyliners.ContainsKey(objectID))
                             {
-                                HolesIdCyliners.TryGetValue(objectID, out int idk);
-                                AttachPropertySet(borholestrata[idk], objectID, entity.Layer, idPropSetCylinder);
-                                Stratacolor = GETStratumColor(borholestrata[idk]);
+                                HolesIdCyliners.TryGetValue(objectID, out int rank);
+                                AttachPropertySet(borholestrata[rank], objectID, entity.Layer, idPropSetCylinder);
+                                Stratacolor = GETStratumColor(borholestrata[rank]);
                                 // The entity was opened for read, so it must be upgraded before
                                 // its Color can be set.
                                 entity.UpgradeOpen();
@@ -372,8 +372,8 @@ namespace FenvaVia
                         {
                             if (HolesIdPoints.ContainsKey(objectID))
                             {
-                                HolesIdPoints.TryGetValue(objectID, out int idk);
-                                AttachPropertySet(borholeids[idk], objectID, entity.Layer, idPropSetCylinderLable);
+                                HolesIdPoints.TryGetValue(objectID, out int rank);
+                                AttachPropertySet(borholeids[rank], objectID, entity.Layer, idPropSetCylinderLable);
                             }
                         }
 
