@@ -117,7 +117,7 @@ Public Class MyDrawOverrule
         If textResult.Status = Autodesk.AutoCAD.EditorInput.PromptStatus.OK Then
 
             ' Blank, turn off the overrule.
-            If CStr(textResult.StringResult) = "" Then
+            If textResult.StringResult = "" Then
                 SearchText = ""
                 ' Blank input removes the overrule and restores the saved Overruling state.
                 ResetBlocks()
