@@ -42,8 +42,8 @@ namespace DalvoLor
             {
                 // Only width and height are saved here, and a save failure is logged without
                 // stopping the close.
-                Program.settings.PayItemDialogWidth = (double)this.Width;
-                Program.settings.PayItemDialogHeight = (double)this.Height;
+                Program.settings.PayItemDialogWidth = this.Width;
+                Program.settings.PayItemDialogHeight = this.Height;
                 Program.settings.SaveSettings();
             }
             catch (Exception ex)
