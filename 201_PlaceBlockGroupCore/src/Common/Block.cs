@@ -159,24 +159,24 @@ namespace Common
                 this.AddRegAppTableRecord(regAppNames);
 
                 //Add XData
-                rb.Add(new TypedValue(1001, "ZalroRa"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "ZalroRa"));
                 // Each application group starts with its 1001 name and is followed by its own
                 // values.
-                rb.Add(new TypedValue(1070, 12));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, 12));
                 foreach (string xd in xData)
                 {
-                    rb.Add(new TypedValue(1000, xd));
+                    rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, xd));
                 }
 
                 //Add AeccUiQTOPayItemFormulaParameters
-                rb.Add(new TypedValue(1001, "AeccUiQTOPayItemFormulaParameters"));
-                rb.Add(new TypedValue(1070, (short)1));
-                rb.Add(new TypedValue(1000, payitem.attributes.Id));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOPayItemFormulaParameters"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)1));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
 
                 //Add AeccUiQTOEntityPayItemData
-                rb.Add(new TypedValue(1001, "AeccUiQTOEntityPayItemData"));
-                rb.Add(new TypedValue(1070, (short)2));
-                rb.Add(new TypedValue(1000, payitem.attributes.Id));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataRegAppName, "AeccUiQTOEntityPayItemData"));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataInteger16, (short)2));
+                rb.Add(new TypedValue((int)DxfCode.ExtendedDataAsciiString, payitem.attributes.Id));
             }
             catch
             {
