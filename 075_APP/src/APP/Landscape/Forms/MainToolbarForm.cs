@@ -593,9 +593,7 @@ namespace APP.Landscape.Forms
 
 		private bool ProjectListExists()
 			{
-			bool exists = false;
-			
-			return exists;
+			return false;
 			}
 
 		internal void RemoveCurrentCommand()
