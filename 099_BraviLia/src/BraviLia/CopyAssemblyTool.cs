@@ -9,7 +9,7 @@ using Dralelin;
 using Dralelin.Properties;
 using Settings = Dralelin.Properties.Settings;
 using static Bentley.Interop.MicroStationDGN.CommandStateLocate;
-using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
+using static Bentley.Interop.MicroStationDGN.ElementMembersSignPlacement;
 
 namespace BraviLia
 {

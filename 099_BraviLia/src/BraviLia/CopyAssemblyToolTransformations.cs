@@ -4,7 +4,7 @@ namespace BraviLia
     using Bentley.DgnPlatformNET;
     using Bentley.DgnPlatformNET.Elements;
     using Bentley.GeometryNET;
-    using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
+    using static Bentley.Interop.MicroStationDGN.ElementMembersSignPlacement;
 
     // Only pieces of code that are not events (such as dynamics/accepts) or actual use
     // the class as instances but stores all the necessary data with the tool instance.

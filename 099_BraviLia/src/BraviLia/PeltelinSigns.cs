@@ -16,7 +16,7 @@ using SignsCommon;
 using CustomItemHost = Bentley.DgnPlatformNET.DgnEC.CustomItemHost;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo.GeometryModel.SDK;
-using static Bentley.Interop.MicroStationDGN.ElementMembersBraviLia;
+using static Bentley.Interop.MicroStationDGN.ElementMembersSignPlacement;
 
 namespace BraviLia
 {

@@ -11,7 +11,7 @@ namespace Bentley.Interop.MicroStationDGN
         {
             object group = null;
             if (ScanCriteria != null)
-                ElementMembersBraviLia.graphicGroups.TryGetValue(ScanCriteria, out group);
+                ElementMembersSignPlacement.graphicGroups.TryGetValue(ScanCriteria, out group);
             return new ElementEnumerator(model.Elements
                 .Where(e => ScanCriteria == null || (ScanCriteria.Accepts(e.Type) && ScanCriteria.AcceptsLevel(e.Level)))
                 .Where(e => group == null || (int)e.Number("graphicGroup") == (int)group)

@@ -16,7 +16,7 @@ using Bentley.Host.Com;
 
 namespace Bentley.Interop.MicroStationDGN
 {
-    internal static class ElementMembersBraviLia
+    internal static class ElementMembersSignPlacement
     {
         internal static readonly ConditionalWeakTable<ElementScanCriteria, object> graphicGroups = new ConditionalWeakTable<ElementScanCriteria, object>();
 
