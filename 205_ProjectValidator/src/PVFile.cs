@@ -3,7 +3,7 @@ using QCReport;
 namespace ProjectValidator
 {
     /// <summary>
-    /// One file of the project: on disk, in a QC project report, or both, with the checks Form1 records for it.
+    /// One file of the project: on disk, in a QC project report, or both, with the checks ProjectValidatorForm records for it.
     /// </summary>
     public class PVFile
     {

@@ -8,7 +8,7 @@ namespace ProjectValidator
         [STAThread]
         static void Main()
         {
-            Application.Run(new Form1());
+            Application.Run(new ProjectValidatorForm());
         }
     }
 }

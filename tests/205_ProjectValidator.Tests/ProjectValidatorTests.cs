@@ -13,7 +13,7 @@ using Xunit;
 
 namespace ProjectValidator.Tests
 {
-    // Form1 keeps its folder and results in static fields, so these tests run one at a time
+    // ProjectValidatorForm keeps its folder and results in static fields, so these tests run one at a time
     // (one class), each on a UI thread of its own.
     public class ProjectValidatorTests : IDisposable
     {
@@ -80,7 +80,7 @@ namespace ProjectValidator.Tests
 
         // Runs body on a thread of its own with a timer that answers the Open dialog with the
         // folder (when given) and closes every other dialog, writing down its text.
-        private static List<string> OnUiThread(string typedFolder, Action<Form1> body)
+        private static List<string> OnUiThread(string typedFolder, Action<ProjectValidatorForm> body)
         {
             var dialogs = new List<string>();
             Exception failure = null;
@@ -88,7 +88,7 @@ namespace ProjectValidator.Tests
             {
                 try
                 {
-                    using (var form = new Form1())
+                    using (var form = new ProjectValidatorForm())
                     using (var timer = new System.Windows.Forms.Timer { Interval = 100 })
                     {
                         timer.Tick += (s, e) =>
@@ -127,7 +127,7 @@ namespace ProjectValidator.Tests
 
         private static T Field<T>(object o, string name)
         {
-            return (T)typeof(Form1).GetField(name, Any).GetValue(o);
+            return (T)typeof(ProjectValidatorForm).GetField(name, Any).GetValue(o);
         }
 
         private static IEnumerable<TreeNode> All(TreeNodeCollection nodes)
@@ -242,11 +242,11 @@ namespace ProjectValidator.Tests
         [Fact]
         public void CreateReport_WithoutAProjectOrMetaInfo_SaysSo()
         {
-            typeof(Form1).GetField("selectedFolderPath", Any).SetValue(null, null);
+            typeof(ProjectValidatorForm).GetField("selectedFolderPath", Any).SetValue(null, null);
             var dialogs = OnUiThread(null, form => form.RunProjectReport(new string[0]));
             Assert.Contains(dialogs, d => d.Contains("You must open a project first."));
 
-            typeof(Form1).GetField("selectedFolderPath", Any).SetValue(null, project);
+            typeof(ProjectValidatorForm).GetField("selectedFolderPath", Any).SetValue(null, project);
             dialogs = OnUiThread(null, form => form.RunProjectReport(new string[0]));
             Assert.Contains(dialogs, d => d.Contains("Not a valid project directory."));
         }

@@ -11,7 +11,7 @@ using System.Windows.Forms;
 
 namespace ProjectValidator
 {
-    public partial class Form1 : Form
+    public partial class ProjectValidatorForm : Form
     {
         private List<PVFile> allFiles = new List<PVFile>();
         /// <summary>
@@ -29,7 +29,7 @@ namespace ProjectValidator
         private static string projectNumber = null;
         private int totalfiles = 0;
         private int totaldgns = 0;
-        public Form1()
+        public ProjectValidatorForm()
         {
             InitializeComponent();
             // Replaces the title set in the designer.
