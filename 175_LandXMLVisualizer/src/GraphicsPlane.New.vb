@@ -23,8 +23,8 @@ Partial Class GraphicsPlane
         actionBrush = New SolidBrush(Color.Yellow)
         cursorBrush = New SolidBrush(Color.Yellow)
         pointBrush = New SolidBrush(Color.Red)
-        ff = FontFamily.GenericSansSerif
-        ft = New Font(ff, 10, FontStyle.Regular, GraphicsUnit.Pixel)
+        labelFontFamily = FontFamily.GenericSansSerif
+        labelFont = New Font(labelFontFamily, 10, FontStyle.Regular, GraphicsUnit.Pixel)
 
         InitializeComponent()
     End Sub

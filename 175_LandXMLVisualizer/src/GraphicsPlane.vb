@@ -82,8 +82,8 @@ Public Class GraphicsPlane
     Public actionBrush As SolidBrush
     Public cursorBrush As SolidBrush
     Public pointBrush As SolidBrush
-    Public ff As FontFamily
-    Public ft As Font
+    Public labelFontFamily As FontFamily
+    Public labelFont As Font
 
     Dim lastIndexes As String
 
@@ -739,7 +739,7 @@ Public Class GraphicsPlane
         End If
         Me.pointBrush = New SolidBrush(Me.pointPen.Color)
         ' The label sits 5 pixels to the right of and below the point.
-        elementGraphics.DrawString(ptname, Me.ft, Me.pointBrush, x + 5, y + 5)
+        elementGraphics.DrawString(ptname, Me.labelFont, Me.pointBrush, x + 5, y + 5)
         elementGraphics.DrawLine(Me.pointPen, x + 5, y, x - 5, y)
         elementGraphics.DrawLine(Me.pointPen, x, y + 5, x, y - 5)
     End Sub
@@ -756,7 +756,7 @@ Public Class GraphicsPlane
             Me.pointPen.DashStyle = dStyle.PenDashStyle
         End If
         Me.pointBrush = New SolidBrush(Me.pointPen.Color)
-        elementGraphics.DrawString(ptname, Me.ft, Me.pointBrush, x + 5, y + 5)
+        elementGraphics.DrawString(ptname, Me.labelFont, Me.pointBrush, x + 5, y + 5)
         elementGraphics.DrawLine(Me.pointPen, x - 5, y - 5, x + 5, y + 5)
         elementGraphics.DrawLine(Me.pointPen, x - 5, y + 5, x + 5, y - 5)
     End Sub
@@ -773,7 +773,7 @@ Public Class GraphicsPlane
             Me.pointPen.DashStyle = dStyle.PenDashStyle
         End If
         Me.pointBrush = New SolidBrush(Me.pointPen.Color)
-        elementGraphics.DrawString(ptname, Me.ft, Me.pointBrush, x + 5, y + 5)
+        elementGraphics.DrawString(ptname, Me.labelFont, Me.pointBrush, x + 5, y + 5)
         elementGraphics.DrawLine(Me.pointPen, x + 5, y, x - 5, y)
         elementGraphics.DrawLine(Me.pointPen, x, y + 5, x, y - 5)
         elementGraphics.DrawEllipse(Me.pointPen, x - 5, y - 5, 10, 10)
@@ -1861,7 +1861,7 @@ Public Class GraphicsPlane
             ys = "" & y1
             elementGraphics.DrawLine(Me.gridPen, xscreenmarker, 0, xscreenmarker, Me.Height)
             ' Labels sit 40 pixels above the bottom of the control.
-            elementGraphics.DrawString(xs, Me.ft, Me.gridBrush, xscreenmarker, CSng(Me.Height - 40))
+            elementGraphics.DrawString(xs, Me.labelFont, Me.gridBrush, xscreenmarker, CSng(Me.Height - 40))
         Next i
         Dim ycount1 As Integer
         ycount1 = CInt(Math.Truncate(yfigure / yinc))
@@ -1877,7 +1877,7 @@ Public Class GraphicsPlane
             xs = "" & x1
             ys = "" & y1
             elementGraphics.DrawLine(Me.gridPen, 0, yscreenmarker, Me.Width, yscreenmarker)
-            elementGraphics.DrawString(ys, Me.ft, Me.gridBrush, 5, yscreenmarker)
+            elementGraphics.DrawString(ys, Me.labelFont, Me.gridBrush, 5, yscreenmarker)
         Next i
     End Sub
 
@@ -1986,9 +1986,9 @@ Public Class GraphicsPlane
         elementBit = New Bitmap(Me.Width, Me.Height - toolBarZoom.Height)
         ' Retrieves the Graphics object for the bitMap that will be used for all drawing.
         elementGraphics = Graphics.FromImage(elementBit)
-        ' ff has to be assigned before Load, because the Font constructor rejects Nothing for the
+        ' labelFontFamily has to be assigned before Load, because the Font constructor rejects Nothing for the
         ' family.
-        ft = New Font(ff, 10, FontStyle.Regular, GraphicsUnit.Pixel)
+        labelFont = New Font(labelFontFamily, 10, FontStyle.Regular, GraphicsUnit.Pixel)
     End Sub
 
     Private Sub GraphicsPlane_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
@@ -2015,8 +2015,8 @@ Public Class GraphicsPlane
                 Dim x As Single = CSng(restoreX(mousex))
                 Dim y As Single = CSng(restoreY(mousey))
 
-                e.Graphics.DrawString("X: " & x, Me.ft, Me.cursorBrush, CInt(mousex + 5), CInt(mousey - 20))
-                e.Graphics.DrawString("Y: " & y, Me.ft, Me.cursorBrush, CInt(mousex + 5), CInt(mousey - 10))
+                e.Graphics.DrawString("X: " & x, Me.labelFont, Me.cursorBrush, CInt(mousex + 5), CInt(mousey - 20))
+                e.Graphics.DrawString("Y: " & y, Me.labelFont, Me.cursorBrush, CInt(mousex + 5), CInt(mousey - 10))
             End If
 
             ' Draw CurrentObject to indicate Highlighted Object.
@@ -2304,9 +2304,9 @@ Public Class GraphicsPlane
             e.Graphics.DrawLine(dPen, ptStart, ptCurrent)
             iSta = restoreX(ptStart.X)
             iElev = restoreY(elev)
-            e.Graphics.DrawString("Tracking - " & pname, Me.ft, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 30))
-            e.Graphics.DrawString("Sta: " & iSta, Me.ft, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 20))
-            e.Graphics.DrawString("Elev: " & iElev, Me.ft, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 10))
+            e.Graphics.DrawString("Tracking - " & pname, Me.labelFont, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 30))
+            e.Graphics.DrawString("Sta: " & iSta, Me.labelFont, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 20))
+            e.Graphics.DrawString("Elev: " & iElev, Me.labelFont, Me.cursorBrush, CInt(ptCurrent.X + 5), CInt(ptCurrent.Y - 10))
         Catch ex As Exception
         End Try
     End Sub
