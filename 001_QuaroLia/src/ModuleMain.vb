@@ -298,8 +298,8 @@ Module moduleMain
             If AppProperties.Errors = 0 Then
                 ' Turns the input extension into a label, so ".ird" becomes "IRD".
                 Msg = Path.GetExtension(AppProperties.Form.TextBoxInput.Text)
-                Msg = CStr(Trim(Msg)).ToUpper
-                Msg = CStr(Msg.Replace(".", ""))
+                Msg = Trim(Msg).ToUpper
+                Msg = Msg.Replace(".", "")
                 If Reloaded Then
                     AppProperties.Form.ToolStripStatusLabel1.Text = Msg & " data re-loaded from " & AppProperties.Form.TextBoxInput.Text & ". Conversion complete. Save or Save As, when ready."
                 Else
