@@ -175,8 +175,7 @@ namespace Bentley.RalmeNo.Dgn
         {
             get
             {
-                IntPtr result = new IntPtr((void*)this.m_dscr);
-                return result;
+                return new IntPtr((void*)this.m_dscr);
             }
             set
             {
