@@ -45,8 +45,7 @@ double      DefaultUnitsToMeters
 [System.Security.SecurityCritical]
 public virtual unsafe nint GetNative()
     {
-    System.IntPtr      nativePtr = new System.IntPtr((void*)m_stationFormatSettingsP);
-    return nativePtr;
+    return new System.IntPtr((void*)m_stationFormatSettingsP);
     }
 
 protected virtual
