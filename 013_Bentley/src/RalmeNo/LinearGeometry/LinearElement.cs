@@ -817,8 +817,7 @@ namespace Bentley.RalmeNo.LinearGeometry
             {
                 get
                 {
-                    bool result = this._IsClosed();
-                    return result;
+                    return this._IsClosed();
                 }
             }
 
