@@ -54,8 +54,7 @@ namespace Bentley.RalmeNo.ContentManagementModel
         /// </summary>	
         internal static GeometryAspectRule Create()
         {
-            GeometryAspectRule geomRule = new GeometryAspectRule();
-            return geomRule;
+            return new GeometryAspectRule();
         }
 
         internal IObjectHolder GeometryAspectHolder

@@ -53,8 +53,7 @@ namespace Bentley.RalmeNo.Model
         protected override ADMS.RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
             // Returns an empty report, so this base rule makes no changes when evaluated.
-            ADMS.RuleEvaluationReport report = new ADMS.RuleEvaluationReport();
-            return report;
+            return new ADMS.RuleEvaluationReport();
         }
         #endregion
 

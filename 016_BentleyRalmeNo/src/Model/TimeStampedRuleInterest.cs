@@ -17,8 +17,7 @@ namespace Bentley.RalmeNo.Model
 
         internal static TimeStampedRuleInterest Create ()
             {
-            var tsri = new TimeStampedRuleInterest ();
-            return tsri;
+            return new TimeStampedRuleInterest ();
             }
 
 
