@@ -45,8 +45,7 @@ namespace Bentley.RalmeNo.Objects.Engine
         public IECSchema[] GetSchemas()
             {
             ValidateECConnection();
-            IECSchema[] ret = m_schemas;
-            return ret;
+            return m_schemas;
             }
 
         public IEnumerable<DirectedRelationship> GetRelations(IECClass cl)

@@ -299,8 +299,7 @@ namespace Bentley.RalmeNo.Objects.Engine
                     }
                 }
             }
-            ObjectKeyInternal returnVal = new ObjectKeyInternal(instanceId, ecClass);
-            return returnVal;
+            return new ObjectKeyInternal(instanceId, ecClass);
         }
 
         public static ObjectKeyInternal GetKey(object obj, ObjectSpace objectSpace, bool checkSameObjectSpace)
@@ -314,8 +313,7 @@ namespace Bentley.RalmeNo.Objects.Engine
             {
                 throw ThrowingPolicy.Apply(new ArgumentNullException("instanceId"));
             }
-            bool retVal = instanceId.Contains(DELETEKEY_PREFIX);
-            return retVal;
+            return instanceId.Contains(DELETEKEY_PREFIX);
         }
         #endregion
 

@@ -226,8 +226,7 @@ namespace Bentley.RalmeNo.Objects.Engine
 
             // Unpersisted and kept out of the snapshot. No NotifyOnModified call is made on this
             // path.
-            ObjectBucket bucket = AddKey(key, modelRelationshipInfo, false, false);
-            return bucket;
+            return AddKey(key, modelRelationshipInfo, false, false);
         }
 
         protected override bool HasProperties

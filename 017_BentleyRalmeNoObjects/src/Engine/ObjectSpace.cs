@@ -1111,8 +1111,7 @@ namespace Bentley.RalmeNo.Objects.Engine
             }
 
             Instance inst = GetInstanceInternal(key, true);
-            ObjectSet set = inst.GetRelatedObjects(relation, firstOnly, withUnresolved, checkUnknown);
-            return set;
+            return inst.GetRelatedObjects(relation, firstOnly, withUnresolved, checkUnknown);
         }
 
         internal ObjectSet GetRelatedObjectsWithUnresolved(ObjectKey ecKey, DirectedRelationship relation, bool firstOnly)
