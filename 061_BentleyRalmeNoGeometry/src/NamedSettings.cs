@@ -20,7 +20,7 @@ namespace Bentley.RalmeNo
             return ConfigurationManager.GetVariable(name);
         }
 
-        /// <summary>The variable's value with each $(NAME) in it replaced by that variable's expanded value (019).</summary>
+        /// <summary>The variable's value with each $(NAME) in it replaced by that variable's expanded value.</summary>
         public static string GetExpandedVariable(string name)
         {
             return Expand(ConfigurationManager.GetVariable(name), 0);
