@@ -24,7 +24,7 @@ namespace StandardsLevelUI
         /// This is evaluated once, when the class is first used. The configuration value is joined
         /// as is, so it must end with a path separator for the folder path to form.
         /// </summary>
-        public static string organizationCivilFolder = (string)ConfigurationManager.GetVariable("_USTN_CUSTOM_CONFIGURATION") + @"Organization-Civil\";
+        public static string organizationCivilFolder = ConfigurationManager.GetVariable("_USTN_CUSTOM_CONFIGURATION") + @"Organization-Civil\";
 
         public LevelUpdateForm()
         {
