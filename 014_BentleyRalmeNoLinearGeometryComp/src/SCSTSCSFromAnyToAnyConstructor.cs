@@ -1117,7 +1117,7 @@ namespace Bentley.RalmeNo.LinearGeometry.ComplexConstructions
             double firstStartDirection = BCMath.Direction2d(firstCC.X, firstCC.Y, firstSpiralStart.Coordinates.X, firstSpiralStart.Coordinates.Y);
             // log10 of just under 100000 rounds to 5, so the distance comparison below is done on
             // values rounded to 5 decimals.
-            int touleranceSignificantDigits = (int)Math.Round(Math.Log10((double)99999.99999999999));
+            int touleranceSignificantDigits = (int)Math.Round(Math.Log10(99999.99999999999));
             double d = BCMath.Distance2d(firstCC.X, firstCC.Y, secondCC.X, secondCC.Y);
             double rAll = this.arcRadius1 + this.entranceSpiral2RadialShift + this.arcRadius2 + this.exitSpiral1RadialShift;
             double sAll = this.entranceSpiral2AbscissaShift + this.exitSpiral1AbscissaShift;
