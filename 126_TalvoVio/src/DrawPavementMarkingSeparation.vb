@@ -687,10 +687,10 @@ skip:
         Dim p As Plane = New Plane(New Point3d(0, 0, 0), New Vector3d(0, 0, 1))
 
         'THIS DEFINES 0 AS A POINTER
-        Dim zero As IntPtr = CType(0, IntPtr)
+        Dim zero As IntPtr = IntPtr.Zero
 
         'THIS DEFINES 0 ANOTHER AS A POINTER
-        Dim fun As IntPtr = CType(0, IntPtr)
+        Dim fun As IntPtr = IntPtr.Zero
 
         ' Despite the name, OnBothOperands extends neither curve. Intersections are found on plane
         ' p, the XY plane.
@@ -710,10 +710,10 @@ skip:
         Dim newIntersectCollection As Point3dCollection = New Point3dCollection()
 
         'THIS DEFINES 0 AS A POINTER
-        Dim zero As IntPtr = CType(0, IntPtr)
+        Dim zero As IntPtr = IntPtr.Zero
 
         'THIS DEFINES 0 ANOTHER AS A POINTER
-        Dim fun As IntPtr = CType(0, IntPtr)
+        Dim fun As IntPtr = IntPtr.Zero
 
         Dim interSectPoint As Point3d = New Point3d()
 
@@ -731,8 +731,8 @@ skip:
 
     Private Function GetIntersectPointExtendArgument(ent1 As Curve, ent2 As Curve) As Point3d
         Dim newIntersectCollection As Point3dCollection = New Point3dCollection()
-        Dim zero As IntPtr = CType(0, IntPtr)
-        Dim fun As IntPtr = CType(0, IntPtr)
+        Dim zero As IntPtr = IntPtr.Zero
+        Dim fun As IntPtr = IntPtr.Zero
         Dim interSectPoint As Point3d = New Point3d()
 
         ' Only ent2, the argument, is extended; the origin means no hit.
