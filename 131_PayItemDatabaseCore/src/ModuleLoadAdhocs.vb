@@ -203,10 +203,10 @@ Module moduleLoadAdhocs
                     If Val(QF) = 0 Then QF = CStr(Val(_ea.QuantityFactor))
                     If Val(QF) > 1 Then
                         sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataAsciiString), "QF"))
-                        sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataReal), CDbl(Val(QF))))
+                        sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataReal), Val(QF)))
                     Else
                         sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataAsciiString), "QF"))
-                        sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataReal), CDbl(1.0)))
+                        sp.Add(New myStringPair(CInt(DxfCode.ExtendedDataReal), 1.0))
                     End If
 
                 Next
