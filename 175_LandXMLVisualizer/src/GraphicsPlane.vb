@@ -1430,11 +1430,11 @@ Public Class GraphicsPlane
                     b = mid2
             End Select
         End If
-        Dim colorxx As New ColorRGB
-        colorxx.R = Convert.ToByte(r * 255)
-        colorxx.G = Convert.ToByte(g * 255)
-        colorxx.B = Convert.ToByte(b * 255)
-        Return colorxx
+        Dim rgbColor As New ColorRGB
+        rgbColor.R = Convert.ToByte(r * 255)
+        rgbColor.G = Convert.ToByte(g * 255)
+        rgbColor.B = Convert.ToByte(b * 255)
+        Return rgbColor
     End Function
 
     ''' <summary>
