@@ -331,12 +331,12 @@ namespace Bentley.SyncXS
             }
             else
             {
-                ProcessSections2();
+                ProcessSections();
             }
         }
         #endregion
         //********************************
-        private void ProcessSections2()
+        private void ProcessSections()
         {
             DateTime StartTime = DateTime.Now;
             List<string> ListOfLevelNames = new List<string>();
