@@ -135,8 +135,8 @@ Public Class classConverter
 
                 ' Reads "<assembly name>.dll.config" beside the add-in DLL. Without this mapping,
                 ' ConfigurationManager would read the host executable's config.
-                Dim aName_git As New System.IO.FileInfo(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), My.Application.Info.AssemblyName.ToString() & ".dll.config"))
-                exeFileMap.ExeConfigFilename = aName_git.FullName
+                Dim configFile As New System.IO.FileInfo(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), My.Application.Info.AssemblyName.ToString() & ".dll.config"))
+                exeFileMap.ExeConfigFilename = configFile.FullName
 
 
                 Dim ExeConfig As Configuration = _
