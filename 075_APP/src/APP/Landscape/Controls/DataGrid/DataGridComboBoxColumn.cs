@@ -4,9 +4,8 @@ using System.Windows.Forms;
 namespace APP.Landscape.Controls.DataGrid
 {
     /// <summary>
-    /// A grid column whose cells are edited with a drop-down list (declared nowhere; written from ProjectManagerForm's
-    /// use, beside DataGridColoredTextBoxColumn): ColumnComboBox, bound by the caller to the field's options, is shown
-    /// over the cell being edited and its choice is written back to the cell.
+    /// A grid column whose cells are edited with a drop-down list: ColumnComboBox, bound by the caller to the field's
+    /// options, is shown over the cell being edited and its choice is written back to the cell.
     /// </summary>
     class DataGridComboBoxColumn : DataGridTextBoxColumn
     {

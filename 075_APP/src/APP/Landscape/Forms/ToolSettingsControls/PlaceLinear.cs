@@ -6,9 +6,9 @@ using System.Windows.Forms;
 namespace APP.Landscape.Forms.ToolSettingsControls
 {
     /// <summary>
-    /// The Place Linear panel of the tool settings window (declared nowhere; written from ToolSettingsForm's and
-    /// CurrentItemSettingsForm's calls): it names the item's settings group and setting and holds the symbology
-    /// (level, color, style, weight) that the LINEAR setting gives and that GetToolSettings hands to the host.
+    /// The Place Linear panel of the tool settings window: it names the item's settings group and setting and holds
+    /// the symbology (level, color, style, weight) that the LINEAR setting gives and that GetToolSettings hands to the
+    /// host.
     /// </summary>
     internal class PlaceLinear : UserControl
     {

@@ -7,10 +7,10 @@ using System.Xml;
 namespace APP.Landscape.Forms.ToolbarChildForms
 {
 	/// <summary>
-	/// The settings of an item already placed in the design file (declared nowhere; written from its callers, beside
-	/// CurrentItemSettingsForm): the host's EditExistingAdhocs hands in the element's adhocs (an Adhocs node with
-	/// element_id and item_id and one Adhoc a field); the form shows the item's category fields filled from them, and
-	/// Update hands the edited adhocs back to the host with the element's id ("SetElementAdhocs:").
+	/// The settings of an item already placed in the design file: the host's EditExistingAdhocs hands in the
+	/// element's adhocs (an Adhocs node with element_id and item_id and one Adhoc a field); the form shows the item's
+	/// category fields filled from them, and Update hands the edited adhocs back to the host with the element's id
+	/// ("SetElementAdhocs:").
 	/// </summary>
 	internal class ExistingItemSettingsForm : Form
 	{

@@ -6,9 +6,8 @@ using System.Windows.Forms;
 namespace APP.Landscape.Forms.ToolbarChildForms
 {
 	/// <summary>
-	/// The Generate Reports panel of the toolbar (declared nowhere; written from its callers, beside the other child
-	/// forms): its buttons start the quantity tabulation over the project's sheets (QuantityTabulationMethods.RunBatch,
-	/// which nothing else starts), on the Excel template or on the newer one.
+	/// The Generate Reports panel of the toolbar: its buttons start the quantity tabulation over the project's sheets
+	/// (QuantityTabulationMethods.RunBatch, which nothing else starts), on the Excel template or on the newer one.
 	/// </summary>
 	internal class GenerateReportsForm : Form
 	{
