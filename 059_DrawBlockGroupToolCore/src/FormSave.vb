@@ -1,6 +1,6 @@
 ''' <summary>
-''' The Save window the (hidden) File menu's Save opens modeless; declared nowhere in the tree, so written here in
-''' its plainest form, a titled window. Patterns are saved through Save Pattern (Pattern.Save).
+''' The Save window the (hidden) File menu's Save opens modeless: a titled window. Patterns are saved through
+''' Save Pattern (Pattern.Save).
 ''' </summary>
 Public Class FormSave
     Inherits System.Windows.Forms.Form
