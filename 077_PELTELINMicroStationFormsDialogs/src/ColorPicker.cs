@@ -37,8 +37,8 @@ namespace PELTELIN.MicroStation.Forms.Dialogs
             TabPage controlPage1 = (TabPage)colorPicker.Controls[0].Controls[1];
             TabPage controlPage2 = (TabPage)colorPicker.Controls[0].Controls[2];
             colorPicker.Controls[0].Controls[0].Controls[0].Text = elementColor.ToString();
-            ColorDisplay elementColor1 = (ColorDisplay)colorPicker.Controls[1];
-            elementColor1.Color = System.Drawing.Color.FromArgb(elementColor.Red, elementColor.Green, elementColor.Blue);
+            ColorDisplay colorDisplay = (ColorDisplay)colorPicker.Controls[1];
+            colorDisplay.Color = System.Drawing.Color.FromArgb(elementColor.Red, elementColor.Green, elementColor.Blue);
             colorPicker.Controls[2].Click += new EventHandler(OKButton_Click);
             colorPicker.Controls[3].Click += new EventHandler(CancelButton_Click);
             // Set only after the control exists, because this user object must be passed into the
@@ -99,11 +99,11 @@ namespace PELTELIN.MicroStation.Forms.Dialogs
             // echoes bUpdate.
             if (bUpdate)
             {
-                ColorDisplay elementColor1 = (ColorDisplay)colorControl.Controls[1];
-                ElementColor elementColor2 = colorControl.SelectedColor;
-                elementColor1.Color = System.Drawing.Color.FromArgb(elementColor2.Red, elementColor2.Green, elementColor2.Blue);
+                ColorDisplay colorDisplay = (ColorDisplay)colorControl.Controls[1];
+                ElementColor selectedColor = colorControl.SelectedColor;
+                colorDisplay.Color = System.Drawing.Color.FromArgb(selectedColor.Red, selectedColor.Green, selectedColor.Blue);
                 TextBox newColor = (TextBox)(colorControl.Controls[0].Controls[0].Controls[0]);
-                newColor.Text = elementColor2.ToString();
+                newColor.Text = selectedColor.ToString();
             }
             return bUpdate;
         }
