@@ -39,8 +39,8 @@ namespace PELTELIN.ORD.CellWebBrowser
         {
             // Both handlers are empty, so subscribing only keeps hooks in place for reload and
             // unload work.
-            this.ReloadEvent += new ReloadEventHandler(PELTELINLabelShape_ReloadEvent);
-            this.UnloadedEvent += new UnloadedEventHandler(PELTELINLabelShape_UnloadedEvent);
+            this.ReloadEvent += new ReloadEventHandler(CellWebBrowser_ReloadEvent);
+            this.UnloadedEvent += new UnloadedEventHandler(CellWebBrowser_UnloadedEvent);
             // Returning zero reports a successful load to MicroStation.
             return 0;
         }
@@ -59,7 +59,7 @@ namespace PELTELIN.ORD.CellWebBrowser
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="eventArgs"></param>
-        private void PELTELINLabelShape_ReloadEvent(AddIn sender, AddIn.ReloadEventArgs eventArgs)
+        private void CellWebBrowser_ReloadEvent(AddIn sender, AddIn.ReloadEventArgs eventArgs)
         {
         }
 
@@ -68,7 +68,7 @@ namespace PELTELIN.ORD.CellWebBrowser
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="eventArgs"></param>
-        private void PELTELINLabelShape_UnloadedEvent(AddIn sender, AddIn.UnloadedEventArgs eventArgs)
+        private void CellWebBrowser_UnloadedEvent(AddIn sender, AddIn.UnloadedEventArgs eventArgs)
         {
         }
         /// <summary>
