@@ -81,7 +81,7 @@ namespace ORDGeotechnicalTools
             var kp2 = new KeyStationPoint(200.0, -10.0, "Point2", KeyStationPoint.KeyStationMethod.StationOffset);
 
 
-            var xx = alignment.KeyStationSetList;
+            var keyStationSets = alignment.KeyStationSetList;
         }
 
         public static void AttachItemType(string unparsed)
