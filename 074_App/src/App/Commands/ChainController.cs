@@ -169,7 +169,7 @@ namespace App.Commands
 		{
 			MsdTransientFlags flags = (MsdTransientFlags)32;
 
-			return AddInMain.ComApp.CreateTransientElementContainer1(elem, flags, unchecked((MsdViewMask)(-1)), (MsdDrawingMode)2);
+			return AddInMain.ComApp.CreateTransientElementContainer1(elem, flags, unchecked((MsdViewMask)(-1)), MsdDrawingMode.msdDrawingModeHilite);
 		}
 
 
