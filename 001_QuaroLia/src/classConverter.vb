@@ -135,7 +135,7 @@ Public Class classConverter
 
                 ' Reads "<assembly name>.dll.config" beside the add-in DLL. Without this mapping,
                 ' ConfigurationManager would read the host executable's config.
-                Dim configFile As New System.IO.FileInfo(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), My.Application.Info.AssemblyName.ToString() & ".dll.config"))
+                Dim configFile As New System.IO.FileInfo(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), My.Application.Info.AssemblyName & ".dll.config"))
                 exeFileMap.ExeConfigFilename = configFile.FullName
 
 
