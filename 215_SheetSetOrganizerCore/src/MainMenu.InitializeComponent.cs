@@ -7,7 +7,7 @@ using PELTELIN.CADD.Civil3D.Core;
 namespace SheetSetOrganizerCore
 {
     /// <summary>
-    /// The window's controls, written from the fields MainMenu.Designer.cs declares and the handlers the other
+    /// The window's controls, written from the fields MainMenu.FieldsAndProjectLoading.cs declares and the handlers the other
     /// MainMenu files hold: the File and Edit menus, the sheet sets list (checked to show their sheets), the sheet
     /// components tree, the sheet grid with its context menu, the sheet and sheet-set selection buttons, Create
     /// Project PDF, Save Changes and Exit, and the status bar.
