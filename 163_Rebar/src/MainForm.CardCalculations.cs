@@ -1037,7 +1037,7 @@ namespace Rebar
                 case "4":
                     // Each end bend adds the allowance from CalcBendLength for its style and bar
                     // size. A style or size pair that is not listed adds nothing.
-                    calcBendLength = (2 * BLengthToUse) + (2 * CLengthToUse) + Math.Max(0.0, Convert.ToDouble(CalcBendLength(A,BarSize))) + Math.Max(0.0, Convert.ToDouble(CalcBendLength(G, BarSize)));
+                    calcBendLength = (2 * BLengthToUse) + (2 * CLengthToUse) + Math.Max(0.0, CalcBendLength(A,BarSize)) + Math.Max(0.0, CalcBendLength(G, BarSize));
                 break;
                 case "5":
                     calcBendLength = (2 * BLengthToUse) + CLengthToUse + DLength + ELength;

@@ -396,7 +396,7 @@ namespace Rebar
                                 {
                                     // CalcBendLength returns -1 for a bend that is not allowed;
                                     // the edited cell is then cleared instead of being kept.
-                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == -1)
                                     {
                                         // Editing column 0 checks both A and G, because the bar
                                         // size set there affects both bends.
@@ -413,7 +413,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["G"].Value.ToString() != "")
                                 {
-                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == -1)
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }
@@ -432,7 +432,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["A"].Value.ToString() != "")
                                 {
-                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["A"].Value.ToString(), out int aValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(aValue, barSize) == -1)
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }
@@ -450,7 +450,7 @@ namespace Rebar
                             {
                                 if (DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString() != "" && DGVCards.Rows[rowIndex].Cells["G"].Value.ToString() != "")
                                 {
-                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == Convert.ToDouble(-1))
+                                    if (!int.TryParse(DGVCards.Rows[rowIndex].Cells["G"].Value.ToString(), out int gValue) || !int.TryParse(DGVCards.Rows[rowIndex].Cells["BarSize"].Value.ToString(), out int barSize) || CalcBendLength(gValue, barSize) == -1)
                                     {
                                         DGVCards.Rows[rowIndex].Cells[columnIndex].Value = "";
                                     }
