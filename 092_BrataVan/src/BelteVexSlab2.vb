@@ -139,7 +139,7 @@ Public Class BelteVexSlab2
                 Dim paramsOffsetTargetObject As Autodesk.Civil.DatabaseServices.WidthOffsetTarget = Nothing
                 ' This width is replaced whenever the offset target resolves, and points are drawn
                 ' only in that case.
-                Dim drivewayPad2Offset As Double = 5.0
+                Dim drivewayPad2Offset As Double = DrivewayPad2OffsetDefault
                 Dim OffsetAtStation As Double, ElevationAtStation As Double, CalcOffset As Double, currentOffset As Double = pt.Offset
                 ' Any exception from the target lookup or the drawing leaves the section with no
                 ' slab and raises no error.
