@@ -595,11 +595,11 @@ Partial Public Class formMain
                     ' The grid text is changed before the Tag object. If the Tag update below
                     ' fails, the row still shows the new values in green while the InRoads object
                     ' keeps its old ones.
-                    .SubItems(1).Text = ComboBoxFeatureDefinitionsConverted.Text
-                    .SubItems(1).ForeColor = Color.Green
+                    .SubItems(siPoint.FeatureDefinitions).Text = ComboBoxFeatureDefinitionsConverted.Text
+                    .SubItems(siPoint.FeatureDefinitions).ForeColor = Color.Green
 
-                    .SubItems(2).Text = ComboBoxStyleConstraintNamesConverted.Text
-                    .SubItems(2).ForeColor = Color.Green
+                    .SubItems(siPoint.StyleConstraints).Text = ComboBoxStyleConstraintNamesConverted.Text
+                    .SubItems(siPoint.StyleConstraints).ForeColor = Color.Green
 
                     Try  'LVI.tag contains object from inroads
                         Dim templatePoint As Object = LVI.Tag
@@ -607,8 +607,8 @@ Partial Public Class formMain
                         ' resolved at run time. A Tag that is Nothing or lacks the member throws,
                         ' and that exception is caught per item, so the other selected rows are
                         ' still processed.
-                        templatePoint.featureName = .SubItems(1).Text
-                        templatePoint.styleConstraintName = .SubItems(2).Text
+                        templatePoint.featureName = .SubItems(siPoint.FeatureDefinitions).Text
+                        templatePoint.styleConstraintName = .SubItems(siPoint.StyleConstraints).Text
 
                     Catch ex As Exception
                         ToolStripStatusLabel1.Text = "Failed to update Point Feature Style and/or Style Constraints."
@@ -637,26 +637,26 @@ Partial Public Class formMain
                     LVI.UseItemStyleForSubItems = False 'let individual colors show
                     Try
 
-                        .SubItems(2).Text = ComboBoxMaterialsConverted.Text
-                        .SubItems(2).ForeColor = Color.Green
+                        .SubItems(siComponent.Materials).Text = ComboBoxMaterialsConverted.Text
+                        .SubItems(siComponent.Materials).ForeColor = Color.Green
 
                         Dim templateComponent As Object = LVI.Tag
                         ' Column 0 is never edited here, so this writes back the name the row
                         ' already shows.
-                        templateComponent.name = .SubItems(0).Text
+                        templateComponent.name = .SubItems(siComponent.Name).Text
 
                         ' Only the first end condition target (index 0) is rewritten. Rows whose
                         ' column 1 holds the EndConditionNotDefined marker keep their target text.
-                        If .SubItems(1).Text <> My.Resources.EndConditionNotDefined Then
-                            .SubItems(1).Text = ComboBoxEndConditionTargetConverted.Text
-                            .SubItems(1).ForeColor = Color.Green
-                            templateComponent.EndConditionTarget(0).targetName = .SubItems(1).Text
+                        If .SubItems(siComponent.StyleConstraints).Text <> My.Resources.EndConditionNotDefined Then
+                            .SubItems(siComponent.StyleConstraints).Text = ComboBoxEndConditionTargetConverted.Text
+                            .SubItems(siComponent.StyleConstraints).ForeColor = Color.Green
+                            templateComponent.EndConditionTarget(0).targetName = .SubItems(siComponent.StyleConstraints).Text
                         End If
 
                         ' The material is written to the object last. If the name or target
                         ' assignment throws, the object keeps its old material even though column
                         ' 2 already shows the new one in green.
-                        templateComponent.material = .SubItems(2).Text
+                        templateComponent.material = .SubItems(siComponent.Materials).Text
 
                     Catch ex As Exception
                         ' Any failure in the steps above for this row is reported here, and the
@@ -696,12 +696,12 @@ Partial Public Class formMain
             For Each LVI As ListViewItem In .SelectedItems
 
                 If Trim(ComboBoxPELTELINOriginal.Text) = "" Then
-                    LVI.SubItems(1).Text = "na"
+                    LVI.SubItems(siTarget.FDOTSS2TargetName).Text = "na"
                 Else
-                    LVI.SubItems(1).Text = ComboBoxPELTELINOriginal.Text
+                    LVI.SubItems(siTarget.FDOTSS2TargetName).Text = ComboBoxPELTELINOriginal.Text
                 End If
 
-                LVI.SubItems(2).Text = ComboBoxPELTELINConverted.Text
+                LVI.SubItems(siTarget.FDOTSS3TargetName).Text = ComboBoxPELTELINConverted.Text
 
                 'changes FDOTSS2 alignment to FDOTSS3 alignment style
                 Dim IRDALGObject As Cogo.HorizontalAlignment
@@ -762,14 +762,14 @@ Partial Public Class formMain
                 RuleConvertedCombo.SelectedIndex = 0
 
                 With .SelectedItems(0)
-                    FieldValue = .SubItems(1).Text
+                    FieldValue = .SubItems(siTarget.FDOTSS2TargetName).Text
                     idx = RuleOriginalCombo.Items.IndexOf(FieldValue)
 
                     ' With no match (-1), the first entry stays selected. The converted combo is
                     ' matched only when the original value matched.
                     If idx >= 0 Then
                         RuleOriginalCombo.SelectedIndex = idx
-                        FieldValue = .SubItems(2).Text
+                        FieldValue = .SubItems(siTarget.FDOTSS3TargetName).Text
                         idx = RuleConvertedCombo.Items.IndexOf(FieldValue)
                         If idx > 0 Then
                             RuleConvertedCombo.SelectedIndex = idx
