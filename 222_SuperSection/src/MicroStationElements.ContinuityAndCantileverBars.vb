@@ -166,7 +166,7 @@ Partial Class MicroStationElements
 
             ' centerDif is half the distance between the first two beams. Example: centres 0 and 8
             ' give centerDif = 4, so the bar ends at X = 6.
-            Dim centerDif = Abs(CDbl((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2))
+            Dim centerDif = Abs((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2)
 
             elmPt3.X = BeamList(0).CenterPt.X + centerDif + 2 'radius
 
@@ -219,7 +219,7 @@ Partial Class MicroStationElements
             elmPt3.Y = upperSteelLines(upperSteelLines.Length - 1).Y2 + yOff
 
             'get centerpt of longitudinal bar spacing using beamlist 
-            centerDif = Abs(CDbl((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2))
+            centerDif = Abs((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2)
 
             ' This mirrors the left side, measured back from the last beam toward the one before
             ' it.
@@ -281,7 +281,7 @@ Partial Class MicroStationElements
             elmPt1.X = upperSteelLines(0).X
             elmPt1.Y = upperSteelLines(0).Y + yOff
 
-            Dim centerDif = Abs(CDbl((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2))
+            Dim centerDif = Abs((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2)
 
             elmPt3.X = BeamList(0).CenterPt.X + centerDif + 3
 
@@ -326,7 +326,7 @@ Partial Class MicroStationElements
             elmPt3.Y = upperSteelLines(upperSteelLines.Length - 1).Y2 + yOff
 
             'get centerpt of longitudinal bar spacing using beamlist 
-            centerDif = Abs(CDbl((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2))
+            centerDif = Abs((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2)
 
             elmPt1.X = BeamList(BeamList.Length - 1).CenterPt.X - (centerDif + 3)
 
@@ -373,7 +373,7 @@ Partial Class MicroStationElements
             ' because the first layer moved elmPt1.
             elmPt1.Y = upperSteelLines(0).Y + (yOff * 2)
 
-            centerDif = Abs(CDbl((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2))
+            centerDif = Abs((BeamList(0).CenterPt.X - BeamList(1).CenterPt.X) / 2)
 
             ' The second layer ends exactly at the beam midpoint, with no extra length.
             elmPt3.X = BeamList(0).CenterPt.X + centerDif
@@ -417,7 +417,7 @@ Partial Class MicroStationElements
             elmPt3.Y = upperSteelLines(upperSteelLines.Length - 1).Y2 + (yOff * 2)
 
             'get centerpt of longitudinal bar spacing using beamlist 
-            centerDif = Abs(CDbl((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2))
+            centerDif = Abs((BeamList(BeamList.Length - 1).CenterPt.X - BeamList(BeamList.Length - 2).CenterPt.X) / 2)
 
             ' Mirrors the left second layer: exactly at the midpoint between the last two beams.
             elmPt1.X = BeamList(BeamList.Length - 1).CenterPt.X - (centerDif)
