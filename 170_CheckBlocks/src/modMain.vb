@@ -56,7 +56,7 @@ Module modMain
     ''' These are sub-item positions of a result row: title, block name, expected library, found
     ''' library, description. They match the header SaveData writes.
     ''' </summary>
-    Private Enum cn
+    Private Enum ResultColumn
         Title = 0
         Name = 1
         Missing = 2
@@ -601,10 +601,10 @@ Module modMain
             srBlocks.WriteLine("Block Title,Block Name,Expected Library,Found in Library,Description")
             For Each lvi As ListViewItem In MissingBlocksSignsData
                 ' Exceptions match the block name column, trimmed and uppercased.
-                If Not lstBlockExceptions.Contains(Trim(lvi.SubItems(cn.Name).Text).ToUpper) Then
-                    strLine = lvi.SubItems(cn.Description).Text.Replace(",", " ")
-                    srBlocks.WriteLine(lvi.SubItems(cn.Title).Text & "," & lvi.SubItems(cn.Name).Text & "," _
-                                    & lvi.SubItems(cn.Missing).Text & "," & lvi.SubItems(cn.Found).Text & "," & strLine)
+                If Not lstBlockExceptions.Contains(Trim(lvi.SubItems(ResultColumn.Name).Text).ToUpper) Then
+                    strLine = lvi.SubItems(ResultColumn.Description).Text.Replace(",", " ")
+                    srBlocks.WriteLine(lvi.SubItems(ResultColumn.Title).Text & "," & lvi.SubItems(ResultColumn.Name).Text & "," _
+                                    & lvi.SubItems(ResultColumn.Missing).Text & "," & lvi.SubItems(ResultColumn.Found).Text & "," & strLine)
                     Dim strFileOrignial = Trim(lvi.SubItems(2).Text)
                     Dim strFileFound = Trim(lvi.SubItems(3).Text)
                     ' This collects expected and found library names for the third section. "na"
@@ -619,9 +619,9 @@ Module modMain
             srBlocks.WriteLine("Block Title,Block Name,Expected Library,Found in Library,Description")
             Try
                 For Each lvi As ListViewItem In MissingBlocksLibraryData
-                    strLine = lvi.SubItems(cn.Description).Text.Replace(",", " ")
-                    srBlocks.WriteLine(lvi.SubItems(cn.Title).Text & "," & lvi.SubItems(cn.Name).Text & "," _
-                                   & lvi.SubItems(cn.Missing).Text & "," & lvi.SubItems(cn.Found).Text & "," & strLine)
+                    strLine = lvi.SubItems(ResultColumn.Description).Text.Replace(",", " ")
+                    srBlocks.WriteLine(lvi.SubItems(ResultColumn.Title).Text & "," & lvi.SubItems(ResultColumn.Name).Text & "," _
+                                   & lvi.SubItems(ResultColumn.Missing).Text & "," & lvi.SubItems(ResultColumn.Found).Text & "," & strLine)
                     Dim strFileOrignial = Trim(lvi.SubItems(2).Text)
                     Dim strFileFound = Trim(lvi.SubItems(3).Text)
                     If strFileOrignial <> "" AndAlso Not bList.Contains(strFileOrignial) Then bList.Add(strFileOrignial)
