@@ -1,4 +1,4 @@
-// Members of this assembly's element wrappers that 009_BentleyRalmeNoGeometryModel reads and no file holds: the element a
+// Members of this assembly's element wrappers that the geometry model reads and no file holds: the element a
 // holder's descriptor is, and the symbology proxy that reads and writes an element's symbology. Both reach the host's
 // native element descriptors, so they are declared without bodies as the other native halves (NativeHalves.cs) are.
 using System.Runtime.CompilerServices;
