@@ -1,4 +1,4 @@
-// The graphics engine namespace (Bentley.RalmeNo.Graphics.Engine), which 017_BentleyRalmeNoObjects imports and no part
+// The graphics engine namespace (Bentley.RalmeNo.Graphics.Engine), which the objects engine imports and nothing
 // declares: only the namespace is held here, in the graphics assembly's own namespace tree.
 namespace Bentley.RalmeNo.Graphics.Engine
 {
