@@ -1,4 +1,4 @@
-// Members the display helpers (012_BentleyRalmeNoGraphics: chevrons, linear element drawer) call on the linear
+// Members the display helpers (the graphics library's chevrons and linear element drawer) call on the linear
 // elements: the element as the host geometry library's curve vector and back, and the part between two distances
 // ready to draw. The conversions are the native engine's (bodiless in NativeLinearGeometry's companion below).
 using System;
