@@ -1,4 +1,4 @@
-// The alignment's name and the project loading 001_QuaroLia reads (the other halves its callers need), over the native
+// The alignment's name and the project loading QuaroLia reads (the other halves its callers need), over the native
 // SDK (declared, bodiless, in this assembly's Module1).
 using System.Runtime.CompilerServices;
 using System.Security;
