@@ -1,5 +1,5 @@
-// Stand-in markers for the host's namespaces that 019_BentleyRalmeNoObjectsPresentatio imports and the stand-in did not yet
-// declare (only the namespaces: the types 019 names in them get files of their own).
+// Stand-in markers for the host's namespaces that 019_BentleyRalmeNoObjectsPresentatio imports
+// (only the namespaces: the types 019 names in them get files of their own).
 namespace Bentley.ECObjects.Expressions
 {
     internal static class NamespaceHolder

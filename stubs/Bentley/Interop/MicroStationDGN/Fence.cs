@@ -18,7 +18,7 @@ namespace Bentley.Interop.MicroStationDGN
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		[return: MarshalAs(UnmanagedType.Interface)]
 		Bentley.Interop.MicroStationDGN.Element CreateElement();
-		// Whether a fence is defined, and the elements it holds (added for 194).
+		// Whether a fence is defined, and the elements it holds.
 		bool IsDefined { get; }
 		ElementEnumerator GetContents(bool InsideOnly = false, bool Overlap = false);
 	}
