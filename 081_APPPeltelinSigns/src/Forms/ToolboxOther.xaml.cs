@@ -47,8 +47,8 @@ namespace APP.PeltelinSigns.Forms
         {
             try
             {
-                string l1 = Dralelin.Properties.Settings.Default.userConnectorLayer;
-                string l2a = Dralelin.Properties.Settings.Default.userLabelJigLayer;
+                string connectorLayer = Dralelin.Properties.Settings.Default.userConnectorLayer;
+                string jigLayer = Dralelin.Properties.Settings.Default.userLabelJigLayer;
 
                 // Both lists are cleared first so repeat calls, such as after layers change, do
                 // not add duplicate entries.
@@ -69,13 +69,13 @@ namespace APP.PeltelinSigns.Forms
 
                 // A saved layer missing from the drawing leaves the connector box with no
                 // selection, but the label box falls back to layer "0".
-                if (cbConnectorLayer.Items.Contains(l1))
+                if (cbConnectorLayer.Items.Contains(connectorLayer))
                 {
-                    cbConnectorLayer.Text = l1;
+                    cbConnectorLayer.Text = connectorLayer;
                 }
-                if (cbJigLayer.Items.Contains(l2a))
+                if (cbJigLayer.Items.Contains(jigLayer))
                 {
-                    cbJigLayer.Text = l2a;
+                    cbJigLayer.Text = jigLayer;
                 }
                 else
                 {
