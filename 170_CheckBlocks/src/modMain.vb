@@ -605,8 +605,8 @@ Module modMain
                     strLine = lvi.SubItems(ResultColumn.Description).Text.Replace(",", " ")
                     srBlocks.WriteLine(lvi.SubItems(ResultColumn.Title).Text & "," & lvi.SubItems(ResultColumn.Name).Text & "," _
                                     & lvi.SubItems(ResultColumn.Missing).Text & "," & lvi.SubItems(ResultColumn.Found).Text & "," & strLine)
-                    Dim strFileOrignial = Trim(lvi.SubItems(2).Text)
-                    Dim strFileFound = Trim(lvi.SubItems(3).Text)
+                    Dim strFileOrignial = Trim(lvi.SubItems(ResultColumn.Missing).Text)
+                    Dim strFileFound = Trim(lvi.SubItems(ResultColumn.Found).Text)
                     ' This collects expected and found library names for the third section. "na"
                     ' is excluded because it marks "not found".
                     If strFileOrignial <> "" AndAlso Not bList.Contains(strFileOrignial) Then bList.Add(strFileOrignial)
@@ -622,8 +622,8 @@ Module modMain
                     strLine = lvi.SubItems(ResultColumn.Description).Text.Replace(",", " ")
                     srBlocks.WriteLine(lvi.SubItems(ResultColumn.Title).Text & "," & lvi.SubItems(ResultColumn.Name).Text & "," _
                                    & lvi.SubItems(ResultColumn.Missing).Text & "," & lvi.SubItems(ResultColumn.Found).Text & "," & strLine)
-                    Dim strFileOrignial = Trim(lvi.SubItems(2).Text)
-                    Dim strFileFound = Trim(lvi.SubItems(3).Text)
+                    Dim strFileOrignial = Trim(lvi.SubItems(ResultColumn.Missing).Text)
+                    Dim strFileFound = Trim(lvi.SubItems(ResultColumn.Found).Text)
                     If strFileOrignial <> "" AndAlso Not bList.Contains(strFileOrignial) Then bList.Add(strFileOrignial)
                     If strFileFound <> "na" AndAlso Not bList.Contains(strFileFound) Then bList.Add(strFileFound)
                 Next
