@@ -38,8 +38,8 @@ namespace PlaceBlockGroup
         {
             var msId = element.ID64;
             var id = new ElementId(ref msId);
-            var Tcb = Program.ActiveDgnModel;
-            var docelm = Tcb.FindElementById(id);
+            var activeModel = Program.ActiveDgnModel;
+            var docelm = activeModel.FindElementById(id);
             if (docelm == null)
                 return false;
             var item = new CustomItemHost(docelm, false).GetCustomItem(LibraryName, PayItemName);
@@ -349,8 +349,8 @@ namespace PlaceBlockGroup
 
                     if (AssocUtility.CreateNewProperty(itemType, "Alignment"))
                     {
-                        ModelElementsCollection gtem = Program.ActiveDgnModel.GetGraphicElements();
-                        AssocUtility.UpdateElementsWithNewProperty(itemType, LibraryName, PayItemName, "Alignment", gtem);
+                        ModelElementsCollection graphicElements = Program.ActiveDgnModel.GetGraphicElements();
+                        AssocUtility.UpdateElementsWithNewProperty(itemType, LibraryName, PayItemName, "Alignment", graphicElements);
                     }
 
                 }
@@ -383,8 +383,8 @@ namespace PlaceBlockGroup
             {
                 var msId = element.ID64;
                 var id = new ElementId(ref msId);
-                var Tcb = Program.ActiveDgnModel;
-                var docelm = Tcb.FindElementById(id);
+                var activeModel = Program.ActiveDgnModel;
+                var docelm = activeModel.FindElementById(id);
 
                 ItemType itemType;
                 using (var library = ItemTypeLibrary.FindByName(LibraryName, Program.ActiveDgnFile))
@@ -456,8 +456,8 @@ namespace PlaceBlockGroup
             {
                 var msId = element.ID64;
                 var id = new ElementId(ref msId);
-                var Tcb = Program.ActiveDgnModel;
-                var docelm = Tcb.FindElementById(id);
+                var activeModel = Program.ActiveDgnModel;
+                var docelm = activeModel.FindElementById(id);
 
                 ItemType itemType;
                 using (var library = ItemTypeLibrary.FindByName(LibraryName, Program.ActiveDgnFile))
@@ -611,8 +611,8 @@ namespace PlaceBlockGroup
             {
                 var msId = element.ID64;
                 var id = new ElementId(ref msId);
-                var Tcb = Program.ActiveDgnModel;
-                var docelm = Tcb.FindElementById(id);
+                var activeModel = Program.ActiveDgnModel;
+                var docelm = activeModel.FindElementById(id);
 
                 ItemType itemType;
                 using (var library = ItemTypeLibrary.FindByName(LibraryName, Program.ActiveDgnFile))
