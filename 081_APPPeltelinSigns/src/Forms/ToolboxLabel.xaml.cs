@@ -258,9 +258,9 @@ namespace APP.PeltelinSigns.Forms
             {
                 // The saved names are read before the lists are cleared, because clearing the
                 // items can change the bound Text and with it the setting.
-                string panel = Dralelin.Properties.Settings.Default.userLabelPanelLayer;
-                string post = Dralelin.Properties.Settings.Default.userLabelPostLayer;
-                string count = Dralelin.Properties.Settings.Default.userLabelPostCountLayer;
+                string panelLayer = Dralelin.Properties.Settings.Default.userLabelPanelLayer;
+                string postLayer = Dralelin.Properties.Settings.Default.userLabelPostLayer;
+                string postCountLayer = Dralelin.Properties.Settings.Default.userLabelPostCountLayer;
 
                 cbPanelLayer.Items.Clear();
                 cbPostLayer.Items.Clear();
@@ -277,18 +277,18 @@ namespace APP.PeltelinSigns.Forms
                     cbPostCountLayer.Items.Add(s);
                 }
 
-                if (cbPanelLayer.Items.Contains(panel))
-                    cbPanelLayer.Text = panel;
+                if (cbPanelLayer.Items.Contains(panelLayer))
+                    cbPanelLayer.Text = panelLayer;
                 else
                     cbPanelLayer.Text = "0";
 
-                if (cbPostLayer.Items.Contains(post))
-                    cbPostLayer.Text = post;
+                if (cbPostLayer.Items.Contains(postLayer))
+                    cbPostLayer.Text = postLayer;
                 else
                     cbPostLayer.Text = "0";
 
-                if (cbPostCountLayer.Items.Contains(count))
-                    cbPostCountLayer.Text = count;
+                if (cbPostCountLayer.Items.Contains(postCountLayer))
+                    cbPostCountLayer.Text = postCountLayer;
                 else
                     cbPostCountLayer.Text = "0";
             }
