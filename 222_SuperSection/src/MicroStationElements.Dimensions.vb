@@ -275,7 +275,7 @@ Partial Friend Class MicroStationElements
             Dim labTextEndPt As MicroStationDGN.Point3d
             Dim labelPt As MicroStationDGN.Point3d
             Dim ltrLine As MicroStationDGN.LineElement
-            Dim soba As MicroStationDGN.LineElement
+            Dim shoulderLine As MicroStationDGN.LineElement
             ' The callout stands 1.5 to the right. Its top is slope × 1.5, so a slope of -0.02
             ' puts the top at -0.03, and its bottom is one slab thickness lower. The leader runs
             ' from 0.5 below the bottom to 3 above the top, then 0.5 across.
@@ -293,7 +293,7 @@ Partial Friend Class MicroStationElements
             labTextEndPt.Y = labTextBasePt.Y
 
             ltrLine = oMSApp.CreateLineElement2(Nothing, labTextPt, labTextBasePt)
-            soba = oMSApp.CreateLineElement2(Nothing, labTextBasePt, labTextEndPt)
+            shoulderLine = oMSApp.CreateLineElement2(Nothing, labTextBasePt, labTextEndPt)
 
 
             Dim cellName As String = "Terminator-Arrow"
@@ -324,11 +324,11 @@ Partial Friend Class MicroStationElements
             If Not oDimLevel Is Nothing Then
                 Me.oMSApp.ActiveSettings.Level = oDimLevel
                 ltrLine.Level = oDimLevel
-                soba.Level = oDimLevel
+                shoulderLine.Level = oDimLevel
             End If
 
             Me.oMSApp.ActiveModelReference.AddElement(ltrLine)
-            Me.oMSApp.ActiveModelReference.AddElement(soba)
+            Me.oMSApp.ActiveModelReference.AddElement(shoulderLine)
             'create the text
             Me.oMSApp.ActiveSettings.TextStyle.Justification = MicroStationDGN.MsdTextJustification.msdTextJustificationLeftCenter
             ' The label starts 0.1 past the end of the leader shoulder, at the same height.

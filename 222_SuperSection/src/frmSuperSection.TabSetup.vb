@@ -86,10 +86,10 @@ Partial Public Class frmSuperSection
                 If CDbl(txtDeckWidth.Text) >= 0 Then
                     ' Each curb offset is half the deck width, so a width of 40 gives 20 on the
                     ' left and 20 on the right.
-                    Dim sstest As Double = CDbl(txtDeckWidth.Text) / 2
-                    txtLeftCurb.Text = CStr(sstest)
+                    Dim halfDeckWidth As Double = CDbl(txtDeckWidth.Text) / 2
+                    txtLeftCurb.Text = CStr(halfDeckWidth)
                     txtLeftCurb.Enabled = False
-                    txtRightCurb.Text = CStr(sstest)
+                    txtRightCurb.Text = CStr(halfDeckWidth)
                     txtRightCurb.Enabled = False
                 End If
 
