@@ -674,7 +674,7 @@ namespace Bentley.RalmeNo.UI.Controls
             /// </summary>
             protected virtual void AddControlColumns(TableLayoutPanel container)
             {
-                float minWidth = 110 + 4;
+                float minWidth = TYPEEDITOR_WIDTH + 4;
                 if (null != m_container)
                 {
                     minWidth = Math.Max(minWidth, m_container.ColumnStyles[3].Width);
