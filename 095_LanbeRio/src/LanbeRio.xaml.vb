@@ -687,14 +687,14 @@ dun:
             TextBoxProjectIdXML.Text = PELTELIN_BRIRINIX_Browse.SelectedPath & "\" & "_meta_Info\" & "ProjectID.xml"
         End If
         ' Get project ID info from XML file and load into textboxes
-        ProcessProjectID.ExampleAccessProjectIdData(Me)
+        ProcessProjectID.AccessProjectIdData(Me)
 
         ' Read after the loader fills TextBoxFpid3, so the shared copy holds the newly loaded ID
         ' with dashes removed.
         oTextBoxFpid3 = TextBoxFpid3.Text
         oTextBoxFpid3 = Replace(oTextBoxFpid3, "-", "")
 
-        modProcessProjectIndex.ExampleAccessProjectIndexData(Me)
+        modProcessProjectIndex.AccessProjectIndexData(Me)
     End Sub
 
     ' Place Sheet Index

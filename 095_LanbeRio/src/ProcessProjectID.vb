@@ -4,7 +4,7 @@ Module ProcessProjectID
 
     Private PID As New KeySheetIndexLib.ProjectIdData
 
-    Friend Function ExampleAccessProjectIdData(ByVal win1 As LanbeRio) As String
+    Friend Function AccessProjectIdData(ByVal win1 As LanbeRio) As String
 
         PID = PID.Read(win1.TextBoxProjectIdXML.Text)
 

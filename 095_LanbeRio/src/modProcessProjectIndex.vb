@@ -11,7 +11,7 @@ Module modProcessProjectIndex
     ''' </summary>
     Friend KSD As New KeySheetIndexLib.KeysheetData
 
-    Friend Function ExampleAccessProjectIndexData(ByVal Win1 As LanbeRio) As String
+    Friend Function AccessProjectIndexData(ByVal Win1 As LanbeRio) As String
 
         Dim fPID = Environment.GetEnvironmentVariable("FDOTSS3_Projects")
 
@@ -110,7 +110,7 @@ Module modProcessProjectIndex
         Return root
     End Function
 
-    Friend Sub ExampleWriteProjectIndexData(ByVal Win1 As LanbeRio)
+    Friend Sub WriteProjectIndexData(ByVal Win1 As LanbeRio)
         Dim fi As New IO.FileInfo("Index.txt")
 
 
