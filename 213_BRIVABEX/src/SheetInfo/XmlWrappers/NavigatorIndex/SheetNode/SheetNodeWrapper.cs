@@ -245,9 +245,7 @@ namespace BRIVABEX.SheetInfo.XmlWrappers.NavigatorIndex.SheetNode
 
 		public string GetDigitalSignature()
 		{
-			string result = "";
-			result = GetNodeInnerText("./DigitalSignature");
-			return result;
+			return GetNodeInnerText("./DigitalSignature");
 		}
 
 		public void SetDigitalSignature(string signature)
@@ -257,9 +255,7 @@ namespace BRIVABEX.SheetInfo.XmlWrappers.NavigatorIndex.SheetNode
 
 		public string GetPrintStyle()
 		{
-			string result = "";
-			result = GetNodeInnerText("./PrintStyle");
-			return result;
+			return GetNodeInnerText("./PrintStyle");
 		}
 
 		public void SetPrintStyle(string print_style)
@@ -269,9 +265,7 @@ namespace BRIVABEX.SheetInfo.XmlWrappers.NavigatorIndex.SheetNode
 
 		public string GetEngineeringRecord()
 		{
-			string result = "";
-			result = GetNodeInnerText("./EngineeringRecord");
-			return result;
+			return GetNodeInnerText("./EngineeringRecord");
 		}
 
 		/// <summary>
