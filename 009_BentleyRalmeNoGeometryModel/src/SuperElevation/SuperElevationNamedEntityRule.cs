@@ -1,1033 +1,1748 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
-using System.Linq;
-using System.Xml;
 using Bentley.GeometryNET;
-using Bentley.RalmeNo.Geometry;
-using Bentley.RalmeNo.Geometry.ParametricCell;
-using Bentley.RalmeNo.Geometry.ScalableMesh;
-using Bentley.RalmeNo.LinearGeometry;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
-using Bentley.RalmeNo.Objects.Data;
+using Bentley.RalmeNo.Geometry;
+using Bentley.RalmeNo.LinearGeometry;
+using Bentley.RalmeNo.LinearGeometry.ComplexConstructions;
 using Bentley.RalmeNo.Objects.RuleManagement;
-using Bentley.RalmeNo.TerrainModel;
+using Bentley.RalmeNo.GeometryModel.RoadwayDesigner;
 
 namespace Bentley.RalmeNo.GeometryModel.SuperElevation
 {
-
     /// <summary>
-    /// SuperElevationControlLineNamedEntity Class
+    /// Rule for the dynamically generated edge constrained point and possibly the slope, start 
+    /// and stop distances.  Regenerated everytime the superelevation entity is (re)constructed.  
+    /// This rule maintains a list of SuperElevationTransitionEntity containing the pivot edge, 
+    /// type and distance of a transition point.
     /// </summary>
-    public class SuperElevationControlLineNamedEntity : SuperElevationNamedEntity
+    public class SuperElevationNamedEntityRule : BaseConstrainedPointOwnerRule
     {
-        #region Constructor
         /// <summary>
-        /// Constructor
+        /// Transitions point list
         /// </summary>
-        protected SuperElevationControlLineNamedEntity()
-            : base()
-        { }
+        private IList m_superElevationTransitionEntityList = new ArrayList();
 
         /// <summary>
-        /// Constructor
+        /// Holds constructed superelevation entity
         /// </summary>
-        internal SuperElevationControlLineNamedEntity(Bentley.RalmeNo.Model.CivilModel civilModel,
-            SuperElevationNamedEntity adjacentSuperElevation,
-            Bentley.RalmeNo.Objects.OptionEntry<SuperElevationType> superType,
-            Bentley.RalmeNo.Objects.OptionEntry<Side> side,
-            DistanceEntry insideEdge,
-            DistanceEntry width,
-            SlopeEntry normalCrossSlope,
-            Bentley.RalmeNo.Objects.BoolEntry copyValues,
-            Bentley.RalmeNo.Objects.BoolEntry mirrorAll,
-            Bentley.RalmeNo.Objects.BoolEntry excludeNormalCrown,
-            SlopeEntry normalCrown,
-            SlopeEntry maxCrossSlope,
-            LinearEntity2dInPlan reference)
-            : base()
+        protected IObjectHolder m_targetSuperElevationHolder = new ObjectHolder();
+
+        /// <summary>
+        /// The superelevation transition entity by station
+        /// </summary>
+        SortedList<double, SuperElevationTransitionEntity> m_sortedTransitionEntityList;
+
+        /// <summary>
+        /// The superelevation transition entity by station
+        /// </summary>
+        List<SuperElevationTransitionEntity> m_sortedTransitionEntityCleanList;
+
+        /// <summary>
+        /// The curve information list
+        /// </summary>
+        List<SuperElevationHelpers.CurveInfo> m_curveSets;
+
+        /// <summary>
+        /// Cached reference
+        /// </summary>
+        private SuperElevationNamedEntity m_superElevationNamedEntity;
+
+        /// <summary>
+        /// Which type of super elevation this is
+        /// </summary>
+        private OptionEntry<SuperElevationType> m_superType = new OptionEntry<SuperElevationType>(SuperElevationType.Primary);
+
+        /// <summary>
+        /// Which side of the horizontal we are on
+        /// </summary>
+        private OptionEntry<Side> m_side = new OptionEntry<Side>(Side.Left);
+
+        protected SuperElevationNamedEntityRule()
         {
-            // The entity owns its rule through the holder. The rule reads the adjacent section and
-            // its slope entries by reference tag.
-            this.m_superElevationNamedEntityRuleHolder.ObjectReference =
-               new Bentley.RalmeNo.GeometryModel.SuperElevation.SuperElevationControlLineNamedEntityRule(civilModel,
-                   adjacentSuperElevation, superType, side, insideEdge, width, normalCrossSlope, copyValues, mirrorAll, excludeNormalCrown, normalCrown, maxCrossSlope, reference);
         }
-        #endregion
 
-        #region Methods
-        /// <summary>
-        /// Create SuperElevationNamedEntity. 
-        /// </summary>
-        internal static SuperElevationControlLineNamedEntity CreateControlLine()
+        internal static SuperElevationNamedEntityRule Create()
         {
-            return new SuperElevationControlLineNamedEntity();
+            return new SuperElevationNamedEntityRule();
         }
-        #endregion
 
-        #region Properties
+        internal SuperElevationNamedEntityRule(CivilModel civilModel,
+                                               OptionEntry<SuperElevationType> superType,
+                                               OptionEntry<Side> side,
+                                               DistanceEntry insideEdgeOffset,
+                                               DistanceEntry width,
+                                               DistanceAlongEntry startDistance,
+                                               DistanceAlongEntry stopDistance,
+                                               SlopeEntry normalCrossSlope,
+                                               LinearEntity2dInPlan reference)
+            : base(civilModel)
+        {
+            m_superType = superType;
+            m_side = side;
+
+            if (insideEdgeOffset != null)
+            {
+                AddEntry((uint)ReferenceTag.ReferenceInsideOffsetEntry, insideEdgeOffset);
+            }
+
+            if (width != null)
+            {
+                AddEntry((uint)ReferenceTag.ReferenceWidthEntry, width);
+            }
+
+            if (startDistance != null)
+            {
+                AddEntry((uint)ReferenceTag.ReferenceStartDistanceEntry, startDistance);
+            }
+
+            if (stopDistance != null)
+            {
+                AddEntry((uint)ReferenceTag.ReferenceStopDistanceEntry, stopDistance);
+            }
+
+            if (normalCrossSlope != null)
+            {
+                AddEntry((uint)ReferenceTag.ReferenceNormalCrossSlopeEntry, normalCrossSlope);
+            }
+
+            // If the reference is null they do not have a 2d view and thus
+            // being in Plan based cant work
+            if (reference?.GeometricSpace is PlanSpace)
+            {
+                // Constrained points are added only when the reference lies in plan space; a null
+                // reference skips them, while the distance entries above are still stored.
+                if (startDistance != null)
+                {
+                    LinearPoint mapPoint = reference.BaseGeometry.GetPointAtDistanceOffset(startDistance.Value, 0.0);
+                    DPoint3d xyz = mapPoint.Coordinates;
+
+                    AddConstrainedPoint((int)TargetTag.ConstrainedStartPoint, reference, xyz, startDistance.Parameter);
+                }
+
+                if (stopDistance != null)
+                {
+                    LinearPoint mapPoint = reference.BaseGeometry.GetPointAtDistanceOffset(stopDistance.Value, 0.0);
+                    DPoint3d xyz = mapPoint.Coordinates;
+
+                    AddConstrainedPoint((int)TargetTag.ConstrainedStopPoint, reference, xyz, stopDistance.Parameter);
+                }
+            }
+
+            // Starts with an empty transition list; points are added later through
+            // AddSuperTransition.
+            m_superElevationTransitionEntityList = new ArrayList();
+        }
+
         /// <summary>
-        /// Get the named control line rule of this named entity.
+        /// The linear element this condition is based (in plan) 
         /// </summary>
-        public SuperElevationControlLineNamedEntityRule ControlLineRule
+        public LinearEntity2dInPlan BaseHorizontal
         {
             get
             {
-                return this.m_superElevationNamedEntityRuleHolder.ObjectReference as
-                    SuperElevationControlLineNamedEntityRule;
-            }
-        }
-
-        #endregion
-
-        public bool AddTransitions()
-        {
-            SuperElevationControlLineNamedEntityRule rule = this.ControlLineRule;
-            if (rule != null)
-                return (rule.AddTransitions());
-            else
-                return false;
-        }
-
-    }
-
-    /// <summary>
-    /// SuperElevationControlLineNamedEntityRule Class
-    /// </summary>
-    public class SuperElevationControlLineNamedEntityRule : SuperElevationNamedEntityRule
-    {
-        #region Reference Tag Enumeration
-
-        /// <summary>
-        /// This enumeration represents all the reference tags a SuperElevationControlLine.
-        /// </summary>
-        private enum ReferenceTag : int
-        {
-            /// <summary>
-            /// These tag values identify the stored entries. Changing them breaks entries that were
-            /// already saved. The same numbers are reused by the shoulder rule in its own
-            /// enumeration.
-            /// </summary>
-            RefereneNormalCrownEntry = 11,
-            ReferenceMaxCrossSlopeEntry = 12,
-            ReferenceAdjacentSuperElevation = 13
-        };
-        #endregion
-
-        #region Member Variables
-        private Bentley.RalmeNo.Objects.BoolEntry m_copyValues = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        private Bentley.RalmeNo.Objects.BoolEntry m_mirrorAll = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        private Bentley.RalmeNo.Objects.BoolEntry m_excludeNormalCrown = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        #endregion
-
-        #region Constructor
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        protected SuperElevationControlLineNamedEntityRule()
-            : base()
-        { }
-
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        internal SuperElevationControlLineNamedEntityRule(Bentley.RalmeNo.Model.CivilModel civilModel,
-            SuperElevationNamedEntity adjacentSuperElevation,
-            Bentley.RalmeNo.Objects.OptionEntry<SuperElevationType> superType,
-            Bentley.RalmeNo.Objects.OptionEntry<Side> side,
-            DistanceEntry insideEdge,
-            DistanceEntry width,
-            SlopeEntry normalCrossSlope,
-            Bentley.RalmeNo.Objects.BoolEntry copyValues,
-            Bentley.RalmeNo.Objects.BoolEntry mirrorAll,
-            Bentley.RalmeNo.Objects.BoolEntry excludeNormalCrown,
-            SlopeEntry normalCrown,
-            SlopeEntry maxCrossSlope,
-            LinearEntity2dInPlan reference)
-            : base(civilModel, superType, side, insideEdge,
-            width, null, null, normalCrossSlope, reference)
-        {
-            this.m_copyValues = copyValues;
-            this.m_mirrorAll = mirrorAll;
-            this.m_excludeNormalCrown = excludeNormalCrown;
-            // The adjacent section is a mandatory reference, so this rule depends on it and is
-            // re-evaluated when it changes. A null one leaves AddTransitions returning false.
-            if (adjacentSuperElevation != null)
-                this.AddMandatoryReferenceEntity((uint)ReferenceTag.ReferenceAdjacentSuperElevation, adjacentSuperElevation);
-            if (normalCrown != null)
-                this.AddEntry((uint)ReferenceTag.RefereneNormalCrownEntry, normalCrown);
-
-            if (maxCrossSlope != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceMaxCrossSlopeEntry, maxCrossSlope);
-        }
-        #endregion
-
-        #region Methods
-        /// <summary>
-        /// Create SuperElevationControlLineNamedEntity. 
-        /// </summary>
-        internal static SuperElevationControlLineNamedEntityRule CreateControlLine()
-        {
-            return new SuperElevationControlLineNamedEntityRule();
-        }
-        #endregion
-
-
-        #region Properties
-
-        public SlopeEntry RefereneNormalCrownEntry
-        {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.RefereneNormalCrownEntry); }
-        }
-
-        public SlopeEntry ReferenceMaxCrossSlopeEntry
-        {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.ReferenceMaxCrossSlopeEntry); }
-        }
-
-        public SuperElevationNamedEntity ReferenceAdjacentSuperElevation
-        {
-            get { return GetReferenceEntity<SuperElevationNamedEntity>((uint)ReferenceTag.ReferenceAdjacentSuperElevation); }
-        }
-
-        /// <summary>
-        /// Get the target control line.
-        /// </summary>
-        public SuperElevationControlLineNamedEntity TargetSuperElevationControlLine
-        {
-            get { return this.m_targetSuperElevationHolder.ObjectReference as SuperElevationControlLineNamedEntity; }
-        }
-
-        public bool CopyValues
-        {
-            get { return this.m_copyValues.Value; }
-            set { this.m_copyValues.Value = value; }
-        }
-
-        public bool MirrorAll
-        {
-            get { return this.m_mirrorAll.Value; }
-            set { this.m_mirrorAll.Value = value; }
-        }
-
-        public bool ExcludeNormalCrown
-        {
-            get { return this.m_excludeNormalCrown.Value; }
-            set { this.m_excludeNormalCrown.Value = value; }
-        }
-
-        #endregion
-        #region Overrides
-
-        /// <summary>
-        /// This method is overridden to process the name entity rule.
-        /// </summary>
-        /// <param name="objectSpace"> the IObjectTracker where all M Objects live </param>
-        /// <param name="changeEvents"> the change events to which the rule must respond </param>
-        /// <param name="info"> DependencyCycleInfo </param>
-        protected override Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport Evaluate(
-            Bentley.RalmeNo.Objects.IObjectTracker objectSpace,
-            IEnumerable<Bentley.RalmeNo.Objects.ObjectChangeInfo> changeEvents,
-            Bentley.RalmeNo.Objects.DependencyCycleInfo info)
-        {
-            try
-            {
-                if (objectSpace != null && changeEvents != null)
+                if (TargetSuperElevation == null)
                 {
-                    // The target is written back only when transitions were rebuilt. The base
-                    // evaluation still runs in both cases.
-                    if (AddTransitions() == true)
-                        objectSpace.PersistChanges(this);
-
-                    return base.Evaluate(objectSpace, changeEvents, info);
+                    return null;
                 }
-                else
-                {
-                    // Return the default no change required report.
-                    Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                        new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(
-                        RuleProcessingStatus.Accepted);
-                    return report;
-                }
+                return TargetSuperElevation.BaseHorizontal;
             }
-            catch (Exception exc)
-            {
-                Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Error, exc.Source, exc.Message);
-                return report;
-            }
-
         }
-        #endregion
-        public bool AddTransitions()
+
+        /// <summary>
+        /// The linear element this condition is based (in plan) 
+        /// </summary>
+        public LinearEntity2d BaseHorizontal2d
         {
-            SuperElevationControlLineNamedEntity targetSuperElevation = this.TargetSuperElevationControlLine;
-            SuperElevationNamedEntity adjacentElevation = this.ReferenceAdjacentSuperElevation;
-            SlopeEntry refereneNormalCrownEntry = this.RefereneNormalCrownEntry;
-            SlopeEntry referenceMaxCrossSlopeEntry = this.ReferenceMaxCrossSlopeEntry;
-            // The normal crown entry and the adjacent section are the only preconditions here. A
-            // null target or a null max slope is checked separately below, and either one makes
-            // the method return false without changes.
-            if (adjacentElevation == null || refereneNormalCrownEntry == null)
-                return false;
-            DistanceAlongEntry startDistance = DistanceAlongEntry.CreateForUI(adjacentElevation.AdjustedStartDistance);
-            DistanceAlongEntry endDistance = DistanceAlongEntry.CreateForUI(adjacentElevation.AdjustedEndDistance);
-            startDistance.Format = 4;
-            endDistance.Format = 4;
-            PivotEdgeType pivotEdgeType = PivotEdgeType.LeftEdge;
-            // With mirroring on, the pivot follows the adjacent section's side. Without it, the
-            // pivot follows this control line's side.
-            if (!MirrorAll)
+            get
             {
-                if (this.SideOfCenterlineEntry.Value == Side.Right)
+                if (TargetSuperElevation == null)
                 {
-                    pivotEdgeType = PivotEdgeType.RightEdge;
+                    return null;
                 }
+                return TargetSuperElevation.BaseHorizontal2d;
             }
-            else
+        }
+
+
+        /// <summary>
+        /// The linear element this condition is based (in plan) 
+        /// </summary>
+        public LinearEntity2dInPlan PartialHorizontal
+        {
+            get
             {
-                if (adjacentElevation.SideOfCenterline == Side.Right)
+                if (TargetSuperElevation == null)
                 {
-                    pivotEdgeType = PivotEdgeType.RightEdge;
+                    return null;
                 }
+                return TargetSuperElevation.PartialHorizontal;
             }
-            double crossSlope = refereneNormalCrownEntry.Value;
-            // A mirrored control line flips the sign of the normal crown for its start and end
-            // points, unless normal crowns are excluded. For example, -0.02 becomes 0.02.
-            if (MirrorAll && !ExcludeNormalCrown)
+        }
+
+        /// <summary>
+        /// The inside edge offset
+        /// </summary>
+        public DistanceEntry ReferenceInsideEdgeOffsetEntry
+        {
+            get
             {
-                crossSlope *= -1;
+                return (DistanceEntry)GetEntry((uint)ReferenceTag.ReferenceInsideOffsetEntry);
             }
+        }
 
-            if (targetSuperElevation != null && adjacentElevation != null && refereneNormalCrownEntry != null && referenceMaxCrossSlopeEntry != null)
+        /// <summary>
+        /// The width
+        /// </summary>
+        public DistanceEntry ReferenceWidthEntry
+        {
+            get
             {
-                targetSuperElevation.RemoveSuperTransitions();
-                SuperElevationTransitionEntity transition;
-                // When values are copied, no start or end normal-crown point is added, and every
-                // transition of the adjacent section is taken as is. When values are not copied,
-                // only the transitions in the range are used, and their slopes are replaced by
-                // this line's own values.
-                if (!CopyValues)
-                    transition = targetSuperElevation.AddSuperTransition(startDistance, SlopeEntry.CreateForUI(crossSlope), 
-                        new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                    new OptionEntry<SuperElevationTransitionType>(SuperElevationTransitionType.Linear),
-                    new OptionEntry<RDSuperPointType>(RDSuperPointType.NormalCrown), 0.0, false);
+                return (DistanceEntry)GetEntry((uint)ReferenceTag.ReferenceWidthEntry);
+            }
+        }
 
-                adjacentElevation.ParentSuperElevationSection.BeginCompute(true);
-                List<SuperElevationTransitionEntity> adjacentTransitions;
-                if (CopyValues)
-                    adjacentTransitions = adjacentElevation.GetAllTransitions(adjacentElevation.AdjustedStartDistance, adjacentElevation.AdjustedEndDistance);
-                else
-                    adjacentTransitions = adjacentElevation.GetTransitions(adjacentElevation.AdjustedStartDistance, adjacentElevation.AdjustedEndDistance);
-                foreach (SuperElevationTransitionEntity t in adjacentTransitions)
+        /// <summary>
+        /// The start distance of this normal crown
+        /// </summary>
+        public DistanceAlongEntry ReferenceStartDistanceEntry
+        {
+            get
+            {
+                return (DistanceAlongEntry)GetEntry((uint)ReferenceTag.ReferenceStartDistanceEntry);
+            }
+        }
+
+        /// <summary>
+        /// The stop distance of this normal crown
+        /// </summary>
+        public DistanceAlongEntry ReferenceStopDistanceEntry
+        {
+            get
+            {
+                return (DistanceAlongEntry)GetEntry((uint)ReferenceTag.ReferenceStopDistanceEntry);
+            }
+        }
+
+        /// <summary>
+        /// The normal crown cross slope
+        /// </summary>
+        public SlopeEntry ReferenceNormalCrossSlope
+        {
+            get
+            {
+                return (SlopeEntry)GetEntry((uint)ReferenceTag.ReferenceNormalCrossSlopeEntry);
+            }
+        }
+
+        public SuperElevationNamedEntity TargetSuperElevation
+        {
+            get
+            {
+                if (m_superElevationNamedEntity == null)
                 {
-                    SlopeEntry slopeEntry = SlopeEntry.CreateForUI(t.CrossSlope);
-                    bool excludeTrans = false;
-                    if (!CopyValues)
+                    // The entity is cached after the first non-null lookup, so later changes to
+                    // the holder are not seen through this property.
+                    m_superElevationNamedEntity = m_targetSuperElevationHolder.ObjectReference as SuperElevationNamedEntity;
+                }
+                return m_superElevationNamedEntity;
+            }
+        }
+
+        /// <summary>
+        /// From the StartDistanceEntry
+        /// </summary>
+        public double AdjustedStartDistance
+        {
+            get
+            {
+                // A stored start distance wins over the section start; with neither set, the NaN
+                // from the section start is returned.
+                if (ReferenceStartDistanceEntry != null)
+                {
+                    return ReferenceStartDistanceEntry.Value;
+                }
+
+                return AdjustedSectionStartDistance;
+            }
+        }
+
+        /// <summary>
+        /// From the StartDistanceEntry
+        /// </summary>
+        public double StartDistance
+        {
+            get
+            {
+                // Throws when there is no target superelevation, because BaseHorizontal2d is then
+                // null.
+                return BaseHorizontal2d.AdjustDistanceAlongBaseToDistanceAlongExtended(AdjustedStartDistance);
+            }
+        }
+
+        /// <summary>
+        /// From the StopDistanceEntry
+        /// </summary>
+        public double AdjustedEndDistance
+        {
+            get
+            {
+                if (ReferenceStopDistanceEntry != null)
+                {
+                    return ReferenceStopDistanceEntry.Value;
+                }
+
+                return AdjustedSectionEndDistance;
+            }
+        }
+
+        /// <summary>
+        /// From the StopDistanceEntry
+        /// </summary>
+        public double EndDistance
+        {
+            get
+            {
+                return BaseHorizontal2d.AdjustDistanceAlongBaseToDistanceAlongExtended(AdjustedEndDistance);
+            }
+        }
+
+        /// <summary>
+        /// From the parent SuperElevationSectionRule
+        /// </summary>
+        public double AdjustedSectionStartDistance
+        {
+            get
+            {
+                if (TargetSuperElevation == null)
+                {
+                    return double.NaN;
+                }
+                return TargetSuperElevation.AdjustedSectionStartDistance;
+            }
+        }
+
+        /// <summary>
+        /// The from ParentSuperElevationSectionRule
+        /// </summary>
+        public double SectionStartDistance
+        {
+            get
+            {
+                if (TargetSuperElevation == null)
+                {
+                    return double.NaN;
+                }
+                return TargetSuperElevation.SectionStartDistance;
+            }
+        }
+
+        /// <summary>
+        /// From the parent SuperElevationSectionRule
+        /// </summary>
+        public double AdjustedSectionEndDistance
+        {
+            get
+            {
+                if (TargetSuperElevation == null)
+                {
+                    return double.NaN;
+                }
+                return TargetSuperElevation.AdjustedSectionEndDistance;
+            }
+        }
+
+        /// <summary>
+        /// From the parent SuperElevationSectionRule
+        /// </summary>
+        public double SectionEndDistance
+        {
+            get
+            {
+                if (TargetSuperElevation == null)
+                {
+                    return double.NaN;
+                }
+                return TargetSuperElevation.SectionEndDistance;
+            }
+        }
+
+        /// <summary>
+        /// The super transition points
+        /// </summary>
+        public IList SuperTransitions
+        {
+            get
+            {
+                return SuperElevationTransitionEntityList;
+            }
+        }
+
+        /// <summary>
+        /// The super transition points in sorted order
+        /// </summary>
+        public IList<SuperElevationTransitionEntity> SuperTransitionsSortedList
+        {
+            get
+            {
+                // Without a parent section the cached list is returned as is, even if empty, and
+                // it is not rebuilt from SuperTransitions.
+                if (TargetSuperElevation.ParentSuperElevationSection == null)
+                {
+                    if (m_sortedTransitionEntityList == null)
                     {
-                        if (t.RDPointType == RDSuperPointType.FullSuper)
-                        {
-                            // A positive full super takes the absolute value of the max slope, a
-                            // negative one takes its negated absolute value, and a zero one takes
-                            // the max slope exactly as stored.
-                            slopeEntry.Value = (t.CrossSlope > 0.0) ? Math.Abs(referenceMaxCrossSlopeEntry.Value)
-                                : (t.CrossSlope < 0.0) ? -Math.Abs(referenceMaxCrossSlopeEntry.Value) : referenceMaxCrossSlopeEntry.Value;
-                        }
-                        else if(t.RDPointType == RDSuperPointType.NormalCrown)
-                        {
-                            slopeEntry.Value = refereneNormalCrownEntry.Value;
-                        }
+                        m_sortedTransitionEntityList = new SortedList<double, SuperElevationTransitionEntity>();
                     }
 
-                    // Excluded normal crowns are still added, but they are tied by a distance
-                    // offset of zero instead of a mirrored slope.
-                    if (ExcludeNormalCrown)
-                    {
-                        if(t.RDPointType == RDSuperPointType.NormalCrown)
-                        {
-                            excludeTrans = true;
-                        }
-                    }
-                    transition = targetSuperElevation.AddSuperTransition(t.DistanceEntry.DeepCopy() as DistanceAlongEntry, slopeEntry, new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                    new OptionEntry<SuperElevationTransitionType>(t.Type),
-                    new OptionEntry<RDSuperPointType>(t.RDPointType), t.NonLinearCurveLength, false);
-
-                    if(transition != null)
-                    {
-                        // Each new point is tied to its source transition t. Mirrored points
-                        // follow t's slope, and the others follow t's station with a zero offset,
-                        // so edits to the adjacent section carry over when the model is
-                        // recomputed.
-                        if (MirrorAll && !excludeTrans)
-                            transition.SetSlopeConstraint(new OptionEntry<SuperElevationSlopeConstraintType>(SuperElevationSlopeConstraintType.MirrorCrossSlope), 
-                                null, t, null);
-                        else
-                            transition.SetDistanceConstraint(new OptionEntry<SuperElevationDistanceConstraintType>(SuperElevationDistanceConstraintType.DistanceOffset), 
-                                t, null, DoubleEntry.CreateForUI(0.0));
-                    }
-
+                    return m_sortedTransitionEntityList.Values;
                 }
 
-                if(!CopyValues)
-                    targetSuperElevation.AddSuperTransition(endDistance, SlopeEntry.CreateForUI(crossSlope), new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                        new OptionEntry<SuperElevationTransitionType>(SuperElevationTransitionType.Linear),
-                        new OptionEntry<RDSuperPointType>(RDSuperPointType.NormalCrown), 0.0, false);
+                // Each BeginCompute here is paired with the EndCompute below; an exception while
+                // rebuilding leaves the section without its EndCompute.
+                TargetSuperElevation.ParentSuperElevationSection.BeginCompute(true);
 
-                adjacentElevation.ParentSuperElevationSection.EndCompute();
+                if (m_sortedTransitionEntityList == null)
+                {
+                    m_sortedTransitionEntityList = new SortedList<double, SuperElevationTransitionEntity>();
+                }
 
-                return true;
+                if (SuperTransitions != null)
+                {
+                    // The sorted cache is rebuilt only when its count differs from
+                    // SuperTransitions or its first entry is no longer valid; a change that keeps
+                    // the count and leaves the first entry valid returns the old order.
+                    if (m_sortedTransitionEntityList.Count != SuperTransitions.Count ||
+                        (m_sortedTransitionEntityList.Count > 0 && m_sortedTransitionEntityList.Values[0].IsValid() == false))
+                    {
+                        m_sortedTransitionEntityList = new SortedList<double, SuperElevationTransitionEntity>();
+
+                        foreach (SuperElevationTransitionEntity transition in SuperTransitions)
+                        {
+                            // Invalid transitions are left out, so this list can hold fewer items
+                            // than SuperTransitions; the count check above then rebuilds the cache
+                            // on every read while any transition is invalid.
+                            if (transition.IsValid())
+                            {
+                                double sortDist = transition.Distance;
+                                while (m_sortedTransitionEntityList.ContainsKey(sortDist) == true)
+                                {
+                                    // Stops the nudge loop when the same transition is already
+                                    // stored under this key, so a transition that appears twice in
+                                    // SuperTransitions is added only once.
+                                    if (m_sortedTransitionEntityList[sortDist] == transition)
+                                    {
+                                        // Else weird stuff can happen
+                                        break;
+                                    }
+                                    // Nudging the key by 1e-7 keeps two transitions at the same
+                                    // distance as separate entries, since SortedList rejects
+                                    // duplicate keys; e.g. two points at 100.0 are stored under
+                                    // 100.0 and 100.0000001, so both stay in the list in insertion
+                                    // order.
+                                    sortDist += 0.0000001;
+                                }
+
+                                if (m_sortedTransitionEntityList.ContainsKey(sortDist) == false)
+                                {
+                                    m_sortedTransitionEntityList.Add(sortDist, transition);
+                                }
+                            }
+                        }
+                    }
+                }
+
+                TargetSuperElevation.ParentSuperElevationSection.EndCompute();
+                return m_sortedTransitionEntityList.Values;
+            }
+        }
+
+        /// <summary>
+        /// The super transition points in sorted order
+        /// </summary>
+        public List<SuperElevationTransitionEntity> SuperTransitionsSortedCleanList
+        {
+            get
+            {
+                if (m_sortedTransitionEntityCleanList == null)
+                {
+                    m_sortedTransitionEntityCleanList = new List<SuperElevationTransitionEntity>();
+                }
+
+                if (SuperTransitions != null)
+                {
+                    // The clean list is rebuilt only when it is empty while transitions exist, or
+                    // when its first entry's adjusted distance has become NaN; otherwise the
+                    // cached clean list is returned even if transitions were added since.
+                    if ((m_sortedTransitionEntityCleanList.Count == 0 && SuperTransitions.Count > 0) ||
+                        (m_sortedTransitionEntityCleanList.Count > 0 && double.IsNaN(m_sortedTransitionEntityCleanList[0].AdjustedDistance)))
+                    {
+                        m_sortedTransitionEntityCleanList = GetCleanTransitionList();
+                    }
+                }
+
+                return m_sortedTransitionEntityCleanList;
+            }
+        }
+
+        /// <summary>
+        /// The curve information list
+        /// </summary>
+        public List<SuperElevationHelpers.CurveInfo> CurveInfo
+        {
+            get
+            {
+                // Computed once and cached until EvaluateTarget clears it after a change.
+                if (m_curveSets == null)
+                {
+                    m_curveSets = GetCurveInfo();
+                }
+
+                return m_curveSets;
+            }
+        }
+
+        /// <summary>
+        /// Which type of super elevation this is
+        /// </summary>
+        public OptionEntry<SuperElevationType> SuperType
+        {
+            get
+            {
+                return m_superType;
+            }
+            set
+            {
+                m_superType = value;
+            }
+        }
+
+        /// <summary>
+        /// Which side of the horizontal we are on
+        /// </summary>
+        public OptionEntry<Side> SideOfCenterlineEntry
+        {
+            get
+            {
+                return m_side;
+            }
+            set
+            {
+                m_side = value;
+            }
+        }
+
+        /// <summary>
+        /// The inside offset signed to one horizontal or the other
+        /// </summary>
+        public double InsideEdgeOffset
+        {
+            get
+            {
+                // Left-side offsets are negative; e.g. an inside offset of 3.6 on the left gives
+                // -3.6. NaN is returned when the entry or side is missing.
+                if (ReferenceInsideEdgeOffsetEntry != null && SideOfCenterlineEntry != null)
+                {
+                    if (SideOfCenterlineEntry.Value == Side.Left)
+                    {
+                        return ReferenceInsideEdgeOffsetEntry.Value * -1;
+                    }
+                    return ReferenceInsideEdgeOffsetEntry.Value;
+                }
+                return double.NaN;
+            }
+        }
+
+        /// <summary>
+        /// The outside offset signed to one horizontal or the other
+        /// </summary>
+        public double OutsideEdgeOffset
+        {
+            get
+            {
+                if (ReferenceInsideEdgeOffsetEntry != null && ReferenceWidthEntry != null && SideOfCenterlineEntry != null)
+                {
+                    if (SideOfCenterlineEntry.Value == Side.Left)
+                    {
+                        // The outside edge is inside offset plus width with the same sign; e.g.
+                        // 3.6 and 3.65 on the left give -7.25.
+                        return (ReferenceInsideEdgeOffsetEntry.Value + ReferenceWidthEntry.Value) * -1;
+                    }
+                    return ReferenceInsideEdgeOffsetEntry.Value + ReferenceWidthEntry.Value;
+                }
+                return double.NaN;
+            }
+        }
+
+        public double Width
+        {
+            get
+            {
+                if (ReferenceWidthEntry != null)
+                {
+                    return ReferenceWidthEntry.Value;
+                }
+                return double.NaN;
+            }
+        }
+
+        #region public helpers	
+        /// <summary>
+        /// Add a Superelevation Point
+        /// </summary>
+        public SuperElevationTransitionEntity AddSuperTransition(DistanceAlongEntry distanceAlongEntry,
+                                                                 SlopeEntry slopeEntry,
+                                                                 OptionEntry<PivotEdgeType> pivotEdge,
+                                                                 OptionEntry<SuperElevationTransitionType> transitionType,
+                                                                 OptionEntry<RDSuperPointType> pointType,
+                                                                 double nonLinearCurveLength,
+                                                                 bool fromEngine)
+        {
+            SuperElevationTransitionEntity transitionEntity = new SuperElevationTransitionEntity(CivilModel, distanceAlongEntry, slopeEntry, pivotEdge, transitionType, pointType, nonLinearCurveLength, BaseHorizontal);
+            int addHere = 0;
+
+            IList<SuperElevationTransitionEntity> sortedTransitionList = SuperTransitionsSortedList;
+            int sortedTransitionCount = sortedTransitionList.Count;
+            // BeginCompute is called only when at least one transition exists, because the section
+            // is reached through the first one; EndCompute below uses the same count.
+            if (sortedTransitionCount > 0)
+            {
+                sortedTransitionList[0].ParentSuperElevationSection.BeginCompute(true);
+            }
+
+            foreach (SuperElevationTransitionEntity transition in sortedTransitionList)
+            {
+                // The new point goes after every existing point at a smaller or nearly equal
+                // distance, so a point added at an existing distance lands after the ones already
+                // there.
+                if (transitionEntity.DistanceEntry.Value <= transition.DistanceEntry.Value &&
+                    ComparisonHelpers.DistancesNearEqual(transitionEntity.DistanceEntry.Value, transition.DistanceEntry.Value) == false)
+                {
+                    break;
+                }
+                addHere++;
+            }
+
+            // The insertion index is counted over the sorted valid transitions but applied to the
+            // unsorted list, so invalid or reordered entries can shift where the point lands.
+            SuperElevationTransitionEntityList.Insert(addHere, transitionEntity);
+
+            // Only points that come from the engine store their rule data when they are added.
+            if (fromEngine == true)
+            {
+                transitionEntity.StoreRuleData();
+            }
+
+            if (sortedTransitionCount > 0)
+            {
+                sortedTransitionList[0].ParentSuperElevationSection.EndCompute();
+            }
+
+            return transitionEntity;
+        }
+
+        /// <summary>
+        /// Add a Superelevation Point
+        /// </summary>
+        public SuperElevationTransitionEntity AddSuperTransitionNeedsAdjusting(DistanceAlongEntry distanceAlongEntry,
+                                                                               SlopeEntry slopeEntry,
+                                                                               OptionEntry<PivotEdgeType> pivotEdge,
+                                                                               OptionEntry<SuperElevationTransitionType> transitionType,
+                                                                               OptionEntry<RDSuperPointType> pointType,
+                                                                               double nonLinearCurveLength,
+                                                                               bool fromEngine,
+                                                                               LinearEntity2dInPlan reference)
+        {
+            // Changes the caller's entry in place, converting the distance to the base before the
+            // entity is built from it.
+            distanceAlongEntry.Value = BaseHorizontal2d.AdjustDistanceAlongThisToDistanceAlongBase(distanceAlongEntry.Value);
+
+            SuperElevationTransitionEntity transitionEntity = new SuperElevationTransitionEntity(CivilModel, distanceAlongEntry, slopeEntry, pivotEdge, transitionType, pointType, nonLinearCurveLength, reference);
+            int addHere = 0;
+
+            // Same placement rule as AddSuperTransition, but without the BeginCompute and
+            // EndCompute bracket.
+            foreach (SuperElevationTransitionEntity transition in SuperTransitionsSortedList)
+            {
+                if (transitionEntity.DistanceEntry.Value <= transition.DistanceEntry.Value &&
+                    ComparisonHelpers.DistancesNearEqual(transitionEntity.DistanceEntry.Value, transition.DistanceEntry.Value) == false)
+                {
+                    break;
+                }
+
+                addHere++;
+            }
+
+            SuperElevationTransitionEntityList.Insert(addHere, transitionEntity);
+
+            if (fromEngine == true)
+            {
+                transitionEntity.StoreRuleData();
+            }
+
+            return transitionEntity;
+        }
+
+        /// <summary>
+        /// Get adjacent superelevations if any based on the distance
+        /// </summary>
+        public void GetAdjacentSuperelevation(double distance, ref SuperElevationNamedEntity leftAdjSuper, ref SuperElevationNamedEntity rightAdjSuper)
+        {
+            leftAdjSuper = null;
+            rightAdjSuper = null;
+
+            List<SuperElevationNamedEntity> leftSupers = new List<SuperElevationNamedEntity>();
+            List<SuperElevationNamedEntity> rightSupers = new List<SuperElevationNamedEntity>();
+
+            GetAdjacentSuperelevations(ref leftSupers, ref rightSupers);
+
+            // Takes the first neighbour whose range covers the distance, ends included within
+            // tolerance; later matches are ignored.
+            foreach (SuperElevationNamedEntity left in leftSupers)
+            {
+                if (ComparisonHelpers.DistancesNearEqual(left.StartDistance, distance) == true ||
+                    ComparisonHelpers.DistancesNearEqual(left.EndDistance, distance) == true ||
+                    (left.StartDistance < distance && distance < left.EndDistance))
+                {
+                    leftAdjSuper = left;
+                    break;
+                }
+            }
+
+            foreach (SuperElevationNamedEntity right in rightSupers)
+            {
+                if (ComparisonHelpers.DistancesNearEqual(right.StartDistance, distance) == true ||
+                    ComparisonHelpers.DistancesNearEqual(right.EndDistance, distance) == true ||
+                    (right.StartDistance < distance && distance < right.EndDistance))
+                {
+                    rightAdjSuper = right;
+                    break;
+                }
+            }
+        }
+
+        /// <summary>
+        /// Get adjacent superelevations if any
+        /// </summary>
+        public void GetAdjacentSuperelevations(ref List<SuperElevationNamedEntity> leftAdjSupers, ref List<SuperElevationNamedEntity> rightAdjSupers)
+        {
+            if (leftAdjSupers == null)
+            {
+                leftAdjSupers = new List<SuperElevationNamedEntity>();
+            }
+
+            if (rightAdjSupers == null)
+            {
+                rightAdjSupers = new List<SuperElevationNamedEntity>();
+            }
+
+            // Needs TargetSuperElevation and its parent section to be set; this is not checked
+            // here.
+            foreach (SuperElevationNamedEntity check in TargetSuperElevation.ParentSuperElevationSection.SuperElevationNameSet)
+            {
+                if (check != TargetSuperElevation)
+                {
+                    // A section on the other side of the centreline is adjacent only if its inside
+                    // edge meets this one's inside edge at the centreline; whether it counts as
+                    // left or right depends only on its own side.
+                    if (check.SideOfCenterline != SideOfCenterlineEntry.Value)
+                    {
+                        // Match on just the inside edge
+                        if (ComparisonHelpers.DistancesNearEqual(check.InsideEdgeOffset, InsideEdgeOffset) == true)
+                        {
+                            if (check.SideOfCenterline == Side.Left)
+                            {
+                                if (leftAdjSupers.Contains(check) == false)
+                                {
+                                    leftAdjSupers.Add(check);
+                                }
+                            }
+                            else
+                            {
+                                if (rightAdjSupers.Contains(check) == false)
+                                {
+                                    rightAdjSupers.Add(check);
+                                }
+                            }
+                        }
+
+                        continue;  // must be other side
+                    }
+
+                    // On the same side, a shared edge decides the direction: meeting this
+                    // section's inside edge, or its outside edge, sorts the neighbour to one side
+                    // or the other, and the left and right cases are mirrored.
+                    if (check.SideOfCenterline == Side.Left)
+                    {
+                        if (ComparisonHelpers.DistancesNearEqual(InsideEdgeOffset, check.OutsideEdgeOffset) == true)
+                        {
+                            if (rightAdjSupers.Contains(check) == false)
+                            {
+                                rightAdjSupers.Add(check);
+                            }
+                        }
+                        else if (ComparisonHelpers.DistancesNearEqual(OutsideEdgeOffset, check.InsideEdgeOffset) == true)
+                        {
+                            if (leftAdjSupers.Contains(check) == false)
+                            {
+                                leftAdjSupers.Add(check);
+                            }
+                        }
+                    }
+                    else
+                    {
+                        if (ComparisonHelpers.DistancesNearEqual(InsideEdgeOffset, check.OutsideEdgeOffset) == true)
+                        {
+                            if (leftAdjSupers.Contains(check) == false)
+                            {
+                                leftAdjSupers.Add(check);
+                            }
+                        }
+                        else if (ComparisonHelpers.DistancesNearEqual(OutsideEdgeOffset, check.InsideEdgeOffset) == true)
+                        {
+                            if (rightAdjSupers.Contains(check) == false)
+                            {
+                                rightAdjSupers.Add(check);
+                            }
+                        }
+                    }
+                }
+            }
+        }
+
+        /// <summary>
+        /// Find out from the transitions points if there is another superelevation built on this baseline
+        /// THis is only needed "if" the rule is part of a property in the editor 
+        /// </summary>
+        public bool GetAdjacentTransitionDataAtDistance(double adjustedDistance,
+                                                        ref PivotEdgeType pivotType,
+                                                        ref SuperElevationTransitionType transitionType)
+        {
+            // Returns false and leaves the ref values unchanged when there are no transitions or
+            // none lies at or before the distance.
+            if (SuperTransitions.Count > 0)
+            {
+                List<SuperElevationTransitionEntity> cleanList = SuperTransitionsSortedCleanList;
+
+                SuperElevationTransitionEntity currentTransition = null;
+                SuperElevationTransitionEntity nextTransition = null;
+
+                for (int i = 0; i < cleanList.Count; i++)
+                {
+                    currentTransition = cleanList[i];
+
+                    // Walks the clean list until it finds a transition at or before the distance
+                    // whose next valid transition lies beyond it; when the loop ends without a
+                    // break, currentTransition only survives if the last entry is at or before the
+                    // distance.
+                    if (currentTransition != null && currentTransition.IsValid())
+                    {
+                        if (currentTransition.AdjustedDistance < adjustedDistance ||
+                            ComparisonHelpers.DistancesNearEqual(currentTransition.AdjustedDistance, adjustedDistance) == true)
+                        {
+                            if (i + 1 < cleanList.Count)
+                            {
+                                nextTransition = cleanList[i + 1];
+                                if (nextTransition != null && nextTransition.IsValid())
+                                {
+                                    if (nextTransition.AdjustedDistance > adjustedDistance)
+                                    {
+                                        break;
+                                    }
+                                }
+                                nextTransition = null;
+                            }
+                            else
+                            {
+                                nextTransition = null;
+                            }
+                            continue;
+                        }
+                    }
+                    // Resets the candidate so that a transition after the distance, or an invalid
+                    // one, never ends up as the result.
+                    currentTransition = null;
+                }
+
+
+                if (currentTransition != null && nextTransition != null)
+                {
+                    if (ComparisonHelpers.DistancesNearEqual(currentTransition.AdjustedDistance, adjustedDistance) == true)
+                    {
+                        pivotType = currentTransition.PivotType;
+                        transitionType = currentTransition.Type;
+                    }
+                    else if (ComparisonHelpers.DistancesNearEqual(nextTransition.AdjustedDistance, adjustedDistance) == true)
+                    {
+                        pivotType = nextTransition.PivotType;
+                        transitionType = nextTransition.Type;
+                    }
+                    else
+                    {
+                        // Between two points the pivot comes from the point before the distance
+                        // and the transition type from the point after it.
+                        pivotType = currentTransition.PivotType;
+                        transitionType = nextTransition.Type;
+                    }
+                    return true;
+                }
+                // Past the last point, its own pivot and type are used.
+                if (currentTransition != null)
+                {
+                    pivotType = currentTransition.PivotType;
+                    transitionType = currentTransition.Type;
+                    return true;
+                }
             }
             return false;
         }
 
-
-    }
-
-    /// <summary>
-    /// SuperElevationShoulderNamedEntity Class
-    /// </summary>
-    public class SuperElevationShoulderNamedEntity : SuperElevationNamedEntity
-    {
-        #region Constructor
         /// <summary>
-        /// Constructor
+        /// Get next transition by type based on the transition you are passing in
         /// </summary>
-        protected SuperElevationShoulderNamedEntity()
-            : base()
-        { }
-
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        internal SuperElevationShoulderNamedEntity(Bentley.RalmeNo.Model.CivilModel civilModel,
-            SuperElevationNamedEntity adjacentSuperElevation,
-            Bentley.RalmeNo.Objects.OptionEntry<SuperElevationType> superType,
-            Bentley.RalmeNo.Objects.OptionEntry<Side> side,
-            DistanceEntry insideEdgeOffset,
-            DistanceEntry width,
-            SlopeEntry initialCrossSlope,
-            SlopeEntry highDifference,
-            Bentley.RalmeNo.Objects.BoolEntry setMax,
-            SlopeEntry maxSlope,
-            Bentley.RalmeNo.Objects.OptionEntry<ShoulderRollupTransition> transitionMethod,
-            DistanceAlongEntry length,
-            SlopeEntry lowDifference,
-            Bentley.RalmeNo.Objects.BoolEntry setMin,
-            SlopeEntry minSlope,
-            LinearEntity2dInPlan reference)
+        public SuperElevationTransitionEntity GetNextTransitionByType(SuperElevationTransitionEntity transition, RDSuperPointType type)
         {
-            this.m_superElevationNamedEntityRuleHolder.ObjectReference =
-               new SuperElevationShoulderNamedEntityRule(civilModel, adjacentSuperElevation, superType, side,
-               insideEdgeOffset, width, initialCrossSlope, highDifference, setMax, maxSlope, transitionMethod,
-               length, lowDifference, setMin, minSlope, reference);
-        }
-        #endregion
-
-        #region Methods
-        /// <summary>
-        /// Create SuperElevationNamedEntity. 
-        /// </summary>
-        internal static SuperElevationShoulderNamedEntity CreateShoulder()
-        {
-            return new SuperElevationShoulderNamedEntity();
-        }
-        #endregion
-
-        #region Properties
-        /// <summary>
-        /// Get the named superelevation rule of this named entity.
-        /// </summary>
-        public SuperElevationShoulderNamedEntityRule ShoulderRule
-        {
-            get
+            if (transition != null)
             {
-                return this.m_superElevationNamedEntityRuleHolder.ObjectReference as
-                    SuperElevationShoulderNamedEntityRule;
+                IList<SuperElevationTransitionEntity> transitions = SuperTransitionsSortedList;
+                // Searches the sorted valid list, so a transition that is invalid or absent from
+                // it gives null.
+                int indexOfPassed = transitions.IndexOf(transition);
+                if (indexOfPassed != -1)
+                {
+                    for (int i = indexOfPassed + 1; i < transitions.Count; i++)
+                    {
+                        if (transitions[i].RDPointType == type)
+                        {
+                            return transitions[i];
+                        }
+                    }
+                }
+
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// Get prev transition by type based on the transition you are passing in
+        /// </summary>
+        public SuperElevationTransitionEntity GetPreviousTransitionByType(SuperElevationTransitionEntity transition, RDSuperPointType type)
+        {
+            if (transition != null)
+            {
+                IList<SuperElevationTransitionEntity> transitions = SuperTransitionsSortedList;
+                int indexOfPassed = transitions.IndexOf(transition);
+                if (indexOfPassed != -1)
+                {
+                    for (int i = indexOfPassed - 1; i >= 0; i--)
+                    {
+                        if (transitions[i].RDPointType == type)
+                        {
+                            return transitions[i];
+                        }
+                    }
+                }
+
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// Get the subset of transitions strictly between start and stop distance in AdjustedStartDistance/AdjustedEndDistance, endpoints
+        /// exclusive, must pass valid start/stop distances as parameters, being between start and end is not checked here.
+        /// </summary>
+        public List<SuperElevationTransitionEntity> GetTransitions(double adjustedStartDistance, double adjustedEndDistance)
+        {
+            List<SuperElevationTransitionEntity> transitions = new List<SuperElevationTransitionEntity>();
+
+            // Equal start and end give an empty list; reversed bounds are swapped first.
+            if (ComparisonHelpers.DistancesNearEqual(adjustedStartDistance, adjustedEndDistance) == false)
+            {
+                if (adjustedStartDistance > adjustedEndDistance)
+                {
+                    double swap = adjustedStartDistance;
+                    adjustedStartDistance = adjustedEndDistance;
+                    adjustedEndDistance = swap;
+                }
+
+                if (SuperTransitions.Count > 0)
+                {
+                    List<SuperElevationTransitionEntity> cleanList = new List<SuperElevationTransitionEntity>(SuperTransitionsSortedList);
+
+                    foreach (SuperElevationTransitionEntity transition in cleanList)
+                    {
+                        double tdist = transition.AdjustedDistance;
+                        // Ends are excluded both strictly and within tolerance, so a point nearly
+                        // on a bound is left out.
+                        if (adjustedStartDistance < tdist && tdist < adjustedEndDistance &&
+                            !ComparisonHelpers.DistancesNearEqual(tdist, adjustedStartDistance) &&
+                            !ComparisonHelpers.DistancesNearEqual(tdist, adjustedEndDistance))
+                        {                            
+                            transitions.Add(transition);
+                        }
+                    }
+                }
+            }
+
+            return transitions;
+        }
+
+        /// <summary>
+        /// Get the subset of transitions between start and stop distance (inclusive).
+        /// </summary>
+        public List<SuperElevationTransitionEntity> GetAllTransitions(double adjustedStartDistance, double adjustedEndDistance)
+        {
+            List<SuperElevationTransitionEntity> transitions = new List<SuperElevationTransitionEntity>();
+
+            if (ComparisonHelpers.DistancesNearEqual(adjustedStartDistance, adjustedEndDistance) == false)
+            {
+                if (adjustedStartDistance > adjustedEndDistance)
+                {
+                    double swap = adjustedStartDistance;
+                    adjustedStartDistance = adjustedEndDistance;
+                    adjustedEndDistance = swap;
+                }
+
+                if (SuperTransitions.Count > 0)
+                {
+                    List<SuperElevationTransitionEntity> cleanList = new List<SuperElevationTransitionEntity>(SuperTransitionsSortedList);
+
+                    foreach (SuperElevationTransitionEntity transition in cleanList)
+                    {
+                        double tdist = transition.AdjustedDistance;
+                        // Inclusive here with no tolerance, so a point a hair outside a bound is
+                        // left out.
+                        if (adjustedStartDistance <= tdist && tdist <= adjustedEndDistance)
+                        {
+                            transitions.Add(transition);
+                        }
+                    }
+                }
+            }
+
+            return transitions;
+        }
+
+        public bool IsUnresolved(IObjectTracker objectSpace)
+        {
+            return objectSpace.IsObjectUnresolved(this) ||
+                TargetSuperElevation == null ||
+                TargetSuperElevation.ParentSuperElevationSectionRule == null ||
+                TargetSuperElevation.ParentSuperElevationSectionRule.IsUnresolved(objectSpace);
+        }
+
+        /// <summary>
+        /// Remove a Superelevation Point
+        /// </summary>
+        public void RemoveSuperTransition(SuperElevationTransitionEntity transition)
+        {
+            SuperElevationTransitionEntityList.Remove(transition);
+        }
+
+        /// <summary>
+        /// Remove all Superelevation Points
+        /// </summary>
+        public void RemoveSuperTransitions()
+        {
+            SuperElevationTransitionEntityList.Clear();
+            m_sortedTransitionEntityList = null;
+            m_sortedTransitionEntityCleanList = null;
+        }
+
+        /// <summary>
+        /// Project a point onto the superelevation stationing
+        /// </summary>
+        public LinearPoint ProjectPointToSuperStation(DPoint3d point)
+        {
+            if (TargetSuperElevation == null)
+            {
+                return null;
+            }
+            return TargetSuperElevation.ProjectPointToSuperStation(point);
+        }
+
+        /// <summary>
+        /// Project a superelevation station onto a linear element
+        /// </summary>
+        public LinearPoint ProjectSuperStationToLinearElement(double station, LinearElement element)
+        {
+            if (TargetSuperElevation == null)
+            {
+                return null;
+            }
+            return TargetSuperElevation.ProjectSuperStationToLinearElement(station, element);
+        }
+        #endregion
+
+        #region Helpers And Checking
+        #region Message Helper	
+
+        internal enum MessageTag
+        {
+            example = 86
+        }
+
+        private void AddMessage(MessageTag msg)
+        {
+            string title = "Superelevation Object Integrity Check";
+            string caption = string.Format("{0}: {1}", StringLocalizer.Instance.GetLocalizedString("Superelevation"), TargetSuperElevation.Name);
+            string brief = null;
+            string detailed = null;
+            ObjectStatusCategory.ObjectStatusCategoryType type = ObjectStatusCategory.ObjectStatusCategoryType.Information;
+            // Only known tags produce a status; anything else returns without adding one.
+            if (msg == MessageTag.example)
+            {
+                type = ObjectStatusCategory.ObjectStatusCategoryType.Information;
+                brief = StringLocalizer.Instance.GetLocalizedString("Superelevation_Error_ExampleShort");
+                detailed = StringLocalizer.Instance.GetLocalizedString("Superelevation_Error_ExampleLong");
+            }
+            else
+            {
+                return;
+            }
+            AddObjectStatus(title, type, (uint)msg, caption, brief, detailed);
+        }
+
+        /// <summary>
+        /// Adds all error messages if it fails
+        /// </summary>
+        private void CheckIntegrity(IObjectTracker objectSpace)
+        {
+            ClearMessages();
+        }
+
+        /// <summary>
+        /// Clear just one message error out
+        /// </summary>
+        /// <param name="msg">The error message to clear out</param>
+        private void ClearMessage(MessageTag msg)
+        {
+            RemoveObjectStatus((uint)msg);
+        }
+
+        /// <summary>
+        /// Clear all error messages
+        /// </summary>
+        private void ClearMessages()
+        {
+            // Removes the status for every MessageTag value, so adding a value to the enum
+            // includes it here.
+            Array itemValues = Enum.GetValues(typeof(MessageTag));
+            for (int i = 0; i < itemValues.Length; i++)
+            {
+                RemoveObjectStatus((uint)(MessageTag)itemValues.GetValue(i));
             }
         }
         #endregion
 
-        public bool AddTransitions()
+        /// <summary>
+        /// Cleans up the transitions removing ignored and invalid, also removes those that do not represent
+        /// the grade change points thus simplifying the operation of the class
+        /// </summary>
+        /// <returns></returns>
+        private List<SuperElevationTransitionEntity> GetCleanTransitionList()
         {
-            SuperElevationShoulderNamedEntityRule rule = this. ShoulderRule;
-            if (rule != null)
-                return (rule.AddTransitions());
-            else
-                return false;
-        }
-    }
+            IList<SuperElevationTransitionEntity> sortedListTrans = SuperTransitionsSortedList;
+            // Works on a copy so that removals here never change the cached sorted list.
+            SuperElevationTransitionEntity[] arrayTransitions = new SuperElevationTransitionEntity[sortedListTrans.Count];
+            sortedListTrans.CopyTo(arrayTransitions, 0);
+            List<SuperElevationTransitionEntity> transitions = new List<SuperElevationTransitionEntity>(arrayTransitions);
 
-    /// <summary>
-    /// SuperElevationShoulderNamedEntityRule Class
-    /// </summary>
-    public class SuperElevationShoulderNamedEntityRule : SuperElevationNamedEntityRule
-    {
-        #region Reference Tag Enumeration
+            if (transitions.Count > 0)
+            {
+                transitions[0].ParentSuperElevationSection.BeginCompute(true);
+            }
+
+            for (int i = 0; i < transitions.Count; i++)
+            {
+                if (transitions[i].Ignore == true || transitions[i].IsValid() == false)
+                {
+                    // The post-decrement together with the loop increment leaves i at the same
+                    // index, so the item that slides into this slot is checked next.
+                    transitions.RemoveAt(i--);
+                    continue;
+                }
+
+                // The collinearity test needs three kept points, so it starts from the third
+                // surviving transition; removals above keep i pointing at the next unchecked item.
+                if (i > 1)
+                {
+                    if (transitions[i].IsValid() == true &&
+                        transitions[i - 1].IsValid() == true &&
+                        transitions[i - 2].IsValid() == true)
+                    {
+                        // Two points at the same distance make this a division by zero, giving an
+                        // infinity or NaN rather than an exception; the near-equal distance test
+                        // below is checked first and removes such pairs.
+                        double slope1 = (transitions[i].CrossSlope - transitions[i - 1].CrossSlope) / (transitions[i].Distance - transitions[i - 1].Distance);
+                        double slope2 = (transitions[i - 1].CrossSlope - transitions[i - 2].CrossSlope) / (transitions[i - 1].Distance - transitions[i - 2].Distance);
+
+                        if (ComparisonHelpers.DistancesNearEqual(transitions[i].Distance, transitions[i - 1].Distance) == true &&
+                            transitions[i].PivotEdge.Value == transitions[i - 1].PivotEdge.Value)
+                        {
+                            // Two neighbours at nearly the same distance with the same pivot edge
+                            // collapse to the later one; i is stepped back so the survivor is
+                            // compared again with its new predecessors on the next pass.
+                            transitions.RemoveAt(--i);
+                        }
+                        else if (ComparisonHelpers.SlopesNearEqual(slope1, slope2) == true &&
+                            transitions[i].PivotEdge.Value == transitions[i - 1].PivotEdge.Value &&
+                            transitions[i - 1].PivotEdge.Value == transitions[i - 2].PivotEdge.Value)
+                        {
+                            transitions.RemoveAt(--i);
+                        }
+                    }
+                }
+            }
+
+            if (transitions.Count > 0)
+            {
+                transitions[0].ParentSuperElevationSection.EndCompute();
+            }
+
+            return transitions;
+        }
 
         /// <summary>
-        /// This enumeration represents all the reference tags a SuperElevationShoulderNamedEntity.
+        /// Gets the subranges that are the varying curvature for a horizontal alignment
+        /// as well as the range (Full,CrownIn,CrownOut) that needs to be ignored
         /// </summary>
-        private enum ReferenceTag : int
+        /// <returns></returns>
+        private List<SuperElevationHelpers.CurveInfo> GetCurveInfo()
         {
-            /// <summary>
-            /// These tag values identify the stored entries, so they must stay stable.
-            /// </summary>
-            ReferenceHighDifferenceEntry = 11,
-            ReferenceMaxSlopeEntry = 12,
-            ReferenceLengthEntry = 13,
-            ReferenceLowDifferenceEntry = 14,
-            ReferenceMinSlopeEntry = 15,
-            ReferenceAdjacentSuperElevation = 16
-        };
+            // Curve sets come from the plan geometry; with none the transitions are not scanned
+            // and the empty list is returned.
+            List<SuperElevationHelpers.CurveInfo> curveInfo = SuperElevationHelpers.GetCurveSets(BaseHorizontal.PlanGeometry);
+
+
+            if (curveInfo.Count > 0)
+            {
+                List<SuperElevationTransitionEntity> transitions = new List<SuperElevationTransitionEntity>(SuperTransitionsSortedList);
+                List<Pair<Int32, Int32>> rangeList = new List<Pair<Int32, Int32>>();
+
+                int nInStart = -1;
+                int reverseInStart = -1;
+
+                int fullInStart = -1;
+                int fullOutStart = -1;
+
+                int reverseOutStart = -1;
+                int outStart = -1;
+
+                for (int tIdx = 0; tIdx < transitions.Count; tIdx++)
+                {
+                    switch (transitions[tIdx].RDPointType)
+                    {
+                        case RDSuperPointType.NormalCrownIn:
+                            {
+                                // A new In point closes the previous range only once both a
+                                // FullSuperIn and a later FullSuperOut have been seen; the range
+                                // is then widened from full super out to the crown points when
+                                // they exist.
+                                if (fullInStart >= 0 && fullOutStart > fullInStart)
+                                {
+                                    Pair<int, int> pair = new Pair<int, int>(fullInStart, fullOutStart);
+
+                                    // NormalCrownIn takes precedence over ReverseCrownIn as the
+                                    // range start, and NormalCrownOut over ReverseCrownOut as the
+                                    // range end.
+                                    if (nInStart != -1)
+                                    {
+                                        pair.First = nInStart;
+                                    }
+                                    else if (reverseInStart != -1)
+                                    {
+                                        pair.First = reverseInStart;
+                                    }
+
+                                    if (outStart != -1)
+                                    {
+                                        pair.Second = outStart;
+                                    }
+                                    else if (reverseOutStart != -1)
+                                    {
+                                        pair.Second = reverseOutStart;
+                                    }
+
+                                    // A widened range is kept only while its start index is below
+                                    // its end, which drops a range whose crown point came after
+                                    // its out point.
+                                    if (pair.First < pair.Second)
+                                    {
+                                        rangeList.Add(pair);
+                                    }
+
+                                    // All markers are reset after a range is recorded so that
+                                    // points of one curve never mix into the next.
+                                    nInStart = -1;
+                                    reverseInStart = -1;
+                                    fullInStart = -1;
+                                    fullOutStart = -1;
+                                    reverseOutStart = -1;
+                                    outStart = -1;
+                                }
+
+                                nInStart = tIdx;
+                                break;
+                            }
+                        case RDSuperPointType.ReverseCrownIn:
+                            {
+                                if (fullInStart >= 0 && fullOutStart > fullInStart)
+                                {
+                                    Pair<int, int> pair = new Pair<int, int>(fullInStart, fullOutStart);
+
+                                    if (nInStart != -1)
+                                    {
+                                        pair.First = nInStart;
+                                    }
+                                    else if (reverseInStart != -1)
+                                    {
+                                        pair.First = reverseInStart;
+                                    }
+
+                                    if (outStart != -1)
+                                    {
+                                        pair.Second = outStart;
+                                    }
+                                    else if (reverseOutStart != -1)
+                                    {
+                                        pair.Second = reverseOutStart;
+                                    }
+
+                                    if (pair.First < pair.Second)
+                                    {
+                                        rangeList.Add(pair);
+                                    }
+
+                                    nInStart = -1;
+                                    reverseInStart = -1;
+                                    fullInStart = -1;
+                                    fullOutStart = -1;
+                                    reverseOutStart = -1;
+                                    outStart = -1;
+                                }
+
+                                reverseInStart = tIdx;
+                                break;
+                            }
+                        case RDSuperPointType.FullSuperIn:
+                            {
+                                if (fullInStart >= 0 && fullOutStart > fullInStart)
+                                {
+                                    Pair<int, int> pair = new Pair<int, int>(fullInStart, fullOutStart);
+
+                                    if (nInStart != -1)
+                                    {
+                                        pair.First = nInStart;
+                                    }
+                                    else if (reverseInStart != -1)
+                                    {
+                                        pair.First = reverseInStart;
+                                    }
+
+                                    if (outStart != -1)
+                                    {
+                                        pair.Second = outStart;
+                                    }
+                                    else if (reverseOutStart != -1)
+                                    {
+                                        pair.Second = reverseOutStart;
+                                    }
+
+                                    if (pair.First < pair.Second)
+                                    {
+                                        rangeList.Add(pair);
+                                    }
+
+                                    nInStart = -1;
+                                    reverseInStart = -1;
+                                    fullInStart = -1;
+                                    fullOutStart = -1;
+                                    reverseOutStart = -1;
+                                    outStart = -1;
+                                }
+
+                                fullInStart = tIdx;
+                                break;
+                            }
+                        // Out points only record their index; the range that uses them is recorded
+                        // when the next In point arrives or after the loop ends.
+                        case RDSuperPointType.FullSuperOut:
+                            {
+                                fullOutStart = tIdx;
+                                break;
+                            }
+                        case RDSuperPointType.ReverseCrownOut:
+                            {
+                                reverseOutStart = tIdx;
+                                break;
+                            }
+                        case RDSuperPointType.NormalCrownOut:
+                            {
+                                outStart = tIdx;
+                                break;
+                            }
+                    }
+                }
+
+                // Records the last range, which no later In point closes.
+                if (fullInStart >= 0 && fullOutStart > fullInStart)
+                {
+                    Pair<int, int> pair = new Pair<int, int>(fullInStart, fullOutStart);
+
+                    if (nInStart != -1)
+                    {
+                        pair.First = nInStart;
+                    }
+                    else if (reverseInStart != -1)
+                    {
+                        pair.First = reverseInStart;
+                    }
+
+                    if (outStart != -1)
+                    {
+                        pair.Second = outStart;
+                    }
+                    else if (reverseOutStart != -1)
+                    {
+                        pair.Second = reverseOutStart;
+                    }
+
+                    if (pair.First < pair.Second)
+                    {
+                        rangeList.Add(pair);
+                    }
+
+                    nInStart = -1;
+                    reverseInStart = -1;
+                    fullInStart = -1;
+                    fullOutStart = -1;
+                    reverseOutStart = -1;
+                    outStart = -1;
+                }
+
+                for (int curveSetIdx = 0; curveSetIdx < curveInfo.Count; curveSetIdx++)
+                {
+                    for (int rangeIdx = 0; rangeIdx < rangeList.Count; rangeIdx++)
+                    {
+                        // Range indices point into the sorted transitions copied above, so they
+                        // index that same list.
+                        double startDist = transitions[rangeList[rangeIdx].First].Distance;
+                        double endDist = transitions[rangeList[rangeIdx].Second].Distance;
+
+                        // A curve set takes the first range that covers it from start to stop,
+                        // with near-equal ends counted as covering; a curve with no covering range
+                        // keeps its default application range.
+                        if (startDist < curveInfo[curveSetIdx].StartDistance || ComparisonHelpers.DistancesNearEqual(startDist, curveInfo[curveSetIdx].StartDistance) == true)
+                        {
+                            if (endDist > curveInfo[curveSetIdx].StopDistance || ComparisonHelpers.DistancesNearEqual(endDist, curveInfo[curveSetIdx].StopDistance) == true)
+                            {
+                                curveInfo[curveSetIdx].SetApplicationRange(startDist, endDist);
+                                break;
+                            }
+                        }
+                    }
+                }
+            }
+
+            return curveInfo;
+        }
         #endregion
 
-        #region Member Variables
-        private Bentley.RalmeNo.Objects.OptionEntry<GeometryModel.SuperElevation.ShoulderRollupTransition> m_transitionMethod =
-            new Bentley.RalmeNo.Objects.OptionEntry<ShoulderRollupTransition>(ShoulderRollupTransition.MatchTransitionSlope);
-        private Bentley.RalmeNo.Objects.BoolEntry m_setMax = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        private Bentley.RalmeNo.Objects.BoolEntry m_setMin = new Bentley.RalmeNo.Objects.BoolEntry(false);
-        #endregion
+        #region rule evaluation
 
-        #region Constructor
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        protected SuperElevationShoulderNamedEntityRule()
-            : base()
-        { }
-
-        /// <summary>
-        /// Constructor
-        /// </summary>
-        internal SuperElevationShoulderNamedEntityRule(Bentley.RalmeNo.Model.CivilModel civilModel,
-            SuperElevationNamedEntity adjacentSuperElevation,
-            Bentley.RalmeNo.Objects.OptionEntry<SuperElevationType> superType,
-            Bentley.RalmeNo.Objects.OptionEntry<Side> side,
-            DistanceEntry insideEdgeOffset,
-            DistanceEntry width,
-            SlopeEntry initialCrossSlope,
-            SlopeEntry highDifference,
-            Bentley.RalmeNo.Objects.BoolEntry setMax,
-            SlopeEntry maxSlope,
-            Bentley.RalmeNo.Objects.OptionEntry<ShoulderRollupTransition> transitionMethod,
-            DistanceAlongEntry length,
-            SlopeEntry lowDifference,
-            Bentley.RalmeNo.Objects.BoolEntry setMin,
-            SlopeEntry minSlope,
-            LinearEntity2dInPlan reference)
-            : base(civilModel, superType, side, insideEdgeOffset,
-            width, null, null, initialCrossSlope, reference)
+        public override EvaluationMode EvaluationMode
         {
-            this.m_transitionMethod = transitionMethod;
-            this.m_setMax = setMax;
-            this.m_setMin = setMin;
-            if (adjacentSuperElevation != null)
-                this.AddMandatoryReferenceEntity((uint)ReferenceTag.ReferenceAdjacentSuperElevation, adjacentSuperElevation);
-
-            if (highDifference != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceHighDifferenceEntry, highDifference);
-
-            if (maxSlope != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceMaxSlopeEntry, maxSlope);
-
-            if (length != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceLengthEntry, length);
-
-            if (lowDifference != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceLowDifferenceEntry, lowDifference);
-
-            if (minSlope != null)
-                this.AddEntry((uint)ReferenceTag.ReferenceMinSlopeEntry, minSlope);
-
-        }
-        #endregion
-
-        #region Methods
-        /// <summary>
-        /// Create SuperElevationShoulderNamedEntity. 
-        /// </summary>
-        internal static SuperElevationShoulderNamedEntityRule CreateShoulder()
-        {
-            return new SuperElevationShoulderNamedEntityRule();
-        }
-        #endregion
-
-        #region Properties
-
-        public SlopeEntry ReferenceHighDifferenceEntry
-        {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.ReferenceHighDifferenceEntry); }
+            get
+            {
+                return EvaluationMode.OnDemand;
+            }
         }
 
-        public SlopeEntry ReferenceMaxSlopeEntry
+        protected override IEnumerable<RuleImpactOnTarget> GetTargetChangesInternal()
         {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.ReferenceMaxSlopeEntry); }
-        }
-
-        public DistanceAlongEntry ReferenceLengthEntry
-        {
-            get { return (DistanceAlongEntry)this.GetEntry((uint)ReferenceTag.ReferenceLengthEntry); }
-        }
-
-        public SlopeEntry ReferenceLowDifferenceEntry
-        {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.ReferenceLowDifferenceEntry); }
-        }
-
-        public SlopeEntry ReferenceMinSlopeEntry
-        {
-            get { return (SlopeEntry)this.GetEntry((uint)ReferenceTag.ReferenceMinSlopeEntry); }
-        }
-
-        public SuperElevationNamedEntity ReferenceAdjacentSuperElevation
-        {
-            get { return GetReferenceEntity<SuperElevationNamedEntity>((uint)ReferenceTag.ReferenceAdjacentSuperElevation); }
+            yield return new RuleImpactOnTarget(Bentley.EC.Persistence.ChangeSetElementState.Deleted, TargetSuperElevation, false, false);
         }
 
         /// <summary>
-        /// Get the target superelevation.
+        /// Every change counts as affecting this rule.
         /// </summary>
-        public SuperElevationShoulderNamedEntity TargetSuperElevationShoulder
+        protected override bool HasImpact(ObjectChangeInfo changeInfo)
         {
-            get { return this.m_targetSuperElevationHolder.ObjectReference as SuperElevationShoulderNamedEntity; }
+            return true;
         }
 
-        /// <summary>
-        /// How to compute the shoulder rollover adjacent to a NormalCrown.
-        /// </summary>
-        public Bentley.RalmeNo.Objects.OptionEntry<Bentley.RalmeNo.GeometryModel.SuperElevation.ShoulderRollupTransition> TransitionMethod
+        protected override RuleEvaluationReport Evaluate(IObjectTracker objectSpace, IEnumerable<ObjectChangeInfo> changeEvents, DependencyCycleInfo info)
         {
-            get { return this.m_transitionMethod; }
-            set { this.m_transitionMethod = value; }
-        }
+            bool isModified = false;
 
-        /// <summary>
-        /// Set the max slope.
-        /// </summary>
-        public bool SetMaxSlope
-        {
-            get { return this.m_setMax.Value; }
-            set { this.m_setMax.Value = value; }
-        }
-
-        /// <summary>
-        /// Set the min slope.
-        /// </summary>
-        public bool SetMinSlope
-        {
-            get { return this.m_setMin.Value; }
-            set { this.m_setMin.Value = value; }
-        }
-
-        #endregion
-        #region Overrides
-
-        /// <summary>
-        /// This method is overridden to process the name entity rule.
-        /// </summary>
-        /// <param name="objectSpace"> the IObjectTracker where all M Objects live </param>
-        /// <param name="changeEvents"> the change events to which the rule must respond </param>
-        /// <param name="info"> DependencyCycleInfo </param>
-        protected override Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport Evaluate(
-            Bentley.RalmeNo.Objects.IObjectTracker objectSpace,
-            IEnumerable<Bentley.RalmeNo.Objects.ObjectChangeInfo> changeEvents,
-            Bentley.RalmeNo.Objects.DependencyCycleInfo info)
-        {
             try
             {
                 if (objectSpace != null && changeEvents != null)
                 {
-                    if (AddTransitions() == true)
-                        objectSpace.PersistChanges(this);
+                    foreach (ObjectChangeInfo change in changeEvents)
+                    {
+                        if (change.ObjectType == typeof(SuperElevationNamedEntityRule))
+                        {
+                            if (change.IsOnApplicationData == false)
+                            {
+                                // Deleted linear geometry or slopes, and any inserted, deleted or
+                                // modified transition, count as a change; any other change still
+                                // evaluates the target, but without clearing the caches.
+                                if (change.IsOnEmbedded == true && change.EmbeddedObjectChange != null)
+                                {
+                                    if (change.EmbeddedObjectChange.ObjectType.IsSubclassOf(typeof(LinearEntity)) == true ||
+                                        change.EmbeddedObjectChange.ObjectType == typeof(SlopeEntry))
+                                    {
+                                        if (change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted)
+                                        {
+                                            isModified = true;
+                                        }
+                                    }
+                                    else if (change.EmbeddedObjectChange.ObjectType == typeof(SuperElevationTransitionEntity))
+                                    {
+                                        if (change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted ||
+                                            change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Inserted ||
+                                            change.EmbeddedObjectChange.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified)
+                                        {
+                                            isModified = true;
+                                        }
+                                    }
+                                }
+                                else if (change.IsOnPresentation == false)
+                                {
+                                    if (change.IsOnRelationship)
+                                    {
+                                        if (change.RelationshipChangeInfo != null)
+                                        {
+                                            if (change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Deleted ||
+                                                change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Inserted ||
+                                                change.RelationshipChangeInfo.Action == Bentley.EC.Persistence.ChangeSetElementState.Modified)
+                                            {
+                                                isModified = true;
+                                                continue;
+                                            }
+                                        }
+                                    }
+                                }
+                            }
+                        }
+                    }
 
-                    return base.Evaluate(objectSpace, changeEvents, info);
+                    if (EvaluateTarget(objectSpace, isModified) == true) 
+                    {
+                        return new RuleEvaluationReport(RuleProcessingStatus.Success);
+                    }
                 }
-                else
-                {
-                    // Return the default no change required report.
-                    Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                        new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(
-                        RuleProcessingStatus.Accepted);
-                    return report;
-                }
+
+                // Also reached when objectSpace or changeEvents is null.
+                return new RuleEvaluationReport(RuleProcessingStatus.Failed);
             }
-            catch (Exception exc)
+            catch (Exception e)
             {
-                Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport report =
-                new Bentley.RalmeNo.Objects.RuleManagement.RuleEvaluationReport(RuleProcessingStatus.Accepted,
-                    LogSeverity.Error, exc.Source, exc.Message);
-                return report;
+                // Any exception becomes a failed report that carries the exception's source and
+                // message.
+                return new RuleEvaluationReport(RuleProcessingStatus.Failed, LogSeverity.Error, e.Source, e.Message);
+            }
+        }
+
+        internal bool EvaluateTarget(IObjectTracker objectSpace, bool isModified)
+        {            
+            // Returns false when required data is missing, and Evaluate then reports failure.
+            if (TargetSuperElevation == null ||
+                TargetSuperElevation.ParentSuperElevationSectionRule == null ||
+                BaseHorizontal == null ||
+                ReferenceInsideEdgeOffsetEntry == null ||
+                ReferenceWidthEntry == null ||
+                SuperTransitions == null)
+            {
+                return false;
             }
 
+            // For auxiliary sections the start and stop entries are put in order and clamped to
+            // the section range; e.g. start 250 and stop 120 in a section 100 to 200 become 120
+            // and 200. Equal values are swapped too, which leaves them unchanged.
+            if (SuperType.Value == SuperElevationType.Auxiliary)
+            {
+                if (ReferenceStartDistanceEntry != null)
+                {
+                    if (ReferenceStopDistanceEntry != null)
+                    {
+                        if (ReferenceStartDistanceEntry.Value >= ReferenceStopDistanceEntry.Value)
+                        {
+                            double swap = ReferenceStartDistanceEntry.Value;
+                            ReferenceStartDistanceEntry.Value = ReferenceStopDistanceEntry.Value;
+                            ReferenceStopDistanceEntry.Value = swap;
+                        }
+
+                        if (ReferenceStartDistanceEntry.Value < AdjustedSectionStartDistance)
+                        {
+                            ReferenceStartDistanceEntry.Value = AdjustedSectionStartDistance;
+                        }
+
+                        if (ReferenceStopDistanceEntry.Value > AdjustedSectionEndDistance)
+                        {
+                            ReferenceStopDistanceEntry.Value = AdjustedSectionEndDistance;
+                        }
+                    }
+                }
+            }
+
+            // Clears the cached lists in place instead of setting them to null, so the next read
+            // of the sorted or clean list rebuilds them because their counts no longer match.
+            if (isModified == true)
+            {
+                m_curveSets = null;
+
+                if (m_sortedTransitionEntityList != null)
+                {
+                    m_sortedTransitionEntityList.Clear();
+                }
+
+                if (m_sortedTransitionEntityCleanList != null)
+                {
+                    m_sortedTransitionEntityCleanList.Clear();
+                }
+            }
+
+            // Trigger calculation
+            TargetSuperElevation.Touch();
+
+            // Check Integrity issues
+            CheckIntegrity(objectSpace);
+
+            // Need to persist 
+            objectSpace.PersistChanges(this);
+            objectSpace.PersistChanges(TargetSuperElevation);
+
+            // Save out Super Transition points to the Point Controls
+            foreach(PointControl pc in TargetSuperElevation.GetRelatedPointControls(objectSpace))
+            {
+                bool changed = false;
+                DistanceDefinitionMethod startMethod = pc.StartDistanceDefinitionMethod;
+                DistanceAlongEntry startEntry = pc.StartDistanceEntry;
+                DistanceDefinitionMethod endMethod = pc.EndDistanceDefinitionMethod;
+                DistanceAlongEntry endEntry = pc.EndDistanceEntry;
+
+                // A point control defined by a given super station but with no entry gets one made
+                // from its current station so it can be moved.
+                if (startEntry == null &&
+                    startMethod == DistanceDefinitionMethod.Calculated)
+                {
+                    startEntry = new DistanceAlongEntry(pc.StartStation);
+                }
+
+                if (endEntry == null && 
+                    endMethod == DistanceDefinitionMethod.Calculated)
+                {
+                    endEntry = new DistanceAlongEntry(pc.StopStation);
+                }
+
+                LinearPoint startPoint = ProjectSuperStationToLinearElement(StartDistance, pc.BaseHorizontal.PlanGeometry);
+                if (startPoint != null && startEntry != null)
+                {
+                    double start = BaseHorizontal2d.AdjustDistanceAlongThisToDistanceAlongBase(startPoint.DistanceAlong);
+                    // The control's start is only pushed later, never earlier: it moves to the
+                    // projected section start only when that lies clearly after the control's
+                    // current start.
+                    if (ComparisonHelpers.DistancesNearEqual(start, pc.StartStation) == false &&
+                        start > pc.StartStation)
+                    {
+                        startMethod = DistanceDefinitionMethod.GivenDistance;
+                        startEntry.Value = start;
+                        changed = true;
+                    }
+                }
+
+                LinearPoint endPoint = ProjectSuperStationToLinearElement(EndDistance, pc.BaseHorizontal.PlanGeometry);
+                if (endPoint != null && endEntry != null)
+                {
+                    double end = BaseHorizontal2d.AdjustDistanceAlongThisToDistanceAlongBase(endPoint.DistanceAlong);
+                    // Likewise, the end is only pulled in when the projected section end lies
+                    // clearly before the control's current stop.
+                    if (ComparisonHelpers.DistancesNearEqual(end, pc.StopStation) == false &&
+                        end < pc.StopStation)
+                    {
+                        endMethod = DistanceDefinitionMethod.GivenDistance;
+                        endEntry.Value = end;
+                        changed = true;
+                    }
+                }
+
+                if (changed == true)
+                {
+                    // Only controls whose start or end moved are redefined and persisted, and a
+                    // moved bound is switched to a given distance.
+                    pc.SetDistanceDefinition(new DistanceDefinition(startMethod, startEntry, endMethod, endEntry));
+                    objectSpace.PersistChanges(pc);
+                }
+            }
+
+            return true;
+        }        
+        #endregion
+
+        /// <summary>
+        /// The written out rule
+        /// </summary>
+        public static readonly Guid TAG_SuperElevationNamedEntityEdgeRule = new Guid("{7A365369-BA61-4b0a-946C-B9BA49E7B27A}");
+
+        #region Internal Properties
+        internal IObjectHolder TargetSuperElevationHolder
+        {
+            get
+            {
+                return m_targetSuperElevationHolder;
+            }
+            set
+            {
+                m_targetSuperElevationHolder = value;
+            }
+        }
+
+        internal IList SuperElevationTransitionEntityList
+        {
+            get
+            {
+                return m_superElevationTransitionEntityList;
+            }
+            set
+            {
+                m_superElevationTransitionEntityList = value;
+            }
         }
         #endregion
 
-        public bool AddTransitions()
+
+        #region Protected Methods
+        protected override void CheckIntegrity(ModelIntegrityReport report)
         {
-            SuperElevationShoulderNamedEntity targetSuperElevation = this.TargetSuperElevationShoulder;
-            SuperElevationNamedEntity adjacentElevation = this.ReferenceAdjacentSuperElevation;
-            SlopeEntry refereneNormalCrossSlope = this.ReferenceNormalCrossSlope;
-            SlopeEntry highSlopeDifferenceEntry = this.ReferenceHighDifferenceEntry;
-            SlopeEntry lowSlopeDifferenceEntry = this.ReferenceLowDifferenceEntry;
-            SlopeEntry referenceMaxSlopeEntry = this.ReferenceMaxSlopeEntry;
-            SlopeEntry referenceMinSlopeEntry = this.ReferenceMinSlopeEntry;
-            DistanceAlongEntry length = this.ReferenceLengthEntry;
-            // Any missing entry makes the method return false without touching the existing
-            // transitions of the target.
-            if (targetSuperElevation != null && adjacentElevation != null && refereneNormalCrossSlope != null 
-                && highSlopeDifferenceEntry != null && lowSlopeDifferenceEntry != null 
-                && referenceMaxSlopeEntry != null && referenceMinSlopeEntry != null && length != null)
-            {
-                // The old transitions are cleared first, so each evaluation rebuilds the full set
-                // instead of appending to it.
-                targetSuperElevation.RemoveSuperTransitions();
-                DistanceAlongEntry startDistance = DistanceAlongEntry.CreateForUI(adjacentElevation.AdjustedStartDistance);
-                DistanceAlongEntry endDistance = DistanceAlongEntry.CreateForUI(adjacentElevation.AdjustedEndDistance);
-                startDistance.Format = 4;
-                endDistance.Format = 4;
-                
-                double crossSlope = refereneNormalCrossSlope.Value;
+            return;
+        }
+        #endregion
 
-                PivotEdgeType pivotEdgeType = PivotEdgeType.LeftEdge;
-                // The pivot follows the adjacent section's side, not this shoulder's own side.
-                if (adjacentElevation.SideOfCenterline == Side.Right)
-                {
-                    pivotEdgeType = PivotEdgeType.RightEdge;
-                }
-                targetSuperElevation.AddSuperTransition(startDistance, SlopeEntry.CreateForUI(crossSlope), new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                    new OptionEntry<SuperElevationTransitionType>(SuperElevationTransitionType.Linear),
-                    new OptionEntry<RDSuperPointType>(RDSuperPointType.NormalCrown), 0.0, false);
-
-                // BeginCompute and EndCompute bracket the reads of the adjacent section. An
-                // exception in between skips EndCompute, and the Evaluate catch turns that
-                // exception into an error report.
-                adjacentElevation.ParentSuperElevationSection.BeginCompute(true);
-                List<SuperElevationTransitionEntity> alignmentTransitions = adjacentElevation.GetTransitions(adjacentElevation.AdjustedStartDistance, adjacentElevation.AdjustedEndDistance);
-                List<SuperElevationTransitionEntity> fullSuperTransitions = new List<SuperElevationTransitionEntity>();
-                bool isFirstShoulder = true;
-                foreach (SuperElevationTransitionEntity t in alignmentTransitions)
-                {
-                    // Only normal-crown and full-super points take part. The shoulder's slopes are
-                    // recomputed for each pair of neighbours in this filtered list whose types
-                    // differ. Pairs of the same type add no transitions.
-                    if(t.RDPointType == RDSuperPointType.NormalCrown || t.RDPointType == RDSuperPointType.FullSuper)
-                    {
-                        fullSuperTransitions.Add(t);
-                    }
-                }
-
-                // This runs Count - 1 times, so a list with zero or one point adds nothing between
-                // the start and end normal-crown transitions.
-                for (int i = 0; i < fullSuperTransitions.Count - 1; i++)
-                {
-                    SuperElevationTransitionEntity t1 = fullSuperTransitions[i];
-                    SuperElevationTransitionEntity t2 = fullSuperTransitions[i + 1];
-                    if (t1.RDPointType != t2.RDPointType)
-                    {
-                        double adjustedCrossSlope1 = 0.0;
-                        double adjustedCrossSlope2 = 0.0;
-                        double finalDistance1 = 0.0;
-                        // The shoulder side is judged by comparing this shoulder's pivot with the
-                        // adjacent transition's pivot. A matching pivot counts as the left
-                        // shoulder.
-                        bool isLeftShoulder = pivotEdgeType == t1.PivotType;
-                        // The four branches depend on which end is the full-super point and
-                        // whether its slope rises toward this shoulder's side (high side) or falls
-                        // away (low side). A high side subtracts the high difference, and the
-                        // result is never allowed to go below the normal slope. A low side
-                        // subtracts the low difference, and the result is never allowed to go
-                        // above the normal slope. For example, with a normal slope of -0.04, a
-                        // full super of 0.06 and a high difference of 0.08, the result is -0.02.
-                        // With a high difference of 0.12, the result of -0.06 is lifted to -0.04.
-                        if (t2.RDPointType == RDSuperPointType.FullSuper
-                            && ((isLeftShoulder && t2.CrossSlope > 0.0) || (!isLeftShoulder && t2.CrossSlope < 0.0)))
-                        {
-                            adjustedCrossSlope1 = crossSlope;
-                            adjustedCrossSlope2 = t2.CrossSlope - highSlopeDifferenceEntry.Value;
-                            if(adjustedCrossSlope2 < adjustedCrossSlope1)
-                            {
-                                adjustedCrossSlope2 = adjustedCrossSlope1;
-                            }
-                        }
-                        else if (t1.RDPointType == RDSuperPointType.FullSuper
-                            && ((isLeftShoulder && t1.CrossSlope > 0.0) || (!isLeftShoulder && t1.CrossSlope < 0.0)))
-                        {
-                            adjustedCrossSlope1 = t1.CrossSlope - highSlopeDifferenceEntry.Value;
-                            adjustedCrossSlope2 = crossSlope;
-                            if (adjustedCrossSlope1 < adjustedCrossSlope2)
-                            {
-                                adjustedCrossSlope1 = adjustedCrossSlope2;
-                            }
-                        }
-                        else if (t2.RDPointType == RDSuperPointType.FullSuper
-                            && ((isLeftShoulder && t2.CrossSlope < 0.0) || (!isLeftShoulder && t2.CrossSlope > 0.0)))
-                        {
-                            adjustedCrossSlope1 = crossSlope;
-                            adjustedCrossSlope2 = t2.CrossSlope - lowSlopeDifferenceEntry.Value;
-                            if (adjustedCrossSlope2 > adjustedCrossSlope1)
-                            {
-                                adjustedCrossSlope2 = adjustedCrossSlope1;
-                            }
-                        }
-                        else
-                        {
-                            adjustedCrossSlope1 = t1.CrossSlope - lowSlopeDifferenceEntry.Value;
-                            adjustedCrossSlope2 = crossSlope;
-                            if (adjustedCrossSlope1 > adjustedCrossSlope2)
-                            {
-                                adjustedCrossSlope1 = adjustedCrossSlope2;
-                            }
-                        }
-
-                        // The max and min limits are applied after the difference step, so they
-                        // can override the clamp against the normal slope. When both are on, the
-                        // min limit wins, because it is applied last.
-                        if (SetMaxSlope)
-                        {
-                            if (adjustedCrossSlope1 > referenceMaxSlopeEntry.Value)
-                                adjustedCrossSlope1 = referenceMaxSlopeEntry.Value;
-
-                            if (adjustedCrossSlope2 > referenceMaxSlopeEntry.Value)
-                                adjustedCrossSlope2 = referenceMaxSlopeEntry.Value;
-                        }
-
-                        if (SetMinSlope)
-                        {
-                            if (adjustedCrossSlope1 < referenceMinSlopeEntry.Value)
-                                adjustedCrossSlope1 = referenceMinSlopeEntry.Value;
-
-                            if (adjustedCrossSlope2 < referenceMinSlopeEntry.Value)
-                                adjustedCrossSlope2 = referenceMinSlopeEntry.Value;
-                        }
-
-
-
-                        DistanceAlongEntry distance1;
-                        DistanceAlongEntry distance2;
-                        SlopeEntry adjustedSlopeEntry1;
-                        SlopeEntry adjustedSlopeEntry2;
-                        // The fixed length applies only to the first normal-crown/full-super pair
-                        // when the method is not MatchTransitionSlope. Every later pair is
-                        // computed by matching the slope.
-                        if (TransitionMethod.Value == ShoulderRollupTransition.MatchTransitionSlope 
-                            || isFirstShoulder == false)
-                        {
-                            DPoint3d P1 = new DPoint3d(t1.Distance, t1.CrossSlope);
-                            DPoint3d P2 = new DPoint3d(t2.Distance, t2.CrossSlope);
-                            Line transistionLine = new Line(P1, P2);
-
-                            DPoint3d PT1 = new DPoint3d(P1);
-                            DPoint3d PT2 = new DPoint3d(P2);
-                            if (t2.RDPointType == RDSuperPointType.FullSuper
-                                && ((isLeftShoulder && t2.CrossSlope > 0.0) || (!isLeftShoulder && t2.CrossSlope < 0.0)))
-                            {
-                                // Lower the full-super point to the adjusted slope and drop the
-                                // normal-crown point by the same amount, so the reference line
-                                // stays parallel to the adjacent transition. For example, P1 =
-                                // (100, -0.02) and P2 = (200, 0.06) with adjustedCrossSlope2 =
-                                // 0.04 give PT1 = (100, -0.04) and PT2 = (200, 0.04).
-                                PT1.Y -= P2.Y - adjustedCrossSlope2 ;
-                                PT2.Y = adjustedCrossSlope2;
-                            }
-                            else if (t1.RDPointType == RDSuperPointType.FullSuper
-                                && ((isLeftShoulder && t1.CrossSlope > 0.0) || (!isLeftShoulder && t1.CrossSlope < 0.0)))
-                            {
-                                PT1.Y = adjustedCrossSlope1;
-                                PT2.Y -= P1.Y - adjustedCrossSlope1;
-                            }
-                            else if (t2.RDPointType == RDSuperPointType.FullSuper
-                                && ((isLeftShoulder && t2.CrossSlope < 0.0) || (!isLeftShoulder && t2.CrossSlope > 0.0)))
-                            {
-                                PT1.Y -= P2.Y - adjustedCrossSlope2;
-                                PT2.Y = adjustedCrossSlope2;
-                            }
-                            else if (t1.RDPointType == RDSuperPointType.FullSuper
-                                && ((isLeftShoulder && t1.CrossSlope < 0.0) || (!isLeftShoulder && t1.CrossSlope > 0.0)))
-                            {
-                                PT1.Y = adjustedCrossSlope1;
-                                PT2.Y -= P1.Y - adjustedCrossSlope1;
-                            }
-
-                            Line referenceLine = new Line(PT1, PT2);
-
-                            // The reference line is stretched from both ends so that the
-                            // horizontal line at the adjusted slope still meets it when that point
-                            // lies outside the stretch between t1 and t2. Line X values are
-                            // stations and Y values are cross slopes, so the distances here are
-                            // stations used as lengths.
-                            referenceLine = referenceLine.ExtendOrTrimBegin(adjacentElevation.AdjustedEndDistance) as Line;
-                            referenceLine = referenceLine.ExtendOrTrimEnd(adjacentElevation.AdjustedEndDistance * 2.0) as Line;
-                            // Horizontal line at the shoulder's held slope, from station 0 to the
-                            // adjacent end station. Its crossing with the reference line is the
-                            // station where the shoulder starts to follow the roadway.
-                            DPoint3d Pr1 = new DPoint3d(0.0, adjustedCrossSlope1);
-                            DPoint3d Pr2 = new DPoint3d(adjacentElevation.AdjustedEndDistance, adjustedCrossSlope1);
-                            if (t1.RDPointType == RDSuperPointType.FullSuper)
-                            {
-                                // When t1 is the full-super point, the shoulder holds its slope on
-                                // the t2 side, so the horizontal line uses adjustedCrossSlope2.
-                                Pr1.Y = adjustedCrossSlope2;
-                                Pr2.Y = adjustedCrossSlope2;
-                            }
-
-                            LinearIntersectionCollection intersections = new Line(Pr1, Pr2).Intersect(referenceLine);
-                            // With no crossing, finalDistance1 stays 0.0. When t2 is a normal
-                            // crown, that zero is caught further down and replaced by t2's
-                            // station.
-                            if (intersections.Count > 0)
-                            {
-                                LinearIntersection intersection = intersections.Item(0);
-                                // DistanceAlong on the first line, which starts at station 0, is
-                                // taken as the station itself.
-                                finalDistance1 = intersection.PointOn1.DistanceAlong;
-                            }
-                        }
-                        else
-                        {
-                            // The length entry is used as an absolute station here, not as an
-                            // offset from t1.
-                            finalDistance1 = length.Value;
-                        }
-
-                        distance1 = DistanceAlongEntry.CreateForUI(finalDistance1);
-                        distance2 = DistanceAlongEntry.CreateForUI(t2.Distance);
-                        adjustedSlopeEntry1 = SlopeEntry.CreateForUI(adjustedCrossSlope1);
-                        adjustedSlopeEntry2 = SlopeEntry.CreateForUI(adjustedCrossSlope2);
-                        isFirstShoulder = false;
-                        // When the pair runs from full super back to normal crown, the points swap
-                        // roles. t1 keeps its station, and the computed station becomes the second
-                        // point. A result of 0.0 means no crossing was found, so t2's own station
-                        // is used instead.
-                        if (t2.RDPointType == RDSuperPointType.NormalCrown)
-                        {
-                            if (finalDistance1 == 0.0)
-                            {
-                                finalDistance1 = t2.Distance;
-                            }
-                            distance1.Value = t1.Distance;
-                            distance2.Value = finalDistance1;
-
-                        }
-                        targetSuperElevation.AddSuperTransition(distance1, adjustedSlopeEntry1, 
-                            new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                            new OptionEntry<SuperElevationTransitionType>(t1.Type),
-                            new OptionEntry<RDSuperPointType>(t1.RDPointType), t1.NonLinearCurveLength, false);
-                        targetSuperElevation.AddSuperTransition(distance2, adjustedSlopeEntry2,
-                            new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                            new OptionEntry<SuperElevationTransitionType>(t2.Type),
-                            new OptionEntry<RDSuperPointType>(t2.RDPointType), t2.NonLinearCurveLength, false);
-                    }
-                }
-
-                targetSuperElevation.AddSuperTransition(endDistance, SlopeEntry.CreateForUI(crossSlope),
-                    new OptionEntry<PivotEdgeType>(pivotEdgeType),
-                    new OptionEntry<SuperElevationTransitionType>(SuperElevationTransitionType.Linear),
-                    new OptionEntry<RDSuperPointType>(RDSuperPointType.NormalCrown), 0.0, false);
-
-                adjacentElevation.ParentSuperElevationSection.EndCompute();
-
-                return true;
-            }
-            return false;
+        #region Tag Definitions
+        private enum TargetTag
+        {
+            ConstrainedStartPoint = 1,
+            ConstrainedStopPoint = 2,
         }
 
-
-    }
-
-    public class TransitionOverlapOptions
-    {
-        private XmlElement m_xmlElement;
-        private List<CurveAdjustmentOption> m_reverseCurveAdjustments = new List<CurveAdjustmentOption>();
-        private List<CurveAdjustmentOption> m_curveCurveAdjustments = new List<CurveAdjustmentOption>();
-
-        public TransitionOverlapOptions(XmlElement xmlElement)
-        {
-            m_xmlElement = xmlElement;
-            // Children with any other name are ignored. A child whose name matches but is not an
-            // element is passed as null.
-            foreach (XmlNode childNode in m_xmlElement.ChildNodes)
-            {
-                if (childNode.Name == "ReverseCurveAdjustmentOption")
-                {
-                    CurveAdjustmentOption newOption =
-                        new CurveAdjustmentOption(childNode as XmlElement);
-                    m_reverseCurveAdjustments.Add(newOption);
-                }
-                else if (childNode.Name == "CurveCurveAdjustmentOption")
-                {
-                    CurveAdjustmentOption newOption =
-                        new CurveAdjustmentOption(childNode as XmlElement);
-                    m_curveCurveAdjustments.Add(newOption);
-                }
-            }
-        }
-
-        public TransitionOverlapOptions()
-        {
-        }
-        public List<CurveAdjustmentOption> ReverseCurveAdjustments
-        {
-            get { return m_reverseCurveAdjustments; }
-        }
-        public List<CurveAdjustmentOption> CurveCurveAdjustments
-        {
-            get { return m_curveCurveAdjustments; }
-        }
         /// <summary>
-        /// Reverse-curve options are written before curve-curve options. Each option's own element
-        /// name lets the constructor sort them back into the right list.
+        /// These values are the stored entry keys, so changing them would break lookup of entries
+        /// that are already stored.
         /// </summary>
-        public XmlElement CreateXmlElement(XmlDocument doc)
+        private enum ReferenceTag
         {
-            XmlElement elem =
-                doc.CreateElement("TransitionOverlapOptions", "OpenRoads");
-            foreach (CurveAdjustmentOption option in m_reverseCurveAdjustments)
-            {
-                elem.AppendChild(option.CreateXmlElement(doc));
-            }
-            foreach (CurveAdjustmentOption option in m_curveCurveAdjustments)
-            {
-                elem.AppendChild(option.CreateXmlElement(doc));
-            }
-            return elem;
+            // Superelevation Point
+            ReferenceNormalCrossSlopeEntry = 1,
+            ReferenceStartDistanceEntry = 2,
+            ReferenceStopDistanceEntry = 3,
+            ReferenceInsideOffsetEntry = 4,
+            ReferenceWidthEntry = 5,
         }
-        public void ClearReverseCurveAdjustmentOptions()
-        {
-            m_reverseCurveAdjustments.Clear();
-        }
-        public void ClearCurveCurveAdjustmentOptions()
-        {
-            m_curveCurveAdjustments.Clear();
-        }
-        public void AddReverseCurveAdjustmentOption(double minGap,
-            string type, string desc, List<Variable> variables,
-            List<AdjustedOverlapStation> adjustedOverlapStations)
-        {
-            CurveAdjustmentOption newOption =
-                new CurveAdjustmentOption(CurveAdjustmentOptionType.ReverseCurve,
-                minGap, type, desc, variables, adjustedOverlapStations);
-            m_reverseCurveAdjustments.Add(newOption);
-        }
+        #endregion
 
-        public void AddReverseCurveAdjustmentOption(CurveAdjustmentOption newOption)
-        {
-
-            m_reverseCurveAdjustments.Add(newOption);
-        }
-
-        public void AddCurveCurveAdjustmentOption(double minGap,
-            string type, string desc, List<Variable> variables,
-            List<AdjustedOverlapStation> adjustedOverlapStations)
-        {
-            CurveAdjustmentOption newOption =
-                new CurveAdjustmentOption(CurveAdjustmentOptionType.CurveCurve,
-                minGap, type, desc, variables, adjustedOverlapStations);
-            m_curveCurveAdjustments.Add(newOption);
-        }
-        public void AddCurveCurveAdjustmentOption(CurveAdjustmentOption newOption)
-        {
-            m_curveCurveAdjustments.Add(newOption);
-        }
     }
 }
