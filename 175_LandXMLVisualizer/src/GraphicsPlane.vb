@@ -980,7 +980,7 @@ Public Class GraphicsPlane
 
             ' The radius is in world units. HeightFactor turns it into pixels, and the bounding
             ' square is centred on the translated centre point.
-            dRScreenRad = CType(dRadius * HeightFactor, Double)
+            dRScreenRad = dRadius * HeightFactor
             XPos = nXORG - dRScreenRad
             YPos = nYORG - dRScreenRad
 
@@ -2158,7 +2158,7 @@ Public Class GraphicsPlane
         Dim pts(2) As PointF
         ' Only the first element is outlined, using its start, centre and end points as the
         ' triangle.
-        Dim de As DrawingElement = CType(drwobj.Elements(0), DrawingElement)
+        Dim de As DrawingElement = drwobj.Elements(0)
         pts(0).X = translateX(de.StartPoint.XCoordinate)
         pts(0).Y = translateY(de.StartPoint.YCoordinate)
         pts(1).X = translateX(de.CenterPoint.XCoordinate)
@@ -2329,7 +2329,7 @@ Public Class GraphicsPlane
 
     Public Function getCentroidPointForObject(ByVal drwObj As DrawObject) As PointF
         Dim pts(2) As PointF
-        Dim el As DrawingElement = CType(drwObj.Elements(0), DrawingElement)
+        Dim el As DrawingElement = drwObj.Elements(0)
         pts(0).X = el.StartPoint.XCoordinate
         pts(0).Y = el.StartPoint.YCoordinate
         pts(1).X = el.CenterPoint.XCoordinate

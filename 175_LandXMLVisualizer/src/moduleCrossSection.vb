@@ -38,7 +38,7 @@ Module moduleCrossSection
                For Each curElement As DrawingElement In dObj.Elements
                   Dim E As Double = 0
                   ' Left unchecked, E stays 0 and the copies keep their original heights.
-                  If CType(frmMain.CheckBoxSetElevation, CheckBox).Checked = True Then
+                  If frmMain.CheckBoxSetElevation.Checked = True Then
                      E = getElevationAtStation(curStation, CurrentProfileElementData)
                   End If
 
