@@ -158,24 +158,24 @@ namespace Signals
         private static IECRelationshipClass GetSignalToLabelRelationshipClass()
         {
             ItemTypeLibrary itemTypelib = ItemTypeLibrary.FindByName("Signals", Session.Instance.GetActiveDgnFile());
-            IECSchema wft = itemTypelib.ECSchema;
+            IECSchema schema = itemTypelib.ECSchema;
 
-            IECRelationshipClass ownCheckoutClass = wft.GetClass("SignalToLabel") as IECRelationshipClass;
-            if (ownCheckoutClass != null)
-                return ownCheckoutClass;
+            IECRelationshipClass existingRelationshipClass = schema.GetClass("SignalToLabel") as IECRelationshipClass;
+            if (existingRelationshipClass != null)
+                return existingRelationshipClass;
 
             ECRelationshipClass relationshipClass = new ECRelationshipClass("SignalToLabel");
-            wft.AddClass(relationshipClass);
+            schema.AddClass(relationshipClass);
             // Referencing strength from signal to label: each label points to one signal and is
             // not owned by it.
             relationshipClass.StrengthDirection = RelatedInstanceDirection.Forward;
             relationshipClass.Strength = StrengthType.Referencing;
 
-            ItemType wfItemType = itemTypelib.GetItemTypeByName("Signal");
-            IECClass primaryClass = wfItemType.ECClass;
+            ItemType itemType = itemTypelib.GetItemTypeByName("Signal");
+            IECClass primaryClass = itemType.ECClass;
 
-            wfItemType = itemTypelib.GetItemTypeByName("Label");
-            IECClass secondaryClass = wfItemType.ECClass;
+            itemType = itemTypelib.GetItemTypeByName("Label");
+            IECClass secondaryClass = itemType.ECClass;
 
             IECRelationshipConstraint source = relationshipClass.Source;
             source.AddClass(primaryClass);
@@ -187,14 +187,14 @@ namespace Signals
             target.Cardinality = RelationshipCardinality.OneOne;
             target.IsPolymorphic = false;
 
-            wft.AddClass(relationshipClass);
+            schema.AddClass(relationshipClass);
 
             // Any non-zero status means the schema was not updated, so null is returned and no
             // relationship is created.
-            if (DgnECManager.Manager.UpdateSchema(wft, Session.Instance.GetActiveDgnFile(), null) != 0)
+            if (DgnECManager.Manager.UpdateSchema(schema, Session.Instance.GetActiveDgnFile(), null) != 0)
                 return null;
 
-            return wft.GetClass("SignalToLabel") as IECRelationshipClass;
+            return schema.GetClass("SignalToLabel") as IECRelationshipClass;
         }
         public static DgnModel GetDefaultModel()
         {
