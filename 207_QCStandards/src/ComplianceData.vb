@@ -54,15 +54,15 @@ Public Class ComplianceData
 
         If searchDiscipline = "" Then
             Dim disc As String
-            Dim earchiveData As ComplianceData
+            Dim match As ComplianceData
             disc = ""
             ' With no discipline given, search every loaded discipline in sorted key order. The
             ' first match wins.
             For Each ditem As DictionaryEntry In Filenames
                 disc = ditem.Key.ToString.ToLower
                 If disc <> "" Then
-                    earchiveData = SearchByKeys(testname, extension, disc)
-                    If earchiveData IsNot Nothing Then Return earchiveData
+                    match = SearchByKeys(testname, extension, disc)
+                    If match IsNot Nothing Then Return match
                 End If
             Next
 
