@@ -320,7 +320,7 @@ Public Class StringPairs
 
         ReDim Preserve _items(Me.Count)
 
-        _items(Me.Count - 1) = DirectCast(value, myStringPair)
+        _items(Me.Count - 1) = value
 
     End Sub
 
@@ -331,7 +331,7 @@ Public Class StringPairs
         ' original item exactly once.
         For Each item In value
             ReDim Preserve _items(Me.Count)
-            _items(Me.Count - 1) = DirectCast(item, myStringPair)
+            _items(Me.Count - 1) = item
         Next
 
     End Sub
