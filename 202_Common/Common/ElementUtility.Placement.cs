@@ -3,7 +3,7 @@ using Bentley.Interop.MicroStationDGN;
 
 namespace Common
 {
-    // The members 202's cell-group placement calls (PlaceCellsUtility, ElementBuilders): the side of a linear element a
+    // The members the cell-group placement calls (PlaceCellsUtility, ElementBuilders): the side of a linear element a
     // point lies on, and the component of a complex string nearest a point.
     internal static partial class ElementUtility
     {
