@@ -69,7 +69,7 @@ Partial Public Class frmMain
 
             ' LastNode.Index + 1 is the number of child folders. A root with no children leaves
             ' LastNode as Nothing, the outer Catch takes it and the method returns False.
-            Dim DirectoryCount As Integer = CInt(fmain.TreeViewProject.Nodes(0).LastNode.Index) + 1
+            Dim DirectoryCount As Integer = fmain.TreeViewProject.Nodes(0).LastNode.Index + 1
             ' Arrays are sized one past the folder count and filled from index 1, so index 0 stays
             ' empty and row j lines up with the j-th child folder.
             ReDim LabelFileFDx(DirectoryCount)
@@ -223,7 +223,7 @@ Partial Public Class frmMain
             ' A failure to create or show the progress window is ignored, so processing goes on
             ' without it.
             fAbort = New frmAbort
-            CType(fAbort, frmAbort).Show(fmain.Left + CInt(fmain.Width / 2) - CInt(fAbort.Width / 2),
+            fAbort.Show(fmain.Left + CInt(fmain.Width / 2) - CInt(fAbort.Width / 2),
                         fmain.Top + CInt(fmain.Height / 2) - CInt(fAbort.Height / 2),
                         AppName, "Processing project folders...")
         Catch

@@ -61,7 +61,7 @@ Partial Public Class frmMain
                     'Set the selected tab to tab Project Files
                     CType(sender, TabControl).SelectedTab = TabPageProjectFiles
                     'Hide the show all files checkbox when the Required ED Files page is selected
-                    If CType(TabControlProjectFiles.SelectedTab, TabPage) Is TabPageRequiredEDFiles Then
+                    If TabControlProjectFiles.SelectedTab Is TabPageRequiredEDFiles Then
                         ' Needed here as well, because TabControlProjectFiles_SelectedIndexChanged
                         ' does not fire when only the main tab changes.
                         CheckBoxShowAllFiles.Visible = False
@@ -685,7 +685,7 @@ Partial Public Class frmMain
     Private Sub TreeViewReports_AfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewReports.AfterCheck
         Static WorkingIsIdle As Boolean = True
         Dim RootNode As TreeNode = TreeViewReports.Nodes(0)
-        Dim TagNode As TreeNode = CType(e.Node, TreeNode)
+        Dim TagNode As TreeNode = e.Node
 
         'Check and uncheck nodes
         If WorkingIsIdle Then

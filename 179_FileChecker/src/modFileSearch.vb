@@ -170,25 +170,25 @@ Module modFileSearch
                                 ls0 = CType(ls.Clone, ListViewItem)
                                 'Add record
                                 Dim fpmemb As FilePosition = CType(fp, FilePosition)
-                                ls0.SubItems.Add(CType(fpmemb, FilePosition).Row.ToString)
+                                ls0.SubItems.Add(fpmemb.Row.ToString)
                                 'Add column
-                                ls0.SubItems.Add(CType(fpmemb, FilePosition).Col.ToString)
+                                ls0.SubItems.Add(fpmemb.Col.ToString)
                                 'Add search text
                                 ls0.SubItems.Add(sr.SearchText)
                                 'Add text
-                                ls0.SubItems.Add(CType(fpmemb, FilePosition).Text)
+                                ls0.SubItems.Add(fpmemb.Text)
                                 .ListViewSearchResults.Items.Add(ls0)
                                 Application.DoEvents()
                             Next
                         Else
                             'Add record
-                            ls.SubItems.Add(CType(sr.Position, FilePosition).Row.ToString)
+                            ls.SubItems.Add(sr.Position.Row.ToString)
                             'Add column
-                            ls.SubItems.Add(CType(sr.Position, FilePosition).Col.ToString)
+                            ls.SubItems.Add(sr.Position.Col.ToString)
                             'Add search text
                             ls.SubItems.Add(sr.SearchText)
                             'Add text
-                            ls.SubItems.Add(CType(sr.Position, FilePosition).Text)
+                            ls.SubItems.Add(sr.Position.Text)
                             .ListViewSearchResults.Items.Add(ls)
                             Application.DoEvents()
                         End If

@@ -60,7 +60,7 @@ Module modProjectFiles
             fAbort = New frmAbort
             ' Centres the abort window on the main form. For example, Left 100, Width 800 and
             ' abort Width 300 give 100 + 400 - 150 = 350.
-            CType(fAbort, frmAbort).Show(fmain.Left + CInt(fmain.Width / 2) - CInt(fAbort.Width / 2), fmain.Top + CInt(fmain.Height / 2) - CInt(fAbort.Height / 2), AppName, "Processing project files...")
+            fAbort.Show(fmain.Left + CInt(fmain.Width / 2) - CInt(fAbort.Width / 2), fmain.Top + CInt(fmain.Height / 2) - CInt(fAbort.Height / 2), AppName, "Processing project files...")
         Catch
         End Try
 
@@ -785,7 +785,7 @@ Module modProjectFiles
 
                     If fi.Exists Then
                         Try
-                            CType(fAbort, frmAbort).CaptionText = "Folder - " & fi.DirectoryName.ToLower
+                            fAbort.CaptionText = "Folder - " & fi.DirectoryName.ToLower
                         Catch
                         End Try
 

@@ -634,7 +634,7 @@ Module modUtilities
             Windows.Forms.Application.DoEvents()
             Try
                 ' A missing or wrong abort form only skips the caption update.
-                CType(fAbort, frmAbort).CaptionText = "Folder - " & ChildNode.FullPath.ToLower
+                fAbort.CaptionText = "Folder - " & ChildNode.FullPath.ToLower
             Catch ex As Exception
             End Try
             RecurseFiles(ChildNode)
