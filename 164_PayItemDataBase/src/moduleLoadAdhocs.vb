@@ -175,7 +175,7 @@ Module moduleLoadAdhocs
                     If Val(uName) = 0 Then uName = Val(_ea.QuantityFactor)
                     If Val(uName) > 1 Then
                         sp.Add(New myStringPair(1000, "QF"))
-                        sp.Add(New myStringPair(1040, CType(Val(uName), Double)))
+                        sp.Add(New myStringPair(1040, Val(uName)))
                     Else
                         sp.Add(New myStringPair(1000, "QF"))
                         sp.Add(New myStringPair(1040, CType(1, Double)))
