@@ -118,17 +118,17 @@ namespace PavementMarkingTool
         public static LineElement ProjectLineAtEndPoint(LineElement line)
         {
             //unit vector between start and end points
-            Point3d slt1 = line.StartPoint; Point3d slt2 = line.EndPoint;
+            Point3d lineStart = line.StartPoint; Point3d lineEnd = line.EndPoint;
             // Subtracting end from start gives a direction from end back toward start, so the ray
             // is long enough, 10000 units, to reach the previous segment's ray.
-            Point3d unitVector = Program.microstation.Point3dSubtract(ref slt1, ref slt2);
+            Point3d unitVector = Program.microstation.Point3dSubtract(ref lineStart, ref lineEnd);
             unitVector = Program.microstation.Point3dNormalize(ref unitVector);
 
             //find a point on a vector from the end point
-            Point3d point1 = Program.microstation.Point3dAddScaled(ref slt2, ref unitVector, 10000);
+            Point3d point1 = Program.microstation.Point3dAddScaled(ref lineEnd, ref unitVector, 10000);
 
             //project the line
-            return Program.microstation.CreateLineElement2(null, ref slt2, ref point1);
+            return Program.microstation.CreateLineElement2(null, ref lineEnd, ref point1);
         }
 
         /// <summary>
@@ -139,17 +139,17 @@ namespace PavementMarkingTool
         public static LineElement ProjectLineAtStartPoint(LineElement line)
         {
             //unit vector between start and end points
-            Point3d slt1 = line.StartPoint; Point3d slt2 = line.EndPoint;
+            Point3d lineStart = line.StartPoint; Point3d lineEnd = line.EndPoint;
             // Subtracting start from end points along the line, so this ray runs from the start
             // point forward through and past the end point.
-            Point3d unitVector = Program.microstation.Point3dSubtract(ref slt2, ref slt1);
+            Point3d unitVector = Program.microstation.Point3dSubtract(ref lineEnd, ref lineStart);
             unitVector = Program.microstation.Point3dNormalize(ref unitVector);
 
             //find a point on a vector from the start point
-            Point3d point1 = Program.microstation.Point3dAddScaled(ref slt1, ref unitVector, 10000);
+            Point3d point1 = Program.microstation.Point3dAddScaled(ref lineStart, ref unitVector, 10000);
 
             //project the line
-            return Program.microstation.CreateLineElement2(null, ref slt1, ref point1);
+            return Program.microstation.CreateLineElement2(null, ref lineStart, ref point1);
         }
 
         /// <summary>
@@ -164,10 +164,10 @@ namespace PavementMarkingTool
         {
             // Raising a copy of the start point one unit in Z gives a vertical second direction,
             // so the cross product is horizontal and perpendicular to the line in plan.
-            Point3d slt1 = line.StartPoint; slt1.Z++;
+            Point3d raisedStart = line.StartPoint; raisedStart.Z++;
             // For a line lying in the XY plane the result has zero Z; a vertical line gives a zero
             // normal and normalising it has no defined direction.
-            Point3d normal = Program.microstation.Point3dCrossProduct3Points(line.StartPoint, slt1, line.EndPoint);
+            Point3d normal = Program.microstation.Point3dCrossProduct3Points(line.StartPoint, raisedStart, line.EndPoint);
             return Program.microstation.Point3dNormalize(ref normal);
         }
 
