@@ -1713,18 +1713,18 @@ namespace PlaceBlockGroupCore
             if (alignment == null)
                 return;
 
-            List<string> list1 = new List<string>();
+            List<string> alignmentNames = new List<string>();
             foreach (var item in AlignmentCombo.Items)
-                list1.Add(item.ToString());
+                alignmentNames.Add(item.ToString());
             // FindIndex gives -1 for an unknown name, which clears the combo selection.
-            AlignmentCombo.SelectedIndex = list1.FindIndex(x => x.Equals(alignment.Name));
+            AlignmentCombo.SelectedIndex = alignmentNames.FindIndex(x => x.Equals(alignment.Name));
 
-            List<string> list2 = new List<string>();
+            List<string> c3dAlignmentNames = new List<string>();
             foreach (var item in AlignmentComboC3d.Items)
-                list2.Add(item.ToString());
+                c3dAlignmentNames.Add(item.ToString());
             // A changed index raises AlignmentCombo_SelectionChanged, which looks the alignment up
             // and calls back here. That second pass sets the same index and raises nothing.
-            AlignmentComboC3d.SelectedIndex = list2.FindIndex(x => x.Equals(alignment.Name));
+            AlignmentComboC3d.SelectedIndex = c3dAlignmentNames.FindIndex(x => x.Equals(alignment.Name));
             curveEntity1 = alignment.BaseCurve;
             Settings.Default.userElementId = curveEntity1.Id.ToString();
             FormatPointFieldContent(selAlignment, curveEntity1);
