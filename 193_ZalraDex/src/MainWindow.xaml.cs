@@ -355,9 +355,9 @@ namespace ZalraDex
                     StringBuilder outPath = new StringBuilder(1024);
                     uint saveDialogFlags = 2241;
                     File.WriteAllText(tmpFullFilePath, csvContent.ToString());
-                    var retSave = ODOTPWWrappers.PWWrappers.aaApi_SaveDocumentDlg2((System.IntPtr) 0, NULL,
+                    var retSave = ODOTPWWrappers.PWWrappers.aaApi_SaveDocumentDlg2(System.IntPtr.Zero, NULL,
                     saveDialogFlags, ref theObjectId, ref theObjectRevisionId, tmpFullFilePath, "PointReport.csv", "PointReport",
-                    "PointReport.csv", "CSV (Comma delimited) (*.csv)", (System.IntPtr)0, (System.IntPtr)0, outPath,1024);
+                    "PointReport.csv", "CSV (Comma delimited) (*.csv)", System.IntPtr.Zero, System.IntPtr.Zero, outPath,1024);
                     File.Delete(tmpFullFilePath);
                     return;
                     }
