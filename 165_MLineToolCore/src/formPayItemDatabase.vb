@@ -129,14 +129,14 @@ Public Class formPayItemDatabase
 
     Private Sub ButtonOK_Click(sender As Object, e As EventArgs) Handles ButtonOK.Click
         Try
-            Dim n0 As TreeNode = Nothing
+            Dim node As TreeNode = Nothing
             Dim bResult As String = String.Empty
-            n0 = TreeViewPayItems.SelectedNode
+            node = TreeViewPayItems.SelectedNode
             ' A category node keeps the dialog open, so OK is returned only with a pay item.
-            If Not (n0 Is Nothing) Then
-                If Not (n0.Tag Is Nothing) Then
-                    SelectedPayItem = n0.Tag
-                    n0 = n0.Parent
+            If Not (node Is Nothing) Then
+                If Not (node.Tag Is Nothing) Then
+                    SelectedPayItem = node.Tag
+                    node = node.Parent
                     Me.DialogResult = DialogResult.OK
                     Me.Close()
                 Else
