@@ -395,11 +395,11 @@ namespace PavementMarkingTool
             uv = UnitVector(arc, arc.EndPoint);
             Point3d ep = Program.microstation.Point3dAddScaled(arc.EndPoint, ref uv, directionFactor * scale);
 
-            ArcElement a3 = Program.microstation.CreateArcElement3(null, ref sp, ref mc, ref ep);
-            a3.LineWeight = Program.microstation.ByLevelLineWeight();
-            a3.Color = Program.microstation.ByLevelColor();
-            a3.LineStyle = Program.microstation.ByLevelLineStyle();
-            return a3;
+            ArcElement offsetArc = Program.microstation.CreateArcElement3(null, ref sp, ref mc, ref ep);
+            offsetArc.LineWeight = Program.microstation.ByLevelLineWeight();
+            offsetArc.Color = Program.microstation.ByLevelColor();
+            offsetArc.LineStyle = Program.microstation.ByLevelLineStyle();
+            return offsetArc;
         }
 
         /// <summary>
