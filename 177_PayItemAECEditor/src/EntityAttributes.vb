@@ -596,9 +596,7 @@ Imports PayItemAECEditor.moduleMain
         End Function
 
         Public Overrides Function ToString() As String
-            Dim unitString As String = ""
-            unitString = "Adhoc = " & Me.Name & ", " & Me.sType & ", " + Me.Locked + ", " + Me.Value + ", " + Me.Hidden.ToString
-            Return unitString
+            Return "Adhoc = " & Me.Name & ", " & Me.sType & ", " + Me.Locked + ", " + Me.Value + ", " + Me.Hidden.ToString
         End Function
 
         Public Shared Function String2Type(ByVal value As String) As String
