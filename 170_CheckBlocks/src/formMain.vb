@@ -160,7 +160,7 @@ Public Class formMain
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
         ' This local frm hides the module-level frm for this method only.
-        Dim frm As New AboutBox1
+        Dim frm As New AboutBox
         frm.ShowDialog()
     End Sub
 

@@ -92,7 +92,7 @@ Public Class formMain
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
-        Dim aboutBox As New AboutBox1
+        Dim aboutBox As New AboutBox
         aboutBox.ShowDialog(Me)
     End Sub
 

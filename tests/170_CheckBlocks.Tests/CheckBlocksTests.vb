@@ -65,7 +65,7 @@ Public Class CheckBlocksTests
     ''' with Answer (Nothing cancels it), an About box by closing it.
     ''' </summary>
     Private Function Driver() As ModalDriver
-        Return New ModalDriver().OnFileDialog(Function(dialog) Answer).On(Of AboutBox1)(Sub(f) f.Close())
+        Return New ModalDriver().OnFileDialog(Function(dialog) Answer).On(Of AboutBox)(Sub(f) f.Close())
     End Function
 
     ''' <summary>Opens the checker through the command and returns its form.</summary>

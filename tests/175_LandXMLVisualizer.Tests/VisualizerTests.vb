@@ -202,7 +202,7 @@ Public Class VisualizerTests
                          Return True
                      End Function)
         Handler(frm, "AboutToolStripMenuItem_Click")
-        Assert.IsType(Of AboutBox1)(seen.Last())
+        Assert.IsType(Of AboutBox)(seen.Last())
         Assert.StartsWith("Version ", version)
     End Sub
 

@@ -2,7 +2,7 @@
 ''' Help › About: the program's title, version, copyright, company and description from its
 ''' assembly information. OK (or Escape) closes it.
 ''' </summary>
-Public NotInheritable Class AboutBox1
+Public NotInheritable Class AboutBox
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents LabelProductName As New Label With {.AutoSize = True, .Location = New Point(12, 12)}
@@ -24,7 +24,7 @@ Public NotInheritable Class AboutBox1
         Me.CancelButton = OKButton
     End Sub
 
-    Private Sub AboutBox1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub AboutBox_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim ApplicationTitle As String
         If My.Application.Info.Title <> "" Then
             ApplicationTitle = My.Application.Info.Title
