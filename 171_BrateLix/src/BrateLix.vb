@@ -44,10 +44,10 @@ Public Class BrateLix
         paramsDouble.Add("WallHeight", WallHeightDefault)
         paramsDouble.Add("WallCopingCover", WallCopingCoverDefault)
         paramsDouble.Add("GroundCover", GroundCoverDefault)
-        ' PadDepth and PadWidth are registered with literal values. PadDepthDefault and
-        ' PadWidthDefault are used only as fallbacks in DrawImplement.
+        ' PadDepth is registered with a literal value; PadDepthDefault is used only as a
+        ' fallback in DrawImplement.
         paramsDouble.Add("PadDepth", 0.6667)
-        paramsDouble.Add("PadWidth", 3.5)
+        paramsDouble.Add("PadWidth", PadWidthDefault)
         Dim paramsString As ParamStringCollection = corridorState.ParamsString
         paramsString.Add("WallPointCode", Codes.RWall.Code)
         paramsString.Add("WallLinkCode", Codes.RWall.Code)
