@@ -160,11 +160,11 @@ namespace ORDGeotechnicalTools
 
                             if(alignment != null)
                             {
-                                NorthingEasting test = PlaceBoreInPlan.GetNorthingEastingFromStationOffset(borehole, alignment);
-                                if(test!=null)
+                                NorthingEasting stationNorthingEasting = PlaceBoreInPlan.GetNorthingEastingFromStationOffset(borehole, alignment);
+                                if(stationNorthingEasting!=null)
                                 {
-                                    northing = test.northing;
-                                    easting = test.easting;
+                                    northing = stationNorthingEasting.northing;
+                                    easting = stationNorthingEasting.easting;
                                 }
                             }
                         }
@@ -232,10 +232,10 @@ namespace ORDGeotechnicalTools
                     /*record in error list*/
                     else
                     {
-                        DataErrors te = new DataErrors();
-                        te.Borehole = borehole.BoreholeId;
-                        te.Error = "Incomplete Location information";
-                        locationErrors.Add(te);
+                        DataErrors locationError = new DataErrors();
+                        locationError.Borehole = borehole.BoreholeId;
+                        locationError.Error = "Incomplete Location information";
+                        locationErrors.Add(locationError);
                     }
 
                     
