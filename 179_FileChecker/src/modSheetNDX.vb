@@ -40,18 +40,18 @@ Module modSheetNDX
                         If ln <> "" Then
                             ' We expect lines like: <a href="1234.e01">Sheet No. 1</a><br>Title: Quantities
                             ' We just want link name and link target. Title is no longer being used
-                            Dim test As Integer = InStr(ln, "<a href", CompareMethod.Text)
+                            Dim hrefPos As Integer = InStr(ln, "<a href", CompareMethod.Text)
                             ' An error on one line, such as a negative Substring length, skips
                             ' only that line.
                             Try
-                                If test > 0 Then
+                                If hrefPos > 0 Then
                                     Dim spos As Integer = InStr(ln, ">Sheet No.", CompareMethod.Text)
                                     ' InStr is 1-based and Substring is 0-based. For <a
-                                    ' href="1234.e01">Sheet No. 1, test=1 and spos=19, so the name
+                                    ' href="1234.e01">Sheet No. 1, hrefPos=1 and spos=19, so the name
                                     ' starts at 9 with length 8.
                                     If spos > 0 Then
                                         ' Get the filename
-                                        Dim fn As String = ln.Substring(test + 8, spos - test - 10)
+                                        Dim fn As String = ln.Substring(hrefPos + 8, spos - hrefPos - 10)
                                         ' check it exists and get date and size
                                         Dim f1 As System.IO.FileInfo
                                         f1 = New System.IO.FileInfo(System.IO.Path.Combine(ProjectPath, fn))
