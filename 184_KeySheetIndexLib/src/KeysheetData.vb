@@ -59,10 +59,10 @@ Public Class KeysheetData
         ''' </summary>
         Public Function AddExceptions(ByVal ex As Exception, ByVal message As String) As SheetExceptions
             Dim Excepts() As SheetExceptions = Exceptions
-            ReDim Preserve Excepts(Count(Exceptions) + 1)
+            ReDim Preserve Excepts(LastIndex(Exceptions) + 1)
             Exceptions = Excepts
-            Exceptions(Count(Exceptions)) = New SheetExceptions(ex, message)
-            Return Exceptions(Count(Exceptions))
+            Exceptions(LastIndex(Exceptions)) = New SheetExceptions(ex, message)
+            Return Exceptions(LastIndex(Exceptions))
         End Function
     End Class
     ''' <summary>
@@ -103,10 +103,10 @@ Public Class KeysheetData
     Private Function AddComponent(ByVal Comp As Component) As Integer
         Dim compArray As Component()
         compArray = Components
-        ReDim Preserve compArray(Count(Components) + 1)
+        ReDim Preserve compArray(LastIndex(Components) + 1)
         Components = compArray
-        Components(Count(Components)) = Comp
-        Return Count(Components)
+        Components(LastIndex(Components)) = Comp
+        Return LastIndex(Components)
     End Function
     ''' <summary>
     ''' The first component with a matching id wins. No match gives "Unknown", and a Components of
@@ -138,7 +138,7 @@ Public Class KeysheetData
 
     ' Accessory Functions
     '******************************************************************************************************************************************************************************************************************************************************
-    Private Shared Function Count(ByVal obj As Object) As Integer
+    Private Shared Function LastIndex(ByVal obj As Object) As Integer
         ' Returns the last index, not the length: Nothing gives -1 and a three-element array gives
         ' 2. An object without Length also gives -1, because the call fails and is caught.
         Try
@@ -185,10 +185,10 @@ Public Class KeysheetData
         Public Function AddSheet(ByVal s As Sheet) As Integer
             Dim Sheets2() As Sheet
             Sheets2 = Sheets
-            ReDim Preserve Sheets2(Count(Sheets) + 1)
+            ReDim Preserve Sheets2(LastIndex(Sheets) + 1)
             Sheets = Sheets2
-            Sheets(Count(Sheets)) = New Sheet(s.CompRefId, s.Number, s.Description)
-            Return Count(Sheets)
+            Sheets(LastIndex(Sheets)) = New Sheet(s.CompRefId, s.Number, s.Description)
+            Return LastIndex(Sheets)
         End Function
     End Class
     Private _Keysheets() As Keysheet
@@ -207,10 +207,10 @@ Public Class KeysheetData
     Public Function AddKeysheet(ByVal Ref_id As String) As Keysheet
         Dim sheetArray() As Keysheet
         sheetArray = Me.Keysheets
-        ReDim Preserve sheetArray(Count(Me.Keysheets) + 1)
+        ReDim Preserve sheetArray(LastIndex(Me.Keysheets) + 1)
         Me.Keysheets = sheetArray
-        Me.Keysheets(Count(Me.Keysheets)) = New Keysheet(CompTitleByRefId(CInt(Ref_id)), Ref_id)
-        Return Me.Keysheets(Count(Me.Keysheets))
+        Me.Keysheets(LastIndex(Me.Keysheets)) = New Keysheet(CompTitleByRefId(CInt(Ref_id)), Ref_id)
+        Return Me.Keysheets(LastIndex(Me.Keysheets))
     End Function
     ''' <summary>
     ''' Failures set Error and return Me, so callers must check Error.Status. The three setup steps
