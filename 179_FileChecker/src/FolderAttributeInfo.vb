@@ -82,10 +82,10 @@ Public Class FolderAttributeInfo
         Dim indx As Integer = Me.getIndex(ai.getRelativeName())
         Dim ObjIndex As Integer = indx
         If indx = -1 Then
-            ' Count() is the last index, so this grows Files by one. Nothing gives length 1 and
+            ' LastIndex() is the last index, so this grows Files by one. Nothing gives length 1 and
             ' length 3 gives length 4. The new entry goes in the last slot.
-            ReDim Preserve Files(Count() + 1)
-            ObjIndex = Count()
+            ReDim Preserve Files(LastIndex() + 1)
+            ObjIndex = LastIndex()
             Files(ObjIndex) = ai
             ' Add throws on a duplicate key. This branch runs only when getIndex found no entry.
             SortedRFName.Add(ai.getRelativeName.ToLower, ObjIndex)
@@ -99,7 +99,7 @@ Public Class FolderAttributeInfo
     ''' <summary>
     ''' Returns the highest index, not the number of entries, and -1 when Files is Nothing.
     ''' </summary>
-    Public Function Count() As Integer
+    Public Function LastIndex() As Integer
         ' return the number of elements in the array
         Try
             Return Files.Length - 1

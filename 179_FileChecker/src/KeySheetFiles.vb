@@ -133,9 +133,9 @@ Public Class KeySheetFiles
         <XmlElement("SheetMetadata")> Public SheetMetadata() As [cSheetMetadata]
 
         ''' <summary>
-        ''' Same rule as the outer Count: highest index, or -1 when there are no sheets.
+        ''' Same rule as the outer LastIndex: highest index, or -1 when there are no sheets.
         ''' </summary>
-        Function Count() As Integer
+        Function LastIndex() As Integer
             Try
                 Return SheetMetadata.Length - 1
             Catch ex As Exception
@@ -150,16 +150,16 @@ Public Class KeySheetFiles
     ''' with one element.
     ''' </summary>
     Sub Add(ByVal DgnMetadata1 As cDgnMetadata)
-        ReDim Preserve DgnMetadata(Count() + 1)
-        ' Count() is evaluated again after the resize, so it already points at the new last slot.
-        DgnMetadata(Count()) = DgnMetadata1
+        ReDim Preserve DgnMetadata(LastIndex() + 1)
+        ' LastIndex() is evaluated again after the resize, so it already points at the new last slot.
+        DgnMetadata(LastIndex()) = DgnMetadata1
     End Sub
 
     ''' <summary>
     ''' Returns the highest index, not the number of entries: three entries give 2. When the array
     ''' is Nothing, the exception is caught and -1 is returned.
     ''' </summary>
-    Function Count() As Integer
+    Function LastIndex() As Integer
         Try
             Return DgnMetadata.Length - 1
         Catch ex As Exception

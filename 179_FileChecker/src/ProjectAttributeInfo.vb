@@ -12,14 +12,14 @@ Imports KeySheetFiles
     <XmlElement("FolderData")> Public Folders() As FolderAttributeInfo
 
     ''' <summary>
-    ''' Returns the highest index, not the length, and -1 when Folders is Nothing, so "0 To Count()"
+    ''' Returns the highest index, not the length, and -1 when Folders is Nothing, so "0 To LastIndex()"
     ''' loops run zero times.
     ''' </summary>
-    Private Function Count() As Integer
+    Private Function LastIndex() As Integer
         Try
-            Count = Folders.Length - 1
+            LastIndex = Folders.Length - 1
         Catch
-            Count = -1
+            LastIndex = -1
         End Try
     End Function
     Public Sub setComponent(ByVal CMD As cComponentMetadata)
@@ -28,7 +28,7 @@ Imports KeySheetFiles
     Public Function AllFiles() As Integer
         Dim cnt As Integer = 0
         Try
-            For i As Integer = 0 To Count()
+            For i As Integer = 0 To LastIndex()
                 Try
                     cnt += Folders(i).Files.Length
                 Catch
@@ -42,12 +42,12 @@ Imports KeySheetFiles
     End Function
     Public Function Add(ByVal fai As FolderAttributeInfo) As FolderAttributeInfo
         Try
-            ' Grows the array by one, after which Count() is the new last index. For example, with
-            ' 3 folders Count() goes from 2 to 3.
-            ReDim Preserve Folders(Count() + 1)
-            Folders(Count()) = New FolderAttributeInfo()
-            Folders(Count()) = fai
-            Folders(Count()).isLoaded = False
+            ' Grows the array by one, after which LastIndex() is the new last index. For example, with
+            ' 3 folders LastIndex() goes from 2 to 3.
+            ReDim Preserve Folders(LastIndex() + 1)
+            Folders(LastIndex()) = New FolderAttributeInfo()
+            Folders(LastIndex()) = fai
+            Folders(LastIndex()).isLoaded = False
             Add = fai
         Catch ex As Exception
             Add = New FolderAttributeInfo
@@ -123,7 +123,7 @@ Imports KeySheetFiles
                 iPAI = ser.Deserialize(fs)
 
                 filecnt = 0
-                For i As Integer = 0 To iPAI.Count()
+                For i As Integer = 0 To iPAI.LastIndex()
                     Try
                         For j As Integer = 0 To iPAI.Folders(i).Files.Length - 1
                             filecnt += 1
