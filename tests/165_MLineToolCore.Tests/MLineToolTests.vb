@@ -328,7 +328,7 @@ Public Class MLineToolTests
         Assert.Equal(2, lines.Count)
         Assert.Equal(("EDGE", "0,-5 105,-5 105,100"), (lines(0).Layer, Vertices(lines(0))))
         Assert.Equal(("STRIPE (10-30)", "0,-10 110,-10 110,100"), (lines(1).Layer, Vertices(lines(1))))
-        Assert.Contains("PayItem=0710 11101", lines(0).GetXDataForApplication("ZalroRa").AsArray().Select(Function(v) CStr(v.Value.ToString())))
+        Assert.Contains("PayItem=0710 11101", lines(0).GetXDataForApplication("ZalroRa").AsArray().Select(Function(v) v.Value.ToString()))
         Assert.Null(lines(1).GetXDataForApplication("ZalroRa"))
         Assert.True(lines(0).Plinegen)
         Assert.True(IsErased(lHandle))
