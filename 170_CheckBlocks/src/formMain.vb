@@ -179,19 +179,19 @@ Public Class formMain
     End Sub
 
     Private Sub ExportBlockLibrariesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportBlockLibrariesToolStripMenuItem.Click
-        Dim database As String = ""
+        Dim exportFile As String = ""
         With SaveFileDialogBlockLibraries
             Dim res As DialogResult = .ShowDialog()
             If res = DialogResult.OK Then
-                database = .FileName
+                exportFile = .FileName
             Else
-                ' On cancel, database stays empty and the file is never opened.
+                ' On cancel, exportFile stays empty and the file is never opened.
                 Return
             End If
         End With
 
         ' StreamWriter overwrites any existing file at this path.
-        Using sw As New StreamWriter(database)
+        Using sw As New StreamWriter(exportFile)
 
             sw.WriteLine("<BlockLibaries>")
 
