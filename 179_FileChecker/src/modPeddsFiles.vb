@@ -894,7 +894,7 @@ Module modPeddsFiles
             ' Does the .xml file exist in the _meta_info folder?
             Dim fiXML As FileInfo
             ' The .xml file spec matching a password file
-            Dim listXML As String
+            Dim xmlPath As String
             ' Full spec of the password file
             Dim pwdPath As String
             Dim sealed As Boolean
@@ -925,11 +925,11 @@ Module modPeddsFiles
                         ' We have found a file that is missing from the manifest, 
                         ' so load the xml version of that file so we can view it.
                         pwdPath = pwdFile.FullName
-                        listXML = Path.Combine(pwdFile.DirectoryName, Path.GetFileNameWithoutExtension(pwdPath) & ".xml")
-                        fiXML = New FileInfo(listXML)
+                        xmlPath = Path.Combine(pwdFile.DirectoryName, Path.GetFileNameWithoutExtension(pwdPath) & ".xml")
+                        fiXML = New FileInfo(xmlPath)
                         If fiXML.Exists Then
 
-                            Signatures.Add(New SignatureFile(Signature.Read(listXML), isSealed(Path.GetFileName(listXML)), fiXML, False))
+                            Signatures.Add(New SignatureFile(Signature.Read(xmlPath), isSealed(Path.GetFileName(xmlPath)), fiXML, False))
 
                         End If
                     Catch exsig As Exception
