@@ -755,9 +755,9 @@ namespace ZalraDex
                             if (Globals.PIDFolderPath == null)
                                 return false;
                             StringBuilder sbProjectName = new StringBuilder(1024);
-                            bool sPath = ODOTPWWrappers.PWWrappers.aaApi_GetProjectNamePath2(
+                            bool gotProjectPath = ODOTPWWrappers.PWWrappers.aaApi_GetProjectNamePath2(
                                 Globals.PIDFolderID, false, '\\', sbProjectName, 1024);                  
-                            if (sPath != true)
+                            if (gotProjectPath != true)
                                 return false;
                             // A trailing backslash is added so the report code can append
                             // subfolders directly.
