@@ -1,4 +1,4 @@
-// The add-in's user settings (the Settings designer file is not in the first commit): the names its code and forms
+// The add-in's user settings: the names its code and forms
 // read, typed as they are read here (numbers the code parses are text), with the defaults 198's copy of the tool gives
 // them. The AEC merge database location is the shared Common library's setting, which its PayItemDBUtility reads.
 namespace PavementMarkingTool.Properties

@@ -1,4 +1,4 @@
-// The part's user settings (the Settings designer file is not in the first commit): the names the code reads, with
+// The part's user settings: the names the code reads, with
 // defaults taken from the code's own use (the first item of each list the form offers).
 namespace PlaceBlockGroupCore.Properties
 {
