@@ -16,13 +16,13 @@ Public Class FrmSuperScrubORD
         InitializeComponent()
         ' Load is wired here instead of with Handles, so the handler runs only for forms built
         ' through this constructor.
-        AddHandler Load, AddressOf Formm1_load
+        AddHandler Load, AddressOf FrmSuperScrubORD_Load
     End Sub
 
     ''' <summary>
     ''' Fills the version labels and variable text before starting the one-second clock timer.
     ''' </summary>
-    Private Sub Formm1_load(sender As Object, e As EventArgs)
+    Private Sub FrmSuperScrubORD_Load(sender As Object, e As EventArgs)
         GetVersions()
         GetSysVar()
         GetTimer1.Enabled = True
