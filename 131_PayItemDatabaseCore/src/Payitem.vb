@@ -1,5 +1,5 @@
 ' The top-level Payitem that PayitemCategory holds and 093, 140 and 165 name as
-' PayItemDatabaseCore.Payitem, written from 164_PayItemDataBase's Payitem (DataBase.vb).
+' PayItemDatabaseCore.Payitem, written from 164_PayItemDataBase's Payitem (PayitemCategory.vb).
 Imports System.Xml.Serialization
 Imports System.CodeDom.Compiler
 Imports System.ComponentModel
