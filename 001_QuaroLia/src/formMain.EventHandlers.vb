@@ -353,7 +353,7 @@ Partial Public Class formMain
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
 
-        Dim About As New AboutBox1
+        Dim About As New AboutBox
         About.ShowDialog()
 
     End Sub

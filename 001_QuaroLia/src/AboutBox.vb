@@ -2,7 +2,7 @@
 ''' The converter's About box: the product's title, version, copyright, company and description from the assembly's
 ''' information; OK closes it.
 ''' </summary>
-Public NotInheritable Class AboutBox1
+Public NotInheritable Class AboutBox
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents LabelProductName As System.Windows.Forms.Label
@@ -16,7 +16,7 @@ Public NotInheritable Class AboutBox1
         InitializeComponent()
     End Sub
 
-    Private Sub AboutBox1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub AboutBox_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ApplicationTitle As String
         If My.Application.Info.Title <> "" Then
             ApplicationTitle = My.Application.Info.Title
