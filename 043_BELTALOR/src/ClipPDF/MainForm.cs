@@ -124,8 +124,8 @@ namespace ClipPDF
                 this.txtDGNFile.Text = MSAPP.ActiveDesignFile.FullName;
                 // Both values come from the county file in txtCoMap. The scale text set here
                 // replaces the saved kmScale selection whenever it matches an item.
-                this.lblGCS.Text = ApplicationSettings.GCSName(txtCoMap.Text.ToString());
-                this.cboScale.Text = ApplicationSettings.PDFScale(txtCoMap.Text.ToString());
+                this.lblGCS.Text = ApplicationSettings.GCSName(txtCoMap.Text);
+                this.cboScale.Text = ApplicationSettings.PDFScale(txtCoMap.Text);
 
                 // Binds each scrollbar's Text to its size box. The numeric link is kept by the
                 // ValueChanged and Leave handlers below.
@@ -263,8 +263,8 @@ namespace ClipPDF
                 if (result == System.Windows.Forms.DialogResult.OK)
                 {
                     this.txtCoMap.Text = fOpen.FileName;
-                    this.lblGCS.Text = ApplicationSettings.GCSName(txtCoMap.Text.ToString());
-                    this.cboScale.Text = ApplicationSettings.PDFScale(txtCoMap.Text.ToString());
+                    this.lblGCS.Text = ApplicationSettings.GCSName(txtCoMap.Text);
+                    this.cboScale.Text = ApplicationSettings.PDFScale(txtCoMap.Text);
                 }
             }
             catch (System.Exception ex)
@@ -398,14 +398,14 @@ namespace ClipPDF
         {
             try
             {
-                string sURL = ApplicationSettings.PDFWebLocation(txtCoMap.Text.ToString());
-                string sFileName = ApplicationSettings.PDFFileName(txtCoMap.Text.ToString());
+                string sURL = ApplicationSettings.PDFWebLocation(txtCoMap.Text);
+                string sFileName = ApplicationSettings.PDFFileName(txtCoMap.Text);
 
                 if (this.chkProxy.Checked)
                 {
                     // True bypasses the proxy for local addresses.
-                    WebProxy proxy = new WebProxy(this.txtProxyAddress.Text.ToString(), true);
-                    proxy.Credentials = new System.Net.NetworkCredential(this.txtProxyUser.Text.ToString(), this.txtProxyPW.Text.ToString());
+                    WebProxy proxy = new WebProxy(this.txtProxyAddress.Text, true);
+                    proxy.Credentials = new System.Net.NetworkCredential(this.txtProxyUser.Text, this.txtProxyPW.Text);
                     // Sets the process-wide default proxy, not only this client's, so later web
                     // requests in MicroStation also use it.
                     System.Net.GlobalProxySelection.Select = proxy;
@@ -438,7 +438,7 @@ namespace ClipPDF
             byte tLevel = 255;
             string filePath;
 
-                    filePath = ApplicationFolders.KeymapTextDir + ApplicationSettings.PDFFileName(txtCoMap.Text.ToString());
+                    filePath = ApplicationFolders.KeymapTextDir + ApplicationSettings.PDFFileName(txtCoMap.Text);
 
                     rasterManager.Rasters.Attach(filePath, tLevel,
                         MsdAttachMode.msdAttachModeFit |
@@ -480,7 +480,7 @@ namespace ClipPDF
         /// </summary>
         private void btnClipMap_Click(object sender, EventArgs e)
         {
-            double dScale = BELTALOR.Helpers.StringHelper.GetValidDouble(ApplicationSettings.BorderScale(txtCoMap.Text.ToString()));
+            double dScale = BELTALOR.Helpers.StringHelper.GetValidDouble(ApplicationSettings.BorderScale(txtCoMap.Text));
             Point3d Point1 = MSAPP.Point3dZero();
             Point1.X = BELTALOR.Helpers.StringHelper.GetValidDouble(txtXLow.Text);
             Point1.Y = BELTALOR.Helpers.StringHelper.GetValidDouble(txtYLow.Text);
@@ -513,7 +513,7 @@ namespace ClipPDF
             CellElement pNorth = MSAPP.CreateCellElement3(ApplicationSettings.NorthArrowName(this.cboScale.SelectedIndex), ref Cell1, false);
             // dScale changes here to the arrow scale, after the border has already used
             // BorderScale.
-            dScale = BELTALOR.Helpers.StringHelper.GetValidDouble(ApplicationSettings.ArrowScale(txtCoMap.Text.ToString()));
+            dScale = BELTALOR.Helpers.StringHelper.GetValidDouble(ApplicationSettings.ArrowScale(txtCoMap.Text));
             Matrix3d pScale = MSAPP.Matrix3dFromScale(dScale);
             Transform3d pTransform = MSAPP.Transform3dFromMatrix3dAndFixedPoint3d(ref pScale, ref Cell1);
             pNorth.Transform(ref pTransform);

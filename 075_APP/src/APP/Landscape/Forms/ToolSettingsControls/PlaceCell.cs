@@ -481,7 +481,7 @@ namespace APP.Landscape.Forms.ToolSettingsControls
         {
             // The angle box is in degrees but the command gets radians; for example "90" returns
             // about 1.5708, and text that does not parse returns "0".
-            return this.ConvertDegToRadians(this.txtRotation.Text.ToString()).ToString();
+            return this.ConvertDegToRadians(this.txtRotation.Text).ToString();
         }
 
         /// <summary>
