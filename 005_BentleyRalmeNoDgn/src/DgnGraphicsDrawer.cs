@@ -188,9 +188,6 @@ namespace Bentley.RalmeNo.Dgn
             double length = startPoint.DistanceXY(endPoint);
             double direction = BCMath.Direction2d(startPoint.X, startPoint.Y, endPoint.X, endPoint.Y);
             DrawArrow(startPoint, length, direction);
-            // The inner DrawArrow already counts the arrow, so this overload adds a second count
-            // for one drawn line string.
-            m_elementCount++;
         }
 
         /// <summary>
