@@ -166,8 +166,8 @@ namespace Bentley.RalmeNo.GeometryModel
       #endregion
       #region Operation
       /// <summary>
-      /// Unlike the 3D range rule, existing distance entries are kept rather than replaced when
-      /// distances are used again. Only missing entries are added from the definition.
+      /// As in the 3D range rule, existing distance entries are replaced when distances are used
+      /// again, and missing entries are added from the definition.
       /// </summary>
       public void SetDistanceDefinition(DistanceDefinition distanceDefinition)
       {
@@ -183,8 +183,12 @@ namespace Bentley.RalmeNo.GeometryModel
          {
             if (this.EndDistance == null)
                this.AddEntry((uint)EntryTag.EndDistance, distanceDefinition.EndDistance.ShallowCopy());
+            else
+               this.ReplaceEntry((uint)EntryTag.EndDistance, this.EndDistance, distanceDefinition.EndDistance.ShallowCopy());
             if (this.StartDistance == null)
                this.AddEntry((uint)EntryTag.StartDistance, distanceDefinition.StartDistance.ShallowCopy());
+            else
+               this.ReplaceEntry((uint)EntryTag.StartDistance, this.StartDistance, distanceDefinition.StartDistance.ShallowCopy());
          }
          this.StartDistanceMethod.Value = distanceDefinition.StartDistanceMethod;
          this.EndDistanceMethod.Value = distanceDefinition.EndDistanceMethod;
