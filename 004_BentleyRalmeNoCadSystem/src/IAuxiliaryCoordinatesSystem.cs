@@ -68,7 +68,7 @@ namespace Bentley.RalmeNo.CadSystem
         /// <param name="relative">Whether the converted input is relative.</param>
         /// <param name="lastPoint">The last entered point that will also used to resolve the "last" or "last point" relative position.</param>
         /// <returns>The converted point in working design file coordinates.</returns>
-        DPoint3d PointFromString (string errorMsg, string inString, Boolean relative, DPoint3d lastPoint);
+        DPoint3d PointFromString (ref string errorMsg, string inString, Boolean relative, DPoint3d lastPoint);
 
         /// <summary>
         /// Converts a point into a localized string value.
@@ -78,7 +78,7 @@ namespace Bentley.RalmeNo.CadSystem
         /// <param name="delta">Whether the point to be converted is a relative point (deltas).</param>
         /// <param name="deltaOrigin">The point of origin for the relative point if the point is delta.</param>
         /// <returns>A formatted and localized string.</returns>
-        string StringFromPoint (string errorMsg, DPoint3d inPoint, Boolean delta, DPoint3d deltaOrigin);
+        string StringFromPoint (ref string errorMsg, DPoint3d inPoint, Boolean delta, DPoint3d deltaOrigin);
 
         /// <summary>
         /// Draws the grid for the given viewport.
