@@ -600,10 +600,6 @@ namespace Bentley.RalmeNo.GeometryModel
                 m_sourceEntity = sourceEntity;
                 m_targetEntity = targetEntity;
 
-                // The target's existing rule is removed before the copy is attached, so the target
-                // ends up with only the copied rule.
-                RemoveRule(targetEntity);
-
                 // The connector and the copy are built from the source rule, so both must come
                 // before the source rule is removed on the last step.
                 m_copyConnector = GetRuleCopyConnector(m_objectTracker, sourceEntity);
@@ -615,12 +611,14 @@ namespace Bentley.RalmeNo.GeometryModel
                 BaseGeometricRule newRule = RuleCopy;
                 if (newRule != null)
                 {
+                    // The target's existing rule is removed before the copy is attached, so the
+                    // target ends up with only the copied rule.
+                    RemoveRule(targetEntity);
                     // Redirects the copied rule from the source entity, which it still targets
                     // after copying, to the target entity.
                     newRule.ReplaceTargetEntity(newRule.TargetGeometricEntity, targetEntity);
+                    RemoveRule(sourceEntity);
                 }
-
-                RemoveRule(sourceEntity);
             }
 
             private bool IsValid
@@ -630,8 +628,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
             /// <summary>
             /// Returns null when the source has no rule, or when the copy did not yield exactly one
-            /// rule. By the time the second check fails, both original rules have already been
-            /// removed and persisted.
+            /// rule. In that case neither original rule is removed.
             /// </summary>
             public static SubstituteGeometryContext Create(IObjectTracker objectTracker, GeometricEntity sourceEntity, GeometricEntity targetEntity)
             {
