@@ -725,8 +725,8 @@ namespace Bentley.RalmeNo.GeometryModel.SuperElevation
                 // RotatedLanes runtime override replaces it only if its value parses as a number.
                 double nRotatedLanes = superRangeLaneSet.NumberOfRotatedLanes(Rule.PivotMethod);
 
-                // Assumes a runtime variables section exists; a file without one throws here.
-                if (m_runtimeVariables.VariableOverrideExists(OverrideInternalOptionVariableType.RotatedLanes))
+                // A file without a runtime variables section has no override.
+                if (m_runtimeVariables != null && m_runtimeVariables.VariableOverrideExists(OverrideInternalOptionVariableType.RotatedLanes))
                 {
                     RuntimeVariable overrideRotatedLanes = m_runtimeVariables.GetOverrideVariable(OverrideInternalOptionVariableType.RotatedLanes);
                     double d = 0;
