@@ -730,9 +730,8 @@ namespace Bentley.RalmeNo.GeometryModel
             // nestDepth must not exceed SearchReferenceModelsDepth.
             if (nestDepth <= selectionCriteria.SearchReferenceModelsDepth || selectionCriteria.SearchReferenceModelsDepth == -1)
                 {
-                // Settings are always looked up in the CivilModel of the model passed in, not in
-                // this model's own CivilModel. The recursive call below keeps passing the same
-                // model, so each reference level queries the same ContentManagementModel again.
+                // Settings are looked up in the CivilModel of the model passed in; the recursive
+                // call below passes each reference model in turn, so each queries its own.
                 ContentManagementModel.ContentManagementModel beltalor = model.CivilModel.GetDataSetModel<ContentManagementModel.ContentManagementModel>();
                 if(null != beltalor)
                     {
@@ -768,9 +767,9 @@ namespace Bentley.RalmeNo.GeometryModel
                     {
                     foreach(GeometricModel refModel in this.GetReferenceModels())
                         {
-                        // The caller's model and settings name are passed on unchanged, and only
-                        // nestDepth grows.
-                        foreach (NamedEntity namedEntity in refModel.GetNamedGeometricEntities(objectSpace, model, featureDefinitionName, selectionCriteria, nestDepth + 1))
+                        // The settings name is passed on unchanged, with the reference model and
+                        // a grown nestDepth.
+                        foreach (NamedEntity namedEntity in refModel.GetNamedGeometricEntities(objectSpace, refModel, featureDefinitionName, selectionCriteria, nestDepth + 1))
                             yield return namedEntity;
                         }
                     }
