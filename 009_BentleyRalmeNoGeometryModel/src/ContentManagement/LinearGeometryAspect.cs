@@ -96,14 +96,14 @@ namespace Bentley.RalmeNo.GeometryModel.ContentManagement
                 {
                     draw = PlanTemplatePath;
 
-                    // The arc and spiral paths fall back to PlanTemplatePath, so a path equal to
-                    // the plan path adds nothing and is not joined. For example, plan "P" and arc
-                    // "A" give "P;A".
-                    if (!string.IsNullOrEmpty(PlanArcTemplatePath) && PlanArcTemplatePath != PlanTemplatePath)
+                    // The arc and spiral paths fall back to PlanTemplatePath, so when both equal
+                    // the plan path nothing is joined. For example, plan "P" and arc "A" give "P;A".
+                    if ((!string.IsNullOrEmpty(PlanArcTemplatePath) && PlanArcTemplatePath != PlanTemplatePath)
+                        || (!string.IsNullOrEmpty(PlanSpiralTemplatePath) && PlanSpiralTemplatePath != PlanTemplatePath))
                     {
                         draw = draw + ";" + PlanArcTemplatePath;
-                        // The spiral path is only joined when a distinct arc path was added first.
-                        // With plan "P", arc equal to "P" and spiral "S", the result stays "P".
+                        // The arc path keeps its place before the spiral path. With plan "P", arc
+                        // equal to "P" and spiral "S", the result is "P;P;S".
                         if (!string.IsNullOrEmpty(PlanSpiralTemplatePath) && PlanSpiralTemplatePath != PlanTemplatePath)
                         {
                             draw = draw + ";" + PlanSpiralTemplatePath;
