@@ -425,6 +425,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
             }
             
+            if (pointCollection == null)
+                return;
+
             // Each stroked point is re-evaluated at the same parameter with the lateral offset
             // applied, so an offset of zero keeps the points on the element.
             foreach (LinearPoint point in pointCollection)
