@@ -43,10 +43,10 @@ namespace Bentley.RalmeNo.GeometryModel
 
             LinearEntity2dInPlanShadow parent = this;
             LinearEntity2dInPlanShadow embedded = null;
-            // Each skipped shadow that was reversed flips the net direction, so two reversals
-            // cancel out. For example, skipping reversed, plain and reversed shadows leaves this
-            // one not reversed.
-            bool reversed = false;
+            // Starting from this shadow's own flag, each skipped shadow that was reversed flips the
+            // net direction, so two reversals cancel out. For example, skipping reversed, plain and
+            // reversed shadows leaves this one as it was.
+            bool reversed = m_isReversed;
             // The loop stops at the first embedded shadow, which is kept as the new master and is
             // not added to the pruned list.
             while (parent.Master is LinearEntity2dInPlanShadow)
@@ -64,8 +64,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // When the chain ends in a non-shadow master, embedded stays null, so Master becomes
             // null.
             Master = embedded;
-            // The reversal flags of the skipped shadows are folded into this one, and this
-            // shadow's own previous flag is not kept.
+            // The reversal flags of the skipped shadows are folded into this one's own flag.
             m_isReversed = reversed;
 
             return pruned;
