@@ -124,11 +124,9 @@ namespace Bentley.RalmeNo.GeometryModel
             {
             get
                 {
-                // Each item is cast to DPoint3d, so this throws if the list holds point entities
-                // rather than coordinates.
-                foreach (DPoint3d coordinate in m_pointList)
+                foreach (PointEntity2d pointEntity in m_pointList)
                     {
-                    yield return coordinate;
+                    yield return pointEntity.Coordinates;
                     }
                 }
             }
