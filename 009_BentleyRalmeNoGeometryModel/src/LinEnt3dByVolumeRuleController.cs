@@ -106,6 +106,14 @@ namespace Bentley.RalmeNo.GeometryModel
 													m_freeBoard.Entry, m_targetVolume.Entry, m_factory);
 					}
 				}
+			else
+				{
+				// An existing rule takes the values the user set, also those of new entries given
+				// through SetFreeBoard, SetSideSlope or SetTargetVolume, which the rule does not hold.
+				CurrentRule.FreeBoard.Value = m_freeBoard.Entry.Value;
+				CurrentRule.SideSlope.Value = m_sideSlope.Entry.Value;
+				CurrentRule.TargetVolume.Value = m_targetVolume.Entry.Value;
+				}
 			}
 
 		/// <summary>
