@@ -58,8 +58,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
                     LightweightDoubleType.SetDelegate setDoubleDelegate = new LightweightDoubleType.SetDelegate(SetDoubleDelegate);
                     LightweightDoubleType doubleType = new LightweightDoubleType(getDoubleDelegate, setDoubleDelegate);
 
-                    // Station is registered, but the delegates have no case for it, so reading it
-                    // always gives 0.0 and writing it is ignored.
+                    // Station is read from the constrained point; writing it is ignored, since the
+                    // point is placed through its relationship.
                     m_class.Add(new LightweightProperty(ECStationPointBinder.PROP_StationPoint_Station, doubleType, PropertyIndex.Station));
                     m_class.Add(new LightweightProperty(ECStationPointBinder.PROP_StationPoint_SubComponentParameter, doubleType, PropertyIndex.SubComponentParameter));
 
@@ -91,6 +91,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
             switch ((PropertyIndex)index)
             {
+                case PropertyIndex.Station:
+                    return (instanceData as StationPoint).Station;
                 case PropertyIndex.SubComponentParameter:
                     // The "as" cast gives null for an instance of another type, and reading the
                     // member then throws NullReferenceException.
