@@ -100,6 +100,7 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <inheritdoc />
         public override void ReverseRule(object element)
         {
+            Slope.Value = -Slope.Value;
             base.ReverseRule(element);
         }
 

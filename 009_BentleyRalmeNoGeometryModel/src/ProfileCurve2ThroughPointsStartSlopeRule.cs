@@ -139,11 +139,12 @@ namespace Bentley.RalmeNo.GeometryModel
         }
 
         /// <summary>
-        /// Adds nothing to the base reversal, so only the stations are mirrored and the stored
-        /// slope keeps its sign.
+        /// The base reversal mirrors the stations, and the slope is negated with them, as the
+        /// grade along the mirrored stations has the other sign.
         /// </summary>
         public override void ReverseRule(object element)
         {
+            Slope.Value = -Slope.Value;
             base.ReverseRule(element);
         }
 

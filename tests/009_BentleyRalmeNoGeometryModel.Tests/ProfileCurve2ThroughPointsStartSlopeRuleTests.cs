@@ -1,0 +1,24 @@
+using Bentley.GeometryNET;
+using Bentley.RalmeNo.GeometryModel;
+using Xunit;
+
+namespace GeometryModel.Tests
+{
+    // A profile curve through two stations with a slope at its start: reversing the profile.
+    public class ProfileCurve2ThroughPointsStartSlopeRuleTests
+    {
+        [Fact]
+        public void ReversingMirrorsTheStationsAndTheSlope()
+        {
+            var rule = ProfileCurve2ThroughPointsStartSlopeRule.Create();
+            rule.AddEntry((uint)ProfileCurve2ThroughPointsRule.EntryTag.StartPoint, PointEntry.Create(PointEntity2d.Create(new DPoint3d(100, 10, 0))));
+            rule.AddEntry((uint)ProfileCurve2ThroughPointsRule.EntryTag.EndPoint, PointEntry.Create(PointEntity2d.Create(new DPoint3d(200, 12, 0))));
+            rule.AddEntry((uint)ProfileCurve2ThroughPointsStartSlopeRule.EntryTag.Slope, new SlopeEntry(0.02));
+
+            rule.ReverseRule(null);
+
+            Assert.Equal(-100.0, rule.StartPoint.Value.X, 9);
+            Assert.Equal(-0.02, rule.Slope.Value, 9);
+        }
+    }
+}
