@@ -100,9 +100,10 @@ namespace Bentley.RalmeNo.GeometryModel
             if (null != strokedGeometry)
                 return strokedGeometry;
 
-            // Other geometry is stroked by chord into a new line string; with ignoreGaps false it
-            // is not stroked and null is returned.
-            if (ignoreGaps)
+            // Other geometry is stroked by chord into a new line string; with ignoreGaps false only
+            // a complex with gaps is not stroked, and null is returned for it.
+            Bentley.RalmeNo.LinearGeometry.LinearComplex complex = (this.Geometry as Bentley.RalmeNo.LinearGeometry.LinearComplex);
+            if (ignoreGaps || null == complex || !complex.HasGaps())
                 return Bentley.RalmeNo.LinearGeometry.LineString3d.Create1((this.Geometry.StrokeByChord(chordTolerance)).GetVertices());
             return null;
         }
