@@ -296,9 +296,8 @@ namespace Bentley.RalmeNo.GeometryModel
         public void UpdateDistanceDefinition(LinearEntity2d element, DistanceDefinitionMethod startDefMethod
             , DistanceDefinitionMethod endDefMethod)
             {
-            // Both methods are stored first, but a GivenDistance outside the element is switched
-            // to EntireElement below in the local variable only; the stored entry keeps
-            // GivenDistance.
+            // Both methods are stored first; a GivenDistance outside the element is switched to
+            // EntireElement below, and the methods are stored again once the switches are done.
             StartDistanceMethod.Entry.Value = startDefMethod;
             EndDistanceMethod.Entry.Value = endDefMethod;
 
@@ -344,6 +343,13 @@ namespace Bentley.RalmeNo.GeometryModel
                     def.SetDistanceByEndDistance(m_endDistance.Entry, endDefMethod);
                     break;
                 }
+
+            // An existing rule takes the new definition; with no rule yet, UpdateRule builds it
+            // from the entries.
+            StartDistanceMethod.Entry.Value = startDefMethod;
+            EndDistanceMethod.Entry.Value = endDefMethod;
+            if (CurrentRule != null)
+                CurrentRule.SetDistanceDefinition(def);
             }
 
         /// <inheritdoc/>

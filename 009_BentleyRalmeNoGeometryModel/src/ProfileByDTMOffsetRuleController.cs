@@ -217,6 +217,13 @@ namespace Bentley.RalmeNo.GeometryModel
                             break;
                         }
                 }
+
+            // The methods are stored as switched above. An existing rule takes the new definition;
+            // with no rule yet, UpdateRule builds it from the entries.
+            StartDistanceMethod.Entry.Value = startDefMethod;
+            EndDistanceMethod.Entry.Value = endDefMethod;
+            if (CurrentRule != null)
+                CurrentRule.SetDistanceDefinition (dd);
             }
 
         /// <inheritdoc/>
