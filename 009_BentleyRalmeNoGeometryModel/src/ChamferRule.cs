@@ -1425,7 +1425,7 @@ namespace Bentley.RalmeNo.GeometryModel
         {
             List<GeometryTagBucket> tags = new List<GeometryTagBucket>(3);
             int id = 0;
-            if (GetAheadArc() != null)
+            if (GetBackArc() != null)
             {
                 tags.Add(new GeometryTagBucket(++id, Tags.BackRadius));
             }
@@ -1435,7 +1435,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 tags.Add(new GeometryTagBucket(++id, Tags.Line));
             }
 
-            if (GetBackArc() != null)
+            if (GetAheadArc() != null)
             {
                 tags.Add(new GeometryTagBucket(++id, Tags.AheadRadius));
             }
