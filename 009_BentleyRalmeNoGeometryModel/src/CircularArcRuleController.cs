@@ -2172,10 +2172,8 @@ namespace Bentley.RalmeNo.GeometryModel
                 {
                     arcDef.SetEndDirectionByPoint(m_endPoint.Entry);
                 }
-                // The flags are refreshed before the new arc definition is stored, so they are
-                // computed from the definition that was there before.
-                SetPassiveEntries();
                 CurrentRule.SetArcDefinition(arcDef);
+                SetPassiveEntries();
                 Method = GetPlacementMethod();
                 m_startArcDefinition = CurrentRule.StartArcDefinitionMethod;
                 m_endArcDefinition = CurrentRule.EndArcDefinitionMethod;
