@@ -97,8 +97,8 @@ namespace Bentley.RalmeNo.GeometryModel
         /// <returns>The linear element representing the rule target.</returns>
         protected override LinearElement ConstructTarget()
         {
-            // A surface type other than terrain, corridor or cell, such as a mesh surface, falls
-            // through every branch below and yields null.
+            // A surface type other than terrain, mesh, corridor or cell falls through every branch
+            // below and yields null.
             NamedEntity surfaceEntity = NamedEntityReference;
             if (surfaceEntity == null)
                 return null;
@@ -116,6 +116,14 @@ namespace Bentley.RalmeNo.GeometryModel
                 }
                 else
                     return null;
+            }
+            else if (surfaceEntity.GetType() == typeof(MeshSurfaceEntity))
+            {
+                // The mesh's outer boundary, which comes before its holes, is used as the terrain
+                // boundary is, keeping its elevations.
+                DPoint3d[][] boundaries = CivilPolyfaceHeader.GetTopologicalBoundaries((surfaceEntity as MeshSurfaceEntity).Surface.Polyface);
+                if (boundaries != null && boundaries.Length > 0)
+                    cls = new ClosedLineString3d(boundaries[0]);
             }
             else if (surfaceEntity.GetType() == typeof(RoadwayDesigner.Corridor))
             {
@@ -272,7 +280,7 @@ namespace Bentley.RalmeNo.GeometryModel
                 return false;
 
             //Any Surface change would do
-            if (namedEntReference is DTMEntity)
+            if (namedEntReference is DTMEntity || namedEntReference is MeshSurfaceEntity)
                 return changeInfo.CLRObject == namedEntReference;
 
             RoadwayDesigner.Corridor corridor = namedEntReference as RoadwayDesigner.Corridor;
