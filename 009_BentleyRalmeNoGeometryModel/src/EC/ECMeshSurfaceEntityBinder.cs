@@ -94,8 +94,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 					LightweightInt32Type intValue = new LightweightInt32Type(new LightweightInt32Type.ValueDelegate(GetIntDelegateHandler), new LightweightInt32Type.SetDelegate(SetIntDelegateHandler));
 
 					IECProperty property;
-					// Volume is registered with the double handlers, but neither handler has a
-					// case for it. Reads return 0.0 and writes are ignored.
+					// Volume is read from the mesh (0.0 without one); writes are ignored, since the
+					// mesh sets it.
 					property = new LightweightProperty(PROP_MeshSurfaceEntity_Volume, doubleValue, PropertyIndex.Volume);
 					m_class.Add(property);
 					property = new LightweightProperty(PROP_MeshSurfaceEntity_Depth, doubleValue, PropertyIndex.Depth);
@@ -172,6 +172,8 @@ namespace Bentley.RalmeNo.GeometryModel.EC
 
 				switch (propertyIndex)
 				{
+					case PropertyIndex.Volume:
+						return ent.Surface != null ? ent.Surface.PolyfaceVolume : 0.0;
 					case PropertyIndex.Depth:
 						return ent.Depth;
 				}
