@@ -388,9 +388,9 @@ namespace Bentley.RalmeNo.GeometryModel
                 solution = thruInfos.Item(0).PointOn1.Coordinates;
                 }
 
-            // The stored selection is set to Ahead after every solve from a line, and later calls
-            // read this value, including the Length branch above.
-            m_solutionSelection.Value = SolutionSelection.Ahead;
+            // The stored selection records the side the joining point fell on (Back for a larger
+            // X), so a length solve keeps the side it was asked for.
+            m_solutionSelection.Value = solution.X > endPoint.X ? SolutionSelection.Back : SolutionSelection.Ahead;
 
             // Orients the result so that its start always has the smaller X, whichever side the
             // joining point fell on.
