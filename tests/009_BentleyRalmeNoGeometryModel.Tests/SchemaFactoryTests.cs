@@ -1,8 +1,10 @@
 using System;
 using System.Linq;
 using Bentley.ECObjects.Schema;
+using Bentley.GeometryNET;
 using Bentley.RalmeNo;
 using Bentley.RalmeNo.DomainModel;
+using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.GeometryModel;
 using Bentley.RalmeNo.GeometryModel.EC;
 using Bentley.RalmeNo.Model;
@@ -63,6 +65,34 @@ namespace GeometryModel.Tests
             Assert.Equal(30.48, equation.PIPositionX, 9);
             Assert.Equal(60.96, equation.PIPositionY, 9);
             Assert.Equal(3.048, equation.PIPositionZ, 9);
+        }
+
+        [Fact]
+        public void AMeshSurfaceEntitysVolumeIsThatOfItsMesh()
+        {
+            // A closed 2 x 1 x 1 box, each face counter-clockwise seen from outside.
+            PolyfaceHeader box = PolyfaceHeader.New();
+            DPoint3d[] p = { new DPoint3d(0, 0, 0), new DPoint3d(2, 0, 0), new DPoint3d(2, 1, 0), new DPoint3d(0, 1, 0),
+                new DPoint3d(0, 0, 1), new DPoint3d(2, 0, 1), new DPoint3d(2, 1, 1), new DPoint3d(0, 1, 1) };
+            foreach (int[] face in new[] { new[] { 0, 3, 2, 1 }, new[] { 4, 5, 6, 7 }, new[] { 0, 1, 5, 4 },
+                new[] { 3, 7, 6, 2 }, new[] { 0, 4, 7, 3 }, new[] { 1, 2, 6, 5 } })
+                box.AddPolygon(Array.ConvertAll(face, i => p[i]));
+
+            MeshSurfaceEntity entity = MeshSurfaceEntity.Create(new MeshElement(box));
+
+            Assert.Equal(2.0, ECMeshSurfaceEntityBinder.Class.CreateInstance(entity)["MeshSurfaceEntity_Volume"].DoubleValue, 9);
+        }
+
+        [Fact]
+        public void AStationPointsStationIsItsConstrainedPointsDistanceAlong()
+        {
+            ConstrainedPointEntity2d constrained = ConstrainedPointEntity2d.Create();
+            constrained.RuleHolder.ObjectReference = ConstrainedPointEntity2dRule.Create();
+            constrained.DistanceAlong = 125.5;
+
+            StationPoint point = StationPoint.Create(constrained);
+
+            Assert.Equal(125.5, ECStationPointBinder.Class.CreateInstance(point)["StationPoint_Station"].DoubleValue);
         }
     }
 }
