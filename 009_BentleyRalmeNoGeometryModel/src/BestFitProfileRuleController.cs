@@ -296,11 +296,6 @@ namespace Bentley.RalmeNo.GeometryModel
         public void UpdateDistanceDefinition(LinearEntity2d element, DistanceDefinitionMethod startDefMethod
             , DistanceDefinitionMethod endDefMethod)
             {
-            // Both methods are stored first; a GivenDistance outside the element is switched to
-            // EntireElement below, and the methods are stored again once the switches are done.
-            StartDistanceMethod.Entry.Value = startDefMethod;
-            EndDistanceMethod.Entry.Value = endDefMethod;
-
             DistanceDefinition def = new DistanceDefinition();
             switch (startDefMethod)
                 {
@@ -344,8 +339,9 @@ namespace Bentley.RalmeNo.GeometryModel
                     break;
                 }
 
-            // An existing rule takes the new definition; with no rule yet, UpdateRule builds it
-            // from the entries.
+            // Both methods are stored as switched above (a GivenDistance outside the element becomes
+            // EntireElement). An existing rule takes the new definition; with no rule yet, UpdateRule
+            // builds it from the entries.
             StartDistanceMethod.Entry.Value = startDefMethod;
             EndDistanceMethod.Entry.Value = endDefMethod;
             if (CurrentRule != null)

@@ -165,9 +165,6 @@ namespace Bentley.RalmeNo.GeometryModel
             double startDistanceAlongBase = element.AdjustDistanceAlongThisToDistanceAlongBase (0.0);
             double endDistanceAlongBase = element.AdjustDistanceAlongThisToDistanceAlongBase (element.BaseIntervalExtendedGeometry.Length);
 
-            StartDistanceMethod.Entry.Value = startDefMethod;
-            EndDistanceMethod.Entry.Value = endDefMethod;
-
             DistanceDefinition dd = new DistanceDefinition ();
 
             switch (startDefMethod)
