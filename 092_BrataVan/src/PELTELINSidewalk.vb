@@ -339,11 +339,11 @@ Public Class PELTELINSidewalk
                 pi = e.Value("FSWKProfileTarget")
                 If Not pi Is Nothing Then
                     Try
-                        ' The rise is measured from the origin elevation, and all of it is spread
-                        ' over SidewalkWidth alone. Example: a target 0.25 above the origin with a
-                        ' width of 5.0 gives a slope of 0.05.
+                        ' The rise is measured from the origin elevation and spread over InsideWidth,
+                        ' so the front top point meets the target. Example: a target 0.25 above the
+                        ' origin with an inside width of 5.0 gives an inside slope of 0.05.
                         sideWalkElev = pi.GetElevation(myAlignmentObjectID, myAlignment.Station, Side) - myAlignment.Elevation
-                        SidewalkSlope = sideWalkElev / SidewalkWidth
+                        InsideSlope = sideWalkElev / InsideWidth
                     Catch ex As Exception
                         ' If a set target cannot give an elevation, the error is recorded and the
                         ' sub exits, so nothing is drawn for this frame.
@@ -354,8 +354,8 @@ Public Class PELTELINSidewalk
             Catch ex As Exception
             End Try
             Try
-                ' This runs after the front target, so when both profile targets are set the back
-                ' target's slope wins.
+                ' This runs after the front target, so when both profile targets are set the walk
+                ' slope runs from the front target to the back one.
                 pi = e.Value("BSWKProfileTarget")
                 If Not pi Is Nothing Then
                     Try

@@ -43,8 +43,8 @@ Public Class PELTELINSidewalkTests
         Dim back = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor(200, "offsettarget BSWKOffsetTarget BSWK")).First
         Assert.Equal(5.0, back.Points(1).Offset, 4)
         Dim profile = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor(200, "elevationtarget FSWKProfileTarget FSWK")).First
-        ' 0.3 above the origin over the 5 ft sidewalk.
-        AssertPoint(profile, 2, 8, 0.06 + 0.3)
+        ' The front of the sidewalk meets the front profile target (0.3 above the origin).
+        AssertPoint(profile, 1, 3, 0.3)
         ' The back profile target (0.3 above the origin) is met by the back of the sidewalk.
         Dim backProfile = SubassemblyRun.Run(Dll, Cls, Drawing, Corridor(200, "elevationtarget BSWKProfileTarget FSWK")).First
         AssertPoint(backProfile, 2, 8, 0.3)
