@@ -1,5 +1,6 @@
 using Bentley.RalmeNo.CadSystem;
 using Bentley.RalmeNo.GraphicalFiltersModel;
+using Bentley.RalmeNo.GraphicalFiltersModel.EC;
 using Xunit;
 
 namespace GraphicalFiltersModel.Tests
@@ -11,6 +12,27 @@ namespace GraphicalFiltersModel.Tests
         {
             protected override Filter OnCopy(Filter targetFilter) { return targetFilter; }
             public override Filter CreateUICopy() { return Copy(new PlainFilter()); }
+        }
+
+        // A filter whose name set has named it "Kerbs".
+        private sealed class KerbsFilter : Filter
+        {
+            protected override string GetName() { return "Kerbs"; }
+            protected override Filter OnCopy(Filter targetFilter) { return targetFilter; }
+            public override Filter CreateUICopy() { return Copy(new KerbsFilter()); }
+        }
+
+        [Fact]
+        public void SchemaFilterNameReadsTheNameAndAWriteAsksForTheRename()
+        {
+            var filter = new KerbsFilter();
+            string renamedTo = null;
+            filter.OnRename += (source, e) => renamedTo = e.NewName;
+            var instance = ECFilterBinder.Class.CreateInstance(filter);
+
+            Assert.Equal("Kerbs", instance["FilterName"].StringValue);
+            instance["FilterName"].StringValue = "Barriers";
+            Assert.Equal("Barriers", renamedTo);
         }
 
         [Fact]

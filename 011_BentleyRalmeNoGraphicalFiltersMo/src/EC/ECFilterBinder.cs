@@ -68,9 +68,8 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel.EC
                     var stringArrayType = new CivilLightweightArrayType(stringType, countDelegate, IsFixedSizeDelegate, RemoveAt, ClearArray);
                     var intArrayType = new CivilLightweightArrayType(intType, countDelegate, IsFixedSizeDelegate, RemoveAt, ClearArray);
 
-                    // FilterName is registered with the string type, but GetStringDelegate and
-                    // SetStringDelegate have no FilterName case, so it reads as an empty string
-                    // and writes are ignored here.
+                    // FilterName reads the filter's name; a write asks the filter's owner to
+                    // rename it (Filter.RenameFilter).
                     m_class.Add(new LightweightProperty(PROP_Filter_Name,                   stringType,      PropertyIndex.FilterName));
 
                     m_class.Add(new LightweightProperty(PROP_Filter_ApplyCellNames,         boolType,        PropertyIndex.ApplyCellNames));
@@ -136,7 +135,10 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel.EC
                 case PropertyIndex.ElevationsFilter:
                     return arrayIndex < filter.ElevationsFilter.Count ? filter.ElevationsFilter[arrayIndex] : string.Empty;
 
-                // Unhandled indices, FilterName among them, read as an empty string.
+                case PropertyIndex.FilterName:
+                    return filter.Name;
+
+                // Unhandled indices read as an empty string.
                 default:
                     return "";
                 }
@@ -189,6 +191,10 @@ namespace Bentley.RalmeNo.GraphicalFiltersModel.EC
                 case PropertyIndex.ElevationsFilter:
                     if (!filter.ElevationsFilter.Contains(value))
                         filter.ElevationsFilter.Add(value);
+                    break;
+
+                case PropertyIndex.FilterName:
+                    filter.RenameFilter(value);
                     break;
                 }
             }
