@@ -1149,7 +1149,7 @@ namespace Bentley.RalmeNo.UI.Controls
         /// </summary>
         private void CopyData ()
             {
-            if (m_ecGrid.Grid.SelectedRows.Count > 0)
+            if (m_ecGrid != null && m_ecGrid.Grid.SelectedRows.Count > 0)
                 {
                 List<object> copiedObjects = new List<object> ();
                 if (m_ecGrid != null)

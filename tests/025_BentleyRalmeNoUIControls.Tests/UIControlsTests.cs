@@ -225,6 +225,21 @@ namespace Bentley.RalmeNo.UI.Controls.Tests
         }
 
         [Fact]
+        public void ECGridPropertyEditor_CopyInAPlainGridCopiesNothing()
+        {
+            using (ECGridPropertyEditor editor = new ECGridPropertyEditor(new TestGridController(), ECGridPropertyEditor.ToolButtonFlags.All))
+            {
+                editor.AddColumn("Name", DataGridViewSelectionMode.FullRowSelect);
+                editor.AddRow("C1", "C1");
+                ToolStrip toolbar = Descendants<ToolStrip>(editor).First();
+
+                Assert.True(toolbar.Items["toolStripButtonCopy"].Enabled);
+                toolbar.Items["toolStripButtonCopy"].PerformClick();
+                Assert.False(toolbar.Items["toolStripButtonPaste"].Enabled);
+            }
+        }
+
+        [Fact]
         public void CivilToolBoxToolStrip_BorderFreeRendererWithoutVisualStyles()
         {
             using (CivilToolBoxToolStrip strip = new CivilToolBoxToolStrip())
