@@ -49,7 +49,8 @@ Namespace EntityManager
     End Function
 
     ''' <summary>
-    ''' Gets alignment by name
+    ''' Gets alignment by name. The alignment is opened for read outside any transaction, so the
+    ''' caller disposes it to close it.
     ''' </summary>
     Friend Shared Function GetAlignmentByName(alignmentName As String) As Alignment
 
@@ -58,19 +59,24 @@ Namespace EntityManager
       Dim alignmentIds As ObjectIdCollection = CivilApplication.ActiveDocument.GetAlignmentIds()
 
       Dim alignment As Alignment = Nothing
+      Dim alignmentId As ObjectId = ObjectId.Null
 
       Using t As Transaction = db.TransactionManager.StartTransaction()
 
         For Each objId As ObjectId In alignmentIds
           Dim candidate As Alignment = DirectCast(t.GetObject(objId, OpenMode.ForRead), Alignment)
           If candidate.Name = alignmentName Then
-            alignment = candidate
+            alignmentId = objId
             Exit For
           End If
         Next
 
         t.Commit()
       End Using
+
+      If Not alignmentId.IsNull Then
+        alignment = DirectCast(alignmentId.Open(OpenMode.ForRead), Alignment)
+      End If
 
       Return alignment
 
