@@ -56,11 +56,13 @@ Friend Class AlignmentUtilities
     End Function
 
     ''' <summary>
-    ''' Returns the first alignment whose name matches, or Nothing when none does.
+    ''' Returns the first alignment whose name matches, or Nothing when none does. The alignment is
+    ''' opened for read outside any transaction, so the caller disposes it to close it.
     ''' </summary>
     Friend Shared Function GetAlignmentByName(alignmentName As String) As Alignment
 
         Dim curReturnAlignment As Alignment = Nothing
+        Dim curReturnId As ObjectId = ObjectId.Null
 
         Dim db As Database = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database
 
@@ -70,13 +72,17 @@ Friend Class AlignmentUtilities
                 Dim alignmentID As ObjectId = alignmentObj
                 Dim curAlignment As Alignment = tx.GetObject(alignmentID, OpenMode.ForRead)
                 If curAlignment.Name = alignmentName Then
-                    curReturnAlignment = curAlignment
+                    curReturnId = alignmentID
                     Exit For
                 End If
             Next alignmentObj
 
             tx.Commit()
         End Using
+
+        If Not curReturnId.IsNull Then
+            curReturnAlignment = CType(curReturnId.Open(OpenMode.ForRead), Alignment)
+        End If
 
         Return curReturnAlignment
 
