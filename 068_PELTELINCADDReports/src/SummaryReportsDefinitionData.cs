@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using System.Xml.Linq;
 using System.Collections.Generic;
@@ -7,14 +8,13 @@ namespace PELTELIN.CADD.Reports
     public class SummaryReportsDefinitionData
     {
         /// <summary>
-        /// The master file path is fixed, so this fails with a file or directory exception on any
-        /// machine without that exact path.
+        /// The master file ships in the Data folder beside this library.
         /// </summary>
         public static SummaryReportsDefinitionData GetSummaryReportDefinitions()
         {
             SummaryReportsDefinitionData returnSummaryReportsDefinitionData = new SummaryReportsDefinitionData();
 
-            XDocument xDocument = XDocument.Load(@"D:\Source Code\PELTELIN\CADD\Reports\PELTELIN CADD Reports Library\SummaryReportsMaster.xml");
+            XDocument xDocument = XDocument.Load(Path.Combine(Path.GetDirectoryName(typeof(SummaryReportsDefinitionData).Assembly.Location), "Data", "SummaryReportsMaster.xml"));
 
             var summaryReports = from item in xDocument.Descendants("SummaryReport")
                                  select item;

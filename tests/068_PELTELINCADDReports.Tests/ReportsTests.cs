@@ -155,26 +155,10 @@ namespace PELTELIN.CADD.Reports.Tests
         }
 
         [Fact]
-        public void SummaryReportsMaster_IsReadFromItsFixedPath()
+        public void SummaryReportsMaster_IsReadFromTheDataShippedBesideTheLibrary()
         {
-            // The master list is read from a fixed path; under MONO_IOMAP=all the drive letter
-            // is dropped and the path is taken below the current directory.
-            string dir = TestData.NewTempDir();
-            string mapped = Path.Combine(dir, "D:", "Source Code", "PELTELIN", "CADD", "Reports", "PELTELIN CADD Reports Library");
-            Directory.CreateDirectory(mapped);
-            File.Copy(TestData.File("SummaryReportsMaster.xml"), Path.Combine(mapped, "SummaryReportsMaster.xml"));
-            File.Copy(TestData.File("SummaryReportsMaster.xml"), Path.Combine(dir, @"D:\Source Code\PELTELIN\CADD\Reports\PELTELIN CADD Reports Library\SummaryReportsMaster.xml"), true);
-            string old = Environment.CurrentDirectory;
-            Environment.CurrentDirectory = dir;
-            try
-            {
-                var data = SummaryReportsDefinitionData.GetSummaryReportDefinitions();
-                Assert.Equal(new[] { "Guardrail", "Signing", "Pavement Marking" }, data.SummaryReportDefinitions.Select(d => d.Name));
-            }
-            finally
-            {
-                Environment.CurrentDirectory = old;
-            }
+            var data = SummaryReportsDefinitionData.GetSummaryReportDefinitions();
+            Assert.Equal(new[] { "Guardrail", "Signing", "Pavement Marking" }, data.SummaryReportDefinitions.Select(d => d.Name));
         }
     }
 
