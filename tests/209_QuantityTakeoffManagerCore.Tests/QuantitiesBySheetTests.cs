@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -83,11 +84,10 @@ namespace QuantityTakeoffManagerCore.Tests
             }
         }
 
-        [Fact]
-        public void BySheet_TabulatesTheSelectedSheetsPayItemsIntoTheWorkbook()
+        /// <summary>By Sheet on this pay item file, every sheet of the first group selected, then Calculate: the groups
+        /// listed and the messages shown.</summary>
+        private (string[] groups, List<string> messages) Calculate(string catalog)
         {
-            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
-                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
             string[] groups = null;
             using (var driver = new ModalDriver())
             {
@@ -113,10 +113,19 @@ namespace QuantityTakeoffManagerCore.Tests
                 session.Run();
                 Assert.Null(session.LastError);
                 var form = Application.OpenForms.OfType<QuantityTakeoffManagerForm>().Last();
-                ModalDriver.Field<TextBox>(form, "textBoxPayItemFile").Text = data.Catalog;
+                ModalDriver.Field<TextBox>(form, "textBoxPayItemFile").Text = catalog;
                 ModalDriver.Call(form, "buttonQuantitiesBySheet_Click", form, EventArgs.Empty);
-                Assert.Contains(driver.Messages, m => m.StartsWith("Tabulation of Quantities Excel File Successfully Created!"));
+                return (groups, driver.Messages);
             }
+        }
+
+        [Fact]
+        public void BySheet_TabulatesTheSelectedSheetsPayItemsIntoTheWorkbook()
+        {
+            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
+                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
+            var (groups, messages) = Calculate(data.Catalog);
+            Assert.Contains(messages, m => m.StartsWith("Tabulation of Quantities Excel File Successfully Created!"));
             Assert.Equal(new[] { "VFG" }, groups);
 
             var workbook = Assert.Single(Directory.GetFiles(Output, "Tabulation_of_Quantities *.xlsx"));
@@ -137,6 +146,17 @@ namespace QuantityTakeoffManagerCore.Tests
                 Assert.Equal(new[] { TakeoffDrawing.Sod, "PERFORMANCE TURF, SOD", "SY", "240" }, new[] { "A4", "B4", "C4", "D4" }.Select(c => first.Cells[c].Text).ToArray());
                 Assert.Equal(new[] { "100", "" }, new[] { "D3", "D4" }.Select(c => second.Cells[c].Text).ToArray());
             }
+        }
+
+        [Fact]
+        public void BySheet_WhenThePayItemFileCannotBeLoaded_StopsAndWritesNoWorkbook()
+        {
+            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
+                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
+            var (_, messages) = Calculate(Path.Combine(data.Dir, "missing.xml"));
+            Assert.Single(messages, m => m.StartsWith("Unable to load Pay Item data!"));
+            Assert.DoesNotContain(messages, m => m.StartsWith("Tabulation of Quantities Excel File Successfully Created!"));
+            Assert.Empty(Directory.GetFiles(Output, "*.xlsx"));
         }
     }
 }

@@ -146,11 +146,11 @@ namespace GalviVio.Forms
                         // Load PayItem XML Data
                         if (PayItemXmlDataLoader.LoadPayItemData(quantityTakeoffObjectData, selectedPayItemIds, _aecMergeFilePath))
                         {
-                            // A true return from the loader counts as failure. It is logged and
-                            // the global error flag is set.
+                            // A true return from the loader counts as failure. It is logged, the
+                            // global error flag is set and the whole calculation is aborted.
                             Utilities.WriteToLogFile(TakeoffManager.LogFilePath, "Unable to Load Pay Item XML File, Aborting Quantity Calculation");
                             TakeoffManager.ErrorsFound = true;
-                            break;
+                            throw new Exception("Unable to Load Pay Item XML File, Aborting Quantity Calculation");
                         }
 
                         // Check to ensure at least one Applicable PayItem XML data record was found
