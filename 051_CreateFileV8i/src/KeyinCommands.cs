@@ -167,9 +167,11 @@ namespace CreateFileV8i
                         
                         string geocoordinateSystem = fcaCD.comboBoxCoordinateSystem.Text;
 
-                        // The coordinate system is assigned with a key-in. Unlike the "createopen"
-                        // branch, this sends the command even when the text is "None".
-                        Utilities.ComApp.CadInputQueue.SendCommand("geocoordinate assign " + geocoordinateSystem, false);
+                        // A key-in would reach the active file, so the coordinate system is written
+                        // to each model of the new file; "None" leaves it unassigned.
+                        if (geocoordinateSystem.ToLower() != "none")
+                            foreach (Bentley.Interop.MicroStationDGN.ModelReference i in openFileDesignFile.Models)
+                                i.WriteGCS(Utilities.ComApp.CreateGCSFromKeyName(geocoordinateSystem), true, false);
 
                         //increment sequence number for newly opened file
                         fcaCD.IncrementSequenceNumber();

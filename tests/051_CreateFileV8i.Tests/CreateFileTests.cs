@@ -110,13 +110,14 @@ namespace CreateFileV8i.Tests
         public void Create_CopiesTheSeedAndAssignsTheCoordinateSystem()
         {
             var (_, form) = Open();
-            string output = Push(form, "buttonCreate", project);
+            Push(form, "buttonCreate", project);
 
             Assert.True(File.Exists(Output));
             Assert.NotNull(DesignFileFormat.Load(Output).FindLevel("Seeded"));
             // The file is opened for the program only: the active file stays.
             Assert.Equal(Path.Combine(dir, "active.dgn"), HostRuntime.ActiveDesign.Path);
-            Assert.Contains("> geocoordinate assign FL83-NF", output);
+            Assert.Equal("FL83-NF", DesignFileFormat.Load(Output).Properties["GCS"]);
+            Assert.False(HostRuntime.ActiveDesign.Properties.ContainsKey("GCS"));
             Assert.Equal(2, ((NumericUpDown)C(form, "numericUpDownSequence")).Value);
         }
 
