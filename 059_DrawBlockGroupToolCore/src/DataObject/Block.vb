@@ -150,8 +150,8 @@ Namespace DataObject
 
         ''' <summary>
         ''' The two acedPostCommand imports bind the same export under the decorated names used by
-        ''' the 32-bit and 64-bit builds of acad.exe. Calling the wrong one fails with an entry
-        ''' point error.
+        ''' the 32-bit and 64-bit builds of acad.exe. CreateBlockIcon picks one through
+        ''' Utilities.Is64Bit, and calling the wrong one fails with an entry point error.
         ''' </summary>
         <DllImport("acad.exe", EntryPoint:="?acedPostCommand@@YAHPB_W@Z", CharSet:=CharSet.Auto, CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function acedPostCommand(ByVal strExpr As String) As Integer
@@ -252,10 +252,16 @@ Namespace DataObject
             If Not wasLocal Then CopyBlockToLocal()
 
             Try
-                ' Editor.Command runs BLOCKICON at once, so the icon exists before it is read
-                ' below. The block must already be in the active drawing, which is why
-                ' a missing one is copied in first.
-                Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Editor.Command("_BLOCKICON", Me.BlockName)
+                ' Only the import matching the running process may be called, because the other
+                ' entry point does not exist in that acad.exe.
+                If Utilities.Is64Bit Then
+                    ' The trailing carriage return submits the block name to the BLOCKICON prompt.
+                    ' The block must already be in the active drawing, which is why
+                    ' a missing one is copied in first.
+                    acedPostCommand_64($"_BLOCKICON {Me.BlockName}{vbCr}")
+                Else
+                    acedPostCommand($"_BLOCKICON {Me.BlockName}{vbCr}")
+                End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 If Not wasLocal Then DeleteBlockFromFile()
                 Throw
