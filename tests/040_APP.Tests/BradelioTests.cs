@@ -176,6 +176,22 @@ public class BradelioTests : IDisposable
     }
 
     [Fact]
+    public void A_menu_or_button_whose_save_fails_stays_modified()
+    {
+        APP.Application app = Start();
+        Call(app.Editor, "MM1_FileToobarEditor_Click", null, EventArgs.Empty);
+        string path = Path.Combine(folder, "gone", "tools.xml");
+        driver.OnFileDialog(d => path);
+        foreach (string newDocument in new[] { "MM_FileNewMenu_Click" })
+        {
+            Call(app.Editor, newDocument, null, EventArgs.Empty);
+            Call(app.Editor, "MM_FileSaveAs_Click", null, EventArgs.Empty);
+            Assert.StartsWith("Unable to save.", driver.Messages.Last());
+            Assert.True(((APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels._EditorPanel)Call(app.Editor.ToolbarPanel, "GetCurrentPanel")).IsModified());
+        }
+    }
+
+    [Fact]
     public void Closing_a_changed_menu_tab_and_choosing_Cancel_keeps_it_open()
     {
         APP.Application app = Start();

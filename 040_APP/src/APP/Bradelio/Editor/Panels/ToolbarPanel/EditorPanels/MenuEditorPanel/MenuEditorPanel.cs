@@ -2746,10 +2746,10 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.MenuEditorPanel
                 XmlDocument moutdoc = new XmlDocument();
                 this.BuildTreeViewXmlDocument(moutdoc);
                     
-                // The baseline is taken from the same document that is saved, so IsModified
-                // reports false right after this point.
-                this.SavedTreeViewXml = moutdoc.OuterXml;
+                // The baseline is taken from the same document once it is saved, so IsModified
+                // reports false after a save and true after a failed one.
                 moutdoc.Save(menufile_path);
+                this.SavedTreeViewXml = moutdoc.OuterXml;
                 this.Doc        = moutdoc;
                 DocPath         = menufile_path;
                 this.DocRootPath= this.App.GetUIRootPath(this.DocPath);
