@@ -145,17 +145,17 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             {
                 if (!File.Exists(filename))
                     return false;
-                // A file counts as unchanged only when its name and creation time both match the
+                // A file counts as unchanged only when its name and last write time both match the
                 // cached ones. Then the cached descriptions are reused without parsing again, and
                 // the result still means "at least one terrain was found".
-                if (m_fileTime == File.GetCreationTime(filename))
+                if (m_fileTime == File.GetLastWriteTime(filename))
                     return m_descriptions.Count != 0;
             }
 
             // These are stored before the existence check, so a missing file leaves an empty
             // description list cached under its name. The next call for the same name then reports
             // false from the cached branch.
-            m_fileTime = File.GetCreationTime(filename);
+            m_fileTime = File.GetLastWriteTime(filename);
             m_filename = filename;
             m_descriptions = new List<DTMImportExportDescription>();
 

@@ -151,7 +151,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             }
 
         /// <summary>
-        /// Rescans only when the name or creation time changes. Returns false for a missing file or
+        /// Rescans only when the name or last write time changes. Returns false for a missing file or
         /// a file with no terrains.
         /// </summary>
         private bool Initialize (string filename)
@@ -161,15 +161,13 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
                 if (!File.Exists(filename))
                     return false;
 
-                // Only the creation time is compared, so a file rewritten in place with the same
-                // creation time still returns the cached list.
-                if (m_fileTime == File.GetCreationTime (filename))
+                if (m_fileTime == File.GetLastWriteTime (filename))
                     return m_descriptions.Count != 0;
                 }
 
             // The cache key and an empty list are stored before the existence check, so a missing
             // file leaves an empty cache rather than stale entries.
-            m_fileTime = File.GetCreationTime(filename);
+            m_fileTime = File.GetLastWriteTime(filename);
             m_filename = filename;
             m_descriptions = new List<DTMImportExportDescription>();
 

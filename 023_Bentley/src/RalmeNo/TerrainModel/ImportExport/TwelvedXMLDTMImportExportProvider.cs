@@ -191,7 +191,7 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
             }
 
         /// <summary>
-        /// Uses the same name and creation-time cache as the MX provider. Returns false for a
+        /// Uses the same name and last-write-time cache as the MX provider. Returns false for a
         /// missing file or a file with no terrains.
         /// </summary>
         private bool Initialize (string filename)
@@ -201,12 +201,11 @@ namespace Bentley.RalmeNo.TerrainModel.ImportExport
                 if (!File.Exists(filename))
                     return false;
             
-                // A file rewritten in place with the same creation time is not rescanned.
-                if (m_fileTime == File.GetCreationTime (filename))
+                if (m_fileTime == File.GetLastWriteTime (filename))
                     return m_descriptions.Count != 0;
                 }
 
-            m_fileTime = File.GetCreationTime(filename);
+            m_fileTime = File.GetLastWriteTime(filename);
             m_filename = filename;
             // The cache is reset before the existence check, so a missing file leaves an empty
             // list.
