@@ -281,7 +281,7 @@ Module moduleLabel
             Dim dres As PromptPointResult = prompts.AcquirePoint(jigOpts)
             ' An unchanged cursor point returns NoChange, so the leader is not rebuilt on every
             ' sample.
-            If m_tempPoint = dres.Value Then
+            If dres.Status = PromptStatus.OK AndAlso m_tempPoint = dres.Value Then
                 Return SamplerStatus.NoChange
             ElseIf dres.Status = PromptStatus.OK Then
                 m_tempPoint = dres.Value

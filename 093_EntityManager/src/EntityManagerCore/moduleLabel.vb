@@ -259,7 +259,7 @@ Module moduleLabel
             Dim pr As PromptPointResult = prompts.AcquirePoint(New JigPromptPointOptions() With {.UserInputControls = UserInputControls.Accept3dCoordinates})
             ' An unchanged point returns NoChange, so the jig skips redrawing for mouse events
             ' that do not move the cursor.
-            If m_tempPoint = pr.Value Then Return SamplerStatus.NoChange
+            If pr.Status = PromptStatus.OK AndAlso m_tempPoint = pr.Value Then Return SamplerStatus.NoChange
             If pr.Status = PromptStatus.OK Then
                 m_tempPoint = pr.Value
                 Return SamplerStatus.OK
