@@ -13,8 +13,8 @@ namespace Bentley
             public class CurveSetInfo
                 {
                 /// <summary>
-                /// Start and end are kept mutually exclusive by the two setters; a fresh instance
-                /// has both false.
+                /// A fresh instance has both false; the only component of a set is both start and
+                /// end.
                 /// </summary>
                 internal bool m_isStart;
 
@@ -56,22 +56,14 @@ namespace Bentley
                  */
                 public void SetIsEnd()
                     {
-                    // Marking the end also clears the start flag, so one component cannot be
-                    // flagged as both start and end.
                     m_isEnd = true;
-
-                    m_isStart = false;
                     }
 
                 /** Sets whether the current component is the start of the curve set 
                  */
                 public void SetIsStart()
                     {
-                    // Marking the start also clears the end flag, so the later of the two setter
-                    // calls wins.
                     m_isStart = true;
-
-                    m_isEnd = false;
                     }
                 }
             }

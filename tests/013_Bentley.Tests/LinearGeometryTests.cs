@@ -60,6 +60,19 @@ namespace LinearGeometry.Tests
         }
     }
 
+    public class CurveSetInfoTests
+    {
+        [Fact]
+        public void TheOnlyComponentIsBothStartAndEnd()
+        {
+            var info = new CurveSetInfo();
+            info.SetIsStart();
+            info.SetIsEnd();
+            Assert.True(info.IsStart);
+            Assert.True(info.IsEnd);
+        }
+    }
+
     public class OuterLoopTests
     {
         private static List<DPoint3d> Square(double x, double y, double size)
