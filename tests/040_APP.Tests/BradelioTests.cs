@@ -182,7 +182,7 @@ public class BradelioTests : IDisposable
         Call(app.Editor, "MM1_FileToobarEditor_Click", null, EventArgs.Empty);
         string path = Path.Combine(folder, "gone", "tools.xml");
         driver.OnFileDialog(d => path);
-        foreach (string newDocument in new[] { "MM_FileNewMenu_Click" })
+        foreach (string newDocument in new[] { "MM_FileNewMenu_Click", "MM_FileNewButton_Click" })
         {
             Call(app.Editor, newDocument, null, EventArgs.Empty);
             Call(app.Editor, "MM_FileSaveAs_Click", null, EventArgs.Empty);

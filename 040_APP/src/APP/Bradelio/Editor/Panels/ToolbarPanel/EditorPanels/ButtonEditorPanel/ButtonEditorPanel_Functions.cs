@@ -326,11 +326,10 @@ namespace APP.Bradelio.Editor.Panels.ToolbarPanel.EditorPanels.ButtonEditorPanel
 
                     xmldoc = new XmlDocument();
                     BuildTreeViewXmlDocument(xmldoc);
-                    // The baseline is set before writing. LoadButtonFile then reloads the saved
-                    // file and records the baseline again from the reloaded tree.
-                    SavedTreeViewXml = xmldoc.OuterXml;
-
                     xmldoc.Save(buttonfile_path);
+                    // The baseline is set once the file is written. LoadButtonFile then reloads
+                    // the saved file and records the baseline again from the reloaded tree.
+                    SavedTreeViewXml = xmldoc.OuterXml;
                     // Reloading after saving makes the tree show what is actually on disk and
                     // resets DocPath to the new location after a Save As.
                     LoadButtonFile(buttonfile_path);
