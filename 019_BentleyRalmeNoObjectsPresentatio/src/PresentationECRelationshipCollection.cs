@@ -285,15 +285,14 @@ namespace Bentley.RalmeNo.Objects.Presentation
       //! Load relationship instances forward
       void LoadSelectionToNavObjectForward (NavObject navObject)
          {
-         // Selection children are stored as NavObjectToNavObject instances but kept in the
-         // selection list. Because the list is chosen by where they are stored, they are returned
-         // under the selection branch of the queries.
+         // Selection children become SelectionNodeToNavObject links, kept in the selection list
+         // that the queries and Contains search for that class.
          IList<NavObject> selection = navObject.GetAllChildren (ChildrenType.Selection);
          if (null != selection)
             {
             foreach (NavObject child in selection)
                {
-               IECRelationshipInstance rel = (IECRelationshipInstance)ObjectHandlerManager.Instance.NavObjectToNavObject.CreateInstance();
+               IECRelationshipInstance rel = (IECRelationshipInstance)ObjectHandlerManager.Instance.SelectionNodeToNavObject.CreateInstance();
 
                rel.Source = m_owner;
 
