@@ -291,6 +291,20 @@ public class BradelioTests : IDisposable
     }
 
     [Fact]
+    public void Host_command_opens_the_tab_list_when_no_list_file_is_found()
+    {
+        APP.Application app = Start();
+        // The host start's tab list, on the shipped settings (no list items).
+        app.TabList = new APP.Bradelio.TabList.TabListForm(app);
+        app.TabList.LoadTabList();
+        var messages = (APP.ApplicationMessages)System.Runtime.Serialization.FormatterServices
+            .GetUninitializedObject(typeof(APP.ApplicationMessages));
+        messages.App = app;
+        Assert.Equal("", messages.RunMessage("StartTabListCommand"));
+        Assert.True(app.TabList.Visible);
+    }
+
+    [Fact]
     public void Host_commands_show_a_value_that_refers_to_itself_without_expanding_it_forever()
     {
         APP.Application app = Start();

@@ -144,7 +144,11 @@ namespace APP.Bradelio.TabList {
             this.Show();
             this.Focus();
 
-            this.tabControl1.SelectedTab.AttachedControl.Controls[0].Focus();
+            // With no list loaded the hidden designer tab stays selected; its panel holds nothing
+            // to focus.
+            if (this.tabControl1.SelectedTab.AttachedControl.Controls.Count > 0) {
+                this.tabControl1.SelectedTab.AttachedControl.Controls[0].Focus();
+            }
             return "";
         }
 
@@ -280,7 +284,7 @@ namespace APP.Bradelio.TabList {
             catch { }
 
             try {
-                if (this.tabControl1.Tabs.Count > 0) {
+                if (this.tabControl1.Tabs.Count > 1) {
                     // Index 0 is the hidden designer tab, so index 1 is the first list loaded from
                     // a file.
                     this.tabControl1.SelectedTabIndex = 1;
