@@ -1,7 +1,9 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
+using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo;
@@ -147,6 +149,38 @@ namespace Bentley.RalmeNo.Objects.Presentation.Tests
             Assert.Empty(Actions(folder));
             folder.SetName("Other");
             Assert.Equal("Alignments", folder.GetName());
+        }
+    }
+
+    public class NodeRelationshipTests
+    {
+        private sealed class Node : NavObject
+        {
+            private readonly IEnumerable m_selection;
+            public Node(IObjectSpace objectSpace, params NavObject[] selection) { Initialize(objectSpace, "Node", null, "RoadsTree", null); m_selection = selection; }
+            public override string GetName() { return "Node"; }
+            public override IEnumerable GetChildren(ChildrenType childrenType) { return childrenType == ChildrenType.Selection ? m_selection : new NavObject[0]; }
+        }
+
+        [Fact]
+        public void LoadedSelectionLinkIsASelectionLinkTheNodeContains()
+        {
+            HostServices.Register();
+            var factory = new Mock<IPresentationIECInstanceFactory>();
+            factory.Setup(f => f.CreatePresentationInstance(It.IsAny<PresentationLightweightClass>(), It.IsAny<object>()))
+                .Returns((PresentationLightweightClass c, object data) => new Mock<PresentationLightweightInstanceBase>(c, data) { CallBase = true }.Object);
+            var provider = new Mock<IHandlerProvider>();
+            provider.Setup(p => p.PresentationIECInstanceFactory).Returns(factory.Object);
+            ObjectHandlerManager.Instance.Initialize(HostServices.Input, provider.Object, null, new Mock<ISessionManager>().Object, null, null);
+            var objectSpace = new Mock<IObjectSpace>().Object;
+            var node = new Node(objectSpace, new Node(objectSpace));
+            ObjectHandlerManager.Instance.IsPresentationInstance(node.ECInstance); // the first query builds the presentation schema
+
+            IECRelationshipInstanceCollection links = ((PresentationLightweightInstanceBase)node.ECInstance).GetRelationshipInstances();
+            IECRelationshipInstance link = links.Cast<IECRelationshipInstance>().Single();
+
+            Assert.Equal("SelectionNodeToNavObject", link.ClassDefinition.Name);
+            Assert.True(links.Contains(link));
         }
     }
 

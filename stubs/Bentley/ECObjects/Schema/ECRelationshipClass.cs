@@ -19,5 +19,6 @@ namespace Bentley.ECObjects.Schema
         public RelatedInstanceDirection StrengthDirection { get; set; } = RelatedInstanceDirection.Forward;
         public virtual IECRelationshipConstraint Source { get; } = new ECRelationshipConstraint();
         public virtual IECRelationshipConstraint Target { get; } = new ECRelationshipConstraint();
+        public override Bentley.ECObjects.Instance.IECInstance CreateInstance() { return new Bentley.ECObjects.Instance.ECRelationshipInstance(this); }
     }
 }
