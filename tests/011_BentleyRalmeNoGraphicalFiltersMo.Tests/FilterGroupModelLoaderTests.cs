@@ -4,6 +4,9 @@ using Bentley.RalmeNo.GraphicalFiltersModel.EC;
 using Bentley.RalmeNo.Model;
 using Xunit;
 
+// The loader and the filter binders build the same model's schema, which is not safe to build from two threads.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace GraphicalFiltersModel.Tests
 {
     // The graphical filter model's loader, on the civil model it extends: the "FilterGroups" schema holds the filter
