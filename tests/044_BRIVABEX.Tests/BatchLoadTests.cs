@@ -150,6 +150,24 @@ public class BatchExitTests : IDisposable
     }
 
     [Fact]
+    public void Collecting_files_passes_over_a_subfolder_that_cannot_be_listed()
+    {
+        var app = new BRIVABEX.Application();
+        app.SettingsDocument = new BRIVABEX.App.Xml.BatchSettingsDocumentWrapper(app);
+        app.SettingsDocument.LoadDocument();
+        app.SettingsDocument.SetDesignFiles("Folder", dir);
+        app.SettingsDocument.SetDesignFiles("Subfolders", "true");
+        app.FilesToProcess = new BRIVABEX.App.Methods.FilesToProcess(app);
+        app.ProcessingDialog = new BRIVABEX.Dialogs.BatchProcessingDialogThreadWrapper();
+        // A subfolder whose contents can't be listed (another process's mapped files: denied even to root here).
+        Process.Start("ln", "-s /proc/1/map_files \"" + Path.Combine(dir, "locked") + "\"").WaitForExit();
+        Assert.Throws<UnauthorizedAccessException>(() => Directory.GetFiles(Path.Combine(dir, "locked")));
+
+        app.FilesToProcess.LoadFiles();
+        Assert.Equal(0, app.FilesToProcess.TotalFileCount);
+    }
+
+    [Fact]
     public void Reprocessing_passes_over_logged_files_unless_their_status_flag_is_set()
     {
         var app = new BRIVABEX.Application();

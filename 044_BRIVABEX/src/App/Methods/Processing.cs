@@ -525,7 +525,7 @@ namespace BRIVABEX.App.Methods
 		}
 		/// <summary>
 		/// Tries the path as a file, then as a folder, then as folder plus search pattern; errors
-		/// at each stage are swallowed so the next one is tried.
+		/// are swallowed, and a folder that cannot be listed is passed over.
 		/// </summary>
 		private void CycleThroughFiles(string path, string search_pattern, bool process_subfolders)
 		{
@@ -593,6 +593,7 @@ namespace BRIVABEX.App.Methods
 			}
 			catch
 			{
+				return;
 			}
 
 
