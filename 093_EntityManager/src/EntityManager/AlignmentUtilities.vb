@@ -155,6 +155,9 @@ Namespace EntityManager
 
       End Using
 
+      ' The object read in the transaction closed with it; the one returned is opened for read
+      ' outside any transaction, so the caller disposes it to close it.
+      alignment = DirectCast(alignmentId.Open(OpenMode.ForRead), Alignment)
       Return alignment
     End Function
   End Class

@@ -489,6 +489,7 @@ Partial Public Class UCEntityManager
             If index < 1 Then
                 index = Me.ComboBoxAlignmentSelection.Items.Add(selAlign.Name)
             End If
+            selAlign.Dispose()
             ' and set the drilist to that alignment.
             Me.ComboBoxAlignmentSelection.SelectedIndex = index
 

@@ -140,6 +140,9 @@ Friend Class AlignmentUtilities
 
         End Using
 
+        ' The object read in the transaction closed with it; the one returned is opened for read
+        ' outside any transaction, so the caller disposes it to close it.
+        alignment = CType(id.Open(OpenMode.ForRead), Autodesk.Civil.DatabaseServices.Alignment)
         Return alignment
 
     End Function

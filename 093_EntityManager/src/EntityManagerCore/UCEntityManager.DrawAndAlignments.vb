@@ -301,6 +301,7 @@ Partial Public Class UCEntityManager
                     selectionIndex = ComboBoxAlignmentSelection.Items.Add(al.Name)
                     ComboBoxAlignmentSelection.SelectedIndex = selectionIndex
                 End If
+                al.Dispose()
             End If
         Catch ex As AutocadException
             MessageBox.Show("Error Message: " & ex.Message, "btnSelectExtentsAlignment_Click", MessageBoxButtons.OK, MessageBoxIcon.Error)

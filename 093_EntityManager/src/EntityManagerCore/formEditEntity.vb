@@ -634,6 +634,7 @@ Public Class formEditEntity
                     index = ComboBoxAlignmentSelection.Items.Add(Alignment.Name)
                     ComboBoxAlignmentSelection.SelectedIndex = index
                 End If
+                Alignment.Dispose()
             End If
 
         Catch ex As Exception
