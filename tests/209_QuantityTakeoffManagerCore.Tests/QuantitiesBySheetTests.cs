@@ -84,10 +84,12 @@ namespace QuantityTakeoffManagerCore.Tests
             }
         }
 
-        /// <summary>By Sheet on this pay item file, every sheet of the first group selected, then Calculate: the groups
-        /// listed and the messages shown.</summary>
+        /// <summary>A sod line on one sheet and a curb line on another; By Sheet on this pay item file, every sheet of the
+        /// first group selected, then Calculate: the groups listed and the messages shown.</summary>
         private (string[] groups, List<string> messages) Calculate(string catalog)
         {
+            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
+                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
             string[] groups = null;
             using (var driver = new ModalDriver())
             {
@@ -122,8 +124,6 @@ namespace QuantityTakeoffManagerCore.Tests
         [Fact]
         public void BySheet_TabulatesTheSelectedSheetsPayItemsIntoTheWorkbook()
         {
-            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
-                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
             var (groups, messages) = Calculate(data.Catalog);
             Assert.Contains(messages, m => m.StartsWith("Tabulation of Quantities Excel File Successfully Created!"));
             Assert.Equal(new[] { "VFG" }, groups);
@@ -151,8 +151,6 @@ namespace QuantityTakeoffManagerCore.Tests
         [Fact]
         public void BySheet_WhenThePayItemFileCannotBeLoaded_StopsAndWritesNoWorkbook()
         {
-            Save(TakeoffDrawing.Tagged(new Point3d(100, 10, 0), new Point3d(220, 10, 0), "CL", new[] { TakeoffDrawing.Sod }),
-                TakeoffDrawing.Tagged(new Point3d(1200, 10, 0), new Point3d(1300, 10, 0), "CL", new[] { TakeoffDrawing.Curb }));
             var (_, messages) = Calculate(Path.Combine(data.Dir, "missing.xml"));
             Assert.Single(messages, m => m.StartsWith("Unable to load Pay Item data!"));
             Assert.DoesNotContain(messages, m => m.StartsWith("Tabulation of Quantities Excel File Successfully Created!"));
