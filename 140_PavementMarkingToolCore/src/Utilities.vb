@@ -36,12 +36,14 @@ Public Class Utilities
 
     ''' <summary>
     ''' Returns Nothing when no alignment matches. The name must not be Nothing, because ToLower is
-    ''' called on it.
+    ''' called on it. The alignment is opened for read outside any transaction, so the caller
+    ''' disposes it to close it.
     ''' </summary>
     Public Shared Function GetAlignmentByName(ByVal name As String) As Alignment
         Dim db As Database = autoCADApplication.DocumentManager.MdiActiveDocument.Database
         Dim civ3Doc As CivilDocument = CivilApplication.ActiveDocument
         Dim alignment As Alignment = Nothing
+        Dim alignmentId As ObjectId = ObjectId.Null
 
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Dim alnIDs As ObjectIdCollection = civ3Doc.GetAlignmentIds
@@ -50,12 +52,16 @@ Public Class Utilities
                 ' The match ignores case, so with names that differ only in case, the first one in
                 ' the ID collection wins.
                 If name.ToLower = evalignment.Name.ToLower Then
-                    alignment = evalignment
+                    alignmentId = id
                     Exit For
                 End If
             Next
             tr.Commit()
         End Using
+
+        If Not alignmentId.IsNull Then
+            alignment = CType(alignmentId.Open(OpenMode.ForRead), Alignment)
+        End If
 
         Return alignment
 
