@@ -9,6 +9,7 @@ namespace Rebar {
         private System.ComponentModel.IContainer components = null;
 
         public Card Card;
+        public Vary VaryLine;
 
         public VaryInput(Card card, int column)
         {
@@ -54,6 +55,7 @@ namespace Rebar {
             bool parsed = Int32.TryParse(txtbox_Sets.Text, out int outParsed);
             if (parsed){ newVaryLine.NumberOfSets = outParsed; }
             else { newVaryLine.NumberOfSets = 1; }
+            VaryLine = newVaryLine;
         }
 
         /// <summary>
