@@ -112,7 +112,7 @@ Public Class ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocation
     <System.Xml.Serialization.XmlArrayItemAttribute("Shape", GetType(ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationPlotShapePoint()), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=False),  _
      System.Xml.Serialization.XmlArrayItemAttribute("Point", GetType(ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationPlotShapePoint), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=False, NestingLevel:=1),  _
      System.Xml.Serialization.XmlArrayAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)> _
-    Public Plot()()() As ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationPlotShapePoint
+    Public Plot()() As ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationPlotShapePoint
 
     ''' <summary>
     ''' Same layout as Plot, but the element names are Shape1 and Point1, which is why a separate
@@ -121,7 +121,7 @@ Public Class ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocation
     <System.Xml.Serialization.XmlArrayAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified),  _
      System.Xml.Serialization.XmlArrayItemAttribute("Point1", GetType(ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationStatePlaneShape1Point1), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=false, NestingLevel:=1), _
      System.Xml.Serialization.XmlArrayItemAttribute("Shape1", GetType(ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationStatePlaneShape1Point1()), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=false)> _
-    Public StatePlane()()() As ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationStatePlaneShape1Point1
+    Public StatePlane()() As ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetLocationStatePlaneShape1Point1
 End Class
 
 Public Class ProjectFileKeySheetFilesDgnMetadataSheetMetadataSheetComponent
@@ -242,11 +242,11 @@ Public Class ProjectFileKeySheetFilesDgnMetadata
     Public FileLocation() As ProjectFileKeySheetFilesDgnMetadataFileLocation
 
     ''' <summary>
-    ''' Each ReferenceFiles wrapper becomes one inner array of ReferenceFile text values.
+    ''' The ReferenceFiles wrapper holds the ReferenceFile text values.
     ''' </summary>
     <System.Xml.Serialization.XmlArrayAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)>
     <System.Xml.Serialization.XmlArrayItemAttribute("ReferenceFile", GetType(ProjectFileKeySheetFilesDgnMetadataReferenceFilesReferenceFile), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)>
-    Public ReferenceFiles()() As ProjectFileKeySheetFilesDgnMetadataReferenceFilesReferenceFile
+    Public ReferenceFiles() As ProjectFileKeySheetFilesDgnMetadataReferenceFilesReferenceFile
 
     <System.Xml.Serialization.XmlElementAttribute("SheetMetadata", Form:=System.Xml.Schema.XmlSchemaForm.Unqualified)>
     Public SheetMetadata() As ProjectFileKeySheetFilesDgnMetadataSheetMetadata
@@ -270,7 +270,7 @@ Public Class ProjectFileKeySheetFilesComponentMetadata
 
     <System.Xml.Serialization.XmlArrayAttribute(Form:=System.Xml.Schema.XmlSchemaForm.Unqualified), _
      System.Xml.Serialization.XmlArrayItemAttribute("Component", GetType(ProjectFileKeySheetFilesComponentMetadataComponentsComponent), Form:=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable:=False)> _
-    Public Components()() As ProjectFileKeySheetFilesComponentMetadataComponentsComponent
+    Public Components() As ProjectFileKeySheetFilesComponentMetadataComponentsComponent
 
     <System.Xml.Serialization.XmlAttributeAttribute()>
     Public primary_component As String
