@@ -114,6 +114,25 @@ namespace PELTELIN.CADD.Common.Tests
         }
     }
 
+    public class BoreHoleTests
+    {
+        [Fact]
+        public void Copy_KeepsTheLabTestsCustomLabels_InItsOwnList()
+        {
+            var source = new Xml.BoreHole { BoreholeId = "B-1" };
+            var test = new Xml.LabTest { StartDepth = "2.5", SampleType = "SPT" };
+            test.CustomLabels.Add(new Xml.BoreHoleCustomLabel { Label = "pH", Value = "6.8" });
+            source.LabTests.Add(test);
+
+            var copy = new Xml.BoreHole(source);
+            test.CustomLabels[0].Value = "7.0";
+
+            var label = Assert.Single(Assert.Single(copy.LabTests).CustomLabels);
+            Assert.Equal("pH", label.Label);
+            Assert.Equal("6.8", label.Value);
+        }
+    }
+
     public class PayItemXmlDataLoaderTests
     {
         static string PayItem(string id) =>

@@ -208,6 +208,10 @@ namespace PELTELIN.CADD.Common.Xml
                 labtest.Sample5 = labTest.Sample5;
                 labtest.Sample6 = labTest.Sample6;
                 labtest.Sample7 = labTest.Sample7;
+                foreach (BoreHoleCustomLabel label in labTest.CustomLabels)
+                {
+                    labtest.CustomLabels.Add(new BoreHoleCustomLabel { Label = label.Label, Value = label.Value });
+                }
 
                 this.LabTests.Add(labtest);
             }
