@@ -427,6 +427,7 @@ Public Class QCInspector
 
         Dim filer As clsFileError
         Dim counter As Integer = 0
+        scanningCanceled = False
         For Each file As String In filelist
             ' Cancel is seen only between files; the file being scanned finishes first.
             If frmObj.cancelScan Then

@@ -100,6 +100,20 @@ Public Class QCInspectorTests
         Assert.Contains("Compliance: 40% (3 error(s) out of 5 entities checked)", report)
     End Sub
 
+    ' A scan cancelled on its progress form writes no report, and the next scan runs in full.
+    <Fact>
+    Public Sub QCProject_AfterACancelledScan_TheNextScanWritesTheReport()
+        Directory.CreateDirectory(proj & "\_meta_info")
+        For i As Integer = 2 To 6
+            host.MakeDrawing(Path.Combine(proj, "roadway", "DSGNRD0" & i & ".dwg"))
+        Next
+        Dim report As String = proj & "\_meta_info\ProjectQCReport-Autodesk.txt"
+        host.QCProject(proj, cancel:=True)
+        Assert.False(File.Exists(report))
+        host.QCProject(proj)
+        Assert.Contains("DSGNRD06.dwg", File.ReadAllText(report))
+    End Sub
+
     <Fact>
     Public Sub QCProject_RejectsAFolderWithoutMetaInfo()
         host.QCProject(proj)

@@ -174,13 +174,15 @@ Public Class Runner
 
     ' ---- the project and batch pickers ----
 
-    Public Function QCProject(ByVal folder As String) As String
+    ''' <summary>QCProject on a folder; with cancel, Cancel is clicked on the progress form as soon as it shows.</summary>
+    Public Function QCProject(ByVal folder As String, Optional ByVal cancel As Boolean = False) As String
         Dim before As Integer = log.ToString.Length
         Using driver As New ModalDriver
             driver.On(Of frmSelectProject)(Sub(f)
                                                f.selectedFolder = folder
                                                ModalDriver.Call(f, "btnOK_Click", f, EventArgs.Empty)
                                            End Sub)
+            If cancel Then driver.On(Of frmProgress)(Sub(f) ModalDriver.Call(f, "btnCancel_Click", f, EventArgs.Empty))
             session.Execute("QCProject")
             Messages.AddRange(driver.Messages)
         End Using
