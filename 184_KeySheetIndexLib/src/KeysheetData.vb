@@ -295,12 +295,12 @@ Public Class KeysheetData
                             ' with the last good one.
                             lastSheet = shtObj
                         Catch ex As Exception
-                            Me.Error.Status = CType(-1, ErrLevel)
+                            Me.Error.Status = ErrLevel.Warning
                             Me.Error.AddExceptions(ex, "Error reading sheet information.")
                         End Try
                     Next
                 Catch ex As Exception
-                    Me.Error.Status = CType(-1, ErrLevel)
+                    Me.Error.Status = ErrLevel.Warning
                     Me.Error.AddExceptions(ex, "Error reading design file information.")
                 End Try
             Next
@@ -314,7 +314,7 @@ Public Class KeysheetData
                                        currentNum & " - " & lastNum, lastSheet.Complete))
             End If
         Catch ex As Exception
-            Me.Error.Status = CType(-1, ErrLevel)
+            Me.Error.Status = ErrLevel.Critical
             Me.Error.AddExceptions(ex, "Error writing project sheet index.")
         End Try
         Return Me

@@ -105,8 +105,17 @@ Public Class KeySheetIndexTests
     Public Sub Read_IndexWithoutSheetsLogsAnError()
         Dim ks As KeysheetData = New KeysheetData().Read(WriteIndex(""))
 
-        Assert.Equal(CType(-1, ErrLevel), ks.Error.Status)
+        Assert.Equal(ErrLevel.Critical, ks.Error.Status)
         Assert.Equal("Error writing project sheet index.", ks.Error.Exceptions(0).Message)
+    End Sub
+
+    <Fact>
+    Public Sub Read_ASheetThatThrowsIsAWarning()
+        Dim ks As KeysheetData = New KeysheetData().Read(WriteIndex(
+            "<FileSheetInfo><Discipline>RD</Discipline><Name>plan</Name>" & Sheet("1", "X", "Key Sheet") & Sheet("2", "1", "Key Sheet") & "</FileSheetInfo>"))
+
+        Assert.Equal(ErrLevel.Warning, ks.Error.Status)
+        Assert.Equal("Error reading sheet information.", ks.Error.Exceptions.Single().Message)
     End Sub
 
     <Fact>
