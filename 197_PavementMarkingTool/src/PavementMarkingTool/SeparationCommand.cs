@@ -47,15 +47,13 @@ namespace PavementMarkingTool
                 {
                     Program.fdotpmt.firstelementtype = mainuserform.ElementType.arc;
                 }
-                else if (e.IsComplexStringElement())
-                {
-                    // Checked before the raw type test, so the line string type wins for any
-                    // element that passes both.
-                    Program.fdotpmt.firstelementtype = mainuserform.ElementType.linestring;
-                }
                 else if (e.Type == MsdElementType.msdElementTypeComplexString)
                 {
                     Program.fdotpmt.firstelementtype = mainuserform.ElementType.linecomplex;
+                }
+                else if (e.IsComplexStringElement())
+                {
+                    Program.fdotpmt.firstelementtype = mainuserform.ElementType.linestring;
                 }
                 else
                 {
@@ -91,13 +89,13 @@ namespace PavementMarkingTool
                 {
                     Program.fdotpmt.secondelementtype = mainuserform.ElementType.arc;
                 }
-                else if (e.IsComplexStringElement())
-                {
-                    Program.fdotpmt.secondelementtype = mainuserform.ElementType.linestring;
-                }
                 else if (e.Type == MsdElementType.msdElementTypeComplexString)
                 {
                     Program.fdotpmt.secondelementtype = mainuserform.ElementType.linecomplex;
+                }
+                else if (e.IsComplexStringElement())
+                {
+                    Program.fdotpmt.secondelementtype = mainuserform.ElementType.linestring;
                 }
                 else
                 {
