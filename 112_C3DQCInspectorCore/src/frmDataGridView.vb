@@ -242,7 +242,7 @@ Public Class frmDataGridView
             rulename = PELTELIN.CADD.Standards.Core.Files.GetRuleName(filename)
 
             If dlgX.ShowDialog = DialogResult.OK Then
-                If dlgX.cmbxLayerSelector.SelectedItem IsNot "" Then
+                If dlgX.cmbxLayerSelector.SelectedItem IsNot Nothing Then
                     Dim selRowCount As Integer = DataGridView1.SelectedRows.Count
                     If selRowCount > 0 Then
                         Dim recordsToDelete As New List(Of Integer)

@@ -60,6 +60,18 @@ Public Class QCInspectorTests
         host.CloseGrid()
     End Sub
 
+    ' OK in the layer dialog with no layer picked changes nothing and says so.
+    <Fact>
+    Public Sub Grid_FixLayer_WithNoLayerPicked_ChangesNothing()
+        host.Run("OPEN " & dwg)
+        host.Run("QCQuick")
+        host.GridMenu(1, "menuItemFixLayer_Click", layerItem:="NoSuchLayer")
+        Assert.Contains("No layer selected, no entities modified", host.Messages)
+        Assert.Equal("Junk|BYLAYER|ByLayer", host.EntityState(ids(2)))
+        Assert.Equal(3, host.GridRows().Length)
+        host.CloseGrid()
+    End Sub
+
     <Fact>
     Public Sub Grid_CreateException_IsWrittenAndExcusesTheNextScan()
         host.Run("OPEN " & dwg)
