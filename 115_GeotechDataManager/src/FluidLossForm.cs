@@ -25,10 +25,10 @@ namespace GeotechDataManager
 
         private void FluidLossForm_Load(object sender, EventArgs e)
         {
-            // Rows added or deleted in the grid change only this new list, not the caller's, until
-            // Save copies it back.
+            // Rows added, deleted or edited in the grid change only this new list of copies, not the
+            // caller's list or its fluid losses, until Save copies it back.
             List<FluidLoss> bindingList = new List<FluidLoss>();
-            bindingList.AddRange(fluidLosses);
+            bindingList.AddRange(fluidLosses.ConvertAll(loss => new FluidLoss { Depth = loss.Depth, Percentage = loss.Percentage }));
             fluidLossBindingSource.DataSource = bindingList;
         }
 

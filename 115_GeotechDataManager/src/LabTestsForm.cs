@@ -24,12 +24,15 @@ namespace GeotechDataManager
         #region Form Events
         private void LabTestsForm_Load(object sender, EventArgs e)
         {
-            // ToList copies references only, so grid edits change the same LabTest objects that
-            // labTests holds. A test whose SampleType is none of the three strings shows in no
-            // grid.
-            List<LabTest> list1 = labTests.Where(item => item.SampleType == "Sample").ToList();
-            List<LabTest> list2 = labTests.Where(item => item.SampleType == "Core").ToList();
-            List<LabTest> list3 = labTests.Where(item => item.SampleType == "Undisturbed").ToList();
+            // The grids edit copies, so an edit reaches labTests only when Save puts the copies in
+            // its place. A test whose SampleType is none of the three strings shows in no grid.
+            Func<LabTest, LabTest> copy = item => new LabTest { StartDepth = item.StartDepth, EndDepth = item.EndDepth,
+                SampleType = item.SampleType, SampleNumber = item.SampleNumber, Sample1 = item.Sample1, Sample2 = item.Sample2,
+                Sample3 = item.Sample3, Sample4 = item.Sample4, Sample5 = item.Sample5, Sample6 = item.Sample6,
+                Sample7 = item.Sample7, CustomLabels = item.CustomLabels };
+            List<LabTest> list1 = labTests.Where(item => item.SampleType == "Sample").Select(copy).ToList();
+            List<LabTest> list2 = labTests.Where(item => item.SampleType == "Core").Select(copy).ToList();
+            List<LabTest> list3 = labTests.Where(item => item.SampleType == "Undisturbed").Select(copy).ToList();
 
             labTestSampleBindingSource.DataSource = list1;
             labTestCoreBindingSource.DataSource = list2;

@@ -262,6 +262,47 @@ namespace GeotechDataManager.Tests
             Assert.Single(losses);
         }
 
+        // A depth typed into an existing row, as the grid commits it when the cell is left.
+        static void EditCell(DataGridView grid, string header, string text)
+        {
+            grid.CurrentCell = grid.Rows[0].Cells[grid.Columns.Cast<DataGridViewColumn>().First(c => c.HeaderText == header).Index];
+            grid.BeginEdit(false);
+            grid.EditingControl.Text = text;
+            grid.EndEdit();
+        }
+
+        [Fact]
+        public void FluidLossForm_CancelDiscardsAnEditedDepth()
+        {
+            var losses = new List<FluidLoss> { new FluidLoss { Depth = 2, Percentage = 20 } };
+            using (new ModalDriver())
+            using (var form = new FluidLossForm(losses))
+            {
+                form.Show();
+                var grid = Control<DataGridView>(form, "dataGridViewFluidLosses");
+                EditCell(grid, "Depth", "7");
+                Assert.Equal(7.0, ((FluidLoss)grid.Rows[0].DataBoundItem).Depth);
+                ModalDriver.Call(form, "buttonCancel_Click", null, EventArgs.Empty);
+            }
+            Assert.Equal(2.0, losses.Single().Depth);
+        }
+
+        [Fact]
+        public void LabTestsForm_CancelDiscardsAnEditedDepth()
+        {
+            var tests = new List<LabTest> { new LabTest { SampleType = "Core", SampleNumber = "C-1", StartDepth = "5" } };
+            using (new ModalDriver())
+            using (var form = new LabTestsForm(tests))
+            {
+                form.Show();
+                var core = Control<DataGridView>(form, "dataGridViewCoreData");
+                EditCell(core, "Start Depth", "9");
+                Assert.Equal("9", ((LabTest)core.Rows[0].DataBoundItem).StartDepth);
+                ModalDriver.Call(form, "buttonCancel_Click", null, EventArgs.Empty);
+            }
+            Assert.Equal("5", tests.Single().StartDepth);
+        }
+
         [Fact]
         public void LabTestsForm_DeletesPerGridAndSaveStampsTypesAndSorts()
         {
