@@ -154,7 +154,7 @@ Public Class MainWindow
                 ' on, in the order of Folders. The unload loop below rebuilds the same names from
                 ' the same list, so neither loop may reorder or filter it.
                 Dim tempfolder As String = "load hku\tempuser" & profileIndex.ToString & " """ & Folder & "\ntuser.dat"""
-                System.Diagnostics.Process.Start("reg", tempfolder)
+                System.Diagnostics.Process.Start("reg", tempfolder).WaitForExit()
                 profileIndex = profileIndex + 1
             Next
 

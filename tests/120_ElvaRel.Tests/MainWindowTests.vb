@@ -31,7 +31,8 @@ Public Class MainWindowTests
             Dim bin = Path.Combine(root, "bin")
             Directory.CreateDirectory(bin)
             RegLog = Path.Combine(bin, "reg.log")
-            File.WriteAllText(Path.Combine(bin, "reg"), "#!/bin/sh" & vbLf & "printf '%s\n' ""reg $*"" >> '" & RegLog & "'" & vbLf)
+            ' It takes a moment before it writes, as loading a hive does.
+            File.WriteAllText(Path.Combine(bin, "reg"), "#!/bin/sh" & vbLf & "sleep 0.5" & vbLf & "printf '%s\n' ""reg $*"" >> '" & RegLog & "'" & vbLf)
             Process.Start("chmod", "+x """ & Path.Combine(bin, "reg") & """").WaitForExit()
             Dim pathVar = Environment.GetEnvironmentVariable("PATH")
             If Not pathVar.Contains("120.users.") Then pathVar = bin & Path.PathSeparator & pathVar Else pathVar = bin & pathVar.Substring(pathVar.IndexOf(Path.PathSeparator))
@@ -114,9 +115,10 @@ Public Class MainWindowTests
     End Sub
 
     ' Scrub for all users: each other user's hive (a user folder with NTUSER.DAT, not Default User)
-    ' is loaded with reg as HKU\tempuserN. The next step grants the Windows account of this user
-    ' rights on each hive's profiles key; there are no Windows accounts under Mono, so the job stops
-    ' there (the rest is followed through the code: see the README).
+    ' is loaded with reg as HKU\tempuserN, each load ending before the next step. That step grants
+    ' the Windows account of this user rights on each hive's profiles key; there are no Windows
+    ' accounts under Mono, so the job stops there (the rest is followed through the code: see the
+    ' README).
     <Fact>
     Public Sub Scrub_AllUsers_LoadsEachOtherUsersHive()
         SyncLock GetType(MainWindowTests)
@@ -132,10 +134,7 @@ Public Class MainWindowTests
                 w.btnCurrUser.IsChecked = False
                 w.btnAllUsers.IsChecked = True
                 Assert.Throws(Of Security.Principal.IdentityNotMappedException)(Sub() w.btnScrub.PerformClick())
-                Dim deadline = Date.Now.AddSeconds(5)
-                While Not File.Exists(m.RegLog) AndAlso Date.Now < deadline
-                    Threading.Thread.Sleep(50)
-                End While
+                ' Each load has ended before that step.
                 Dim reg = File.ReadAllLines(m.RegLog)
                 Assert.Single(reg)
                 ' (Mono splits the arguments as a POSIX shell does: the backslash before "tempuser0" goes.)
