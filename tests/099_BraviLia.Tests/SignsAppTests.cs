@@ -119,6 +119,45 @@ namespace BraviLia.Tests
             Assert.Equal(cells[1].ToString(), connector.TargetItemId);
         }
 
+        /// <summary>With modify handling on, the host's change event for a post cell: an edit that leaves its origin
+        /// keeps its connector; moving the post replaces the connector (drawing none, as connect on place is off).</summary>
+        [Fact]
+        public void MovingAPost_ReplacesItsConnector()
+        {
+            Ustation.Ustation.Run("BraviLia LoadMain");
+            long[] cells = PlaceCells("0,0", "20,0");
+            Ustation.Ustation.Run("place line 1,0 19,0");
+            long line = HostRuntime.ActiveModel.Elements.Last(e => e.Type == "Line").Id;
+            var assembly = new AssemblyItemType(ElementUtility.FindElementById(cells[0]));
+            assembly.Attach("");
+            assembly.Name = "A-12";
+            new PostItemType(ElementUtility.FindElementById(cells[1])).Attach("", "A-12", "");
+            new ConnectorItemType(ElementUtility.FindElementById(line)).Attach("A-12", cells[0].ToString(), cells[1].ToString());
+            var post = HostRuntime.ActiveModel.Elements.Single(e => e.Id == cells[1]);
+            var changed = (Bentley.MstnPlatformNET.AddIn.ElementChangedEventHandler)typeof(Bentley.MstnPlatformNET.AddIn)
+                .GetField("ElementChangedEvent", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(SignsApp.App);
+            SignsApp.ModifyEventEnabled = true;
+            try
+            {
+                // The host hands the element as it was (its native reference) and as it is now.
+                Action<ElementData> modify = old => changed(SignsApp.App, new Bentley.MstnPlatformNET.AddIn.ElementChangedEventArgs(
+                    Bentley.MstnPlatformNET.AddIn.ChangeTrackKind.Modify, System.Runtime.InteropServices.GCHandle.ToIntPtr(System.Runtime.InteropServices.GCHandle.Alloc(old)),
+                    ElementUtility.FindElementById(cells[1])));
+                var before = new ElementData { Id = post.Id, Type = post.Type, Model = post.Model };
+                before.Points.AddRange(post.Points);
+                modify(before);
+                Assert.NotNull(ElementUtility.FindElementById(line));
+
+                post.Points[0] = new Bentley.GeometryNET.DPoint3d(post.Points[0].X, post.Points[0].Y + 5000, 0);
+                modify(before);
+                Assert.Null(ElementUtility.FindElementById(line));
+            }
+            finally
+            {
+                SignsApp.ModifyEventEnabled = false;
+            }
+        }
+
         private long[] PlaceCells(params string[] points)
         {
             Ustation.Ustation.Run("attach library \"" + Path.Combine(dir, "posts.cel") + "\"", "active cell P-1", "place cell");

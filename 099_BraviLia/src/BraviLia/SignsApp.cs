@@ -192,12 +192,12 @@ namespace BraviLia
         public static bool ReconnectAllAssemblyPostsEnabled { get; set; } = true;
 
         /// <summary>
-        /// Tests whether two elements have origins that are equal
+        /// Tests whether two elements have origins that differ
         /// </summary>
         /// <param name="c0">The first element</param>
         /// <param name="c1">The second element</param>
-        /// <returns>true if the elements are both cells and have the same origin</returns>
-        private static bool TestCellsAndEqualOrigins(Element c0, Element c1)
+        /// <returns>true if the elements are both cells and have different origins</returns>
+        private static bool TestCellsAndMovedOrigins(Element c0, Element c1)
         {
             // Matched on the type name string, so any element type whose name contains
             // CellHeaderElement passes.
@@ -210,9 +210,9 @@ namespace BraviLia
             DPoint3d originNew = new DPoint3d(0, 0, 0);
             (c1 as CellHeaderElement).GetSnapOrigin(out originNew);
 
-            // Origins must be exactly equal. Any movement of the snap origin, however small,
-            // returns false.
-            if (!originOld.Equals(originNew))
+            // Origins are compared exactly. Any movement of the snap origin, however small,
+            // returns true.
+            if (originOld.Equals(originNew))
             {
                 return false;
             }
@@ -284,9 +284,9 @@ namespace BraviLia
                 if(!ModifyEventEnabled) return;
                 
                 // The old element comes from OldElementRef and the new one from the event
-                // arguments. Reconnection runs only when both are cells whose origins are
-                // unchanged.
-                bool test = TestCellsAndEqualOrigins(Bentley.DgnPlatformNET.Elements.Element.GetFromElementRef(Args.OldElementRef),
+                // arguments. Reconnection runs only when both are cells whose origins have
+                // moved.
+                bool test = TestCellsAndMovedOrigins(Bentley.DgnPlatformNET.Elements.Element.GetFromElementRef(Args.OldElementRef),
                                                     Args.NewElement);
 
                 if (test)
