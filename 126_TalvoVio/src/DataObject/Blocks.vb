@@ -62,7 +62,7 @@ Namespace DataObject
                             ' geometry, BlockExtents stays at its default.
                             Using bref As New BlockReference(New Point3d(0, 0, 0), blkrd.Id)
                                 If Not blkrd.IsAnonymous And Not blkrd.IsLayout Then
-                                    If Not Me.List.Contains(blkrd.Name.Trim.ToLower) Then
+                                    If Not Me.List.Cast(Of Block)().Any(Function(b) b.BlockName.Trim.ToLower = blkrd.Name.Trim.ToLower) Then
                                         Dim newBlock As New Block(blkrd.Name, filePath, blkrd.PreviewIcon)
                                         If bref.Bounds.HasValue Then
                                             newBlock.BlockExtents = bref.Bounds.Value
