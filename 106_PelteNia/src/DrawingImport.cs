@@ -128,6 +128,8 @@ namespace PelteNia
                     // The custom command opens the given drawing and writes its structures and
                     // pipes to the data file; both paths are escaped for the Lisp string.
                     acadDoc.SendCommand("( PELTELINDrainage \"" + filePath + "\" \"" + dataFilePath + "\" ) ");
+                    // The send call can return before the command has written the data file.
+                    Common.WaitForFile(xmlPath);
                     acadApp.WindowState = AcWindowState.acMin;
                     acadApp.Visible = false;
 
