@@ -238,11 +238,12 @@ Public Class StructInfo
         Public Sub New(ByVal xmlObject As XmlNode)
             For Each child As XmlNode In xmlObject.Attributes
                 Me._featureAttrs.Add(child.Name, child.InnerText)
+                Me._feature = True
             Next
         End Sub
         ''' <summary>
-        ''' Gives Nothing unless _feature is True. The "Features" node, unlike the others, gets no
-        ''' image index.
+        ''' Gives Nothing unless _feature is True, which New sets when the element has attributes.
+        ''' The "Features" node, unlike the others, gets no image index.
         ''' </summary>
         Public Function ToTreeNode()
             If Me._feature = True Then

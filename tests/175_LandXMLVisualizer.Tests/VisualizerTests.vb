@@ -249,6 +249,16 @@ Public Class VisualizerTests
     End Sub
 
     <Fact>
+    Public Sub Open_ShowsAnInletStructuresAttributesUnderFeatures()
+        Dim inlets As String = Path.Combine(Home, "inlets.xml")
+        File.WriteAllText(inlets, File.ReadAllText(site).Replace("<CircStruct diameter=""4.0"" />", "<InletStruct desc=""Curb inlet"" />"))
+        CallModule("moduleLoadXML", "LoadLandXMLFile", inlets)
+        Dim desc As TreeNode = FindNode(Member(Of TreeView)(frm, "TreeViewPlan").Nodes, "Desc: Curb inlet")
+        Assert.NotNull(desc)
+        Assert.Equal("Features", desc.Parent.Text)
+    End Sub
+
+    <Fact>
     Public Sub TreeCheck_UncheckingAGroupUnchecksItsEntries()
         CallModule("moduleLoadXML", "LoadLandXMLFile", site)
         Dim tree As TreeView = Member(Of TreeView)(frm, "TreeViewPlan")
