@@ -112,9 +112,9 @@ Public Class formMain
                 ListSelectedProjectFiles()
             End If
         End If
-        ' Cleared on every tab change, so leaving and returning without touching a checkbox does
-        ' not rebuild the list.
-        moduleMain.Update = False
+        ' Cleared once the Actions tab is shown, so leaving and returning without touching a
+        ' checkbox does not rebuild the list.
+        If TabControl1.SelectedTab Is TabPageActions Then moduleMain.Update = False
 
     End Sub
 

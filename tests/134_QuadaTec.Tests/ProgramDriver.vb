@@ -4,7 +4,8 @@ Imports System.IO
 ' Runs a WinForms program of this tree in its own process, from its own entry point, and drives
 ' its main form once it is open: the program's own start, and room for handlers that call End.
 ' Actions: "click:Name" (a button, menu or tool-strip item of the form), "check:Name" (a check
-' box or option), "select:Name=index" (an item of a list), "help:" (F1), "call:Method" (a
+' box or option; "check:Name=index" flips the box of a list view's item), "select:Name=index" (an
+' item of a list, or a tab), "help:" (F1), "call:Method" (a
 ' handler Control_Event of the form, called with that control and EventArgs.Empty, or
 ' "call:Method=value" with its event arguments made from value), "print:Name" (the Text of a
 ' control or item, a list's rows), "wait:ms". A dialog that a handler opens is written out
@@ -49,10 +50,12 @@ static class Driver {
     }
     object c = Member(form, name);
     if (c == null) throw new Exception(""no member "" + name);
+    if (verb == ""check"" && c is ListView) { var item = ((ListView)c).Items[int.Parse(arg)]; item.Checked = !item.Checked; return; }
     if (verb == ""check"") { c.GetType().GetProperty(""Checked"").SetValue(c, true, null); return; }
     if (verb == ""select"") {
       if (c is ListView) { foreach (ListViewItem it in ((ListView)c).SelectedItems) it.Selected = false; ((ListView)c).Items[int.Parse(arg)].Selected = true; }
       else if (c is ComboBox) ((ComboBox)c).SelectedIndex = int.Parse(arg);
+      else if (c is TabControl) ((TabControl)c).SelectedIndex = int.Parse(arg);
       else ((ListBox)c).SelectedIndex = int.Parse(arg);
       return;
     }

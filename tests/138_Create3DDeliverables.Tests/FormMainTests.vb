@@ -134,6 +134,22 @@ Public Class FormMainTests
         Assert.StartsWith("Error(s) occurred. Last error: ", r.Line("ToolStripStatusLabel1"))
     End Sub
 
+    ' A command unchecked after the actions were listed: the Actions tab lists them again when it
+    ' is next opened, also by way of the Results tab.
+    <Fact>
+    Public Sub Actions_AreListedAgainAfterACommandIsUnchecked()
+        Dim s = Program()
+        ProgramDriver.Run(s.Exe, s.Env, 60000)
+        Write(s.UserData(), "<C3DDeliverables><AutoCAD><Command Source=""*.xml"" Destination=""Out"" Naming="""" /><Command Source=""*.dwg"" Destination=""Out"" Naming="""" /></AutoCAD></C3DDeliverables>")
+        Write(Path.Combine(s.Project, "EG.xml"), String.Format(LandXml, "<Surfaces/>"))
+        Write(Path.Combine(s.Project, "Corridor.dwg"), "c")
+        Dim r = ProgramDriver.Run(s.Exe, s.Env, 60000, "dialog:Browse For Folder=ok:", "click:ToolStripMenuItemOpen", "print:ListViewActions",
+                                  "select:TabControl1=0", "check:ListViewCommands=1", "select:TabControl1=2", "select:TabControl1=1", "print:ListViewActions")
+        Assert.True(r.ExitCode = 3, r.Output)
+        Dim names = Rows(r, "ListViewActions").Select(Function(a) Path.GetFileName(a.Split({" | "}, StringSplitOptions.None)(0))).ToArray()
+        Assert.Equal({"EG.xml", "Corridor.dwg", "EG.xml"}, names)
+    End Sub
+
     ' A command file that cannot be written: the program still starts, and Reset says the save failed.
     <Fact>
     Public Sub Reset_TellsWhenTheCommandsCannotBeWritten()
