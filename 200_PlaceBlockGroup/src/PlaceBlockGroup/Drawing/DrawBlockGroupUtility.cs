@@ -8,11 +8,13 @@ namespace PlaceBlockGroup.Drawing
     {
         /// <summary>
         /// Name match ignores case; returns the first alignment whose name matches, or null when
-        /// none does or the drawing has none.
+        /// none does or the drawing has none. The alignment is opened for read outside any
+        /// transaction, so the caller disposes it to close it.
         /// </summary>
         public static Alignment GetAlignmentByName( string alignmentName )
         {
             Alignment result = null;
+            ObjectId resultId = ObjectId.Null;
             using (Transaction transaction = Active.Database.TransactionManager.StartTransaction())
             {
                 ObjectIdCollection alignments = CivilApplication.ActiveDocument.GetAlignmentIds();
@@ -23,15 +25,18 @@ namespace PlaceBlockGroup.Drawing
 
                     if (alignmentName.ToLower().Equals(alignent.Name.ToLower()))
                     {
-                        result = alignent;
+                        resultId = alignmentId;
                         break;
                     }
                 }
 
-                // The returned alignment was opened inside this transaction, so callers reading it
-                // afterwards rely on it staying usable once the transaction ends.
                 transaction.Commit();
             }
+
+            // Objects of the committed transaction are closed, so the alignment is opened again
+            // for read outside it.
+            if (!resultId.IsNull)
+                result = (Alignment) resultId.Open(OpenMode.ForRead);
 
             return result;
         }
