@@ -58,19 +58,21 @@ Module modGeneral
         Dim a As String()
         a = str.Split(New [Char]() {CType(Microsoft.VisualBasic.Constants.vbCrLf, Char), CType(Microsoft.VisualBasic.Constants.vbLf, Char)}, StringSplitOptions.RemoveEmptyEntries)
 
+        ReplaceReservedXMLCharacters = ""
         For Each stringrow As String In a
             firstQuote = stringrow.IndexOf(""""c)
             lastQuote = stringrow.LastIndexOf(""""c)
             If firstQuote > 0 And firstQuote < lastQuote Then
-                stringrow.Replace("&", "&amp;")
-                stringrow.Replace("'", "&apos;")
-                stringrow.Replace(Chr(34), "&quot;")
-                stringrow.Replace("<", "&lt;")
-                stringrow.Replace(">", "&gt;")
+                stringrow = stringrow.Replace("&", "&amp;")
+                stringrow = stringrow.Replace("'", "&apos;")
+                stringrow = stringrow.Replace(Chr(34), "&quot;")
+                stringrow = stringrow.Replace("<", "&lt;")
+                stringrow = stringrow.Replace(">", "&gt;")
             End If
+            ReplaceReservedXMLCharacters &= stringrow
         Next
 
-        Return str
+        Return ReplaceReservedXMLCharacters
     End Function
 
     ''' <summary>
