@@ -1336,7 +1336,7 @@ namespace Bentley.RalmeNo.GeometryModel
             var p2 = Helpers.NearestIntersectToPoint(aoIntersections, startPt).PointOn1.Coordinates;
 
             l1 = l1.ExtendOrTrimBeginByPoint(p1) as Line;
-            l1 = l1.ExtendOrTrimEndByPoint(p2) as Line;
+            l1 = l1?.ExtendOrTrimEndByPoint(p2) as Line;
             // When the end points lie behind startPt, trimming along the found direction returns
             // no line. The line is then rebuilt pointing the opposite way, and trimmed to the same
             // two points.
