@@ -449,6 +449,7 @@ namespace Bentley.RalmeNo.GeometryModel
             // instead of one for the whole element.
             if (linearElement as LinearComplex != null && this.StartMethod.Value == EqualSpacePointRuleController.StartMethod.BySegment)
             {
+                points = new LinearPointCollection(new DPoint3d[0], linearElement);
                 foreach (LinearElement element in (linearElement as LinearComplex).GetNestedSubLinearElements())
                 {
                     List<DPoint3d> pointCollection = null;
