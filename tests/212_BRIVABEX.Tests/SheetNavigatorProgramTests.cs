@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using Xunit;
 
@@ -57,5 +58,21 @@ public class SheetNavigatorProgramTests : IDisposable
         Assert.Equal("B-12", messages.RunMessage("GetSheetNumberFromSheetXml:<SheetMetadata><SheetType>USERVERSION01</SheetType>"
             + "<AdHocPoints><Point><SheetNumber>B-12</SheetNumber></Point></AdHocPoints></SheetMetadata>"));
         Assert.Equal("", messages.RunMessage("NoSuchMessage"));
+    }
+
+    // The processing dialog runs on its own thread; closed there after DoModal raised its modal event and before that
+    // event's handlers return, it must still release the caller waiting in DoModal.
+    [Fact]
+    public void Processing_dialog_closed_right_after_its_modal_event_releases_DoModal()
+    {
+        var wrapper = new BRIVABEX.Dialogs.ProcessingDialog.ProcessingDialogThreadWrapper();
+        var dialog = (BRIVABEX.Dialogs.ProcessingDialog.ProcessingDialog)typeof(BRIVABEX.Dialogs.ProcessingDialog.ProcessingDialogThreadWrapper)
+            .GetField("Dialog", Any).GetValue(wrapper);
+        var closed = new System.Threading.ManualResetEventSlim();
+        dialog.ClosedEvent += closed.Set;
+        wrapper.Show();
+        Assert.True(System.Threading.SpinWait.SpinUntil(() => dialog.IsHandleCreated && dialog.Visible, 5000));
+        wrapper.DoModalEvent += () => { wrapper.Close(); closed.Wait(5000); };
+        Assert.True(Task.Run(() => wrapper.DoModal()).Wait(5000));
     }
 }

@@ -84,14 +84,12 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 
         public void DoModal()
         {
+            ThreadEvent = new AutoResetEvent(false);
             if (Dialog.InvokeRequired)
                 Dialog.Invoke(DoModalEvent);
             else
                 DoModalEvent();
 
-            ThreadEvent = new AutoResetEvent(false);
-            // The wait handle is created after DoModalEvent fires. If the dialog closes before
-            // this line, Dialog_ClosedEvent finds it null and WaitOne never returns.
             ThreadEvent.WaitOne();
         }
 

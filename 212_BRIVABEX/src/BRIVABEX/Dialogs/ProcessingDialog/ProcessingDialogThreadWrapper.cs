@@ -48,11 +48,11 @@ namespace BRIVABEX.Dialogs.ProcessingDialog
 
         public void DoModal()
         {
+            ThreadEvent = new System.Threading.AutoResetEvent(false);
             if (Dialog.InvokeRequired)
                 Dialog.Invoke(DoModalEvent);
             else
                 DoModalEvent();
-            ThreadEvent = new System.Threading.AutoResetEvent(false);
             // Blocks the calling thread until the dialog reports that it has closed.
             ThreadEvent.WaitOne();
         }
