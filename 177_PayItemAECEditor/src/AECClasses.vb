@@ -534,10 +534,10 @@ Public Class GroupCodes
         Public Function Merge(ByVal gc As GroupItem) As GroupItem
             Try
                 ' Fields are merged in order and any exception is swallowed, so a failure part
-                ' way, such as a Nothing Description, leaves the fields above it already
+                ' way, such as a Nothing comment, leaves the fields above it already
                 ' merged and the rest unchanged.
                 If MyClass.GroupCode.Code.Trim = "" Or gc.GroupCode.Code.Trim <> "" Then MyClass.GroupCode = gc.GroupCode
-                If MyClass.Description.Trim = "" Or gc.Description.Trim <> "" Then MyClass.Description = gc.Description
+                If String.IsNullOrWhiteSpace(MyClass.Description) Or Not String.IsNullOrWhiteSpace(gc.Description) Then MyClass.Description = gc.Description
 
                 If MyClass.Comments.C1.Trim = "" Or gc.Comments.C1.Trim <> "" Then MyClass.Comments.C1 = gc.Comments.C1
                 If MyClass.Comments.C2.Trim = "" Or gc.Comments.C2.Trim <> "" Then MyClass.Comments.C2 = gc.Comments.C2

@@ -58,4 +58,13 @@ Public Class EntityAttributesRules
         Assert.Equal("2.0", ea.BlockScale)
     End Sub
 
+    <Fact>
+    Public Sub GroupItem_MergeWithNoDescriptionYet_StillMergesTheComments()
+        Dim from As New GroupCodes.GroupItem("101-1")
+        from.Comments.C1 = "first"
+        from.Comments.C2 = "second"
+        Dim item As GroupCodes.GroupItem = New GroupCodes.GroupItem("101-1").Merge(from)
+        Assert.Equal({"first", "second"}, {item.Comments.C1, item.Comments.C2})
+    End Sub
+
 End Class
