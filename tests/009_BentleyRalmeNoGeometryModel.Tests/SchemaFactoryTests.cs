@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using Bentley.ECObjects.Lightweight;
 using Bentley.ECObjects.Schema;
 using Bentley.GeometryNET;
 using Bentley.RalmeNo;
@@ -7,8 +8,11 @@ using Bentley.RalmeNo.DomainModel;
 using Bentley.RalmeNo.Geometry;
 using Bentley.RalmeNo.GeometryModel;
 using Bentley.RalmeNo.GeometryModel.EC;
+using Bentley.RalmeNo.GeometryModel.ModelDetailing;
+using Bentley.RalmeNo.GeometryModel.ModelDetailing.EC;
 using Bentley.RalmeNo.Model;
 using Bentley.RalmeNo.Objects;
+using Bentley.TerrainModelNET;
 using Xunit;
 
 namespace GeometryModel.Tests
@@ -45,6 +49,21 @@ namespace GeometryModel.Tests
             foreach (string name in new[] { "GeometricSpace__GeometricEntity", "SpeedTable__SpeedSection", "CantEntity__CantStationPoint",
                 "SuperElevation__SuperElevationRule", "DTMSlopeTraceComponent__GeometryAspect" })
                 Assert.IsAssignableFrom<IECRelationshipClass>(schema[name]);
+        }
+
+        [Fact]
+        public void TheConicSlopeTerrainRulesBindTheirFeatureIdsAsAnArray()
+        {
+            BooleanCSlopeEntityByDTMRule boolean = BooleanCSlopeEntityByDTMRule.Create();
+            boolean.DTMFeaturedIds.Add(new DTMFeatureId(42));
+
+            foreach (var (rule, ecClass, id) in new (object, IECClass, string)[] { (boolean, ECBooleanCSlopeEntityByDTMRuleBinder.Class, "42") })
+            {
+                LightweightProperty property = (LightweightProperty)ecClass[ecClass.Name + "_dtmFeaturedIds"];
+                LightweightArrayType array = (LightweightArrayType)property.Type;
+                Assert.Equal(1, array.GetCount(rule, property.PropertyData, null));
+                Assert.Equal(id, array.GetNativeValue(rule, property.PropertyData, 0, null));
+            }
         }
 
         [Fact]
