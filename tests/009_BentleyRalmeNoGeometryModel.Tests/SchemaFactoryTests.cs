@@ -55,9 +55,12 @@ namespace GeometryModel.Tests
         public void TheConicSlopeTerrainRulesBindTheirFeatureIdsAsAnArray()
         {
             BooleanCSlopeEntityByDTMRule boolean = BooleanCSlopeEntityByDTMRule.Create();
+            GetCSlopeDTMCutFillMeshRule cutFill = GetCSlopeDTMCutFillMeshRule.Create();
             boolean.DTMFeaturedIds.Add(new DTMFeatureId(42));
+            cutFill.DTMFeaturedIds.Add(new DTMFeatureId(43));
 
-            foreach (var (rule, ecClass, id) in new (object, IECClass, string)[] { (boolean, ECBooleanCSlopeEntityByDTMRuleBinder.Class, "42") })
+            foreach (var (rule, ecClass, id) in new (object, IECClass, string)[] { (boolean, ECBooleanCSlopeEntityByDTMRuleBinder.Class, "42"),
+                (cutFill, ECGetCSlopeDTMCutFillMeshRuleBinder.Class, "43") })
             {
                 LightweightProperty property = (LightweightProperty)ecClass[ecClass.Name + "_dtmFeaturedIds"];
                 LightweightArrayType array = (LightweightArrayType)property.Type;

@@ -47,6 +47,12 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
                     LightweightStringType.SetDelegate setdtmFeaturedIdDelegate = new LightweightStringType.SetDelegate(SetdtmFeaturedId);
                     LightweightStringType.ValueDelegate getdtmFeaturedIdDelegate = new LightweightStringType.ValueDelegate(GetdtmFeaturedId);
                     LightweightStringType dtmFeaturedIdArrayType = new LightweightStringType(getdtmFeaturedIdDelegate, setdtmFeaturedIdDelegate);
+                    LightweightArrayType arrayType = new LightweightArrayType(dtmFeaturedIdArrayType,
+                        new LightweightArrayType.CountDelegate(GetdtmFeaturedIdsCount),
+                        new LightweightArrayType.IsFixedSizeDelegate(dtmFeaturedIdsIsFixedSize),
+                        new LightweightArrayType.RemoveAtDelegate(dtmFeaturedIdsRemoveAt),
+                        new LightweightArrayType.ClearDelegate(dtmFeaturedIdsClear));
+                    m_class.Add(new LightweightProperty(CLASS_GetCSlopeDTMCutFillMeshRulee_DTMFEATUREDIDS, arrayType, PropertyIndex.dtmFeaturedId));
                 }
 
                 return m_class;
@@ -91,6 +97,37 @@ namespace Bentley.RalmeNo.GeometryModel.ModelDetailing.EC
                         csObject.DTMFeaturedIds.Add(id);
                 }
             }
+        }
+
+        private static int GetdtmFeaturedIdsCount(object instanceData, object propertyData, int unused, IECPropertyValue propVal)
+        {
+            GetCSlopeDTMCutFillMeshRule csObject = instanceData as GetCSlopeDTMCutFillMeshRule;
+            if ((PropertyIndex)propertyData == PropertyIndex.dtmFeaturedId)
+                return csObject.DTMFeaturedIds.Count;
+
+            return 0;
+        }
+
+        /// <summary>
+        /// The list has a variable size, so ids can be removed and cleared.
+        /// </summary>
+        private static bool dtmFeaturedIdsIsFixedSize(object instanceData, object propertyData, int unused, IECPropertyValue propVal)
+        {
+            return false;
+        }
+
+        private static void dtmFeaturedIdsRemoveAt(object instanceData, object propertyData, int index, IECPropertyValue propVal)
+        {
+            GetCSlopeDTMCutFillMeshRule csObject = instanceData as GetCSlopeDTMCutFillMeshRule;
+            if ((PropertyIndex)propertyData == PropertyIndex.dtmFeaturedId)
+                csObject.DTMFeaturedIds.RemoveAt(index);
+        }
+
+        private static void dtmFeaturedIdsClear(object instanceData, object propertyData, int unused, IECPropertyValue propVal)
+        {
+            GetCSlopeDTMCutFillMeshRule csObject = instanceData as GetCSlopeDTMCutFillMeshRule;
+            if ((PropertyIndex)propertyData == PropertyIndex.dtmFeaturedId)
+                csObject.DTMFeaturedIds.Clear();
         }
 
         #endregion Delegates
