@@ -503,8 +503,12 @@ namespace Bentley.RalmeNo.Objects.DataAccess
                     return null;
 
                 // Outside an operation, every call takes a new isolated copy of the active space.
+                // A handler found keeps the copy to work in; otherwise it is disposed here.
                 IObjectSpace objectSpace = ActiveRepositoryConnection.Instance.ObjectSpace.GetIsolated();
-                return GetDeleteManipulator(objectSpace, ecKey, opType, modify);
+                IDeleteHandler deleteHandler = GetDeleteManipulator(objectSpace, ecKey, opType, modify);
+                if (deleteHandler == null)
+                    objectSpace.Dispose();
+                return deleteHandler;
             }, null);
         }
 
