@@ -106,11 +106,10 @@ namespace PlaceBlockGroup
                 Program.Log("ERROR CREATING ITEM TYPE AND PROPERTIES: " + PayItemName);
                 return;
             }
-            // SetArrayProperty adds PayItems before AddPayItemsAttributeToItemType runs. That
-            // method then sees the property and only sets its priority, so PayItemStruct is not
-            // attached here either.
-            SetArrayProperty(ref itemType, "PayItems", 5);
+            // AddPayItemsAttributeToItemType adds PayItems as an array of PayItemStruct first;
+            // SetArrayProperty then finds it and leaves it as it is.
             AddPayItemsAttributeToItemType(library, ref itemType, 5);
+            SetArrayProperty(ref itemType, "PayItems", 5);
 
             SetProperty(ref itemType, "PayItemNumber", 4);
             SetProperty(ref itemType, "PayItemDescription", 3);
