@@ -167,6 +167,7 @@ namespace Bentley.RalmeNo.GeometryModel
 
         //Used to extract ByElementsRule from DTM
         internal DTMEntityByElementsRule(CivilModel civilModel, DTM dtm, IDTMEntityFactory factory, DTMEntityByElementsRuleParams parameters)
+            : base(civilModel)
         {
             // No target entity is given here, so the rule creates its own through the factory and
             // assigns the supplied DTM to it.
