@@ -284,9 +284,9 @@ namespace Bentley.RalmeNo.GeometryModel
 
                      
 
-            // Both offsets are passed as 0.0, so OffsetToFirst and OffsetToSecond are stored but
-            // do not move the line; only the angles and nearest points take part.
-            Line line =  Line.CreateTangentToTwoElements(baseElement, aheadElement, 0.0, AngleToFirst.Value, 0.0, AngleToSecond.Value, m_nearestPoint1, m_nearestPoint2);
+            // The line leaves each element at its offset and angle; the nearest points pick among
+            // the solutions.
+            Line line =  Line.CreateTangentToTwoElements(baseElement, aheadElement, OffsetToFirst.Value, AngleToFirst.Value, OffsetToSecond.Value, AngleToSecond.Value, m_nearestPoint1, m_nearestPoint2);
                         
             return line;
         
