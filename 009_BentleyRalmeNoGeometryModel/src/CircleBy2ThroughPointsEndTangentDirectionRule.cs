@@ -90,11 +90,13 @@ namespace Bentley.RalmeNo.GeometryModel
         }
 
         /// <summary>
-        /// Reversing swaps the start and end point entries; the direction entry stays as it is.
+        /// The direction is the tangent at the end point, so swapping the points would move it to
+        /// the other point and change the circle; the full circle does not depend on point order,
+        /// so reversing keeps the entries as they are.
         /// </summary>
         internal override void Reverse()
         {
-            base.SwitchEntries((int)EntryTag.StartPoint, (int)EntryTag.EndPoint);
+            base.Reverse();
         }
     }
 }
