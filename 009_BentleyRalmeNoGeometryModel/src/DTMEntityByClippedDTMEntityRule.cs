@@ -274,8 +274,10 @@ namespace Bentley.RalmeNo.GeometryModel
                 return targetDTM;
 
 				}
-			catch
+			catch (Exception e)
 			    {
+				// A failure in any step is reported under the clipping tag, which the next run clears.
+				AddObjectStatus("DTM", ObjectStatusCategory.ObjectStatusCategoryType.Error, 1700u, TargetDTMEntity != null ? TargetDTMEntity.Name : "Terrain Element", StringLocalizer.Instance.GetLocalizedString("ClippingFailed"), StringLocalizer.Instance.GetLocalizedString("ClippingFailed") + " - " + e.Message);
 				}
 
 			return null;
