@@ -26,14 +26,14 @@ namespace Bentley.RalmeNo.SDK
 		#region methods
 		/// <summary>
 		/// A generator, when set, takes priority and yields a fresh wrapper for each enumeration,
-		/// so repeated foreach loops each start from the beginning.
+		/// so repeated foreach loops each start from the beginning; the enumerator owns it.
 		/// </summary>
 		public virtual IEnumerator<Bentley.RalmeNo.GeometryModel.SDK.Alignment> GetEnumeratorExp()
 		{
 			if (null != m_generator)
 			{
 				return new AlignmentEnumerator
-				(m_generator());
+				(m_generator(), true);
 			}
 			// Without a generator, every enumerator shares the one wrapper, so two enumerations at
 			// once move the same cursor.

@@ -11,16 +11,18 @@ namespace Bentley.RalmeNo.SDK
 	{
 		#region members
 		AlignmentCollectionWrapper m_col;
+		bool m_ownsCol;
 		#endregion
 		
 		#region ctors/dtors
 		/// <summary>
 		/// The enumerator keeps no position of its own; the wrapper holds the cursor, so Reset and
-		/// MoveNext act on the shared native state.
+		/// MoveNext act on the shared native state. An owned wrapper is disposed with the enumerator.
 		/// </summary>
-		public AlignmentEnumerator(AlignmentCollectionWrapper col)
+		public AlignmentEnumerator(AlignmentCollectionWrapper col, bool ownsCol = false)
 		{
 			m_col = col;
+			m_ownsCol = ownsCol;
 		}
 		#endregion
 		
@@ -59,11 +61,13 @@ namespace Bentley.RalmeNo.SDK
 
 		#region IDisposable 'Members'
 		/// <summary>
-		/// Disposing releases nothing, because the collection wrapper is not owned by this
-		/// enumerator.
+		/// Disposing releases the collection wrapper only when this enumerator owns it, as a
+		/// generated one is; a shared wrapper is left to its collection.
 		/// </summary>
 		protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
 		{
+			if (disposing && m_ownsCol)
+				m_col.Dispose();
 		}
 
 		public void Dispose()
